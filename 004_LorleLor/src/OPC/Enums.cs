@@ -1,0 +1,29 @@
+namespace LorleLor.OPC
+{
+    public enum LCID : int
+    {
+        LANGUAGE_NEUTRAL_NEUTRAL = 0x00,
+        LANGUAGE_NEUTRAL_DEFAULT = 0x400,
+        LANGUAGE_NEUTRAL_SYSDEFAULT = 0x800,
+        LANGUAGE_ENGLISH_US = 0x409,
+        LANGUAGE_ITALIAN_ITALIAN = 0x410,
+        LANGUAGE_GERMAN_GERMAN = 0x407
+    }
+
+    public enum Interfaces
+    {
+        IOPCSERVER,
+        IOPCCOMMON,
+        IOPCSYNCIO,
+        IOPCSYNCIO2,
+        IOPCASYNCIO,
+        IOPCASYNCIO2,
+        IOPCASYNCIO3,
+        IOPCITEMDEADBANDMGT,
+        IOPCITEMSAMPLINGMGT,
+        IOPCBROWSESERVERADDRESSSPACE,
+        IOPCBROWSE,
+        IOPCITEMPROPERTIES,
+        IOPCITEMMGT
+    }
+}

@@ -1,0 +1,10 @@
+Namespace Client
+''' <summary>
+''' Adds no members. All behaviour comes from Trend.
+''' </summary>
+Public Class DigitalTrend
+    Inherits Trend
+
+
+End Class
+End Namespace

@@ -1,0 +1,10 @@
+using System.Windows.Forms;
+using System.Windows.Forms.Design;
+using SelriVo.Localizacion;
+
+namespace PLCSketch.Controls {
+    /// <summary>
+    /// STANDARD is value 0, so an unset Editors field means STANDARD.
+    /// </summary>
+    public enum Editors { STANDARD, MULTILINE_TEXT }
+}

@@ -1,0 +1,51 @@
+using LorleLor.Serialization;
+
+namespace PLCSketch
+{
+    /// <summary>
+    /// Rappresenta una scheda di input analogico a 4 canali - 10kOhm.
+    /// </summary>
+    [FileVersion("CFG_V01")]
+    public class MLADC4R10000 : ADC4Board
+    {
+        /// <summary>
+        /// Costruttore di default - non usare.
+        /// </summary>
+        /// <exception cref="CustomApplicationException">Lanciata se il riferimento alla scheda è nullo</exception>
+        public MLADC4R10000() :
+            base()
+        {
+            // The default constructor sets only the descriptive fields and adds no channels.
+            Name = "ML-ADC4-R10000";
+            Remark = "4 ingressi analogici isolati 0-10kOhm";
+            Image = "IMG_PLC_ADC4";
+            BusCurrentmA = 55;
+        }
+        /// <summary>
+        /// Crea una scheda MLADC4R10000
+        /// </summary>
+        /// <param name="plc">PLC alla quale appartiene la scheda</param>
+        /// <exception cref="CustomApplicationException">Lanciata se il riferimento alla scheda è nullo</exception>
+        public MLADC4R10000(PLC plc) :
+            base(plc)
+        {
+            // All four channels from the base constructor are set to 10 kOhm resistance, and this
+            // card draws 55 mA.
+            Name = "ML-ADC4-R10000";
+            Remark = "4 ingressi analogici isolati 0-10kOhm";
+            Image = "IMG_PLC_ADC4";
+            BusCurrentmA = 55;
+            Remote = false;
+            Internal = false;
+            ((ADC)ADCs[0]).SensorID = (int)ADCSetting.ADCUMInternalID.R10000;
+            ((ADC)ADCs[1]).SensorID = (int)ADCSetting.ADCUMInternalID.R10000;
+            ((ADC)ADCs[2]).SensorID = (int)ADCSetting.ADCUMInternalID.R10000;
+            ((ADC)ADCs[3]).SensorID = (int)ADCSetting.ADCUMInternalID.R10000;
+
+            ((ADC)ADCs[0]).CompatibleHardwareType = ADCSetting.ADCChannelType.INPUT_R10000;
+            ((ADC)ADCs[1]).CompatibleHardwareType = ADCSetting.ADCChannelType.INPUT_R10000;
+            ((ADC)ADCs[2]).CompatibleHardwareType = ADCSetting.ADCChannelType.INPUT_R10000;
+            ((ADC)ADCs[3]).CompatibleHardwareType = ADCSetting.ADCChannelType.INPUT_R10000;
+        }
+    }
+}

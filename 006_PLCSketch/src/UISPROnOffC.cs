@@ -1,0 +1,515 @@
+namespace PLCSketch
+{
+	using System;
+	using System.Drawing;
+	using System.ComponentModel;
+	using System.Windows.Forms;
+	using System.Collections.Specialized;
+	using RalroVio.Chart;
+	using RalroVio.Controls;
+	using LorleLor.Windows;
+	using LorleLor.Math;
+	using SelriVo.HistLib;
+
+	/// <summary>
+	/// Edits one on/off block. Values are stored raw as Int16 and shown in the selected unit
+	/// through its FormulaY. FormulaYInv converts typed values back to raw.
+	/// </summary>
+	public class UISPROnOffC: System.Windows.Forms.Form
+	{
+		protected ROnOffBlockC m_block;
+        protected EU m_eu;
+		#region Form Controls
+		protected System.Windows.Forms.ToolTip tlt;
+		#endregion
+		#region Form Controls
+		private RalroVio.Controls.TitleBar panBottom;
+		protected RalroVio.Controls.exButton btnOK;
+		protected RalroVio.Controls.exButton btnCancel;
+		protected RalroVio.Controls.ExTextBox txtXp;
+		private System.Windows.Forms.Label label2;
+		protected RalroVio.Controls.ExTextBox txtBp;
+		private RalroVio.Controls.Checker chkAuto;
+        private RalroVio.Controls.SelectBox cmbEU;
+		private System.Windows.Forms.Label lblXp;
+		private System.Windows.Forms.Label lblBp;
+		private RalroVio.Controls.Checker chkY1Man;
+		private RalroVio.Controls.Checker chkY2Man;
+		private RalroVio.Controls.Checker chkY3Man;
+		private RalroVio.Controls.Checker chkY4Man;
+		public System.Windows.Forms.HelpProvider help;
+		private System.ComponentModel.IContainer components;
+		#endregion
+
+		#region Constructors
+		public UISPROnOffC()
+		{
+			InitializeComponent();
+		}
+		public UISPROnOffC(ROnOffBlockC block) 
+		{
+			InitializeComponent();
+			m_block = block;
+			help.SetHelpKeyword(this, block.Help3);
+			// Fill EUs
+			ListDictionary lstranges = new ListDictionary();
+			this.chkY1Man.Visible = false;
+			this.chkY3Man.Visible = false;
+			this.chkY3Man.Visible = false;
+			this.chkY4Man.Visible = false;
+			
+            cmbEU.Clear();
+            foreach (EU eu in App.EUs)
+            {
+                if (eu.Range == m_block.EURange)
+                    m_eu = eu;
+                // Only the first unit of each range goes into the list, because ListDictionary.Add
+                // throws on a repeated key.
+                if (!lstranges.Contains(eu.Range))
+                {
+					cmbEU.AddItem(eu.Range, eu.GetRangeDescription());
+					lstranges.Add(eu.Range, eu);
+                }
+            }
+			// This enthalpy unit is built here rather than taken from App.EUs. With it, raw 2500
+			// shows as 25.0 kJ/kg, and 25.0 typed back stores 2500.
+			m_euenthalpy = new EU();
+			m_euenthalpy.Range = EU.Ranges.ENTHALPY;
+			m_euenthalpy.ID = 70;
+			m_euenthalpy.FormulaY = "Me/100";
+			m_euenthalpy.FormulaYInv = "Me*100";
+			m_euenthalpy.Name = "";
+			m_euenthalpy.UnitX = "V";
+			m_euenthalpy.UnitY = "kJ/kg";
+			m_euenthalpy.FormatX = "{0:0.000}";
+			m_euenthalpy.FormatY = "{0:0.0}";
+			m_euenthalpy.MinXValue = 0.0d;
+			m_euenthalpy.MaxXValue = 10.0d;
+			cmbEU.AddItem(m_euenthalpy.Range, m_euenthalpy.GetRangeDescription());
+			if (m_block.EURange == EU.Ranges.ENTHALPY){
+				m_eu = m_euenthalpy;
+			}
+			
+			// The selection is set and FillData runs before the handler is attached, so this first
+			// selection does not trigger a second refill.
+			cmbEU.SelectedItem = m_block.EURange;
+			lstranges.Clear();
+			FillData();
+			cmbEU.SelectIndexChanged += new RalroVio.Controls.SelectBox.SelectIndexChangedDelegate(cmbEU_SelectIndexChanged);
+		}
+		#endregion
+
+		#region Disposing
+		/// <summary>
+		/// Clean up any resources being used.
+		/// </summary>
+		protected override void Dispose(bool disposing)
+		{
+			if (disposing)
+			{
+				if(components != null)
+				{
+					components.Dispose();
+				}
+			}
+			base.Dispose(disposing);
+		}
+		#endregion
+
+		#region Windows Form Designer generated code
+		/// <summary>
+		/// Required method for Designer support - do not modify
+		/// the contents of this method with the code editor.
+		/// </summary>
+		private void InitializeComponent()
+		{
+			this.components = new System.ComponentModel.Container();
+			System.ComponentModel.ComponentResourceManager resources = new System.ComponentModel.ComponentResourceManager(typeof(UISPROnOffC));
+			this.txtXp = new RalroVio.Controls.ExTextBox();
+			this.lblXp = new System.Windows.Forms.Label();
+			this.tlt = new System.Windows.Forms.ToolTip(this.components);
+			this.panBottom = new RalroVio.Controls.TitleBar();
+			this.btnOK = new RalroVio.Controls.exButton();
+			this.btnCancel = new RalroVio.Controls.exButton();
+			this.label2 = new System.Windows.Forms.Label();
+			this.cmbEU = new RalroVio.Controls.SelectBox();
+			this.txtBp = new RalroVio.Controls.ExTextBox();
+			this.lblBp = new System.Windows.Forms.Label();
+			this.chkAuto = new RalroVio.Controls.Checker();
+			this.chkY1Man = new RalroVio.Controls.Checker();
+			this.chkY2Man = new RalroVio.Controls.Checker();
+			this.chkY3Man = new RalroVio.Controls.Checker();
+			this.chkY4Man = new RalroVio.Controls.Checker();
+			this.help = new System.Windows.Forms.HelpProvider();
+			this.panBottom.SuspendLayout();
+			this.SuspendLayout();
+			// 
+			// txtXp
+			// 
+			this.txtXp.AcceptsTab = true;
+			this.txtXp.BackColor = System.Drawing.SystemColors.Window;
+			this.txtXp.BorderColor = System.Drawing.SystemColors.AppWorkspace;
+			this.txtXp.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle;
+			this.txtXp.Filter = RalroVio.Controls.ExTextBox.Filters.None;
+			this.txtXp.ForeColor = System.Drawing.SystemColors.WindowText;
+			resources.ApplyResources(this.txtXp, "txtXp");
+			this.txtXp.Name = "txtXp";
+			this.help.SetShowHelp(this.txtXp, ((bool)(resources.GetObject("txtXp.ShowHelp"))));
+			this.txtXp.Value = "";
+			// 
+			// lblXp
+			// 
+			resources.ApplyResources(this.lblXp, "lblXp");
+			this.lblXp.Name = "lblXp";
+			this.help.SetShowHelp(this.lblXp, ((bool)(resources.GetObject("lblXp.ShowHelp"))));
+			// 
+			// panBottom
+			// 
+			this.panBottom.Angle = 45F;
+			this.panBottom.Border = true;
+			this.panBottom.BorderColor = System.Drawing.SystemColors.ControlDarkDark;
+			this.panBottom.Controls.Add(this.btnOK);
+			this.panBottom.Controls.Add(this.btnCancel);
+			resources.ApplyResources(this.panBottom, "panBottom");
+			this.panBottom.EndColor = System.Drawing.SystemColors.ControlLightLight;
+			this.panBottom.ForeColor = System.Drawing.Color.White;
+			this.panBottom.HTextAlign = System.Windows.Forms.HorizontalAlignment.Left;
+			this.panBottom.Name = "panBottom";
+			this.help.SetShowHelp(this.panBottom, ((bool)(resources.GetObject("panBottom.ShowHelp"))));
+			this.panBottom.StartColor = System.Drawing.SystemColors.ActiveBorder;
+			this.panBottom.Title = null;
+			this.panBottom.VTextAlign = RalroVio.Controls.VerticalAlignment.Middle;
+			// 
+			// btnOK
+			// 
+			resources.ApplyResources(this.btnOK, "btnOK");
+			this.btnOK.BackColor = System.Drawing.SystemColors.Control;
+			this.btnOK.ButtonBorderColor = System.Drawing.Color.FromArgb(((int)(((byte)(112)))), ((int)(((byte)(112)))), ((int)(((byte)(112)))));
+			this.btnOK.ButtonEndColor = System.Drawing.Color.FromArgb(((int)(((byte)(192)))), ((int)(((byte)(192)))), ((int)(((byte)(255)))));
+			this.btnOK.ButtonStartColor = System.Drawing.Color.FromArgb(((int)(((byte)(0)))), ((int)(((byte)(0)))), ((int)(((byte)(192)))));
+			this.btnOK.Caption = "Ok";
+			this.btnOK.Cursor = System.Windows.Forms.Cursors.Hand;
+			this.btnOK.DialogResult = System.Windows.Forms.DialogResult.OK;
+			this.btnOK.ForeColor = System.Drawing.Color.White;
+			this.btnOK.Name = "btnOK";
+			this.btnOK.Radius = 9;
+			this.help.SetShowHelp(this.btnOK, ((bool)(resources.GetObject("btnOK.ShowHelp"))));
+			this.btnOK.TrasparentColor = System.Drawing.Color.Purple;
+			this.btnOK.Click += new System.EventHandler(this.btnOK_Click);
+			// 
+			// btnCancel
+			// 
+			resources.ApplyResources(this.btnCancel, "btnCancel");
+			this.btnCancel.BackColor = System.Drawing.SystemColors.Control;
+			this.btnCancel.ButtonBorderColor = System.Drawing.Color.FromArgb(((int)(((byte)(112)))), ((int)(((byte)(112)))), ((int)(((byte)(112)))));
+			this.btnCancel.ButtonEndColor = System.Drawing.Color.FromArgb(((int)(((byte)(192)))), ((int)(((byte)(192)))), ((int)(((byte)(255)))));
+			this.btnCancel.ButtonStartColor = System.Drawing.Color.FromArgb(((int)(((byte)(0)))), ((int)(((byte)(0)))), ((int)(((byte)(192)))));
+			this.btnCancel.Caption = "Annulla";
+			this.btnCancel.Cursor = System.Windows.Forms.Cursors.Hand;
+			this.btnCancel.DialogResult = System.Windows.Forms.DialogResult.Cancel;
+			this.btnCancel.ForeColor = System.Drawing.Color.White;
+			this.btnCancel.Name = "btnCancel";
+			this.btnCancel.Radius = 8;
+			this.help.SetShowHelp(this.btnCancel, ((bool)(resources.GetObject("btnCancel.ShowHelp"))));
+			this.btnCancel.TrasparentColor = System.Drawing.Color.Purple;
+			this.btnCancel.Click += new System.EventHandler(this.btnCancel_Click);
+			// 
+			// label2
+			// 
+			resources.ApplyResources(this.label2, "label2");
+			this.label2.Name = "label2";
+			this.help.SetShowHelp(this.label2, ((bool)(resources.GetObject("label2.ShowHelp"))));
+			// 
+			// cmbEU
+			// 
+			this.cmbEU.BackBorderColor = System.Drawing.Color.Black;
+			this.cmbEU.BackColor = System.Drawing.SystemColors.Window;
+			this.cmbEU.BackEndColor = System.Drawing.Color.White;
+			this.cmbEU.BackStartColor = System.Drawing.Color.CornflowerBlue;
+			this.cmbEU.BorderColor = System.Drawing.SystemColors.AppWorkspace;
+			this.cmbEU.ButtonBorderColor = System.Drawing.SystemColors.AppWorkspace;
+			this.cmbEU.ButtonEndColor = System.Drawing.Color.LightBlue;
+			this.cmbEU.ButtonStartColor = System.Drawing.Color.Navy;
+			this.cmbEU.DrawBorder = true;
+			this.cmbEU.ForeColor = System.Drawing.SystemColors.WindowText;
+			resources.ApplyResources(this.cmbEU, "cmbEU");
+			this.cmbEU.MaxItems = 8;
+			this.cmbEU.Name = "cmbEU";
+			this.cmbEU.Radius = 0;
+			this.cmbEU.SelectedIndex = -1;
+			this.cmbEU.SelectedItem = null;
+			this.help.SetShowHelp(this.cmbEU, ((bool)(resources.GetObject("cmbEU.ShowHelp"))));
+			// 
+			// txtBp
+			// 
+			this.txtBp.AcceptsTab = true;
+			this.txtBp.BackColor = System.Drawing.SystemColors.Window;
+			this.txtBp.BorderColor = System.Drawing.SystemColors.AppWorkspace;
+			this.txtBp.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle;
+			this.txtBp.Filter = RalroVio.Controls.ExTextBox.Filters.None;
+			this.txtBp.ForeColor = System.Drawing.SystemColors.WindowText;
+			resources.ApplyResources(this.txtBp, "txtBp");
+			this.txtBp.Name = "txtBp";
+			this.help.SetShowHelp(this.txtBp, ((bool)(resources.GetObject("txtBp.ShowHelp"))));
+			this.txtBp.Value = "";
+			// 
+			// lblBp
+			// 
+			resources.ApplyResources(this.lblBp, "lblBp");
+			this.lblBp.Name = "lblBp";
+			this.help.SetShowHelp(this.lblBp, ((bool)(resources.GetObject("lblBp.ShowHelp"))));
+			// 
+			// chkAuto
+			// 
+			this.chkAuto.BorderColor = System.Drawing.Color.FromArgb(((int)(((byte)(224)))), ((int)(((byte)(224)))), ((int)(((byte)(224)))));
+			this.chkAuto.Caption = "Automatico";
+			this.chkAuto.Checked = false;
+			this.chkAuto.CheckerColor = System.Drawing.SystemColors.WindowText;
+			this.chkAuto.ForeColor = System.Drawing.SystemColors.WindowText;
+			resources.ApplyResources(this.chkAuto, "chkAuto");
+			this.chkAuto.Name = "chkAuto";
+			this.help.SetShowHelp(this.chkAuto, ((bool)(resources.GetObject("chkAuto.ShowHelp"))));
+			this.chkAuto.TextAlign = System.Windows.Forms.HorizontalAlignment.Right;
+			// 
+			// chkY1Man
+			// 
+			this.chkY1Man.BorderColor = System.Drawing.Color.FromArgb(((int)(((byte)(224)))), ((int)(((byte)(224)))), ((int)(((byte)(224)))));
+			this.chkY1Man.Caption = "Manuale Y1";
+			this.chkY1Man.Checked = false;
+			this.chkY1Man.CheckerColor = System.Drawing.SystemColors.WindowText;
+			this.chkY1Man.ForeColor = System.Drawing.SystemColors.WindowText;
+			resources.ApplyResources(this.chkY1Man, "chkY1Man");
+			this.chkY1Man.Name = "chkY1Man";
+			this.help.SetShowHelp(this.chkY1Man, ((bool)(resources.GetObject("chkY1Man.ShowHelp"))));
+			this.chkY1Man.TextAlign = System.Windows.Forms.HorizontalAlignment.Right;
+			// 
+			// chkY2Man
+			// 
+			this.chkY2Man.BorderColor = System.Drawing.Color.FromArgb(((int)(((byte)(224)))), ((int)(((byte)(224)))), ((int)(((byte)(224)))));
+			this.chkY2Man.Caption = "Manuale Y2";
+			this.chkY2Man.Checked = false;
+			this.chkY2Man.CheckerColor = System.Drawing.SystemColors.WindowText;
+			this.chkY2Man.ForeColor = System.Drawing.SystemColors.WindowText;
+			resources.ApplyResources(this.chkY2Man, "chkY2Man");
+			this.chkY2Man.Name = "chkY2Man";
+			this.help.SetShowHelp(this.chkY2Man, ((bool)(resources.GetObject("chkY2Man.ShowHelp"))));
+			this.chkY2Man.TextAlign = System.Windows.Forms.HorizontalAlignment.Right;
+			// 
+			// chkY3Man
+			// 
+			this.chkY3Man.BorderColor = System.Drawing.Color.FromArgb(((int)(((byte)(224)))), ((int)(((byte)(224)))), ((int)(((byte)(224)))));
+			this.chkY3Man.Caption = "Manuale Y3";
+			this.chkY3Man.Checked = false;
+			this.chkY3Man.CheckerColor = System.Drawing.SystemColors.WindowText;
+			this.chkY3Man.ForeColor = System.Drawing.SystemColors.WindowText;
+			resources.ApplyResources(this.chkY3Man, "chkY3Man");
+			this.chkY3Man.Name = "chkY3Man";
+			this.help.SetShowHelp(this.chkY3Man, ((bool)(resources.GetObject("chkY3Man.ShowHelp"))));
+			this.chkY3Man.TextAlign = System.Windows.Forms.HorizontalAlignment.Right;
+			// 
+			// chkY4Man
+			// 
+			this.chkY4Man.BorderColor = System.Drawing.Color.FromArgb(((int)(((byte)(224)))), ((int)(((byte)(224)))), ((int)(((byte)(224)))));
+			this.chkY4Man.Caption = "Manuale Y4";
+			this.chkY4Man.Checked = false;
+			this.chkY4Man.CheckerColor = System.Drawing.SystemColors.WindowText;
+			this.chkY4Man.ForeColor = System.Drawing.SystemColors.WindowText;
+			resources.ApplyResources(this.chkY4Man, "chkY4Man");
+			this.chkY4Man.Name = "chkY4Man";
+			this.help.SetShowHelp(this.chkY4Man, ((bool)(resources.GetObject("chkY4Man.ShowHelp"))));
+			this.chkY4Man.TextAlign = System.Windows.Forms.HorizontalAlignment.Right;
+			// 
+			// UISPROnOffC
+			// 
+			resources.ApplyResources(this.help, "help");
+			resources.ApplyResources(this, "$this");
+			this.BackColor = System.Drawing.SystemColors.Window;
+			this.Controls.Add(this.chkY4Man);
+			this.Controls.Add(this.chkY3Man);
+			this.Controls.Add(this.chkY2Man);
+			this.Controls.Add(this.chkY1Man);
+			this.Controls.Add(this.chkAuto);
+			this.Controls.Add(this.txtBp);
+			this.Controls.Add(this.cmbEU);
+			this.Controls.Add(this.txtXp);
+			this.Controls.Add(this.lblBp);
+			this.Controls.Add(this.label2);
+			this.Controls.Add(this.panBottom);
+			this.Controls.Add(this.lblXp);
+			this.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedDialog;
+			this.help.SetHelpKeyword(this, resources.GetString("$this.HelpKeyword"));
+			this.help.SetHelpNavigator(this, ((System.Windows.Forms.HelpNavigator)(resources.GetObject("$this.HelpNavigator"))));
+			this.MaximizeBox = false;
+			this.MinimizeBox = false;
+			this.Name = "UISPROnOffC";
+			this.help.SetShowHelp(this, ((bool)(resources.GetObject("$this.ShowHelp"))));
+			this.panBottom.ResumeLayout(false);
+			this.ResumeLayout(false);
+			this.PerformLayout();
+		}
+		#endregion
+
+		#region OK Clicked
+		private EU m_euenthalpy;
+
+		private void btnOK_Click(object sender, System.EventArgs e)
+		{
+            // Find EU
+            EU eu = null;
+            EU.Ranges eur = (EU.Ranges)cmbEU.SelectedItem;
+            foreach(EU current in App.EUs) {
+                if (eur == current.Range){
+                    eu = current;
+                    break;
+                }
+            }
+			// Enthalpy always uses the unit built in the constructor, even when App.EUs holds a
+			// unit with that range.
+			if (eur == EU.Ranges.ENTHALPY){
+				eu = m_euenthalpy;
+			}
+
+            // With no matching unit, OK does nothing and the dialog stays open.
+            if (eu == null)
+                return;
+
+			m_block.Auto = chkAuto.Checked;
+			m_block.EURange = eur;
+			DoubleParser parser = new DoubleParser();
+			parser.AddVariable("Me", 0.0);
+			string field;
+			double min;
+			double max;
+			field = "Xp";
+			min = -32767d;
+			max = 32767d;
+			parser.SetVariableValue("Me", Convert.ToDouble(txtXp.Value));
+
+			double value = parser.Evaluate(eu.FormulaYInv);
+			// The range check is done on the raw value, so Convert.ToInt16 cannot overflow. It
+			// rounds to nearest, with ties to even.
+			if (value >= min && value <= max)
+				m_block.Sp = Convert.ToInt16(value);
+			else
+			{
+				// Error
+				parser.SetVariableValue("Me", min);
+				// The raw limits are converted back for the message. With enthalpy, the Xp limits
+				// read -327.67 to 327.67 kJ/kg.
+				double minUI = parser.Evaluate(eu.FormulaY);
+				parser.SetVariableValue("Me", max);
+				double maxUI = parser.Evaluate(eu.FormulaY);
+				MessageBox.Show(string.Format(App.Resources.GetString("MESSAGE_DEFAULTSETPOINT_SP_OUTOFRANGE"),
+					field, minUI + " " + eu.UnitY, maxUI + " " + eu.UnitY),
+					App.Resources.GetString("MESSAGE_CAPTION_DEFAULTSETPOINT"), MessageBoxButtons.OK, MessageBoxIcon.Error);
+				txtXp.Focus();
+				return;
+			}
+
+			field = "Bp";
+			// The differential must be at least 20 raw, which is 0.2 kJ/kg with enthalpy.
+			min = 20d;
+			max = 32767d;
+			parser.SetVariableValue("Me", Convert.ToDouble(txtBp.Value));
+
+			value = parser.Evaluate(eu.FormulaYInv);
+			if (value >= min && value <= max)
+				m_block.Bp = Convert.ToInt16(value);
+			else
+			{
+				// Error
+				parser.SetVariableValue("Me", min);
+				double minUI = parser.Evaluate(eu.FormulaY);
+				parser.SetVariableValue("Me", max);
+				double maxUI = parser.Evaluate(eu.FormulaY);
+				MessageBox.Show(string.Format(App.Resources.GetString("MESSAGE_DEFAULTSETPOINT_SP_OUTOFRANGE"),
+					field, minUI + " " + eu.UnitY, maxUI + " " + eu.UnitY),
+					App.Resources.GetString("MESSAGE_CAPTION_DEFAULTSETPOINT"), MessageBoxButtons.OK, MessageBoxIcon.Error);
+				txtBp.Focus();
+				return;
+			}
+
+			m_block.Y1Man = chkY1Man.Checked;
+			m_block.Y2Man = chkY2Man.Checked;
+			m_block.Y3Man = chkY3Man.Checked;
+			m_block.Y4Man = chkY4Man.Checked;
+
+
+
+			DialogResult = DialogResult.OK;
+		}
+
+		private void btnCancel_Click(object sender, System.EventArgs e)
+		{
+			DialogResult = DialogResult.Cancel;
+		}
+
+		#endregion
+
+		#region Fill Data
+		private void FillData()
+		{
+			txtXp.Filter = ExTextBox.Filters.Numeric | ExTextBox.Filters.DecimalPoint | ExTextBox.Filters.Minus;
+			txtBp.Filter = ExTextBox.Filters.Numeric | ExTextBox.Filters.SignedDecimalPoint;
+
+			chkAuto.Checked = m_block.Auto;
+
+			DoubleParser parser = new DoubleParser();
+			parser.AddVariable("Me", 0.0);
+
+			parser.SetVariableValue("Me", Convert.ToDouble(m_block.Sp));
+			txtXp.Text = string.Format(m_eu.FormatY, (float)parser.Evaluate(m_eu.FormulaY));
+			lblXp.Text = "Xp (" + m_eu.UnitY + ")";
+
+			parser.SetVariableValue("Me", Convert.ToDouble(m_block.Bp));
+			txtBp.Text = string.Format(m_eu.FormatY, (float)parser.Evaluate(m_eu.FormulaY));
+			lblBp.Text = "D (" + m_eu.UnitY + ")";
+
+
+			// Xp cannot be edited while its pin is shown.
+			if (!m_block.GetPin("Xp").Hide)
+				this.txtXp.Enabled = false;
+
+			// Visibility of Y outputs
+			this.chkY1Man.Visible = false;
+			this.chkY2Man.Visible = false;
+			this.chkY3Man.Visible = false;
+			this.chkY4Man.Visible = false;
+
+			chkY1Man.Checked = m_block.Y1Man;
+			chkY2Man.Checked = m_block.Y2Man;
+			chkY3Man.Checked = m_block.Y3Man;
+			chkY4Man.Checked = m_block.Y4Man;
+
+			// There is one manual checkbox per step. Steps above 4 show all four boxes, and zero
+			// or less shows none. Hidden boxes still carry the block's flags back on OK.
+			int steps = m_block.Steps;
+			if (steps >= 1) this.chkY1Man.Visible = true;
+			if (steps >= 2) this.chkY2Man.Visible = true;
+			if (steps >= 3) this.chkY3Man.Visible = true;
+			if (steps >= 4) this.chkY4Man.Visible = true;
+		}
+		#endregion
+		/// <summary>
+		/// Refilling from the block's stored raw values drops any unsaved text typed in Xp or D.
+		/// </summary>
+		private void cmbEU_SelectIndexChanged(object sender, EventArgs e)
+		{
+            EU.Ranges eur = (EU.Ranges)cmbEU.SelectedItem;
+            foreach(EU current in App.EUs) {
+                if (eur == current.Range){
+                    m_eu = current;
+                    break;
+                }
+            }
+			if (eur == EU.Ranges.ENTHALPY){
+				m_eu = m_euenthalpy;
+			}
+			
+            FillData();
+		}
+
+
+	}
+
+}

@@ -1,0 +1,21 @@
+using System;
+
+namespace SelriVo.IO.OPCNet
+{
+    public class OPCNetException : ApplicationException
+    {
+        public OPCNetException()
+            : base()
+        {
+        }
+    }
+
+    public class OPCNetInvalidArguments : OPCNetException
+    {
+        public OPCNetInvalidArguments()
+            : base()
+        {
+        }
+    }
+
+}

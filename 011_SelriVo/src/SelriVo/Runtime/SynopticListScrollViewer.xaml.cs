@@ -1,0 +1,9 @@
+using System.Windows;
+using System.Windows.Controls;
+
+namespace SelriVo.Runtime
+{
+    public partial class SynopticListScrollViewer : UserControl
+    {
+    }
+}
