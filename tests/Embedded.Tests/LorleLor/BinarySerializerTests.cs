@@ -1,0 +1,36 @@
+using System.Collections;
+using System.IO;
+using LorleLor.Serialization;
+using Xunit;
+
+namespace Embedded.Tests.LorleLor
+{
+    [FileVersion("T_V01")]
+    public class Node
+    {
+        [BinSerializable(0)] public string Name;
+        [BinSerializable(1)] public int Value;
+        [BinSerializable(2)] public ArrayList Children = new ArrayList();
+    }
+
+    public class BinarySerializerTests
+    {
+        [Fact]
+        public void ObjectGraphIsWrittenAndReadBack()
+        {
+            var root = new Node { Name = "plc", Value = 7 };
+            root.Children.Add(new Node { Name = "program", Value = 3 });
+            var stream = new MemoryStream();
+            new BinarySerializer().Serialize(stream, root);
+            stream.Position = 0;
+
+            var back = (Node)new BinarySerializer().Deserialize(stream);
+
+            Assert.Equal("plc", back.Name);
+            Assert.Equal(7, back.Value);
+            var child = Assert.IsType<Node>(Assert.Single(back.Children));
+            Assert.Equal("program", child.Name);
+            Assert.Equal(3, child.Value);
+        }
+    }
+}
