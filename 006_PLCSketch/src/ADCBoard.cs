@@ -1,5 +1,4 @@
 using System;
-using SelriVo.Runtime.Diagnostic;
 using LorleLor.Serialization;
 
 namespace PLCSketch

@@ -4,8 +4,6 @@ using System.Collections;
 using LorleLor.Serialization;
 
 using RalroVio.Controls;
-using RalroVio.Controls.AxGraphicalInterface;
-using RalroVio.Controls.Languages;
 
 namespace PLCSketch
 {

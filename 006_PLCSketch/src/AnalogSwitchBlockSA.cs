@@ -1,7 +1,6 @@
 using System;
 using System.Collections;
 using RalroVio.Controls;
-using RalroVio.Executables;
 using RalroVio.Forms;
 using LorleLor.Serialization;
 

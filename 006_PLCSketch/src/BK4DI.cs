@@ -1,9 +1,7 @@
 using RalroVio.Controls;
 
-using PLCSketch.Persistents;
 
 using PLCSketch.UI;
-using PLCSketch.DataModels;
 using LorleLor.Serialization;
 
 namespace PLCSketch

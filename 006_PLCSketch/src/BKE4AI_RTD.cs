@@ -1,6 +1,5 @@
 using System.Drawing;
 using LorleLor.Serialization;
-using RalroVio.Serialization;
 
 namespace PLCSketch
 {

@@ -1,5 +1,4 @@
 using LorleLor.Serialization;
-using RalroVio.Serialization;
 using System.Drawing;
 
 namespace PLCSketch

@@ -7,10 +7,6 @@ using System.Windows.Forms;
 using System.Xml.Serialization;
 using LorleLor.IO;
 using LorleLor.Serialization;
-using LorleLor.UI;
-using LorleLor.UI.Components;
-using CalvoRix.UI.Design;
-using CalvoRix.UI;
 using CalvoRix.Lib;
 
 namespace PLCSketch

@@ -1,10 +1,7 @@
 using System.Windows.Forms;
-using LorleLor.Help;
 using PLCSketch.Properties;
-using LorleLor.Painter;
 using LorleLor.Serialization;
 using SelriVo.Components; using HElib;
-using ExtinguishingBar;
 
 
 namespace PLCSketch

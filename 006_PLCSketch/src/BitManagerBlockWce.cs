@@ -1,12 +1,8 @@
 using SelriVo.Runtime;
 using CalvoRix.Lib;
 using LorleLor.Serialization;
-using HistoricalLibrary;
-using RalroVio.RalroVioForm;
-using LorleLor.View;
 using System.Drawing.Design;
 using System.Windows.Forms;
-using BizP;
 
 namespace PLCSketch
 {

@@ -4,7 +4,6 @@ using System.Data;
 using System.IO.MemoryMappedFiles;
 using System.Text;
 using System.Windows.Forms;
-using RalroVio.Blocks;
 using RalroVio.Controls;
 using SelriVo.IO;
 using LorleLor;

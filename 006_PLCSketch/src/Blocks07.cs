@@ -7,11 +7,8 @@ using System.ComponentModel;
 using System.Collections.Generic;
 
 using LorleLor.Serialization;
-using RalroVio.PropertyGrid;
 
 using RalroVio.Controls;
-using RalroVio.Controls.Bundles;
-using RalroVio.Controls.Designables;
 
 namespace PLCSketch
 {

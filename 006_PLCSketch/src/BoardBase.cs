@@ -1,6 +1,5 @@
 using System;
 using System.Collections.Generic;
-using LorleLor.DataUtils;
 using LorleLor.Serialization;
 using LorleLor.Protocols;
 using PLCSketch.UI;

@@ -3,7 +3,6 @@ using System.IO;
 using System.Windows.Forms;
 using LorleLor;
 using CalvoRix;
-using RalroVio.Scheduling;
 using System.Collections;
 using System.Text;
 using LorleLor.Serialization;

@@ -2,14 +2,10 @@ using System.Windows.Forms;
 using System.Xml.Serialization;
 
 using SelriVo;
-using SelriVo.Library;
-using SelriVo.HistLib;
 
-using LorleLor.Library;
 using LorleLor.Serialization;
 
 using PLCSketch;
-using PLCRUNTIME;
 
 using RalroVio;
 using RalroVio.Controls;

@@ -2,7 +2,6 @@ using System;
 using System.Collections;
 using System.Xml.Serialization;
 using System.Windows.Forms;
-using RalroVio.ToVariant;
 using RalroVio.Controls;
 using LorleLor;
 using LorleLor.Serialization;

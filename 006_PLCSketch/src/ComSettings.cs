@@ -1,5 +1,4 @@
 using RalroVio.Controls;
-using LorleLor.Development;
 using LorleLor.Serialization;
 
 namespace PLCSketch

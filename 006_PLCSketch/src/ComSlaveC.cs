@@ -3,7 +3,6 @@ using System.Collections;
 using System.Windows.Forms;
 using System.Xml.Serialization;
 using RalroVio.Controls;
-using RalroVio.ToVariant;
 using SelriVo.Designer;
 using LorleLor;
 using LorleLor.Serialization;

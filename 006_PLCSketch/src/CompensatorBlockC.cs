@@ -3,25 +3,14 @@ using System.Collections;
 using System.Windows.Forms;
 using System.Management;
 using System.Security.Cryptography;
-using RalroVio.PoliBox;
 using LorleLor.Serialization;
 using SelriVo.Designer;
-using RalroVio.CapsuleLib;
-using RalroVio.Captalize;
 using RalroVio.Controls.Drawable;
-using RalroVio.Syslib;
-using LorleLor.CommUnicateLib;
-using LorleLor.Comm;
-using LorleLor.Material;
 using SelriVo.Runtime;
-using PLCSketch.SelriVo.Runtime;
-using SelriVo.ServiceModel;
 using SelriVo.IO;
 using Microsoft.Win32;
 using System.Media;
 using System.Net.Sockets;
-using PLCSketch.App;
-using RalroVio.Instruments;
 using RalroVio.Controls.Pin;
 
 namespace PLCSketch

@@ -1,7 +1,6 @@
 using System;
 using System.Collections;
 
-using LorleLor.PLC;
 using RalroVio.Controls;
 
 using SelriVo.IO;

@@ -3,11 +3,8 @@ using System.Collections;
 using System.Windows.Forms;
 using LorleLor.Serialization;
 using RalroVio.Controls;
-using RalroVio.Helpers;
 using RalroVio.Forms;
-using LorleLor.Helpers.UnitConversion;
 using System.Windows.Forms.Design;
-using RalroVio.Legacy;
 
 namespace PLCSketch
 {

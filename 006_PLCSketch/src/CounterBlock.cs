@@ -3,9 +3,7 @@ using RalroVio.Controls;
 using LorleLor.Serialization;
 using System.Collections;
 using System.Xml.Serialization;
-using Core.PLC;
 
-using CompilerMsgUtil;
 
 namespace PLCSketch
 {

@@ -5,13 +5,10 @@ using System.Collections.Generic;
 using System.Text;
 
 using LorleLor.Serialization;
-using LorleLor.Helpers;
 
 using RalroVio.Controls;
 using RalroVio.Controls.Drawable;
-using RalroVio.Interface;
 
-using RalroVio.Utils;
 
 namespace PLCSketch
 {

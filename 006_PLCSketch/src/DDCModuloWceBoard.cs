@@ -2,10 +2,8 @@ using System;
 
 using RalroVio.Controls;
 
-using PLCSketch.Persistents;
 
 using PLCSketch.UI;
-using PLCSketch.DataModels;
 
 using LorleLor;
 using LorleLor.Serialization;

@@ -4,10 +4,8 @@ namespace PLCSketch {
     using System.Windows.Forms;
     using System.Collections;
     using LorleLor.Serialization;
-    using HMI;
     using SelriVo.Designer;
     using RalroVio.Controls;
-    using CalvoRix.Localization;
 	using System.Drawing;
 	using LorleLor;
 	using System.Text;

@@ -4,7 +4,6 @@ using System.Windows.Forms;
 using System.Drawing.Design;
 using System.Xml.Serialization;
 using System.ServiceModel;
-using LorleLor.Validators;
 using LorleLor.Serialization;
 using RalroVio.Controls;
 

@@ -2,12 +2,7 @@ using System;
 using System.Collections;
 using System.Drawing.Design;
 using RalroVio.Controls;
-using RalroVio.DataController;
-using RalroVio.Experiment.Operation;
-using RalroVio.Properties;
-using RalroVio.Serialization;
 using LorleLor.Serialization;
-using RalroVio.UI.Window;
 namespace PLCSketch
 
 {

@@ -1,12 +1,9 @@
 using System;
 using System.Collections;
-using RalroVio.Library;
 using RalroVio.Controls;
 using RalroVio.Controls.Drawable;
 using LorleLor.Serialization;
-using PLCSketch.Drawing;
 using SelriVo.IO;
-using SelriVo.Resources.Icons;
 
 
 namespace PLCSketch {

@@ -8,8 +8,6 @@ using System.Xml.Serialization;
 using LorleLor.Serialization;
 using RalroVio.Controls.Drawable;
 using RalroVio.Controls;
-using RalroVio.Controls.Roller;
-using RalroVio.Templates;
 
 using PLCSketch.Resources;
 

@@ -7,9 +7,7 @@ using LorleLor;
 using LorleLor.Serialization;
 
 using RalroVio;
-using RalroVio.Drawing;
 using RalroVio.Controls;
-using RalroVio.ComponentModel;
 
 namespace PLCSketch
 {

@@ -4,14 +4,11 @@ using System.Collections;
 using System.Collections.Generic;
 using System.Text;
 
-using RalroVio.Utils;
 
 using LorleLor.Serialization;
-using LorleLor.Helpers;
 
 using RalroVio.Controls;
 using RalroVio.Controls.Drawable;
-using RalroVio.Interface;
 
 namespace PLCSketch
 {

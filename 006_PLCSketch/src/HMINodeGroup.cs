@@ -2,7 +2,6 @@ using System;
 using System.Collections;
 using System.Collections.Generic;
 using LorleLor.Serialization;
-using SelriVo.HistLib;
 
 namespace PLCSketch
 {

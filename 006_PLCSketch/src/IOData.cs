@@ -3,7 +3,6 @@ using System.Collections.Generic;
 using System.Collections;
 using SelriVo;
 using LorleLor.Serialization;
-using SelriVo.PLCTypes;
 
 namespace PLCSketch
 {

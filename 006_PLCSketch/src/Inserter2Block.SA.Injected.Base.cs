@@ -1,13 +1,8 @@
 using System.Windows.Forms;
-using LorleLor.Interfaces;
-using LorleLor.UI;
 using LorleLor.Serialization;
 using RalroVio.Controls;
-using RalroVio.Controls.Interfaces;
 using RalroVio.Controls.Drawable;
 
-using PLCSketch.dlg;
-using PrimitiveLib;
 
 #pragma warning disable 0108, 0162 // ignore all mesages relative to "new" keyword and unreachable code
 

@@ -7,8 +7,6 @@ using System.Windows.Forms;
 using RalroVio;
 using RalroVio.Controls;
 using LorleLor.Serialization;
-using PLCDatabase;
-using SelriVo_Core;
 using System.Resources;
 
 namespace PLCSketch

@@ -1,5 +1,4 @@
 using System;
-using Core;
 using LorleLor.Serialization;
 using RalroVio.Controls;
 

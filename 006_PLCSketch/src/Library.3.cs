@@ -1,8 +1,4 @@
-using RalroVio.Application.Utility;
 using RalroVio.Controls;
-using RalroVio.Engine;
-using RalroVio.IO.XmlHandler;
-using SelriVo.Designer.ComponentModel;
 using System.IO;
 using System.Text;
 

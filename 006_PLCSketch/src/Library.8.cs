@@ -5,9 +5,6 @@ using System.Collections;
 using System.Collections.Specialized;
 using RalroVio;
 using RalroVio.Controls;
-using RalroVio.Scada.Tags;
-using RalroVio.Scada.Alarm;
-using RalroVio.Scada;
 using PLCSketch.Resources;
 
 

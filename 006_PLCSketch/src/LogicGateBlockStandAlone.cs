@@ -4,7 +4,6 @@ using LorleLor.Serialization;
 using CalvoRix;
 using CalvoRix.IO;
 using RalroVio.Controls;
-using RalroVio.Geometry;
 
 namespace PLCSketch
 {

@@ -6,10 +6,7 @@ using System.Management;
 using System.Text;
 using System.Threading;
 using LorleLor.Serialization;
-using RalroVio.Controls.Design;
 using RalroVio.Controls;
-using RalroVio.Utils;
-using SelriVo.HistLib;
 using SelriVo.Icons;
 
 namespace PLCSketch

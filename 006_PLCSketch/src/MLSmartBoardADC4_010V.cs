@@ -1,6 +1,5 @@
 using System;
 using LorleLor.Serialization;
-using PLCSketch.PLCDriver;
 
 namespace PLCSketch
 {

@@ -1,12 +1,8 @@
 using System.Xml.Serialization;
 
-using SysCAD.Interface;
-using CalvoRix.isc;
 using System.Reflection.Emit;
 using PLCSketch.UI;
-using CarelTCP;
 using LorleLor.Serialization;
-using LorleLor.DataXchg;
 using DataLoggers;
 using System.Drawing;
 using LorleLor.Protocols;

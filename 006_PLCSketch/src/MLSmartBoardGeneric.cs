@@ -1,6 +1,5 @@
 using System.Collections;
 
-using PLCSketch.PLCDriver;
 using LorleLor.Serialization;
 
 namespace PLCSketch

@@ -1,10 +1,7 @@
 using System.Xml.Serialization;
 
-using SysCAD.Interface;
-using CalvoRix.isc;
 using System.Reflection.Emit;
 using PLCSketch.UI;
-using CarelTCP;
 using LorleLor.Serialization;
 
 using System.ServiceModel;

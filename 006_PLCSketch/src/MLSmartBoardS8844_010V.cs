@@ -1,5 +1,4 @@
 using LorleLor.Serialization;
-using PLCSketch.PLCDriver;
 
 namespace PLCSketch
 {

@@ -1,7 +1,6 @@
 using System;
 using RalroVio.Controls;
 using LorleLor.Serialization;
-using LorleLor.Library;
 
 using AnalogPoint = RalroVio.Controls.Pin;
 using DigitalPoint = RalroVio.Controls.Pin;

@@ -1,4 +1,3 @@
-using PLCSketch.PLCDriver;
 using LorleLor.Serialization;
 
 namespace PLCSketch

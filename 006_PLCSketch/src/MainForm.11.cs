@@ -4,7 +4,6 @@ using System.Windows.Forms;
 using PLCSketch.Resources;
 using RalroVio.Controls;
 using PLCSketch.UI;
-using PLCSketch.Drawing;
 using LorleLor.Serialization;
 
 namespace PLCSketch

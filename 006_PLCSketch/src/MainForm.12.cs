@@ -11,10 +11,7 @@ using PLCSketch;
 using PLCSketch.UI;
 using System.Text;
 using PLCSketch.Properties;
-using PLCSketch.Diagram;
-using PLCSketch.Exchange;
 using RalroVio.Controls;
-using NumericUpDownButton;
 
 namespace PLCSketch
 {

@@ -13,10 +13,7 @@ using System.Management;
 using System.Diagnostics;
 
 
-using SysWebServer;
 using System.Security.Permissions;
-using SelriVo.Device.Serial;
-using SelriVo.Device.DDC;
 using System.IO.Compression;
 
 namespace PLCSketch

@@ -1,6 +1,5 @@
 using System;
 using System.Diagnostics;
-using SelriVo.HistLib;
 using SelriVo.Runtime;
 using System.Drawing.Drawing2D;
 using System.Linq;

@@ -9,20 +9,14 @@ using System.ServiceModel;
 using System.ComponentModel;
 using System.Runtime.Serialization.Formatters.Binary;
 
-using SelriVo.HistLib;
 using SelriVo.Serialization;
 using SelriVo.Runtime;
 using SelriVo.IO.Drivers;
 using SelriVo.IO;
-using SelriVo.IO.Protocols;
-using SelriVo.Actions;
 
 using System.Timers;
 
-using RalroVio.Collections;
 using RalroVio.Controls;
-using RalroVio.FBD;
-using RalroVio.Interface;
 
 
 namespace PLCSketch

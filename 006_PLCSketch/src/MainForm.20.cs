@@ -8,7 +8,6 @@ using System.IO;
 using PLCSketch.UI;
 using System.ServiceModel;
 using System.IO.Ports;
-using EnlaceXNetLib;
 using System.Net;
 using System.Reflection;
 using System.Text;

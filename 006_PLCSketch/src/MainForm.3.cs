@@ -5,13 +5,11 @@ using System.ComponentModel;
 using SelriVo;
 using SelriVo.Designer;
 using SelriVo.Historian;
-using SelriVo.Logo;
 using DataLoggers;
 using SelriVo.IO;
 using SelriVo.IO.Drivers;
 using SelriVo.Serialization;
 using SelriVo.DataLogger;
-using SelriVo.Logo.Designer;
 using PLCSketch.UI.HMIDesigner;
 
 namespace PLCSketch

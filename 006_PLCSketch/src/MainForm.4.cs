@@ -9,8 +9,6 @@ using System.Collections;
 using PLCSketch.UI;
 using RalroVio.Controls;
 using PLCSketch;
-using Comp;
-using PLCSketch.Compilation;
 using RalroVio.Forms;
 
 namespace PLCSketch

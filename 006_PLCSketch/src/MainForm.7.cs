@@ -7,13 +7,11 @@ using System.Drawing;
 using System.Data.SqlClient;
 using System.Data.SqlTypes;
 using System.Data;
-using RalroVio.Xml;
 using PLCSketch.Resources;
 using SelriVo.Runtime;
 using SelriVo.IO;
 using RalroVio.Controls;
 using SelriVo.Historian;
-using HistorianServiceCore.DataModel;
 using System.Data.Common;
 
 namespace PLCSketch

@@ -5,7 +5,6 @@ using System.Collections.Generic;
 using System.ComponentModel;
 using System.Windows.Forms;
 using System.IO;
-using SelriVo.HistLib.Reports;
 
 namespace PLCSketch
 {

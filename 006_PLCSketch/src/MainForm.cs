@@ -11,9 +11,7 @@ using System.ServiceModel;
 using System.ServiceModel.Channels;
 
 using RalroVio.Controls;
-using RalroVio.Designer;
 using PLCSketch.UI;
-using PLCSketch.Formats.Conc;
 using PLCSketch;
 using DataLoggers;
 using LorleLor;

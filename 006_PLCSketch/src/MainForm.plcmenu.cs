@@ -12,7 +12,6 @@ using System.Windows.Threading;
 
 using LorleLor;
 using LorleLor.IO;
-using LorleLor.Devices;
 using LorleLor.Protocols;
 
 using RalroVio.Controls;

@@ -4,11 +4,9 @@ using SelriVo.Icons;
 using CalvoRix.Lib;
 using SelriVo.Runtime;
 using LorleLor.Serialization;
-using LorleLor.Graph.Routing;
 
 using RalroVio.Controls;
 using SelriVo.Designer;
-using RalroVio.Visio;
 
 namespace PLCSketch
 {

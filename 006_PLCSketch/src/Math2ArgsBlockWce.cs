@@ -1,8 +1,6 @@
 using System;
 using System.Text;
 using LorleLor.Serialization;
-using SilverLib;
-using RalroVio.App;
 using RalroVio.Controls;
 using System.Windows.Forms;
 

@@ -3,7 +3,6 @@ using LorleLor;
 using LorleLor.Serialization;
 using SelriVo.Runtime;
 using RalroVio.Controls;
-using RalroVio.Controls.SelectionPane;
 
 namespace PLCSketch
 {

@@ -2,7 +2,6 @@ using System;
 using RalroVio.Controls;
 using LorleLor.Serialization;
 using System.Drawing.Design;
-using RalroVio.Controls.Design;
 namespace PLCSketch
 {
     [FileVersion("CFG_V01")]

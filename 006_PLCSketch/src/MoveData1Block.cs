@@ -3,11 +3,8 @@ using System.Collections;
 using System.Text;
 using System.Windows.Forms;
 using System.Xml.Serialization;
-using LorleLor.Controls;
-using LorleLor.ExtensionMethods;
 using LorleLor.Serialization;
 using RalroVio.Controls;
-using Core;
 using PLCSketch;
 using SelriVo.IO;
 

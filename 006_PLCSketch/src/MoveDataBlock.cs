@@ -3,11 +3,9 @@ using System.Collections;
 using System.Text;
 using System.Xml.Serialization;
 using LorleLor.Serialization;
-using Core.PLC;
 using RalroVio.Controls;
 
 
-using CompilerMsgUtil;
 
 namespace PLCSketch
 {

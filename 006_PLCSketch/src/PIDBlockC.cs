@@ -8,11 +8,7 @@ using LorleLor.Serialization;
 using RalroVio;
 using RalroVio.Controls;
 using RalroVio.Controls.Drawable;
-using SelriVo.Serialize;
-using RalroVio.UndoRedo;
 using System.Windows.Forms;
-using LorleLor.ServerCore.AlarmGen;
-using SelriVo.Core.Common;
 
 namespace PLCSketch
 { 

@@ -2,8 +2,6 @@ using System.Resources;
 using System.Collections;
 using System.Windows.Forms;
 using RalroVio.Controls;
-using RalroVio.Common;
-using LorleLor.Common;
 using LorleLor.Serialization;
 using System;
 

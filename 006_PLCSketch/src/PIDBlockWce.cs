@@ -7,7 +7,6 @@ using LorleLor;
 using LorleLor.IO;
 using LorleLor.Serialization;
 using RalroVio.Controls;
-using RalroVio.Drawing;
 using RalroVio.Forms;
 
 namespace PLCSketch

@@ -4,8 +4,6 @@ using System.Collections.Specialized;
 using System.Text;
 using System.ComponentModel;
 using LorleLor.Serialization;
-using CalvoRix.Compression;
-using PLCSketch.VM;
 using System.Linq;
 
 namespace PLCSketch

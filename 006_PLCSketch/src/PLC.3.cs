@@ -9,12 +9,6 @@ using Microsoft.Win32;
 using System.Drawing.Design;
 using SelriVo;
 using SelriVo.IO;
-using SelriVo.IO.DataLogger;
-using SelriVo.IO.Equipment;
-using SelriVo.IO.Network;
-using SelriVo.IO.Network.Frames;
-using SelriVo.IO.Network.Ethernet;
-using SelriVo.IO.Network.CST;
 
 namespace PLCSketch
 {

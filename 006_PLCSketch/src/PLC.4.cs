@@ -5,7 +5,6 @@ using System.Collections.Generic;
 
 using RalroVio;
 using LorleLor;
-using HMI;
 
 namespace PLCSketch
 {

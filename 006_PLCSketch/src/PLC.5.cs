@@ -4,7 +4,6 @@ using System.Collections.Generic;
 using SelriVo.IO;
 using SelriVo.Runtime;
 using SelriVo.Designer;
-using LorleLor.Controls;
 using RalroVio.Controls;
 using LorleLor.Serialization;
 

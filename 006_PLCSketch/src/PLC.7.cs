@@ -3,7 +3,6 @@ using System.IO;
 
 using LorleLor.Serialization;
 
-using Core.NAddIn;
 
 namespace PLCSketch
 {

@@ -3,7 +3,6 @@ using System.Collections;
 using System.ComponentModel;
 using System.Drawing.Design;
 using System.Data;
-using RalroVio.Winforms;
 using System.Text;
 using System.IO;
 using SelriVo.Designer;

@@ -2,7 +2,6 @@ namespace PLCSketch
 {
     using LorleLor.Serialization;
     using RalroVio.Controls;
-    using SelriVo.HistLib;
     using System;
     using System.Collections;
     using System.Text;

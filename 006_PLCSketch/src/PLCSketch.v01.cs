@@ -7,7 +7,6 @@ using System.Runtime.InteropServices;
 using System.Reflection;
 using RalroVio.Controls;
 using LorleLor.Serialization;
-using RalroVio.Drawing;
 using SelriVo.Runtime;
 using System.Windows.Forms;
 using System.Collections.Generic;

@@ -2,7 +2,6 @@ using System;
 using System.Text;
 using System.Windows.Forms;
 using LorleLor;
-using HMI;
 using SelriVo.Designer;
 using System.Collections;
 using SelriVo.Icons;

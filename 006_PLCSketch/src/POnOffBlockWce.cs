@@ -1,14 +1,9 @@
 using System;
 using System.Text;
 using System.Collections;
-using LorleLor.Algebra;
-using LorleLor.Prog;
 using LorleLor.Serialization;
 using System.Resources;
 using System.Windows.Forms;
-using SelriVo.Assembly;
-using SelriVo.Assembly.RuntimeBranching;
-using SelriVo.HistLib;
 using SelriVo.Icons;
 using RalroVio;
 using RalroVio.Controls;

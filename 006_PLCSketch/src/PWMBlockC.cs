@@ -3,7 +3,6 @@ using System.Collections;
 using System.Xml.Serialization;
 using System.Windows.Forms;
 using RalroVio.Controls;
-using RalroVio.ToVariant;
 using LorleLor;
 using LorleLor.Serialization;
 using System.ComponentModel;

@@ -8,10 +8,7 @@ using System.Drawing.Drawing2D;
 
 using RalroVio.Controls;
 using LorleLor.Serialization;
-using SelriVo.Config;
-using SelriVo.HistLib;
 using SelriVo.IO;
-using SelriVo.Properties;
 
 namespace PLCSketch
 {

@@ -7,7 +7,6 @@ namespace PLCSketch
 	using LorleLor.IO;
 	using System.IO;
 
-	using PLCSketch.Panels;
 	using System.Text;
 
 	/// <summary>

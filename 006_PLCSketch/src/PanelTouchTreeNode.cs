@@ -1,6 +1,5 @@
 using System.Windows.Forms;
 using System.Drawing.Design;
-using PLCSketch.Forms;
 
 namespace PLCSketch
 {

@@ -1,8 +1,6 @@
 using LorleLor.Math;
 using LorleLor.Serialization;
 using RalroVio.Controls;
-using HMI;
-using SelriVo.Catalogs;
 using System;
 
 namespace PLCSketch

@@ -1,5 +1,4 @@
 using LorleLor.Serialization;
-using RalroVio.Base;
 using RalroVio.Controls;
 using System;
 using System.Collections;

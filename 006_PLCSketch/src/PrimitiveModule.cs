@@ -1,7 +1,4 @@
 using System;
-using SysCAD.Serialisation;
-using SysCAD.Runtime;
-using SysCAD;
 using LorleLor.Serialization;
 
 namespace PLCSketch

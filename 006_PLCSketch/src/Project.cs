@@ -12,7 +12,6 @@ using PLCSketch.Resources;
 using System.Windows.Forms;
 using System.Management;
 using SelriVo.Serialization;
-using LorleLor.Miscellaneous;
 using System.Reflection;
 using Scada.Server.Alarms;
 using SelriVo.DataLogger;

@@ -1,14 +1,9 @@
 using System;
 
-using LorleLor.Interfaces;
-using LorleLor.UI;
 using LorleLor.Serialization;
 using RalroVio.Controls;
-using RalroVio.Controls.Interfaces;
 using RalroVio.Controls.Drawable;
 
-using PLCSketch.dlg;
-using PrimitiveLib;
 
 namespace PLCSketch
 {

@@ -6,10 +6,8 @@ using RalroVio.Controls;
 using RalroVio.Controls.Drawable;
 using LorleLor.Serialization;
 using LorleLor.Collections;
-using LorleLor.Factories;
 using SelriVo.Designer;
 
-using CalvoRix.Misc.Mathematics;
 
 namespace PLCSketch
 {

@@ -12,31 +12,12 @@ using SelriVo.Runtime;
 
 using LorleLor;
 using LorleLor.Serialization;
-using LorleLor.Data;
-using LorleLor.Generic;
 using RalroVio.Controls;
 
-using BizSketch;
-using BizSketch.BizSerialization;
-using BizSketch.BizSketch;
 
 using PLCSketch;
-using PLCSketch.Designer;
-using PLCSketch.Compiler;
-using PLCSketch.Compiler.ST;
-using PLCSketch.Cryptography;
-using PLCSketch.HMIContainerControl;
-using PLCSketch.PlantDispatcherClientApi;
-using PLCSketch.PLCJournal;
-using PLCSketch.PLCJournal.JournalProperty;
 using SelriVo;
-using SelriVo.Components;
 using SelriVo.Designer;
-using SelriVo.Library;
-using SelriVo.Localization;
-using SelriVo.Localization.IEC61131;
-using SelriVo.Navigator;
-using SelriVo.Navigator.Extensions;
 using SelriVo.IO;
 
 namespace PLCSketch

@@ -2,9 +2,7 @@ using System.Collections;
 using System.Windows;
 using RalroVio.Controls;
 using LorleLor.Serialization;
-using SolutionManager;
 
-using RalroVio.Libraries;
 
 namespace PLCSketch
 {

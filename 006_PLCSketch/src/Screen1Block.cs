@@ -9,12 +9,8 @@ using System.Windows.Forms;
 
 using LorleLor.IO;
 using LorleLor.Serialization;
-using LorleLor.Helpers;
-using LorleLor.Core;
 using RalroVio.Controls;
 using RalroVio.Controls.Drawable;
-using RalroVio.Controls.Drawable.PLCBuilders;
-using RalroVio.Helpers;
 
 namespace PLCSketch
 {

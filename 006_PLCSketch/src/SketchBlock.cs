@@ -6,24 +6,14 @@ using System.Windows.Forms;
 using System.Management;
 using Microsoft.Win32;
 using CalvoRix.Lib;
-using CalvoRix.Lib.IO;
 
 using SelriVo.Runtime;
-using SelriVo.Runtime.Models;
-using SelriVo.Runtime.Parser;
-using SelriVo.Runtime.Parser.Tokens;
-using SelriVo.Runtime.Variables;
-using SelriVo.Runtime.Exceptions;
-using SelriVo.Modbus.Sketch;
-using SelriVo.SketchControl.Communication.V2;
 using System.ServiceModel;
 using LorleLor.Serialization;
 
-using StructureAndEnum;
 
 using RalroVio.Controls;
 using SelriVo.Designer;
-using EP;
 
 using SelriVo.IO;
 

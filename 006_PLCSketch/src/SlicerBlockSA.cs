@@ -2,7 +2,6 @@ using System;
 using System.Collections;
 using RalroVio.Controls;
 using LorleLor.IO;
-using LorleLor.Utils;
 using LorleLor.Serialization;
 
 namespace PLCSketch

@@ -3,13 +3,9 @@ using System.Xml.Serialization;
 using System.Collections;
 using System.Text;
 
-using SysCAD.Interface;
 using LorleLor.Serialization;
-using CalvoRix.isc;
 using System.Reflection.Emit;
 using PLCSketch.UI;
-using CarelTCP;
-using LorleLor.DataXchg;
 using DataLoggers;
 using LorleLor.Protocols;
 

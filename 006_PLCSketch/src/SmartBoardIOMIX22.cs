@@ -2,13 +2,9 @@ using System;
 using System.Xml.Serialization;
 using System.Text;
 
-using SysCAD.Interface;
-using CalvoRix.isc;
 using System.Reflection.Emit;
 using PLCSketch.UI;
-using CarelTCP;
 using LorleLor.Serialization;
-using LorleLor.DataXchg;
 using DataLoggers;
 using System.Drawing;
 using LorleLor.Protocols;

@@ -7,7 +7,6 @@ using System.Drawing.Design;
 using System.Xml.Serialization;
 using System.ServiceModel;
 
-using LorleLor.Validators;
 using LorleLor.Serialization;
 
 using RalroVio.Controls;

@@ -1,14 +1,10 @@
-using DrawSketch.BasicClass;
-using DrawSketch;
 
 using System;
 using System.Windows.Forms;
 using RalroVio.Controls;
 using System.ComponentModel;
 using System.Drawing;
-using DrawSketch.Classes;
 using SelriVo.Icons;
-using DrawSketch.WPFDrawing;
 
 using PLCSketch.Resources;
 namespace PLCSketch

@@ -8,13 +8,9 @@ using System.Windows.Forms;
 using System.IO;
 using RalroVio.Controls;
 using SelriVo.Icons;
-using RalroVio.Common;
 using PLCSketch.UI;
-using PLCSketch.UI.Windows;
 
 using System.Xml.Serialization;
-using PLCSketch.ListViews;
-using PLCSketch.DDC.Flat;
 using DataLoggers;
 
 namespace PLCSketch

@@ -5,7 +5,6 @@ using System.Drawing;
 using System.Windows.Forms;
 using LorleLor.Math;
 using RalroVio.Controls;
-using SelriVo.IO.IOStructs;
 
 namespace PLCSketch {
 	/// <summary>

@@ -8,10 +8,6 @@ using LorleLor;
 using LorleLor.Math;
 using RalroVio;
 using RalroVio.Controls;
-using RalroVio.DataModels;
-using RalroVio.Designers;
-using RalroVio.IO;
-using RalroVio.Helper;
 
 namespace PLCSketch
 {

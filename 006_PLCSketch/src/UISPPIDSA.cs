@@ -6,10 +6,6 @@ using System.Collections.Specialized;
 
 using LorleLor.Math;
 using RalroVio.Controls;
-using SelriVo.Core;
-using SelriVo.Common;
-using SelriVo.GraphicObjects;
-using SelriVo.HistLib;
 
 namespace PLCSketch
 {

@@ -4,7 +4,6 @@ using System.Collections;
 using System.Windows.Forms;
 
 using RalroVio;
-using RalroVio.Libraries;
 using RalroVio.Controls;
 using SelriVo.Designer;
 

@@ -5,11 +5,8 @@ namespace PLCSketch
 	using System.ComponentModel;
 	using System.Windows.Forms;
 	using System.Collections.Specialized;
-	using RalroVio.Chart;
 	using RalroVio.Controls;
-	using LorleLor.Windows;
 	using LorleLor.Math;
-	using SelriVo.HistLib;
 
 	/// <summary>
 	/// Edits one on/off block. Values are stored raw as Int16 and shown in the selected unit

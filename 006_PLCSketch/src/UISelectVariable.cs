@@ -1,4 +1,3 @@
-using DrawSketch.BasicClass;
 using System;
 using System.Windows.Forms;
 using System.Collections;

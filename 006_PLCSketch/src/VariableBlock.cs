@@ -6,7 +6,6 @@ using LorleLor;
 using LorleLor.Serialization;
 using RalroVio.Controls;
 using RalroVio.Controls.Drawable;
-using RalroVio.Extractor;
 using SelriVo.Designer;
 using Message = RalroVio.Message;
 using Warning = RalroVio.Warning;

@@ -1,6 +1,5 @@
 using System.Windows.Forms;
 using System.Windows.Forms.Design;
-using SelriVo.Localizacion;
 
 namespace PLCSketch.Controls {
     /// <summary>

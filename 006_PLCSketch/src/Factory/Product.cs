@@ -1,7 +1,6 @@
 using System;
 using System.Xml.Serialization;
 using LorleLor.Protocols;
-using LorleLor.Cpu.ArmStm32F1xx;
 using System.Globalization;
 
 namespace PLCSketch.Factory

@@ -2,13 +2,8 @@ using System;
 using System.ComponentModel;
 using System.Collections;
 
-using SysCAD;
-using SysCAD.Geometry;
-using SysCAD.Log;
-using SysCAD.Protocol;
 
 using RalroVio.Controls;
-using RalroVio.Dialogs;
 
 namespace QUASAREN
   {

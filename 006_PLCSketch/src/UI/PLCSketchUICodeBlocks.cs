@@ -6,8 +6,6 @@ namespace PLCSketch.UI {
   using System.ComponentModel;
   using CalvoRix.IO;
   using RalroVio.Controls;
-	using RalroVio.Package;
-	using SelriVo.HTML;
 	using RalroVio;
 				
 	/// <summary>

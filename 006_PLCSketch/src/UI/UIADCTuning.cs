@@ -3,8 +3,6 @@ using System.Drawing;
 using System.Collections;
 using System.ComponentModel;
 using System.Windows.Forms;
-using PLCSketch.Comm;
-using PLCSketch.Comm.ProsIIFunctions;
 using System.Timers;
 
 namespace PLCSketch.UI

@@ -4,7 +4,6 @@ using System.Drawing;
 using System.Windows.Forms;
 using System.Drawing.Drawing2D;
 using RalroVio.Controls;
-using PLCSketch.BlockInt;
 
 namespace PLCSketch.UI {
 	/// <summary>

@@ -5,7 +5,6 @@ using System.Drawing;
 using System.Resources;
 
 using RalroVio.Controls;
-using RalroVio.Library;
 
 namespace PLCSketch.UI
 {

@@ -2,7 +2,6 @@ using System;
 using System.Windows.Forms;
 using System.Drawing;
 
-using Solvodor.PLC;
 using RalroVio.Controls;
 
 namespace PLCSketch.UI

@@ -3,7 +3,6 @@ using System.Text;
 using System.Windows.Forms;
 
 using RalroVio.Controls;
-using RalroVio.Library;
 
 namespace PLCSketch.UI
 {

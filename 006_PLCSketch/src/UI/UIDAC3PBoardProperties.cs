@@ -2,8 +2,6 @@ namespace PLCSketch.UI
 {
     using RalroVio.Controls;
     using PLCSketch.Resources;
-    using SelriVo.Device.Property;
-    using SelriVo.PlugIns;
     using System.ComponentModel;
     using System.Drawing;
     using System.Windows.Forms;

@@ -3,7 +3,6 @@ using System.Drawing;
 using System.ComponentModel;
 using System.Windows.Forms;
 using RalroVio.Controls;
-using Core;
 
 namespace PLCSketch.UI {
     public partial class UIDataLogger : UICodeBlockBase {

@@ -5,11 +5,9 @@ using System.ComponentModel;
 using System.Windows.Forms;
 using RalroVio.Controls;
 using LorleLor;
-using Core;
 using CalvoRix.Lib;
 using System.Text;
 
-using RalroVio.Archive;
 
 namespace PLCSketch.UI {
 	/// <summary>

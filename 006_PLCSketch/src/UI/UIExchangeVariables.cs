@@ -6,7 +6,6 @@ using System.Drawing;
 using System.Drawing.Drawing2D;
 using System.Windows.Forms;
 
-using RalroVio.Classes;
 using RalroVio.Controls;
 
 using System.Runtime;

@@ -6,15 +6,11 @@ using System.Windows.Forms;
 using System.ServiceModel.Channels;
 using System.ServiceModel;
 using LorleLor;
-using RalroVio.BizWin;
 using PLCSketch.Properties;
 using RalroVio.Controls;
-using SelriVo.Designer.Serializers;
 using SelriVo.Runtime;
 using System.Text;
 using System.Collections;
-using PLCSketch.DDCDirect;
-using PLCSketch.PLCDLX;
 using PLCSketch.Resources;
 using SelriVo.Designer;
 

@@ -7,7 +7,6 @@ using System.ComponentModel;
 using System.Windows.Forms;
 
 using RalroVio.Controls;
-using RalroVio.Controls.Utils;
 using LorleLor.Serialization;
 
 namespace PLCSketch.UI

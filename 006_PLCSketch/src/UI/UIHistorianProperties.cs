@@ -14,7 +14,6 @@ using SelriVo.IO.Drivers;
 
 using PLCSketch.Resources;
 using System.ServiceModel;
-using SelriVo.HistLib;
 using PLCSketch.UI.HMIDesigner;
 
 namespace PLCSketch.UI

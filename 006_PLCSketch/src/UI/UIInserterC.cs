@@ -6,7 +6,6 @@ using System.Windows.Forms;
 
 using SelriVo.Runtime;
 using RalroVio.Controls;
-using Core;
 
 #endregion
 

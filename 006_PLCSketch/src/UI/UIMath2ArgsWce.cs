@@ -7,7 +7,6 @@ namespace PLCSketch.UI
     using System.Text;
     using System.Windows.Forms;
     using PLCSketch.Resources;
-    using RalroVio.Drawing;
     using RalroVio;
     using RalroVio.Controls;
 

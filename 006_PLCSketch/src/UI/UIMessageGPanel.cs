@@ -1,15 +1,10 @@
 using System;
 using System.Text;
 using System.Windows.Forms;
-using SelriVo.Runtime.Core.Project;
 using System.Drawing;
 using RalroVio.Controls;
 using PLCSketch.Resources;
-using SelriVo.Designer.Runtime;
-using SelriVo.Runtime.Users;
-using SelriVo.Runtime.Users.Core;
 using LorleLor;
-using SelriVo.Designer.Application;
 namespace PLCSketch.UI
 {
     /// <summary>

@@ -6,7 +6,6 @@ using System.Windows.Forms;
 using RalroVio.Forms;
 using RalroVio.Controls;
 using PLCSketch.Resources;
-using Core.Runtime.Serialization;
 
 
 namespace PLCSketch.UI

@@ -5,12 +5,7 @@ using System.Drawing;
 using System.Text;
 using System.Windows.Forms;
 using PLCSketch.Resources;
-using SelriVo.Designer.Runtime;
-using SelriVo.Runtime.Users;
-using SelriVo.Runtime.Users.Core;
-using SelriVo.Runtime.Core.Project;
 using LorleLor;
-using SelriVo.Designer.Application;
 
 namespace PLCSketch.UI
 {

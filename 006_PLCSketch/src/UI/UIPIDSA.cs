@@ -1,8 +1,6 @@
 using System;
 using CalvoRix;
 using RalroVio.Controls;
-using SelriVo.Localizer;
-using PLCSketch.Operations;
 
 namespace PLCSketch.UI
 {

@@ -1,7 +1,6 @@
 using System;
 using System.Windows.Forms;
 using RalroVio.Controls;
-using Utils;
 
 namespace PLCSketch.UI
 {

@@ -6,7 +6,6 @@ using System.Drawing;
 using System.Text;
 using System.Windows.Forms;
 
-using RalroVio.App;
 using RalroVio.Controls;
 
 #endregion

@@ -3,7 +3,6 @@ using System.Windows.Forms;
 using System.Drawing;
 using System.Drawing.Text;
 using RalroVio.Controls;
-using SelriVo.Runtime.Blocks;
 
 namespace PLCSketch.UI
 {

@@ -2,7 +2,6 @@ using System;
 using System.Drawing;
 using System.Windows.Forms;
 using RalroVio.Controls;
-using Utils;
 
 namespace PLCSketch.UI
 {

@@ -2,8 +2,6 @@ using System;
 using System.Drawing;
 using System.Windows.Forms;
 using RalroVio.Controls;
-using Utils;
-using Core.Helpers;
 
 namespace PLCSketch.UI
 {

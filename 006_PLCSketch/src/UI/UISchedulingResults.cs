@@ -1,8 +1,6 @@
 using System.ComponentModel;
 using System.Windows.Forms;
 
-using PLCSketch.Utilities;
-using PLCSketch.Boards;
 
 namespace PLCSketch.UI
 {

@@ -6,7 +6,6 @@ using System.Windows.Forms;
 using SelriVo;
 using SelriVo.Runtime;
 using SelriVo.Historian;
-using Utility;
 using RalroVio;
 
 using System.Drawing;

@@ -3,7 +3,6 @@ using System.Drawing;
 using System.ComponentModel;
 using System.Windows.Forms;
 using System.Data;
-using Core.DrawObject;
 using RalroVio.Controls;
 using PLCSketch.Resources;
 using SelriVo.DataLogger;

@@ -5,8 +5,6 @@ using System.ComponentModel;
 using System.Windows.Forms;
 using RalroVio.Controls;
 using LorleLor.Protocols;
-using SelriVo.Plc.uPLC.Win.UI;
-using SelriVo.Plc.uPLC.Icons;
 
 namespace PLCSketch.UI
 {

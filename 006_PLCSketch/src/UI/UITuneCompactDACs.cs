@@ -1,12 +1,7 @@
-using LorleLor.Protocols.DataLayer;
 
 using RalroVio.Controls;
 
-using PLCSketch.Comm.DataLoggers;
-using PLCSketch.Comm.DataLoggers.Data;
 
-using SelriVo.Comm.AVDomainWS;
-using SelriVo.HistLib;
 using System;
 using System.Collections;
 using System.ComponentModel;
@@ -15,7 +10,6 @@ using System.Threading;
 using System.Timers;
 using System.Windows.Forms;
 
-using xRegistry;
 
 
 namespace PLCSketch.UI

@@ -3,7 +3,6 @@ using System.Collections.Specialized;
 using System.ComponentModel;
 using System.Drawing;
 using System.Windows.Forms;
-using SelriVo.HistLib.DataModel;
 
 namespace PLCSketch.UI
 {

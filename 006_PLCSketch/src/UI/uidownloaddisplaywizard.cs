@@ -5,9 +5,7 @@ using System.Runtime.ExceptionServices;
 using LorleLor;
 using RalroVio;
 using PLCSketch;
-using PLCSketch.Language;
 using PLCSketch.UI;
-using PLCSketch.UI.FbBlock;
 
 namespace PLCSketch.UI
 {

@@ -3,7 +3,6 @@ using System.Windows.Controls;
 using System.Windows.Input;
 using System.Windows.Media;
 using SelriVo.IO;
-using SelriVo.HistLib;
 using System.Reflection;
 
 namespace SelriVo.Designer

@@ -22,7 +22,6 @@ namespace SelriVo.Designer {
     using System.Windows.Shapes;
     using System.Xml;
     using System.Xml.Serialization;
-    using SelriVo.HistLib;
     using SelriVo.Designer.XamlParser;
     using SelriVo.Icons;
     using SelriVo.IO;

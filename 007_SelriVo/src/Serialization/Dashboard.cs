@@ -7,7 +7,6 @@ using System.Xml.Serialization;
 
 
 using System.Xml.Serialization;
-using SelriVo.HistLib;
 using SelriVo.Icons;
 using System.Drawing.Drawing2D;
 #endregion

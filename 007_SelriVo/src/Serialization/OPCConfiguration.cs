@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.Windows;
 using SelriVo.Serialization;
-using SelriVo.Tools;
 
 namespace SelriVo.Serialization
 {

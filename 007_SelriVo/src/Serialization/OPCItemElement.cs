@@ -1,6 +1,5 @@
 using System;
 using SelriVo.Serialization;
-using SelriVo.Tools;
 
 namespace SelriVo.Serialization
 {

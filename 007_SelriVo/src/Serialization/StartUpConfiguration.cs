@@ -2,7 +2,6 @@ using System;
 using SelriVo.Serialization;
 using System.Xml.Serialization;
 using System.IO;
-using SelriVo.Tools;
 
 namespace SelriVo.Serialization
 {

@@ -4,13 +4,10 @@ using System.Reflection;
 using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Media;
-using SelriVo.Runtime.Widgets.Dashboard;
-using SelriVo.Designer.IO;
 using SelriVo.Serialization;
 using SelriVo.Icons;
 using Microsoft.Win32;
 using SelriVo.IO;
-using SelriVo.Datalogger;
 
 namespace SelriVo.Designer.Dashboard
 {

@@ -3,7 +3,6 @@ using System.Collections.Generic;
 using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Input;
-using SelriVo.Designer.Synoptic;
 using System.Windows.Media.Imaging;
 using System.Windows.Media;
 using SelriVo.IO;
@@ -12,8 +11,6 @@ using SelriVo.Icons;
 using SelriVo.Icons.Attributes;
 using System.Reflection;
 using SelriVo.Runtime;
-using SelriVo.Runtime.Widgets.Dashboard;
-using SelriVo.Designer.IO;
 
 namespace SelriVo.Designer.Dashboard
 {

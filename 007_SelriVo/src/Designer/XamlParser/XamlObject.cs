@@ -9,7 +9,6 @@ using System.Xml.XPath;
 using System.IO;
 using System.Windows.Documents;
 using System.Windows.Media;
-using SelriVo.Starter;
 using SelriVo.Runtime;
 using System.Text.RegularExpressions;
 using System.ComponentModel;
