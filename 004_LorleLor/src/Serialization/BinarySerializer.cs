@@ -301,7 +301,11 @@ namespace LorleLor.Serialization
 				else if(memberInfo.MemberType==MemberTypes.Property)
 				{
 					System.Reflection.PropertyInfo myProperty=(System.Reflection.PropertyInfo)memberInfo;									
-					Serialize(myProperty.GetValue(data, null));
+					Object myValue=myProperty.GetValue(data, null);
+					if(myValue!=null)
+						Serialize(myValue);
+					else
+						SerializeNull(data);
 				}
 			}
 		}

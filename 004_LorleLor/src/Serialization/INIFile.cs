@@ -54,12 +54,11 @@ namespace LorleLor.Serialization
                     pos = tmp.IndexOf('=');
                     if (pos >= 0)
                     {
-                        name = tmp.Substring(0, pos);
+                        name = tmp.Substring(0, pos).Trim(new char[] { '\t' });
                         valore = tmp.Substring(pos + 1, tmp.Length - pos - 1);
                         // When a name repeats, the first value is kept.
                         if (!Symbols.Contains(name))
                         {
-                            name.Trim(new char[] { '\t' });
                             Symbols.Add(name, valore);
                         }
                     }

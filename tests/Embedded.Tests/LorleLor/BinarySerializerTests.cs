@@ -13,6 +13,13 @@ namespace Embedded.Tests.LorleLor
         [BinSerializable(2)] public ArrayList Children = new ArrayList();
     }
 
+    public class Holder
+    {
+        [BinSerializable(0)] public int Value = 1;
+        [BinSerializable(1)] public ArrayList Items { get; set; }
+        [BinSerializable(2)] public ArrayList Last;
+    }
+
     public class BinarySerializerTests
     {
         [Fact]
@@ -31,6 +38,19 @@ namespace Embedded.Tests.LorleLor
             var child = Assert.IsType<Node>(Assert.Single(back.Children));
             Assert.Equal("program", child.Name);
             Assert.Equal(3, child.Value);
+        }
+
+        [Fact]
+        public void NullMembersComeBackNullEvenAtTheEndOfTheStream()
+        {
+            var stream = new MemoryStream();
+            new BinarySerializer().Serialize(stream, new Holder());
+            stream.Position = 0;
+
+            var back = (Holder)new BinarySerializer().Deserialize(stream);
+
+            Assert.Null(back.Items);
+            Assert.Null(back.Last);
         }
     }
 }
