@@ -114,7 +114,7 @@ namespace RalroVio.Controls
 
         public void Save(string filename)
         {
-            FileStream fs = new FileStream(filename, FileMode.OpenOrCreate, FileAccess.Write);
+            FileStream fs = new FileStream(filename, FileMode.Create, FileAccess.Write);
             new BinarySerializer().Serialize(fs, this);
             fs.Close();
         }
@@ -196,7 +196,7 @@ namespace RalroVio.Controls
 
         public static Diagram Load(string filename)
         {
-            FileStream fs = new FileStream(filename, FileMode.OpenOrCreate, FileAccess.ReadWrite);
+            FileStream fs = new FileStream(filename, FileMode.Open, FileAccess.Read);
 			Diagram diagram = (Diagram)new BinarySerializer().Deserialize(fs);
 			fs.Close();
             return diagram;

@@ -6,6 +6,10 @@ namespace RalroVio.Controls
     public abstract class Drawable
     {
         public const int QUANTUM_SIZE = 18;
+        /// <summary>
+        /// Side of one block grid cell: pins stand one cell apart, so it is the same 18-unit quantum.
+        /// </summary>
+        public const int BLOCK_SIZE = QUANTUM_SIZE;
 
         /// <summary>
         /// Not const, so the value can be changed at run time; 12*12 gives 144.

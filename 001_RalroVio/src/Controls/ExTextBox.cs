@@ -24,10 +24,6 @@ namespace RalroVio.Controls
 		#region Dichiarazioni API
 		[DllImport("user32.dll", EntryPoint="SendMessageA")]
 		private static extern int SendMessage(IntPtr hwnd, int wMsg, IntPtr wParam, object lParam);
-		[DllImport("user32")]
-		private static extern IntPtr GetWindowDC(IntPtr hWnd);
-		[DllImport("user32")]
-		private static extern int ReleaseDC(IntPtr hWnd, IntPtr hDC);
 		#endregion
 		public ExTextBox()
 		{
@@ -609,19 +605,12 @@ namespace RalroVio.Controls
 				return;
 			}
 			
-			// 0xF is WM_PAINT. The base paints first so the border is drawn on top of it. The
-			// window DC is used so drawing can reach the non-client edge.
+			// 0xF is WM_PAINT. The base paints first so the border is drawn on top of it.
 			if(m.Msg==0xf)
 			{
 				base.WndProc(ref m);
-				IntPtr hDC=GetWindowDC(this.Handle);
-				Graphics g;
-				g=Graphics.FromHdc(hDC);
-				
+				Graphics g=CreateGraphics();
 				ControlPaint.DrawBorder(g,this.ClientRectangle,BorderColor,ButtonBorderStyle.Solid);
-				// Every DC taken from GetWindowDC must be released, or the process leaks GDI
-				// handles on each repaint.
-				ReleaseDC(m.HWnd,hDC);
 				g.Dispose();
 			}
 			else

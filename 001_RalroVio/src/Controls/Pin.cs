@@ -865,7 +865,7 @@ namespace RalroVio.Controls
 
 		public enum Types
 		{ 
-			BOOL=0,		
+			BOOL=0, BIT=BOOL,
 			BYTE=1,		
 			SIGNED_BYTE=2,
 			SHORT=3,

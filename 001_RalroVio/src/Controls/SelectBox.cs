@@ -12,12 +12,6 @@ namespace RalroVio.Controls
 	
 	public class SelectBox : System.Windows.Forms.UserControl
 	{
-		/// <summary>
-		/// Used to move the control's window out of and back into its parent window while the list
-		/// is open.
-		/// </summary>
-		[DllImport("user32.dll", EntryPoint = "SetParent")]
-		public static extern IntPtr SetParent(IntPtr hWndChild, IntPtr hWndNewParent);
 
 		private class item
 		{
@@ -382,7 +376,7 @@ namespace RalroVio.Controls
 				m_selecting = false;
 				// Must run before Location is restored, since m_originalLocation is in parent
 				// coordinates.
-				SetParent(this.Handle, this.m_parent.Handle);
+				this.m_parent.Controls.Add(this);
 				m_selectingItem = null;
 				Height = m_normalHeight;
 				this.Location = new Point(m_originalLocation.X, m_originalLocation.Y);
@@ -421,10 +415,12 @@ namespace RalroVio.Controls
 			m_dummyControl.Visible = true;
 			m_dummyControl.Location = this.Location;
 			m_originalLocation = Location;
-			// Once detached, Location is read as screen coordinates, so the parent-relative point
-			// is converted first.
-			this.Location = GetParent().PointToScreen(m_originalLocation);
-			SetParent(this.Handle, IntPtr.Zero);
+			// The list is moved onto its form, above the other controls, so it can open past the
+			// parent's edges; the parent-relative point is converted to form coordinates first.
+			Control top = (Control)FindForm() ?? m_parent;
+			this.Location = top.PointToClient(m_parent.PointToScreen(m_originalLocation));
+			top.Controls.Add(this);
+			BringToFront();
 			Calc();
 			Height = m_expandedHeight - 1;
 			scr.Top = m_textRectangle.Bottom + 2;
@@ -432,7 +428,7 @@ namespace RalroVio.Controls
 			scr.Height = m_expandedHeight - m_textRectangle.Height - 4;
 			// The scroll bar shows only when there are more entries than MaxItems.
 			scr.Visible = (scr.Maximum > 0);
-			GetParent().Controls.Add(m_dummyControl);
+			m_parent.Controls.Add(m_dummyControl);
 			m_dummyControl.Focus();
 			this.ResumeLayout();
 			Invalidate();

@@ -5,7 +5,6 @@ using System.Drawing.Text;
 using System.Drawing.Imaging;
 using System.Windows.Forms;
 using System.ComponentModel;
-using RalroVio.EntityBase;
 
 namespace RalroVio.Controls
 {
