@@ -1,0 +1,154 @@
+using System;
+using System.Collections;
+using System.Drawing;
+using System.Windows.Forms;
+using RalroVio.Controls;
+using Xunit;
+
+namespace Embedded.Tests.RalroVio
+{
+    public class ControlsTests
+    {
+        class Typing : ExTextBox
+        {
+            public void Type(string keys)
+            {
+                foreach (char c in keys)
+                {
+                    var e = new KeyPressEventArgs(c);
+                    OnKeyPress(e);
+                    if (!e.Handled) Text += c;
+                }
+            }
+        }
+
+        [Fact]
+        public void ExTextBoxTakesOnlyWhatItsFilterAllows()
+        {
+            using (var form = new Form())
+            {
+                var txt = new Typing { Filter = ExTextBox.Filters.INTEGER_NUMBER, BorderStyle = BorderStyle.FixedSingle };
+                form.Controls.Add(txt);
+                form.Show();
+                Exception paintError = null;
+                System.Threading.ThreadExceptionEventHandler onError = (s, e) => paintError = e.Exception;
+                Application.ThreadException += onError;
+                try { txt.Refresh(); }   // paints its own border
+                finally { Application.ThreadException -= onError; }
+                Assert.Null(paintError);
+
+                string entered = null;
+                txt.EnterPress += (s, e) => entered = e.Text;
+                txt.Type("-1a2.5\r");
+                Assert.Equal("-125", txt.Text);
+                Assert.Equal(-125, txt.Value);
+                Assert.Equal("-125", entered);
+
+                txt.Text = "";
+                txt.Filter = ExTextBox.Filters.HEX_NUMBER;
+                txt.Type("1fG-");
+                Assert.Equal(0x1f, txt.Value);
+            }
+        }
+
+        class Clicking : SelectBox
+        {
+            public void Click(int x, int y)
+            {
+                OnMouseMove(new MouseEventArgs(MouseButtons.None, 0, x, y, 0));
+                OnMouseDown(new MouseEventArgs(MouseButtons.Left, 1, x, y, 0));
+            }
+        }
+
+        [Fact]
+        public void SelectBoxOpensOverItsFormAndPicksAnItem()
+        {
+            using (var form = new Form { Size = new Size(400, 300) })
+            {
+                var panel = new Panel { Location = new Point(20, 20), Size = new Size(200, 40) };
+                var box = new Clicking { Location = new Point(10, 5), Size = new Size(150, 20) };
+                panel.Controls.Add(box);
+                form.Controls.Add(panel);
+                form.Show();
+                box.AddItem(10, "ten");
+                box.AddItem(20, "twenty");
+                box.AddItem(30, "thirty");
+                int changes = 0;
+                box.SelectIndexChanged += (s, e) => changes++;
+
+                box.Click(5, 5);                       // opens the list on the form, over the panel's edge
+                Assert.Same(form, box.Parent);
+                Assert.Equal(new Point(30, 25), box.Location);
+                Assert.True(box.Height > panel.Height);
+
+                int row = box.Height * 5 / 6;          // the last row of the open list
+                box.Click(5, row);
+                Assert.Equal(2, box.SelectedIndex);
+                Assert.Equal(30, box.SelectedItem);
+                Assert.Equal(1, changes);
+                Assert.Same(panel, box.Parent);        // closed back in place
+                Assert.Equal(new Point(10, 5), box.Location);
+            }
+        }
+
+        static Band NewBand(int startHour, int stopHour)
+        {
+            var b = new Band();
+            for (int d = 0; d < 7; d++) { b.StartTime[d].Hours = (short)startHour; b.StopTime[d].Hours = (short)stopHour; }
+            return b;
+        }
+
+        [Fact]
+        public void WeekProgramKeepsItsBandsAndRefusesTooMany()
+        {
+            using (var form = new Form())
+            {
+                var week = new WeekProgram { MaxBands = 2 };
+                week.Days = 7;
+                week.VisibleBands = 2;
+                form.Controls.Add(week);
+                form.Show();
+                week.Bands = new ArrayList { NewBand(6, 8), NewBand(17, 22) };
+
+                Assert.True(week.ValidateData());
+                Assert.Equal(2, week.DayBands.Count);
+                Assert.Equal(17, ((Band)week.DayBands[1]).StartTime[3].Hours);
+                Assert.Equal(22, ((Band)week.DayBands[1]).StopTime[6].Hours);
+                Assert.False(week.AddBand(new Band()));
+                Assert.Throws<TooMuchBandsException>(() => week.Bands = new ArrayList { NewBand(1, 2), NewBand(3, 4), NewBand(5, 6) });
+                Assert.Equal(2, week.Bands.Count);
+
+                week.Bands = new ArrayList { NewBand(8, 12), NewBand(10, 14) };   // overlapping bands
+                Assert.False(week.ValidateData());
+            }
+        }
+
+        [Fact]
+        public void YearDaysKeepsHolidaysAndRefusesAReversedPeriod()
+        {
+            using (var form = new Form())
+            {
+                var year = new YearDays();
+                form.Controls.Add(year);
+                form.Show();
+                year.Dates = new Date[24];
+                year.Dates[0] = new Date(12, 25);
+                year.Dates[1] = new Date(1, 6);
+                year.StartDates[0] = new Date(8, 1);
+                year.StopDates[0] = new Date(8, 20);
+                year.Fill();
+
+                Assert.True(year.ValidateData());
+                Assert.Equal(new Date(12, 25), year.Dates[0]);
+                Assert.Equal(new Date(1, 6), year.Dates[1]);
+                Assert.True(year.Dates[2].IsZero());
+                Assert.Equal(new Date(8, 20), year.StopDates[0]);
+
+                year.StartDates[1] = new Date(9, 30);
+                year.StopDates[1] = new Date(9, 1);
+                year.Fill();
+                Assert.False(year.ValidateData());
+            }
+        }
+    }
+}
