@@ -3346,6 +3346,6 @@ namespace RalroVio.Controls
 
 		private enum MenuImages{Cut=0,Copy=1,Paste=2,Delete=3,Help=4,Save=5}
 
-		internal enum ConnectStates{Wait,Begin,Connecting}public enum Operations{Move,Connect,Info}
+		internal enum ConnectStates{Wait,Begin,Connecting}public enum Operations{Move,Connect,Info, OP_MOVE=Move,OP_CONNECT=Connect,OP_INFO=Info,OK=Move}
 	}
 }
