@@ -412,9 +412,8 @@ namespace DataLoggers
                                 Rec.Values[j] = BitConverter.ToUInt16(buffer, i * mDataLogger.RecordLen + k - 1);
                                 k -= 2;
                                 break;
-                            // INT uses three data bytes, sign-extended from bit 7 of the top byte,
-                            // but the cursor steps back four bytes. For example, bytes 00 00 80
-                            // decode to -8388608.
+                            // INT uses three data bytes, sign-extended from bit 7 of the top byte.
+                            // For example, bytes 00 00 80 decode to -8388608.
                             case "INT":
                                 Var = new byte[4];
                                 Var[0] = buffer[i * mDataLogger.RecordLen + k - 2];
@@ -425,7 +424,7 @@ namespace DataLoggers
                                 else
                                     Var[3] = 0x00;
                                 Rec.Values[j] = BitConverter.ToInt32(Var, 0);
-                                k -= 4;
+                                k -= 3;
                                 break;
                             case "UINT":
                                 Var = new byte[4];
@@ -434,7 +433,7 @@ namespace DataLoggers
                                 Var[2] = buffer[i * mDataLogger.RecordLen + k];
                                 Var[3] = 0x00;
                                 Rec.Values[j] = BitConverter.ToInt32(Var, 0);
-                                k -= 4;
+                                k -= 3;
                                 break;
                             case "LONG":
                                 Rec.Values[j] = BitConverter.ToInt32(buffer, i * mDataLogger.RecordLen + k - 3);
@@ -510,12 +509,9 @@ namespace DataLoggers
 
             // Record 0 of the buffer, the slot before the write index, is taken as the first guess
             // at EndDate.
-            if (mDataLogger.HasDateTimeField)
-            {
-                EndDate = GetTime(buffer, 1);
-                if (!TimeIsValid(EndDate))
-                    return false;
-            }
+            EndDate = GetTime(buffer, 1);
+            if (!TimeIsValid(EndDate))
+                return false;
 
             object BaseDate = null;
 

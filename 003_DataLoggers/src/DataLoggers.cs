@@ -2,6 +2,8 @@ using System;
 using System.Collections;
 using System.Collections.Generic;
 using System.Drawing;
+using LorleLor.Math;
+using LorleLor.Serialization;
 
 namespace DataLoggers
 {
@@ -668,7 +670,7 @@ namespace DataLoggers
 				if (Time is DateTime)
 					return ((DateTime)Time).Subtract(startdate).TotalMilliseconds;
 				else
-					return (double)Time;
+					return (int)Time;
 			}
 			
 			public int CompareTo(Object obj)

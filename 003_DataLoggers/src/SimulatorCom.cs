@@ -67,11 +67,10 @@ namespace DataLoggers
                     index = 0;
             }
 
-            // Only the low two bytes of the index are stored. This is the byte offset relative to
-            // DataAddress, so the logger's DataAddress has to match 10 for Start to find a record
-            // boundary.
-            m_buffer[0] = BitConverter.GetBytes(index)[0];
-            m_buffer[1] = BitConverter.GetBytes(index)[1];
+            // Only the low two bytes of the index are stored. This is the byte address of the
+            // next record, as the reader expects, so the logger's DataAddress is 10.
+            m_buffer[0] = BitConverter.GetBytes(batch + index)[0];
+            m_buffer[1] = BitConverter.GetBytes(batch + index)[1];
 
             this.index = index;
         }
@@ -112,8 +111,8 @@ namespace DataLoggers
                     index = 0;
             }
 
-            m_buffer[0] = BitConverter.GetBytes(index)[0];
-            m_buffer[1] = BitConverter.GetBytes(index)[1];
+            m_buffer[0] = BitConverter.GetBytes(batch + index)[0];
+            m_buffer[1] = BitConverter.GetBytes(batch + index)[1];
 
             this.index = index;
         }
@@ -153,8 +152,8 @@ namespace DataLoggers
                     index = 0;
             }
 
-            m_buffer[0] = BitConverter.GetBytes(index)[0];
-            m_buffer[1] = BitConverter.GetBytes(index)[1];
+            m_buffer[0] = BitConverter.GetBytes(batch + index)[0];
+            m_buffer[1] = BitConverter.GetBytes(batch + index)[1];
 
             this.index = index;
         }

@@ -6,6 +6,7 @@ using System.IO;
 using System.Windows.Forms;
 using System.Drawing;
 using System.Threading;
+using LorleLor.Serialization;
 
 namespace DataLoggers
 {
@@ -390,6 +391,10 @@ namespace DataLoggers
 					{
 						samples[i] = (PointF[])track.Points.ToArray( typeof(PointF ) );
 						track.Points = new ArrayList();
+						if (track.Axis == 0)
+							chart.AddTrackY1(track);
+						else
+							chart.AddTrackY2(track);
 						i++;
 					}
 
@@ -405,10 +410,9 @@ namespace DataLoggers
 								value[i] = samples[i][index[i]].Y;
 								index[i]++;
 							}
+							track.AddData(timestamp, value[i]);
 							i++;
 						}
-						
-						gf.StartDate.AddMilliseconds(timestamp);
    					}
 
 					chart.StartDate = gf.StartDate;
@@ -416,7 +420,8 @@ namespace DataLoggers
 					chart.GridColor			= gf.GridColor;
 					chart.ShowXGrid			= gf.ShowXGrid;
 					chart.ShowYGrid			= gf.ShowYGrid;
-
+					SelectTrack((Track)gf.Tracks[0]);
+					chart.RefreshChart();
 				}
 				catch
 				{
@@ -434,6 +439,13 @@ namespace DataLoggers
 
 		private void tlb_ButtonClick(object sender, ToolBarButtonClickEventArgs e)
 		{
+			if (e.Button == tlbReset)
+				DeleteGraph();
+			if (e.Button == tlbSave)
+				SaveGraph();
+			if (e.Button == tlbLoad)
+				LoadGraph();
+
 			if (e.Button == tlbPlay)
 			{
 				dlm.Play = tlbPlay.Pushed;
@@ -670,7 +682,7 @@ namespace DataLoggers
 				m_updatethread.Join();
 			}
 
-			if (e.Error == DataLoggerManager.ErrorCodes.NOERROR)
+			if (e.Error == DataLoggerManager.ErrorCodes.NONE)
 			{
 				UITimeSpan uit = new UITimeSpan(e.Begin, e.End, e.Samples, dl.Size);
 
@@ -717,7 +729,7 @@ namespace DataLoggers
           tlsProgress.Maximum = e.RecordList.Count + 1;
           tlsProgress.Value   = 0;
             
-          if (e.Error == DataLoggerManager.ErrorCodes.NOERROR)
+          if (e.Error == DataLoggerManager.ErrorCodes.NONE)
           {
 		     foreach (DataLogger.DataLoggerRecord record in e.RecordList)
 		     {

@@ -1196,7 +1196,7 @@ namespace PLCSketch
 			}
 			if(block is DataLoggerBlock)
 			{
-				UIDataLogger m = new UIDataLogger((DataLoggerBlock)block, m_program);
+				UI.UIDataLogger m = new UI.UIDataLogger((DataLoggerBlock)block, m_program);
 				m.ShowDialog(this);
 				UpdateSelectionRectangle();
 				return;
