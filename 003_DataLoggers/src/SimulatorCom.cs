@@ -187,6 +187,8 @@ namespace DataLoggers
                 index += 13;
                 if (batch + index >= m_buffer.Length)
                     index = 0;
+                m_buffer[0] = BitConverter.GetBytes(batch + index)[0];
+                m_buffer[1] = BitConverter.GetBytes(batch + index)[1];
 
                 now = now.AddSeconds(30);
                 cont++;
