@@ -830,6 +830,39 @@ Public Class Chart
 
     End Sub
 
+    ''' <summary>
+    ''' A left press starts the zoom line of the active zoom, or with no zoom shows the value under
+    ''' the mouse until the button is released.
+    ''' </summary>
+    Private Sub picXYGraph_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+        If e.Button <> MouseButtons.Left Then Exit Sub
+        Dim p As PointF = ClampToGraph(e.X, e.Y)
+        If mintZoomType = enumZoomType.NONE Then
+            mobjCurrentPoint = p
+            mbolDrawCurrentPoint = True
+        Else
+            mobjZoomLineStart = p
+            mobjZoomLineEnd = p
+            mbolDrawZoom = True
+        End If
+        picXYGraph.Invalidate(mobjGraphRectangle)
+    End Sub
+
+    Private Sub picXYGraph_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+        If e.Button <> MouseButtons.Left Then Exit Sub
+        If mbolDrawZoom Then
+            mobjZoomLineEnd = ClampToGraph(e.X, e.Y)
+            picXYGraph.Invalidate(mobjGraphRectangle)
+        ElseIf mbolDrawCurrentPoint Then
+            mobjCurrentPoint = ClampToGraph(e.X, e.Y)
+            picXYGraph.Invalidate(mobjGraphRectangle)
+        End If
+    End Sub
+
+    Private Function ClampToGraph(ByVal x As Integer, ByVal y As Integer) As PointF
+        Return New PointF(Math.Min(Math.Max(x, mintMinX), mintMaxX), Math.Min(Math.Max(y, mintMaxY), mintMinY))
+    End Function
+
     Private Sub Chart_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picXYGraph.MouseDown
         If e.Button = MouseButtons.Right Then
             If mCurrentTrack IsNot Nothing Then

@@ -140,6 +140,148 @@ Public Class TYChart : Inherits Chart
     PaintMe(sender, New System.Windows.Forms.PaintEventArgs(e.Graphics, New Rectangle(0, 0, Width, Height)))
   End Sub
 
+  ''' <summary>Draws grid, labels, tracks, statistics, cursor, zoom lines and the point under the
+  ''' mouse inside e.ClipRectangle, and fills the statistics boxes of the current track.</summary>
+  Protected Sub PaintMe(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs)
+    Dim g As Graphics = e.Graphics
+    Dim area As Rectangle = e.ClipRectangle
+    mintMinX = area.Left + mintLeftBorder
+    mintMaxX = area.Right - mintRightBorder
+    mintMaxY = area.Top + mintTopBorder
+    mintMinY = area.Bottom - mintBottomBorder
+    If mintMaxX <= mintMinX OrElse mintMinY <= mintMaxY Then Return
+    mobjGraphRectangle = New Rectangle(mintMinX, mintMaxY, mintMaxX - mintMinX, mintMinY - mintMaxY)
+    ' Value to row: Min lands on the bottom edge and Max on the top one.
+    If mdblMaxY <> mdblMinY Then
+      mdblaY = (mintMaxY - mintMinY) / (mdblMaxY - mdblMinY)
+      mdblbY = mintMinY - mdblaY * mdblMinY
+    Else
+      mdblaY = 0
+      mdblbY = (mintMinY + mintMaxY) / 2
+    End If
+
+    Dim sf As New StringFormat()
+    sf.Alignment = StringAlignment.Center
+    Using yBrush As New SolidBrush(mobjYLabelColor), xBrush As New SolidBrush(mobjXLabelColor)
+      For i As Integer = 0 To mintLines
+        Dim y As Integer = mintMinY - CInt(i * (mintMinY - mintMaxY) / mintLines)
+        g.DrawLine(mobjGridPen, mintMinX, y, mintMaxX, y)
+        If marrYLabel(i) IsNot Nothing Then g.DrawString(marrYLabel(i), mobjLabelFont, yBrush, area.Left + 2, y - 6)
+      Next
+      For i As Integer = 0 To mintRows
+        Dim x As Integer = mintMinX + CInt(i * (mintMaxX - mintMinX) / mintRows)
+        g.DrawLine(mobjGridPen, x, mintMaxY, x, mintMinY)
+        If marrXLabel(i) IsNot Nothing Then g.DrawString(marrXLabel(i), mobjLabelFont, xBrush, x, mintMinY + 4, sf)
+      Next
+    End Using
+    g.DrawRectangle(mobjBorderPen, mobjGraphRectangle)
+    Using b As New SolidBrush(mobjXLegendColor)
+      g.DrawString(mXLabel, mobjLegendFont, b, CSng((mintMinX + mintMaxX) / 2), mintMinY + 40, sf)
+    End Using
+    Using b As New SolidBrush(mobjYLegendColor)
+      g.DrawString(mYLabel, mobjLegendFont, b, area.Left + 2, area.Top)
+    End Using
+
+    g.SetClip(mobjGraphRectangle)
+    Dim n As Integer = 0
+    Dim sum As Double = 0, sum2 As Double = 0
+    For Each t As Track In marrTracks
+      If Not t.CanDraw Then Continue For
+      Dim pts As New List(Of Point)
+      For i As Integer = 0 To t.Count - 1
+        Dim p As TimeYTrackPoint = CType(t(i), TimeYTrackPoint)
+        ' Digital values hold until the next sample, so they are drawn as steps.
+        If mDigital AndAlso pts.Count > 0 Then pts.Add(New Point(XtoPixel(p.X), pts(pts.Count - 1).Y))
+        pts.Add(New Point(XtoPixel(p.X), YtoPixel(p.Y)))
+        If t Is mCurrentTrack AndAlso p.X >= mdatMinX AndAlso p.X <= mdatMaxX Then
+          If n = 0 OrElse p.Y < mMinValue Then mMinValue = p.Y
+          If n = 0 OrElse p.Y > mMaxValue Then mMaxValue = p.Y
+          n += 1
+          sum += p.Y
+          sum2 += p.Y * p.Y
+        End If
+      Next
+      mobjTrackPen.Color = t.Color
+      If Interpolation = InterpolationType.SPLINE AndAlso Not mDigital Then
+        g.DrawCurve(mobjTrackPen, pts.ToArray())
+      Else
+        g.DrawLines(mobjTrackPen, pts.ToArray())
+      End If
+    Next
+
+    If n > 0 Then
+      Dim average As Double = sum / n
+      Dim deviation As Double = Math.Sqrt(Math.Max(0, sum2 / n - average * average))
+      txtSamples.Text = n.ToString()
+      txtAverage.Text = String.Format(mCurrentTrack.YFormat, average)
+      txtStandardDeviation.Text = String.Format(mCurrentTrack.YFormat, deviation)
+      If Not mDigital Then
+        txtMin.Text = String.Format(mCurrentTrack.YFormat, mMinValue)
+        txtMax.Text = String.Format(mCurrentTrack.YFormat, mMaxValue)
+      End If
+      If mbolShowStatistic Then
+        g.DrawLine(mobjAveragePen, mintMinX, YtoPixel(average), mintMaxX, YtoPixel(average))
+        g.DrawLine(mobjStandardDeviationPen, mintMinX, YtoPixel(average + deviation), mintMaxX, YtoPixel(average + deviation))
+        g.DrawLine(mobjStandardDeviationPen, mintMinX, YtoPixel(average - deviation), mintMaxX, YtoPixel(average - deviation))
+      End If
+    End If
+
+    If mbolShowCursor AndAlso mobjCurrentTrackPoint IsNot Nothing Then
+      Dim cp As TimeYTrackPoint = CType(mobjCurrentTrackPoint, TimeYTrackPoint)
+      g.DrawLine(mobjCursorPen, XtoPixel(cp.X), mintMaxY, XtoPixel(cp.X), mintMinY)
+      g.DrawLine(mobjCursorPen, mintMinX, YtoPixel(cp.Y), mintMaxX, YtoPixel(cp.Y))
+    End If
+    If mbolDrawZoom Then
+      If mintZoomType = enumZoomType.ZOOMX Then
+        g.DrawLine(mobjZoomPen, mobjZoomLineStart.X, mintMaxY, mobjZoomLineStart.X, mintMinY)
+        g.DrawLine(mobjZoomPen, mobjZoomLineEnd.X, mintMaxY, mobjZoomLineEnd.X, mintMinY)
+      ElseIf mintZoomType = enumZoomType.ZOOMY Then
+        g.DrawLine(mobjZoomPen, mintMinX, mobjZoomLineStart.Y, mintMaxX, mobjZoomLineStart.Y)
+        g.DrawLine(mobjZoomPen, mintMinX, mobjZoomLineEnd.Y, mintMaxX, mobjZoomLineEnd.Y)
+      End If
+    End If
+    If mbolDrawCurrentPoint AndAlso mCurrentTrack IsNot Nothing Then
+      Dim x As DateTime = PixeltoX(CInt(mobjCurrentPoint.X))
+      g.DrawLine(mobjCursorPen, mobjCurrentPoint.X, mintMaxY, mobjCurrentPoint.X, mintMinY)
+      g.DrawLine(mobjCursorPen, mintMinX, mobjCurrentPoint.Y, mintMaxX, mobjCurrentPoint.Y)
+      g.DrawString(x.ToLongTimeString & "  " & String.Format(mCurrentTrack.YFormat, PixeltoY(CInt(mobjCurrentPoint.Y))), _
+                   mobjLabelFont, mobjTextBrush, mobjCurrentPoint.X + 4, mobjCurrentPoint.Y - 14)
+    End If
+    g.ResetClip()
+  End Sub
+
+  ''' <summary>Opens UIChartOptions on the chart's settings and applies them on OK.</summary>
+  Protected Overrides Sub ShowOptions()
+    Dim dlg As New UIChartOptions
+    dlg.txtMinY.Value = DefaultMinY
+    dlg.txtMaxY.Value = DefaultMaxY
+    dlg.txtTotalMinutes.Value = DefaultXTimeSpan.TotalMinutes
+    dlg.cmbTotalSamples.Text = TotalSamples.ToString()
+    dlg.txtXFilter.Value = XFilter
+    dlg.txtYFilter.Value = YFilter
+    dlg.colBackground.SelectedColor = GraphBackColor
+    dlg.colGrid.SelectedColor = GridColor
+    dlg.colLegendX.SelectedColor = XLegendColor
+    dlg.colLegendY.SelectedColor = YLegendColor
+    dlg.colLabelX.SelectedColor = XLabelColor
+    dlg.colLabelY.SelectedColor = YLabelColor
+    If dlg.ShowDialog(Me) = DialogResult.OK Then
+      DefaultMinY = dlg.txtMinY.Value
+      DefaultMaxY = dlg.txtMaxY.Value
+      DefaultXTimeSpan = TimeSpan.FromMinutes(dlg.txtTotalMinutes.Value)
+      Integer.TryParse(dlg.cmbTotalSamples.Text, TotalSamples)
+      XFilter = dlg.txtXFilter.Value
+      YFilter = dlg.txtYFilter.Value
+      GraphBackColor = dlg.colBackground.SelectedColor
+      GridColor = dlg.colGrid.SelectedColor
+      XLegendColor = dlg.colLegendX.SelectedColor
+      YLegendColor = dlg.colLegendY.SelectedColor
+      XLabelColor = dlg.colLabelX.SelectedColor
+      YLabelColor = dlg.colLabelY.SelectedColor
+    End If
+    dlg.Dispose()
+  End Sub
+
   Protected Overrides Sub Print()
     mPrintDocument = New PrintDocument
     AddHandler mPrintDocument.PrintPage, AddressOf PrintDocument
@@ -274,7 +416,7 @@ Public Class TYChart : Inherits Chart
   End Sub
 
   ''' <summary>Zooms the Graph in accoridn to the pixel values selected in the screen (uses x values</summary>
-  Private Sub CTimeYGraph_XZoom(ByVal min As Integer, ByVal max As Integer)
+  Private Sub CTimeYGraph_XZoom(ByVal min As Integer, ByVal max As Integer) Handles MyBase.XZoom
     Dim minx, maxx As DateTime
     minx = PixeltoX(min)
     maxx = PixeltoX(max)
