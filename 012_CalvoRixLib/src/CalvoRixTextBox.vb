@@ -139,6 +139,23 @@ Public Class CalvoRixTextBox
     End Sub
 #End Region
 
+    ''' <summary>
+    ''' Text set in code goes through mText and TextFormat, so moldText keeps the last value set;
+    ''' typed text reaches mText through OnTextChanged.
+    ''' </summary>
+    Public Overrides Property Text() As String
+        Get
+            Return MyBase.Text
+        End Get
+        Set(ByVal Value As String)
+            mText = Value
+            TextFormat()
+        End Set
+    End Property
+    Protected Overrides Sub OnTextChanged(ByVal e As System.EventArgs)
+        mText = MyBase.Text
+        MyBase.OnTextChanged(e)
+    End Sub
 #Region " Methods "
     ''' <summary>
     ''' Shows mText and remembers it in moldText. When Format is set and mText is empty, the

@@ -11,6 +11,12 @@ Public Class WeekProgram
     Dim mBandLocation As Point              'Posizione delle fasce orarie all'intero del pannello.
     Dim mEnabled As Boolean                 'True se il controllo è abilitato.
     Public DayBands As ArrayList            'Array contenente solo le bande di tempo per il giorno corrente.
+    Public Sub New()
+        MyBase.New()
+        InitializeComponent()
+        mBands = New ArrayList
+        ReDim chkStatus(6)
+    End Sub
     Public Property Days() As Integer
         Get
             Return mDays
@@ -55,12 +61,27 @@ Public Class WeekProgram
             chkStatus(i).Checked = Value
         End Set
     End Property
-    Public ReadOnly Property Bands() As ArrayList
+    Public Property Bands() As ArrayList
         Get
             ' Returns the internal list itself. Changes made through it do not update the panel or
             ' the scroll bar.
             Return mBands
         End Get
+        Set(ByVal Value As ArrayList)
+            ' Replaces the bands and shows their times. Bands past MaxBands are left out and raise
+            ' TooMuchBandsException.
+            If Value Is Nothing Then Exit Property
+            Dim NewBands As New ArrayList(Value)
+            For Each CurBand As Band In mBands
+                panBands.Controls.Remove(CurBand.UI)
+            Next
+            mBands.Clear()
+            For Each CurBand As Band In NewBands
+                If Not AddBand(CurBand) Then Throw New TooMuchBandsException
+                CurBand.UI.SetStartTime(CurBand.StartTime)
+                CurBand.UI.SetStopTime(CurBand.StopTime)
+            Next
+        End Set
     End Property
     Private Sub ShowBands()
         'Visualizza tutte le fasce orarie gestite nell'array Bands,
