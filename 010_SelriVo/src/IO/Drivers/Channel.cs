@@ -1,5 +1,4 @@
 #if !IOLIBRARY
-using SelriVo.IOGateway;
 #endif
 #if IOLIBRARY
 using SelriVo.IO.Core;
@@ -34,7 +33,10 @@ namespace SelriVo.IO.Drivers
             FAST=1,
             MEDIUM=2,
             SLOW=3,
-            VERYSLOW=4
+            VERYSLOW=4,
+            // Names of the no-wait speed used by other versions of the callers.
+            ZEROWAIT=SUPERFAST,
+            NONE=SUPERFAST
         }
         public static ChannelSpeeds ChannelSpeed;
         #endregion

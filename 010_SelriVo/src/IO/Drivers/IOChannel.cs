@@ -71,7 +71,15 @@ namespace SelriVo.IO.Drivers
             CHANNEL_NOTEXISTS = 3,
             PROTOCOL_ERROR = 4,
             CHANNEL_NOTOPEN = 5,
-            BAD_ADDRESS_EEPROM_ERROR = 6
+            BAD_ADDRESS_EEPROM_ERROR = 6,
+            // Names of the same values used by other versions of the callers.
+            None = NONE,
+            NoErrors = NONE,
+            InvalidAddress = BAD_ADDRESS_EEPROM_ERROR,
+            Success = NONE,
+            Timeout = DEVICE_TIMEOUT_ERROR,
+            CRC = BAD_CRC_ERROR,
+            Protocol = PROTOCOL_ERROR
         }
 
         public override string ToString()

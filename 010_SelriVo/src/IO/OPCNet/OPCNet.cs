@@ -4,8 +4,6 @@ using System.Collections.Generic;
 using System.IO;
 using SelriVo.IO.Drivers;
 using SelriVo.IO.Drivers.Protocols;
-using OpcRcw.Comn;
-using OpcRcw.Da;
 using System.Runtime.Serialization.Formatters.Binary;
 using System.Runtime.Serialization.Formatters;
 

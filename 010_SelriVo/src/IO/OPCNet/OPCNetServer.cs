@@ -1277,9 +1277,9 @@ namespace SelriVo.IO.OPCNet
         {
             foreach (OPCNetItem item in items)
             {
-                // Only active items that are not already flagged Created take part. Inactive items
+                // Only active items that were created in the namespace take part. Inactive items
                 // get no cache entry here.
-                if (item.Created == false && item.Active)
+                if (item.Created == OPCNetCreateResults.Success && item.Active)
                 {
                     // Stays false when no cache entry can absorb the item, so the block after the
                     // loop creates a dedicated entry. It is also false when the item already lies

@@ -8,6 +8,9 @@ using System.ServiceModel;
 using Scada.Server.Services;
 using System.Net.Mail;
 using SelriVo.IO.OPCNet;
+using System.ServiceModel.Channels;
+using Scada.Server.Configurations;
+using SelriVo.Runtime;
 
 namespace Scada.Server
 {
@@ -27,6 +30,89 @@ namespace Scada.Server
         /// Shared logger of the server
         /// </summary>
         public static WindowsLog WindowsLog = new WindowsLog("SEDesktop",0, ConsoleMode, false); 
-       
+
+        static ServiceHost m_host;
+        static ServerConfiguration m_configuration;
+
+        /// <summary>
+        /// Console start: loads the server files from the program folder (or the folder given as
+        /// the first argument), starts the item server and the service host, then reads commands.
+        /// </summary>
+        static void Main(string[] args)
+        {
+            ConsoleMode = true;
+            WindowsLog = new WindowsLog("SEDesktop", 0, ConsoleMode, false);
+            DataPath = Path.GetFullPath(args.Length > 0 ? args[0] : AppDomain.CurrentDomain.BaseDirectory).TrimEnd('/', '\\');
+            Console.WriteLine(Resources.MESSAGE_WELCOME);
+            Server.Boot(DataPath);
+            try { m_configuration = ServerConfiguration.Load(Files.ServicesConfigurationFullFileName); }
+            catch { WindowsLog.WriteEntry(Resources.ERROR_CONSOLE_CANNOTOPENSERVICECONFIGURATION, System.Diagnostics.EventLogEntryType.Warning); m_configuration = new ServerConfiguration(); }
+            StartServiceHost();
+
+            string line;
+            while ((line = Console.ReadLine()) != null && line.Trim().ToLower() != "quit")
+            {
+                switch (line.Trim().ToLower())
+                {
+                    case "": break;
+                    case "help":
+                        foreach (string h in new[] { Resources.COMMAND_HELP_HELP, Resources.COMMAND_QUIT_HELP, Resources.COMMAND_STOP_HELP, Resources.COMMAND_RESTART_HELP, Resources.COMMAND_CLIENTLIST_HELP, Resources.COMMAND_CONFIGURATION_HELP })
+                            Console.WriteLine(h);
+                        break;
+                    case "stop": StopServiceHost(); break;
+                    case "restart": StopServiceHost(); StartServiceHost(); break;
+                    case "clientlist":
+                        lock (Server.Syncro)
+                        {
+                            if (Server.Sessions.Count == 0) Console.WriteLine(Resources.MESSAGE_NOCLIENTS);
+                            foreach (Session s in Server.Sessions)
+                                Console.WriteLine("{0} {1} {2} {3} {4}", s.SessionName, s.ClientDescription, s.EndPointAddress, s.User != null ? s.User.UserName : "", s.Plant != null ? s.Plant.ApplicationName : "");
+                        }
+                        break;
+                    case "configuration":
+                        Console.WriteLine("{0} {1}", Resources.STRING_WEBENDPOINT, m_configuration.WebEndPoint);
+                        Console.WriteLine(DataPath);
+                        break;
+                    default: Console.WriteLine(Resources.ERROR_UNKNOWNCOMMAND); break;
+                }
+            }
+            if (line == null) System.Threading.Thread.Sleep(System.Threading.Timeout.Infinite);
+            Console.WriteLine(Resources.MESSAGE_QUITMESSAGE);
+            StopServiceHost();
+            Server.Shutdown();
+            Console.WriteLine(Resources.MESSAGE_SERVERSTOPPED);
+        }
+
+        /// <summary>
+        /// Mono's WSDualHttpBinding throws NotImplementedException from CreateBindingElements, so
+        /// a net.tcp address (duplex over TCP) is the one that runs there.
+        /// </summary>
+        static void StartServiceHost()
+        {
+            if (m_host != null) { Console.WriteLine(Resources.MESSAGE_SERVICEHOSTSTARTED, m_configuration.WebEndPoint); return; }
+            try
+            {
+                WindowsLog.WriteEntry(string.Format(Resources.MESSAGE_STARTSERVICEHOST, m_configuration.WebEndPoint), System.Diagnostics.EventLogEntryType.Information);
+                Uri address = new Uri(m_configuration.WebEndPoint);
+                Binding binding = address.Scheme == Uri.UriSchemeNetTcp ? (Binding)new NetTcpBinding(SecurityMode.None) : new WSDualHttpBinding(WSDualHttpSecurityMode.None);
+                m_host = new ServiceHost(typeof(ScadaServices));
+                m_host.AddServiceEndpoint(typeof(IScadaServices), binding, address);
+                m_host.Open();
+                WindowsLog.WriteEntry(string.Format(Resources.MESSAGE_SERVICEHOSTSTARTED, address), System.Diagnostics.EventLogEntryType.Information);
+            }
+            catch (Exception e)
+            {
+                m_host = null;
+                WindowsLog.WriteEntry(Resources.MESSAGE_CANNOTSTARTSERVICEHOST + " " + e.Message, System.Diagnostics.EventLogEntryType.Error);
+            }
+        }
+
+        static void StopServiceHost()
+        {
+            if (m_host == null) { Console.WriteLine(Resources.MESSAGE_NOSERVICEHOSTRUNNING); return; }
+            try { m_host.Close(); } catch { m_host.Abort(); }
+            m_host = null;
+            WindowsLog.WriteEntry(Resources.MESSAGE_SERVICEHOSTSTOPPED, System.Diagnostics.EventLogEntryType.Information);
+        }
     }
 }

@@ -64,7 +64,8 @@ namespace Scada.Server.NameSpace
         Integration_PerMonth         = 103,
         IntegrationAverage_PerHour   = 201,
         IntegrationAverage_PerDay    = 202,
-        IntegrationAverage_PerMonth  = 203
+        IntegrationAverage_PerMonth  = 203,
+        None                         = Normal
     }
 
 
@@ -72,7 +73,8 @@ namespace Scada.Server.NameSpace
     public enum TrendQueryType
     {
         Interval   = 0,
-        RecordsNumber = 1
+        RecordsNumber = 1,
+        None = Interval
     }
 
 
@@ -131,7 +133,11 @@ namespace Scada.Server
         [EnumMember] UnknownUser     = unchecked((int)0x80000002),
         [EnumMember] LicenseLimit    = unchecked((int)0x80000004),
         [EnumMember] BadFormat       = unchecked((int)0x80000008),
-        [EnumMember] Duplicated      = unchecked((int)0x80000010)
+        [EnumMember] Duplicated      = unchecked((int)0x80000010),
+        [EnumMember] UserDelete      = unchecked((int)0x80000020),
+        [EnumMember] UserNotExists   = unchecked((int)0x80000040),
+        [EnumMember] UserRemind      = unchecked((int)0x80000080),
+        [EnumMember] UserUpdate      = unchecked((int)0x80000100)
     }
 
 
@@ -386,6 +392,7 @@ namespace SelriVo.Framework
     {
         MODBUS_RTU  = 0,
         MODBUS_TCP  = 1,
-        MODBUS_EZ80 = 2
+        MODBUS_EZ80 = 2,
+        EASYLOGIC   = 3
     }
 }

@@ -175,7 +175,7 @@ namespace Scada.Server
                                 {
                                     devaddrs = Convert.ToInt32(split[3].Substring(0, split[3].Length - 1), 16);
                                 }
-                                else if (split[3].StartsWith("0x") || split[3].EndsWith("0X"))
+                                else if (split[3].StartsWith("0x") || split[3].StartsWith("0X"))
                                 {
                                     devaddrs = Convert.ToInt32(split[3].Substring(2, split[3].Length - 2), 16);
                                 }
@@ -222,7 +222,7 @@ namespace Scada.Server
                                     {
                                         OutAddress = Convert.ToInt32(split[4].Substring(0, split[4].Length - 1), 16);
                                     }
-                                    else if (split[4].StartsWith("0x") || split[4].EndsWith("0X"))
+                                    else if (split[4].StartsWith("0x") || split[4].StartsWith("0X"))
                                     {
                                         OutAddress = Convert.ToInt32(split[4].Substring(2, split[4].Length - 2), 16);
                                     }
@@ -371,7 +371,7 @@ namespace Scada.Server
                 return ServiceResult.Failed;
             }
 
-            Scada.Server.NameSpace.LicenseDescriptor lic = Server.LicenseList.GetLicense(m_session.User.LicenseName);
+            Scada.Server.NameSpace.LicenseDescriptor lic = Server.LicenseList.GetLicense(m_session.User?.LicenseName ?? "");
 
             if (m_session.User != null && lic != null && m_session.User.Category >= Scada.Server.Security.User.SecurityCategories.GlobalView && m_session.User.CanCreateUsers && m_session.User.CanChangeCredential)
             {
@@ -420,7 +420,7 @@ namespace Scada.Server
                 return ServiceResult.Failed;
             }
 
-            Scada.Server.NameSpace.LicenseDescriptor lic = Server.LicenseList.GetLicense(m_session.User.LicenseName);
+            Scada.Server.NameSpace.LicenseDescriptor lic = Server.LicenseList.GetLicense(m_session.User?.LicenseName ?? "");
 
             if (m_session.User != null && lic != null && m_session.User.Category > User.SecurityCategories.Guest && m_session.User.CanCreateUsers)
             {
@@ -480,7 +480,7 @@ namespace Scada.Server
             {
                 return ServiceResult.Failed;
             }
-            Scada.Server.NameSpace.LicenseDescriptor lic = Server.LicenseList.GetLicense(m_session.User.LicenseName);
+            Scada.Server.NameSpace.LicenseDescriptor lic = Server.LicenseList.GetLicense(m_session.User?.LicenseName ?? "");
             if (m_session.User != null && lic != null && m_session.User.CanCreateUsers)
             {
                 lock (Server.Syncro)
@@ -676,7 +676,7 @@ namespace Scada.Server
 
             Server.AddSession(m_session);
 
-            if (m_client == null && clientDescription.ToUpper() != "Windows Phone Client")
+            if (m_client == null && clientDescription.ToUpper() != "WINDOWS PHONE CLIENT")
             {
                 m_client = OperationContext.Current.GetCallbackChannel<IScadaServicesCallbacks>();
             }
@@ -833,7 +833,7 @@ namespace Scada.Server
             }
 
 
-            Scada.Server.NameSpace.LicenseDescriptor lic = Server.LicenseList.GetLicense(m_session.User.LicenseName);
+            Scada.Server.NameSpace.LicenseDescriptor lic = Server.LicenseList.GetLicense(m_session.User?.LicenseName ?? "");
 
             if (m_session.User != null && lic != null && m_session.User.CanChangeCredential)
             {
@@ -907,7 +907,7 @@ namespace Scada.Server
             }
 
 
-            Scada.Server.NameSpace.LicenseDescriptor lic = Server.LicenseList.GetLicense(m_session.User.LicenseName);
+            Scada.Server.NameSpace.LicenseDescriptor lic = Server.LicenseList.GetLicense(m_session.User?.LicenseName ?? "");
             if (m_session.User != null && lic != null && m_session.User.CanCreateUsers)
             {
                 bool OperationFailed;
@@ -952,7 +952,7 @@ namespace Scada.Server
                 return ServiceResult.Failed;
             }
 
-            Scada.Server.NameSpace.LicenseDescriptor lic = Server.LicenseList.GetLicense(m_session.User.LicenseName);
+            Scada.Server.NameSpace.LicenseDescriptor lic = Server.LicenseList.GetLicense(m_session.User?.LicenseName ?? "");
             if (m_session.User != null && lic != null && m_session.User.CanChangeCredential)
             {
                 bool OperationFailed;
@@ -996,7 +996,7 @@ namespace Scada.Server
                 return ServiceResult.Failed;
             }
 
-            Scada.Server.NameSpace.LicenseDescriptor lic = Server.LicenseList.GetLicense(m_session.User.LicenseName);
+            Scada.Server.NameSpace.LicenseDescriptor lic = Server.LicenseList.GetLicense(m_session.User?.LicenseName ?? "");
             if (m_session.User != null && lic != null && m_session.User.CanCreateUsers)
             {
                 bool OperationFailed;
@@ -1041,7 +1041,7 @@ namespace Scada.Server
                 return ServiceResult.Failed;
             }
 
-            Scada.Server.NameSpace.LicenseDescriptor lic = Server.LicenseList.GetLicense(m_session.User.LicenseName);
+            Scada.Server.NameSpace.LicenseDescriptor lic = Server.LicenseList.GetLicense(m_session.User?.LicenseName ?? "");
             if (m_session.User != null && lic != null && m_session.User.CanCreateUsers)
             {
                 m_session.ResetTimeout();
@@ -1094,7 +1094,7 @@ namespace Scada.Server
                 return ServiceResult.Failed;
             }
 
-            Scada.Server.NameSpace.LicenseDescriptor lic = Server.LicenseList.GetLicense(m_session.User.LicenseName);
+            Scada.Server.NameSpace.LicenseDescriptor lic = Server.LicenseList.GetLicense(m_session.User?.LicenseName ?? "");
             if (m_session.User != null && lic != null && m_session.User.CanCreateUsers)
             {
                 m_session.ResetTimeout();
@@ -1198,7 +1198,7 @@ namespace Scada.Server
 
                         string xamlfilename;
 
-                        xamlfilename = Server.StartupPath + "\\Plants\\" + pd.ApplicationName + "\\thumbnail.png";
+                        xamlfilename = Server.StartupPath + "/Plants/" + pd.ApplicationName + "/thumbnail.png";
 
                         if (File.Exists(xamlfilename))
                         {
@@ -1243,7 +1243,7 @@ namespace Scada.Server
                 {
                     //verifico le stazioni collegate
 
-                    Scada.Server.NameSpace.LicenseDescriptor lic = Server.LicenseList.GetLicense(m_session.User.LicenseName);
+                    Scada.Server.NameSpace.LicenseDescriptor lic = Server.LicenseList.GetLicense(m_session.User?.LicenseName ?? "");
 
 
                     if (Server.PlantSessions(plantName) > lic.MaxClients)
@@ -1582,7 +1582,7 @@ namespace Scada.Server
                 return ServiceResult.Failed;
             }
 
-            Scada.Server.NameSpace.LicenseDescriptor lic = Server.LicenseList.GetLicense(m_session.User.LicenseName);
+            Scada.Server.NameSpace.LicenseDescriptor lic = Server.LicenseList.GetLicense(m_session.User?.LicenseName ?? "");
 
             if (m_session.User != null && m_session.User.Category >= User.SecurityCategories.GlobalView && lic != null && lic.MaxRecipients >= recipients.Count)
             {
@@ -3300,7 +3300,7 @@ namespace Scada.Server
             {
                 lock (Server.Syncro)
                 {
-                    FileInfo fc = new FileInfo(Server.StartupPath + "\\configuration.xml");
+                    FileInfo fc = new FileInfo(Server.StartupPath + "/Configuration.xml");
 
                     if (fc.Exists)
                     {
@@ -3332,7 +3332,7 @@ namespace Scada.Server
                             schedulergroupnames.Add("Gruppo 5");
                         }
                     }
-                    DirectoryInfo di = new DirectoryInfo(Server.StartupPath + "\\Xaml");
+                    DirectoryInfo di = new DirectoryInfo(Server.StartupPath + "/Xaml");
 
                     if (di.Exists)
                     {
@@ -3528,7 +3528,7 @@ namespace Scada.Server
                 {
                     try
                     {
-                        string workingpath = Server.StartupPath + "\\Plants\\" + this.Session.Plant.ApplicationName + "\\UsersFiles";
+                        string workingpath = Server.StartupPath + "/Plants/" + this.Session.Plant.ApplicationName + "/UsersFiles";
 
                         DirectoryInfo di = new DirectoryInfo(workingpath);
 
@@ -3537,12 +3537,12 @@ namespace Scada.Server
                             di.Create();
                         }
 
-                        if (!(new FileInfo(di + "\\Filesystem.xml")).Exists)
+                        if (!(new FileInfo(di + "/Filesystem.xml")).Exists)
                         {
-                            Scada.Server.FileSystem.FileSystem.Save(di + "\\Filesystem.xml", new Scada.Server.FileSystem.FileSystem());
+                            Scada.Server.FileSystem.FileSystem.Save(di + "/Filesystem.xml", new Scada.Server.FileSystem.FileSystem());
                         }
 
-                        Scada.Server.FileSystem.FileSystem fs = Scada.Server.FileSystem.FileSystem.Load(di + "\\Filesystem.xml");
+                        Scada.Server.FileSystem.FileSystem fs = Scada.Server.FileSystem.FileSystem.Load(di + "/Filesystem.xml");
 
                         files = new List<FileDescriptor>();
                         foreach (FileDescriptor f in fs.Files)
@@ -3554,7 +3554,7 @@ namespace Scada.Server
                             {
                                 try
                                 {
-                                    f.RawFile = System.IO.File.ReadAllText(workingpath + "\\" + f.FileName);
+                                    f.RawFile = System.IO.File.ReadAllText(workingpath + "/" + f.FileName);
                                     files.Add(f);
                                 }
                                 catch (Exception)
@@ -3589,11 +3589,11 @@ namespace Scada.Server
                 {
                     try
                     {
-                        string workingpath = Server.StartupPath + "\\Plants\\" + this.Session.Plant.ApplicationName + "\\UsersFiles";
+                        string workingpath = Server.StartupPath + "/Plants/" + this.Session.Plant.ApplicationName + "/UsersFiles";
 
                         DirectoryInfo di = new DirectoryInfo(workingpath);
 
-                        Scada.Server.FileSystem.FileSystem fs = Scada.Server.FileSystem.FileSystem.Load(di + "\\Filesystem.xml");
+                        Scada.Server.FileSystem.FileSystem fs = Scada.Server.FileSystem.FileSystem.Load(di + "/Filesystem.xml");
 
                         FileDescriptor fileToRemove = null;
                         foreach (FileDescriptor f in fs.Files)
@@ -3607,10 +3607,10 @@ namespace Scada.Server
 
                         if (fileToRemove != null)
                         {
-                            (new FileInfo(workingpath + "\\" + filename)).Delete();
+                            (new FileInfo(workingpath + "/" + filename)).Delete();
 
                             fs.Files.Remove(fileToRemove);
-                            Scada.Server.FileSystem.FileSystem.Save(di + "\\Filesystem.xml", fs);
+                            Scada.Server.FileSystem.FileSystem.Save(di + "/Filesystem.xml", fs);
                             return ServiceResult.Success;
                         }
                     }
@@ -3637,11 +3637,11 @@ namespace Scada.Server
                 {
                     try
                     {
-                        string workingpath = Server.StartupPath + "\\Plants\\" + this.Session.Plant.ApplicationName + "\\UsersFiles";
+                        string workingpath = Server.StartupPath + "/Plants/" + this.Session.Plant.ApplicationName + "/UsersFiles";
 
                         DirectoryInfo di = new DirectoryInfo(workingpath);
 
-                        Scada.Server.FileSystem.FileSystem fs = Scada.Server.FileSystem.FileSystem.Load(di + "\\Filesystem.xml");
+                        Scada.Server.FileSystem.FileSystem fs = Scada.Server.FileSystem.FileSystem.Load(di + "/Filesystem.xml");
 
                         FileDescriptor fileToChange = null;
                         foreach (FileDescriptor f in fs.Files)
@@ -3655,12 +3655,12 @@ namespace Scada.Server
 
                         if (fileToChange != null)//si salva
                         {
-                            (new FileInfo(workingpath + "\\" + newfile.FileName)).Delete();
+                            (new FileInfo(workingpath + "/" + newfile.FileName)).Delete();
                             fileToChange.ModifyDate = DateTime.Now;
                             fileToChange.FileName = newfile.FileName;
                             fileToChange.Name = newfile.Name;
-                            Scada.Server.FileSystem.FileSystem.Save(di + "\\Filesystem.xml", fs);
-                            System.IO.File.WriteAllText(workingpath + "\\" + newfile.FileName, newfile.RawFile);
+                            Scada.Server.FileSystem.FileSystem.Save(di + "/Filesystem.xml", fs);
+                            System.IO.File.WriteAllText(workingpath + "/" + newfile.FileName, newfile.RawFile);
                             return ServiceResult.Success;
                         }
                         else if (fileToChange == null)//si crea un nuovo file
@@ -3676,8 +3676,8 @@ namespace Scada.Server
    
                                 fs.Files.Add(newfile);
 
-                                Scada.Server.FileSystem.FileSystem.Save(di + "\\Filesystem.xml", fs);
-                                System.IO.File.WriteAllText(di + "\\" + newfile.FileName, newfile.RawFile);
+                                Scada.Server.FileSystem.FileSystem.Save(di + "/Filesystem.xml", fs);
+                                System.IO.File.WriteAllText(di + "/" + newfile.FileName, newfile.RawFile);
 
                                 return  ServiceResult.Success;
                             }

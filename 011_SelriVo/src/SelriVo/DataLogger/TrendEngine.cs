@@ -135,7 +135,7 @@ namespace SelriVo.DataLogger
 
             // The working-buffer item must return exactly 6 bytes. Any other length, or a bad
             // quality, puts the state machine back to Init.
-            Engine.OPCNetServer.ReadSync(m_WorkingBuffer, OPCNetTypeCode.Array | OPCNetTypeCode.Unsigned1, ref rres, out val, out quality);
+            Engine.OPCNetServer.ReadSync(m_WorkingBuffer, OPCNetTypeCode.ByteArray, ref rres, out val, out quality);
             if (quality == Quality.GoodNonSpecific)
             {
                 buf = (byte[])val;
@@ -159,7 +159,7 @@ namespace SelriVo.DataLogger
                             // starts at the pointer. Otherwise reading starts from zero.
                             m_tmpData.Address = string.Format("{0:X6}", m_dataaddress + index);
                             m_tmpData.Len = 1;
-                            Engine.OPCNetServer.ReadSync(m_tmpData, OPCNetTypeCode.Array | OPCNetTypeCode.Unsigned1, ref rres, out val, out quality);
+                            Engine.OPCNetServer.ReadSync(m_tmpData, OPCNetTypeCode.ByteArray, ref rres, out val, out quality);
                             if (quality == Quality.GoodNonSpecific)
                             {
                                 if (((byte[])val)[0] != 0)
@@ -185,7 +185,7 @@ namespace SelriVo.DataLogger
                                     m_toindex = Math.Min(m_fromindex + m_slicelenght - 1, m_Data.Len - 1);
                                     m_tmpData.Address = string.Format("{0:X6}", m_dataaddress + m_fromindex);
                                     m_tmpData.Len = m_toindex - m_fromindex + 1;
-                                    Engine.OPCNetServer.ReadSync(m_tmpData, OPCNetTypeCode.Array | OPCNetTypeCode.Unsigned1, ref rres, out val, out quality);
+                                    Engine.OPCNetServer.ReadSync(m_tmpData, OPCNetTypeCode.ByteArray, ref rres, out val, out quality);
                                     if (quality == Quality.GoodNonSpecific)
                                     {
                                         ParseAndSaveData((byte[])val);
@@ -236,7 +236,7 @@ namespace SelriVo.DataLogger
                                 m_toindex = m_Data.Len - 1;
                             m_tmpData.Address = string.Format("{0:X6}", m_dataaddress + m_fromindex);
                             m_tmpData.Len = m_toindex - m_fromindex + 1;
-                            Engine.OPCNetServer.ReadSync(m_tmpData, OPCNetTypeCode.Array | OPCNetTypeCode.Unsigned1, ref rres, out val, out quality);
+                            Engine.OPCNetServer.ReadSync(m_tmpData, OPCNetTypeCode.ByteArray, ref rres, out val, out quality);
                             if (quality == Quality.GoodNonSpecific)
                             {
                                 ParseAndSaveData((byte[])val);

@@ -18,7 +18,6 @@ using SelriVo.IO.Drivers.Protocols;
 using SelriVo.DataLogger;
 
 using Scada.Server;
-using Scada.Server.Logging;
 using System.Resources;
 
 namespace SelriVo.Framework
@@ -800,7 +799,7 @@ namespace SelriVo.Framework
 
             // The script references the server executable so it can use the Context, Trends and
             // Channels types.
-            string strPath = Scada.Server.Server.StartupPath + "\\SelriVo Server.exe";
+            string strPath = Scada.Server.Server.StartupPath + "/SelriVo Server.exe";
 
             string[] refs = new String[] { "System.dll", strPath };
 

@@ -1,6 +1,6 @@
 using System;
 
-using SelriVo.Runtime;
+using SelriVo.IO.OPCNet;
 
 namespace SelriVo.Serialization
 {	

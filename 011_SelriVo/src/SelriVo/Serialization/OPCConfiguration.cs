@@ -310,9 +310,9 @@ namespace SelriVo.Serialization {
     /// <summary>
     /// Each read returns a new descriptor, so changes made to one instance are not kept.
     /// </summary>
-    public SelriVo.Runtime.ScadaServices.LicenseDescriptor License {
+    public Scada.Server.NameSpace.LicenseDescriptor License {
       get {
-        return new SelriVo.Runtime.ScadaServices.LicenseDescriptor();
+        return new Scada.Server.NameSpace.LicenseDescriptor();
       }
     }
     #endregion;

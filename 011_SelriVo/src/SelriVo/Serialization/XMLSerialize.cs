@@ -25,7 +25,7 @@ namespace SelriVo.Serialization
         /// </summary>
         public System.Collections.Generic.Dictionary<string, Type> ElementsType;
 
-        public XMLArrayElement(Type[] elementsType)
+        public XMLArrayElement(params Type[] elementsType)
         {
             ElementsType = new System.Collections.Generic.Dictionary<string, Type>();
             for (int i = 0; i < elementsType.Length; i++)

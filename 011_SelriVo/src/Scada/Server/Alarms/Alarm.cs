@@ -1,9 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.Runtime.InteropServices;
-using Scada.Server.Configuration.Plant;
-using Scada.Server.Devices;
-using Scada.Server.Security.User;
+using static Scada.Server.Security.User;
 using Scada.Server.Logs;
 using SelriVo.IO.OPCNet;
 using SelriVo.IO;
@@ -159,7 +157,7 @@ namespace Scada.Server.Alarms
             }
             Acquired = true;
             AcquiredTimestamp = DateTime.Now;
-            Logs.Logs.AddAlarm(this, Logs.Logs.AlarmOperations.AcquireAlarm, user, plantID, plantname, notes);            
+            Server.Logs.AddAlarm(this, Logs.Logs.AlarmOperations.AcquireAlarm, user, plantID, plantname, notes);            
         }
 
         /// <summary>
@@ -217,7 +215,7 @@ namespace Scada.Server.Alarms
                         // the value conditions.
                         if (Trigger || Resetting)
                         {
-                            Logs.Logs.AddAlarm(this, Logs.Logs.AlarmOperations.ResetAlarm, "",dispatcher.PlantName,dispatcher.PlantDescription);
+                            Server.Logs.AddAlarm(this, Logs.Logs.AlarmOperations.ResetAlarm, "",dispatcher.PlantName,dispatcher.PlantDescription);
                         }
                         if (Trigger)
                         {
@@ -259,12 +257,12 @@ namespace Scada.Server.Alarms
                             // empty user.
                             if (!Resetting)
                             {    
-                                Logs.Logs.AddAlarm(this, Logs.Logs.AlarmOperations.ResetAlarm, "",dispatcher.PlantName,dispatcher.PlantDescription);
+                                Server.Logs.AddAlarm(this, Logs.Logs.AlarmOperations.ResetAlarm, "",dispatcher.PlantName,dispatcher.PlantDescription);
                                 SendAlarmResetNofication(Logs.Logs.AlarmOperations.ResetAlarm, dispatcher);
                             }
                             else
                             {
-                                Logs.Logs.AddAlarm(this, Logs.Logs.AlarmOperations.ResetAlarmByCommand, Resettingusername, dispatcher.PlantName, dispatcher.PlantDescription);                                
+                                Server.Logs.AddAlarm(this, Logs.Logs.AlarmOperations.ResetAlarmByCommand, Resettingusername, dispatcher.PlantName, dispatcher.PlantDescription);                                
                                 // The command state is cleared before the notification is queued,
                                 // so a later off transition is not attributed to the same command.
                                 Resetting = false;
@@ -302,12 +300,12 @@ namespace Scada.Server.Alarms
                             StoreEZ80Log();
                             if (!Resetting)
                             {
-                                Logs.Logs.AddAlarm(this, Logs.Logs.AlarmOperations.ResetAlarm, "",dispatcher.PlantName,dispatcher.PlantDescription);
+                                Server.Logs.AddAlarm(this, Logs.Logs.AlarmOperations.ResetAlarm, "",dispatcher.PlantName,dispatcher.PlantDescription);
                                 SendAlarmResetNofication(Logs.Logs.AlarmOperations.ResetAlarm, dispatcher);
                             }
                             else
                             {
-                                Logs.Logs.AddAlarm(this, Logs.Logs.AlarmOperations.ResetAlarmByCommand, Resettingusername, dispatcher.PlantName, dispatcher.PlantDescription);
+                                Server.Logs.AddAlarm(this, Logs.Logs.AlarmOperations.ResetAlarmByCommand, Resettingusername, dispatcher.PlantName, dispatcher.PlantDescription);
                                 
                                 Resetting = false;
                                 ResettingDateTime = DateTime.MaxValue;
@@ -366,12 +364,12 @@ namespace Scada.Server.Alarms
                         {
                             if (!Resetting)
                             {
-                                Logs.Logs.AddAlarm(this, Logs.Logs.AlarmOperations.ResetAlarm, "", dispatcher.PlantName, dispatcher.PlantDescription);
+                                Server.Logs.AddAlarm(this, Logs.Logs.AlarmOperations.ResetAlarm, "", dispatcher.PlantName, dispatcher.PlantDescription);
                                 SendAlarmResetNofication(Logs.Logs.AlarmOperations.ResetAlarm, dispatcher);
                             }
                             else
                             {
-                                Logs.Logs.AddAlarm(this, Logs.Logs.AlarmOperations.ResetAlarmByCommand, Resettingusername, dispatcher.PlantName, dispatcher.PlantDescription);
+                                Server.Logs.AddAlarm(this, Logs.Logs.AlarmOperations.ResetAlarmByCommand, Resettingusername, dispatcher.PlantName, dispatcher.PlantDescription);
                                 Resetting = false;
                                 ResettingDateTime = DateTime.MaxValue;
                                 SendAlarmResetNofication(Logs.Logs.AlarmOperations.ResetAlarmByCommand, dispatcher);

@@ -9,7 +9,6 @@ using Scada.Server.Configurations;
 
 using SelriVo;
 using SelriVo.IO.OPCNet;
-using SelriVo.Web;
 
 namespace Scada.Server.Alarms
 {

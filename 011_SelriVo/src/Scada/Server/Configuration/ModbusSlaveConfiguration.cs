@@ -36,6 +36,7 @@ namespace Scada.Server.Configuration
         public enum ProtocolConversions
         {
             NONE,
+            None = NONE,
             TCPTORTU,
             RTUTOTCP
         }

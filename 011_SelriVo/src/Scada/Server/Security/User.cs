@@ -123,7 +123,11 @@ namespace Scada.Server.Security
                 [EnumMember]
                 Maintainer = 50,
                 [EnumMember]
-                Guest = 0
+                Guest = 0,
+                // Names of the same levels used by other versions of the callers.
+                GlobalView = Manager,
+                Operator = Maintainer,
+                Undefined = Guest
 
         }
 

@@ -30,14 +30,21 @@ namespace SelriVo.IO.OPCNet
         /// </summary>
         [EnumMember()]Int24 = 100,
         [EnumMember()]UInt24 = 101,
-        [EnumMember()]ByteArray = 200
+        [EnumMember()]ByteArray = 200,
+        // Names of the same codes used by other versions of the callers (not part of the contract).
+        EMPTY = Empty, BYTE = Byte, UNSIGNED_INT8 = Byte, SBYTE = SByte, SHORT = Int16, INT16 = Int16, Integer2 = Int16,
+        SWORD = UInt16, UINT = UInt16, UNSIGNED_INT16 = UInt16, Unsigned2 = UInt16, INT24 = Int24, UINT24 = UInt24,
+        INT32 = Int32, UINT32 = UInt32, UNSIGNED_INT32 = UInt32, INT64 = Int64, UNSIGNED_INT64 = UInt64,
+        REAL = Single, SINGLE = Single, DOUBLE = Double, OPCNetBytes = ByteArray
     }
 
     public enum OPCNetCreateResults
     {
         Success,
         Failed,
-        UnknownItemID
+        UnknownItemID,
+        None = Success,
+        AllDone = Success
     }
 
     /// <summary>
@@ -64,7 +71,9 @@ namespace SelriVo.IO.OPCNet
         [EnumMember()]BadCRC,
         [EnumMember()]BadData,
         [EnumMember()]DataOutOfLimits,
-        [EnumMember()]BadChannel
+        [EnumMember()]BadChannel,
+        Ok = Success,
+        Write = Failed
     }
 
     public enum OPCNetReadResult
@@ -74,7 +83,13 @@ namespace SelriVo.IO.OPCNet
         UnknownItemID,
         TimeoutError,
         BadCRC,
-        BadChannel
+        BadChannel,
+        Good = Success,
+        OPCNetSuccess = Success,
+        OPCNetErrNotFound = UnknownItemID,
+        Timeout = TimeoutError,
+        Crc = BadCRC,
+        Read = Failed
     }
 
     /// <summary>
@@ -152,6 +167,9 @@ namespace SelriVo.IO.OPCNet
         /// <summary>
         /// 0x02: Limit bit mask -- High limited
         /// </summary>
-        OPCLimitHigh = 2
+        OPCLimitHigh = 2,
+        GoodNonSpecific = Good,
+        BadConfigurationError = ConfigError,
+        QualityAccessDenied = Bad
     }
 }

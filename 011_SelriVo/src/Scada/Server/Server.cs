@@ -1,0 +1,270 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using System.Net.Mail;
+using Scada.Server.Alarms;
+using Scada.Server.Configurations;
+using Scada.Server.NameSpace;
+using Scada.Server.Security;
+using SelriVo.DataLogger;
+using SelriVo.IO.OPCNet;
+using SelriVo.Runtime;
+
+namespace Scada.Server
+{
+    /// <summary>
+    /// State shared by every client session of the server: plants, licences, users, alarms, logs,
+    /// data logger and the OPCNet item server. Boot loads it from the files beside the program.
+    /// </summary>
+    internal static class Server
+    {
+        public static string StartupPath;
+        public static string Name = "SelriVo Server";
+
+        public static readonly object Syncro = new object();
+        public static readonly object m_AlarmThreadSyncro = new object();
+
+        public static List<Session> Sessions = new List<Session>();
+        public static PlantsList PlantsList = new PlantsList();
+        public static LicenseList LicenseList = new LicenseList();
+        public static AccessPolicy AccessPolicy = new AccessPolicy();
+        public static Dictionary<string, AlarmDispatcher> AlarmsList = new Dictionary<string, AlarmDispatcher>();
+        public static TrendEngine DataLogger;
+        public static OPCNetServer OPCNetServer;
+        public static Logs.Logs Logs;
+
+        /// <summary>
+        /// Loads the server files and starts the item server. Each file that can't be read is told on
+        /// the console and the rest goes on, as the console messages of the resources imply.
+        /// </summary>
+        public static void Boot(string startupPath)
+        {
+            StartupPath = startupPath;
+            var log = Program.WindowsLog;
+            try { PlantsList = PlantsList.Load(Files.PlantListFullFileName); }
+            catch (Exception e) { log.WriteEntry(Resources.ERROR_CONSOLE_CANNOTOPENPLANTS + " " + e.Message, System.Diagnostics.EventLogEntryType.Error); }
+            try { LicenseList = LicenseList.Load(Files.LicenseListFullFileName); }
+            catch (Exception e) { log.WriteEntry(Resources.ERROR_CONSOLE_CANNOTOPENLICENSES + " " + e.Message, System.Diagnostics.EventLogEntryType.Error); }
+            try { AccessPolicy = AccessPolicy.Load(Files.UsersFullFileName); }
+            catch (Exception e) { log.WriteEntry(Resources.ERROR_CONSOLE_CANNOTOPENACCESSPOLICY + " " + e.Message, System.Diagnostics.EventLogEntryType.Error); }
+            try { Logs = new Logs.Logs(Files.AlarmsAndEventsDataBaseFullFileName()); }
+            catch (Exception e) { log.WriteEntry(Resources.ERROR_CONSOLE_CANNOTOPENLOGDB + " " + e.Message, System.Diagnostics.EventLogEntryType.Error); }
+
+            OPCNetServer = new OPCNetServer();
+            try { OPCNetServer.LoadChannelConfiguration(Files.ChannelsFullFileName); }
+            catch (Exception e) { log.WriteEntry(Resources.ERROR_CONSOLE_CANNOTOPENCHANNELS + " " + e.Message, System.Diagnostics.EventLogEntryType.Error); }
+            foreach (PlantDescriptor plant in PlantsList.Plants)
+            {
+                if (!OPCNetServer.AddNamespace(plant.ApplicationName, Files.NamespaceFullFileName(plant.ApplicationName)))
+                    log.WriteEntry(Resources.ERROR_CONSOLE_CANNOTOPENNAMESPACE + " " + plant.ApplicationName, System.Diagnostics.EventLogEntryType.Error);
+                OPCNetServer.AddComunicationTasks(plant.ApplicationName, Files.ComunicationTaskFileName(plant.ApplicationName));
+                try
+                {
+                    AlarmDispatcher ad = File.Exists(Files.AlarmsFileName(plant.ApplicationName)) ? AlarmDispatcher.Load(Files.AlarmsFileName(plant.ApplicationName)) : new AlarmDispatcher();
+                    ad.PlantName = plant.ApplicationName;
+                    ad.PlantApplicationName = plant.ApplicationName;
+                    ad.PlantDescription = plant.Description;
+                    AlarmsList[plant.ApplicationName] = ad;
+                }
+                catch (Exception e) { log.WriteEntry(Resources.ERROR_CONSOLE_CANNOTOPENALARMS + " " + e.Message, System.Diagnostics.EventLogEntryType.Error); }
+            }
+            OPCNetServer.Start();
+        }
+
+        public static void Shutdown()
+        {
+            lock (Syncro)
+            {
+                foreach (Session s in Sessions.ToArray()) s.Close();
+                Sessions.Clear();
+            }
+            if (OPCNetServer != null) OPCNetServer.Close();
+            if (Logs != null) Logs.Close();
+        }
+
+        public static void AddSession(Session session)
+        {
+            lock (Syncro) Sessions.Add(session);
+        }
+
+        public static void RemoveSession(Session session)
+        {
+            lock (Syncro) Sessions.Remove(session);
+        }
+
+        public static int PlantSessions(string plantname)
+        {
+            lock (Syncro) return Sessions.Count(s => s.Plant != null && s.Plant.ApplicationName == plantname);
+        }
+
+        public static PlantDescriptor OpenPlant(string plantname)
+        {
+            lock (Syncro)
+            {
+                PlantDescriptor plant = PlantsList.GetPlant(plantname);
+                if (plant != null) plant.ClientReference++;
+                return plant;
+            }
+        }
+
+        public static void ClosePlant(string plantname)
+        {
+            PlantDescriptor plant = PlantsList.GetPlant(plantname);
+            if (plant != null && plant.ClientReference > 0) plant.ClientReference--;
+        }
+
+        public static bool ClosePlantSyncro(string plantname)
+        {
+            lock (Syncro) ClosePlant(plantname);
+            return true;
+        }
+
+        public static void SavePlantAlarms(string plantname)
+        {
+            AlarmDispatcher.Save(Files.AlarmsFileName(plantname), AlarmsList[plantname]);
+        }
+
+        public static bool SaveAccessPolicy(AccessPolicy policy)
+        {
+            try
+            {
+                lock (Syncro) AccessPolicy.Save(Files.UsersFullFileName, policy);
+                return true;
+            }
+            catch
+            {
+                return false;
+            }
+        }
+
+        /// <summary>
+        /// Finds the user with these credentials (user name without case, password exactly) that
+        /// reaches the requested level and, when a plant is given, may open it. Returns a copy.
+        /// </summary>
+        public static User CheckAuthentication(string username, string password, User.SecurityCategories requestedlevel, string plantname)
+        {
+            lock (Syncro)
+            {
+                User user = FindUser(username);
+                if (user == null || user.Password != password || user.Category < requestedlevel) return null;
+                if (plantname != "" && !user.Plants.Contains(plantname) && !user.Plants.Contains("*")) return null;
+                return (User)user.Clone();
+            }
+        }
+
+        /// <summary>False when the new user name belongs to another user.</summary>
+        public static bool ChangeUser(string username, string newusername, string newpassword)
+        {
+            lock (Syncro)
+            {
+                User user = FindUser(username);
+                User other = FindUser(newusername);
+                if (user == null || (other != null && other != user)) return false;
+                user.UserName = newusername;
+                user.Password = newpassword;
+                user.CredentialsStartDate = DateTime.Now;
+                user.ForceExpired = false;
+                return true;
+            }
+        }
+
+        /// <summary>
+        /// The user administration calls return false with operationFailed false when the user
+        /// doesn't exist (or, for CreateUser, already exists), and with operationFailed true when
+        /// the users file can't be written.
+        /// </summary>
+        public static bool CreateUser(UserDescriptor2 descriptor, out bool operationFailed)
+        {
+            lock (Syncro)
+            {
+                operationFailed = false;
+                if (FindUser(descriptor.UserName) != null) return false;
+                User user = new User();
+                Copy(descriptor, user);
+                user.ID = AccessPolicy.Users.Count == 0 ? 1 : AccessPolicy.Users.Max(u => u.ID) + 1;
+                AccessPolicy.Users.Add(user);
+                return Saved(out operationFailed);
+            }
+        }
+
+        public static bool UpdateUser(UserDescriptor2 descriptor, out bool operationFailed)
+        {
+            lock (Syncro)
+            {
+                operationFailed = false;
+                User user = AccessPolicy.Users.FirstOrDefault(u => u.ID == descriptor.ID) ?? FindUser(descriptor.UserName);
+                if (user == null) return false;
+                Copy(descriptor, user);
+                return Saved(out operationFailed);
+            }
+        }
+
+        public static bool DeleteUser(string username, out bool operationFailed)
+        {
+            lock (Syncro)
+            {
+                operationFailed = false;
+                User user = FindUser(username);
+                if (user == null) return false;
+                AccessPolicy.Users.Remove(user);
+                return Saved(out operationFailed);
+            }
+        }
+
+        /// <summary>The temporary password must be changed at the next login.</summary>
+        public static bool ResetUserPassword(string username, string tempPassword, out bool operationFailed)
+        {
+            lock (Syncro)
+            {
+                operationFailed = false;
+                User user = FindUser(username);
+                if (user == null) return false;
+                user.Password = tempPassword;
+                user.ForceExpired = true;
+                return Saved(out operationFailed);
+            }
+        }
+
+        /// <summary>Mails the user his credentials, through the SMTP server of the host.</summary>
+        public static bool RemindAccountUser(string username, out bool operationFailed)
+        {
+            User user;
+            lock (Syncro) user = FindUser(username);
+            operationFailed = false;
+            if (user == null) return false;
+            try
+            {
+                using (MailMessage message = new MailMessage("notifications@mail.example", user.Email, Name, string.Format(Resources.MESSAGE_REMIND_CREDENTIAL, user.Name, user.UserName, user.Password)))
+                    new SmtpClient("localhost", 25).Send(message);
+                return true;
+            }
+            catch
+            {
+                operationFailed = true;
+                return false;
+            }
+        }
+
+        private static User FindUser(string username)
+        {
+            return AccessPolicy.Users.FirstOrDefault(u => string.Equals(u.UserName, username, StringComparison.OrdinalIgnoreCase));
+        }
+
+        private static bool Saved(out bool operationFailed)
+        {
+            operationFailed = !SaveAccessPolicy(AccessPolicy);
+            return !operationFailed;
+        }
+
+        private static void Copy(UserDescriptor2 d, User u)
+        {
+            u.Name = d.Name; u.UserName = d.UserName; u.Password = d.Password; u.Category = d.Level;
+            u.CanChangeCredential = d.CanChangeCredential; u.CanCreateUsers = d.CanCreateUsers;
+            u.CanExpired = d.CanExpired; u.ExpiredDays = d.ExpiredDays; u.ForceExpired = d.ForceExpired;
+            u.ClientTimeout = d.ClientTimeout; u.Email = d.Email; u.PhoneNumber = d.PhoneNumber;
+            if (d.CredentialsStartDate != DateTime.MinValue) u.CredentialsStartDate = d.CredentialsStartDate;
+            if (d.Plants != null) u.Plants = d.Plants.ToList();
+        }
+    }
+}
