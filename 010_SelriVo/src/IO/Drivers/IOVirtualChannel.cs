@@ -65,7 +65,7 @@ namespace SelriVo.IO.Drivers
         /// <summary>
         /// Check connection status with device. Did not verify the real status
         /// </summary>
-        public virtual bool Connected
+        public override bool Connected
         {
             get { return m_connected; }
         }

@@ -97,6 +97,7 @@ namespace Scada.Server
                 Binding binding = address.Scheme == Uri.UriSchemeNetTcp ? (Binding)new NetTcpBinding(SecurityMode.None) : new WSDualHttpBinding(WSDualHttpSecurityMode.None);
                 m_host = new ServiceHost(typeof(ScadaServices));
                 m_host.AddServiceEndpoint(typeof(IScadaServices), binding, address);
+
                 m_host.Open();
                 WindowsLog.WriteEntry(string.Format(Resources.MESSAGE_SERVICEHOSTSTARTED, address), System.Diagnostics.EventLogEntryType.Information);
             }

@@ -8,6 +8,7 @@ using Scada.Server.Configurations;
 using Scada.Server.NameSpace;
 using Scada.Server.Security;
 using SelriVo.DataLogger;
+using SelriVo.Framework;
 using SelriVo.IO.OPCNet;
 using SelriVo.Runtime;
 
@@ -33,6 +34,7 @@ namespace Scada.Server
         public static TrendEngine DataLogger;
         public static OPCNetServer OPCNetServer;
         public static Logs.Logs Logs;
+        public static FrameworkEngine Framework = new FrameworkEngine();
 
         /// <summary>
         /// Loads the server files and starts the item server. Each file that can't be read is told on
@@ -59,6 +61,17 @@ namespace Scada.Server
                 if (!OPCNetServer.AddNamespace(plant.ApplicationName, Files.NamespaceFullFileName(plant.ApplicationName)))
                     log.WriteEntry(Resources.ERROR_CONSOLE_CANNOTOPENNAMESPACE + " " + plant.ApplicationName, System.Diagnostics.EventLogEntryType.Error);
                 OPCNetServer.AddComunicationTasks(plant.ApplicationName, Files.ComunicationTaskFileName(plant.ApplicationName));
+                // The plant's script context owns the memory of the virtual channels whose Source is the plant.
+                Context context = Framework.AddContext(plant.ApplicationName);
+                OPCNetServer.AttachVirtualMemory(plant.ApplicationName, context.VirtualMemory.m_memory);
+                if (File.Exists(Files.ScriptFileName(plant.ApplicationName)))
+                {
+                    string results;
+                    if (context.CompileAndRunScript(File.ReadAllText(Files.ScriptFileName(plant.ApplicationName)), out results))
+                        log.WriteEntry(Resources.MESSAGE_SCRIPTCOMPILEDSUCCESSFULLY + " " + plant.ApplicationName, System.Diagnostics.EventLogEntryType.Information);
+                    else
+                        log.WriteEntry(Resources.ERROR_CONSOLE_CANNOTCOMPILESCRIPT + " " + plant.ApplicationName + Environment.NewLine + results, System.Diagnostics.EventLogEntryType.Error);
+                }
                 try
                 {
                     AlarmDispatcher ad = File.Exists(Files.AlarmsFileName(plant.ApplicationName)) ? AlarmDispatcher.Load(Files.AlarmsFileName(plant.ApplicationName)) : new AlarmDispatcher();
@@ -79,6 +92,7 @@ namespace Scada.Server
                 foreach (Session s in Sessions.ToArray()) s.Close();
                 Sessions.Clear();
             }
+            Framework.Dispose();
             if (OPCNetServer != null) OPCNetServer.Close();
             if (Logs != null) Logs.Close();
         }

@@ -2,7 +2,12 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.Data;
-using System.Data.OleDb;
+// Jet can't be opened under Mono: the same code runs on an SQLite file through Mono.Data.Sqlite
+// (the Provider key of the connection string is ignored there). Table layout: sample/silvereyedb.sql.
+using OleDbConnection = Mono.Data.Sqlite.SqliteConnection;
+using OleDbDataAdapter = Mono.Data.Sqlite.SqliteDataAdapter;
+using OleDbCommand = Mono.Data.Sqlite.SqliteCommand;
+using OleDbCommandBuilder = Mono.Data.Sqlite.SqliteCommandBuilder;
 using Scada.Server.Alarms;
 using Scada.Server.Security;
 using Scada.Server.NameSpace;
