@@ -5,6 +5,7 @@ using System.ComponentModel;
 using SelriVo.IO.OPCNet;
 using System.Globalization;
 using System;
+using LorleLor.Math;
 
 namespace SelriVo.Runtime
 {

@@ -7,7 +7,6 @@ using System.Windows.Ink;
 using System.Text.RegularExpressions;
 using System.ComponentModel;
 using System.ServiceModel;
-using System.Windows.Browser;
 
 namespace SelriVo.Runtime
 {

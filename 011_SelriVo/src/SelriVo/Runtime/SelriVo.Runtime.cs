@@ -1044,15 +1044,19 @@ namespace SelriVo.Runtime {
             if ((plantdescriptor.Thumbnail != null)) {
                 this.Thumbnail = new System.Windows.Media.Imaging.BitmapImage();
                 System.IO.Stream ms = new System.IO.MemoryStream(plantdescriptor.Thumbnail);
-                // Position is reset so SetSource reads the image from the start of the thumbnail
+                // Position is reset so the decoder reads the image from the start of the thumbnail
                 // bytes.
                 ms.Position = 0;
-                this.Thumbnail.SetSource(ms);
+                this.Thumbnail.BeginInit();
+                this.Thumbnail.StreamSource = ms;
+                this.Thumbnail.EndInit();
             }
             else {
                 this.Thumbnail = new System.Windows.Media.Imaging.BitmapImage();
                 // Plants without thumbnail bytes show the image packaged in this assembly.
+                this.Thumbnail.BeginInit();
                 this.Thumbnail.UriSource = new System.Uri("/SelriVo.Runtime;component/Images/Building.png", System.UriKind.Relative);
+                this.Thumbnail.EndInit();
             }
         }
         

@@ -4,36 +4,6 @@ namespace SelriVo.Runtime.ScadaServices {
     
     public partial class ScadaServicesClient : System.ServiceModel.DuplexClientBase<IScadaServices>, IScadaServices {
         
-        /// <summary>
-        /// These events are raised only through the On...Completed methods, and each method checks
-        /// for subscribers first.
-        /// </summary>
-        public event System.EventHandler<DeleteTrendCompletedEventArgs> DeleteTrendCompleted;
-        
-        public event System.EventHandler<GetChannelsStatusCompletedEventArgs> GetChannelsStatusCompleted;
-        
-        public event System.EventHandler<ResetChannelStatisticsCompletedEventArgs> ResetChannelStatisticsCompleted;
-        
-        public event System.EventHandler<GetDiagnoticsCompletedEventArgs> GetDiagnoticsCompleted;
-        
-        public event System.EventHandler<GetServerClockCompletedEventArgs> GetServerClockCompleted;
-        
-        public event System.EventHandler<GetSchedulersAndTimeDataCompletedEventArgs> GetSchedulersAndTimeDataCompleted;
-        
-        /// <summary>
-        /// DataChangedReceived is raised for server-initiated messages on the duplex channel, not
-        /// in reply to a call from this client.
-        /// </summary>
-        public event System.EventHandler<DataChangedReceivedEventArgs> DataChangedReceived;
-        
-        /// <summary>
-        /// OpenCompleted and CloseCompleted report the channel's own lifecycle, separately from the
-        /// per-operation events.
-        /// </summary>
-        public event System.EventHandler<System.ComponentModel.AsyncCompletedEventArgs> OpenCompleted;
-        
-        public event System.EventHandler<System.ComponentModel.AsyncCompletedEventArgs> CloseCompleted;
-        
         [System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)]
         System.IAsyncResult IScadaServices.BeginCreateSession(string sessionName, string clientDescription, int requestedSessionTimeout, System.AsyncCallback callback, object asyncState) {
             return base.Channel.BeginCreateSession(sessionName, clientDescription, requestedSessionTimeout, callback, asyncState);

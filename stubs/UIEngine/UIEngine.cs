@@ -1,0 +1,821 @@
+// Stand-in for the client engine SelriVo.Runtime.UIEngine in the WPF build.
+// 011 Runtime/UIEngine.cs is the Silverlight engine (browser page, isolated storage, XAP parts,
+// PollingDuplex) and stays out of the build; this class holds the members of it that the built
+// files call (OPCGroup, ItemEntity, the icons and dialogs), taken from UIEngine.cs, with a net48
+// duplex binding in place of PollingDuplexHttpBinding and the plant's synoptics read from an
+// assembly already loaded instead of a downloaded XAP.
+using System;
+using System.Collections.Generic;
+using System.Collections.ObjectModel;
+using System.Reflection;
+using System.ServiceModel;
+using System.Windows;
+using System.Windows.Controls;
+using System.Windows.Data;
+using System.Windows.Media;
+using SelriVo.Runtime.ScadaServices;
+
+namespace SelriVo.Runtime
+{
+    public class UIEngine
+    {
+        internal LicenseDescriptor CurrentLicense;
+        static int m_UniqueIDRequest;
+        Dictionary<int, EventHandler<BrowseDataLoggerCompletedEventArgs>> m_browsetrenddelegates = new Dictionary<int, EventHandler<BrowseDataLoggerCompletedEventArgs>>();
+        Dictionary<int, EventHandler<QueryTrendCompletedEventArgs>> m_querytrenddelegates = new Dictionary<int, EventHandler<QueryTrendCompletedEventArgs>>();
+        Dictionary<int, EventHandler<ScadaServices.DownloadTrendCompletedEventArgs>> m_downloadtrenddelegates = new Dictionary<int, EventHandler<ScadaServices.DownloadTrendCompletedEventArgs>>();
+
+        #region Events
+
+        public delegate void ServiceConnectedDelegate(object sender, ServiceConnectedEventArgs e);
+        public event ServiceConnectedDelegate ServiceConnected;
+        public class ServiceConnectedEventArgs : EventArgs
+        {
+            public readonly bool Connected;
+
+            public ServiceConnectedEventArgs(bool connected)
+            {
+                Connected = connected;
+            }
+        }
+        public delegate void ServiceDisconnectedDelegate(object sender, ServiceDisconnectedEventArgs e);
+        public event ServiceDisconnectedDelegate ServiceDisconnected;
+        public class ServiceDisconnectedEventArgs : EventArgs
+        {
+        }
+        public delegate void UserLoggedDelegate(object sender, UserLoggedEventArgs e);
+        public event UserLoggedDelegate UserLogged;
+        public class UserLoggedEventArgs : EventArgs
+        {
+            public readonly bool Logged;
+            public readonly bool LicenseLimit;
+            public UserLoggedEventArgs(bool logged, bool licenselimit)
+            {
+                Logged = logged;
+                LicenseLimit = licenselimit;
+            }
+
+        }
+        public delegate void OpenSynopticCompletedDelegate(object sender, OpenSynopticCompletedEventArgs e);
+        public event OpenSynopticCompletedDelegate OpenSynopticCompleted;
+        public class OpenSynopticCompletedEventArgs : EventArgs
+        {
+            public readonly bool Success;
+            public readonly Synoptic Synoptic;
+            public readonly string PlantName;
+            public OpenSynopticCompletedEventArgs(Synoptic synoptic, bool success)
+            {
+                this.Synoptic = synoptic;
+                Success = success;
+            }
+        }
+        public delegate void CloseSynopticCompletedDelegate(object sender, CloseSynopticCompletedEventArgs e);
+        public event CloseSynopticCompletedDelegate CloseSynopticCompleted;
+        public class CloseSynopticCompletedEventArgs : EventArgs
+        {
+            public readonly Synoptic Synoptic;
+            public readonly string PlantName;
+            public CloseSynopticCompletedEventArgs(Synoptic synoptic)
+            {
+                this.Synoptic = synoptic;
+            }
+        }
+        public delegate void AcquireAlarmsCompletedDelegate(object sender, AcquireAlarmsCompletedEventArgs e);
+        public event AcquireAlarmsCompletedDelegate AcquireAlarmsCompleted;
+        public class AcquireAlarmsCompletedEventArgs : EventArgs
+        {
+            public readonly bool Success;
+            public AcquireAlarmsCompletedEventArgs(bool success)
+            {
+                Success = success;
+            }
+        }
+        public delegate void ResetAlarmsCompletedDelegate(object sender, ResetAlarmsCompletedEventArgs e);
+        public event ResetAlarmsCompletedDelegate ResetAlarmsCompleted;
+        public class ResetAlarmsCompletedEventArgs : EventArgs
+        {
+            public readonly bool[] Results;
+            public ResetAlarmsCompletedEventArgs(bool[] results)
+            {
+                Results = results;
+            }
+        }
+        public delegate void AlarmsReadCompletedDelegate(object sender, AlarmsReadCompletedEventArgs e);
+        public event AlarmsReadCompletedDelegate AlarmsReadCompleted;
+        public class AlarmsReadCompletedEventArgs : EventArgs
+        {
+            public List<AlarmDescriptor> Alarms;
+            public bool Result;
+            public AlarmsReadCompletedEventArgs(List<AlarmDescriptor> alarms, bool result)
+            {
+                Alarms = alarms;
+                Result = result;
+            }
+        }
+        public delegate void BrowseDataLogger2CompletedDelegate(object sender, BrowseDataLogger2CompletedEventArgs e);
+        public event BrowseDataLogger2CompletedDelegate BrowseDataLoggerCompleted;
+        public class BrowseDataLogger2CompletedEventArgs : EventArgs
+        {
+            public readonly bool Success;
+            public readonly int ClientRequestID;
+            public readonly List<TrendDescriptor> Trends;
+            public readonly List<OPCNetElementDescriptor> Items;
+            public BrowseDataLogger2CompletedEventArgs(bool success, List<OPCNetElementDescriptor> items,List<TrendDescriptor> trends, int oclientRequestID)
+            {
+                Trends = trends;
+                Items = items;
+                Success = success;
+                ClientRequestID = oclientRequestID;
+            }
+        }
+        public delegate void QueryTrendCompletedDelegate(object sender, QueryTrendCompleted2EventArgs e);
+        public event QueryTrendCompletedDelegate QueryTrendCompleted;
+        public class QueryTrendCompleted2EventArgs : EventArgs
+        {
+            public readonly bool Success;
+            public readonly int Records;
+            public readonly int serverID;
+            public readonly int ClientRequestID;
+            public QueryTrendCompleted2EventArgs(bool success , int records,int serverid, int oClientRequestID)
+            {
+                Success = success;
+                Records = records;
+                serverID = serverid;
+                ClientRequestID = oClientRequestID;
+            }
+        }
+        public delegate void DownloadTrendCompletedDelegate(object sender, DownloadTrendCompletedEventArgs e);
+        public event DownloadTrendCompletedDelegate DownloadTrendCompleted;
+        public class DownloadTrendCompletedEventArgs : EventArgs
+        {
+            public readonly bool Success;
+            public readonly bool EndData;
+            public readonly int ClientRequestID;
+            public readonly byte[] Data;
+            public DownloadTrendCompletedEventArgs(bool success, bool enddata,byte[] data, int oclientRequestID)
+            {
+                Success = success;
+                EndData = enddata;
+                ClientRequestID = oclientRequestID;
+                Data = data;
+            }
+        }
+        public delegate void LoginCompletedDelegate(object sender, LoginCompletedArgs e);
+        public event LoginCompletedDelegate LoginCompleted;
+        public class LoginCompletedArgs : EventArgs
+        {
+            public readonly bool Success;
+            public LoginCompletedArgs(bool success)
+            {
+                Success = success;
+            }
+        }
+        #endregion
+
+        bool m_connected;
+        bool m_readingAlarms = false;
+        bool m_alarmQuickMode = false;
+        internal Plant m_currentPlant = null;
+        internal Dictionary<int, OPCGroup> m_ScadaGroups;
+        internal ScadaServicesClient m_ServiceProxy = null;
+        public UserDescriptor CurrentUser = null;
+
+        public UIEngine()
+        {
+            m_ScadaGroups = new Dictionary<int, OPCGroup>();
+            CurrentLicense = new LicenseDescriptor();
+            // Hooking the UI Engine to Runtime Helper
+            RuntimeHelper.UIEngine = this;
+        }
+
+        public bool Connected
+        {
+            get
+            {
+                return m_connected;
+            }
+        }
+
+        public Plant CurrentPlant
+        {
+            get
+            {
+                return m_currentPlant;
+            }
+        }
+
+        /// <summary>
+        /// Connects to the service at serviceaddress and creates the session (UIEngine.cs
+        /// BeginConnectingToService, with a duplex binding that net48 has).
+        /// </summary>
+        public void Open(string serviceaddress)
+        {
+            try
+            {
+                WSDualHttpBinding binding = new WSDualHttpBinding(WSDualHttpSecurityMode.None);
+                binding.MaxReceivedMessageSize = 10000000;
+                binding.ReceiveTimeout = TimeSpan.FromSeconds(60);
+                binding.SendTimeout = TimeSpan.FromSeconds(60);
+                binding.OpenTimeout = TimeSpan.FromSeconds(60);
+                binding.CloseTimeout = TimeSpan.FromSeconds(60);
+
+                if (m_ServiceProxy != null)
+                {
+                    m_ServiceProxy.Abort();
+                    m_ServiceProxy = null;
+                }
+                m_ServiceProxy = new ScadaServicesClient(binding, new EndpointAddress(serviceaddress));
+
+                m_ServiceProxy.ChannelFactory.Faulted += new EventHandler(InnerChannel_Faulted);
+                m_ServiceProxy.ChannelFactory.Opened += new EventHandler(InnerChannel_Opened);
+
+                m_ServiceProxy.CreateSessionCompleted += new EventHandler<CreateSessionCompletedEventArgs>(EndConnectingToService);
+                m_ServiceProxy.CreateSessionAsync("Desktop App", "Silverlight Web Client", 60);
+            }
+            catch
+            {
+                if (ServiceConnected != null) ServiceConnected(this, new ServiceConnectedEventArgs(false));
+            }
+        }
+
+        /// <summary>
+        /// Makes the plant of the given application current, with one Synoptic per
+        /// SelriVo.Icons.SynopticCanvas type of the assembly (the loop of UIEngine.cs EndOpenPlant).
+        /// </summary>
+        public void OpenPlant(Plant plant, Assembly assembly)
+        {
+            m_currentPlant = plant;
+            m_currentPlant.ApplicationAssembly = assembly;
+            m_currentPlant.Synoptics.Clear();
+            string ns = "SelriVo." + m_currentPlant.ApplicationName;
+            foreach (Type t in assembly.GetTypes())
+            {
+                if (t.FullName.Contains(ns) && t.BaseType.FullName == "SelriVo.Icons.SynopticCanvas")
+                {
+                    Synoptic Synoptic = new Synoptic(t.Name);
+                    Synoptic.SynopticType = t;
+                    m_currentPlant.Synoptics.Add(Synoptic);
+                }
+            }
+            m_currentPlant.Synoptics.Sort();
+        }
+
+        void EndLogin(object sender, LoginCompletedEventArgs e)
+        {
+            m_ServiceProxy.LoginCompleted -= new EventHandler<LoginCompletedEventArgs>(EndLogin);
+            if (e.Error == null)
+            {
+                if (e.Result == ServiceResult.Success)
+                {
+                    CurrentUser = e.user;
+                    CurrentLicense = e.license;
+                    if (UserLogged != null) UserLogged(this, new UserLoggedEventArgs(true, false));
+                    if (LoginCompleted != null) LoginCompleted(this, new LoginCompletedArgs(true));
+                }
+                else
+                {
+                    if (UserLogged != null) UserLogged(this, new UserLoggedEventArgs(false, e.Result == ServiceResult.LicenseLimit));
+                    if (LoginCompleted != null) LoginCompleted(this, new LoginCompletedArgs(false));
+                }
+            }
+            else
+            {
+                m_connected = false;
+                if (ServiceDisconnected != null) ServiceDisconnected(this, new ServiceDisconnectedEventArgs());
+                if (LoginCompleted != null) LoginCompleted(this, new LoginCompletedArgs(false));
+            }
+        }
+
+        /// <summary>
+        /// Opens a Synoptic given its name
+        /// </summary>
+        /// <param name="synopticname"></param>
+        public void OpenSynoptic(string synopticname)
+        {
+            // Riterno il sinottico dato il nome
+            // Attenzione! Non viene controllata la corrispondenza 100% tra nome Sinottico e sinottico!!!
+            Synoptic synoptic = GetSynoptic(synopticname);
+
+            if (synoptic != null)
+            {
+                try
+                {
+                    // Provo ad avanziare
+                    synoptic.UserInterface = m_currentPlant.ApplicationAssembly.CreateInstance(synoptic.SynopticType.FullName) as Canvas;
+                    synoptic.OPCServerName = (string)synoptic.UserInterface.GetType().GetProperty("OPCServerName").GetValue(synoptic.UserInterface, null);
+
+                    // Associo i dati al sinottico
+
+                    List<ItemEntity> itemEntities = new List<ItemEntity>();
+                    List<OPCItem> items = new List<OPCItem>();
+                    OPCGroup sg = new OPCGroup();
+                    // Create Items
+
+                    GetSynopticItemEntities(synoptic.UserInterface, ref itemEntities);
+                    // Per ogni ItemEntity prendo le OPCItem e le metto nella lista delle item da creare
+                    foreach (ItemEntity entity in itemEntities)
+                    {
+                        sg.AddItems(entity.Items);
+                    }
+
+                    if (itemEntities.Count > 0)
+                    {
+                        sg.CreateGroupCompleted += SynopticGroup_CreateGroupCompleted;
+                        sg.Tag = synoptic;
+                        sg.Create(synoptic.OPCServerName);
+                    }
+                    else
+                    {
+                        if (OpenSynopticCompleted != null) OpenSynopticCompleted(this, new OpenSynopticCompletedEventArgs(synoptic, true));
+
+                    }
+                }
+                catch
+                {
+                    // on error perform the event OpenSynopticCompleted
+                    if (OpenSynopticCompleted != null) OpenSynopticCompleted(this, new OpenSynopticCompletedEventArgs(synoptic, false));
+                }
+            }
+            else
+            {
+                if (OpenSynopticCompleted != null) OpenSynopticCompleted(this, new OpenSynopticCompletedEventArgs(null, false));
+            }
+        }
+
+        public void GetSynopticItemEntities(DependencyObject root, ref List<ItemEntity> ItemEntities)
+        {
+            for (int i = 0; i < VisualTreeHelper.GetChildrenCount(root); i++)
+            {
+                FrameworkElement child = (FrameworkElement)VisualTreeHelper.GetChild(root, i);
+                // Attempt to set security level
+                Type type = child.GetType();
+                if (child.GetType().BaseType.FullName == "SelriVo.Icons.IconBase")
+                {
+                    byte level = Convert.ToByte(child.GetType().GetProperty("SecurityReadLevel").GetValue(child, null));
+                    if (level > ((byte)CurrentUser.Level))
+                    {
+                        child.Visibility = Visibility.Collapsed;
+                        continue;
+                    }
+                }
+
+                // Reflected Bindings
+                FieldInfo[] fieldsInfo = child.GetType().GetFields(BindingFlags.Static | BindingFlags.Public | BindingFlags.NonPublic);
+                foreach (FieldInfo fieldInfo in fieldsInfo)
+                {
+                    if (fieldInfo.FieldType == typeof(DependencyProperty))
+                    {
+                        // Getting the dependency property.
+                        DependencyProperty dp = (DependencyProperty)fieldInfo.GetValue(null);
+                        BindingExpression expression = child.GetBindingExpression(dp);
+                        if (expression != null)
+                        {
+                            ItemEntity wrapper = null;
+                            if (expression.ParentBinding is SEBinding)
+                            {
+
+                                if (expression.ParentBinding is SEBooleanBinding)
+                                {
+                                    SEBooleanBinding binding = expression.ParentBinding as SEBooleanBinding;
+
+                                    // Making clone of the binding
+                                    SEBooleanBinding b = SEBooleanBinding.Clone(binding);
+                                    wrapper = new ItemEntity(b, child);
+                                    ItemEntities.Add(wrapper);
+                                    b.Source = wrapper;
+
+                                    // Setting a converter if needed
+                                    b.Converter = new BooleanConverter(b.Inverse);
+
+                                    // Restoring the binding
+                                    child.SetBinding(dp, b);
+                                }
+                                if (expression.ParentBinding is SENumericBinding)
+                                {
+                                    SENumericBinding binding = expression.ParentBinding as SENumericBinding;
+
+                                    // Making clone of the binding
+                                    SENumericBinding b = SENumericBinding.Clone(binding);
+                                    wrapper = new ItemEntity(b, child);
+                                    ItemEntities.Add(wrapper);
+                                    b.Source = wrapper;
+
+                                    // Setting a converter if needed
+                                    b.Converter = new NumericConverter(b.Format, b.UM, b.MinValue, b.MaxValue, b.Formula, b.InvFormula);
+
+                                    // Restoring the binding
+                                    child.SetBinding(dp, b);
+                                }
+                                if (expression.ParentBinding is SEDateTimeBinding)
+                                {
+                                    SEDateTimeBinding binding = expression.ParentBinding as SEDateTimeBinding;
+
+                                    // Making clone of the binding
+                                    SEDateTimeBinding b = SEDateTimeBinding.Clone(binding);
+                                    wrapper = new ItemEntity(b, child);
+                                    ItemEntities.Add(wrapper);
+                                    b.Source = wrapper;
+
+                                    // Setting a converter if needed
+                                    b.Converter = new DateTimeConverter();
+
+                                    // Restoring the binding
+                                    child.SetBinding(dp, b);
+                                }
+                                if (expression.ParentBinding is SEVisibilityBinding)
+                                {
+                                    SEVisibilityBinding binding = expression.ParentBinding as SEVisibilityBinding;
+
+                                    // Making clone of the binding
+                                    SEVisibilityBinding b = SEVisibilityBinding.Clone(binding);
+                                    wrapper = new ItemEntity(b, child);
+                                    ItemEntities.Add(wrapper);
+                                    b.Source = wrapper;
+
+                                    // Setting a converter if needed
+                                    b.Converter = new VisibilityConverter(b.Inverse);
+
+                                    // Restoring the binding
+                                    child.SetBinding(dp, b);
+                                }
+                                if (wrapper != null)
+                                {
+                                    if (ItemEntity.IsIconBase(type))
+                                    {
+                                        type.InvokeMember("AddItemEntity", BindingFlags.Public | BindingFlags.InvokeMethod, null, child, new object[] { wrapper });
+                                        if (Convert.ToByte(type.GetProperty("SecurityReadLevel").GetValue(child, null)) > ((byte)CurrentUser.Level)) child.Visibility = Visibility.Collapsed;
+                                    }
+                                }
+                            }
+                        }
+                    }
+                }
+                GetSynopticItemEntities(child, ref ItemEntities);
+            }
+        }
+
+        void ConvertItemID(SEBinding binding)
+        {
+        }
+
+        /// <summary>
+        /// Returns a synoptic given its name
+        /// </summary>
+        /// <param name="synopticname"></param>
+        /// <returns></returns>
+        public Synoptic GetSynoptic(string synopticname)
+        {
+            // Riterno il sinottico dato il nome
+            // Attenzione! Non viene controllata la corrispondenza 100% tra nome Sinottico e sinottico!!!
+            foreach (Synoptic synoptic in m_currentPlant.Synoptics)
+            {
+                if (synoptic.Name == synopticname) return synoptic;
+            }
+            return null;
+        }
+
+        /// <summary>
+        /// Closes a Synoptic given its name
+        /// </summary>
+        /// <param name="synopticname"></param>
+        public void CloseSynoptic(string synopticname)
+        {
+            // Riterno il sinottico dato il nome
+            // Attenzione! Non viene controllata la corrispondenza 100% tra nome Sinottico e sinottico!!!
+            Synoptic synoptic = GetSynoptic(synopticname);
+            if (synoptic != null)
+            {
+                if (synoptic.Group != null)
+                {
+                    synoptic.Group.Tag = synoptic;
+                    synoptic.Group.RemoveGroupCompleted += new OPCGroup.RemoveGroupCompletedDelegate(Group_RemoveGroupCompleted);
+                    synoptic.Group.Remove();
+                }
+
+            }
+        }
+
+        void Group_RemoveGroupCompleted(object sender, OPCGroup.RemoveGroupCompletedEventArgs e)
+        {
+            // Raccolgo la variabile passata al gruppo e raccolgo il sinottico associato
+            Synoptic synoptic = e.Group.Tag as Synoptic;
+            synoptic.Open = false;
+            e.Group.Tag = null;
+            if (CloseSynopticCompleted != null) CloseSynopticCompleted(this, new CloseSynopticCompletedEventArgs(synoptic));
+        }
+
+        public void RefreshSynoptic(string synopticname, bool device)
+        {
+            Synoptic synoptic = GetSynoptic(synopticname);
+            if (synoptic != null && synoptic.Group != null)
+                synoptic.Group.Refresh(synoptic.OPCServerName, device);
+        }
+
+        void SynopticGroup_CreateGroupCompleted(object sender, OPCGroup.CreateGroupCompletedEventArgs e)
+        {
+            e.Group.CreateGroupCompleted -= SynopticGroup_CreateGroupCompleted;
+            if (e.Group.Tag != null && e.Group.Tag is Synoptic)
+            {
+                ((Synoptic)e.Group.Tag).Open = true;
+                ((Synoptic)e.Group.Tag).Group = e.Group;
+                e.Group.GroupCreated = true;
+
+                DependencyObject root = ((Synoptic)e.Group.Tag).UserInterface;
+                for (int i = 0; i < VisualTreeHelper.GetChildrenCount(root); i++)
+                {
+                    FrameworkElement child = (FrameworkElement)VisualTreeHelper.GetChild(root, i);
+
+                    // Reflected Bindings
+                    FieldInfo[] fieldsInfo = child.GetType().GetFields(BindingFlags.Static | BindingFlags.Public | BindingFlags.NonPublic);
+                    foreach (FieldInfo fieldInfo in fieldsInfo)
+                    {
+                        if (fieldInfo.FieldType == typeof(DependencyProperty))
+                        {
+                            // Getting the dependency property.
+                            DependencyProperty dp = (DependencyProperty)fieldInfo.GetValue(null);
+                            BindingExpression expression = child.GetBindingExpression(dp);
+                            if (expression != null && expression.ParentBinding is SEBinding)
+                            {
+                                string id = (expression.ParentBinding as SEBinding).ItemID;
+                                foreach (OPCItem item in e.Group.Items)
+                                {
+                                    if (!item.ItemCreated && item.ItemID == id)
+                                    {
+                                        (expression.ParentBinding as SEBinding).ItemCreated = false;
+                                        child.Opacity = 0.2d;
+                                    }
+                                    else
+                                    {
+                                        (expression.ParentBinding as SEBinding).ItemCreated = true;
+                                    }
+                                }
+                            }
+                        }
+                    }
+                }
+
+
+                if (OpenSynopticCompleted != null) OpenSynopticCompleted(this, new OpenSynopticCompletedEventArgs((Synoptic)e.Group.Tag, true));
+
+            }
+            else
+            {
+                if (OpenSynopticCompleted != null) OpenSynopticCompleted(this, new OpenSynopticCompletedEventArgs(null, false));
+            }
+        }
+
+        void EndConnectingToService(object sender, CreateSessionCompletedEventArgs e)
+        {
+            m_ServiceProxy.CreateSessionCompleted -= new EventHandler<CreateSessionCompletedEventArgs>(EndConnectingToService);
+            if (e.Error == null && e.Result == ServiceResult.Success)
+            {
+                m_connected = true;
+                m_ServiceProxy.DataChangedReceived += new EventHandler<DataChangedReceivedEventArgs>(OnDataChangedReceived);
+                if (ServiceConnected != null) ServiceConnected(this, new ServiceConnectedEventArgs(true));
+            }
+            else
+            {
+                if (ServiceConnected != null) ServiceConnected(this, new ServiceConnectedEventArgs(false));
+            }
+        }
+
+        void InnerChannel_Opened(object sender, EventArgs e)
+        {
+        }
+
+        void InnerChannel_Faulted(object sender, EventArgs e)
+        {
+        }
+
+        public bool Login(string username, string password,  UserSecurityCategories requestedlevel)
+        {
+            if (Connected)
+            {
+                BeginLogin(username, password, requestedlevel);
+                
+                return true;
+            }
+            else
+                return false;
+        }
+
+        void BeginLogin(string username, string password, UserSecurityCategories requestedlevel)
+        {
+            m_ServiceProxy.LoginCompleted += new EventHandler<LoginCompletedEventArgs>(EndLogin);
+            m_ServiceProxy.LoginAsync(username, password, requestedlevel, username);
+        }
+
+        public void AlarmSpeedUp(bool quickmode)
+        {
+            m_alarmQuickMode = quickmode;
+        }
+
+        public void GetAlarms()
+        {
+            if (!m_readingAlarms)
+            {
+                m_readingAlarms = true;
+                m_ServiceProxy.GetAlarmsCompleted += new EventHandler<GetAlarmsCompletedEventArgs>(EndGetAlarms);
+                m_ServiceProxy.GetAlarmsAsync();
+            }
+        }
+
+        void EndGetAlarms(object sender, GetAlarmsCompletedEventArgs e)
+        {
+            m_readingAlarms = false;
+            m_ServiceProxy.GetAlarmsCompleted -= new EventHandler<GetAlarmsCompletedEventArgs>(EndGetAlarms);
+            if (e.Error == null && e.Result == ServiceResult.Success)
+            {
+                if (AlarmsReadCompleted != null)
+                {
+                    List<AlarmDescriptor> alarms = new List<AlarmDescriptor>();
+                    foreach (AlarmDescriptor desc in e.alarms)
+                    {
+                        alarms.Add(desc);
+                    }
+                    AlarmsReadCompleted(this, new AlarmsReadCompletedEventArgs(alarms,true));
+                }
+            }
+            else
+            {
+                if (AlarmsReadCompleted != null) AlarmsReadCompleted(this, new AlarmsReadCompletedEventArgs(null, false));
+            }
+        }
+
+        public void BeginBrowseDataLogger(int ClientRequestID)
+        {
+            lock (this)
+            {
+                EventHandler<BrowseDataLoggerCompletedEventArgs> handler = new EventHandler<BrowseDataLoggerCompletedEventArgs>(EndBrowseDataLogger);
+
+                m_browsetrenddelegates.Add(ClientRequestID, handler);
+                m_ServiceProxy.BrowseDataLoggerCompleted += handler;
+                m_ServiceProxy.BrowseDataLoggerAsync(ClientRequestID);
+            }
+        }
+
+        void EndBrowseDataLogger(object sender, BrowseDataLoggerCompletedEventArgs e)
+        {
+            lock (this)
+            {
+                if (m_browsetrenddelegates.ContainsKey(e.oclientRequestID))
+                {
+                    m_ServiceProxy.BrowseDataLoggerCompleted -= m_browsetrenddelegates[e.oclientRequestID];
+                    m_browsetrenddelegates.Remove(e.oclientRequestID);
+                }
+
+                if (e.Error == null && e.Result == ServiceResult.Success)
+                {
+                    if (BrowseDataLoggerCompleted != null) BrowseDataLoggerCompleted(this, new BrowseDataLogger2CompletedEventArgs(true, new List<OPCNetElementDescriptor>(e.items),new List<TrendDescriptor>(e.trends), e.oclientRequestID));
+                }
+                else
+                {
+                    if (BrowseDataLoggerCompleted != null) BrowseDataLoggerCompleted(this, new BrowseDataLogger2CompletedEventArgs(false, null, null, e.oclientRequestID));
+                }
+            }
+        }
+
+        public void BeginQueryTrend(int clientRequestID, string name, QueryTrendDescriptor query)
+        {
+           lock (this)
+           {
+               EventHandler<QueryTrendCompletedEventArgs> handler = new EventHandler<QueryTrendCompletedEventArgs>(EndQueryTrend);
+               m_querytrenddelegates.Add(clientRequestID, handler);
+               m_ServiceProxy.QueryTrendCompleted += handler;
+               m_ServiceProxy.QueryTrendAsync(clientRequestID, name, query);
+           }
+        }
+
+        void EndQueryTrend(object sender, QueryTrendCompletedEventArgs e)
+        {
+            lock (this)
+            {
+                if (m_querytrenddelegates.ContainsKey(e.oclientRequestID))
+               {
+                   m_ServiceProxy.QueryTrendCompleted -= m_querytrenddelegates[e.oclientRequestID];
+                   m_querytrenddelegates.Remove(e.oclientRequestID);
+               }
+                if (e.Error == null && e.Result == ServiceResult.Success)
+                {
+                    if (QueryTrendCompleted != null) QueryTrendCompleted(this, new QueryTrendCompleted2EventArgs(true, e.records,e.serverID, e.oclientRequestID));
+                }
+                else
+                {
+                    if (QueryTrendCompleted != null) QueryTrendCompleted(this, new QueryTrendCompleted2EventArgs(false, 0, e.serverID, e.oclientRequestID));
+                }
+            }
+        }
+
+        public void BeginDownloadTrend(int clientRequestID, int serverID)
+        {
+            lock (this)
+            {
+                EventHandler<ScadaServices.DownloadTrendCompletedEventArgs> handler = new EventHandler<ScadaServices.DownloadTrendCompletedEventArgs>(EndBeginDownloadTrend);
+                m_downloadtrenddelegates.Add(clientRequestID, handler);
+                m_ServiceProxy.DownloadTrendCompleted += handler;
+                m_ServiceProxy.DownloadTrendAsync(clientRequestID,serverID);
+            }
+        }
+
+        void EndBeginDownloadTrend(object sender, ScadaServices.DownloadTrendCompletedEventArgs e)
+        {
+            lock (this)
+            {
+                if (m_downloadtrenddelegates.ContainsKey(e.oclientRequestID))
+                {
+                    m_ServiceProxy.DownloadTrendCompleted -= m_downloadtrenddelegates[e.oclientRequestID];
+                    m_downloadtrenddelegates.Remove(e.oclientRequestID);
+                }
+
+                if (e.Error == null && e.Result == ServiceResult.Success)
+                {
+                    if (DownloadTrendCompleted != null) DownloadTrendCompleted(this, new DownloadTrendCompletedEventArgs(true,e.EndData,e.data, e.oclientRequestID));
+                }
+                else
+                {
+                    if (DownloadTrendCompleted != null) DownloadTrendCompleted(this, new DownloadTrendCompletedEventArgs(false,e.EndData,null, e.oclientRequestID));
+                }
+            }
+        }
+
+        public void AcquireAlarms(List<AlarmDescriptor> alarms)
+        {
+            m_ServiceProxy.AcquireAlarmsCompleted += new EventHandler<ScadaServices.AcquireAlarmsCompletedEventArgs>(EndAcquireAlarms);
+            ObservableCollection<AlarmDescriptor> alarmsDesc = new ObservableCollection<AlarmDescriptor>();
+            foreach (AlarmDescriptor desc in alarms) alarmsDesc.Add(desc);
+            m_ServiceProxy.AcquireAlarmsAsync(alarmsDesc);
+        }
+
+        void EndAcquireAlarms(object sender, ScadaServices.AcquireAlarmsCompletedEventArgs e)
+        {
+            m_ServiceProxy.AcquireAlarmsCompleted -= new EventHandler<ScadaServices.AcquireAlarmsCompletedEventArgs>(EndAcquireAlarms);
+
+            if (e.Error == null && e.Result == ServiceResult.Success)
+            {
+                if (AcquireAlarmsCompleted != null) AcquireAlarmsCompleted(this, new AcquireAlarmsCompletedEventArgs(true));
+            }
+            else
+            {
+                if (AcquireAlarmsCompleted != null) AcquireAlarmsCompleted(this, new AcquireAlarmsCompletedEventArgs(false));
+            }
+        }
+
+        public void ResetAlarms(List<AlarmDescriptor> alarms)
+        {
+            m_ServiceProxy.ResetAlarmsCompleted += new EventHandler<ScadaServices.ResetAlarmsCompletedEventArgs>(EndResetAlarms);
+            ObservableCollection<AlarmDescriptor> alarmsDesc = new ObservableCollection<AlarmDescriptor>();
+            foreach (AlarmDescriptor desc in alarms) alarmsDesc.Add(desc);
+            m_ServiceProxy.ResetAlarmsAsync(alarmsDesc);
+        }
+
+        void EndResetAlarms(object sender, ScadaServices.ResetAlarmsCompletedEventArgs e)
+        {
+            m_ServiceProxy.ResetAlarmsCompleted -= new EventHandler<ScadaServices.ResetAlarmsCompletedEventArgs>(EndResetAlarms);
+
+            if (e.Error == null && e.Result == ServiceResult.Success)
+            {
+                bool[] results = new bool[e.results.Count];
+                int i = 0;
+                foreach (bool b in e.results) results[i++] = b;
+                if (ResetAlarmsCompleted != null) ResetAlarmsCompleted(this, new ResetAlarmsCompletedEventArgs(results));
+            }
+            else
+            {
+                if (AcquireAlarmsCompleted != null) AcquireAlarmsCompleted(this, new AcquireAlarmsCompletedEventArgs(false));
+            }
+        }
+
+        void OnDataChangedReceived(object sender, DataChangedReceivedEventArgs e)
+        {
+            if (e.Error == null)
+            {
+                lock (this)
+                {
+                    if (m_ScadaGroups.ContainsKey(e.groupHandle))
+                    {
+                        OPCGroup group = m_ScadaGroups[e.groupHandle];
+                        List<OPCItem> changedItems = new List<OPCItem>();
+                        for (int i = 0; i < e.clientHandles.Count; i++)
+                        {
+                            OPCItem item = group.GetItem(e.clientHandles[i]);
+                            if (item != null)
+                            {
+                                item.SetValue(e.values[i].Value, (SelriVo.IO.OPCNet.Quality)e.values[i].Quality, e.values[i].Timestamp);
+                                changedItems.Add(item);
+                            }
+                        }
+                        if (changedItems.Count > 0) group.PerformDataChanged(changedItems);
+                    }
+                }
+            }
+        }
+
+        public int GetUniqueIDRequest()
+        {
+            lock (this)
+            {
+                return m_UniqueIDRequest++;
+            }
+        }
+    }
+}
