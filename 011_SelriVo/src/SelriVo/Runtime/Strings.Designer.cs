@@ -73,6 +73,12 @@ namespace SelriVo.Runtime {
             }
         }
         
+        internal static string MESSAGE_DEMO {
+            get {
+                return ResourceManager.GetString("MESSAGE_DEMO", resourceCulture);
+            }
+        }
+        
         internal static string CAPTION_ALARM {
             get {
                 return ResourceManager.GetString("CAPTION_ALARM", resourceCulture);

@@ -4,7 +4,7 @@ using System.Windows.Controls;
 
 namespace SelriVo.Runtime.Controls
 {
-    public partial class LicenseDialog : ChildWindow
+    public partial class LicenseDialog : Window
     {
 
         public LicenseDialog()

@@ -4,7 +4,7 @@ using System.Windows.Controls;
 
 namespace SelriVo.Runtime.Controls
 {
-    public partial class MessageBox : ChildWindow
+    public partial class MessageBox : Window
     {
         /// <summary>
         /// Specifica i pulsanti visibili nella finestra
@@ -131,10 +131,10 @@ namespace SelriVo.Runtime.Controls
                     _icon = new System.Windows.Media.Imaging.BitmapImage(new Uri("/SelriVo.Runtime;Component/Images/Warning.png", UriKind.Relative));
                     break;
             }
-            // Show returns at once; the caller learns the answer only through Closed and
-            // DialogResult.
+            // A WPF window takes a DialogResult only when shown as a dialog, so this waits for a
+            // button; the caller learns the answer through Closed and DialogResult.
             imgIcon.Source = _icon;
-            this.Show();
+            this.ShowDialog();
         }
 
         /// <summary>

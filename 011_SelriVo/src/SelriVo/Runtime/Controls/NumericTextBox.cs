@@ -89,12 +89,12 @@ namespace SelriVo.Runtime.Controls
                 }
 
             ////Controllando punto
-            if (e.PlatformKeyCode == 190 && (this.Filter == Filters.SignedDecimal || this.Filter == Filters.UnsignedDecimal))
+            if (KeyInterop.VirtualKeyFromKey(e.Key) == 190 && (this.Filter == Filters.SignedDecimal || this.Filter == Filters.UnsignedDecimal))
             {
                 e.Handled = false;
                 return;
             }
-            if (e.PlatformKeyCode == 47 && (this.Filter == Filters.SignedDecimal || this.Filter == Filters.UnsignedDecimal))
+            if (KeyInterop.VirtualKeyFromKey(e.Key) == 47 && (this.Filter == Filters.SignedDecimal || this.Filter == Filters.UnsignedDecimal))
             {
                 e.Handled = false;
                 return;
@@ -103,7 +103,7 @@ namespace SelriVo.Runtime.Controls
 
 
             //Controllando segno meno
-            if (e.PlatformKeyCode == 189 && (this.Filter == Filters.SignedDecimal || this.Filter == Filters.SignedInteger))
+            if (KeyInterop.VirtualKeyFromKey(e.Key) == 189 && (this.Filter == Filters.SignedDecimal || this.Filter == Filters.SignedInteger))
             {
                 e.Handled = false;
                 return;
