@@ -10,7 +10,6 @@ using System.Windows.Media;
 using System.Windows.Media.Animation;
 using System.Windows.Shapes;
 using SelriVo.IO.OPCNet;
-using SelriVo.IO.Core;
 using System.Windows.Controls.Primitives;
 
 namespace SelriVo.Runtime.Controls

@@ -9,7 +9,6 @@ using System.Windows.Media.Animation;
 using System.Windows.Shapes;
 
 using System.IO;
-using System.Windows.Browser;
 using SelriVo.Runtime.Controls;
 
 
