@@ -22,7 +22,7 @@ Public Class AllarmEngine
     Public Delegate Sub MessageReceivedEventHandler(ByVal TCPMessage As TCPMessage)
     Public Delegate Sub MessageSentEventHandler(ByVal TCPMessage As TCPMessage)
     Public Delegate Sub EventHappensEventHandler(ByVal [Event] As [Event])
-    Public Delegate Sub ServerConnectedEventHandler(ByVal Server As Server)
+    Public Delegate Sub ServerConnectedEventHandler(ByVal Server As Network.Server)
     Public Delegate Sub ServerDisconnectedEventHandler()
     Public Delegate Sub UserLoginEventHandler(ByVal username As String)
     Public Delegate Sub UserLogoutEventHandler(ByVal username As String)
@@ -165,7 +165,7 @@ Public Class AllarmEngine
         mTCPClient.SendMessage(TcpEvent)
     End Sub
 
-    Private Shared Function CreateConnectToServerEvent(ByVal Server As Server) As [Event]
+    Private Shared Function CreateConnectToServerEvent(ByVal Server As Network.Server) As [Event]
         Dim Event1 As [Event] = New [Event](Common.Network.Event.EventGroup.OTHERS)
         Event1.Type = [Event].TypeOfEvent.INFO
         Event1.Date = Now
@@ -296,6 +296,7 @@ Public Class AllarmEngine
             myProcess.EnableRaisingEvents = False
             myProcess.Start()
             myProcess.Dispose()
+            Return True
 
         Catch exec As Exception
             Throw exec
@@ -337,7 +338,7 @@ Public Class AllarmEngine
     ''' The modem is initialised on every connection, and mGSMOk records the result. With GSM
     ''' disabled, mGSMOk keeps its previous value.
     ''' </summary>
-    Private Shared Sub OnServerConnected(ByVal Server As Server)
+    Private Shared Sub OnServerConnected(ByVal Server As Network.Server)
         RaiseEvent ServerConnected(Server)
         RaiseEvent EventHappens(CreateConnectToServerEvent(Server))
 
@@ -736,7 +737,7 @@ Public Class AllarmEngine
             MailMessage.Body = "CalvoRix.NET Alarm Dispatcher" & vbCrLf
             MailMessage.Body += "-------------------------------------------------" & vbCrLf
             MailMessage.Body += "Sistema:" & alarmSystem.Name & vbCrLf
-            MailMessage.Body += "Descrizione Allarme:" & tag.Description() & vbCrLf
+            MailMessage.Body += "Descrizione Allarme:" & tag.Description & vbCrLf
             MailMessage.Body += "Variabile:" & tag.Name() & vbCrLf
 
             If (TypeOf tag Is CalvoRix.Client.SystemStructure.DigitalTag) Then
@@ -1428,7 +1429,7 @@ Public Class AllarmEngine
     ''' </summary>
     Protected Shared Sub ReadOk(ByVal Mission As ClientMission)
         If (UpdatingReport Is Nothing) Then Return
-        Monitor.Enter(UpdatingReport.System())
+        Monitor.Enter(UpdatingReport.System)
         If TypeOf Mission.Tag Is SystemStructure.DigitalTag Then
             CType(Mission.Tag, SystemStructure.DigitalTag).GetMission(Mission)
             Dim reportTag As HTMLTag

@@ -25,7 +25,7 @@ Public Class ClientEngine
     Public Shared Event ChangeSystem(ByRef ClosedSystem As SystemStructure.System, ByRef OpenSystem As SystemStructure.System)
     Public Shared Event SystemModified(ByRef System As SystemStructure.System)
     Public Shared Event EventHappens(ByVal [Event] As [Event])
-    Public Shared Event ServerConnected(ByVal Server As Server)
+    Public Shared Event ServerConnected(ByVal Server As Network.Server)
     Public Shared Event ServerDisconnected()
     Public Shared Event UserLogin(ByVal username As String)
     Public Shared Event UserLogout(ByVal username As String)
@@ -670,7 +670,7 @@ Label_01:
 
 #Region "Events"
 
-    Private Shared Function CreateConnectToServerEvent(ByVal Server As Server) As [Event]
+    Private Shared Function CreateConnectToServerEvent(ByVal Server As Network.Server) As [Event]
         Dim [evnt] As [Event]
         [evnt] = New [Event]([Event].EventGroup.OTHERS)
         [evnt].Type = [Event].TypeOfEvent.INFO
@@ -865,7 +865,7 @@ Label_01:
         For Each tagname In page.GetTags
             'Add the connessione to the tag
             tag = Tags(tagname)
-            If tag.IsOPCItem() Then
+            If tag.IsOPCItem Then
                 'Verify if is already present the server to which connect my item
                 source = New OPCSource
                 source.Parse(tag.OPCItem)
@@ -1039,7 +1039,7 @@ Label_01:
         RaiseEvent ServerDisconnected()
         RaiseEvent EventHappens(CreateDisconnectToServerEvent())
     End Sub
-    Private Shared Sub OnServerConnected(ByVal server As Server)
+    Private Shared Sub OnServerConnected(ByVal server As Network.Server)
         ' A Nothing server is still passed to ServerConnected but produces no event log entry.
         If server IsNot Nothing Then
             RaiseEvent ServerConnected(server)

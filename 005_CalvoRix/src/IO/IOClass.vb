@@ -29,7 +29,7 @@ Public Class Devices
         If Contains(value.Name) = False Then
             InnerList.Add(value)
         Else
-            Throw New Exceptions.DeviceAlreadyExistsException()
+            Throw New Global.CalvoRix.Exceptions.DeviceAlreadyExistsException()
         End If
     End Sub
 
@@ -342,6 +342,9 @@ Public Class Device
                 Else
                     Return ConnectResponse.CONNECT
                 End If
+            Case Else
+                Monitor.Exit(Me)
+                Return ConnectResponse.REMOTENOCARRIER
         End Select
     End Function
 

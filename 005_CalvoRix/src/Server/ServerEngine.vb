@@ -76,6 +76,7 @@ Public Class ServerEngine
   Public Shared Sub onClientConnected(ByVal TCPRequest As Common.Network.TCPConnectionRequest, ByVal TCPResponse As Common.Network.TCPConnectionResponse)
     Dim OverClient As Network.Client = Nothing
     ClientsLocker.AcquireWriterLock(-1)
+    Try
     Dim NewClient As New Network.Client
     NewClient.DNS = TCPRequest.ClientDNS
     NewClient.CurrentUserName = TCPRequest.ClientCurrentUserName
@@ -98,7 +99,9 @@ Public Class ServerEngine
         OverClient = NewClient
       End If
     End If
-    ClientsLocker.ReleaseWriterLock()
+    Finally
+      ClientsLocker.ReleaseWriterLock()
+    End Try
     If Not OverClient Is Nothing Then
       DisconnectClient(OverClient)
     End If
@@ -164,7 +167,7 @@ Public Class ServerEngine
         Client = New Network.Client
         Client.Connection = Connection
         Client.CurrentUserName = "Intruder"
-        Client.DNS = Connection.Socket.Client.LocalEndPoint.ToString
+        Client.DNS = Connection.Socket.Client.RemoteEndPoint.ToString
         Client.DateOfConnection = Date.Now
         Client.Refused = True
         RaiseEvent ClientDisconnected(Client)

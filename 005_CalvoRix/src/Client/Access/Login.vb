@@ -76,7 +76,7 @@ Namespace Client.Access
                         If l.AutoLogOut.TotalMilliseconds > 0 Then
                             mTimer = New Timer
                             AddHandler mTimer.Tick, AddressOf TimeElapsed
-                            mTimer.Interval = 500000
+                            mTimer.Interval = CInt(l.AutoLogOut.TotalMilliseconds)
                             mTimer.Start()
                         End If
                         ResetTime()
@@ -102,7 +102,7 @@ Namespace Client.Access
                         If l.AutoLogOut.TotalMilliseconds > 0 Then
                             mTimer = New Timer
                             AddHandler mTimer.Tick, AddressOf TimeElapsed
-                            mTimer.Interval = 500000
+                            mTimer.Interval = CInt(l.AutoLogOut.TotalMilliseconds)
                             mTimer.Start()
                         End If
                         ResetTime()

@@ -402,7 +402,7 @@ Public Class MissionThread
 
             For Each Mission In mOptimizedReadBufferMissions
                 ' The merged request itself is dropped along with its reads.
-                If Mission.Id = MessageByte(i) Then MissionsInGarbage.Add(Mission)
+                If CType(Mission, ReadBufferMission).ID = MessageByte(i) Then MissionsInGarbage.Add(Mission)
             Next
         Next
 

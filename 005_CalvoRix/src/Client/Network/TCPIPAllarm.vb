@@ -69,7 +69,7 @@ Public Class TCPIPAllarm : Inherits TCPIPClient
 
 
         Finally
-
+            mLockerConnection.ReleaseWriterLock()
         End Try
     End Sub
 

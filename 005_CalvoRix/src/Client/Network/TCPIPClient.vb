@@ -46,6 +46,8 @@ Public Class TCPIPClient : Inherits TCPIPBase
     Public WithEvents ServerConnection As ServerConnection
 
     Protected mHostName As String
+    ' One connection attempt at a time.
+    Protected mLockerConnection As New ReaderWriterLock
 
     Public Overrides ReadOnly Property Connected() As Boolean
         Get
@@ -137,7 +139,7 @@ Public Class TCPIPClient : Inherits TCPIPBase
 
 
         Finally
-
+            mLockerConnection.ReleaseWriterLock()
         End Try
     End Sub
 

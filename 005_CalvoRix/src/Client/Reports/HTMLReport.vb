@@ -62,7 +62,7 @@ Public Class HTMLReport
         Dim report As New HTMLReport
         Try
 
-            sr = New IO.StreamReader(filename)
+            sr = New Global.System.IO.StreamReader(filename)
 
             report.OriginalHtml = sr.ReadToEnd()
 

@@ -51,6 +51,33 @@ Namespace Client.Serializer
         End Sub
 #End Region
 
+#Region " Deserialize "
+        Public Function Deserialize(ByRef filestream As System.IO.FileStream) As Security
+            'Decrypt, then read back what Serialize wrote, in the same order
+            Dim binaryreader As New System.IO.BinaryReader(CalvoRix.Utility.Crypto.Decrypt(filestream, 55))
+            Dim Security As New Security
+            Dim Login As Login
+            Dim Count As Integer = binaryreader.ReadInt32()
+
+            For i As Integer = 1 To Count
+                Login = New Login
+                Login.UserName = binaryreader.ReadString()
+                Login.Password = binaryreader.ReadString()
+                Login.Level = CType(binaryreader.ReadInt32(), Security.LevelOfSecurity)
+                Login.Developer = binaryreader.ReadBoolean()
+                Login.LastLoginDate = Date.Parse(binaryreader.ReadString())
+                Login.LastLogoutDate = Date.Parse(binaryreader.ReadString())
+                Login.AutoLogOut = TimeSpan.FromMilliseconds(binaryreader.ReadDouble())
+                Login.IsDefault = binaryreader.ReadBoolean()
+                Security.Logins.Add(Login)
+            Next
+
+            Security.ID = binaryreader.ReadInt32()
+            binaryreader.Close()
+            Return Security
+        End Function
+#End Region
+
     End Class
 
 End Namespace

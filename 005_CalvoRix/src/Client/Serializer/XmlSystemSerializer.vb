@@ -242,7 +242,7 @@ Namespace Client.Serializer
         Friend Const XMLFONTSTYLEREGULAR As String = "Regular"
         Friend Const XMLFONTSTYLEBOLD As String = "Bold"
         Friend Const XMLFONTSTYLEITALIC As String = "Italic"
-        Friend Const XMLFONTSTYLEUL As String = "UnderLine"
+        Friend Const XMLFONTSTYLEUL As String = "Underline"
 
         Friend Const XMLFOREGROUNDCOLOR As String = "FGCol"
         Friend Const XMLBACKGROUNDCOLOR As String = "BGCol"
@@ -268,7 +268,7 @@ Namespace Client.Serializer
         ''' Writes the System as an indented UTF-8 XML document to the stream. Neither the writer
         ''' nor the stream is closed here, so the caller owns the stream and disposes it.
         ''' </summary>
-        Public Sub Serialize(ByRef filestream As IO.FileStream, ByVal System As CalvoRix.Client.SystemStructure.System)
+        Public Sub Serialize(ByRef filestream As Global.System.IO.FileStream, ByVal System As CalvoRix.Client.SystemStructure.System)
             Dim xmlDocument As New XmlDocument
             XmlSystemSerializer.SerializeSystem(xmlDocument, System)
             Dim xmlWriter As New XmlTextWriter(filestream, Global.System.Text.Encoding.UTF8)
@@ -1287,7 +1287,7 @@ Namespace Client.Serializer
         ''' TelephoneNumber is read, and pages, tags and signalations are skipped. The stream is
         ''' read but not closed.
         ''' </summary>
-        Public Shared Function Deserialize(ByRef filestream As IO.FileStream, Optional ByVal Deep As Boolean = True) As CalvoRix.Client.SystemStructure.System
+        Public Shared Function Deserialize(ByRef filestream As Global.System.IO.FileStream, Optional ByVal Deep As Boolean = True) As CalvoRix.Client.SystemStructure.System
             Dim xmlDocument As New XmlDocument
             ' With no resolver, external DTDs and entities referenced by the file are not fetched
             ' while it loads.

@@ -29,12 +29,12 @@ Namespace Client.SystemStructure
             Else
                 d = 0
             End If
-            Return CType(d, System.DayOfWeek)
+            Return CType(d, Global.System.DayOfWeek)
         End Function
 
         Protected Overridable Function PCToDay(ByVal d As DayOfWeek) As Integer
             ' Inverse of DayToPC: Sunday becomes 6 and Monday becomes 0.
-            If d = System.DayOfWeek.Sunday Then
+            If d = Global.System.DayOfWeek.Sunday Then
                 Return 6
             Else
                 Return d - 1

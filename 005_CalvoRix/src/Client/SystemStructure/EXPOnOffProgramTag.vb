@@ -24,7 +24,7 @@ Namespace Client.SystemStructure
             DAILY = 32 'Exp
         End Enum
 
-        Public Overrides Function ParseProgramBuffer(ByVal Buffer() As Byte, ByRef Bands As System.Collections.ArrayList, ByRef Status() As Boolean, ByRef SpecialDays() As Date, ByRef AutoMan As Boolean, ByRef Output As Boolean, ByRef StartDays() As Date, ByRef EndDays() As Date) As Boolean
+        Public Overrides Function ParseProgramBuffer(ByVal Buffer() As Byte, ByRef Bands As Global.System.Collections.ArrayList, ByRef Status() As Boolean, ByRef SpecialDays() As Date, ByRef AutoMan As Boolean, ByRef Output As Boolean, ByRef StartDays() As Date, ByRef EndDays() As Date) As Boolean
             Dim buf_index As Integer
             Dim band As Band
             Dim res As Boolean
@@ -170,7 +170,7 @@ Namespace Client.SystemStructure
             Return res
         End Function
 
-        Public Overrides Function ParseProgram(ByVal Bands As System.Collections.ArrayList, ByVal Status() As Boolean, ByVal SpecialDays() As Date, ByVal AutoMan As Boolean, ByVal Output As Boolean, ByRef StartDays() As Date, ByRef EndDays() As Date) As Byte()
+        Public Overrides Function ParseProgram(ByVal Bands As Global.System.Collections.ArrayList, ByVal Status() As Boolean, ByVal SpecialDays() As Date, ByVal AutoMan As Boolean, ByVal Output As Boolean, ByRef StartDays() As Date, ByRef EndDays() As Date) As Byte()
             Dim res As Boolean
             Dim band As Band
             Dim buffer() As Byte
@@ -392,9 +392,9 @@ Namespace Client.SystemStructure
         End Function
 
         Public Overrides Function Clone() As Tag
-            Dim xmlDoc As New System.Xml.XmlDocument
+            Dim xmlDoc As New Global.System.Xml.XmlDocument
             Dim o As New EXPOnOffProgramTag
-            Dim xmlNode As System.Xml.XmlNode
+            Dim xmlNode As Global.System.Xml.XmlNode
 
             ' The copy is rebuilt from serialized XML. It shares no object references with this
             ' tag and carries only what the serializer round-trips.

@@ -237,11 +237,11 @@ Namespace Client.SystemStructure
             Return clon
         End Function
 
-        Protected Overridable Sub UIPaint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles UI.Paint
+        Protected Overridable Sub UIPaint(ByVal sender As Object, ByVal e As Global.System.Windows.Forms.PaintEventArgs) Handles UI.Paint
 
         End Sub
 
-        Public Overridable Sub Dispose() Implements System.IDisposable.Dispose
+        Public Overridable Sub Dispose() Implements Global.System.IDisposable.Dispose
             mTags = Nothing
 
             If UI IsNot Nothing Then
@@ -466,7 +466,7 @@ Namespace Client.SystemStructure
             MyBase.UIPaintImage(g, dx, dy)
         End Sub
 
-        Protected Overrides Sub UIPaint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles UI.Paint
+        Protected Overrides Sub UIPaint(ByVal sender As Object, ByVal e As Global.System.Windows.Forms.PaintEventArgs) Handles UI.Paint
             If TextVisible Then
                 MyBase.UIPaint(sender, e)
             End If

@@ -56,20 +56,20 @@ Public Class OnOffProgramTag
     ''' Converts a device day index to DayOfWeek. The device counts 0 = Monday to 6 = Sunday, so 0
     ''' becomes Monday (1) and 6 wraps to Sunday (0).
     ''' </summary>
-    Protected Overridable Function DayToPC(ByVal d As Integer) As System.DayOfWeek
+    Protected Overridable Function DayToPC(ByVal d As Integer) As Global.System.DayOfWeek
         If d < 6 Then
             d += 1
         Else
             d = 0
         End If
 
-        Return CType(d, System.DayOfWeek)
+        Return CType(d, Global.System.DayOfWeek)
     End Function
     ''' <summary>
     ''' Inverse of DayToPC: Sunday becomes 6 and Monday becomes 0.
     ''' </summary>
-    Protected Overridable Function PCToDay(ByVal d As System.DayOfWeek) As Integer
-        If d = System.DayOfWeek.Sunday Then
+    Protected Overridable Function PCToDay(ByVal d As Global.System.DayOfWeek) As Integer
+        If d = Global.System.DayOfWeek.Sunday Then
             Return 6
         Else
             Return (d - 1)
@@ -559,8 +559,8 @@ Public Class PICOnOffProgramTag
     ''' by the serializer carry over.
     ''' </summary>
     Public Overrides Function Clone() As Tag
-        Dim d As New System.Xml.XmlDocument
-        Dim n As System.Xml.XmlNode
+        Dim d As New Global.System.Xml.XmlDocument
+        Dim n As Global.System.Xml.XmlNode
         Dim ncl As New CalvoRix.Client.SystemStructure.PICOnOffProgramTag
         n = Client.Serializer.XmlSystemSerializer.SerializeTag(d, Me)
 

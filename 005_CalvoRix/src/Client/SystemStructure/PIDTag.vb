@@ -117,7 +117,7 @@ Namespace Client.SystemStructure
         ''' 99.
         ''' </summary>
         Public Overrides Sub RandomUpdate()
-            Dim classRandom As New System.Random()
+            Dim classRandom As New Global.System.Random()
 
             Value = classRandom.Next(0, 100)
 

@@ -423,7 +423,7 @@ Public Class Tags
         If Not Me.Contains(value.Name) Then
             InnerList.Add(value)
         Else
-            Throw New TagAlreadyExistsException(value.Name)
+            Throw New Global.CalvoRix.Exceptions.TagAlreadyExistsException(value.Name)
         End If
     End Sub
 

@@ -580,7 +580,7 @@ Namespace Client.SystemStructure
                 ReDim b(7)
                 Array.Copy(SourceArray, b, SourceArray.Length)
                 If Not LH Then
-                    Array.Reverse(b)
+                    Array.Reverse(b, 0, SourceArray.Length)
                 End If
                 If Signed Then
                     If b(SourceArray.Length - 1) And &H80 Then
@@ -603,7 +603,7 @@ Namespace Client.SystemStructure
             mValue = Value
             ' TimeStamp and the raw value are stored before InvalidSource, whose setter runs the
             ' formula step that can overwrite mValue when the source is valid.
-            InvalidSource = IIf((Quality And ClientX.OPCQuality.OPCQualityGood) = 0, False, True)
+            InvalidSource = IIf(Quality And ClientX.OPCQuality.OPCQualityGood, False, True)
         End Sub
 
         Private Sub CalcOPCFormula()

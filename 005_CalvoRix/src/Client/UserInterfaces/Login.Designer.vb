@@ -83,7 +83,7 @@ Partial Public Class UILoginProperties
         '
         'txtName
         '
-        Me.txtName.Filter = CalvoRix.Lib.CalvoRixTextBox.AcceptFilter.Alfanumeric
+        Me.txtName.Filter = CalvoRix.Lib.CalvoRixTextBox.AcceptFilter.DigitAndNumber
         Me.txtName.Format = ""
         Me.txtName.Location = New System.Drawing.Point(120, 12)
         Me.txtName.Name = "txtName"
@@ -248,7 +248,7 @@ Partial Public Class UILogin
         '
         'txtPassword
         '
-        Me.txtPassword.Filter = CalvoRix.Lib.CalvoRixTextBox.AcceptFilter.Alfanumeric
+        Me.txtPassword.Filter = CalvoRix.Lib.CalvoRixTextBox.AcceptFilter.DigitAndNumber
         Me.txtPassword.Format = ""
         Me.Hlp.SetHelpKeyword(Me.txtPassword, "Login")
         Me.Hlp.SetHelpNavigator(Me.txtPassword, System.Windows.Forms.HelpNavigator.KeywordIndex)
@@ -262,7 +262,7 @@ Partial Public Class UILogin
         '
         'txtUserName
         '
-        Me.txtUserName.Filter = CalvoRix.Lib.CalvoRixTextBox.AcceptFilter.Alfanumeric
+        Me.txtUserName.Filter = CalvoRix.Lib.CalvoRixTextBox.AcceptFilter.DigitAndNumber
         Me.txtUserName.Format = ""
         Me.Hlp.SetHelpKeyword(Me.txtUserName, "Login")
         Me.Hlp.SetHelpNavigator(Me.txtUserName, System.Windows.Forms.HelpNavigator.KeywordIndex)

@@ -61,6 +61,12 @@ Partial Public Class UILoginProperties
         ' Minutes"; above 30 is out of range.
         Me.cmbAutoLogout.SelectedIndex = Login.AutoLogOut.Minutes
     End Sub
+    Public Sub CopyToObject(ByRef Login As CalvoRix.Client.Access.Login)
+        Login.UserName = Me.txtName.Text
+        Login.Password = Me.txtPassword.Text
+        Login.Level = CType(Me.MaxLevelShow + Me.cmbAccessType.SelectedIndex, CalvoRix.Client.Access.Security.LevelOfSecurity)
+        Login.AutoLogOut = TimeSpan.FromMinutes(Me.cmbAutoLogout.SelectedIndex)
+    End Sub
     Protected Overrides Sub Ok()
         Me.DialogResult = System.Windows.Forms.DialogResult.OK
     End Sub

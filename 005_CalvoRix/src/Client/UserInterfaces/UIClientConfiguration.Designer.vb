@@ -199,7 +199,7 @@ Partial Class UIClientConfiguration
         '
         'txtIOServerIP
         '
-        Me.txtIOServerIP.Filter = CalvoRix.Lib.CalvoRixTextBox.AcceptFilter.[Nothing]
+        Me.txtIOServerIP.Filter = CalvoRix.Lib.CalvoRixTextBox.AcceptFilter.Formula
         Me.txtIOServerIP.Format = ""
         Me.txtIOServerIP.Location = New System.Drawing.Point(180, 44)
         Me.txtIOServerIP.Name = "txtIOServerIP"
@@ -209,7 +209,7 @@ Partial Class UIClientConfiguration
         '
         'txtIOServerPath
         '
-        Me.txtIOServerPath.Filter = CalvoRix.Lib.CalvoRixTextBox.AcceptFilter.[Nothing]
+        Me.txtIOServerPath.Filter = CalvoRix.Lib.CalvoRixTextBox.AcceptFilter.Formula
         Me.txtIOServerPath.Format = ""
         Me.txtIOServerPath.Location = New System.Drawing.Point(180, 12)
         Me.txtIOServerPath.Name = "txtIOServerPath"
@@ -239,7 +239,7 @@ Partial Class UIClientConfiguration
         '
         'txtDataServerPath
         '
-        Me.txtDataServerPath.Filter = CalvoRix.Lib.CalvoRixTextBox.AcceptFilter.[Nothing]
+        Me.txtDataServerPath.Filter = CalvoRix.Lib.CalvoRixTextBox.AcceptFilter.Formula
         Me.txtDataServerPath.Format = ""
         Me.txtDataServerPath.Location = New System.Drawing.Point(144, 12)
         Me.txtDataServerPath.Name = "txtDataServerPath"
@@ -261,7 +261,7 @@ Partial Class UIClientConfiguration
         '
         'txtAlarmServerPath
         '
-        Me.txtAlarmServerPath.Filter = CalvoRix.Lib.CalvoRixTextBox.AcceptFilter.[Nothing]
+        Me.txtAlarmServerPath.Filter = CalvoRix.Lib.CalvoRixTextBox.AcceptFilter.Formula
         Me.txtAlarmServerPath.Format = ""
         Me.txtAlarmServerPath.Location = New System.Drawing.Point(152, 12)
         Me.txtAlarmServerPath.Name = "txtAlarmServerPath"
@@ -346,7 +346,7 @@ Partial Class UIClientConfiguration
         '
         'txtNetPassword
         '
-        Me.txtNetPassword.Filter = CalvoRix.Lib.CalvoRixTextBox.AcceptFilter.[Nothing]
+        Me.txtNetPassword.Filter = CalvoRix.Lib.CalvoRixTextBox.AcceptFilter.Formula
         Me.txtNetPassword.Format = ""
         Me.txtNetPassword.Location = New System.Drawing.Point(180, 112)
         Me.txtNetPassword.Name = "txtNetPassword"

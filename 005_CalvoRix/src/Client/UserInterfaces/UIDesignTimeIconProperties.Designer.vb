@@ -293,7 +293,7 @@ Partial Class UIDesignTimeIconProperties
         '
         'txtName
         '
-        Me.txtName.Filter = CalvoRix.Lib.CalvoRixTextBox.AcceptFilter.All
+        Me.txtName.Filter = CalvoRix.Lib.CalvoRixTextBox.AcceptFilter.Formula
         Me.txtName.Format = ""
         Me.Hlp.SetHelpKeyword(Me.txtName, "Icone")
         Me.Hlp.SetHelpNavigator(Me.txtName, System.Windows.Forms.HelpNavigator.KeywordIndex)
@@ -1088,7 +1088,7 @@ Partial Class UIDesignTimeIconProperties
         'txtChannel
         '
         Me.txtChannel.Digits = 2
-        Me.txtChannel.Filter = CalvoRix.Lib.CalvoRixNumericLinkBox.AcceptFilter.Numeric
+        Me.txtChannel.Filter = CalvoRix.Lib.CalvoRixNumericLinkBox.AcceptFilter.Base10
         Me.Hlp.SetHelpKeyword(Me.txtChannel, "Indirizzo del Tag")
         Me.Hlp.SetHelpNavigator(Me.txtChannel, System.Windows.Forms.HelpNavigator.KeywordIndex)
         Me.Hlp.SetHelpString(Me.txtChannel, "Canale di comunicazione su cui richiedere il tag. Ad ogni canale corrisponde un " & _
@@ -1110,7 +1110,7 @@ Partial Class UIDesignTimeIconProperties
         'txtPLCCode
         '
         Me.txtPLCCode.Digits = 2
-        Me.txtPLCCode.Filter = CalvoRix.Lib.CalvoRixNumericLinkBox.AcceptFilter.Numeric
+        Me.txtPLCCode.Filter = CalvoRix.Lib.CalvoRixNumericLinkBox.AcceptFilter.Base10
         Me.Hlp.SetHelpKeyword(Me.txtPLCCode, "Indirizzo del Tag")
         Me.Hlp.SetHelpNavigator(Me.txtPLCCode, System.Windows.Forms.HelpNavigator.KeywordIndex)
         Me.txtPLCCode.HideSelection = False

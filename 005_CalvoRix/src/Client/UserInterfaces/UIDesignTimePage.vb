@@ -402,6 +402,11 @@ Public Class UIDesignTimePage
         End If
     End Sub
 
+    Private Sub TextPositionChanged(ByVal Location As Point)
+        ' The text dragged on the selected icon keeps its new place in the model.
+        If TypeOf Me.mSelectedIcon Is TextIcon Then CType(Me.mSelectedIcon, TextIcon).TextLocation = Location
+    End Sub
+
     Private Sub mnuBlockTextPosition_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuBlockTextPosition.Click
         If (Me.mSelectedIcon Is Nothing) Then Exit Sub
 

@@ -59,7 +59,7 @@ Partial Class UIDeveloperLoginProperties
         '
         'txtName
         '
-        Me.txtName.Filter = CalvoRix.Lib.CalvoRixTextBox.AcceptFilter.AllString
+        Me.txtName.Filter = CalvoRix.Lib.CalvoRixTextBox.AcceptFilter.Formula
         Me.txtName.Format = ""
         Me.txtName.Location = New System.Drawing.Point(120, 12)
         Me.txtName.Name = "txtName"

@@ -124,7 +124,7 @@ Partial Class UIOpenSystem
         '
         'txtTelephoneNumber
         '
-        Me.txtTelephoneNumber.Filter = CalvoRix.Lib.CalvoRixTextBox.AcceptFilter.Numeric_WithDot_Dash_Plus
+        Me.txtTelephoneNumber.Filter = CalvoRix.Lib.CalvoRixTextBox.AcceptFilter.TelephoneNumber
         Me.txtTelephoneNumber.Format = ""
         Me.txtTelephoneNumber.Location = New System.Drawing.Point(176, 16)
         Me.txtTelephoneNumber.MaxLength = 20

@@ -14,7 +14,7 @@ Public Class UIPage
         Set(ByVal Value As SystemStructure.Page)
             ' Sets the working directory to the startup folder, so a relative PagesPath resolves
             ' against the application folder.
-            IO.Directory.SetCurrentDirectory(Windows.Forms.Application.StartupPath)
+            Global.System.IO.Directory.SetCurrentDirectory(Windows.Forms.Application.StartupPath)
 
             mPage = Value
             Dim PicURL As String = SystemStructure.System.PagesPath & "\" & mPage.BackgroundImageURL
@@ -31,7 +31,7 @@ Public Class UIPage
             Catch
                 mPicture.BackgroundImage = New System.Drawing.Bitmap(mPicture.Size.Width, mPicture.Size.Height)
                 Dim gr As Graphics = System.Drawing.Graphics.FromImage(mPicture.BackgroundImage)
-                gr.DrawString(StringName(StringNames.PageURLNotExists) & vbNewLine & PicURL, mPicture.Font, New System.Drawing.SolidBrush(System.Drawing.Color.Black), 5, 5)
+                gr.DrawString(Common.Resources.StringResources.StringName(Common.Resources.StringResources.StringNames.PageURLNotExists) & vbNewLine & PicURL, mPicture.Font, New System.Drawing.SolidBrush(System.Drawing.Color.Black), 5, 5)
                 gr.Dispose()
             Finally
 

@@ -126,7 +126,7 @@ Partial Class UIRunTimeClockIconProperties
         Me.txtYear.BackColor = System.Drawing.Color.White
         Me.txtYear.BorderStyle = System.Windows.Forms.BorderStyle.None
         Me.txtYear.Digits = 4
-        Me.txtYear.Filter = CalvoRix.Lib.CalvoRixNumericLinkBox.AcceptFilter.AcceptDigit
+        Me.txtYear.Filter = CalvoRix.Lib.CalvoRixNumericLinkBox.AcceptFilter.Base10
         Me.txtYear.Location = New System.Drawing.Point(41, 0)
         Me.txtYear.MaxLength = 4
         Me.txtYear.MaxValue = 9999
@@ -142,7 +142,7 @@ Partial Class UIRunTimeClockIconProperties
         Me.txtMonth.BackColor = System.Drawing.Color.White
         Me.txtMonth.BorderStyle = System.Windows.Forms.BorderStyle.None
         Me.txtMonth.Digits = 2
-        Me.txtMonth.Filter = CalvoRix.Lib.CalvoRixNumericLinkBox.AcceptFilter.AcceptDigit
+        Me.txtMonth.Filter = CalvoRix.Lib.CalvoRixNumericLinkBox.AcceptFilter.Base10
         Me.txtMonth.Location = New System.Drawing.Point(22, 0)
         Me.txtMonth.MaxLength = 2
         Me.txtMonth.MaxValue = 59
@@ -187,7 +187,7 @@ Partial Class UIRunTimeClockIconProperties
         Me.txtDays.BackColor = System.Drawing.Color.White
         Me.txtDays.BorderStyle = System.Windows.Forms.BorderStyle.None
         Me.txtDays.Digits = 2
-        Me.txtDays.Filter = CalvoRix.Lib.CalvoRixNumericLinkBox.AcceptFilter.AcceptDigit
+        Me.txtDays.Filter = CalvoRix.Lib.CalvoRixNumericLinkBox.AcceptFilter.Base10
         Me.txtDays.Location = New System.Drawing.Point(1, 0)
         Me.txtDays.MaxLength = 2
         Me.txtDays.MaxValue = 59
@@ -232,7 +232,7 @@ Partial Class UIRunTimeClockIconProperties
         Me.txtMinutes.BackColor = System.Drawing.Color.White
         Me.txtMinutes.BorderStyle = System.Windows.Forms.BorderStyle.None
         Me.txtMinutes.Digits = 2
-        Me.txtMinutes.Filter = CalvoRix.Lib.CalvoRixNumericLinkBox.AcceptFilter.AcceptDigit
+        Me.txtMinutes.Filter = CalvoRix.Lib.CalvoRixNumericLinkBox.AcceptFilter.Base10
         Me.txtMinutes.Location = New System.Drawing.Point(21, 0)
         Me.txtMinutes.MaxLength = 2
         Me.txtMinutes.MaxValue = 59
@@ -248,7 +248,7 @@ Partial Class UIRunTimeClockIconProperties
         Me.txtHours.BackColor = System.Drawing.Color.White
         Me.txtHours.BorderStyle = System.Windows.Forms.BorderStyle.None
         Me.txtHours.Digits = 2
-        Me.txtHours.Filter = CalvoRix.Lib.CalvoRixNumericLinkBox.AcceptFilter.AcceptDigit
+        Me.txtHours.Filter = CalvoRix.Lib.CalvoRixNumericLinkBox.AcceptFilter.Base10
         Me.txtHours.Location = New System.Drawing.Point(1, 0)
         Me.txtHours.MaxLength = 2
         Me.txtHours.MaxValue = 23

@@ -919,7 +919,7 @@ Public Class UIRunTimePIDIconProperties
         ShowMessage(StringResources.StringName(StringResources.StringNames.DataModify), _
                     StringResources.StringName(StringResources.StringNames.Writing))
         ' True requests manual mode, and SetAuto sends False through the same call.
-        Dim Mis As WriteBufferMission = Tag.CreateAutoManMission(True, AddressOf WriteAutoManOk, AddressOf WriteTimeout)
+        Dim Mis As WriteBitMission = Tag.CreateAutoManMission(True, AddressOf WriteAutoManOk, AddressOf WriteTimeout)
         ClientEngine.SendMission(Mis)
         ' Forces a flags read on the next tick so the LEDs show the new mode.
         Me.mFlagsCount = 0
@@ -981,7 +981,7 @@ Public Class UIRunTimePIDIconProperties
         Dim PICIC As PIDIcon = CType(IconLinked, PIDIcon)
         ShowMessage(StringResources.StringName(StringResources.StringNames.DataModify), _
                     StringResources.StringName(StringResources.StringNames.Writing))
-        Dim Mis As WriteBufferMission = Tag.CreateAutoManMission(False, AddressOf WriteAutoManOk, AddressOf WriteTimeout)
+        Dim Mis As WriteBitMission = Tag.CreateAutoManMission(False, AddressOf WriteAutoManOk, AddressOf WriteTimeout)
         ClientEngine.SendMission(Mis)
         Me.mFlagsCount = 0
 

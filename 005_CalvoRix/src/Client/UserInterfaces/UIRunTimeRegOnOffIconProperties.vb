@@ -631,7 +631,7 @@ Public Class UIRunTimeRegOnOffIconProperties
 
             If TypeOf lRegons.GetMainTag Is PICRegOnOffTag Then
 
-                If Value >= RegOnOffTag.RegType.REG_TYPE_L1 Then
+                If Value >= RegOnOffTag.RegType.STEP1 Then
                     lblOut1.Visible = True
                     txtDx1.Visible = True
                     lblUMDx1.Visible = True
@@ -647,7 +647,7 @@ Public Class UIRunTimeRegOnOffIconProperties
                     mSteps = 1
                 End If
 
-                If Value >= RegOnOffTag.RegType.REG_TYPE_L2 Then
+                If Value >= RegOnOffTag.RegType.STEP2 Then
                     lblOut2.Visible = True
                     txtDx2.Visible = True
                     lblUMDx2.Visible = True
@@ -661,7 +661,7 @@ Public Class UIRunTimeRegOnOffIconProperties
                     mSteps = 2
                 End If
 
-                If Value >= RegOnOffTag.RegType.REG_TYPE_L3 Then
+                If Value >= RegOnOffTag.RegType.STEP3 Then
                     lblOut3.Visible = True
                     txtDx3.Visible = True
                     lblUMDx3.Visible = True
@@ -675,7 +675,7 @@ Public Class UIRunTimeRegOnOffIconProperties
                     mSteps = 3
                 End If
 
-                If Value >= RegOnOffTag.RegType.REG_TYPE_L4 Then
+                If Value >= RegOnOffTag.RegType.STEP4 Then
                     lblOut4.Visible = True
                     txtDx4.Visible = True
                     lblUMDx4.Visible = True
@@ -701,7 +701,7 @@ Public Class UIRunTimeRegOnOffIconProperties
                 txtXdz1.Visible = False
                 lblUMXdz1.Visible = False
                 lblNeutra.Visible = False
-                If Value >= RegOnOffTag.RegType.REG_TYPE_L1 Then
+                If Value >= RegOnOffTag.RegType.STEP1 Then
                     lblOut1.Visible = True
                     btnManStatus1.Visible = True
                     lblManStep1.Visible = True
@@ -710,7 +710,7 @@ Public Class UIRunTimeRegOnOffIconProperties
                     lModifyFlag = 592
                     mSteps = 1
                 End If
-                If Value >= RegOnOffTag.RegType.REG_TYPE_L2 Then
+                If Value >= RegOnOffTag.RegType.STEP2 Then
                     lblOut2.Visible = True
                     btnManStatus2.Visible = True
                     lblManStep2.Visible = True
@@ -720,7 +720,7 @@ Public Class UIRunTimeRegOnOffIconProperties
                     mSteps = 2
                 End If
 
-                If Value >= RegOnOffTag.RegType.REG_TYPE_L3 Then
+                If Value >= RegOnOffTag.RegType.STEP3 Then
                     lblOut3.Visible = True
                     btnManStatus3.Visible = True
                     lblManStep3.Visible = True
@@ -730,7 +730,7 @@ Public Class UIRunTimeRegOnOffIconProperties
                     mSteps = 3
                 End If
 
-                If Value >= RegOnOffTag.RegType.REG_TYPE_L4 Then
+                If Value >= RegOnOffTag.RegType.STEP4 Then
                     lblOut4.Visible = True
                     btnManStatus4.Visible = True
                     lblManStep4.Visible = True

@@ -472,16 +472,16 @@ Namespace Client.UserInterfaces
                     ' The step checks are cumulative, because each higher type also passes the
                     ' lower comparisons. Step3, for example, makes output bits 1 to 3 visible.
                     ' Output 4 keeps the visibility it already had.
-                    If tagc.Type >= PICRegOnOffTag.RegOnOffType.Step1 Then
+                    If tagc.Type >= RegOnOffTag.RegType.STEP1 Then
                         Me.cmbBitOut1.Visible = True
                     End If
-                    If tagc.Type >= PICRegOnOffTag.RegOnOffType.Step2 Then
+                    If tagc.Type >= RegOnOffTag.RegType.STEP2 Then
                         Me.cmbBitOut2.Visible = True
                     End If
-                    If tagc.Type >= PICRegOnOffTag.RegOnOffType.Step3 Then
+                    If tagc.Type >= RegOnOffTag.RegType.STEP3 Then
                         Me.cmbBitOut3.Visible = True
                     End If
-                    If tagc.Type >= PICRegOnOffTag.RegOnOffType.Step4 Then
+                    If tagc.Type >= RegOnOffTag.RegType.STEP4 Then
                         Me.cmbBitOut4.Visible = True
                     End If
                     Me.lblPIDLoop.Visible = False
@@ -649,18 +649,18 @@ Namespace Client.UserInterfaces
                 If TypeOf mTag Is EXPRegOnOffTag Then
                     Dim tagc As EXPRegOnOffTag = CType(mTag, EXPRegOnOffTag)
                     Me.lblBitOut.Visible = True
-                    If tagc.Type >= EXPRegOnOffTag.RegOnOffType.Step1 Then
+                    If tagc.Type >= RegOnOffTag.RegType.STEP1 Then
                         Me.cmbBitOut1.Visible = True
                     End If
-                    If tagc.Type >= EXPRegOnOffTag.RegOnOffType.Step2 Then
+                    If tagc.Type >= RegOnOffTag.RegType.STEP2 Then
                         Me.cmbBitOut2.Visible = True
                         Me.txtOutput2.Visible = True
                     End If
-                    If tagc.Type >= EXPRegOnOffTag.RegOnOffType.Step3 Then
+                    If tagc.Type >= RegOnOffTag.RegType.STEP3 Then
                         Me.cmbBitOut3.Visible = True
                         Me.txtOutput3.Visible = True
                     End If
-                    If tagc.Type >= EXPRegOnOffTag.RegOnOffType.Step4 Then
+                    If tagc.Type >= RegOnOffTag.RegType.STEP4 Then
                         Me.cmbBitOut4.Visible = True
                         Me.txtOutput4.Visible = True
                     End If

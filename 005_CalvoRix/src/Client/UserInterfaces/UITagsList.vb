@@ -107,9 +107,9 @@ Namespace Client.UserInterfaces
       Set(ByVal Value As OpenType)
         Me.mOpenAs = Value
         If Value = OpenType.Normal Then
-          Me.btnApply.Text = CalvoRix.Common.Resources.StringResources.StringName(Resources.StringResources.StringNames.OK)
+          Me.btnApply.Text = CalvoRix.Common.Resources.StringResources.StringName(Common.Resources.StringResources.StringNames.OK)
         Else
-          Me.btnApply.Text = CalvoRix.Common.Resources.StringResources.StringName(Resources.StringResources.StringNames.Associate)
+          Me.btnApply.Text = CalvoRix.Common.Resources.StringResources.StringName(Common.Resources.StringResources.StringNames.Associate)
         End If
       End Set
     End Property
@@ -247,9 +247,9 @@ Namespace Client.UserInterfaces
 
             NewSubItem = New ListViewItem.ListViewSubItem
             If tg.WriteTag Then
-              NewSubItem.Text = CalvoRix.Common.Resources.StringResources.StringName(Resources.StringResources.StringNames.ReadAndWrite)
+              NewSubItem.Text = CalvoRix.Common.Resources.StringResources.StringName(Common.Resources.StringResources.StringNames.ReadAndWrite)
             Else
-              NewSubItem.Text = CalvoRix.Common.Resources.StringResources.StringName(Resources.StringResources.StringNames.ReadOnly)
+              NewSubItem.Text = CalvoRix.Common.Resources.StringResources.StringName(Common.Resources.StringResources.StringNames.ReadOnly)
             End If
             NewItem.SubItems.Add(NewSubItem)
 
@@ -282,10 +282,10 @@ Namespace Client.UserInterfaces
             ' Ifs, so the last matching one sets the image.
             If TypeOf tg Is NumericTag Then
               NewSubItem = New ListViewItem.ListViewSubItem
-              NewSubItem.Text = CalvoRix.Common.Resources.StringResources.StringName(Resources.StringResources.StringNames.NumericTag)
+              NewSubItem.Text = CalvoRix.Common.Resources.StringResources.StringName(Common.Resources.StringResources.StringNames.NumericTag)
               NewItem.ImageIndex = UITagsList.TreeImages.NumericTagImage
               If TypeOf tg Is FormulaTag Then
-                NewSubItem.Text = CalvoRix.Common.Resources.StringResources.StringName(Resources.StringResources.StringNames.FormulaTag)
+                NewSubItem.Text = CalvoRix.Common.Resources.StringResources.StringName(Common.Resources.StringResources.StringNames.FormulaTag)
                 NewItem.ImageIndex = UITagsList.TreeImages.FormulaTag
               End If
               NewItem.SubItems.Add(NewSubItem)
@@ -293,21 +293,21 @@ Namespace Client.UserInterfaces
 
             If TypeOf tg Is PICPIDTag Then
               NewSubItem = New ListViewItem.ListViewSubItem
-              NewSubItem.Text = CalvoRix.Common.Resources.StringResources.StringName(Resources.StringResources.StringNames.PICPIDTag)
+              NewSubItem.Text = CalvoRix.Common.Resources.StringResources.StringName(Common.Resources.StringResources.StringNames.PICPIDTag)
               NewItem.ImageIndex = UITagsList.TreeImages.PIDTagImage
               NewItem.SubItems.Add(NewSubItem)
             End If
 
             If TypeOf tg Is EXPPIDTag Then
               NewSubItem = New ListViewItem.ListViewSubItem
-              NewSubItem.Text = CalvoRix.Common.Resources.StringResources.StringName(Resources.StringResources.StringNames.EXPPIDTag)
+              NewSubItem.Text = CalvoRix.Common.Resources.StringResources.StringName(Common.Resources.StringResources.StringNames.EXPPIDTag)
               NewItem.ImageIndex = UITagsList.TreeImages.PIDTagImage
               NewItem.SubItems.Add(NewSubItem)
             End If
 
             If TypeOf tg Is PICCompensatorTag Then
               NewSubItem = New ListViewItem.ListViewSubItem
-              NewSubItem.Text = CalvoRix.Common.Resources.StringResources.StringName(Resources.StringResources.StringNames.PICCompensatorTag)
+              NewSubItem.Text = CalvoRix.Common.Resources.StringResources.StringName(Common.Resources.StringResources.StringNames.PICCompensatorTag)
               NewItem.ImageIndex = UITagsList.TreeImages.CompensatorTagImage
               NewItem.SubItems.Add(NewSubItem)
             End If
@@ -322,28 +322,28 @@ Namespace Client.UserInterfaces
 
             If TypeOf tg Is DigitalTag Then
               NewSubItem = New ListViewItem.ListViewSubItem
-              NewSubItem.Text = CalvoRix.Common.Resources.StringResources.StringName(Resources.StringResources.StringNames.DigitalTag)
+              NewSubItem.Text = CalvoRix.Common.Resources.StringResources.StringName(Common.Resources.StringResources.StringNames.DigitalTag)
               NewItem.ImageIndex = UITagsList.TreeImages.DigitalTagImage
               NewItem.SubItems.Add(NewSubItem)
             End If
 
             If TypeOf tg Is ClockTag Then
               NewSubItem = New ListViewItem.ListViewSubItem
-              NewSubItem.Text = CalvoRix.Common.Resources.StringResources.StringName(Resources.StringResources.StringNames.ClockTag)
+              NewSubItem.Text = CalvoRix.Common.Resources.StringResources.StringName(Common.Resources.StringResources.StringNames.ClockTag)
               NewItem.ImageIndex = UITagsList.TreeImages.ClockTagImage
               NewItem.SubItems.Add(NewSubItem)
             End If
 
             If TypeOf tg Is OnOffProgramTag Then
               NewSubItem = New ListViewItem.ListViewSubItem
-              NewSubItem.Text = CalvoRix.Common.Resources.StringResources.StringName(Resources.StringResources.StringNames.OnOffProgramTag)
+              NewSubItem.Text = CalvoRix.Common.Resources.StringResources.StringName(Common.Resources.StringResources.StringNames.OnOffProgramTag)
               NewItem.ImageIndex = UITagsList.TreeImages.OnOffProgramTagImage
               NewItem.SubItems.Add(NewSubItem)
             End If
 
             If TypeOf tg Is PICRegOnOffTag Then
               NewSubItem = New ListViewItem.ListViewSubItem
-              NewSubItem.Text = CalvoRix.Common.Resources.StringResources.StringName(Resources.StringResources.StringNames.PICRegOnOffTag)
+              NewSubItem.Text = CalvoRix.Common.Resources.StringResources.StringName(Common.Resources.StringResources.StringNames.PICRegOnOffTag)
               NewItem.ImageIndex = UITagsList.TreeImages.RegOnOffTagImage
               NewItem.SubItems.Add(NewSubItem)
             End If
@@ -357,7 +357,7 @@ Namespace Client.UserInterfaces
             ' both columns.
             If tg.WriteTag Then
               NewSubItem = New ListViewItem.ListViewSubItem
-              NewSubItem.Text = CStr(IIf(tg.PasswordRequired, CalvoRix.Common.Resources.StringResources.StringName(Resources.StringResources.StringNames.Yes), CalvoRix.Common.Resources.StringResources.StringName(Resources.StringResources.StringNames.No)))
+              NewSubItem.Text = CStr(IIf(tg.PasswordRequired, CalvoRix.Common.Resources.StringResources.StringName(Common.Resources.StringResources.StringNames.Yes), CalvoRix.Common.Resources.StringResources.StringName(Common.Resources.StringResources.StringNames.No)))
               NewItem.SubItems.Add(NewSubItem)
 
               NewSubItem = New ListViewItem.ListViewSubItem
@@ -418,7 +418,7 @@ Namespace Client.UserInterfaces
       If Me.lswTags.SelectedItems.Count > 0 Then
         Name = SelectedPath & CStr(IIf(SelectedPath <> "", ".", "")) & Me.lswTags.SelectedItems(0).Text
       Else
-        Common.Resources.Messages.ShowMessageDialog(Me, Resources.Messages.MessageNames.NoTagSelected)
+        Common.Resources.Messages.ShowMessageDialog(Me, Common.Resources.Messages.MessageNames.NoTagSelected)
         Exit Sub
       End If
       Dim TagF As New UITagProperties
@@ -668,7 +668,7 @@ Namespace Client.UserInterfaces
       Dim Item As ListViewItem
 
       If Me.lswTags.SelectedItems.Count > 0 Then
-        If CalvoRix.Common.Resources.Questions.ShowQuestionDialog(Me, Resources.Questions.QuestionNames.DeleteTag) = DialogResult.Yes Then
+        If CalvoRix.Common.Resources.Questions.ShowQuestionDialog(Me, Common.Resources.Questions.QuestionNames.DeleteTag) = DialogResult.Yes Then
           For Each Item In Me.lswTags.SelectedItems
             Name = SelectedPath & CStr(IIf(SelectedPath <> "", ".", "")) & Item.Text
             ClientEngine.OpenSystem.Tags.Remove(Name)
@@ -676,7 +676,7 @@ Namespace Client.UserInterfaces
           Next
         End If
       Else
-        CalvoRix.Common.Resources.Messages.ShowMessageDialog(Me, Resources.Messages.MessageNames.NoTagSelected)
+        CalvoRix.Common.Resources.Messages.ShowMessageDialog(Me, Common.Resources.Messages.MessageNames.NoTagSelected)
       End If
       Me.lswTags.Select()
 
@@ -702,12 +702,12 @@ Namespace Client.UserInterfaces
       If Me.lswTags.SelectedItems.Count > 0 Then
         Dim Item As ListViewItem
         Dim NewValue As New UINumberEntry()
-        NewValue.Number.Filter = CalvoRixNumericLinkBox.AcceptFilter.Int32
+        NewValue.Number.Filter = CalvoRixNumericLinkBox.AcceptFilter.Base10
         NewValue.Number.MinValue = 1
         NewValue.Number.MaxValue = 255
         NewValue.Number.Digits = 2
         NewValue.Number.Value = 1
-        NewValue.Label = CalvoRix.Common.Resources.StringResources.StringName(Resources.StringResources.StringNames.NewChannel)
+        NewValue.Label = CalvoRix.Common.Resources.StringResources.StringName(Common.Resources.StringResources.StringNames.NewChannel)
         If NewValue.ShowDialog = Windows.Forms.DialogResult.OK Then
           Dim tg As Tag
           For Each Item In Me.lswTags.SelectedItems
@@ -719,7 +719,7 @@ Namespace Client.UserInterfaces
           Me.FillTags(SelectedPath)
         End If
       Else
-        CalvoRix.Common.Resources.Messages.ShowMessageDialog(Me, Resources.Messages.MessageNames.NoTagSelected)
+        CalvoRix.Common.Resources.Messages.ShowMessageDialog(Me, Common.Resources.Messages.MessageNames.NoTagSelected)
       End If
 
     End Sub
@@ -732,12 +732,12 @@ Namespace Client.UserInterfaces
       If Me.lswTags.SelectedItems.Count > 0 Then
         Dim Item As ListViewItem
         Dim NewValue As New UINumberEntry()
-        NewValue.Number.Filter = CalvoRixNumericLinkBox.AcceptFilter.Int32
+        NewValue.Number.Filter = CalvoRixNumericLinkBox.AcceptFilter.Base10
         NewValue.Number.MinValue = 0
         NewValue.Number.MaxValue = 255
         NewValue.Number.Digits = 2
         NewValue.Number.Value = 0
-        NewValue.Label = CalvoRix.Common.Resources.StringResources.StringName(Resources.StringResources.StringNames.NewHeader)
+        NewValue.Label = CalvoRix.Common.Resources.StringResources.StringName(Common.Resources.StringResources.StringNames.NewHeader)
         If NewValue.ShowDialog = Windows.Forms.DialogResult.OK Then
           Dim tg As Tag
           For Each Item In Me.lswTags.SelectedItems
@@ -749,7 +749,7 @@ Namespace Client.UserInterfaces
           Me.FillTags(SelectedPath)
         End If
       Else
-        CalvoRix.Common.Resources.Messages.ShowMessageDialog(Me, Resources.Messages.MessageNames.NoTagSelected)
+        CalvoRix.Common.Resources.Messages.ShowMessageDialog(Me, Common.Resources.Messages.MessageNames.NoTagSelected)
       End If
     End Sub
 
@@ -959,13 +959,13 @@ Namespace Client.UserInterfaces
 
       Me.trwNodes.LabelEdit = False
       If CheckGroup(e.Node) Then
-        CalvoRix.Common.Resources.Messages.ShowMessageDialog(Me, Resources.Messages.MessageNames.TagsGroupAlreadyExists)
+        CalvoRix.Common.Resources.Messages.ShowMessageDialog(Me, Common.Resources.Messages.MessageNames.TagsGroupAlreadyExists)
         Me.trwNodes.LabelEdit = True
         e.Node.BeginEdit()
       ElseIf e.Label = "" Then
         e.CancelEdit = True
       ElseIf e.Label.IndexOf(".") <> -1 Or e.Label.IndexOf(" ") <> -1 Then
-        CalvoRix.Common.Resources.Messages.ShowMessageDialog(Me, Resources.Messages.MessageNames.TagsGroupNameWrong)
+        CalvoRix.Common.Resources.Messages.ShowMessageDialog(Me, Common.Resources.Messages.MessageNames.TagsGroupNameWrong)
         Me.trwNodes.LabelEdit = True
         e.Node.BeginEdit()
       Else

@@ -265,10 +265,10 @@ Namespace Common.Network
                         mTCPEvent.Description = br.ReadString
                         mTCPEvent.Date = DateTime.Parse(br.ReadString)
                         mTCPEvent.BroadCast = br.ReadBoolean
-                        mTCPEvent.TypeOfEvent = CType(br.ReadInt32, CalvoRix.Common.Scripts.Event.TypeOfEvent)
+                        mTCPEvent.TypeOfEvent = CType(br.ReadInt32, CalvoRix.Common.Network.Event.TypeOfEvent)
                         mTCPEvent.UserName = br.ReadString
-                        mTCPEvent.EventGroup = CType(br.ReadInt32, CalvoRix.Common.Scripts.Event.EventGroup)
-                        mTCPEvent.Notify = CType(br.ReadInt32, CalvoRix.Common.Scripts.Event.NotifyType)
+                        mTCPEvent.EventGroup = CType(br.ReadInt32, CalvoRix.Common.Network.Event.EventGroup)
+                        mTCPEvent.Notify = CType(br.ReadInt32, CalvoRix.Common.Network.Event.NotifyType)
                         mTCPEvent.SystemName = br.ReadString
                         mTCPEvent.Argument = br.ReadString
 

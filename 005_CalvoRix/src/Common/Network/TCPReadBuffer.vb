@@ -36,7 +36,7 @@ Namespace Common.Network
         End Sub
 
 #End Region
-        Public Overrides Function CreateMission() As CalvoRix.Server.Network.ServerMission
+        Public Overrides Function CreateMission() As ServerMission
             Dim Mission As New CalvoRix.Server.Network.ReadBufferMission
             Mission.Requested = True
             Mission.ID = Me.ID

@@ -32,7 +32,7 @@ Namespace Common.Network
         End Function
 
 #End Region
-        Public Overrides Function CreateMission() As CalvoRix.Server.Network.ServerMission
+        Public Overrides Function CreateMission() As ServerMission
 
             Dim Mission As New CalvoRix.Server.Network.SpecialMission
             Mission.Requested = True

@@ -28,7 +28,7 @@ Namespace Common.Network
         End Sub
 
 #End Region
-        Public Overrides Function CreateMission() As CalvoRix.Server.Network.ServerMission
+        Public Overrides Function CreateMission() As ServerMission
 
             Dim Mission As New CalvoRix.Server.Network.WriteBufferMission
             Mission.Requested = True

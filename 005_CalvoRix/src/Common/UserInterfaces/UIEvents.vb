@@ -203,7 +203,7 @@ Public Class UIEvents
         If cmbFiles.SelectedIndex = 0 Then
             mFileName = mEventsStore.FileName
         Else
-            Dim oFile As New IO.FileInfo(mEventsStore.FileName)
+            Dim oFile As New Global.System.IO.FileInfo(mEventsStore.FileName)
 
             ' Backup entries are bare file names, resolved in the folder of the current store
             ' file: "C:\Data\events.dat" with "ev_01.bak" gives "C:\Data\ev_01.bak".

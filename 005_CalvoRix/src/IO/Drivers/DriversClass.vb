@@ -31,7 +31,7 @@ Public Class Drivers
         If Contains(value.Channel) = False Then
             InnerList.Add(value)
         Else
-            Throw New Exceptions.ChannelAlreadyExistsException()
+            Throw New Global.CalvoRix.Exceptions.ChannelAlreadyExistsException()
         End If
 
     End Sub

@@ -90,7 +90,7 @@ Partial Class UIDevicesProperties
         '
         'txtName
         '
-        Me.txtName.Filter = CalvoRix.Lib.CalvoRixTextBox.AcceptFilter.AlfaNumeric
+        Me.txtName.Filter = CalvoRix.Lib.CalvoRixTextBox.AcceptFilter.DigitAndNumber
         Me.txtName.Format = ""
         Me.txtName.Location = New System.Drawing.Point(80, 8)
         Me.txtName.MaxLength = 20

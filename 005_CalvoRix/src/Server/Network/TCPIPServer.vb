@@ -126,8 +126,8 @@ Public Class TCPIPServer
     Public Sub ondisconnectsocket(ByVal connection As ConnectionBase)
         'If the server is connected to the client
         If Not Me.ClientDisconnected Is Nothing Then
-            AddHandler connection.MessageReceived, AddressOf Me.onMessageReceived
-            AddHandler connection.Disconnected, AddressOf Me.ondisconnectsocket
+            RemoveHandler connection.MessageReceived, AddressOf Me.onMessageReceived
+            RemoveHandler connection.Disconnected, AddressOf Me.ondisconnectsocket
             Me.ClientDisconnected(connection)
         End If
         connection.Stop()
