@@ -1,7 +1,9 @@
 ' Rs232: the serial port SerialDevice drives, written for the build (no file held it) over
 ' System.IO.Ports.SerialPort, with only the members SerialDevice uses.
 ' Port n is "COMn" on Windows; elsewhere it is the path in the environment variable CALVORIX_COMn
-' (e.g. a pseudo-terminal made by socat), else /dev/ttyS(n-1).
+' (e.g. a pseudo-terminal made by socat), else /dev/ttyS(n-1). A device without modem lines (a
+' pseudo-terminal refuses SerialPort's DTR call) is used as a plain file. A reader thread gathers
+' what arrives.
 Imports System.IO.Ports
 
 Namespace IO
@@ -24,6 +26,8 @@ Public Class Rs232
     End Enum
 
     Private mPort As New SerialPort
+    Private mStream As System.IO.Stream
+    Private mReceived As New List(Of Byte)
     Private mInput As Byte() = New Byte() {}
 
     Public Port As Integer = 1
@@ -48,8 +52,42 @@ Public Class Rs232
         mPort.StopBits = CType(StopBit, StopBits)
         mPort.ReadBufferSize = BufferSize
         mPort.WriteBufferSize = BufferSize
-        mPort.Open()
+        Try
+            mPort.Open()
+            mStream = mPort.BaseStream
+        Catch ex As System.IO.IOException
+            mStream = New System.IO.FileStream(mPort.PortName, System.IO.FileMode.Open, System.IO.FileAccess.ReadWrite, System.IO.FileShare.ReadWrite, 1)
+        End Try
+        Dim Reader As New Threading.Thread(AddressOf ReadLoop)
+        Reader.IsBackground = True
+        Reader.Start(mStream)
     End Sub
+
+    Private Sub ReadLoop(ByVal Stream As Object)
+        Dim b(BufferSize - 1) As Byte
+        Try
+            Do
+                Dim n As Integer = CType(Stream, System.IO.Stream).Read(b, 0, b.Length)
+                If n <= 0 Then Exit Do
+                SyncLock mReceived
+                    For i As Integer = 0 To n - 1
+                        mReceived.Add(b(i))
+                    Next
+                End SyncLock
+            Loop
+        Catch
+        End Try
+    End Sub
+
+    Private Function Take(ByVal Max As Integer) As Byte()
+        SyncLock mReceived
+            Dim n As Integer = mReceived.Count
+            If Max > 0 Then n = Math.Min(n, Max)
+            Dim b As Byte() = mReceived.GetRange(0, n).ToArray()
+            mReceived.RemoveRange(0, n)
+            Return b
+        End SyncLock
+    End Function
 
     Private Function PortName() As String
         If Environment.OSVersion.Platform = PlatformID.Win32NT Then Return "COM" & Port
@@ -59,12 +97,14 @@ Public Class Rs232
     End Function
 
     Public Sub Close()
+        If mStream IsNot Nothing Then mStream.Close()
+        mStream = Nothing
         If mPort.IsOpen Then mPort.Close()
     End Sub
 
     Public Sub Write(ByVal Buffer() As Byte)
-        mPort.WriteTimeout = SendDelayTimeout + WriteTotalTimeoutMultiplier * Buffer.Length + 1000
-        mPort.Write(Buffer, 0, Buffer.Length)
+        mStream.Write(Buffer, 0, Buffer.Length)
+        mStream.Flush()
     End Sub
 
     ''' <summary>
@@ -75,14 +115,9 @@ Public Class Rs232
         Dim Received As New System.IO.MemoryStream
         Dim Limit As Date = Now.AddMilliseconds(Math.Max(ReceiveTimeout, 0) + ReadTotalTimeoutMultiplier * Bytes)
         Do
-            Dim n As Integer = mPort.BytesToRead
-            If Bytes > 0 Then n = Math.Min(n, Bytes - CInt(Received.Length))
-            If n > 0 Then
-                Dim b(n - 1) As Byte
-                n = mPort.Read(b, 0, n)
-                Received.Write(b, 0, n)
-            End If
-            If Bytes = 0 AndAlso mPort.BytesToRead = 0 Then Exit Do
+            Dim b As Byte() = Take(Bytes - CInt(Received.Length))
+            Received.Write(b, 0, b.Length)
+            If Bytes = 0 Then Exit Do
             If Bytes > 0 AndAlso Received.Length >= Bytes Then Exit Do
             If Now > Limit Then
                 mInput = Received.ToArray()
@@ -106,7 +141,7 @@ Public Class Rs232
     End Property
 
     Public Sub ClearInputBuffer()
-        If mPort.IsOpen Then mPort.DiscardInBuffer()
+        Take(0)
         mInput = New Byte() {}
     End Sub
 End Class
