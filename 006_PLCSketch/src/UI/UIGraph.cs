@@ -7,6 +7,7 @@ using System.ComponentModel;
 using System.Windows.Forms;
 
 using RalroVio.Controls;
+using DataLoggers;
 using RalroVio.Controls.Utils;
 using LorleLor.Serialization;
 
@@ -19,7 +20,7 @@ namespace PLCSketch.UI
 	{		
 		private System.Windows.Forms.Splitter splitter1;
 		protected System.Windows.Forms.ListView lswData;
-		internal RalroVio.Controls.Chart chart;		
+		internal DataLoggers.Chart chart;		
 		private System.Windows.Forms.Panel panSX;
 		private System.Windows.Forms.ListView lswTracks;
 		private System.Windows.Forms.ColumnHeader colTrack;
@@ -29,7 +30,7 @@ namespace PLCSketch.UI
 		/// Required designer variable.
 		/// </summary>
 		private System.ComponentModel.IContainer components;
-		private RalroVio.Controls.Track m_selectedtrack;	
+		private DataLoggers.Track m_selectedtrack;	
 		private System.Collections.ArrayList m_watches;	
 		private System.Windows.Forms.Splitter splitter2;	
 		private System.Drawing.Color[] m_trackColors;
@@ -122,8 +123,8 @@ namespace PLCSketch.UI
             lswTracks.ItemChecked += new ItemCheckedEventHandler(lswTracks_SelectedIndexChanged);
             lswData.SelectedIndexChanged += new EventHandler(lswData_SelectedIndexChanged);
 
-            chart.MoveOnChart += new RalroVio.Controls.Chart.MoveOnChartDelegate(chart_MoveOnChart);
-            chart.SelectPoint += new RalroVio.Controls.Chart.SelectPointDelegate(chart_SelectPoint);
+            chart.MoveOnChart += new DataLoggers.Chart.MoveOnChartDelegate(chart_MoveOnChart);
+            chart.SelectPoint += new DataLoggers.Chart.SelectPointDelegate(chart_SelectPoint);
         }
 
         private void UIGraph_Shown(object sender, EventArgs e)
@@ -131,7 +132,7 @@ namespace PLCSketch.UI
             chart.RefreshChart();
         }
 
-        private void chart_SelectPoint(RalroVio.Controls.Chart.MoveOnChartArgs e)
+        private void chart_SelectPoint(DataLoggers.Chart.MoveOnChartArgs e)
         {
             if (chart.SelectTrack == null)
                 return;
@@ -152,7 +153,7 @@ namespace PLCSketch.UI
             ShowDifferences();
         }
 
-        private void chart_MoveOnChart(RalroVio.Controls.Chart.MoveOnChartArgs e)
+        private void chart_MoveOnChart(DataLoggers.Chart.MoveOnChartArgs e)
 		{
             if (chart.SelectTrack == null)
                 return;
@@ -251,7 +252,7 @@ namespace PLCSketch.UI
 			this.tlsCoordinates1 = new System.Windows.Forms.ToolStripStatusLabel();
 			this.tlsDifferences = new System.Windows.Forms.ToolStripStatusLabel();
 			this.tlsProgress = new System.Windows.Forms.ToolStripProgressBar();
-			this.chart = new RalroVio.Controls.Chart();
+			this.chart = new DataLoggers.Chart();
 			this.tmrSimulate = new System.Windows.Forms.Timer(this.components);
 			this.panSX.SuspendLayout();
 			this.panSxDown.SuspendLayout();
@@ -666,12 +667,12 @@ namespace PLCSketch.UI
 		}
 		#endregion
 
-		public RalroVio.Controls.Track AddTrack(Watch watch, string name, string format, string eu, string remark)
+		public DataLoggers.Track AddTrack(Watch watch, string name, string format, string eu, string remark)
         {
             if (chart.Tracks.Count > 7)
                 return null;
 
-            RalroVio.Controls.Track track = new RalroVio.Controls.Track();
+            DataLoggers.Track track = new DataLoggers.Track();
 
 			track.Name = name;
 			track.Format = format;
@@ -690,7 +691,7 @@ namespace PLCSketch.UI
 			return track;
 		}
 
-		public void AddTrack(RalroVio.Controls.Track track)
+		public void AddTrack(DataLoggers.Track track)
         {
             if (chart.Tracks.Count > 7)
                 return;
@@ -758,7 +759,7 @@ namespace PLCSketch.UI
 			int i=0;
 			int j=0;
 
-			foreach (RalroVio.Controls.Track track in chart.Tracks)
+			foreach (DataLoggers.Track track in chart.Tracks)
 			{
 				if (track.Name == name)
 				{
@@ -925,7 +926,7 @@ namespace PLCSketch.UI
 				if (m_selectedtrack != null)
 					m_selectedtrack.ShowStatistic = false;
 
-				m_selectedtrack = (RalroVio.Controls.Track)lswTracks.SelectedItems[0].Tag;
+				m_selectedtrack = (DataLoggers.Track)lswTracks.SelectedItems[0].Tag;
 				chart.SelectTrack =	m_selectedtrack;
 
 				if (m_selectedtrack != null && m_selectedtrack.Axis == 0)
@@ -939,7 +940,7 @@ namespace PLCSketch.UI
 				{
 					if (tlbMarkers.Pushed)
 					{
-						foreach (RalroVio.Controls.Track t in chart.Tracks)
+						foreach (DataLoggers.Track t in chart.Tracks)
 						{
 							if (m_selectedtrack == t)
 								t.PointMarkers = Track.Markers.DOTRECT;
@@ -949,7 +950,7 @@ namespace PLCSketch.UI
 					}
 					else
 					{
-						foreach (RalroVio.Controls.Track t in chart.Tracks)
+						foreach (DataLoggers.Track t in chart.Tracks)
 							t.PointMarkers = Track.Markers.NOTHING;		
 					}
 					
@@ -1017,7 +1018,7 @@ namespace PLCSketch.UI
 			{
                 Monitor.Enter(this);
                 
-                foreach (RalroVio.Controls.Track track in chart.Tracks)
+                foreach (DataLoggers.Track track in chart.Tracks)
 				{
 					lswData.Items.Clear();
 					track.Clear();
@@ -1122,7 +1123,7 @@ namespace PLCSketch.UI
 
 					stm = new System.IO.StreamWriter(info.FullName);
 
-					Track primary = (RalroVio.Controls.Track)chart.Tracks[0];
+					Track primary = (DataLoggers.Track)chart.Tracks[0];
 					int[] pos = new int[chart.Tracks.Count];
 					float[] output = new float[chart.Tracks.Count];
 					float keyx;
@@ -1139,7 +1140,7 @@ namespace PLCSketch.UI
 						stm.Write(dt.ToShortDateString() + " " + dt.ToLongTimeString() + ";");
 						stm.Write(keyx.ToString() + ";");
 
-						foreach (RalroVio.Controls.Track track in chart.Tracks)
+						foreach (DataLoggers.Track track in chart.Tracks)
 						{
 							output[i] = 0;
 														
@@ -1254,7 +1255,7 @@ namespace PLCSketch.UI
 
                     // ths is a tricky code, AddTrack increase the original track point count...
 
-                    foreach (RalroVio.Controls.Track track in file.Tracks)
+                    foreach (DataLoggers.Track track in file.Tracks)
                     {
                         tracks[i] = (PointF[])track.Points.ToArray(typeof(PointF));
 

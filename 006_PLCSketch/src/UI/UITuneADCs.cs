@@ -857,7 +857,7 @@ namespace PLCSketch.UI
 						varW.Formula   = "";
 						
 						// Track
-						RalroVio.Controls.Track track = m_Graph.AddTrack( varW, varW.Name, varW.Format, 
+						DataLoggers.Track track = m_Graph.AddTrack( varW, varW.Name, varW.Format, 
 											varW.EU, varW.Remark );
 						track.MinDevToSample = 1;
 						track.DigitalMode = false;
