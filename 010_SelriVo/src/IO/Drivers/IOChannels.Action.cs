@@ -475,7 +475,7 @@ namespace SelriVo.IO.Drivers
             foreach (ProtocolMessage msg in Messages)
             {
                 //Check message error
-                if (msg.Error != ProtocolMessage.ResponseErrors.NONE)
+                if (msg.Error != ProtocolMessage.MessageErrors.NONE)
                 {
                     //return Null Buffer
                     return null;
