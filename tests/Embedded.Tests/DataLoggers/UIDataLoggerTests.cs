@@ -1,0 +1,154 @@
+using System;
+using System.Drawing;
+using System.IO;
+using System.Windows.Forms;
+using DataLoggers;
+using Xunit;
+
+namespace Embedded.Tests.DataLoggers
+{
+    // The simulator holds 1000 samples 30 s apart, 01/01/2009 13:00:00 to 21:19:30; sample j reads
+    // CH0 = (50 + j) % 256 and CH1 = 60. Reading the last hour gives its last 121 samples.
+    public class UIDataLoggerTests
+    {
+        const float Last = 999 * 30000f, LastHour = 120 * 30000f;
+
+        [Fact]
+        public void ReadsTheRingBufferAndDrawsItOnTheChart()
+        {
+            using (var w = new Window(new SimulatorCom()))
+            {
+                w.Until(() => w.Chart.Tracks.Count == 4 && w.Track(0).Samples() == 1000);
+
+                Assert.Equal(new DateTime(2009, 1, 1, 13, 0, 0), w.Chart.StartDate);
+                Assert.Equal(new PointF(0, 50), w.Track(0)[0]);
+                Assert.Equal(new PointF(Last, 25), w.Track(0)[999]);
+                Assert.Equal(60, w.Track(1)[500].Y);
+                Assert.Equal(1, w.Track(2).Axis);
+                Assert.Equal(1000, w.Rows);
+
+                var image = new Bitmap(w.Chart.Width, w.Chart.Height);
+                w.Chart.DrawToBitmap(image, new Rectangle(Point.Empty, image.Size));
+                int yellow = 0;
+                for (int x = 0; x < image.Width; x++)
+                    for (int y = 0; y < image.Height; y++)
+                        if (image.GetPixel(x, y).ToArgb() == Color.Yellow.ToArgb()) yellow++;
+                Assert.True(yellow > 100, "CH0 is drawn");
+            }
+        }
+
+        [Fact]
+        public void ZoomsAndScrollsTheChart()
+        {
+            var plc = new SimulatorCom();
+            using (var w = new Window(plc, minutes: 60))
+            {
+                w.Until(() => w.Chart.Tracks.Count == 4 && w.Track(0).Samples() == 121);
+                Chart c = w.Chart;
+
+                w.Click("tlbZoom");
+                w.Drag(0.25f, 0.1f, 0.75f, 0.9f);
+                Assert.InRange(c.XminValue, LastHour * 0.2f, LastHour * 0.3f);
+                Assert.InRange(c.XmaxValue, LastHour * 0.7f, LastHour * 0.8f);
+
+                w.Click("tlbPan");
+                Assert.Equal(0, c.XminValue);
+                Assert.Equal(LastHour, c.XmaxValue);
+
+                // autoscale off: new samples scroll the window and keep its width
+                w.Click("tlbAutoScaleX");
+                plc.Sample(); plc.Sample(); plc.Sample();
+                w.Until(() => w.Track(0).Samples() == 124);
+                Assert.Equal(LastHour + 90000, c.XmaxValue);
+                Assert.Equal(90000, c.XminValue);
+            }
+        }
+
+        [Fact]
+        public void SavesTheGraphAndLoadsItBackOntoTheChart()
+        {
+            string file = Path.Combine(Path.GetTempPath(), "dataloggers-test.grp");
+            File.Delete(file);
+            using (var w = new Window(new SimulatorCom(), minutes: 60))
+            {
+                w.Until(() => w.Chart.Tracks.Count == 4 && w.Track(0).Samples() == 121);
+                Track saved = w.Track(0);
+                w.FileName = file;
+
+                w.Click("tlbSave");
+                w.Until(() => File.Exists(file) && w.Dialogs.Count == 2);
+                w.Click("tlbReset");
+                w.Until(() => w.Track(0).Samples() == 0);
+                w.Click("tlbLoad");
+                w.Until(() => w.Dialogs.Count == 5);
+
+                Assert.Equal(4, w.Chart.Tracks.Count);
+                Assert.NotSame(saved, w.Track(0));
+                Assert.Equal("CH0", w.Track(0).Name);
+                Assert.Equal(121, w.Track(0).Samples());
+                Assert.Equal(new PointF(LastHour, 25), w.Track(0)[120]);
+                Assert.Equal(new DateTime(2009, 1, 1, 20, 19, 30), w.Chart.StartDate);
+            }
+        }
+
+        [Fact]
+        public void ReadsTheChosenTimeSpanAndFiltersTheRecords()
+        {
+            using (var w = new Window(new SimulatorCom(), minutes: 60))
+            {
+                // the last hour: 20:19:30 to 21:19:30
+                w.Until(() => w.Chart.Tracks.Count == 4 && w.Track(0).Samples() == 121 && w.Rows == 121);
+                Assert.Equal(new DateTime(2009, 1, 1, 20, 19, 30), w.Chart.StartDate);
+                Assert.Equal(new PointF(0, (50 + 879) % 256), w.Track(0)[0]);
+
+                var filter = w.Get<ComboBox>("cmbFilter");
+                filter.SelectedIndex = 2;   // power states only
+                Assert.Equal(0, w.Rows);
+                filter.SelectedIndex = 1;   // samples only
+                Assert.Equal(121, w.Rows);
+            }
+        }
+
+        // A PLC memory of 20 records of 9 bytes from address 4 (type, 3-byte counter time, SHORT,
+        // INT), index word at 0; 30 records were written, so the ring has wrapped and slot 10 is
+        // the oldest. Record k: time 1000 k, SHORT 100 + k, INT -k.
+        class Memory : IDataLoggerCom
+        {
+            public readonly byte[] Bytes = new byte[4 + 20 * 9];
+            public Memory()
+            {
+                for (int k = 0; k < 30; k++)
+                {
+                    int a = 4 + k % 20 * 9;
+                    Bytes[a] = 0xA0;
+                    Array.Copy(BitConverter.GetBytes(1000 * k), 0, Bytes, a + 1, 3);
+                    Array.Copy(BitConverter.GetBytes((short)(100 + k)), 0, Bytes, a + 4, 2);
+                    Array.Copy(BitConverter.GetBytes(-k), 0, Bytes, a + 6, 3);
+                }
+                Bytes[0] = 4 + 10 * 9;
+            }
+            public bool Read(int code, int address, int len, out byte[] buffer)
+            {
+                buffer = new byte[len];
+                Array.Copy(Bytes, address, buffer, 0, len);
+                return true;
+            }
+        }
+
+        [Fact]
+        public void ReadsALoggerWithCounterTimeAndThreeByteFields()
+        {
+            var dl = new DataLogger(false, Window.Tracks("SHORT", "INT"));
+            dl.IndexAddress = 0;
+            dl.DataAddress = 4;
+            dl.Size = 20;
+            using (var w = new Window(new Memory(), dl))
+            {
+                w.Until(() => w.Chart.Tracks.Count == 2 && w.Track(0).Samples() == 20);
+                Assert.Equal(new PointF(10000, 110), w.Track(0)[0]);
+                Assert.Equal(new PointF(29000, -29), w.Track(1)[19]);
+                Assert.Equal(20, w.Rows);
+            }
+        }
+    }
+}
