@@ -16,14 +16,16 @@ namespace Embedded.Tests.DataLoggers
         [Fact]
         public void ReadsTheRingBufferAndDrawsItOnTheChart()
         {
-            using (var w = new Window(new SimulatorCom()))
+            var dl = Window.SimulatorLogger();
+            dl.TrackDescriptors[1].Formula = "Me / 2";
+            using (var w = new Window(new SimulatorCom(), dl))
             {
                 w.Until(() => w.Chart.Tracks.Count == 4 && w.Track(0).Samples() == 1000);
 
                 Assert.Equal(new DateTime(2009, 1, 1, 13, 0, 0), w.Chart.StartDate);
                 Assert.Equal(new PointF(0, 50), w.Track(0)[0]);
                 Assert.Equal(new PointF(Last, 25), w.Track(0)[999]);
-                Assert.Equal(60, w.Track(1)[500].Y);
+                Assert.Equal(30, w.Track(1)[500].Y);   // CH1 through its formula
                 Assert.Equal(1, w.Track(2).Axis);
                 Assert.Equal(1000, w.Rows);
 
