@@ -78,7 +78,7 @@ Public Class GraphicModifyIcon
     Protected Overrides Sub OnMouseDown(ByVal e As MouseEventArgs)
         MyBase.OnMouseDown(e)
         If Not mModify OrElse e.Button <> MouseButtons.Left Then Exit Sub
-        mStartMouse = Control.MousePosition
+        mStartMouse = New Point(Left + e.X, Top + e.Y)
         mStartBounds = Bounds
         mStartText = TextLocation
         If mTextPositioning Then
@@ -93,8 +93,9 @@ Public Class GraphicModifyIcon
     Protected Overrides Sub OnMouseMove(ByVal e As MouseEventArgs)
         MyBase.OnMouseMove(e)
         If mDrag = DragKind.NONE Then Exit Sub
-        Dim dx As Integer = Control.MousePosition.X - mStartMouse.X
-        Dim dy As Integer = Control.MousePosition.Y - mStartMouse.Y
+        ' The mouse is taken in the page's coordinates, which do not move with the icon.
+        Dim dx As Integer = Left + e.X - mStartMouse.X
+        Dim dy As Integer = Top + e.Y - mStartMouse.Y
         Select Case mDrag
             Case DragKind.MOVE
                 ' The grid is laid on the page, so the scroll offset is taken out and put back.
