@@ -67,7 +67,7 @@ Namespace CalvoRixLib
         End Sub
 
         <Fact>
-        Public Sub YZoomDragZoomsToTheDraggedRows()
+        Public Sub ZoomDragsZoomToTheDraggedRowsAndColumns()
             Dim chart As New ProbeChart
             Dim t As New Track
             chart.AddTrack(t)
@@ -81,6 +81,13 @@ Namespace CalvoRixLib
             chart.Mouse("OnMouseUp", 200, 5)
             Assert.Equal(50.0, chart.YZoom(0), 0)
             Assert.Equal(100.0, chart.YZoom(1), 6)
+
+            ' Columns 80 to 460 span the minute, so 270 is its middle.
+            chart.Zoom = Chart.enumZoomType.ZOOMX
+            chart.Mouse("OnMouseDown", 460, 100)
+            chart.Mouse("OnMouseMove", 270, 100)
+            chart.Mouse("OnMouseUp", 270, 100)
+            Assert.Equal(New DateTime() {Date.Today.AddSeconds(30), Date.Today.AddMinutes(1)}, chart.XZoom)
         End Sub
     End Class
 End Namespace
