@@ -136,12 +136,12 @@ namespace SelriVo.Icons
             if (IsOn)
             {
                 if ((story != null) && Blink == true)
-                    story.Begin();
+                    story.Begin(this, true);
                 else
                 {
                     this.shadowlamp.Opacity = 0;
                     if (story != null)
-                        story.Stop();                    
+                        story.Stop(this);                    
                 }
             }
             else
@@ -149,7 +149,7 @@ namespace SelriVo.Icons
                 // Stopping drops the animated opacity, so the local value set next is the one
                 // shown.
                 if (story != null)
-                    story.Stop();                
+                    story.Stop(this);                
                 this.shadowlamp.Opacity = 0.7;
             }
         }

@@ -16,7 +16,7 @@ using System.Resources;
 
 namespace SelriVo.Icons.Dialogs
 {
-	public partial class CompensatorDialog : ChildWindow, IDialogBase
+	public partial class CompensatorDialog : Window, IDialogBase
 	{
 		/// <summary>
 		/// Fixed at seven slots because extended symbols use seven curve points; otherwise only the

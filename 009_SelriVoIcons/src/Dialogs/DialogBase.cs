@@ -38,9 +38,9 @@ namespace SelriVo.Icons.Dialogs
         internal OPC.Quality DataQuality;
 
         internal List<OPCItem> Writingitems;
-        private ChildWindow m_window;
+        private Window m_window;
 
-        public DialogBase(ChildWindow window, IconBase icon, DialogButton btnmodify, DialogButton btnconfirm, DialogButton btncancel, DialogButton btnexit)
+        public DialogBase(Window window, IconBase icon, DialogButton btnmodify, DialogButton btnconfirm, DialogButton btncancel, DialogButton btnexit)
         {
             this.m_window = window;
             this.m_icon = icon;
@@ -242,7 +242,7 @@ namespace SelriVo.Icons.Dialogs
             this.CurrentOPCGroup.WriteCompleted -= this.WriteCompleted;
 
             List<OPC.OPCNetWriteResult> results = new List<OPC.OPCNetWriteResult>();
-            foreach (ScadaServices.OPCNetWriteResult res in e.Results)
+            foreach (OPC.OPCNetWriteResult res in e.Results)
                 results.Add(res);
 
             string errortext = IconBase.GetWriteErrorReport(this.Writingitems, results);
@@ -297,7 +297,7 @@ namespace SelriVo.Icons.Dialogs
         /// Stricter than the two above: every item must be created and good. A null item throws
         /// here, and an empty array gives true.
         /// </summary>
-        public static bool QualityIsGood(OPCItem[] items)
+        public static bool QualityIsGood(params OPCItem[] items)
         {
             foreach (OPCItem item in items)
             {

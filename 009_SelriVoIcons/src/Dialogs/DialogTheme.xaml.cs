@@ -12,11 +12,11 @@ namespace SelriVo.Icons.Dialogs
         }
 
         /// <summary>
-        /// The sender's direct Parent must be a ChildWindow, or the cast throws.
+        /// The sender's direct Parent must be a Window, or the cast throws.
         /// </summary>
         public void MoveWindow(object sender, MouseButtonEventArgs ev)
         {
-            ChildWindow win = (ChildWindow)((FrameworkElement)sender).Parent;
+            Window win = (Window)((FrameworkElement)sender).Parent;
         }
     }
 }

@@ -11,7 +11,7 @@ using System.Windows.Data;
 
 namespace SelriVo.Icons.Dialogs
 {
-    public partial class DigitalDialog : ChildWindow, IDialogBase
+    public partial class DigitalDialog : Window, IDialogBase
     {
         private DialogBase m_parentclass;
         private SwitchImage m_icon;
@@ -161,7 +161,6 @@ namespace SelriVo.Icons.Dialogs
         public DigitalDialog()
         {
             this.InitializeComponent();
-            this.Init();
         }
 
         public DigitalDialog(SwitchImage icon)

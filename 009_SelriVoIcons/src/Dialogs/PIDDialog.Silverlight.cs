@@ -1,7 +1,6 @@
 using System;
 using System.Collections.Generic;
 using System.Windows;
-using System.Windows.Browser;
 using System.Windows.Controls;
 using System.Windows.Data;
 using System.Windows.Documents;
@@ -14,7 +13,7 @@ using SelriVo.Runtime.Controls;
 
 namespace SelriVo.Icons.Dialogs
 {
-    public partial class PIDDialog : ChildWindow, IDialogBase
+    public partial class PIDDialog : Window, IDialogBase
     {
         #region variables
         /// <summary>
@@ -735,7 +734,7 @@ namespace SelriVo.Icons.Dialogs
                     m_parentclass.CurrentOPCGroup.DataChanged += new OPCGroup.DataChangedDelegate( OnDataChanged );
                     m_parentclass.CurrentOPCGroup.CreateGroupCompleted += new OPCGroup.CreateGroupCompletedDelegate( OnCreateGroupCompleted );
                     m_parentclass.CurrentOPCGroup.AddItems( opclist );
-                    m_parentclass.CurrentOPCGroup.Create();
+                    m_parentclass.CurrentOPCGroup.Create("");
                 }
             }
         }
@@ -801,7 +800,7 @@ namespace SelriVo.Icons.Dialogs
             if( DialogBase.ItemCreatedAndQualityIsGood( m_itemAutoMan ) )
             {
                 chkAutoMan.IsChecked = (bool)(m_itemAutoMan.Value);
-                ledAutoMan.IsOn = chkAutoMan.IsChecked;
+                ledAutoMan.IsOn = chkAutoMan.IsChecked == true;
             }
 
             // Setting the knobs fires their ValueChanged handlers, which rewrite txtManual and

@@ -4,6 +4,7 @@ using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Media.Animation;
 using SelriVo.Runtime;
+using SelriVo.IO.OPCNet;
 using SelriVo.Runtime.Controls;
 
 namespace SelriVo.Icons.Dialogs
@@ -25,7 +26,6 @@ namespace SelriVo.Icons.Dialogs
         public SchedulerDailyDialog()
         {
             InitializeComponent();
-			Init();
         }
 
         public SchedulerDailyDialog(Scheduler icon)
@@ -209,7 +209,7 @@ namespace SelriVo.Icons.Dialogs
                 ob = new OPCItem(m_tagGroup + "[Program]");
                 // The program is requested as a raw byte array, which FillProgram and
                 // CheckAndSaveData decode with the fixed four-byte layout.
-                ob.RequestedDataType = typeof(byte[]);
+                ob.RequestedDataType = OPCNetTypeCode.ByteArray;
                 items.Add(ob);
 
                 m_OPCGroup.DataChanged += new OPCGroup.DataChangedDelegate(OnDataChanged);

@@ -35,7 +35,8 @@ namespace SelriVo.IO.OPCNet
         EMPTY = Empty, BYTE = Byte, UNSIGNED_INT8 = Byte, SBYTE = SByte, SHORT = Int16, INT16 = Int16, Integer2 = Int16,
         SWORD = UInt16, UINT = UInt16, UNSIGNED_INT16 = UInt16, Unsigned2 = UInt16, INT24 = Int24, UINT24 = UInt24,
         INT32 = Int32, UINT32 = UInt32, UNSIGNED_INT32 = UInt32, INT64 = Int64, UNSIGNED_INT64 = UInt64,
-        REAL = Single, SINGLE = Single, DOUBLE = Double, OPCNetBytes = ByteArray
+        REAL = Single, SINGLE = Single, DOUBLE = Double, OPCNetBytes = ByteArray,
+        VTFloat = Double, VTBoolean = Boolean
     }
 
     public enum OPCNetCreateResults
@@ -170,6 +171,7 @@ namespace SelriVo.IO.OPCNet
         OPCLimitHigh = 2,
         GoodNonSpecific = Good,
         BadConfigurationError = ConfigError,
-        QualityAccessDenied = Bad
+        QualityAccessDenied = Bad,
+        GOOD = Good, BAD = Bad
     }
 }

@@ -9,7 +9,6 @@ using System.Windows.Input;
 using System.Windows.Media;
 using System.Windows.Media.Animation;
 using System.Windows.Shapes;
-using System.Windows.Browser;
 using System.Diagnostics;
 
 namespace SelriVo.Runtime.Controls

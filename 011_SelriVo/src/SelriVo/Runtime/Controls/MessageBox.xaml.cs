@@ -49,8 +49,10 @@ namespace SelriVo.Runtime.Controls
             /// <summary>
             /// Icona di Esclamazione
             /// </summary>
-            Exclamation
-
+            Exclamation,
+            // Names the icon dialogs use for the same icons.
+            Information = Info,
+            Warning = Exclamation
         }
 
         private MessageBoxButtons m_messageBoxButton;
