@@ -8,7 +8,7 @@ using System.Windows.Shapes;
 using SelriVo.Runtime;
 using SelriVo.Runtime.Controls;
 using SelriVo.Runtime.ScadaServices;
-using SelriVo.Runtime.UIEngine;
+using static SelriVo.Runtime.UIEngine;
 using System.Windows.Threading;
 using SelriVo.IO.OPCNet;
 

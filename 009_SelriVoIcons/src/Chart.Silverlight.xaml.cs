@@ -6,7 +6,7 @@ using System.Windows.Threading;
 using SelriVo.IO.OPCNet;
 using SelriVo.Runtime;
 using SelriVo.Runtime.ScadaServices;
-using SelriVo.Runtime.UIEngine;
+using static SelriVo.Runtime.UIEngine;
 using Math = System.Math;
 using SelriVo.Runtime.Controls;
 using System.Collections.Generic;

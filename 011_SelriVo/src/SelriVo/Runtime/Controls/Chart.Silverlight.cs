@@ -19,7 +19,9 @@ namespace SelriVo.Runtime.Controls
         #region Values, Properties and Delegates
         public enum XBarTypes
         {
-            Day, Hour, Month
+            Day, Hour, Month,
+            // Names the trend icon uses.
+            Daily = Day, Monthly = Month
         }
 
         public enum ChartTypes

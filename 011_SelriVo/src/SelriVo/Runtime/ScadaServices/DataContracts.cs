@@ -13,7 +13,9 @@ namespace SelriVo.Runtime.ScadaServices {
     [DataContract(Name = "TrendQueryType", Namespace = ContractNamespaces.NameSpace)]
     public enum TrendQueryType {
         [EnumMember()] Interval = 0,
-        [EnumMember()] RecordsNumber = 1
+        [EnumMember()] RecordsNumber = 1,
+        // Name the trend icon (009 Chart) uses for a query of the whole interval.
+        Complete = Interval
     }
 
     [DataContract(Name = "DataValue", Namespace = ContractNamespaces.NameSpace)]

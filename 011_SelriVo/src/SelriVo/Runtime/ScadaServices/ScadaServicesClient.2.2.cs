@@ -299,6 +299,10 @@ namespace SelriVo.Runtime.ScadaServices
         [EnumMember()]Integration_PerMonth = 103,
         [EnumMember()]IntegrationAverage_PerHour = 201,
         [EnumMember()]IntegrationAverage_PerDay = 202,
-        [EnumMember()]IntegrationAverage_PerMonth = 203
+        [EnumMember()]IntegrationAverage_PerMonth = 203,
+        // Names the trend icon (009 Chart) uses for the same aggregations.
+        Default = Normal,
+        Average = Average_PerMonth,
+        EnergyMonthlyAverage = Average_TotalPerMonth
     }
 }
