@@ -180,9 +180,17 @@ namespace SelriVo.Runtime
         internal ScadaServicesClient m_ServiceProxy = null;
         public UserDescriptor CurrentUser = null;
 
+        internal int m_TimeoutCounter = 0;
+        System.Windows.Threading.DispatcherTimer m_OperationsTimer;
+
         public UIEngine()
         {
             m_ScadaGroups = new Dictionary<int, OPCGroup>();
+
+            m_OperationsTimer = new System.Windows.Threading.DispatcherTimer();
+            m_OperationsTimer.Interval = TimeSpan.FromSeconds(1.0);
+            m_OperationsTimer.Tick += new EventHandler(m_OperationsTimer_Tick);
+            m_OperationsTimer.Start();
             CurrentLicense = new LicenseDescriptor();
             // Hooking the UI Engine to Runtime Helper
             RuntimeHelper.UIEngine = this;
@@ -258,6 +266,37 @@ namespace SelriVo.Runtime
                 }
             }
             m_currentPlant.Synoptics.Sort();
+        }
+
+        /// <summary>The alarm polling of UIEngine.cs: every 5 s, or every second in quick mode.</summary>
+        void m_OperationsTimer_Tick(object sender, EventArgs e)
+        {
+            if (m_ServiceProxy != null && m_connected == true)
+            {
+                if (m_ServiceProxy.State == System.ServiceModel.CommunicationState.Opened)
+                {
+                    if (RuntimeHelper.UIEngine.CurrentPlant != null)
+                    {
+                        // Each 5 seconds check for alarms
+                        if (!m_alarmQuickMode)
+                        {
+                            if (m_TimeoutCounter % 5 == 0 && AlarmsReadCompleted != null)
+                            {
+                                GetAlarms();
+                            }
+                        }
+                        else
+                        {
+                            GetAlarms();
+                        }
+                    }
+                }
+                else
+                {
+                    m_connected = false;
+                }
+            }
+            m_TimeoutCounter++;
         }
 
         void EndLogin(object sender, LoginCompletedEventArgs e)
