@@ -8,7 +8,6 @@ using System.Net;
 using System.Reflection;
 using System.ServiceModel;
 using SelriVo.Runtime.Controls;
-using SelriVo.Icons;
 using SelriVo.Runtime.ScadaServices;
 using SelriVo.IO.OPCNet;
 using System.Windows.Threading;
