@@ -1185,7 +1185,7 @@ namespace SelriVo.IO.Drivers
         }
 
 
-        public bool WriteAsync(Protocols.Protocols protocol, int node, int address, byte[] data, out int ID)
+        public virtual bool WriteAsync(Protocols.Protocols protocol, int node, int address, byte[] data, out int ID)
         {
             ID = -1;
 
@@ -1289,7 +1289,7 @@ namespace SelriVo.IO.Drivers
                 message.ReceivedBuffer[2] = (byte)ID.Length;
                 // Enumerable.Reverse returns a new sequence and leaves bytesid unchanged, so the
                 // ID is copied below in its original order.
-                bytesid.Reverse() ;
+                Enumerable.Reverse(bytesid);
 
                 for (int ind = 0; ind < bytesid.Length; ind++)
                 {

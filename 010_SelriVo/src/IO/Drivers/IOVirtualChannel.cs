@@ -65,7 +65,7 @@ namespace SelriVo.IO.Drivers
         /// <summary>
         /// Check connection status with device. Did not verify the real status
         /// </summary>
-        public virtual bool Connected
+        public override bool Connected
         {
             get { return m_connected; }
         }
@@ -278,6 +278,23 @@ namespace SelriVo.IO.Drivers
                 return read;
             }
             
+        }
+
+        /// <summary>
+        /// Queues a write into the virtual memory; WriteAsyncCompleted reports it.
+        /// </summary>
+        public override bool WriteAsync(Protocols.Protocols protocol, int node, int address, byte[] data, out int ID)
+        {
+            ID = -1;
+            if (!m_connected)
+                return false;
+            IOWriteAction actionwrite = new IOWriteAction(this, protocol, node, address, data, "");
+            ID = actionwrite.ID;
+            lock (this)
+            {
+                m_hipriorityactionsqueue.Enqueue(actionwrite);
+            }
+            return true;
         }
 
         /// <summary>

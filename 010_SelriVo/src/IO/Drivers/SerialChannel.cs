@@ -75,7 +75,7 @@ namespace SelriVo.IO.Drivers
             m_port.ReadTimeout = readTimeout;
             m_port.WriteTimeout = writeTimeout;
             m_port.Handshake = Handshake.None;
-            m_port.DiscardNull = false;
+            // DiscardNull keeps its default, false: Mono's SerialPort throws on setting it.
             m_port.ReadBufferSize = 4096;
             m_port.WriteBufferSize = 4096;
             m_port.RtsEnable = false;

@@ -453,7 +453,8 @@ namespace SelriVo.IO.OPCNet
                     UDPChannelConfiguration udpchcfg = channelconfiguration as UDPChannelConfiguration;
                     channel = m_IOEngine.CreateIOChannel(
                         udpchcfg.DefaultHost,
-                        udpchcfg.ListenPort);
+                        udpchcfg.ListenPort,
+                        udpchcfg.RoutingTable != null ? udpchcfg.RoutingTable.ToArray() : new string[0]);
 
                 }
                 else if (channelconfiguration is TCPChannelConfiguration)

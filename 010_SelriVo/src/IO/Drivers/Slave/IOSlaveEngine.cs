@@ -117,11 +117,11 @@ namespace SelriVo.IO.Drivers.Slave
 
             SocketState state = new SocketState();
 
-            // Over the limit the new socket is dropped, and since Listen is not called again the
-            // engine stops accepting further clients.
+            // Over the limit the new socket is dropped, and the listener waits for the next client.
             if (m_masters.Count >= MaxMasters)
             {
                 acceptsocket.Disconnect(false);
+                m_listener.Listen();
                 return;
             }
 
