@@ -1,0 +1,109 @@
+using System;
+using System.Net.Sockets;
+using System.Threading;
+using SelriVo.IO.Drivers;
+using SelriVo.IO.Drivers.Protocols;
+using SelriVo.IO.Drivers.Slave;
+using Stubs.Device;
+using Xunit;
+using P = SelriVo.IO.Drivers.Protocols.Protocols;
+using E = SelriVo.IO.Drivers.IOChannel.IOChannelComunicationErrors;
+
+namespace Embedded.Tests.Protocols
+{
+    public class SlaveAndErrorTests : IDisposable
+    {
+        readonly IOEngine m_engine = new IOEngine();
+
+        public void Dispose()
+        {
+            m_engine.Dispose();
+        }
+
+        [Fact]
+        public void SlaveEngine_AnswersAModbusMaster()
+        {
+            int port = ChannelTests.FreePort();
+            IOSlaveEngine slave = new IOSlaveEngine();
+            slave.Protocol = P.MODBUS_TCP;
+            slave.ProtocolRequest += (s, e) =>
+            {
+                // Registers hold their own number; a request beyond register 100 is refused.
+                e.Request.Data = new byte[e.Request.Len * 2];
+                for (int i = 0; i < e.Request.Len; i++) e.Request.Data[2 * i] = (byte)(e.Request.Address % 100000 + i);
+                slave.RequestCompleted(e.Request, e.Request.Address > 400100 ? ProtocolMessage.MessageErrors.ILLEGAL_DATA_ADDRESS : ProtocolMessage.MessageErrors.NONE);
+            };
+            slave.StartListener("localhost", port);
+            try
+            {
+                IOChannel master = m_engine.CreateIOChannel("localhost", port);
+                Assert.True(master.Connect());
+                byte[] data;
+                E err;
+                Assert.True(master.Read(P.MODBUS_TCP, 1, 400010, 3, out data, out err), err.ToString());
+                Assert.Equal(new byte[] { 10, 0, 11, 0, 12, 0 }, data);
+                Assert.False(master.Read(P.MODBUS_TCP, 1, 400200, 1, out data, out err));
+                Assert.Equal(E.PROTOCOL_ERROR, err);
+            }
+            finally
+            {
+                slave.Dispose();
+            }
+        }
+
+        [Fact]
+        public void SlaveEngine_AcceptsAgainAfterRefusingAMasterOverMaxMasters()
+        {
+            int port = ChannelTests.FreePort();
+            IOSlaveEngine slave = new IOSlaveEngine();
+            slave.StartListener("localhost", port);
+            try
+            {
+                TcpClient first = new TcpClient("localhost", port), second = new TcpClient("localhost", port);
+                Thread.Sleep(300);
+                first.Close();
+                Thread.Sleep(300);
+                int connected = 0;
+                slave.ClientConnected += (s, e) => connected++;
+                TcpClient third = new TcpClient("localhost", port);
+                for (int i = 0; i < 30 && connected == 0; i++) Thread.Sleep(100);
+                Assert.Equal(1, connected);
+                second.Close();
+                third.Close();
+            }
+            finally
+            {
+                slave.Dispose();
+            }
+        }
+
+        [Fact]
+        public void DeviceErrors_ComeBackAsChannelErrors()
+        {
+            int port = ChannelTests.FreePort();
+            Device device = new Device("ABCD") { CrcFaultNode = 3 };
+            device.Nodes.Add(3);
+            device.ListenTcp(port);
+            try
+            {
+                IOChannel ch = m_engine.CreateIOChannel("localhost", port);
+                Assert.True(ch.Connect());
+                ch.Channel.ReceiveTimeout = 1000;
+                byte[] data;
+                E err;
+                Assert.False(ch.Read(P.MODBUS_RTU, 9, 400001, 1, out data, out err));
+                Assert.Equal(E.DEVICE_TIMEOUT_ERROR, err);
+                Assert.False(ch.Read(P.EZ80_MODBUS, 3, 0, 4, out data, out err));
+                Assert.Equal(E.BAD_CRC_ERROR, err);
+                Assert.False(ch.Read(P.MODBUS_RTU, 1, 409999, 5, out data, out err));
+                Assert.Equal(E.PROTOCOL_ERROR, err);
+                Assert.False(ch.Read(P.MODBUS_RTU, 1, 0, 1, out data, out err));
+                Assert.Equal(E.PROTOCOL_ERROR, err);
+            }
+            finally
+            {
+                device.Stop();
+            }
+        }
+    }
+}
