@@ -400,6 +400,11 @@ namespace SelriVo.Historian
             }
         }
 
+        public static void AddEvent(string message)
+        {
+            AddEvent(message, EventLogEntryType.Information);
+        }
+
         public static void AddEvent(string message, EventLogEntryType type)
         {
             m_log.WriteEntry(message, type, 10);
