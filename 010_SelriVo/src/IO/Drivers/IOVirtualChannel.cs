@@ -281,6 +281,23 @@ namespace SelriVo.IO.Drivers
         }
 
         /// <summary>
+        /// Queues a write into the virtual memory; WriteAsyncCompleted reports it.
+        /// </summary>
+        public override bool WriteAsync(Protocols.Protocols protocol, int node, int address, byte[] data, out int ID)
+        {
+            ID = -1;
+            if (!m_connected)
+                return false;
+            IOWriteAction actionwrite = new IOWriteAction(this, protocol, node, address, data, "");
+            ID = actionwrite.ID;
+            lock (this)
+            {
+                m_hipriorityactionsqueue.Enqueue(actionwrite);
+            }
+            return true;
+        }
+
+        /// <summary>
         /// Start reading memory from device in an asynchronous way. 
         /// <para>see<see cref="ReadCompleted">ReadCompleted</see> ReadCompleted event </para>
         /// </summary>        
