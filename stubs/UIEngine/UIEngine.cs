@@ -1,8 +1,8 @@
 // Stand-in for the client engine SelriVo.Runtime.UIEngine in the WPF build.
 // 011 Runtime/UIEngine.cs is the Silverlight engine (browser page, isolated storage, XAP parts,
 // PollingDuplex) and stays out of the build; this class holds the members of it that the built
-// files call (OPCGroup, ItemEntity, the icons and dialogs), taken from UIEngine.cs, with a net48
-// duplex binding in place of PollingDuplexHttpBinding and the plant's synoptics read from an
+// files call (OPCGroup, ItemEntity, the icons and dialogs), taken from UIEngine.cs, with the server's
+// duplex bindings in place of PollingDuplexHttpBinding and the plant's synoptics read from an
 // assembly already loaded instead of a downloaded XAP.
 using System;
 using System.Collections.Generic;
@@ -220,8 +220,10 @@ namespace SelriVo.Runtime
         {
             try
             {
-                WSDualHttpBinding binding = new WSDualHttpBinding(WSDualHttpSecurityMode.None);
-                binding.MaxReceivedMessageSize = 10000000;
+                // The server's bindings: net.tcp addresses take NetTcpBinding, others WSDualHttpBinding.
+                System.ServiceModel.Channels.Binding binding = new Uri(serviceaddress).Scheme == Uri.UriSchemeNetTcp
+                    ? (System.ServiceModel.Channels.Binding)new NetTcpBinding(SecurityMode.None) { MaxReceivedMessageSize = 10000000 }
+                    : new WSDualHttpBinding(WSDualHttpSecurityMode.None) { MaxReceivedMessageSize = 10000000 };
                 binding.ReceiveTimeout = TimeSpan.FromSeconds(60);
                 binding.SendTimeout = TimeSpan.FromSeconds(60);
                 binding.OpenTimeout = TimeSpan.FromSeconds(60);
