@@ -1,8 +1,8 @@
 // Stand-in for the client engine SelriVo.Runtime.UIEngine in the WPF build.
 // 011 Runtime/UIEngine.cs is the Silverlight engine (browser page, isolated storage, XAP parts,
 // PollingDuplex) and stays out of the build; this class holds the members of it that the built
-// files call (OPCGroup, ItemEntity, the icons and dialogs), taken from UIEngine.cs, with a net48
-// duplex binding in place of PollingDuplexHttpBinding and the plant's synoptics read from an
+// files call (OPCGroup, ItemEntity, the icons and dialogs), taken from UIEngine.cs, with the server's
+// duplex bindings in place of PollingDuplexHttpBinding and the plant's synoptics read from an
 // assembly already loaded instead of a downloaded XAP.
 using System;
 using System.Collections.Generic;
@@ -180,9 +180,17 @@ namespace SelriVo.Runtime
         internal ScadaServicesClient m_ServiceProxy = null;
         public UserDescriptor CurrentUser = null;
 
+        internal int m_TimeoutCounter = 0;
+        System.Windows.Threading.DispatcherTimer m_OperationsTimer;
+
         public UIEngine()
         {
             m_ScadaGroups = new Dictionary<int, OPCGroup>();
+
+            m_OperationsTimer = new System.Windows.Threading.DispatcherTimer();
+            m_OperationsTimer.Interval = TimeSpan.FromSeconds(1.0);
+            m_OperationsTimer.Tick += new EventHandler(m_OperationsTimer_Tick);
+            m_OperationsTimer.Start();
             CurrentLicense = new LicenseDescriptor();
             // Hooking the UI Engine to Runtime Helper
             RuntimeHelper.UIEngine = this;
@@ -212,8 +220,10 @@ namespace SelriVo.Runtime
         {
             try
             {
-                WSDualHttpBinding binding = new WSDualHttpBinding(WSDualHttpSecurityMode.None);
-                binding.MaxReceivedMessageSize = 10000000;
+                // The server's bindings: net.tcp addresses take NetTcpBinding, others WSDualHttpBinding.
+                System.ServiceModel.Channels.Binding binding = new Uri(serviceaddress).Scheme == Uri.UriSchemeNetTcp
+                    ? (System.ServiceModel.Channels.Binding)new NetTcpBinding(SecurityMode.None) { MaxReceivedMessageSize = 10000000 }
+                    : new WSDualHttpBinding(WSDualHttpSecurityMode.None) { MaxReceivedMessageSize = 10000000 };
                 binding.ReceiveTimeout = TimeSpan.FromSeconds(60);
                 binding.SendTimeout = TimeSpan.FromSeconds(60);
                 binding.OpenTimeout = TimeSpan.FromSeconds(60);
@@ -258,6 +268,37 @@ namespace SelriVo.Runtime
                 }
             }
             m_currentPlant.Synoptics.Sort();
+        }
+
+        /// <summary>The alarm polling of UIEngine.cs: every 5 s, or every second in quick mode.</summary>
+        void m_OperationsTimer_Tick(object sender, EventArgs e)
+        {
+            if (m_ServiceProxy != null && m_connected == true)
+            {
+                if (m_ServiceProxy.State == System.ServiceModel.CommunicationState.Opened)
+                {
+                    if (RuntimeHelper.UIEngine.CurrentPlant != null)
+                    {
+                        // Each 5 seconds check for alarms
+                        if (!m_alarmQuickMode)
+                        {
+                            if (m_TimeoutCounter % 5 == 0 && AlarmsReadCompleted != null)
+                            {
+                                GetAlarms();
+                            }
+                        }
+                        else
+                        {
+                            GetAlarms();
+                        }
+                    }
+                }
+                else
+                {
+                    m_connected = false;
+                }
+            }
+            m_TimeoutCounter++;
         }
 
         void EndLogin(object sender, LoginCompletedEventArgs e)
