@@ -401,6 +401,7 @@ namespace SelriVo.LocalAgent
         {
             m_end = true;
             m_thread.Join();
+            m_icon.Dispose();
             Application.Exit();
         }
 
