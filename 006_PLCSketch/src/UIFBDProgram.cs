@@ -8,13 +8,9 @@ using System.Windows.Forms;
 using System.IO;
 using RalroVio.Controls;
 using SelriVo.Icons;
-using RalroVio.Common;
 using PLCSketch.UI;
-using PLCSketch.UI.Windows;
 
 using System.Xml.Serialization;
-using PLCSketch.ListViews;
-using PLCSketch.DDC.Flat;
 using DataLoggers;
 
 namespace PLCSketch
@@ -1196,7 +1192,7 @@ namespace PLCSketch
 			}
 			if(block is DataLoggerBlock)
 			{
-				UIDataLogger m = new UIDataLogger((DataLoggerBlock)block, m_program);
+				UI.UIDataLogger m = new UI.UIDataLogger((DataLoggerBlock)block, m_program);
 				m.ShowDialog(this);
 				UpdateSelectionRectangle();
 				return;

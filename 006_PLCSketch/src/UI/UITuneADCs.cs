@@ -5,8 +5,6 @@ using System.ComponentModel;
 using System.Windows.Forms;
 using RalroVio.Controls;
 using LorleLor.Protocols;
-using SelriVo.Plc.uPLC.Win.UI;
-using SelriVo.Plc.uPLC.Icons;
 
 namespace PLCSketch.UI
 {
@@ -857,7 +855,7 @@ namespace PLCSketch.UI
 						varW.Formula   = "";
 						
 						// Track
-						RalroVio.Controls.Track track = m_Graph.AddTrack( varW, varW.Name, varW.Format, 
+						DataLoggers.Track track = m_Graph.AddTrack( varW, varW.Name, varW.Format, 
 											varW.EU, varW.Remark );
 						track.MinDevToSample = 1;
 						track.DigitalMode = false;

@@ -71,7 +71,15 @@ namespace SelriVo.IO.Drivers
             CHANNEL_NOTEXISTS = 3,
             PROTOCOL_ERROR = 4,
             CHANNEL_NOTOPEN = 5,
-            BAD_ADDRESS_EEPROM_ERROR = 6
+            BAD_ADDRESS_EEPROM_ERROR = 6,
+            // Names of the same values used by other versions of the callers.
+            None = NONE,
+            NoErrors = NONE,
+            InvalidAddress = BAD_ADDRESS_EEPROM_ERROR,
+            Success = NONE,
+            Timeout = DEVICE_TIMEOUT_ERROR,
+            CRC = BAD_CRC_ERROR,
+            Protocol = PROTOCOL_ERROR
         }
 
         public override string ToString()
@@ -1177,7 +1185,7 @@ namespace SelriVo.IO.Drivers
         }
 
 
-        public bool WriteAsync(Protocols.Protocols protocol, int node, int address, byte[] data, out int ID)
+        public virtual bool WriteAsync(Protocols.Protocols protocol, int node, int address, byte[] data, out int ID)
         {
             ID = -1;
 
@@ -1281,7 +1289,7 @@ namespace SelriVo.IO.Drivers
                 message.ReceivedBuffer[2] = (byte)ID.Length;
                 // Enumerable.Reverse returns a new sequence and leaves bytesid unchanged, so the
                 // ID is copied below in its original order.
-                bytesid.Reverse() ;
+                Enumerable.Reverse(bytesid);
 
                 for (int ind = 0; ind < bytesid.Length; ind++)
                 {

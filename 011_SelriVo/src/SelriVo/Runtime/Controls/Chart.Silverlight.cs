@@ -9,7 +9,6 @@ using System.Windows.Media.Animation;
 using System.Windows.Shapes;
 
 using System.IO;
-using System.Windows.Browser;
 using SelriVo.Runtime.Controls;
 
 
@@ -20,7 +19,9 @@ namespace SelriVo.Runtime.Controls
         #region Values, Properties and Delegates
         public enum XBarTypes
         {
-            Day, Hour, Month
+            Day, Hour, Month,
+            // Names the trend icon uses.
+            Daily = Day, Monthly = Month
         }
 
         public enum ChartTypes

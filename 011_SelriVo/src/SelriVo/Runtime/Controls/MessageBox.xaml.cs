@@ -4,7 +4,7 @@ using System.Windows.Controls;
 
 namespace SelriVo.Runtime.Controls
 {
-    public partial class MessageBox : ChildWindow
+    public partial class MessageBox : Window
     {
         /// <summary>
         /// Specifica i pulsanti visibili nella finestra
@@ -49,8 +49,10 @@ namespace SelriVo.Runtime.Controls
             /// <summary>
             /// Icona di Esclamazione
             /// </summary>
-            Exclamation
-
+            Exclamation,
+            // Names the icon dialogs use for the same icons.
+            Information = Info,
+            Warning = Exclamation
         }
 
         private MessageBoxButtons m_messageBoxButton;
@@ -131,10 +133,10 @@ namespace SelriVo.Runtime.Controls
                     _icon = new System.Windows.Media.Imaging.BitmapImage(new Uri("/SelriVo.Runtime;Component/Images/Warning.png", UriKind.Relative));
                     break;
             }
-            // Show returns at once; the caller learns the answer only through Closed and
-            // DialogResult.
+            // A WPF window takes a DialogResult only when shown as a dialog, so this waits for a
+            // button; the caller learns the answer through Closed and DialogResult.
             imgIcon.Source = _icon;
-            this.Show();
+            this.ShowDialog();
         }
 
         /// <summary>
