@@ -322,6 +322,28 @@ namespace Scada.Server
         [OperationContract]
         ServiceResult GetServerClock(out DateTime serverdatetime);
 
+        // User administration and the user file store, implemented by ScadaServices.
+        [OperationContract]
+        ServiceResult CreateUser(NameSpace.UserDescriptor2 user);
+
+        [OperationContract]
+        ServiceResult UpdateUser(NameSpace.UserDescriptor2 user);
+
+        [OperationContract]
+        ServiceResult DeleteUser(string username);
+
+        [OperationContract]
+        ServiceResult ResetUserPassword(string username, string tempPassword);
+
+        [OperationContract]
+        ServiceResult FileSystemBrowse(string token, FileSystem.FileSystemFilter filter, out List<FileSystem.FileDescriptor> files);
+
+        [OperationContract]
+        ServiceResult FileSystemDelete(string token, string filename);
+
+        [OperationContract]
+        ServiceResult FileSystemCreateOrSave(string token, FileSystem.FileDescriptor newfile);
+
         [OperationContract]
         ServiceResult GetSchedulersAndTimeData(out List<string> schedulergroupnames,
                                                 out List<NameSpace.SchedulerEntityData> schedulers,

@@ -185,20 +185,21 @@ namespace Scada.Server
 
         /// <summary>
         /// The user administration calls return false with operationFailed false when the user
-        /// doesn't exist (or, for CreateUser, already exists), and with operationFailed true when
-        /// the users file can't be written.
+        /// doesn't exist, and with operationFailed true when the users file can't be written.
+        /// CreateUser sets operationFailed when the user name is taken (ScadaServices answers
+        /// Duplicated).
         /// </summary>
         public static bool CreateUser(UserDescriptor2 descriptor, out bool operationFailed)
         {
             lock (Syncro)
             {
-                operationFailed = false;
-                if (FindUser(descriptor.UserName) != null) return false;
+                operationFailed = FindUser(descriptor.UserName) != null;
+                if (operationFailed) return false;
                 User user = new User();
                 Copy(descriptor, user);
                 user.ID = AccessPolicy.Users.Count == 0 ? 1 : AccessPolicy.Users.Max(u => u.ID) + 1;
                 AccessPolicy.Users.Add(user);
-                return Saved(out operationFailed);
+                return SaveAccessPolicy(AccessPolicy);
             }
         }
 

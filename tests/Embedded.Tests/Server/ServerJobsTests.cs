@@ -1,0 +1,242 @@
+using System;
+using System.Collections.Generic;
+using System.Linq;
+using Scada.Server;
+using Scada.Server.FileSystem;
+using Scada.Server.NameSpace;
+using Scada.Server.Security;
+using SelriVo.IO.OPCNet;
+using Xunit;
+
+namespace Embedded.Tests.Server
+{
+    /// <summary>The jobs of the started server, each through a client of its contract.</summary>
+    public class ServerJobsTests : IClassFixture<ServerFixture>
+    {
+        readonly ServerFixture m_server;
+
+        public ServerJobsTests(ServerFixture server) { m_server = server; }
+
+        Client Login(string user = "admin", string password = "admin", bool openPlant = true)
+        {
+            Client c = m_server.Connect();
+            Assert.Equal(ServiceResult.Success, c.Service.CreateSession("test", "Test client", 60));
+            UserDescriptor u; LicenseDescriptor l;
+            Assert.Equal(ServiceResult.Success, c.Service.Login(user, password, User.SecurityCategories.Guest, out u, out l));
+            if (openPlant) Assert.Equal(ServiceResult.Success, c.Service.OpenPlant("Demo", false, out var pc, out var xap));
+            return c;
+        }
+
+        static ServiceResult TryLogin(Client c, string user, string password)
+        {
+            UserDescriptor u; LicenseDescriptor l;
+            return c.Service.Login(user, password, User.SecurityCategories.Guest, out u, out l);
+        }
+
+        [Fact]
+        public void SessionIsCreatedRefreshedAndClosed()
+        {
+            using (Client c = m_server.Connect())
+            {
+                Assert.Equal(ServiceResult.Success, c.Service.CreateSession("test", "Test client", 60));
+                Assert.Equal(ServiceResult.Success, c.Service.RefreshSession());
+                Assert.Equal(ServiceResult.Success, c.Service.CloseSession());
+                Assert.Equal(ServiceResult.Failed, c.Service.RefreshSession());
+            }
+        }
+
+        [Fact]
+        public void LoginChecksUsersXmlAndLogoutEndsIt()
+        {
+            using (Client c = m_server.Connect())
+            {
+                c.Service.CreateSession("test", "Test client", 60);
+                Assert.NotEqual(ServiceResult.Success, TryLogin(c, "admin", "wrong"));
+                UserDescriptor u; LicenseDescriptor l;
+                Assert.Equal(ServiceResult.Success, c.Service.Login("ADMIN", "admin", User.SecurityCategories.Guest, out u, out l));
+                Assert.Equal("Administrator", u.Name);
+                Assert.Equal(1, l.MaxClients);
+                Assert.Equal(ServiceResult.Success, c.Service.Logout());
+                List<PlantDescriptor> plants;
+                Assert.Equal(ServiceResult.UnhautorizedUser, c.Service.BrowsePlants(out plants));
+            }
+        }
+
+        [Fact]
+        public void OwnCredentialsAreChanged()
+        {
+            using (Client admin = Login())
+            using (Client c = m_server.Connect())
+            {
+                admin.Service.CreateUser(new UserDescriptor2 { Name = "Keeper", UserName = "keeper", Password = "keeper1", CanChangeCredential = true, Plants = new[] { "Demo" } });
+                c.Service.CreateSession("test", "Test client", 60);
+                Assert.Equal(ServiceResult.Success, TryLogin(c, "keeper", "keeper1"));
+                Assert.Equal(ServiceResult.BadFormat, c.Service.ChangeCredential("keeper", "keeper1", "keeper", "short"));
+                Assert.Equal(ServiceResult.Success, c.Service.ChangeCredential("keeper", "keeper1", "keeper2", "secret22"));
+                using (Client other = m_server.Connect())
+                {
+                    other.Service.CreateSession("test", "Test client", 60);
+                    Assert.NotEqual(ServiceResult.Success, TryLogin(other, "keeper", "keeper1"));
+                    Assert.Equal(ServiceResult.Success, TryLogin(other, "keeper2", "secret22"));
+                }
+                admin.Service.DeleteUser("keeper2");
+            }
+        }
+
+        [Fact]
+        public void UsersAreAdministered()
+        {
+            using (Client c = Login())
+            {
+                var oper = new UserDescriptor2 { Name = "Operator", UserName = "oper", Password = "oper123", Level = User.SecurityCategories.Maintainer, Plants = new[] { "Demo" } };
+                Assert.Equal(ServiceResult.Success, c.Service.CreateUser(oper));
+                List<UserDescriptor> users;
+                Assert.Equal(ServiceResult.Success, c.Service.LoadUsersConfiguration(out users, "Demo"));
+                oper.ID = users.Single(u => u.UserName == "oper").ID;
+                oper.Name = "Night operator";
+                Assert.Equal(ServiceResult.Success, c.Service.UpdateUser(oper));
+                Assert.Equal(ServiceResult.Success, c.Service.ResetUserPassword("oper", "temp123"));
+                using (Client o = m_server.Connect())
+                {
+                    o.Service.CreateSession("test", "Test client", 60);
+                    Assert.Equal(ServiceResult.Success, TryLogin(o, "oper", "temp123"));
+                }
+                Assert.Equal(ServiceResult.Success, c.Service.DeleteUser("oper"));
+                Assert.Equal(ServiceResult.UserNotExists, c.Service.DeleteUser("oper"));
+            }
+        }
+
+        [Fact]
+        public void PlantsAreBrowsedOpenedAndClosedWithinTheLicence()
+        {
+            using (Client a = Login())
+            using (Client b = Login())
+            using (Client c = Login(openPlant: false))
+            {
+                List<PlantDescriptor> plants;
+                Assert.Equal(ServiceResult.Success, c.Service.BrowsePlants(out plants));
+                Assert.Equal("Demo", plants.Single().ApplicationName);
+                // Two clients hold the plant and the licence allows one more than MaxClients = 1.
+                Assert.Equal(ServiceResult.LicenseLimit, c.Service.OpenPlant("Demo", false, out var pc, out var xap));
+                Assert.Equal(ServiceResult.Success, a.Service.ClosePlant());
+                Assert.Equal(ServiceResult.Success, c.Service.OpenPlant("Demo", false, out pc, out xap));
+                Assert.NotNull(pc);
+            }
+        }
+
+        [Fact]
+        public void GroupReceivesDataChangesAndTagIsWritten()
+        {
+            using (Client c = Login())
+            {
+                bool[] results; int group; int[] handles; ItemAttributes[] attributes;
+                var items = new[] { new ItemDescriptor { Path = "CH1:Temperature", ClientHandle = 7 } };
+                Assert.Equal(ServiceResult.Success, c.Service.CreateGroup("", 1, 200, true, items, out results, out group, out handles, out attributes));
+                Assert.True(results[0]);
+                DataValue v;
+                do Assert.True(c.DataChanges.TryTake(out v, 20000)); while (v.Quality != (short)Quality.Good);
+
+                items[0].ServerHandle = handles[0];
+                items[0].Value = 25.5;
+                OPCNetWriteResult[] written;
+                Assert.Equal(ServiceResult.Success, c.Service.Write("", group, items, out written));
+                Assert.Equal(OPCNetWriteResult.Success, written[0]);
+                do Assert.True(c.DataChanges.TryTake(out v, 20000)); while (Convert.ToDouble(v.Value) != 25.5);
+            }
+        }
+
+        [Fact]
+        public void MaintenanceModeIsSetAndCleared()
+        {
+            using (Client c = Login())
+            {
+                bool maintenance;
+                Assert.Equal(ServiceResult.Success, c.Service.SetMaintenance(600));
+                c.Service.RefreshSessionWithStates(out maintenance);
+                Assert.True(maintenance);
+                Assert.Equal(ServiceResult.Success, c.Service.SetMaintenance(0));
+                c.Service.RefreshSessionWithStates(out maintenance);
+                Assert.False(maintenance);
+            }
+        }
+
+        [Fact]
+        public void AlarmsConfigurationIsLoadedAndSaved()
+        {
+            using (Client c = Login())
+            {
+                List<AlarmConfigDescriptor> alarms; List<RecipientDescriptor> recipients;
+                Assert.Equal(ServiceResult.Success, c.Service.LoadAlarmsConfiguration(out alarms, out recipients));
+                recipients.Add(new RecipientDescriptor { Name = "Maintenance", Email = "maintenance@plant.example" });
+                Assert.Equal(ServiceResult.Success, c.Service.SaveAlarmsConfiguration(alarms, recipients));
+                Assert.Equal(ServiceResult.Success, c.Service.LoadAlarmsConfiguration(out alarms, out recipients));
+                Assert.Contains(recipients, r => r.Email == "maintenance@plant.example");
+            }
+        }
+
+        [Fact]
+        public void ChannelsReportStatusAndDiagnostics()
+        {
+            using (Client c = Login())
+            {
+                List<ChannelStatusDescriptor> channels; ServerDiagnostic diagnostic;
+                Assert.Equal(ServiceResult.Success, c.Service.GetChannelsStatus(out channels));
+                Assert.Equal(ServiceResult.Success, c.Service.GetDiagnotics(out diagnostic, out channels));
+                Assert.NotNull(diagnostic);
+                Assert.True(channels.Single(ch => ch.ChannelName == "CH1").Connected);
+                Assert.Equal(ServiceResult.Success, c.Service.ResetChannelStatistics("CH1"));
+            }
+        }
+
+        [Fact]
+        public void AdministratorCommandsRun()
+        {
+            using (Client c = Login())
+            {
+                string output;
+                Assert.Equal(ServiceResult.Success, c.Service.ExecuteCommand("ver server", out output));
+                Assert.Matches(@"^\d+\.\d+\.\d+\.\d+$", output);
+                c.Service.ExecuteCommand("ping 127.0.0.1", out output);
+                Assert.StartsWith("127.0.0.1:", output);
+                c.Service.ExecuteCommand("listening localhost " + new Uri(m_server.Address).Port, out output);
+                Assert.EndsWith("Client exists", output);
+                // Node and address in upper-case hexadecimal.
+                c.Service.ExecuteCommand("read CH1 MODBUS_TCP 0X01 400011 1", out output);
+                Assert.StartsWith("400011 1:", output);
+                c.Service.ExecuteCommand("read CH1 EZ80 0X01 0X0 4", out output);
+                Assert.StartsWith("0X0 4:41-42-43-44", output);
+                c.Service.ExecuteCommand("chlist", out output);
+                Assert.Contains("CH1", output);
+            }
+        }
+
+        [Fact]
+        public void SchedulersAndClocksAreFoundInXaml()
+        {
+            using (Client c = Login())
+            {
+                List<string> groups; List<SchedulerEntityData> schedulers; List<ClockEntityData> clocks;
+                Assert.Equal(ServiceResult.Success, c.Service.GetSchedulersAndTimeData(out groups, out schedulers, out clocks));
+                Assert.Equal("Pump program", schedulers.Single().Description);
+                Assert.Equal("CH0:Clock", clocks.Single().ItemID);
+            }
+        }
+
+        [Fact]
+        public void UserFilesAreSavedBrowsedAndDeleted()
+        {
+            using (Client c = Login())
+            {
+                List<FileDescriptor> files;
+                var reports = new FileSystemFilter { idFilter = "reports" };
+                Assert.Equal(ServiceResult.Success, c.Service.FileSystemBrowse("", reports, out files));
+                Assert.Equal(ServiceResult.Success, c.Service.FileSystemCreateOrSave("", new FileDescriptor { Name = "Notes", idFilter = "reports", RawFile = "pump checked" }));
+                Assert.Equal(ServiceResult.Success, c.Service.FileSystemBrowse("", reports, out files));
+                Assert.Equal("pump checked", files.Single().RawFile);
+                Assert.Equal(ServiceResult.Success, c.Service.FileSystemDelete("", files.Single().FileName));
+                c.Service.FileSystemBrowse("", reports, out files);
+                Assert.Empty(files);
+            }
+        }
+    }
+}
