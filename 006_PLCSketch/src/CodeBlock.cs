@@ -8,7 +8,7 @@ using RalroVio;
 using LorleLor;
 using LorleLor.Serialization;
 using RalroVio.Controls;
-using RalroVio.Controls.Drawable;
+using static RalroVio.Controls.Drawable;
 
 namespace PLCSketch
 {

@@ -5,13 +5,13 @@ using System.Management;
 using System.Security.Cryptography;
 using LorleLor.Serialization;
 using SelriVo.Designer;
-using RalroVio.Controls.Drawable;
+using static RalroVio.Controls.Drawable;
 using SelriVo.Runtime;
 using SelriVo.IO;
 using Microsoft.Win32;
 using System.Media;
 using System.Net.Sockets;
-using RalroVio.Controls.Pin;
+using static RalroVio.Controls.Pin;
 
 namespace PLCSketch
 {

@@ -5,7 +5,7 @@ using System.Reflection;
 using LorleLor;
 using LorleLor.Serialization;
 using RalroVio.Controls;
-using RalroVio.Controls.Drawable;
+using static RalroVio.Controls.Drawable;
 using EU = LorleLor.Controls.EU;
 
 namespace PLCSketch

@@ -1,7 +1,7 @@
 using System;
 using LorleLor.Serialization;
 using RalroVio.Controls;
-using RalroVio.Controls.Drawable;
+using static RalroVio.Controls.Drawable;
 
 namespace PLCSketch
 {

@@ -1,7 +1,7 @@
 using System;
 using System.Collections;
 using RalroVio.Controls;
-using RalroVio.Controls.Drawable;
+using static RalroVio.Controls.Drawable;
 using LorleLor.Serialization;
 using SelriVo.IO;
 

@@ -6,7 +6,7 @@ using System.ServiceModel;
 using System.Text;
 using System.Xml.Serialization;
 using LorleLor.Serialization;
-using RalroVio.Controls.Drawable;
+using static RalroVio.Controls.Drawable;
 using RalroVio.Controls;
 
 using PLCSketch.Resources;

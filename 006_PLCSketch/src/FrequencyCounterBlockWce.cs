@@ -8,7 +8,7 @@ using System.Text;
 using LorleLor.Serialization;
 
 using RalroVio.Controls;
-using RalroVio.Controls.Drawable;
+using static RalroVio.Controls.Drawable;
 
 namespace PLCSketch
 {

@@ -1,7 +1,7 @@
 using System.Windows.Forms;
 using LorleLor.Serialization;
 using RalroVio.Controls;
-using RalroVio.Controls.Drawable;
+using static RalroVio.Controls.Drawable;
 
 
 #pragma warning disable 0108, 0162 // ignore all mesages relative to "new" keyword and unreachable code

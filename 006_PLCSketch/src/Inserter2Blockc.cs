@@ -5,7 +5,7 @@ namespace PLCSketch
 	using PLCSketch;
 
 	using RalroVio.Controls;
-	using RalroVio.Controls.Drawable;
+	using static RalroVio.Controls.Drawable;
 
 	using LorleLor.Serialization;
 

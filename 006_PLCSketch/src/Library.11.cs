@@ -7,7 +7,7 @@ using RalroVio.Controls;
 
 namespace PLCSketch
 {
-	public class Library
+	public partial class Library
 	{
 		/// <summary>
 		/// Writes one .lib file per flip-flop type into "Flip Flop". These use a plain Diagram with

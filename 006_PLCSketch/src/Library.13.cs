@@ -8,7 +8,7 @@ namespace PLCSketch
 	using RalroVio.Controls;
 
 	#region class: Library
-	public class Library
+	public partial class Library
 	#region empty
 	{
 		public static string LibraryFolder = "";

@@ -6,7 +6,7 @@ using System.Collections.Specialized;
 
 namespace PLCSketch
 {
-    public class Library
+    public partial class Library
     {
         /// <summary>
         /// Builds the fixed-address library under "RTOS" in the given parent directory. Each entry

@@ -1,7 +1,7 @@
 using System.Collections;
 using System.IO;
 using RalroVio.Controls;
-using RalroVio.Controls.Drawable;
+using static RalroVio.Controls.Drawable;
 using PLCSketch;
 using PLCSketch.Resources;
 

@@ -7,7 +7,7 @@ using LorleLor;
 using LorleLor.Serialization;
 using RalroVio;
 using RalroVio.Controls;
-using RalroVio.Controls.Drawable;
+using static RalroVio.Controls.Drawable;
 using System.Windows.Forms;
 
 namespace PLCSketch

@@ -2,7 +2,7 @@ using System;
 using PLCSketch;
 
 using RalroVio.Controls;
-using RalroVio.Controls.Drawable;
+using static RalroVio.Controls.Drawable;
 using LorleLor;
 using LorleLor.Serialization;
 using SelriVo.Runtime;

@@ -4,7 +4,7 @@ namespace PLCSketch
 	using LorleLor.Serialization;
 	using PLCSketch;
 	using RalroVio.Controls;
-	using RalroVio.Controls.Drawable;
+	using static RalroVio.Controls.Drawable;
 	using System.Collections;
 	
 	/// <summary>

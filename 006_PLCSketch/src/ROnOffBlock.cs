@@ -3,7 +3,7 @@ using System.Collections;
 using System.Windows;
 
 using RalroVio.Controls;
-using RalroVio.Controls.Drawable;
+using static RalroVio.Controls.Drawable;
 using LorleLor.Serialization;
 using LorleLor.Collections;
 using SelriVo.Designer;

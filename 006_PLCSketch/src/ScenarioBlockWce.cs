@@ -6,7 +6,7 @@ using System.Windows.Forms;
 
 using LorleLor.Serialization;
 using RalroVio.Controls;
-using RalroVio.Controls.Drawable;
+using static RalroVio.Controls.Drawable;
 using CalvoRix.Lib;
 
 namespace PLCSketch

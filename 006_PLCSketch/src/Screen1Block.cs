@@ -10,7 +10,7 @@ using System.Windows.Forms;
 using LorleLor.IO;
 using LorleLor.Serialization;
 using RalroVio.Controls;
-using RalroVio.Controls.Drawable;
+using static RalroVio.Controls.Drawable;
 
 namespace PLCSketch
 {

@@ -3,7 +3,7 @@ using System.Collections;
 using System.Text;
 using System.Drawing;
 using RalroVio.Controls;
-using RalroVio.Controls.Drawable;
+using static RalroVio.Controls.Drawable;
 using LorleLor.Collections;
 using LorleLor;
 using LorleLor.Serialization;

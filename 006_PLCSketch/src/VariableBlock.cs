@@ -5,7 +5,7 @@ using RalroVio;
 using LorleLor;
 using LorleLor.Serialization;
 using RalroVio.Controls;
-using RalroVio.Controls.Drawable;
+using static RalroVio.Controls.Drawable;
 using SelriVo.Designer;
 using Message = RalroVio.Message;
 using Warning = RalroVio.Warning;
