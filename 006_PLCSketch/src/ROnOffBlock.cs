@@ -50,7 +50,7 @@ namespace PLCSketch
 		/// <summary>
 		///  Range de EU
 		/// </summary>
-		[BinSerializableAttribute(300)]
+		[BinSerializable(300)]
 		public EU.Ranges			EURange;
 
 		public override int			SetpointAddress
