@@ -11,7 +11,7 @@ namespace PLCSketch
         /// <summary>
         /// Program code
         /// </summary>
-        [BinSerializableAttribute(100)]
+        [BinSerializable(100)]
         public string Code;
 
         /// <summary>

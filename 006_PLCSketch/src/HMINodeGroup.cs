@@ -9,7 +9,7 @@ namespace PLCSketch
     /// A group of screen items, holding its children in Nodes and keeping their Parent pointing
     /// back at the group.
     /// </summary>
-    [FileVersionAttribute("CFG_V01")]
+    [FileVersion("CFG_V01")]
     public class HMINodeGroup : HMINode
     {
         public HMINodeGroup()

@@ -4,7 +4,7 @@ using LorleLor;
 
 namespace PLCSketch
 	{
-	[Serialization.FileVersion("CFG_V01")]
+	[LorleLor.Serialization.FileVersion("CFG_V01")]
 	public class MLAA44_010V : IO22MIX
 		{
 		public MLAA44_010V()
@@ -124,7 +124,7 @@ namespace PLCSketch
 
 		}
 
-	[Serialization.FileVersion("CFG_V01")]
+	[LorleLor.Serialization.FileVersion("CFG_V01")]
 	public class MLAA44_R1700 : IO22MIX
 		{
 		public MLAA44_R1700()
@@ -230,7 +230,7 @@ namespace PLCSketch
 
 		}
 
-	[Serialization.FileVersion("CFG_V01")]
+	[LorleLor.Serialization.FileVersion("CFG_V01")]
 	public class MRIO22MIX : IO22MIX
 		{
 		/// <summary>
@@ -409,7 +409,7 @@ namespace PLCSketch
 	/// Only the name, remark and sensor settings differ from MLIO22MIX. The channels come from the
 	/// base constructor.
 	/// </summary>
-	[Serialization.FileVersion("CFG_V01")]
+	[LorleLor.Serialization.FileVersion("CFG_V01")]
 	public class MLIO22MIX010V : MLIO22MIX
 		{
 		public MLIO22MIX010V()
@@ -433,7 +433,7 @@ namespace PLCSketch
 		}
 
 
-	[Serialization.FileVersion("CFG_V01")]
+	[LorleLor.Serialization.FileVersion("CFG_V01")]
 	public class MLIO22MIXR55K : MLIO22MIX
 		{
 		public MLIO22MIXR55K()
@@ -457,7 +457,7 @@ namespace PLCSketch
 
 
 
-	[Serialization.FileVersion("CFG_V01")]
+	[LorleLor.Serialization.FileVersion("CFG_V01")]
 	public class MLIO22MIXR1700 : MLIO22MIX
 		{
 		public MLIO22MIXR1700()
@@ -481,7 +481,7 @@ namespace PLCSketch
 
 		}
 
-	[Serialization.FileVersion("CFG_V01")]
+	[LorleLor.Serialization.FileVersion("CFG_V01")]
 	public class MLIO22MIXR10K : MLIO22MIX
 		{
 		public MLIO22MIXR10K()
@@ -510,7 +510,7 @@ namespace PLCSketch
 	/// Remote variant: it inherits the four-frame RS485 layout and channel set from MRIO22MIX and
 	/// overrides only the naming and sensor settings.
 	/// </summary>
-	[Serialization.FileVersion("CFG_V01")]
+	[LorleLor.Serialization.FileVersion("CFG_V01")]
 	public class MRIO22MIX010V : MRIO22MIX
 		{
 		public MRIO22MIX010V()
@@ -532,7 +532,7 @@ namespace PLCSketch
         }
 
 		}
-	[Serialization.FileVersion("CFG_V01")]
+	[LorleLor.Serialization.FileVersion("CFG_V01")]
 	public class MRIO22MIXR1700 : MRIO22MIX
 		{
 		public MRIO22MIXR1700()
@@ -555,7 +555,7 @@ namespace PLCSketch
             }
 
 		}
-	[Serialization.FileVersion("CFG_V01")]
+	[LorleLor.Serialization.FileVersion("CFG_V01")]
 	public class MRIO22MIXR55K : MRIO22MIX
 		{
 		public MRIO22MIXR55K()
@@ -577,7 +577,7 @@ namespace PLCSketch
 
 		}
 
-	[Serialization.FileVersion("CFG_V01")]
+	[LorleLor.Serialization.FileVersion("CFG_V01")]
 	public class MRIO22MIXR10000 : MRIO22MIX
 		{
 		public MRIO22MIXR10000()
@@ -603,7 +603,7 @@ namespace PLCSketch
 	/// The parameterless and plc constructors set only the name and remark. Every other field is
 	/// left to ADCBoard.
 	/// </summary>
-	[Serialization.FileVersion("CFG_V01")]
+	[LorleLor.Serialization.FileVersion("CFG_V01")]
 	public class MLGPANEL : ADCBoard
 		{
 		public MLGPANEL()
@@ -627,7 +627,7 @@ namespace PLCSketch
     /// The parameterless constructor sets the address fields but adds no channels. Only the plc
     /// constructor builds the channel list.
     /// </summary>
-    [Serialization.FileVersion("CFG_V01")]
+    [LorleLor.Serialization.FileVersion("CFG_V01")]
     public class MRGPANEL : ADCBoard
     {
         public MRGPANEL()
@@ -814,7 +814,7 @@ namespace PLCSketch
     /// Built on the local MLGPANEL base, but it sends frames over RS485 with the same four-frame
     /// layout as the remote panel.
     /// </summary>
-    [Serialization.FileVersion("CFG_V01")]
+    [LorleLor.Serialization.FileVersion("CFG_V01")]
     public class MLGPANEL_01 : MLGPANEL
     {
         public MLGPANEL_01()
