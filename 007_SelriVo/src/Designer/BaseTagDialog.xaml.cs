@@ -1,5 +1,6 @@
 namespace SelriVo.Designer
 {
+    using LorleLor.Math;
     using SelriVo.Designer.XamlParser;
     using SelriVo.Icons;
     using SelriVo.Runtime;

@@ -142,6 +142,14 @@ namespace SelriVo.Designer.Dashboard
         }
         
         /// <summary>
+        /// The widget control that shows this descriptor on the dashboard canvas.
+        /// </summary>
+        internal virtual UIWidgetBase CreateUI()
+        {
+            return new UIWidgetDummy(this);
+        }
+
+        /// <summary>
         /// Parses "#AARRGGBB" (9 characters) or "#RRGGBB" (7 characters, alpha 255). The pairs are
         /// read from the end, so the first character is never checked. Any other length gives
         /// opaque black, and null throws. For example, "#FF336699" gives A=255, R=51, G=102, B=153.
