@@ -40,7 +40,7 @@ namespace SelriVo.Historian
         string m_insertcommandText;
         DateTime m_lastbackupcheck;
 
-        SelriVo.Historian.HistorianServiceClient.DBDiagnostic m_DBDiagnostic;
+        DBDiagnostic m_DBDiagnostic;
 
         SelriVo.Historian.HistorianServiceClient.HistorianServiceClient m_serviceclient;
      
@@ -98,7 +98,7 @@ namespace SelriVo.Historian
             }
 
             // Create diagnostic
-            m_DBDiagnostic = new SelriVo.Historian.HistorianServiceClient.DBDiagnostic();
+            m_DBDiagnostic = new DBDiagnostic();
 
 
             //START SCHEDULE TIMER            
@@ -250,7 +250,7 @@ namespace SelriVo.Historian
                             {
                                 try
                                 {
-                                     SelriVo.Historian.HistorianServiceClient.SampleCache sample;
+                                     SampleCache sample;
                                     // Read sample from FB
                                     SelriVo.Historian.HistorianServiceClient.HistorianServiceResult result = m_serviceclient.Pop(m_configuration.ComunicationTask.TaskID, m_DBDiagnostic, out sample);
 
@@ -405,7 +405,7 @@ namespace SelriVo.Historian
                     new EndpointAddress(endpoint));
 
                 m_serviceclient.Open();
-                SelriVo.Historian.HistorianServiceClient.SampleCache sample;
+                SampleCache sample;
                 m_serviceclient.Pop("", m_DBDiagnostic,out sample);
                 return true;
             }

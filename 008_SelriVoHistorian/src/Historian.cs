@@ -74,7 +74,7 @@ namespace SelriVo.Historian
                 {
                     try
                     {
-                        HistorianConfiguration C = HistorianConfiguration.LoadOrCreate(path + "\\Historian.xml");
+                        HistorianConfiguration C = HistorianConfiguration.LoadOrCreate(path + "/Historian.xml");
 
                         if (C.ListenServiceEndPoint != "")
                             Configuration.ListenServiceEndPoint = C.ListenServiceEndPoint;
@@ -398,6 +398,11 @@ namespace SelriVo.Historian
                 m_ServiceHost = null;
                 return false;
             }
+        }
+
+        public static void AddEvent(string message)
+        {
+            AddEvent(message, EventLogEntryType.Information);
         }
 
         public static void AddEvent(string message, EventLogEntryType type)
