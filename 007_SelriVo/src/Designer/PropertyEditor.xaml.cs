@@ -16,6 +16,8 @@ using SelriVo.Runtime;
 
 namespace SelriVo.Designer
 {
+    using Light = SelriVo.Icons.Light;
+
     /// <summary>
     /// Interaction logic for PropertyEditor.xaml
     /// </summary>
@@ -511,9 +513,9 @@ namespace SelriVo.Designer
                 List<object> vals = new List<object>();
 
                 names.Add(DesignerIconResources.STRING_PROPERTY_CHART_TYPELINE);
-                vals.Add(SelriVo.Runtime.Controls.Chart.ChartTypes.Lines);
+                vals.Add(SelriVo.Runtime.Controls.Chart.ChartTypes.Line);
                 names.Add(DesignerIconResources.STRING_PROPERTY_CHART_TYPEBAR);
-                vals.Add(SelriVo.Runtime.Controls.Chart.ChartTypes.Bars);
+                vals.Add(SelriVo.Runtime.Controls.Chart.ChartTypes.Bar);
 
                 PropertyList.Add(new PropertyComboItem(DesignerIconResources.STRING_PROPERTY_CHART_TYPE, "ChartType", DesignerIconResources.STRING_CATEGORY_APPEARANCE, typeof(SelriVo.Runtime.Controls.Chart.ChartTypes), names, vals, false, false));
                 PropertyList.Add(new PropertyItem(DesignerIconResources.STRING_PROPERTY_CHART_TILEBARS, "TileBars", DesignerIconResources.STRING_CATEGORY_APPEARANCE, typeof(bool), false, false));

@@ -22,7 +22,7 @@ namespace SelriVo.Designer
         /// Argument order is display name, property name, category, while the subclasses take
         /// filter or extra data between property name and category.
         /// </summary>
-        public PropertyItem(String displayname, String propertyname, String category, Type propertytype, Boolean bindable, Boolean locked)
+        public PropertyItem(String displayname, String propertyname, String category, Type propertytype, Boolean bindable = true, Boolean locked = false)
         {
             Category = category;
             DisplayName = displayname;
@@ -42,7 +42,7 @@ namespace SelriVo.Designer
         public TextEditor.Filters Filter;
 
         public PropertyTextItem(String displayname, String propertyname,
-            TextEditor.Filters filter, String category, Type propertytype, Boolean bindable, Boolean locked)
+            TextEditor.Filters filter, String category, Type propertytype, Boolean bindable = true, Boolean locked = false)
             : base(displayname, propertyname, category, propertytype, bindable, locked)
         {
             Filter = filter;
@@ -109,7 +109,7 @@ namespace SelriVo.Designer
 
         public PropertyComboItem(String displayname, String propertyname,
             String category, Type propertytype, List<String> names, List<Object> values,
-            Boolean bindable, Boolean locked)
+            Boolean bindable = true, Boolean locked = false)
             : base(displayname, propertyname, category, propertytype, bindable, locked)
         {
             Names = names;
@@ -125,7 +125,7 @@ namespace SelriVo.Designer
         public Boolean Onlysolid;
 
         public PropertyColorItem(String displayname, String propertyname,
-            String category, Boolean onlysolid, Boolean bindable, Boolean locked)
+            String category, Boolean onlysolid, Boolean bindable, Boolean locked = false)
             : base(displayname, propertyname, category, typeof(System.Windows.Media.Color), bindable, locked)
         {
             Onlysolid = onlysolid;

@@ -5,6 +5,7 @@ using System.Diagnostics;
 using System.Reflection;
 using SelriVo.Designer.VS;
 using System.Collections.Generic;
+using System.IO.Compression;
 
 namespace SelriVo.Designer
 {
@@ -337,9 +338,8 @@ namespace SelriVo.Designer
                 if (ret && dllsource != "" && zipdestination != "")
                 {
                     if (File.Exists(m_projectpath.FullName + "\\Xap\\" + zipdestination)) File.Delete(m_projectpath.FullName + "\\Xap\\" + zipdestination);
-                    ZipStorer file = ZipStorer.Create(m_projectpath.FullName + "\\Xap\\" + zipdestination, "");
-                    file.AddFile(ZipStorer.Compression.Store, m_projectpath.FullName + "\\Xap\\" + dllsource, dllsource, "");
-                    file.Close();
+                    using (ZipArchive file = ZipFile.Open(m_projectpath.FullName + "\\Xap\\" + zipdestination, ZipArchiveMode.Create))
+                        file.CreateEntryFromFile(m_projectpath.FullName + "\\Xap\\" + dllsource, dllsource, CompressionLevel.NoCompression);
                 }
                 return ret;
             }

@@ -15,6 +15,8 @@ using Scada.Server.Configurations;
 using Scada.Server.Security;
 using Scada.Server.Alarms;
 using Scada.Server.NameSpace;
+using StartUpConfiguration = SelriVo.Serialization.StartUpConfiguration;
+using PlantConfiguration = Scada.Server.Configurations.PlantConfiguration;
 
 namespace SelriVo.Designer
 {
@@ -42,7 +44,7 @@ namespace SelriVo.Designer
         public AccessPolicy UserConfiguration;
         public AlarmDispatcher AlarmConfiguration;
         internal Dictionary<string, string> m_images;
-        public List<Dashboard> Dashboards;
+        public List<SelriVo.Serialization.Dashboard> Dashboards;
         #endregion
 
         #region Constructor\Destructor
@@ -63,7 +65,7 @@ namespace SelriVo.Designer
             AlarmConfiguration = new AlarmDispatcher();
             StartUpConfiguration = new StartUpConfiguration();
             UserConfiguration.CreateDefaultUser();
-            this.Dashboards = new List<Dashboard>(); 
+            this.Dashboards = new List<SelriVo.Serialization.Dashboard>(); 
         }
         /// <summary>
         /// Only these four configurations are created here. The path is not stored, so ProjectPath
@@ -231,7 +233,7 @@ namespace SelriVo.Designer
                             {
                                 try
                                 {
-                                    Dashboard d = Dashboard.Load(fi.FullName);
+                                    SelriVo.Serialization.Dashboard d = SelriVo.Serialization.Dashboard.Load(fi.FullName);
                                     // The dashboard's name is its file name without the extension.
                                     // For example, "Line1.xml" becomes "Line1".
                                     d.FileName = Path.GetFileNameWithoutExtension(fi.Name);
