@@ -9,10 +9,6 @@ namespace SelriVo.Designer
 
         }
 
-        /// <summary>
-        /// Seeded from the current millisecond (0-999), so only 1000 distinct values are possible
-        /// across runs.
-        /// </summary>
-        public static int AppInstance = new Random(DateTime.Now.Millisecond).Next(0, 65535555);
+        public static int AppInstance = new Random(Guid.NewGuid().GetHashCode()).Next(0, 65535555);
     }
 }

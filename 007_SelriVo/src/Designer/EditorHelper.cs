@@ -253,7 +253,7 @@ namespace SelriVo.Designer
         /// </summary>
         public static bool BuildSLProject(string dllsource, string zipdestination)
         {
-            return m_SLproject.Build(dllsource, zipdestination);
+            return m_SLproject != null && m_SLproject.Build(dllsource, zipdestination);
         }
 
         public static string GetBuildWebOutput()

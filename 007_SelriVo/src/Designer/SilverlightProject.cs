@@ -116,8 +116,8 @@ namespace SelriVo.Designer
                         {
                             // Save the radix name of the synoptic
                             string name = itemname.Substring(0, itemname.IndexOf(".xaml"));
-                            // Add to the list the synoptic with the absolute path
-                            ret.Add(new WPFSynoptic(name, name, Path.Combine(m_projectpath.FullName, itemname)));
+                            // Add to the list the synoptic with the project folder
+                            ret.Add(new WPFSynoptic(name, name, m_projectpath.FullName));
                         }
                     }
                 }
@@ -152,9 +152,7 @@ namespace SelriVo.Designer
                         {
                             // Search for version pattern
                             int a = itm.Include.IndexOf("Version=");
-                            // Does not run when "Version=" is missing, because a is then -1.
-                            // IndexOf with a start of -1 throws.
-                            int b = itm.Include.IndexOf(",", a);
+                            int b = a >= 0 ? itm.Include.IndexOf(",", a) : -1;
                             if (b >= a && a >=0)
                             {
                                 // Save the orginal version
@@ -169,7 +167,7 @@ namespace SelriVo.Designer
                         {
                             // Search for version pattern
                             int a = itm.Include.IndexOf("Version=");
-                            int b = itm.Include.IndexOf(",", a);
+                            int b = a >= 0 ? itm.Include.IndexOf(",", a) : -1;
                             if (b >= a && a >= 0)
                             {
                                 // Save the orginal version
@@ -300,7 +298,7 @@ namespace SelriVo.Designer
                 }
                 catch { }
 
-                m_vsproject.Save(m_projectpath.FullName + "\\scadaweb45.csproj");
+                m_vsproject.Save(m_projectpath.FullName + "\\ScadaWeb45.csproj");
                 return true;
             }
             return false;
@@ -512,7 +510,7 @@ namespace SelriVo.Designer
                 // DependentUpon nests the code file under its xaml page in the project.
                 itm2.SetMetadata("DependentUpon", name + ".xaml");
                 // Save the project
-                project.m_vsproject.Save(project.m_projectpath + "\\scadaweb45.csproj");
+                project.m_vsproject.Save(project.m_projectpath + "\\ScadaWeb45.csproj");
             }
             catch
             {
@@ -577,7 +575,7 @@ namespace SelriVo.Designer
                 }
                 if (CSItem != null)
                     m_vsproject.RemoveItem(CSItem);
-                m_vsproject.Save(m_projectpath.FullName + "\\scadaweb45.csproj");
+                m_vsproject.Save(m_projectpath.FullName + "\\ScadaWeb45.csproj");
                 Synoptics.Remove(Syn);
             }
         }

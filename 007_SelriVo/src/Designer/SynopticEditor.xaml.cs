@@ -1934,7 +1934,7 @@ namespace SelriVo.Designer {
                             // IconBase children with bindings get a tooltip listing the
                             // description and each binding. Errors are skipped so one icon cannot
                             // stop the load.
-                            List<Tuple<string, string>> bindings = EditorHelper.CurrentSynoptic.GetBindings(child);
+                            List<Tuple<string, string>> bindings = GetBindings(child);
                             if (bindings.Count > 0) {
                                 StackPanel panel = new StackPanel();
                                 panel.Orientation = Orientation.Vertical;

@@ -367,7 +367,7 @@ namespace SelriVo.Designer
             {
                 // A single typed character must be in this set; TEXT_FILTER has no branch, so
                 // every character passes.
-                Regex regex = new Regex("[a-zA-z0-9_ ò,.àèùì\\-\\+°\\%:()]");
+                Regex regex = new Regex("[a-zA-Z0-9_ ò,.àèùì\\-\\+°\\%:()]");
                 if (!(regex.IsMatch(e.Text)))
                 {
                     e.Handled = true;

@@ -162,9 +162,8 @@ namespace SelriVo.Designer
             // A fresh engine on every load keeps state from a previously loaded project out of the
             // new one.
             this.m_engine = new Engine();
-            // Gives this editor session a random instance number from 0 to 65535554. The seed is
-            // the current millisecond, so it can repeat across sessions.
-            App.AppInstance = new Random(DateTime.Now.Millisecond).Next(0, 65535555);
+            // Gives this editor session a random instance number from 0 to 65535554.
+            App.AppInstance = new Random(Guid.NewGuid().GetHashCode()).Next(0, 65535555);
             this.m_vsproject = new Microsoft.Build.BuildEngine.Project(this.m_engine);
             try
             {
@@ -279,7 +278,7 @@ namespace SelriVo.Designer
                     string s = rd.ReadToEnd();
                     rd.Close();
                     //cerca il parametro di ordine
-                    Regex order = new Regex("Order=\"(?<value>[a-zA-z0-9 _]+)\"", RegexOptions.IgnoreCase);
+                    Regex order = new Regex("Order=\"(?<value>[a-zA-Z0-9 _]+)\"", RegexOptions.IgnoreCase);
                     Match m = order.Match(s);
                     if (m.Success)
                     {
@@ -291,7 +290,7 @@ namespace SelriVo.Designer
                         catch { }
                     }
                     //cerca il parametro di area
-                    Regex area = new Regex("Group=\"(?<value>[a-zA-z0-9 _]+)\"", RegexOptions.IgnoreCase);
+                    Regex area = new Regex("Group=\"(?<value>[a-zA-Z0-9 _]+)\"", RegexOptions.IgnoreCase);
                     m = area.Match(s);
                     if (m.Success)
                     {
@@ -377,7 +376,7 @@ namespace SelriVo.Designer
                     // The name is the include path without folders or extension. For example,
                     // "Pages\Main.xaml" gives "main". The name is lowercase because path was
                     // lowercased.
-                    string name = Path.GetFileName(path.Substring(0, item.Include.IndexOf(".xaml")));
+                    string name = Path.GetFileName(path.Substring(0, path.IndexOf(".xaml")));
                     result.Add(new WPFSynoptic(name, remark, this.m_projectpath.FullName));
                 }
             }
@@ -425,7 +424,7 @@ namespace SelriVo.Designer
                         string s = rd.ReadToEnd();
                         rd.Close();
                         //cerca le immagini referenziate
-                        Regex order = new Regex(@"/SelriVo;component/(Images/[a-zA-z0-9 _]+(.png|.jpg|.bmp|.gif))", RegexOptions.IgnoreCase);
+                        Regex order = new Regex(@"/SelriVo;component/(Images/[a-zA-Z0-9 _]+(.png|.jpg|.bmp|.gif))", RegexOptions.IgnoreCase);
                         // Each match adds one image. For example,
                         // "/SelriVo;component/Images/Pump.png" is stored under the key
                         // "images/pump.png" with the value "Images\Pump.png".
@@ -547,10 +546,7 @@ namespace SelriVo.Designer
                         if (!td.Exists)
                             td.Create();                        
                         foreach(FileInfo fi in tdsrc.GetFiles("*.xaml"))
-                            if(fi.Name.ToLower() !="app.xml")
-                                fi.CopyTo(td + @"\" + fi.Name, true);
-                        foreach (FileInfo fi in tdsrc.GetFiles("*.xaml"))
-                            if (fi.Name.ToLower() != "app.xml")
+                            if(fi.Name.ToLower() !="app.xaml")
                                 fi.CopyTo(td + @"\" + fi.Name, true);
                     }
                     catch { }
@@ -677,7 +673,7 @@ namespace SelriVo.Designer
                     string s = rd.ReadToEnd();
                     rd.Close();
                     //cerca il parametro di ordine e lo cambia con quello richiesto
-                    Regex order = new Regex(" Order=\"[a-zA-z0-9 _]*\"", RegexOptions.IgnoreCase);
+                    Regex order = new Regex(" Order=\"[a-zA-Z0-9 _]*\"", RegexOptions.IgnoreCase);
                     if (order.IsMatch(s))
                     {
                         s = order.Replace(s, " Order=\"" + synoptic.Order.ToString() + "\"");
@@ -686,7 +682,7 @@ namespace SelriVo.Designer
                         wr.Close();
                     }
                     //cerca il parametro di area e lo cambia con quello richiesto
-                    order = new Regex(" Group=\"[a-zA-z0-9 _]*\"", RegexOptions.IgnoreCase);
+                    order = new Regex(" Group=\"[a-zA-Z0-9 _]*\"", RegexOptions.IgnoreCase);
                     if (order.IsMatch(s))
                     {
                         s = order.Replace(s, " Group=\"" + synoptic.Area + "\"");
@@ -727,7 +723,8 @@ namespace SelriVo.Designer
                     if (xf != null)
                     {
                         bool changed = false;
-                        xf.m_root.ModifyProperty("Group", newarea, ref changed);
+                        if (synoptic.Area == newarea)
+                            xf.m_root.ModifyProperty("Group", newarea, ref changed);
                         if (changed)
                             xf.Save();
                     }
@@ -1182,7 +1179,7 @@ namespace SelriVo.Designer
 
                 // Saved under the same file name as Save uses, with different casing. Windows
                 // treats them as one file.
-                project.m_vsproject.Save(project.m_projectpath + "\\scada45.csproj");
+                project.m_vsproject.Save(project.m_projectpath + "\\Scada45.csproj");
             }
             catch
             {
@@ -1348,7 +1345,7 @@ namespace SelriVo.Designer
                     this.m_vsproject.RemoveItem(xamlcs);
                 }
                 //salva il file di progetto
-                this.m_vsproject.Save(this.m_projectpath.FullName + "\\scada45.csproj");
+                this.m_vsproject.Save(this.m_projectpath.FullName + "\\Scada45.csproj");
                 
                 this.Synoptics.Remove(syn);
                 // The open-file cache is keyed by XAML path.

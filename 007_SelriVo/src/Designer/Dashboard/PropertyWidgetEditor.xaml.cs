@@ -505,10 +505,8 @@ namespace SelriVo.Designer.Dashboard
                 // get a tag button.
                 if (pi.Bindable)
                 {
-                    // Here m_source is checked against CurrentSynoptic even when it is a widget on
-                    // a dashboard, so a binding is only seen as present if that synoptic reports
-                    // it.
-                    bool binded = EditorHelper.CurrentSynoptic.HasBinding(m_source, pi.PropertyName);
+                    // A widget is not on a synoptic page; with no page open it has no binding.
+                    bool binded = EditorHelper.CurrentSynoptic != null && EditorHelper.CurrentSynoptic.HasBinding(m_source, pi.PropertyName);
                     
                     TagEditor tagEditor = new TagEditor(pi.PropertyName, pi.PropertyType, m_source, binded, pi.DisplayName);
                     gr.Children.Add(tagEditor);
