@@ -1,37 +1,8 @@
 using System;
 using System.Xml.Serialization;
 
-namespace SelriVo.Serialization
-{
-    /// <summary>
-    /// Single-bit values, so kinds can be combined as flags.
-    /// </summary>
-    public enum NativeItemType
-    {
-        Digital = 0x01,
-        Analog = 0x02,
-        Binary = 0x04,
-        Buffer = 0x08,
-        Time = 0x10,
-    }
-
-    /// <summary>
-    /// Byte-backed, so each driver id must stay within 0 to 255.
-    /// </summary>
-    public enum Drivers : byte
-    {
-        DRIVER_IPIC = 100,
-        DRIVER_EZ80 = 102,
-        DRIVER_EZ80PLUS = 103,
-        DRIVER_MODBUSRTU = 104,
-        DRIVER_MODBUSASCII = 105,
-        DRIVER_MODULO = 106,
-        DRIVER_SELRIVO_OVERIP = 108,
-        DRIVER_SELRIVO_OVERSERIAL = 109,
-        DRIVER_SIMULATOR = 199,
-        DRIVER_MODBUSASCII_VIPENERGY = 230
-    }
-}
+// NativeItemType and Drivers stood here too; they are built once, in SelriVo Server
+// (011 Serialization/Enumerations.cs, which now holds drivers 108 and 109 as well).
 namespace SelriVo.Designer
 {
     public interface IEditor

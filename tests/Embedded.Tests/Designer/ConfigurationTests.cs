@@ -1,0 +1,50 @@
+using System.IO;
+using SelriVo.Serialization;
+using Xunit;
+
+namespace Embedded.Tests.Designer
+{
+    public class ConfigurationTests
+    {
+        // Job 23 (and the tag registry of jobs 1/3/8): the designer's opc.xml goes through
+        // XMLSerializer and comes back with the fields only 007's copy holds.
+        [Fact]
+        public void OpcConfigurationRoundTripsThroughXmlSerializer()
+        {
+            string file = Path.Combine(Path.GetTempPath(), "designer-opc-" + Path.GetRandomFileName() + ".xml");
+            OPCConfiguration conf = new OPCConfiguration { PlantName = "Plant 7", PlantID = "WXYZ", DownloadWindowsPhone = false };
+            conf.Items.Add(new OPCItemElement { ItemID = "PLC_01H[T1]", ItemType = NativeItemType.Digital, Driver = Drivers.DRIVER_MODBUSRTU, ProtocolFlags = 3, Formula = "Me*2", Max = 50, GroupNode = true });
+            try
+            {
+                OPCConfiguration.Save(conf, file);
+                OPCConfiguration back = OPCConfiguration.Load(file);
+
+                Assert.Equal("Plant 7", back.PlantName);
+                Assert.Equal("WXYZ", back.PlantID);
+                Assert.False(back.DownloadWindowsPhone);
+                OPCItemElement item = Assert.Single(back.Items);
+                Assert.Equal("PLC_01H[T1]", item.ItemID);
+                Assert.Equal(NativeItemType.Digital, item.ItemType);
+                Assert.Equal(Drivers.DRIVER_MODBUSRTU, item.Driver);
+                Assert.Equal(3, item.ProtocolFlags);
+                Assert.Equal("Me*2", item.Formula);
+                Assert.Equal(50, item.Max);
+                Assert.False(item.GroupNode); // not tagged XMLSerialize
+            }
+            finally
+            {
+                File.Delete(file);
+            }
+        }
+
+        // The number formats 006 exports to the HMI: with or without '#', anything else is "0".
+        [Fact]
+        public void HmiFormatMapsKnownFormatsAndFallsBackToInteger()
+        {
+            Assert.Equal("0.00", OPCItemElement.GetHMIFormat("{0:#0.00}"));
+            Assert.Equal("0.0", OPCItemElement.GetHMIFormat("{0:0.0}"));
+            Assert.Equal("0", OPCItemElement.GetHMIFormat("{0:N2}"));
+            Assert.Equal("0", OPCItemElement.GetHMIFormat(null));
+        }
+    }
+}
