@@ -22,6 +22,10 @@ namespace SelriVo.Serialization {
     public string SelriVoServerUsername;
     [XMLSerialize]
     public string SelriVoServerPassword;
+    [XMLSerialize]
+    public string PlantID;
+    [XMLSerialize]
+    public bool DownloadWindowsPhone;
 
 
     [XMLSerialize]
@@ -41,6 +45,8 @@ namespace SelriVo.Serialization {
       SelriVoServerUsername = "";
       SelriVoServerPassword = "";
       SelriVoServerIP = "";
+      PlantID = "ABCD";
+      DownloadWindowsPhone = true;
     }
     #endregion;
     #region \3: static methods :\
@@ -118,6 +124,8 @@ namespace SelriVo.Serialization {
     public double Deadband;
     [XMLSerialize]
     public int Reference;
+    [XMLSerialize]
+    public int ProtocolFlags;
 
     /// <summary>
     /// Has no XMLSerialize mark, unlike the fields above. The constructor starts it as false.
@@ -164,6 +172,7 @@ namespace SelriVo.Serialization {
       ItemID = "";
       Description = "";
       Reference = 0;
+      ProtocolFlags = 0;
       Driver = Drivers.DRIVER_EZ80PLUS;
       CanonicalDataType = "System.String";
       NativeDataType = "System.Byte";
@@ -182,6 +191,19 @@ namespace SelriVo.Serialization {
       UM = "";
     }
     #endregion;
+    /// <summary>
+    /// Maps the known numeric format strings, with or without a leading '#', to plain patterns;
+    /// any other input, null included, gives "0".
+    /// </summary>
+    public static string GetHMIFormat(string csharpformat) {
+      switch (csharpformat) {
+        case "{0:#0.0}": case "{0:0.0}": return "0.0";
+        case "{0:#0.00}": case "{0:0.00}": return "0.00";
+        case "{0:#0.000}": case "{0:0.000}": return "0.000";
+        case "{0:#0.0000}": case "{0:0.0000}": return "0.0000";
+      }
+      return "0";
+    }
   }
   [XMLSerializableClass]
   public class UserConfiguration {
