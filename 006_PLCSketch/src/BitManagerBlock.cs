@@ -1,7 +1,7 @@
 using System.Windows.Forms;
 using PLCSketch.Properties;
 using LorleLor.Serialization;
-using SelriVo.Components; using HElib;
+
 
 
 namespace PLCSketch

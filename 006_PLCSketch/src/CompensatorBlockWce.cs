@@ -6,7 +6,6 @@ using LorleLor;
 using LorleLor.Serialization;
 using RalroVio.Controls;
 using static RalroVio.Controls.Drawable;
-using EU = LorleLor.Controls.EU;
 
 namespace PLCSketch
 {
@@ -933,9 +932,9 @@ namespace PLCSketch
 			MaskEO = p.Bit;
 		}
 
-		public override SelriVo.Designer.HMINodeGroup GenerateHMINode(PLC plc, bool page, HMI.ExportTypes type)
+		public override HMINodeGroup GenerateHMINode(PLC plc, bool page, HMI.ExportTypes type)
 		{
-			SelriVo.Designer.HMINodeGroup ng = new SelriVo.Designer.HMINodeGroup(Name);
+			HMINodeGroup ng = new HMINodeGroup(Name);
 			// The group's ID combines the PLC code, the block code and sub-code 0. Each child node
 			// uses the same first two codes with its own Compensator_SUBIDS value, which keeps the
 			// IDs unique within the block.

@@ -35,7 +35,7 @@ namespace PLCSketch
             AddDAC();
         }
 
-        public override byte[] GetI2CBuffers(ref int messages, ref Core.IOPointer address)
+        public override byte[] GetI2CBuffers(ref int messages, ref IOPointer address)
         {
             // Single 11-byte write message; the I2C format has no function code or remote address,
             // unlike the 14-byte RS485 one.

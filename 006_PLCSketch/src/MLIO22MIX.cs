@@ -60,7 +60,7 @@ namespace PLCSketch
             (ADCs[1] as ADC).CompatibleHardwareType = ADCSetting.ADCChannelType.INPUT_010V;
         }
 
-        public override byte[] GetI2CBuffers(ref int messages, ref Core.IOPointer address)
+        public override byte[] GetI2CBuffers(ref int messages, ref IOPointer address)
         {
             int j = 0;
             byte[] tmp = new byte[4];

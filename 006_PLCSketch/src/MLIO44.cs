@@ -49,7 +49,7 @@ namespace PLCSketch
             AddDO();
         }
 
-        public override byte[] GetI2CBuffers(ref int messages, ref Core.IOPointer address)
+        public override byte[] GetI2CBuffers(ref int messages, ref IOPointer address)
         {
             // Two 11-byte messages back to back: a read for the inputs at offset 0 and a write for
             // the outputs at offset 11.

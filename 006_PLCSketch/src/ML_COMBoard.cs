@@ -161,7 +161,7 @@ namespace PLCSketch
             Boards = new Boards();
         }
 
-        public override byte[] GetI2CBuffers(ref int messages, ref Core.IOPointer address)
+        public override byte[] GetI2CBuffers(ref int messages, ref IOPointer address)
         {
             // Built as a list because the message count depends on which channel kinds exist; each
             // message is 11 bytes and j is its offset.

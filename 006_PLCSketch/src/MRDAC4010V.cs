@@ -34,7 +34,7 @@ namespace PLCSketch
             AddDAC();
         }
 
-        public override byte[] GetRS485Buffers(ref int messages, ref Core.IOPointer address)
+        public override byte[] GetRS485Buffers(ref int messages, ref IOPointer address)
         {
             // Message is 14 bytes; FillUpdateWMode fills the update/mode fields from offset 0
             // after the header and base address are placed.

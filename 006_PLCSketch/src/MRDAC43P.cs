@@ -34,7 +34,7 @@ namespace PLCSketch
             AddDAC();
         }
 
-        public override byte[] GetRS485Buffers(ref int messages, ref Core.IOPointer address)
+        public override byte[] GetRS485Buffers(ref int messages, ref IOPointer address)
         {
             // Same layout as the 0-10V remote board: type 2, remote slot, function code 103, fixed
             // device address, length 8, AO base.

@@ -8,7 +8,7 @@ namespace PLCSketch
     /// Remote panel with two 0-10V analog inputs, two analog outputs, two DIs and two DOs. Its
     /// project structures are named XIStruct and XOStruct.
     /// </summary>
-    [FileVersionAttribute ("CFG_V01")]
+    [FileVersion("CFG_V01")]
     public class MRGPANEL_01 : MRGPANEL
     {
         

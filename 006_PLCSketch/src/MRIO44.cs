@@ -46,7 +46,7 @@ namespace PLCSketch
             AddDO();
         }
 
-        public override byte[] GetRS485Buffers(ref int messages, ref Core.IOPointer address)
+        public override byte[] GetRS485Buffers(ref int messages, ref IOPointer address)
         {
             // Two 14-byte messages: a read of the inputs with function code 101 at offset 0, then
             // a write of the outputs with function code 103 at offset 14.

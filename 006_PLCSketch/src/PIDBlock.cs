@@ -1,13 +1,13 @@
 using System;
 using System.Collections;
 using System.Windows.Forms;
-using RalroVio = RalroVio.Controls;
 using SelriVo.Designer;
 using SelriVo.Runtime;
 using LorleLor.Serialization;
 
 namespace PLCSketch
 {
+	using RalroVio = RalroVio.Controls;
 	[FileVersion("CFG_V01")]
 	public class PIDBlock : CodeBlock
 	{

@@ -905,9 +905,9 @@ namespace PLCSketch
 		/// Builds one HMI group holding a node for every monitored or tunable value of this loop.
 		/// Each node id combines the PLC id, this block's id and a PID_SUBIDS code.
 		/// </summary>
-		public override HMI.HMINodeGroup GenerateHMINode(PLC plc, bool page, HMI.ExportTypes type)
+		public override HMINodeGroup GenerateHMINode(PLC plc, bool page, HMI.ExportTypes type)
 		{
-			HMI.HMINodeGroup		group = new HMI.HMINodeGroup(this.Name); 
+			HMINodeGroup		group = new HMINodeGroup(this.Name); 
 			HMI.HMIAnalogNode		an;
 			HMI.HMIDigitalNode		dn;
 			Pin						hmiPin;

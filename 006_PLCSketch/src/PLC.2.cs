@@ -549,7 +549,7 @@ namespace PLCSketch
 	    /// </summary>
 	    public void ReadMemoryAllocationLimits(ref Hashtable symbols)
         {
-            string s = this.CVAREA_ADDRESS;
+            string s = CVAREA_ADDRESS;
             if (symbols.Contains(s))
             {
                 try

@@ -720,11 +720,11 @@ namespace PLCSketch
         /// <summary>
         /// Genera il nodo HMI basato sul tipo di pannello passato come parametro
         /// </summary>
-        public override HMINodeGroup GenerateHMINode(PLC plc, bool page, ExportTypes type)
+        public override HMINodeGroup GenerateHMINode(PLC plc, bool page, HMI.ExportTypes type)
         {
             // The DISPLAY export gets field-by-field nodes laid out for fixed-width rows. Every
             // other export type gets buffer-level nodes.
-            if (type == ExportTypes.DISPLAY)
+            if (type == HMI.ExportTypes.DISPLAY)
                 return GenerateHMINode2(plc);
             return GenerateHMINode1(plc, page);
         }

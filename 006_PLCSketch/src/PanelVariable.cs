@@ -46,7 +46,7 @@ namespace PLCSketch
 		public bool RightAlign;
 
 		[BinSerializable(12)]
-		public AccessRights AccessRights;
+		public HMI.AccessRights AccessRights;
 
 		[BinSerializable(13)]
 		public int StartData;
@@ -125,7 +125,7 @@ namespace PLCSketch
 			OneText = "1";
 			ZeroText = "1";
 			EU = "°C";
-			AccessRights = AccessRights.READABLE;
+			AccessRights = HMI.AccessRights.READABLE;
 			Type = Pin.Types.WORD;
 			Formula = "Me/100";
 			Digits = 1;

@@ -7,8 +7,6 @@ using LorleLor.Serialization;
 using RalroVio.Controls;
 using static RalroVio.Controls.Drawable;
 using SelriVo.Designer;
-using Message = RalroVio.Message;
-using Warning = RalroVio.Warning;
 
 namespace PLCSketch
 {

@@ -426,7 +426,7 @@ namespace PLCSketch.Controls
             this.Invalidate(new Rectangle(0, 0, this.Width, this.Height));
         }
 
-        protected override void WndProc(ref Message m)
+        protected override void WndProc(ref System.Windows.Forms.Message m)
         {
             // Background erase messages are swallowed, so the control never erases its background
             // before painting.

@@ -4,7 +4,7 @@ using System.Text;
 
 namespace PLCSketch.UI
 {
-    public class UIAnalogSwitch : UI.UICodeBlockBase
+    public class UIAnalogSwitch : UICodeBlockBase
     {
         /// <summary>
         /// Layout flag bits. 0x0FFE keeps only the data-type bits, so a type can change layout

@@ -10,7 +10,7 @@ namespace PLCSketch.UI
     /// Settings dialog for an analog switch block. The switching direction and the data type are
     /// both carried in the block's single Type value.
     /// </summary>
-    public class UIAnalogSwitchC : UI.UICodeBlockBase
+    public class UIAnalogSwitchC : UICodeBlockBase
     {
         #region File
 
@@ -35,7 +35,7 @@ namespace PLCSketch.UI
         /// Both boxes stay editable only while none of pins A, B or C is wired. Once a pin is
         /// connected, direction and type are locked.
         /// </summary>
-        public UIAnalogSwitchC(AnalogSwitchBlockC block, PLCSketch.FBD.FBDProgram program)
+        public UIAnalogSwitchC(AnalogSwitchBlockC block, PLCSketch.FBDProgram program)
             : base(block, program)
         {
             m_block = block;

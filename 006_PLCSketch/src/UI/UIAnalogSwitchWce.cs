@@ -10,7 +10,7 @@ namespace PLCSketch.UI
     /// Settings dialog for the analog switch block variant whose type list also offers 32-bit and
     /// float entries. Direction and data type share the block's single Type value.
     /// </summary>
-    public class UIAnalogSwitchWce : UI.UICodeBlockBase
+    public class UIAnalogSwitchWce : UICodeBlockBase
     {
         #region File
 
@@ -34,7 +34,7 @@ namespace PLCSketch.UI
         /// <summary>
         /// Direction and type can be changed only while none of pins A, B or C is connected.
         /// </summary>
-        public UIAnalogSwitchWce(AnalogSwitchBlockWce block, PLCSketch.FBD.FBDProgram program)
+        public UIAnalogSwitchWce(AnalogSwitchBlockWce block, PLCSketch.FBDProgram program)
             : base(block, program)
         {
             m_block = block;

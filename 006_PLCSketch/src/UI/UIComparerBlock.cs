@@ -9,7 +9,7 @@ namespace PLCSketch.UI {
 	/// <summary>
 	/// Settings dialog for a comparer block.
 	/// </summary>
-	public class UIComparerBlock : PLCSketch.UI.UICodeBlockBase {
+	public class UIComparerBlock : PLCSketch.UICodeBlockBase {
 		private ComparerBlock m_block;
 		private System.Windows.Forms.Label label2;
 		private RalroVio.Controls.Checker chk1;

@@ -9,7 +9,7 @@ namespace PLCSketch.UI {
     /// Settings dialog for a comparator block: the compared data type and whether the enable input
     /// is used.
     /// </summary>
-    public class UIComparerBlockC : UI.UICodeBlockBase
+    public class UIComparerBlockC : UICodeBlockBase
     {
         #region File
 
@@ -34,7 +34,7 @@ namespace PLCSketch.UI {
         /// The type is editable only while pins 0 and 1 (A and B) are both unwired. The enable
         /// option is editable only while pin E is unwired.
         /// </summary>
-        public UIComparerBlockC(ComparerBlockc block, PLCSketch.FBD.FBDProgram program)
+        public UIComparerBlockC(ComparerBlockc block, PLCSketch.FBDProgram program)
             : base(block, program)
         {
             m_block = block;

@@ -13,7 +13,7 @@ namespace PLCSketch.UI {
 	/// <summary>
 	/// Descrizione di riepilogo per UIExchangeIO.
 	/// </summary>
-	public class UIExchangeIO: PLCSketch.UI.UICodeBlockBase {
+	public class UIExchangeIO: PLCSketch.UICodeBlockBase {
 		private System.Windows.Forms.Label label1;
 		private RalroVio.Controls.SelectBox cmbVariables;
 		/// <summary> 

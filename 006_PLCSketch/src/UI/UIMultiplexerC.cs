@@ -12,7 +12,7 @@ namespace PLCSketch.UI
     /// block when it opens, locked while the matching pins are wired, and written back only in
     /// btnOK_Click.
     /// </summary>
-    public class UIMultiplexerC : PLCSketch.UI.UICodeBlockBase
+    public class UIMultiplexerC : PLCSketch.UICodeBlockBase
     {
         MultiplexerBlockC m_block;
         private System.Windows.Forms.Label label4;

@@ -13,7 +13,7 @@ namespace PLCSketch.UI
 	/// Settings dialog for the on/off controller block: visible optional pins, setpoint mode and
 	/// number of output steps.
 	/// </summary>
-	public class UIROnOffC : PLCSketch.UI.UICodeBlockBase
+	public class UIROnOffC : PLCSketch.UICodeBlockBase
 	{
 		ROnOffBlockC m_block;	
 		private System.Windows.Forms.Label label2;

@@ -12,7 +12,7 @@ namespace PLCSketch.UI
 	/// <summary>
 	/// Settings dialog for the sample-and-hold block: enable pin visibility and the data type.
 	/// </summary>
-	public class UISampleHoldC : PLCSketch.UI.UICodeBlockBase
+	public class UISampleHoldC : PLCSketch.UICodeBlockBase
 	{
 		SampleAndHoldBlockC m_block;	
 		private System.Windows.Forms.Label label2;

@@ -10,7 +10,7 @@ using SelriVo.Runtime;
 
 namespace PLCSketch.UI
 {
-    public class UISlaveC : PLCSketch.UI.UICodeBlockBase
+    public class UISlaveC : PLCSketch.UICodeBlockBase
     {
         private ComSlaveC m_block;
         private System.Windows.Forms.Label lblReg;

@@ -16,7 +16,7 @@ namespace PLCSketch.UI
 	/// Settings dialog for the time counter block: input and reset negation, reset pin visibility
 	/// and the time base.
 	/// </summary>
-	public class UITimeCounterC : PLCSketch.UI.UICodeBlockBase
+	public class UITimeCounterC : PLCSketch.UICodeBlockBase
 	{
 		TimeCounterC m_block;
 		private System.Windows.Forms.Label label2;
