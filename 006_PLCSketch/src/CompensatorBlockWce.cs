@@ -1235,7 +1235,7 @@ namespace PLCSketch
 			} else {
 		    	ng.SetDisplayString(ng.Remark, page);
 			}
-			foreach (SelriVo.Designer.HMINode hmin in ng.Nodes) {
+			foreach (HMINode hmin in ng.Nodes) {
 				string ds = hmin.GetStandardDisplayString();
 				// Each node shows its short name, and the standard display string is used only to
 				// compute the start column.

@@ -890,7 +890,7 @@ namespace PLCSketch {
             n1.Address = ADDRESS_CLOCK;
             n1.Type = Pin.Types.TIME;
             n1.CanonicalType = Pin.Types.TIME;
-            n1.AccessRights = AccessRights.Runtime | AccessRights.Only;
+            n1.AccessRights = HMI.AccessRights.Runtime | HMI.AccessRights.Only;
             n1.SamplingTime = 5000;
             n1.Name = "ClockTime";
             n1.Remark = App.Resources.GetString("STRING_HMICLOCK_REMARK");

@@ -29,7 +29,9 @@ namespace PLCSketch
     public class HMI : ICloneable
     {
         public enum Categories { ANALOG_INPUT, ANALOG_OUTPUT, REGS, RONOFFS, PID_NODE = 100, RONOFF_NODE, PONOFF_NODE, DATAOGGER_NODE, ALARM = 110, DIGITAL = 111, CLOCK = 200, TIMER_NODE = 300, COMPENSATOR_NODE = 400, PONOFFSA_NODE = 402, FANCPANELS_NODE=403 };
-        public enum AccessRights { READABLE = 1, WRITEABLE = 2 };
+        public enum AccessRights { READABLE = 1, WRITEABLE = 2, EXECUTABLE = 4,
+            READ = READABLE, WRITABLE = WRITEABLE, WRITEONLY = WRITEABLE,
+            READWRITE = READABLE | WRITEABLE, READ_WRITE = READWRITE, READABLE_WRITEABLE = READWRITE };
         public enum Organizations { PLC, FUNCTION };
         public enum ExportTypes { CALVORIX_NET5, OPC_DATABASE, DISPLAY, MOBILE_EXPLORER,OPC_DATABASETELE, THIRD_PART = 128 };
         public enum HMITypes { Namespace, OperatorPanel };

@@ -908,14 +908,14 @@ namespace PLCSketch
 		public override HMINodeGroup GenerateHMINode(PLC plc, bool page, HMI.ExportTypes type)
 		{
 			HMINodeGroup		group = new HMINodeGroup(this.Name); 
-			HMI.HMIAnalogNode		an;
-			HMI.HMIDigitalNode		dn;
+			HMIAnalogNode		an;
+			HMIDigitalNode		dn;
 			Pin						hmiPin;
 
 			#region Generate Group node data
-			HMI.HMINode.HMIID_SetPLCCode(ref group.HMIID, plc.UniqueID);
-			HMI.HMINode.HMIID_SetBlockCode(ref group.HMIID, this.UniqueID);
-			HMI.HMINode.HMIID_SetSubCode(ref group.HMIID, 0);
+			HMINode.HMIID_SetPLCCode(ref group.HMIID, plc.UniqueID);
+			HMINode.HMIID_SetBlockCode(ref group.HMIID, this.UniqueID);
+			HMINode.HMIID_SetSubCode(ref group.HMIID, 0);
 			group.Category = HMI.Categories.PID_NODE;
 			group.Syncronize = true;
 			// The sampling period is ten PID steps, limited to 1000..3000 ms. For example, a 500
@@ -940,10 +940,10 @@ namespace PLCSketch
 			#endregion
 			#region X
 			hmiPin = this.GetPin("X");
-			an = new HMI.HMIAnalogNode();
-			HMI.HMINode.HMIID_SetPLCCode(ref an.HMIID, plc.UniqueID);
-			HMI.HMINode.HMIID_SetBlockCode(ref an.HMIID, this.UniqueID);
-			HMI.HMINode.HMIID_SetSubCode(ref an.HMIID, (int)PID_SUBIDS.CODE_X);
+			an = new HMIAnalogNode();
+			HMINode.HMIID_SetPLCCode(ref an.HMIID, plc.UniqueID);
+			HMINode.HMIID_SetBlockCode(ref an.HMIID, this.UniqueID);
+			HMINode.HMIID_SetSubCode(ref an.HMIID, (int)PID_SUBIDS.CODE_X);
 			an.Export = true;
 			an.Name = "X";
 			an.AccessRights = HMI.AccessRights.READABLE;
@@ -956,10 +956,10 @@ namespace PLCSketch
 			#endregion
 			#region Y
 			hmiPin = this.GetPin("Y");
-			an = new HMI.HMIAnalogNode();
-			HMI.HMINode.HMIID_SetPLCCode(ref an.HMIID, plc.UniqueID);
-			HMI.HMINode.HMIID_SetBlockCode(ref an.HMIID, this.UniqueID);
-			HMI.HMINode.HMIID_SetSubCode(ref an.HMIID, (int)PID_SUBIDS.CODE_Y);
+			an = new HMIAnalogNode();
+			HMINode.HMIID_SetPLCCode(ref an.HMIID, plc.UniqueID);
+			HMINode.HMIID_SetBlockCode(ref an.HMIID, this.UniqueID);
+			HMINode.HMIID_SetSubCode(ref an.HMIID, (int)PID_SUBIDS.CODE_Y);
 			an.Export = true;
 			an.Name = "Y";
 			an.AccessRights = HMI.AccessRights.READABLE;
@@ -972,10 +972,10 @@ namespace PLCSketch
 			#endregion
 			#region Err
 			hmiPin = this.GetPin("X");
-			an = new HMI.HMIAnalogNode();
-			HMI.HMINode.HMIID_SetPLCCode(ref an.HMIID, plc.UniqueID);
-			HMI.HMINode.HMIID_SetBlockCode(ref an.HMIID, this.UniqueID);
-			HMI.HMINode.HMIID_SetSubCode(ref an.HMIID, (int)PID_SUBIDS.CODE_ERR);
+			an = new HMIAnalogNode();
+			HMINode.HMIID_SetPLCCode(ref an.HMIID, plc.UniqueID);
+			HMINode.HMIID_SetBlockCode(ref an.HMIID, this.UniqueID);
+			HMINode.HMIID_SetSubCode(ref an.HMIID, (int)PID_SUBIDS.CODE_ERR);
 			an.Export = false;
 			an.Name = "Err";
 			an.Remark = App.Resources.GetString("STRING_BLOCK_PID_ERROR");
@@ -995,10 +995,10 @@ namespace PLCSketch
 			// Xp and Xpi become writable setpoint nodes only when the Xp pin is hidden, at
 			// setpoint offsets 0 and 4. A wired Xp comes from the program instead.
 			if (hmiPin.Hide) {
-				an = new HMI.HMIAnalogNode();
-				HMI.HMINode.HMIID_SetPLCCode(ref an.HMIID, plc.UniqueID);
-				HMI.HMINode.HMIID_SetBlockCode(ref an.HMIID, this.UniqueID);
-				HMI.HMINode.HMIID_SetSubCode(ref an.HMIID, (int)PID_SUBIDS.CODE_XP);
+				an = new HMIAnalogNode();
+				HMINode.HMIID_SetPLCCode(ref an.HMIID, plc.UniqueID);
+				HMINode.HMIID_SetBlockCode(ref an.HMIID, this.UniqueID);
+				HMINode.HMIID_SetSubCode(ref an.HMIID, (int)PID_SUBIDS.CODE_XP);
 				an.Export = true;
 				an.Name = "Xp";
 				an.Remark = App.Resources.GetString("STRING_BLOCK_PID_XP");
@@ -1010,10 +1010,10 @@ namespace PLCSketch
 				an.SamplingTime = milliseconds * 2;
 				CodeBlock.FillBlockAnalogNodeXaml(an, type, this);
 				group.AddNode(an);
-				an = new HMI.HMIAnalogNode();
-				HMI.HMINode.HMIID_SetPLCCode(ref an.HMIID, plc.UniqueID);
-				HMI.HMINode.HMIID_SetBlockCode(ref an.HMIID, this.UniqueID);
-				HMI.HMINode.HMIID_SetSubCode(ref an.HMIID, (int)PID_SUBIDS.CODE_XPI);
+				an = new HMIAnalogNode();
+				HMINode.HMIID_SetPLCCode(ref an.HMIID, plc.UniqueID);
+				HMINode.HMIID_SetBlockCode(ref an.HMIID, this.UniqueID);
+				HMINode.HMIID_SetSubCode(ref an.HMIID, (int)PID_SUBIDS.CODE_XPI);
 				an.Export = true;
 				an.Name = "Xpi";
 				an.Remark = App.Resources.GetString("STRING_BLOCK_PID_XPI");
@@ -1028,10 +1028,10 @@ namespace PLCSketch
 			#endregion
 			#region Xwp
 			hmiPin = this.GetPin("X");
-			an = new HMI.HMIAnalogNode();
-			HMI.HMINode.HMIID_SetPLCCode(ref an.HMIID, plc.UniqueID);
-			HMI.HMINode.HMIID_SetBlockCode(ref an.HMIID, this.UniqueID);
-			HMI.HMINode.HMIID_SetSubCode(ref an.HMIID, (int)PID_SUBIDS.CODE_XWP);
+			an = new HMIAnalogNode();
+			HMINode.HMIID_SetPLCCode(ref an.HMIID, plc.UniqueID);
+			HMINode.HMIID_SetBlockCode(ref an.HMIID, this.UniqueID);
+			HMINode.HMIID_SetSubCode(ref an.HMIID, (int)PID_SUBIDS.CODE_XWP);
 			an.Export = true;
 			an.Name = "Xwp";
 			an.Remark = App.Resources.GetString("STRING_BLOCK_PID_XWP");
@@ -1044,10 +1044,10 @@ namespace PLCSketch
 			group.AddNode(an);
 			#endregion
 			#region Bp
-			an = new HMI.HMIAnalogNode();
-			HMI.HMINode.HMIID_SetPLCCode(ref an.HMIID, plc.UniqueID);
-			HMI.HMINode.HMIID_SetBlockCode(ref an.HMIID, this.UniqueID);
-			HMI.HMINode.HMIID_SetSubCode(ref an.HMIID, (int)PID_SUBIDS.CODE_BP);
+			an = new HMIAnalogNode();
+			HMINode.HMIID_SetPLCCode(ref an.HMIID, plc.UniqueID);
+			HMINode.HMIID_SetBlockCode(ref an.HMIID, this.UniqueID);
+			HMINode.HMIID_SetSubCode(ref an.HMIID, (int)PID_SUBIDS.CODE_BP);
 			an.Export = true;
 			an.Name = "Bp";
 			an.Remark = App.Resources.GetString("STRING_BLOCK_PID_BP");
@@ -1063,10 +1063,10 @@ namespace PLCSketch
 			group.AddNode(an);
 			#endregion
 			#region Ti
-			an = new HMI.HMIAnalogNode();
-			HMI.HMINode.HMIID_SetPLCCode(ref an.HMIID, plc.UniqueID);
-			HMI.HMINode.HMIID_SetBlockCode(ref an.HMIID, this.UniqueID);
-			HMI.HMINode.HMIID_SetSubCode(ref an.HMIID, (int)PID_SUBIDS.CODE_TI);
+			an = new HMIAnalogNode();
+			HMINode.HMIID_SetPLCCode(ref an.HMIID, plc.UniqueID);
+			HMINode.HMIID_SetBlockCode(ref an.HMIID, this.UniqueID);
+			HMINode.HMIID_SetSubCode(ref an.HMIID, (int)PID_SUBIDS.CODE_TI);
 			an.Export = true;
 			// Ti and Td take their names, units and loop-time formulas from GetProperties, so the
 			// HMI and the property grid show the same seconds.
@@ -1080,10 +1080,10 @@ namespace PLCSketch
 			group.AddNode(an);
 			#endregion
 			#region Td
-			an = new HMI.HMIAnalogNode();
-			HMI.HMINode.HMIID_SetPLCCode(ref an.HMIID, plc.UniqueID);
-			HMI.HMINode.HMIID_SetBlockCode(ref an.HMIID, this.UniqueID);
-			HMI.HMINode.HMIID_SetSubCode(ref an.HMIID, (int)PID_SUBIDS.CODE_TD);
+			an = new HMIAnalogNode();
+			HMINode.HMIID_SetPLCCode(ref an.HMIID, plc.UniqueID);
+			HMINode.HMIID_SetBlockCode(ref an.HMIID, this.UniqueID);
+			HMINode.HMIID_SetSubCode(ref an.HMIID, (int)PID_SUBIDS.CODE_TD);
 			an.Export = true;
 			an.FillFromProperty(this.GetProperties("Td"));
 			an.Code = plc.Code;
@@ -1095,10 +1095,10 @@ namespace PLCSketch
 			group.AddNode(an);
 			#endregion
 			#region Windup
-			an = new HMI.HMIAnalogNode();
-			HMI.HMINode.HMIID_SetPLCCode(ref an.HMIID, plc.UniqueID);
-			HMI.HMINode.HMIID_SetBlockCode(ref an.HMIID, this.UniqueID);
-			HMI.HMINode.HMIID_SetSubCode(ref an.HMIID, (int)PID_SUBIDS.CODE_WU);
+			an = new HMIAnalogNode();
+			HMINode.HMIID_SetPLCCode(ref an.HMIID, plc.UniqueID);
+			HMINode.HMIID_SetBlockCode(ref an.HMIID, this.UniqueID);
+			HMINode.HMIID_SetSubCode(ref an.HMIID, (int)PID_SUBIDS.CODE_WU);
 			an.Export = true;
 			an.Name = "Windup";
 			an.Remark = App.Resources.GetString("STRING_BLOCK_PID_WINDUP");
@@ -1122,10 +1122,10 @@ namespace PLCSketch
 			#endregion
 			#region I
 			hmiPin = this.GetPin("X");
-			an = new HMI.HMIAnalogNode();
-			HMI.HMINode.HMIID_SetPLCCode(ref an.HMIID, plc.UniqueID);
-			HMI.HMINode.HMIID_SetBlockCode(ref an.HMIID, this.UniqueID);
-			HMI.HMINode.HMIID_SetSubCode(ref an.HMIID, (int)PID_SUBIDS.CODE_I);
+			an = new HMIAnalogNode();
+			HMINode.HMIID_SetPLCCode(ref an.HMIID, plc.UniqueID);
+			HMINode.HMIID_SetBlockCode(ref an.HMIID, this.UniqueID);
+			HMINode.HMIID_SetSubCode(ref an.HMIID, (int)PID_SUBIDS.CODE_I);
 			an.Export = false;
 			an.Name = "I";
 			an.Remark = App.Resources.GetString("STRING_BLOCK_PID_INTEGRAL");
@@ -1147,10 +1147,10 @@ namespace PLCSketch
 			group.AddNode(an); // no from page
 			#endregion
 			#region Ymin
-			an = new HMI.HMIAnalogNode();
-			HMI.HMINode.HMIID_SetPLCCode(ref an.HMIID, plc.UniqueID);
-			HMI.HMINode.HMIID_SetBlockCode(ref an.HMIID, this.UniqueID);
-			HMI.HMINode.HMIID_SetSubCode(ref an.HMIID, (int)PID_SUBIDS.CODE_YMIN);
+			an = new HMIAnalogNode();
+			HMINode.HMIID_SetPLCCode(ref an.HMIID, plc.UniqueID);
+			HMINode.HMIID_SetBlockCode(ref an.HMIID, this.UniqueID);
+			HMINode.HMIID_SetSubCode(ref an.HMIID, (int)PID_SUBIDS.CODE_YMIN);
 			an.Export = true;
 			an.Name = "Ymin";
 			an.Remark = App.Resources.GetString("STRING_BLOCK_PID_YMIN");
@@ -1174,10 +1174,10 @@ namespace PLCSketch
 			group.AddNode(an);
 			#endregion
 			#region Ymax
-			an = new HMI.HMIAnalogNode();
-			HMI.HMINode.HMIID_SetPLCCode(ref an.HMIID, plc.UniqueID);
-			HMI.HMINode.HMIID_SetBlockCode(ref an.HMIID, this.UniqueID);
-			HMI.HMINode.HMIID_SetSubCode(ref an.HMIID, (int)PID_SUBIDS.CODE_YMAX);
+			an = new HMIAnalogNode();
+			HMINode.HMIID_SetPLCCode(ref an.HMIID, plc.UniqueID);
+			HMINode.HMIID_SetBlockCode(ref an.HMIID, this.UniqueID);
+			HMINode.HMIID_SetSubCode(ref an.HMIID, (int)PID_SUBIDS.CODE_YMAX);
 			an.Export = true;
 			an.Name = "Ymax";
 			an.Remark = App.Resources.GetString("STRING_BLOCK_PID_YMAX");
@@ -1200,10 +1200,10 @@ namespace PLCSketch
 			group.AddNode(an);
 			#endregion
 			#region Yman
-			an = new HMI.HMIAnalogNode();
-			HMI.HMINode.HMIID_SetPLCCode(ref an.HMIID, plc.UniqueID);
-			HMI.HMINode.HMIID_SetBlockCode(ref an.HMIID, this.UniqueID);
-			HMI.HMINode.HMIID_SetSubCode(ref an.HMIID, (int)PID_SUBIDS.CODE_YMAN);
+			an = new HMIAnalogNode();
+			HMINode.HMIID_SetPLCCode(ref an.HMIID, plc.UniqueID);
+			HMINode.HMIID_SetBlockCode(ref an.HMIID, this.UniqueID);
+			HMINode.HMIID_SetSubCode(ref an.HMIID, (int)PID_SUBIDS.CODE_YMAN);
 			an.Export = true;
 			an.Name = "Yman";
 			an.Remark = App.Resources.GetString("STRING_BLOCK_PID_YMAN");
@@ -1226,10 +1226,10 @@ namespace PLCSketch
 			group.AddNode(an);
 			#endregion
 			#region Auto
-			dn = new HMI.HMIDigitalNode();
-			HMI.HMINode.HMIID_SetPLCCode(ref dn.HMIID, plc.UniqueID);
-			HMI.HMINode.HMIID_SetBlockCode(ref dn.HMIID, this.UniqueID);
-			HMI.HMINode.HMIID_SetSubCode(ref dn.HMIID, (int)PID_SUBIDS.CODE_AM);
+			dn = new HMIDigitalNode();
+			HMINode.HMIID_SetPLCCode(ref dn.HMIID, plc.UniqueID);
+			HMINode.HMIID_SetBlockCode(ref dn.HMIID, this.UniqueID);
+			HMINode.HMIID_SetSubCode(ref dn.HMIID, (int)PID_SUBIDS.CODE_AM);
 			
 			dn.Export = true;
 			dn.Name = "AutoMan";
@@ -1252,10 +1252,10 @@ namespace PLCSketch
 			#endregion
 			#region Enable
 			hmiPin = this.GetPin("E");
-			dn = new HMI.HMIDigitalNode();
-			HMI.HMINode.HMIID_SetPLCCode(ref dn.HMIID, plc.UniqueID);
-			HMI.HMINode.HMIID_SetBlockCode(ref dn.HMIID, this.UniqueID);
-			HMI.HMINode.HMIID_SetSubCode(ref dn.HMIID, (int)PID_SUBIDS.CODE_E);
+			dn = new HMIDigitalNode();
+			HMINode.HMIID_SetPLCCode(ref dn.HMIID, plc.UniqueID);
+			HMINode.HMIID_SetBlockCode(ref dn.HMIID, this.UniqueID);
+			HMINode.HMIID_SetSubCode(ref dn.HMIID, (int)PID_SUBIDS.CODE_E);
 			dn.Export = true;
 			dn.Name = "State";
 			dn.Remark = App.Resources.GetString("STRING_BLOCK_PID_STATE");
@@ -1277,10 +1277,10 @@ namespace PLCSketch
 			#endregion
 			#region Inv
 			hmiPin = this.GetPin("Inv");
-			dn = new HMI.HMIDigitalNode();
-			HMI.HMINode.HMIID_SetPLCCode(ref dn.HMIID, plc.UniqueID);
-			HMI.HMINode.HMIID_SetBlockCode(ref dn.HMIID, this.UniqueID);
-			HMI.HMINode.HMIID_SetSubCode(ref dn.HMIID, (int)PID_SUBIDS.CODE_INV);
+			dn = new HMIDigitalNode();
+			HMINode.HMIID_SetPLCCode(ref dn.HMIID, plc.UniqueID);
+			HMINode.HMIID_SetBlockCode(ref dn.HMIID, this.UniqueID);
+			HMINode.HMIID_SetSubCode(ref dn.HMIID, (int)PID_SUBIDS.CODE_INV);
 			dn.Export = true;
 			dn.Name = "Inv";
 			dn.Remark = App.Resources.GetString("STRING_BLOCK_PID_INV");
@@ -1309,10 +1309,10 @@ namespace PLCSketch
 			#endregion
 			#region Correct
 			hmiPin = this.GetPin("EC");
-			dn = new HMI.HMIDigitalNode();
-			HMI.HMINode.HMIID_SetPLCCode(ref dn.HMIID, plc.UniqueID);
-			HMI.HMINode.HMIID_SetBlockCode(ref dn.HMIID, this.UniqueID);
-			HMI.HMINode.HMIID_SetSubCode(ref dn.HMIID, (int)PID_SUBIDS.CODE_EC);
+			dn = new HMIDigitalNode();
+			HMINode.HMIID_SetPLCCode(ref dn.HMIID, plc.UniqueID);
+			HMINode.HMIID_SetBlockCode(ref dn.HMIID, this.UniqueID);
+			HMINode.HMIID_SetSubCode(ref dn.HMIID, (int)PID_SUBIDS.CODE_EC);
 			dn.Export = false;
 			dn.Name = "EC";
 			dn.Remark = App.Resources.GetString("STRING_BLOCK_PID_EC");
@@ -1331,10 +1331,10 @@ namespace PLCSketch
 			group.AddNode(dn);
 			#endregion
 			#region Setpoints
-			HMI.HMIBufferNode	bn = new HMI.HMIBufferNode();
-			HMI.HMINode.HMIID_SetPLCCode(ref bn.HMIID, plc.UniqueID);
-			HMI.HMINode.HMIID_SetBlockCode(ref bn.HMIID, this.UniqueID);
-			HMI.HMINode.HMIID_SetSubCode(ref bn.HMIID, (int)PID_SUBIDS.CODE_SETPOINTS);
+			HMIBufferNode	bn = new HMIBufferNode();
+			HMINode.HMIID_SetPLCCode(ref bn.HMIID, plc.UniqueID);
+			HMINode.HMIID_SetBlockCode(ref bn.HMIID, this.UniqueID);
+			HMINode.HMIID_SetSubCode(ref bn.HMIID, (int)PID_SUBIDS.CODE_SETPOINTS);
 			bn.Export = true;
 			bn.Name = "Setpoints";
 			// The whole setpoint block is exchanged as raw bytes and polled every 10 s.
@@ -1354,7 +1354,7 @@ namespace PLCSketch
 				group.SetDisplayString(group.Name, page);
 			else 
 				group.SetDisplayString(group.Remark, page);
-			foreach (HMI.HMINode iter in group.Nodes) {
+			foreach (HMINode iter in group.Nodes) {
 				string s = iter.GetStandardDisplayString();
 				// StartData1 is the space left after the standard display text within a width of
 				// 40 characters on a page and 20 otherwise. For example, a 12-character string

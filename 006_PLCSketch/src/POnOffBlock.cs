@@ -191,7 +191,7 @@ namespace PLCSketch
             vars.Name = pinname;
             vars.String=pinname;
             vars.Export = true;
-            var.AccessRights = AccessRights.READABLE;
+            var.AccessRights = HMI.AccessRights.READABLE;
             var.Code = plc.Code;
             pin = GetPin(pinname);
             FillDigitalNode(ref var, ref pin);
@@ -258,7 +258,7 @@ namespace PLCSketch
                     em.StartData=22;
                     vh.Code = plc.Code;
                     vh.EUCode = (byte)1;
-                    vh.AccessRights = AccessRights.WRITEABLE;
+                    vh.AccessRights = HMI.AccessRights.WRITEABLE;
                     vh.Type = RalroVio.Controls.Pin.Types.INTEGER;
                     vh.Len = 1;
                     vh.MinValue = 0.0;
@@ -273,7 +273,7 @@ namespace PLCSketch
 
                     vm.Code = plc.Code;
                     vm.EUCode = (byte)0;
-                    vm.AccessRights = AccessRights.WRITEABLE;
+                    vm.AccessRights = HMI.AccessRights.WRITEABLE;
                     vm.Type = RalroVio.Controls.Pin.Types.INTEGER;
                     vm.Len = 1;
                     vm.MinValue = 0.0;
@@ -286,7 +286,7 @@ namespace PLCSketch
 
                     eh.Code = plc.Code;
                     eh.EUCode = (byte)1;
-                    eh.AccessRights = AccessRights.WRITEABLE;
+                    eh.AccessRights = HMI.AccessRights.WRITEABLE;
                     eh.Type = RalroVio.Controls.Pin.Types.INTEGER;
                     eh.Len = 1;
                     eh.MinValue = 0.0;
@@ -299,7 +299,7 @@ namespace PLCSketch
 
                     em.Code = plc.Code;
                     em.EUCode = (byte)0;
-                    em.AccessRights = AccessRights.WRITEABLE;
+                    em.AccessRights = HMI.AccessRights.WRITEABLE;
                     em.Type = RalroVio.Controls.Pin.Types.INTEGER;
                     em.Len = 1;
                     em.MinValue = 0.0;
@@ -330,7 +330,7 @@ namespace PLCSketch
                     vars.Name=pinname;
                     vars.Export = true;
                     vars.String=DayNames[n];
-                    var.AccessRights = AccessRights.WRITEABLE;
+                    var.AccessRights = HMI.AccessRights.WRITEABLE;
                     var.Code = plc.Code;
                     var.Type = RalroVio.Controls.Pin.Types.BOOLEAN;
                     var.Len = 1;
@@ -377,7 +377,7 @@ namespace PLCSketch
                         em.StartData=22;
                         vh.Code = plc.Code;
                         vh.EUCode = (byte)1;
-                        vh.AccessRights = AccessRights.WRITEABLE;
+                        vh.AccessRights = HMI.AccessRights.WRITEABLE;
                         vh.Type = RalroVio.Controls.Pin.Types.INTEGER;
                         vh.Len = 1;
                         vh.MinValue = 0.0;
@@ -391,7 +391,7 @@ namespace PLCSketch
 
                         vm.Code = plc.Code;
                         vm.EUCode = (byte)0;
-                        vm.AccessRights = AccessRights.WRITEABLE;
+                        vm.AccessRights = HMI.AccessRights.WRITEABLE;
                         vm.Type = RalroVio.Controls.Pin.Types.INTEGER;
                         vm.Len = 1;
                         vm.MinValue = 0.0;
@@ -403,7 +403,7 @@ namespace PLCSketch
 
                         eh.Code = plc.Code;
                         eh.EUCode = (byte)1;
-                        eh.AccessRights = AccessRights.WRITEABLE;
+                        eh.AccessRights = HMI.AccessRights.WRITEABLE;
                         eh.Type = RalroVio.Controls.Pin.Types.INTEGER;
                         eh.Len = 1;
                         eh.MinValue = 0.0;
@@ -415,7 +415,7 @@ namespace PLCSketch
 
                         em.Code = plc.Code;
                         em.EUCode = (byte)0;
-                        em.AccessRights = AccessRights.WRITEABLE;
+                        em.AccessRights = HMI.AccessRights.WRITEABLE;
                         em.Type = RalroVio.Controls.Pin.Types.INTEGER;
                         em.Len = 1;
                         em.MinValue = 0.0;
@@ -460,7 +460,7 @@ namespace PLCSketch
             vars.Name=pinname;
             vars.String="Stato";
             vars.Export = true;
-            var.AccessRights = AccessRights.READABLE;
+            var.AccessRights = HMI.AccessRights.READABLE;
             var.Code = plc.Code;
             var.OneText = "Acceso";
             var.ZeroText = "Spento";
@@ -534,7 +534,7 @@ namespace PLCSketch
                     em.StartData=22;
                     vh.Code = plc.Code;
                     vh.EUCode = (byte)1;
-                    vh.AccessRights = AccessRights.WRITEABLE;
+                    vh.AccessRights = HMI.AccessRights.WRITEABLE;
                     vh.Type = RalroVio.Controls.Pin.Types.INTEGER;
                     vh.Len = 1;
                     vh.MinValue = 0.0;
@@ -547,7 +547,7 @@ namespace PLCSketch
 
                     vm.Code = plc.Code;
                     vm.EUCode = (byte)0;
-                    vm.AccessRights = AccessRights.WRITEABLE;
+                    vm.AccessRights = HMI.AccessRights.WRITEABLE;
                     vm.Type = RalroVio.Controls.Pin.Types.INTEGER;
                     vm.Len = 1;
                     vm.MinValue = 0.0;
@@ -560,7 +560,7 @@ namespace PLCSketch
 
                     eh.Code = plc.Code;
                     eh.EUCode = (byte)1;
-                    eh.AccessRights = AccessRights.WRITEABLE;
+                    eh.AccessRights = HMI.AccessRights.WRITEABLE;
                     eh.Type = RalroVio.Controls.Pin.Types.INTEGER;
                     eh.Len = 1;
                     eh.MinValue = 0.0;
@@ -573,7 +573,7 @@ namespace PLCSketch
 
                     em.Code = plc.Code;
                     em.EUCode = (byte)0;
-                    em.AccessRights = AccessRights.WRITEABLE;
+                    em.AccessRights = HMI.AccessRights.WRITEABLE;
                     em.Type = RalroVio.Controls.Pin.Types.INTEGER;
                     em.Len = 1;
                     em.MinValue = 0.0;
@@ -639,7 +639,7 @@ namespace PLCSketch
                         em.StartData=22;
                         vh.Code = plc.Code;
                         vh.EUCode = (byte)1;
-                        vh.AccessRights = AccessRights.WRITEABLE;
+                        vh.AccessRights = HMI.AccessRights.WRITEABLE;
                         vh.Type = RalroVio.Controls.Pin.Types.INTEGER;
                         vh.Len = 1;
                         vh.MinValue = 0.0;
@@ -653,7 +653,7 @@ namespace PLCSketch
 
                         vm.Code = plc.Code;
                         vm.EUCode = (byte)0;
-                        vm.AccessRights = AccessRights.WRITEABLE;
+                        vm.AccessRights = HMI.AccessRights.WRITEABLE;
                         vm.Type = RalroVio.Controls.Pin.Types.INTEGER;
                         vm.Len = 1;
                         vm.MinValue = 0.0;
@@ -665,7 +665,7 @@ namespace PLCSketch
 
                         eh.Code = plc.Code;
                         eh.EUCode = (byte)1;
-                        eh.AccessRights = AccessRights.WRITEABLE;
+                        eh.AccessRights = HMI.AccessRights.WRITEABLE;
                         eh.Type = RalroVio.Controls.Pin.Types.INTEGER;
                         eh.Len = 1;
                         eh.MinValue = 0.0;
@@ -677,7 +677,7 @@ namespace PLCSketch
 
                         em.Code = plc.Code;
                         em.EUCode = (byte)0;
-                        em.AccessRights = AccessRights.WRITEABLE;
+                        em.AccessRights = HMI.AccessRights.WRITEABLE;
                         em.Type = RalroVio.Controls.Pin.Types.INTEGER;
                         em.Len = 1;
                         em.MinValue = 0.0;
@@ -703,7 +703,7 @@ namespace PLCSketch
                     vars.Name=pinname;
                     vars.Export = true;
                     vars.String="Disattiva Giorno";
-                    var.AccessRights = AccessRights.WRITEABLE;
+                    var.AccessRights = HMI.AccessRights.WRITEABLE;
                     var.Code = plc.Code;
                     var.Type = RalroVio.Controls.Pin.Types.BOOLEAN;
                     var.Len = 1;
@@ -759,7 +759,7 @@ namespace PLCSketch
             HMINode.HMIID_SetSubCode(ref node.HMIID, (byte)PONOFF_SUBIDS.CODE_Y);
             node.Export = true;
             node.Name = "Y";
-            node.AccessRights = AccessRights.READABLE;
+            node.AccessRights = HMI.AccessRights.READABLE;
             node.Remark = Remark;
             node.SamplingTime=scantime;
             node.Code = plc.Code;
@@ -812,7 +812,7 @@ namespace PLCSketch
                     anode.Remark= App.Resources.GetString("STRING_BLOCK_PONOFF_FASCIA");
                     anode.Code = plc.Code;
                     anode.eucode = 3;
-                    anode.AccessRights = AccessRights.READWRITE;
+                    anode.AccessRights = HMI.AccessRights.READWRITE;
                     anode.Type = RalroVio.Controls.Pin.Types.INTEGER;
                     anode.CanonicalType = RalroVio.Controls.Pin.Types.INTEGER;
                     anode.Len = 1;
@@ -838,7 +838,7 @@ namespace PLCSketch
                     anode.Remark=App.Resources.GetString("STRING_BLOCK_PONOFF_FASCIA");
                     anode.Code = plc.Code;
                     anode.eucode = 2;
-                    anode.AccessRights = AccessRights.READWRITE;
+                    anode.AccessRights = HMI.AccessRights.READWRITE;
                     anode.Type = RalroVio.Controls.Pin.Types.INTEGER;
                     anode.CanonicalType = RalroVio.Controls.Pin.Types.INTEGER;
                     anode.Len = 1;
@@ -863,7 +863,7 @@ namespace PLCSketch
                     anode.Remark=App.Resources.GetString("STRING_BLOCK_PONOFF_FASCIA");
                     anode.Code = plc.Code;
                     anode.eucode = 3;
-                    anode.AccessRights = AccessRights.READWRITE;
+                    anode.AccessRights = HMI.AccessRights.READWRITE;
                     anode.Type = RalroVio.Controls.Pin.Types.INTEGER;
                     anode.CanonicalType = RalroVio.Controls.Pin.Types.INTEGER;
                     anode.Len = 1;
@@ -887,7 +887,7 @@ namespace PLCSketch
                     anode.Remark=App.Resources.GetString("STRING_BLOCK_PONOFF_FASCIA");
                     anode.Code = plc.Code;
                     anode.eucode = 2;
-                    anode.AccessRights = AccessRights.READWRITE;
+                    anode.AccessRights = HMI.AccessRights.READWRITE;
                     anode.Type = RalroVio.Controls.Pin.Types.INTEGER;
                     anode.CanonicalType = RalroVio.Controls.Pin.Types.INTEGER;
                     anode.Len = 1;
@@ -917,7 +917,7 @@ namespace PLCSketch
                     HMINode.HMIID_SetSubCode(ref node.HMIID, (byte)(10 + i));
                     node.Export = true;
                     node.Name = daynames[i];
-                    node.AccessRights = AccessRights.READWRITE;
+                    node.AccessRights = HMI.AccessRights.READWRITE;
                     node.Remark=App.Resources.GetString("STRING_BLOCK_PONOFF_DAYSTATE");
                     node.SamplingTime=scantime;
                     node.Code = plc.Code;
@@ -968,7 +968,7 @@ namespace PLCSketch
                         anode.Remark=App.Resources.GetString("STRING_BLOCK_PONOFF_FASCIA");
                         anode.Code = plc.Code;
                         anode.eucode = 3;
-                        anode.AccessRights = AccessRights.READWRITE;
+                        anode.AccessRights = HMI.AccessRights.READWRITE;
                         anode.Type = RalroVio.Controls.Pin.Types.INTEGER;
                         anode.CanonicalType = RalroVio.Controls.Pin.Types.INTEGER;
                         anode.Len = 1;
@@ -994,7 +994,7 @@ namespace PLCSketch
                         anode.Remark=App.Resources.GetString("STRING_BLOCK_PONOFF_FASCIA");
                         anode.Code = plc.Code;
                         anode.eucode = 2;
-                        anode.AccessRights = AccessRights.READWRITE;
+                        anode.AccessRights = HMI.AccessRights.READWRITE;
                         anode.Type = RalroVio.Controls.Pin.Types.INTEGER;
                         anode.CanonicalType = RalroVio.Controls.Pin.Types.INTEGER;
                         anode.Len = 1;
@@ -1019,7 +1019,7 @@ namespace PLCSketch
                         anode.Remark=App.Resources.GetString("STRING_BLOCK_PONOFF_FASCIA");
                         anode.Code = plc.Code;
                         anode.eucode = 3;
-                        anode.AccessRights = AccessRights.READWRITE;
+                        anode.AccessRights = HMI.AccessRights.READWRITE;
                         anode.Type = RalroVio.Controls.Pin.Types.INTEGER;
                         anode.CanonicalType = RalroVio.Controls.Pin.Types.INTEGER;
                         anode.Len = 1;
@@ -1043,7 +1043,7 @@ namespace PLCSketch
                         anode.Remark=App.Resources.GetString("STRING_BLOCK_PONOFF_FASCIA");
                         anode.Code = plc.Code;
                         anode.eucode = 2;
-                        anode.AccessRights = AccessRights.READWRITE;
+                        anode.AccessRights = HMI.AccessRights.READWRITE;
                         anode.Type = RalroVio.Controls.Pin.Types.INTEGER;
                         anode.CanonicalType = RalroVio.Controls.Pin.Types.INTEGER;
                         anode.Len = 1;
@@ -1097,7 +1097,7 @@ namespace PLCSketch
                     anode.Remark=App.Resources.GetString("STRING_BLOCK_PONOFF_FESTIVITY");
                     anode.Code = plc.Code;
                     anode.eucode = 4;
-                    anode.AccessRights = AccessRights.READWRITE;
+                    anode.AccessRights = HMI.AccessRights.READWRITE;
                     anode.Type = RalroVio.Controls.Pin.Types.INTEGER;
                     anode.CanonicalType = RalroVio.Controls.Pin.Types.INTEGER;
                     anode.Len = 1;
@@ -1123,7 +1123,7 @@ namespace PLCSketch
                     anode.Remark=App.Resources.GetString("STRING_BLOCK_PONOFF_FESTIVITY");
                     anode.Code = plc.Code;
                     anode.eucode = 5;
-                    anode.AccessRights = AccessRights.READWRITE;
+                    anode.AccessRights = HMI.AccessRights.READWRITE;
                     anode.Type = RalroVio.Controls.Pin.Types.INTEGER;
                     anode.CanonicalType = RalroVio.Controls.Pin.Types.INTEGER;
                     anode.Len = 1;
@@ -1148,7 +1148,7 @@ namespace PLCSketch
                     anode.Remark = App.Resources.GetString("STRING_BLOCK_PONOFF_FESTIVITY");
                     anode.Code = plc.Code;
                     anode.eucode = 4;
-                    anode.AccessRights = AccessRights.READWRITE;
+                    anode.AccessRights = HMI.AccessRights.READWRITE;
                     anode.Type = RalroVio.Controls.Pin.Types.INTEGER;
                     anode.CanonicalType = RalroVio.Controls.Pin.Types.INTEGER;
                     anode.Len = 1;
@@ -1172,7 +1172,7 @@ namespace PLCSketch
                     anode.Remark=App.Resources.GetString("STRING_BLOCK_PONOFF_FESTIVITY");
                     anode.Code = plc.Code;
                     anode.eucode = 5;
-                    anode.AccessRights = AccessRights.READWRITE;
+                    anode.AccessRights = HMI.AccessRights.READWRITE;
                     anode.Type = RalroVio.Controls.Pin.Types.INTEGER;
                     anode.CanonicalType = RalroVio.Controls.Pin.Types.INTEGER;
                     anode.Len = 1;
@@ -1221,7 +1221,7 @@ namespace PLCSketch
                     anode.Remark=App.Resources.GetString("STRING_BLOCK_PONOFF_HOLIDAY");
                     anode.Code = plc.Code;
                     anode.eucode = 4;
-                    anode.AccessRights = AccessRights.READWRITE;
+                    anode.AccessRights = HMI.AccessRights.READWRITE;
                     anode.Type = RalroVio.Controls.Pin.Types.INTEGER;
                     anode.CanonicalType = RalroVio.Controls.Pin.Types.INTEGER;
                     anode.Len = 1;
@@ -1247,7 +1247,7 @@ namespace PLCSketch
                     anode.Remark=App.Resources.GetString("STRING_BLOCK_PONOFF_HOLIDAY");
                     anode.Code = plc.Code;
                     anode.eucode = 5;
-                    anode.AccessRights = AccessRights.READWRITE;
+                    anode.AccessRights = HMI.AccessRights.READWRITE;
                     anode.Type = RalroVio.Controls.Pin.Types.INTEGER;
                     anode.CanonicalType = RalroVio.Controls.Pin.Types.INTEGER;
                     anode.Len = 1;
@@ -1272,7 +1272,7 @@ namespace PLCSketch
                     anode.Remark=App.Resources.GetString("STRING_BLOCK_PONOFF_HOLIDAY");
                     anode.Code = plc.Code;
                     anode.eucode = 4;
-                    anode.AccessRights = AccessRights.READWRITE;
+                    anode.AccessRights = HMI.AccessRights.READWRITE;
                     anode.Type = RalroVio.Controls.Pin.Types.INTEGER;
                     anode.CanonicalType = RalroVio.Controls.Pin.Types.INTEGER;
                     anode.Len = 1;
@@ -1296,7 +1296,7 @@ namespace PLCSketch
                     anode.Remark=App.Resources.GetString("STRING_BLOCK_PONOFF_HOLIDAY");
                     anode.Code = plc.Code;
                     anode.eucode = 5;
-                    anode.AccessRights = AccessRights.READWRITE;
+                    anode.AccessRights = HMI.AccessRights.READWRITE;
                     anode.Type = RalroVio.Controls.Pin.Types.INTEGER;
                     anode.CanonicalType = RalroVio.Controls.Pin.Types.INTEGER;
                     anode.Len = 1;
@@ -1357,7 +1357,7 @@ namespace PLCSketch
             HMINode.HMIID_SetSubCode(ref node.HMIID, (byte)PONOFF_SUBIDS.CODE_Y);
             node.Export = true;
             node.Name = "Y";
-            node.AccessRights = AccessRights.READABLE;
+            node.AccessRights = HMI.AccessRights.READABLE;
             node.Remark = Remark;
             node.SamplingTime=scantime;
             node.Code = plc.Code;
@@ -1374,7 +1374,7 @@ namespace PLCSketch
                 bufnode.Name = "Program";
                 // Daily mode exposes only the single 32-byte day block.
                 bufnode.Len = 32;
-                bufnode.AccessRights = AccessRights.READWRITE;
+                bufnode.AccessRights = HMI.AccessRights.READWRITE;
                 bufnode.Remark = "";
                 bufnode.SamplingTime=10000;
                 bufnode.Code = plc.Code;
@@ -1394,7 +1394,7 @@ namespace PLCSketch
                 // 224 bytes covers all seven 32-byte day blocks. The active mask at offset 224 is
                 // exposed separately, as DayStatus.
                 bufnode.Len = 224;
-                bufnode.AccessRights = AccessRights.READWRITE;
+                bufnode.AccessRights = HMI.AccessRights.READWRITE;
                 bufnode.Remark = "";
                 bufnode.SamplingTime=10000;
                 bufnode.Code = plc.Code;
@@ -1409,7 +1409,7 @@ namespace PLCSketch
                 anode.Export = true;
                 anode.Name = "DayStatus";
                 anode.Len = 1;
-                anode.AccessRights = AccessRights.READWRITE;
+                anode.AccessRights = HMI.AccessRights.READWRITE;
                 anode.Remark = "";
                 anode.Code = plc.Code;
                 anode.Type = RalroVio.Controls.Pin.Types.INTEGER;
@@ -1426,7 +1426,7 @@ namespace PLCSketch
                 HMINode.HMIID_SetSubCode(ref bufnode.HMIID, (byte)PONOFF_SUBIDS.CODE_MONDAY);
                 bufnode.Export = true;
                 bufnode.Name = "Monday";
-                bufnode.AccessRights = AccessRights.READWRITE;
+                bufnode.AccessRights = HMI.AccessRights.READWRITE;
                 bufnode.Remark=App.Resources.GetString("STRING_BLOCK_PONOFF_FASCIA");
                 bufnode.SamplingTime=10000;
                 bufnode.Code = plc.Code;
@@ -1443,7 +1443,7 @@ namespace PLCSketch
                 HMINode.HMIID_SetSubCode(ref bufnode.HMIID, (byte)PONOFF_SUBIDS.CODE_TUESDAY);
                 bufnode.Export = true;
                 bufnode.Name = "Tuesday";
-                bufnode.AccessRights = AccessRights.READWRITE;
+                bufnode.AccessRights = HMI.AccessRights.READWRITE;
                 bufnode.Remark=App.Resources.GetString("STRING_BLOCK_PONOFF_FASCIA");
                 bufnode.SamplingTime=10000;
                 bufnode.Code = plc.Code;
@@ -1458,7 +1458,7 @@ namespace PLCSketch
                 HMINode.HMIID_SetSubCode(ref bufnode.HMIID, (byte)PONOFF_SUBIDS.CODE_WENESDAY);
                 bufnode.Export = true;
                 bufnode.Name = "Wednesday";
-                bufnode.AccessRights = AccessRights.READWRITE;
+                bufnode.AccessRights = HMI.AccessRights.READWRITE;
                 bufnode.Remark=App.Resources.GetString("STRING_BLOCK_PONOFF_FASCIA");
                 bufnode.SamplingTime=10000;
                 bufnode.Code = plc.Code;
@@ -1473,7 +1473,7 @@ namespace PLCSketch
                 HMINode.HMIID_SetSubCode(ref bufnode.HMIID, (byte)PONOFF_SUBIDS.CODE_THURSDAY);
                 bufnode.Export = true;
                 bufnode.Name = "Thursday";
-                bufnode.AccessRights = AccessRights.READWRITE;
+                bufnode.AccessRights = HMI.AccessRights.READWRITE;
                 bufnode.Remark=App.Resources.GetString("STRING_BLOCK_PONOFF_FASCIA");
                 bufnode.SamplingTime=10000;
                 bufnode.Code = plc.Code;
@@ -1488,7 +1488,7 @@ namespace PLCSketch
                 HMINode.HMIID_SetSubCode(ref bufnode.HMIID, (byte)PONOFF_SUBIDS.CODE_FRIDAY);
                 bufnode.Export = true;
                 bufnode.Name = "Friday";
-                bufnode.AccessRights = AccessRights.READWRITE;
+                bufnode.AccessRights = HMI.AccessRights.READWRITE;
                 bufnode.Remark=App.Resources.GetString("STRING_BLOCK_PONOFF_FASCIA");
                 bufnode.SamplingTime=10000;
                 bufnode.Code = plc.Code;
@@ -1503,7 +1503,7 @@ namespace PLCSketch
                 HMINode.HMIID_SetSubCode(ref bufnode.HMIID, (byte)PONOFF_SUBIDS.CODE_SATURDAY);
                 bufnode.Export = true;
                 bufnode.Name = "Saturday";
-                bufnode.AccessRights = AccessRights.READWRITE;
+                bufnode.AccessRights = HMI.AccessRights.READWRITE;
                 bufnode.Remark=App.Resources.GetString("STRING_BLOCK_PONOFF_FASCIA");
                 bufnode.SamplingTime=10000;
                 bufnode.Code = plc.Code;
@@ -1518,7 +1518,7 @@ namespace PLCSketch
                 HMINode.HMIID_SetSubCode(ref bufnode.HMIID, (byte)PONOFF_SUBIDS.CODE_SUNDAY);
                 bufnode.Export = true;
                 bufnode.Name = "Sunday";
-                bufnode.AccessRights = AccessRights.READWRITE;
+                bufnode.AccessRights = HMI.AccessRights.READWRITE;
                 bufnode.Remark=App.Resources.GetString("STRING_BLOCK_PONOFF_FASCIA");
                 bufnode.SamplingTime=10000;
                 bufnode.Code = plc.Code;
@@ -1534,7 +1534,7 @@ namespace PLCSketch
                 node.Export = true;
                 node.Name = "MonState";
                 node.Remark=App.Resources.GetString("STRING_BLOCK_PONOFF_DAYSTATE");
-                node.AccessRights = AccessRights.READWRITE;
+                node.AccessRights = HMI.AccessRights.READWRITE;
                 node.Code = plc.Code;
                 node.Type = RalroVio.Controls.Pin.Types.BOOLEAN;
                 node.Len = 1;
@@ -1554,7 +1554,7 @@ namespace PLCSketch
                 node.Export = true;
                 node.Name = "TueState";
                 node.Remark=App.Resources.GetString("STRING_BLOCK_PONOFF_DAYSTATE");
-                node.AccessRights = AccessRights.READWRITE;
+                node.AccessRights = HMI.AccessRights.READWRITE;
                 node.Code = plc.Code;
                 node.Type = RalroVio.Controls.Pin.Types.BOOLEAN;
                 node.Len = 1;
@@ -1572,7 +1572,7 @@ namespace PLCSketch
                 node.Export = true;
                 node.Name = "WedState";
                 node.Remark=App.Resources.GetString("STRING_BLOCK_PONOFF_DAYSTATE");
-                node.AccessRights = AccessRights.READWRITE;
+                node.AccessRights = HMI.AccessRights.READWRITE;
                 node.Code = plc.Code;
                 node.Type = RalroVio.Controls.Pin.Types.BOOLEAN;
                 node.Len = 1;
@@ -1590,7 +1590,7 @@ namespace PLCSketch
                 node.Export = true;
                 node.Name = "ThuState";
                 node.Remark=App.Resources.GetString("STRING_BLOCK_PONOFF_DAYSTATE");
-                node.AccessRights = AccessRights.READWRITE;
+                node.AccessRights = HMI.AccessRights.READWRITE;
                 node.Code = plc.Code;
                 node.Type = RalroVio.Controls.Pin.Types.BOOLEAN;
                 node.Len = 1;
@@ -1608,7 +1608,7 @@ namespace PLCSketch
                 node.Export = true;
                 node.Name = "FriState";
                 node.Remark=App.Resources.GetString("STRING_BLOCK_PONOFF_DAYSTATE");
-                node.AccessRights = AccessRights.READWRITE;
+                node.AccessRights = HMI.AccessRights.READWRITE;
                 node.Code = plc.Code;
                 node.Type = RalroVio.Controls.Pin.Types.BOOLEAN;
                 node.Len = 1;
@@ -1626,7 +1626,7 @@ namespace PLCSketch
                 node.Export = true;
                 node.Name = "SatState";
                 node.Remark=App.Resources.GetString("STRING_BLOCK_PONOFF_DAYSTATE");
-                node.AccessRights = AccessRights.READWRITE;
+                node.AccessRights = HMI.AccessRights.READWRITE;
                 node.Code = plc.Code;
                 node.Type = RalroVio.Controls.Pin.Types.BOOLEAN;
                 node.Len = 1;
@@ -1644,7 +1644,7 @@ namespace PLCSketch
                 node.Export = true;
                 node.Name = "SunState";
                 node.Remark=App.Resources.GetString("STRING_BLOCK_PONOFF_DAYSTATE");
-                node.AccessRights = AccessRights.READWRITE;
+                node.AccessRights = HMI.AccessRights.READWRITE;
                 node.Code = plc.Code;
                 node.Type = RalroVio.Controls.Pin.Types.BOOLEAN;
                 node.Len = 1;
@@ -1662,7 +1662,7 @@ namespace PLCSketch
                 HMINode.HMIID_SetSubCode(ref bufnode.HMIID, (byte)PONOFF_SUBIDS.CODE_FESTIVITY);
                 bufnode.Export = true;
                 bufnode.Name = "Festivities";
-                bufnode.AccessRights = AccessRights.READWRITE;
+                bufnode.AccessRights = HMI.AccessRights.READWRITE;
                 bufnode.Remark=App.Resources.GetString("STRING_BLOCK_PONOFF_FESTIVITY");
                 bufnode.SamplingTime=10000;
                 bufnode.Code = plc.Code;
@@ -1678,7 +1678,7 @@ namespace PLCSketch
                 HMINode.HMIID_SetSubCode(ref bufnode.HMIID, (byte)PONOFF_SUBIDS.CODE_HOLIDAY);
                 bufnode.Export = true;
                 bufnode.Name = "Holidays";
-                bufnode.AccessRights = AccessRights.READWRITE;
+                bufnode.AccessRights = HMI.AccessRights.READWRITE;
                 bufnode.Remark=App.Resources.GetString("STRING_BLOCK_PONOFF_HOLIDAY");
                 bufnode.SamplingTime=10000;
                 bufnode.Code = plc.Code;

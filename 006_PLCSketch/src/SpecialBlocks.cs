@@ -652,7 +652,7 @@ namespace PLCSketch
             }
         }
 
-        public static FixedAddressBlock CreateLibrary(Pin.Types type, String blockname, String name, int address, byte bit, bool output)
+        public static FixedAddressBlock CreateLibrary(Pin.Types type, String blockname, String name, int address, byte bit, bool output = false)
         {
             FixedAddressBlock fab = new FixedAddressBlock();
             fab.Name = name;

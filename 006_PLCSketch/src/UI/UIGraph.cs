@@ -8,7 +8,6 @@ using System.Windows.Forms;
 
 using RalroVio.Controls;
 using DataLoggers;
-using RalroVio.Controls.Utils;
 using LorleLor.Serialization;
 
 namespace PLCSketch.UI
