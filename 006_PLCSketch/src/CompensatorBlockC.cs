@@ -5,6 +5,7 @@ using System.Management;
 using System.Security.Cryptography;
 using LorleLor.Serialization;
 using SelriVo.Designer;
+using RalroVio.Controls;
 using static RalroVio.Controls.Drawable;
 using SelriVo.Runtime;
 using SelriVo.IO;

@@ -16,6 +16,11 @@ namespace PLCSketch
         [BinSerializable(300)] public int Channel;
         [BinSerializable(301)] public int intLoopCycles;
 
+        // Modbus function codes the FC byte takes.
+        public const byte FUNC_READ_HOLDING_REGISTERS = 3;
+        public const byte FUNC_READ_INPUT_REGISTERS = 4;
+        public const byte FUNC_PRESET_MULTIBLE_REGISTERS = 16;
+
         public enum Modes : byte
         {
             Slave = 0,

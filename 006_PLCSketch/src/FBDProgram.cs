@@ -442,7 +442,7 @@ namespace PLCSketch
                         p.Address = pin.Address;
                         p.AbsoluteAddress = pin.AbsoluteAddress;
                         p.Bit = pin.Bit;
-                        if ((p.Type & PinPLCType.Array) != 0)
+                        if ((p.Type & Pin.Types.ARRAY) != 0)
                         {
                             if (p.Len == 0)
                                 p.Len = pin.Len;
@@ -554,7 +554,7 @@ namespace PLCSketch
                                 p_start.Address = p.Address;
                                 p_start.AbsoluteAddress = p.AbsoluteAddress;
                                 p_start.Bit = p.Bit;
-                                if ((p.Type & PinPLCType.Array) != 0)
+                                if ((p.Type & Pin.Types.ARRAY) != 0)
                                 {
                                     if (p_start.Len == 0)
                                         p_start.Len = p.Len;
@@ -612,7 +612,7 @@ namespace PLCSketch
                                         p_start.Address = p.Address;
                                         p_start.AbsoluteAddress = p.AbsoluteAddress;
                                         p_start.Bit = p.Bit;
-                                        if ((p.Type & PinPLCType.Array) != 0)
+                                        if ((p.Type & Pin.Types.ARRAY) != 0)
                                         {
                                             if (p_start.Len == 0)
                                                 p_start.Len = p.Len;

@@ -616,7 +616,7 @@ namespace PLCSketch
 					item.OneText				= dnode.OneText;
 					item.ZeroText				= dnode.ZeroText;
 					item.Bit					= dnode.Bit;
-					item.ItemType				= NativeItemType.AsBit;
+					item.ItemType				= NativeItemType.Digital;
 					item.Address				= string.Format("{0:X6}", dnode.Address);
 					item.Len					= dnode.Len;
 					item.SamplingRate			= dnode.SamplingTime;
@@ -641,7 +641,7 @@ namespace PLCSketch
 					item.Min					= anode.MinValue;
 					item.Max					= anode.MaxValue;
 					item.Deadband				= anode.Deadband;
-					item.ItemType				= NativeItemType.AsNumber;
+					item.ItemType				= NativeItemType.Analog;
 					item.Description			= this.Remark;
 					item.ProtocolFlags			= this.ProtocolFlags;
 				}
@@ -655,7 +655,7 @@ namespace PLCSketch
 					item.NativeDataType		= typeof(System.Byte[]).FullName;
 					item.CanonicalDataType	= typeof(System.Byte[]).FullName;
 					item.SamplingRate			= bnode.SamplingTime;
-					item.ItemType				= NativeItemType.AsBuffer;
+					item.ItemType				= NativeItemType.Buffer;
 					item.Description			= this.Remark;
 					item.ProtocolFlags			= this.ProtocolFlags;
 				}
@@ -673,7 +673,7 @@ namespace PLCSketch
 					item.ProtocolFlags			= this.ProtocolFlags;
 					// Pin type values with bit 64 set are sent as buffers.
 					if (((int)bnode.Type & 64) == 64)
-						item.ItemType			= NativeItemType.AsBuffer;
+						item.ItemType			= NativeItemType.Buffer;
 				}
 			}
 		}

@@ -490,7 +490,7 @@ namespace PLCSketch
                     {
                         // On a DDCCompact, the first board in the list is ignored, so its slot is
                         // never treated as occupied.
-                        if ((boardslist[0] == board) && (board.PLC is SelriVo.PLCTypes.DDCCompact))
+                        if ((boardslist[0] == board) && (board.PLC is DDCCompact))
                         {
                             continue;
                         }

@@ -189,7 +189,7 @@ namespace PLCSketch
 				// 1-based index.
 				ADCSetting adcSetting = new ADCSetting(); 
 				this.Settings.ADCsSettings.Add(adcSetting);
-				adcSetting.Name = this.AIEUAREA_STRING+(i+1).ToString();
+				adcSetting.Name = AIEUAREA_STRING+(i+1).ToString();
 				adcSetting.Type = ADCSetting.ADCChannelType.INPUT_010V;
 				adcSetting.SetDefault();
 			}
@@ -568,7 +568,7 @@ namespace PLCSketch
             {
                 App.AddError(new Error(String.Format(App.Resources.GetString("REBUILD_ERROR_MISSINGVARIABLE"), s), String.Format(App.Resources.GetString("REBUILD_CONTEXT_COMPILINGPLC"), this.Name, this.Code)));
             }
-            s = this.CVAREA_LEN;
+            s = CVAREA_LEN;
             if (symbols.Contains(s))
             {
                 try
@@ -584,7 +584,7 @@ namespace PLCSketch
             {
                 App.AddError(new Error(String.Format(App.Resources.GetString("REBUILD_ERROR_MISSINGVARIABLE"), s), String.Format(App.Resources.GetString("REBUILD_CONTEXT_COMPILINGPLC"), this.Name, this.Code)));
             }
-            s = this.VMAREA_ADDRESS;
+            s = VMAREA_ADDRESS;
             if (symbols.Contains(s))
             {
                 try
@@ -600,7 +600,7 @@ namespace PLCSketch
             {
                 App.AddError(new Error(String.Format(App.Resources.GetString("REBUILD_ERROR_MISSINGVARIABLE"), s), String.Format(App.Resources.GetString("REBUILD_CONTEXT_COMPILINGPLC"), this.Name, this.Code)));
             }
-            s = this.VMAREA_LEN;
+            s = VMAREA_LEN;
             if (symbols.Contains(s))
             {
                 try
@@ -616,7 +616,7 @@ namespace PLCSketch
             {
                 App.AddError(new Error(String.Format(App.Resources.GetString("REBUILD_ERROR_MISSINGVARIABLE"), s), String.Format(App.Resources.GetString("REBUILD_CONTEXT_COMPILINGPLC"), this.Name, this.Code)));
             }
-            s = this.NVVAREA_ADDRESS;
+            s = NVVAREA_ADDRESS;
             if (symbols.Contains(s))
             {
                 try
@@ -632,7 +632,7 @@ namespace PLCSketch
             {
                 App.AddError(new Error(String.Format(App.Resources.GetString("REBUILD_ERROR_MISSINGVARIABLE"), s), String.Format(App.Resources.GetString("REBUILD_CONTEXT_COMPILINGPLC"), this.Name, this.Code)));
             }
-            s = this.NVVAREA_LEN;
+            s = NVVAREA_LEN;
             if (symbols.Contains(s))
             {
                 try
@@ -648,7 +648,7 @@ namespace PLCSketch
             {
                 App.AddError(new Error(String.Format(App.Resources.GetString("REBUILD_ERROR_MISSINGVARIABLE"), s), String.Format(App.Resources.GetString("REBUILD_CONTEXT_COMPILINGPLC"), this.Name, this.Code)));
             }
-            s = this.VVAREA_ADDRESS;
+            s = VVAREA_ADDRESS;
             if (symbols.Contains(s))
             {
                 try
@@ -664,7 +664,7 @@ namespace PLCSketch
             {
                 App.AddError(new Error(String.Format(App.Resources.GetString("REBUILD_ERROR_MISSINGVARIABLE"), s), String.Format(App.Resources.GetString("REBUILD_CONTEXT_COMPILINGPLC"), this.Name, this.Code)));
             }
-            s = this.VVAREA_LEN;
+            s = VVAREA_LEN;
             if (symbols.Contains(s))
             {
                 try
@@ -680,7 +680,7 @@ namespace PLCSketch
             {
                 App.AddError(new Error(String.Format(App.Resources.GetString("REBUILD_ERROR_MISSINGVARIABLE"), s), String.Format(App.Resources.GetString("REBUILD_CONTEXT_COMPILINGPLC"), this.Name, this.Code)));
             }
-            s = this.SVAREA_ADDRESS;
+            s = SVAREA_ADDRESS;
             if (symbols.Contains(s))
             {
                 try
@@ -696,7 +696,7 @@ namespace PLCSketch
             {
                 App.AddError(new Error(String.Format(App.Resources.GetString("REBUILD_ERROR_MISSINGVARIABLE"), s), String.Format(App.Resources.GetString("REBUILD_CONTEXT_COMPILINGPLC"), this.Name, this.Code)));
             }
-            s = this.SVBITAREA_LEN;
+            s = SVBITAREA_LEN;
             if (symbols.Contains(s))
             {
                 try
@@ -716,12 +716,12 @@ namespace PLCSketch
                 App.AddError(new Error(String.Format(App.Resources.GetString("REBUILD_ERROR_MISSINGVARIABLE"), s), String.Format(App.Resources.GetString("REBUILD_CONTEXT_COMPILINGPLC"), this.Name, this.Code)));
             }
 
-            s = this.CVBITAREA_ADDRESS;
+            s = CVBITAREA_ADDRESS;
             // The CV bit area starts right after the CV byte area. That is why the CV address and
             // length must be read first. If either symbol was missing or bad, this uses whatever
             // value the area held before, such as the default length of 1024.
             this.CVBitArea.Address = CVArea.Address + CVArea.MaxLength;
-            s = this.CVBITAREA_LEN;
+            s = CVBITAREA_LEN;
             if (symbols.Contains(s))
             {
                 try
@@ -738,11 +738,11 @@ namespace PLCSketch
                 App.AddError(new Error(String.Format(App.Resources.GetString("REBUILD_ERROR_MISSINGVARIABLE"), s), String.Format(App.Resources.GetString("REBUILD_CONTEXT_COMPILINGPLC"), this.Name, this.Code)));
             }
 
-            s = this.VMBITAREA_ADDRESS;
+            s = VMBITAREA_ADDRESS;
             // The VM bit area starts right after the VM byte area. With VMArea at 8192 and a
             // length of 2048, it starts at 10240.
             this.VMBitArea.Address = VMArea.Address + VMArea.MaxLength;
-            s = this.VMBITAREA_LEN;
+            s = VMBITAREA_LEN;
             if (symbols.Contains(s))
             {
                 try
@@ -758,11 +758,11 @@ namespace PLCSketch
             {
                 App.AddError(new Error(String.Format(App.Resources.GetString("REBUILD_ERROR_MISSINGVARIABLE"), s), String.Format(App.Resources.GetString("REBUILD_CONTEXT_COMPILINGPLC"), this.Name, this.Code)));
             }
-            s = this.NVVBITAREA_ADDRESS;
+            s = NVVBITAREA_ADDRESS;
             // The NVV bit area starts right after the NVV byte area, so the NVV symbols must be
             // read before this line.
             this.NVVBitArea.Address = NVVArea.Address + NVVArea.MaxLength;
-            s = this.NVVBITAREA_LEN;
+            s = NVVBITAREA_LEN;
             if (symbols.Contains(s))
             {
                 try
@@ -779,11 +779,11 @@ namespace PLCSketch
                 App.AddError(new Error(String.Format(App.Resources.GetString("REBUILD_ERROR_MISSINGVARIABLE"), s), String.Format(App.Resources.GetString("REBUILD_CONTEXT_COMPILINGPLC"), this.Name, this.Code)));
             }
 
-            s = this.VVBITAREA_ADDRESS;
+            s = VVBITAREA_ADDRESS;
             // The VV bit area starts right after the VV byte area, so the VV symbols must be read
             // before this line.
             this.VVBitArea.Address = VVArea.Address + VVArea.MaxLength;
-            s = this.VVBITAREA_LEN;
+            s = VVBITAREA_LEN;
             if (symbols.Contains(s))
             {
                 try
@@ -799,9 +799,9 @@ namespace PLCSketch
             {
                 App.AddError(new Error(String.Format(App.Resources.GetString("REBUILD_ERROR_MISSINGVARIABLE"), s), String.Format(App.Resources.GetString("REBUILD_CONTEXT_COMPILINGPLC"), this.Name, this.Code)));
             }
-            s = this.VVBITAREA_ADDRESS;
+            s = VVBITAREA_ADDRESS;
             this.VVBitArea.Address = VVArea.Address + VVArea.MaxLength;
-            s = this.SVBITAREA_LEN;
+            s = SVBITAREA_LEN;
             if (symbols.Contains(s))
             {
                 try

@@ -11,15 +11,15 @@ namespace PLCSketch
         public PLC_A202010V()
         {
             MLA2O2010V M_BOARD = new MLA2O2010V(this);
-            M_BOARD.ADCAddress = AIBINAREA_ADDRESS;
+            M_BOARD.ADCAddress = (uint)AIBINAREA_ADDRESS;
 
             // The board is added before Boards.ADCs is touched, because the ADC entries come from
             // AddBoard.
             AddBoard(M_BOARD);
 
             // No SensorID is set, so both ADCs keep the board's own sensor default.
-            Boards.ADCs[0].Samples = 1;
-            Boards.ADCs[1].Samples = 1;
+            ((ADC)Boards.ADCs[0]).Samples = 1;
+            ((ADC)Boards.ADCs[1]).Samples = 1;
 
             // Diagnostic mask 3 is 251, which is 255 with bit 2 cleared; masks 1 and 2 keep all
             // eight bits.

@@ -11,16 +11,16 @@ namespace PLCSketch
         public PLC_A202R10K()
         {
             MLA2O2R10K M_BOARD = new MLA2O2R10K(this);
-            M_BOARD.ADCAddress = AIBINAREA_ADDRESS;
+            M_BOARD.ADCAddress = (uint)AIBINAREA_ADDRESS;
             // The board is added before its ADCs are configured, because Boards.ADCs is filled in
             // by AddBoard.
             AddBoard(M_BOARD);
 
             // Both analog inputs use sensor 22, each with a single sample.
-            Boards.ADCs[0].SensorID = 22;
-            Boards.ADCs[0].Samples = 1;
-            Boards.ADCs[1].SensorID = 22;
-            Boards.ADCs[1].Samples = 1;
+            ((ADC)Boards.ADCs[0]).SensorID = 22;
+            ((ADC)Boards.ADCs[0]).Samples = 1;
+            ((ADC)Boards.ADCs[1]).SensorID = 22;
+            ((ADC)Boards.ADCs[1]).Samples = 1;
 
             // Diagnostic mask 3 is 251, which is 255 with bit 2 cleared; masks 1 and 2 keep all
             // eight bits.

@@ -11,7 +11,7 @@ namespace PLCSketch
         public PLC_IO22MIX010V()
         {
             MLIO22MIX010V M_BOARD = new MLIO22MIX010V(this);
-            M_BOARD.ADCAddress = AIBINAREA_ADDRESS;
+            M_BOARD.ADCAddress = (uint)AIBINAREA_ADDRESS;
 
             // The board must be added before touching Boards.ADCs, since ADC entries 0 and 1 are
             // read from Boards after AddBoard.
@@ -19,8 +19,8 @@ namespace PLCSketch
 
             // No SensorID is set here, unlike the resistive variants, so both ADCs keep the
             // board's own sensor default.
-            Boards.ADCs[0].Samples = 1;
-            Boards.ADCs[1].Samples = 1;
+            ((ADC)Boards.ADCs[0]).Samples = 1;
+            ((ADC)Boards.ADCs[1]).Samples = 1;
 
             M_BOARD.MaskDiagnostic1 = 255;
             M_BOARD.MaskDiagnostic2 = 255;

@@ -11,17 +11,17 @@ namespace PLCSketch
         public PLC_IO22MIXR1700()
         {
             MLIO22MIXR1700 M_BOARD = new MLIO22MIXR1700(this);
-            M_BOARD.ADCAddress = AIBINAREA_ADDRESS;
+            M_BOARD.ADCAddress = (uint)AIBINAREA_ADDRESS;
 
             // AddBoard comes first so that Boards.ADCs holds this board's two ADC entries before
             // they are configured.
             AddBoard(M_BOARD);
 
             // Both analog inputs use sensor 302, each sampled once per reading.
-            Boards.ADCs[0].SensorID = 302;
-            Boards.ADCs[0].Samples = 1;
-            Boards.ADCs[1].SensorID = 302;
-            Boards.ADCs[1].Samples = 1;
+            ((ADC)Boards.ADCs[0]).SensorID = 302;
+            ((ADC)Boards.ADCs[0]).Samples = 1;
+            ((ADC)Boards.ADCs[1]).SensorID = 302;
+            ((ADC)Boards.ADCs[1]).Samples = 1;
 
             // Diagnostic mask 3 is 251, which is 255 with bit 2 cleared; masks 1 and 2 keep all
             // eight bits.

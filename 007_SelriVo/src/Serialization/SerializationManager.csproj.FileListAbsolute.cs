@@ -4,18 +4,6 @@ using System.Xml.Serialization;
 namespace SelriVo.Serialization
 {
     /// <summary>
-    /// Single-bit values, so kinds can be combined as flags.
-    /// </summary>
-    public enum NativeItemType
-    {
-        Digital = 0x01,
-        Analog = 0x02,
-        Binary = 0x04,
-        Buffer = 0x08,
-        Time = 0x10,
-    }
-
-    /// <summary>
     /// Byte-backed, so each driver id must stay within 0 to 255.
     /// </summary>
     public enum Drivers : byte
