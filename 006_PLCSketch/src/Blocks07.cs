@@ -683,7 +683,7 @@ namespace PLCSketch
                 analogNode = new HMIAnalogNode();
                 HMINode.HMIID_SetPLCCode(ref analogNode.HMIID, plc.UniqueID);
                 HMINode.HMIID_SetBlockCode(ref analogNode.HMIID, UniqueID);
-                HMINode.HMIID_SetSubCode(ref analogNode.HMIID, (uint)TIMER_SUBIDS.CODE_T);
+                HMINode.HMIID_SetSubCode(ref analogNode.HMIID, (byte)TIMER_SUBIDS.CODE_T);
                 analogNode.Export = false;
                 analogNode.FillFromProperty(GetProperties("Te"));
                 analogNode.Name = "T";
@@ -702,7 +702,7 @@ namespace PLCSketch
             digitalNode = new HMIDigitalNode();
             HMINode.HMIID_SetPLCCode(ref digitalNode.HMIID, plc.UniqueID);
             HMINode.HMIID_SetBlockCode(ref digitalNode.HMIID, UniqueID);
-            HMINode.HMIID_SetSubCode(ref digitalNode.HMIID, (uint)TIMER_SUBIDS.CODE_RESET);
+            HMINode.HMIID_SetSubCode(ref digitalNode.HMIID, (byte)TIMER_SUBIDS.CODE_RESET);
             digitalNode.Export = true;
             digitalNode.Name = "Reset";
             digitalNode.Remark = App.Resources.GetString("STRING_BLOCK_TIMER_SWRESET");
@@ -728,7 +728,7 @@ namespace PLCSketch
             analogNode = new HMIAnalogNode();
             HMINode.HMIID_SetPLCCode(ref analogNode.HMIID, plc.UniqueID);
             HMINode.HMIID_SetBlockCode(ref analogNode.HMIID, UniqueID);
-            HMINode.HMIID_SetSubCode(ref analogNode.HMIID, (uint)TIMER_SUBIDS.CODE_TE);
+            HMINode.HMIID_SetSubCode(ref analogNode.HMIID, (byte)TIMER_SUBIDS.CODE_TE);
             analogNode.Export = true;
             analogNode.FillFromProperty(GetProperties("Te"));
             analogNode.Code = plc.Code;

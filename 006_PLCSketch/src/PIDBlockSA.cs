@@ -575,7 +575,7 @@ public static PIDBlockSA CreateForLibrary()
        node = new HMIAnalogNode();
        HMINode.HMIID_SetPLCCode(ref (node.HMIID), plc.UniqueID);
        HMINode.HMIID_SetBlockCode(ref (node.HMIID), UniqueID);
-       HMINode.HMIID_SetSubCode(ref (node.HMIID), (ushort)PID_SUBIDS.CODE_X);
+       HMINode.HMIID_SetSubCode(ref (node.HMIID), (byte)PID_SUBIDS.CODE_X);
        node.Export = true;
        node.Name = "X";
        node.AccessRights = HMI.AccessRights.READABLE;
@@ -591,7 +591,7 @@ public static PIDBlockSA CreateForLibrary()
        node = new HMIAnalogNode();
        HMINode.HMIID_SetPLCCode(ref (node.HMIID), plc.UniqueID);
        HMINode.HMIID_SetBlockCode(ref (node.HMIID), UniqueID);
-       HMINode.HMIID_SetSubCode(ref (node.HMIID), (ushort)PID_SUBIDS.CODE_Y);
+       HMINode.HMIID_SetSubCode(ref (node.HMIID), (byte)PID_SUBIDS.CODE_Y);
        node.Export = true;
        node.Name = "Y";
        node.AccessRights = HMI.AccessRights.READABLE;
@@ -610,7 +610,7 @@ public static PIDBlockSA CreateForLibrary()
           node = new HMIAnalogNode();
           HMINode.HMIID_SetPLCCode(ref (node.HMIID), plc.UniqueID);
           HMINode.HMIID_SetBlockCode(ref (node.HMIID), UniqueID);
-          HMINode.HMIID_SetSubCode(ref (node.HMIID), (ushort)PID_SUBIDS.CODE_XP);
+          HMINode.HMIID_SetSubCode(ref (node.HMIID), (byte)PID_SUBIDS.CODE_XP);
           node.Export = true;
           node.Name = "Xp";
           node.Remark = App.Resources.GetString("STRING_BLOCK_PID_XP");
@@ -629,7 +629,7 @@ public static PIDBlockSA CreateForLibrary()
        node = new HMIAnalogNode();
        HMINode.HMIID_SetPLCCode(ref (node.HMIID), plc.UniqueID);
        HMINode.HMIID_SetBlockCode(ref (node.HMIID), UniqueID);
-       HMINode.HMIID_SetSubCode(ref (node.HMIID), (ushort)PID_SUBIDS.CODE_XWP);
+       HMINode.HMIID_SetSubCode(ref (node.HMIID), (byte)PID_SUBIDS.CODE_XWP);
        node.Export = true;
        node.Name = "Xwp";
        node.Remark = App.Resources.GetString("STRING_BLOCK_PID_XWP");
@@ -644,7 +644,7 @@ public static PIDBlockSA CreateForLibrary()
        node = new HMIAnalogNode();
        HMINode.HMIID_SetPLCCode(ref (node.HMIID), plc.UniqueID);
        HMINode.HMIID_SetBlockCode(ref (node.HMIID), UniqueID);
-       HMINode.HMIID_SetSubCode(ref (node.HMIID), (ushort)PID_SUBIDS.CODE_BP);
+       HMINode.HMIID_SetSubCode(ref (node.HMIID), (byte)PID_SUBIDS.CODE_BP);
        node.Export = true;
        node.Name = "Bp";
        node.Remark = App.Resources.GetString("STRING_BLOCK_PID_BP");
@@ -661,7 +661,7 @@ public static PIDBlockSA CreateForLibrary()
        node = new HMIAnalogNode();
        HMINode.HMIID_SetPLCCode(ref (node.HMIID), plc.UniqueID);
        HMINode.HMIID_SetBlockCode(ref (node.HMIID), UniqueID);
-       HMINode.HMIID_SetSubCode(ref (node.HMIID), (ushort)PID_SUBIDS.CODE_TI);
+       HMINode.HMIID_SetSubCode(ref (node.HMIID), (byte)PID_SUBIDS.CODE_TI);
        node.Export = true;
        // Takes the name, units and the seconds-per-loop formula from the Ti property, so the scale
        // stays tied to PIDLoopMilliseconds.
@@ -679,7 +679,7 @@ public static PIDBlockSA CreateForLibrary()
        node = new HMIAnalogNode();
        HMINode.HMIID_SetPLCCode(ref (node.HMIID), plc.UniqueID);
        HMINode.HMIID_SetBlockCode(ref (node.HMIID), UniqueID);
-       HMINode.HMIID_SetSubCode(ref (node.HMIID), (ushort)PID_SUBIDS.CODE_I);
+       HMINode.HMIID_SetSubCode(ref (node.HMIID), (byte)PID_SUBIDS.CODE_I);
        // This node is added to the group but is not exported.
        node.Export = false;
        node.Name = "I";
@@ -704,7 +704,7 @@ public static PIDBlockSA CreateForLibrary()
        node = new HMIAnalogNode();
        HMINode.HMIID_SetPLCCode(ref (node.HMIID), plc.UniqueID);
        HMINode.HMIID_SetBlockCode(ref (node.HMIID), UniqueID);
-       HMINode.HMIID_SetSubCode(ref (node.HMIID), (ushort)PID_SUBIDS.CODE_YMIN);
+       HMINode.HMIID_SetSubCode(ref (node.HMIID), (byte)PID_SUBIDS.CODE_YMIN);
        node.Export = true;
        node.Name = "Ymin";
        node.Remark = App.Resources.GetString("STRING_BLOCK_PID_YMIN");
@@ -727,7 +727,7 @@ public static PIDBlockSA CreateForLibrary()
        node = new HMIAnalogNode();
        HMINode.HMIID_SetPLCCode(ref (node.HMIID), plc.UniqueID);
        HMINode.HMIID_SetBlockCode(ref (node.HMIID), UniqueID);
-       HMINode.HMIID_SetSubCode(ref (node.HMIID), (ushort)PID_SUBIDS.CODE_YMAX);
+       HMINode.HMIID_SetSubCode(ref (node.HMIID), (byte)PID_SUBIDS.CODE_YMAX);
        node.Export = true;
        node.Name = "Ymax";
        node.Remark = App.Resources.GetString("STRING_BLOCK_PID_YMAX");
@@ -750,7 +750,7 @@ public static PIDBlockSA CreateForLibrary()
        node = new HMIAnalogNode();
        HMINode.HMIID_SetPLCCode(ref (node.HMIID), plc.UniqueID);
        HMINode.HMIID_SetBlockCode(ref (node.HMIID), UniqueID);
-       HMINode.HMIID_SetSubCode(ref (node.HMIID), (ushort)PID_SUBIDS.CODE_YMAN);
+       HMINode.HMIID_SetSubCode(ref (node.HMIID), (byte)PID_SUBIDS.CODE_YMAN);
        node.Export = true;
        node.Name = "Yman";
        node.Remark = App.Resources.GetString("STRING_BLOCK_PID_YMAN");
@@ -773,7 +773,7 @@ public static PIDBlockSA CreateForLibrary()
        digiOut = new HMIDigitalNode();
        HMINode.HMIID_SetPLCCode(ref (digiOut.HMIID), plc.UniqueID);
        HMINode.HMIID_SetBlockCode(ref (digiOut.HMIID), UniqueID);
-       HMINode.HMIID_SetSubCode(ref (digiOut.HMIID), (ushort)PID_SUBIDS.CODE_AM);
+       HMINode.HMIID_SetSubCode(ref (digiOut.HMIID), (byte)PID_SUBIDS.CODE_AM);
        digiOut.Export = true;
        digiOut.Name = "AutoMan";
        digiOut.Remark = App.Resources.GetString("STRING_BLOCK_PID_AUTOSTATE");
@@ -794,7 +794,7 @@ public static PIDBlockSA CreateForLibrary()
        digiOut = new HMIDigitalNode();
        HMINode.HMIID_SetPLCCode(ref (digiOut.HMIID), plc.UniqueID);
        HMINode.HMIID_SetBlockCode(ref (digiOut.HMIID), UniqueID);
-       HMINode.HMIID_SetSubCode(ref (digiOut.HMIID), (ushort)PID_SUBIDS.CODE_E);
+       HMINode.HMIID_SetSubCode(ref (digiOut.HMIID), (byte)PID_SUBIDS.CODE_E);
        digiOut.Export = true;
        digiOut.Name = "State";
        digiOut.Remark = App.Resources.GetString("STRING_BLOCK_PID_STATE");
@@ -817,7 +817,7 @@ public static PIDBlockSA CreateForLibrary()
        digiOut = new HMIDigitalNode();
        HMINode.HMIID_SetPLCCode(ref (digiOut.HMIID), plc.UniqueID);
        HMINode.HMIID_SetBlockCode(ref (digiOut.HMIID), UniqueID);
-       HMINode.HMIID_SetSubCode(ref (digiOut.HMIID), (ushort)PID_SUBIDS.CODE_INV);
+       HMINode.HMIID_SetSubCode(ref (digiOut.HMIID), (byte)PID_SUBIDS.CODE_INV);
        digiOut.Export = true;
        digiOut.Name = "Inv";
        digiOut.Remark = App.Resources.GetString("STRING_BLOCK_PID_INV");

@@ -356,7 +356,7 @@ namespace PLCSketch
 			
 				HMINode.HMIID_SetPLCCode(ref node.HMIID, plc.UniqueID);
 				HMINode.HMIID_SetBlockCode(ref node.HMIID, this.UniqueID);
-				HMINode.HMIID_SetSubCode(ref node.HMIID, (uint)TIMER_SUBIDS.CODE_T);
+				HMINode.HMIID_SetSubCode(ref node.HMIID, (byte)TIMER_SUBIDS.CODE_T);
 				
 				node.Export = false;
 				node.FillFromProperty(GetProperties("Te"));
@@ -374,7 +374,7 @@ namespace PLCSketch
 			
 			HMINode.HMIID_SetPLCCode(ref node.HMIID, plc.UniqueID);
 			HMINode.HMIID_SetBlockCode(ref node.HMIID, this.UniqueID);
-			HMINode.HMIID_SetSubCode(ref node.HMIID, (uint)TIMER_SUBIDS.CODE_TE);
+			HMINode.HMIID_SetSubCode(ref node.HMIID, (byte)TIMER_SUBIDS.CODE_TE);
 			
 			node.Export = true;
 			node.FillFromProperty(GetProperties("Te"));
