@@ -23,49 +23,49 @@ namespace PLCSketch
         /// <summary>
         /// Diagrams in the program
         /// </summary>
-        [BinSerializableAttribute(100)]
+        [BinSerializable(100)]
 	    public ArrayList Diagrams { get { return m_diagrams; } set { m_diagrams = value; } }
 
         /// <summary>
         /// Indicates if Grid is shown or not
         /// </summary>
-        [BinSerializableAttribute(104)]
+        [BinSerializable(104)]
         public bool ShowGrid;
 
         /// <summary>
         /// Not used string
         /// </summary>
-        [BinSerializableAttribute(101)]
+        [BinSerializable(101)]
         public string ReserverdString1 = "";
 
         /// <summary>
         /// Not used string
         /// </summary>
-        [BinSerializableAttribute(102)]
+        [BinSerializable(102)]
         public string ReserverdString2 = "";
                 
         /// <summary>
         /// Size of the sheet diagram
         /// </summary>
-        [BinSerializableAttribute(103)]
+        [BinSerializable(103)]
         public string SheetSize = "356,252";
 
         /// <summary>
         /// Not used bool
         /// </summary>
-        [BinSerializableAttribute(105)]
+        [BinSerializable(105)]
         public bool ReserverdBool2;
 
         /// <summary>
         /// Not used bool
         /// </summary>
-        [BinSerializableAttribute(106)]
+        [BinSerializable(106)]
         public bool ReserverdBool3;
 
         /// <summary>
         /// Not used array list
         /// </summary>
-        [BinSerializableAttribute(107)]
+        [BinSerializable(107)]
         public ArrayList ReserverdArrayList1 = new ArrayList();
 
         #endregion
@@ -442,7 +442,7 @@ namespace PLCSketch
                         p.Address = pin.Address;
                         p.AbsoluteAddress = pin.AbsoluteAddress;
                         p.Bit = pin.Bit;
-                        if ((p.Type & PinPLCType.Array) != 0)
+                        if ((p.Type & Pin.Types.ARRAY) != 0)
                         {
                             if (p.Len == 0)
                                 p.Len = pin.Len;
@@ -554,7 +554,7 @@ namespace PLCSketch
                                 p_start.Address = p.Address;
                                 p_start.AbsoluteAddress = p.AbsoluteAddress;
                                 p_start.Bit = p.Bit;
-                                if ((p.Type & PinPLCType.Array) != 0)
+                                if ((p.Type & Pin.Types.ARRAY) != 0)
                                 {
                                     if (p_start.Len == 0)
                                         p_start.Len = p.Len;
@@ -612,7 +612,7 @@ namespace PLCSketch
                                         p_start.Address = p.Address;
                                         p_start.AbsoluteAddress = p.AbsoluteAddress;
                                         p_start.Bit = p.Bit;
-                                        if ((p.Type & PinPLCType.Array) != 0)
+                                        if ((p.Type & Pin.Types.ARRAY) != 0)
                                         {
                                             if (p_start.Len == 0)
                                                 p_start.Len = p.Len;

@@ -74,7 +74,7 @@ namespace SelriVo.Historian
                 {
                     try
                     {
-                        HistorianConfiguration C = HistorianConfiguration.LoadOrCreate(path + "\\Historian.xml");
+                        HistorianConfiguration C = HistorianConfiguration.LoadOrCreate(path + "/Historian.xml");
 
                         if (C.ListenServiceEndPoint != "")
                             Configuration.ListenServiceEndPoint = C.ListenServiceEndPoint;
