@@ -151,7 +151,8 @@ namespace SelriVo.Historian
 
                             if (h.HistorianFBEnabled)
                             {
-                                CreateChannels();
+                                if (ioEngine == null)
+                                    CreateChannels();
 
                                 FBHistorianEngine FBE = new FBHistorianEngine(h);
                                 m_FBengines.Add(h.ComunicationTask.TaskID, FBE);

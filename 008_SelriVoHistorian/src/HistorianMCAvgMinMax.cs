@@ -6,8 +6,8 @@ namespace SelriVo.Historian
 
     public class HistorianMCAvgMinMax : HistorianMC
     {
-        protected double m_min;
-        protected double m_max;
+        protected double m_min = double.MaxValue;
+        protected double m_max = double.MinValue;
         protected double m_averagetotal;
         protected int m_averagesamples;
 
@@ -67,12 +67,11 @@ namespace SelriVo.Historian
         internal override void CalcColumn()
         {
             base.CalcColumn();
-            // Takes the extremes gathered since the last interval and then resets them.
-            m_values[1] = m_min;
-            m_values[2] = m_max;
+            // Takes the extremes gathered since the last interval (the average when there were
+            // none) and then resets them.
+            m_values[1] = m_min <= m_max ? m_min : m_values[0];
+            m_values[2] = m_min <= m_max ? m_max : m_values[0];
 
-            // m_min and m_max start at 0 rather than these sentinels, so the first interval
-            // includes 0 as an extreme.
             m_min = double.MaxValue;
             m_max = double.MinValue;
         }
@@ -80,9 +79,11 @@ namespace SelriVo.Historian
         internal override void FillColumns(int taskn, bool valid, byte[] buffer)
         {
             base.FillColumns(taskn, valid, buffer);
-            // Tracks extremes of m_values[0], which holds the last interval average rather than
-            // the raw read.
-            double val = m_values[0];
+            // Tracks extremes of the good reads of the value coordinate.
+            double val;
+            DataCoordinate c = m_coordinates[0];
+            if (c == null || c.task != taskn || !valid || !GetValue(c, buffer, out val))
+                return;
 
             if (val > m_max)
                 m_max = val;

@@ -75,7 +75,7 @@ namespace SelriVo.Historian.Resources {
         }
         
         /// <summary>
-        ///   Cerca una stringa localizzata simile a Stop channel {0}.
+        ///   Cerca una stringa localizzata simile a Stop channels.
         /// </summary>
         internal static string MESSAGE_CLOSE {
             get {
@@ -138,7 +138,7 @@ namespace SelriVo.Historian.Resources {
         }
         
         /// <summary>
-        ///   Cerca una stringa localizzata simile a Start Historian {0} function, task: {1}.
+        ///   Cerca una stringa localizzata simile a Start Historian function, task: {0}.
         /// </summary>
         internal static string MESSAGE_FBENGINE_STARTED {
             get {
@@ -147,7 +147,7 @@ namespace SelriVo.Historian.Resources {
         }
         
         /// <summary>
-        ///   Cerca una stringa localizzata simile a Stop Historian {0} function, task {1}.
+        ///   Cerca una stringa localizzata simile a Stop Historian function, task {0}.
         /// </summary>
         internal static string MESSAGE_FBENGINE_STOP {
             get {
@@ -174,7 +174,7 @@ namespace SelriVo.Historian.Resources {
         }
         
         /// <summary>
-        ///   Cerca una stringa localizzata simile a Historian task {0} started.
+        ///   Cerca una stringa localizzata simile a Historian started.
         /// </summary>
         internal static string MESSAGE_HISTORIANSTART {
             get {
