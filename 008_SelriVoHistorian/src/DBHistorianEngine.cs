@@ -40,7 +40,7 @@ namespace SelriVo.Historian
         string m_insertcommandText;
         DateTime m_lastbackupcheck;
 
-        DBDiagnostic m_DBDiagnostic;
+        SelriVo.Historian.DBDiagnostic m_DBDiagnostic;
 
         SelriVo.Historian.HistorianServiceClient.HistorianServiceClient m_serviceclient;
      
@@ -78,7 +78,7 @@ namespace SelriVo.Historian
                 m_reconnectDelaysec = 5;
                
             }
-            else if (m_configuration.SampleAvgTime < 300)
+            else if (m_configuration.SampleAvgTime >= 60)
             {
                 m_loopms = 5000;
                 m_readAgainNoDataDelaysec = 15;
@@ -98,7 +98,7 @@ namespace SelriVo.Historian
             }
 
             // Create diagnostic
-            m_DBDiagnostic = new DBDiagnostic();
+            m_DBDiagnostic = new SelriVo.Historian.DBDiagnostic();
 
 
             //START SCHEDULE TIMER            
@@ -250,7 +250,7 @@ namespace SelriVo.Historian
                             {
                                 try
                                 {
-                                     SampleCache sample;
+                                     SelriVo.Historian.SampleCache sample;
                                     // Read sample from FB
                                     SelriVo.Historian.HistorianServiceClient.HistorianServiceResult result = m_serviceclient.Pop(m_configuration.ComunicationTask.TaskID, m_DBDiagnostic, out sample);
 
@@ -405,7 +405,7 @@ namespace SelriVo.Historian
                     new EndpointAddress(endpoint));
 
                 m_serviceclient.Open();
-                SampleCache sample;
+                SelriVo.Historian.SampleCache sample;
                 m_serviceclient.Pop("", m_DBDiagnostic,out sample);
                 return true;
             }
