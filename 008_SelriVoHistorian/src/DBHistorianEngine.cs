@@ -78,7 +78,7 @@ namespace SelriVo.Historian
                 m_reconnectDelaysec = 5;
                
             }
-            else if (m_configuration.SampleAvgTime >= 60)
+            else if (m_configuration.SampleAvgTime < 300)
             {
                 m_loopms = 5000;
                 m_readAgainNoDataDelaysec = 15;
