@@ -559,9 +559,11 @@ namespace SelriVo.Historian
             scheduleTimer.Elapsed += new ElapsedEventHandler(Schedule);
 
             m_comTask = new List<ComTask>();
+            int taskn = -1;
 
             foreach (HistorianTask ht in Configuration.ComunicationTask.Tasks)
             {
+                taskn++;
                 string[] tk = ht.TaskRead.Split(',');
                 
                 int Node;  
@@ -614,6 +616,7 @@ namespace SelriVo.Historian
                             ct.Protocol = Protocols.EZ80_MODBUS;
                         }
 
+                        ct.Task = taskn;
                         ct.Node = Node;
                         ct.Address = Address;
                         ct.Len = Len;
@@ -705,7 +708,7 @@ namespace SelriVo.Historian
                             }
 
                             foreach (HistorianMC M in Configuration.HistorianMetacolumns)
-                                M.FillColumns(i, h.IsGood, h.Buffer);
+                                M.FillColumns(h.Task, h.IsGood, h.Buffer);
 
                             i++;
                         }
@@ -792,6 +795,7 @@ namespace SelriVo.Historian
         public int Node;
         public int Address;
         public int Len;
+        public int Task;
         public byte[] Buffer;
         public bool IsGood;
         public uint Calls;

@@ -40,10 +40,12 @@ namespace Embedded.Tests.Historian
 
             EndPoint = "http://localhost:" + Protocols.ChannelTests.FreePort() + "/Selrivo.Historian";
             HistorianDataTable t = new HistorianDataTable { SampleTime = 1, SampleAvgTime = 2, ServiceEndPoint = EndPoint, DBBackupEnabled = true, DBBackupPath = Dir };
+            // Task 0 names node 0, so it is left out; the coordinates still read task 1.
+            t.ComunicationTask.Tasks.Add(new HistorianTask { TaskRead = "CH0,MODBUS_TCP,0,400001,4" });
             t.ComunicationTask.Tasks.Add(new HistorianTask { TaskRead = "CH0,MODBUS_TCP,1,400001,4" });
-            t.HistorianMetacolumns.Add(new HistorianMCSingleValue { VCoordinates = "READTASK,0,0,INT16", Formula = "Me/100" });
-            t.HistorianMetacolumns.Add(new HistorianMCAvgMinMax { VCoordinates = "READTASK,0,2,UINT16" });
-            t.HistorianMetacolumns.Add(new HistorianMCEnergyCounter { VCoordinates = "READTASK,0,4,UINT32nx" });
+            t.HistorianMetacolumns.Add(new HistorianMCSingleValue { VCoordinates = "READTASK,1,0,INT16", Formula = "Me/100" });
+            t.HistorianMetacolumns.Add(new HistorianMCAvgMinMax { VCoordinates = "READTASK,1,2,UINT16" });
+            t.HistorianMetacolumns.Add(new HistorianMCEnergyCounter { VCoordinates = "READTASK,1,4,UINT32nx" });
             HistorianConfiguration c = new HistorianConfiguration { ListenServiceEndPoint = EndPoint };
             c.HistorianDataTables.Add(t);
             c.Channels.Add(new TCPChannelConfiguration { Name = "CH0", Address = "localhost", Port = port, IDMatchResponse = "" });
