@@ -326,7 +326,7 @@ namespace PLCSketch
                 buffers[j + 5] = tmp[2];
 
                 // Two bytes per output, so the AO address moves by twice the count.
-                address.AOAddress += ((UInt32)(DACs.Count * 2));
+                address.AOAddress += DACs.Count * 2;
                 address.AOCount += DACs.Count;
 
                 buffers[j + 6] = 0x00; //Configurazione nuova, 01 v2 nuova, 0 e null non leggono automaticamente

@@ -361,7 +361,7 @@ namespace PLCSketch
 		}
 		public PIDBlockC()
 		{
-			this.PrimitiveModule.ISC = (short)13;
+			this.PrimitiveModule.ISC = 13;
 			// Buffer sizes must match the byte offsets used by the properties above: config uses
 			// bytes 0..14, setpoints use 0..12.
 			PrimitiveModule.ConfigurationBuffer = new byte[CONFIG_BUFFER];

@@ -47,7 +47,7 @@ namespace PLCSketch
     {
         /// <summary>
         /// This caps how many messages CreateI2CBuffer packs. The buffer it returns is this count
-        /// times PLC.I2CMESSLEN bytes.
+        /// times PLC.I2C_MESSAGE_LEN bytes.
         /// </summary>
         public const int I2C_MAXMESSAGES = 62;
         // Configuration buffer
@@ -93,7 +93,7 @@ namespace PLCSketch
             messages = 0;
             int fitstmessage = 0;
             // Number of messages * 64 (length of each message)
-            byte[] buffer = new byte[I2C_MAXMESSAGES * PLC.I2CMESSLEN];
+            byte[] buffer = new byte[I2C_MAXMESSAGES * PLC.I2C_MESSAGE_LEN];
             byte[] boardbyte = null;
             foreach (DDCModuloWceBoard b in Boards)
             {
@@ -306,7 +306,7 @@ namespace PLCSketch
             messages = 0;
             int fitstmessage = 0;
             // Number of messages * 64 (length of each message)
-            byte[] buffer = new byte[I2C_MAXMESSAGES * PLC.I2CMESSLEN];
+            byte[] buffer = new byte[I2C_MAXMESSAGES * PLC.I2C_MESSAGE_LEN];
             byte[] boardbyte = null;
             foreach (SmartBoard b in Boards)
             {

@@ -740,7 +740,7 @@ namespace PLCSketch
             HMINode.HMIID_SetSubCode(ref group.HMIID, 0);
             group.Category = HMI.Categories.PONOFF_NODE;
             group.Syncronize = true;
-            group.DisplayString = CreateDisplayString(Name, Name, HMINode.DisplayViewTypes.ITEMLIST);
+            group.DisplayString = HMI.CreateDisplayString(Name, Name, HMINode.DisplayViewTypes.ITEMLIST);
             // The sampling time is the program's scheduling period times 50. A 100 ms schedule
             // gives 5000.
             int scantime=((Program)(Diagram.Parent)).SchedulingMilliseconds()*50;

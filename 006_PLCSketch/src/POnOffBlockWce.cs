@@ -780,7 +780,7 @@ namespace PLCSketch
         {
             switch (type)
             {
-                case LorleLor.HMI.ExportTypes.DISPLAY:
+                case HMI.ExportTypes.DISPLAY:
                     return GenerateHMINode2(plc);
             }
             return GenerateHMINode1(plc, page);
@@ -1428,7 +1428,7 @@ namespace PLCSketch
                     hdnode = new HMIDigitalNode();
                     HMINode.HMIID_SetPLCCode(ref hdnode.HMIID, plc.UniqueID);
                     HMINode.HMIID_SetBlockCode(ref hdnode.HMIID, UniqueID);
-                    HMINode.HMIID_SetSubCode(ref hdnode.HMIID, (int)PONOFF_SUBIDS.CODE_Y1 + i);
+                    HMINode.HMIID_SetSubCode(ref hdnode.HMIID, (byte)((int)PONOFF_SUBIDS.CODE_Y1 + i));
                     hdnode.Export = true;
                     hdnode.Name = "Y" + (i + 1).ToString();
                     hdnode.AccessRights = HMI.AccessRights.READABLE;

@@ -36,7 +36,7 @@ namespace PLCSketch
         /// Matches this board's channels to the sum of the connected devices; new AIs take the
         /// hardware type of the given ADCs (of the board just added), else INPUT_ALL.
         /// </summary>
-        internal void AdjustIO(int nadc, int ndac, int ndi, int ndo, ArrayList adcs)
+        internal void AdjustIO(int nadc, int ndac, int ndi, int ndo, ArrayList adcs = null)
         {
             int k = 0;
             while (ADCs.Count < nadc)
@@ -54,6 +54,17 @@ namespace PLCSketch
             while (DOs.Count < ndo) AddDO();
             while (DOs.Count > ndo) RemoveLastDO();
             PLC.Boards.AdjustName();
+        }
+
+        /// <summary>
+        /// Bus current drawn by the remote boards wired to this coupler.
+        /// </summary>
+        internal int GetBoardsCurrent()
+        {
+            int n = 0;
+            foreach (Board board in Boards)
+                if (board.Remote) n += board.BusCurrentmA;
+            return n;
         }
 
         internal int GetSubADCn()

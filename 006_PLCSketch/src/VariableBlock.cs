@@ -125,7 +125,7 @@ namespace PLCSketch
 							{
 								((Pin)Pins[0]).Type = v.Type;
 								App.AddMessage(
-									new RalroVio.Message(
+									new Message(
 									String.Format(App.Resources.GetString("EDITING_MESSAGE_TYPEMISMATCH_CHANGEVARIABLE"), v.Name),
 									String.Format(App.Resources.GetString("EDITING_CONTEXT_FBD"), PLC.Name, PLC.Code, program.Name, Diagram.Name),
 									new FBDMessageFinder(
@@ -141,7 +141,7 @@ namespace PLCSketch
 								// reader.
 								Change();
 								App.AddMessage(
-									new RalroVio.Message(
+									new Message(
 									String.Format(App.Resources.GetString("EDITING_MESSAGE_BADDIRECTION_CHANGEVARIABLE"), v.Name),
 									String.Format(App.Resources.GetString("EDITING_CONTEXT_FBD"), PLC.Name, PLC.Code, program.Name, Diagram.Name),
 									new FBDMessageFinder(
@@ -156,7 +156,7 @@ namespace PLCSketch
 							if (((Pin)Pins[0]).Type != v.Type)
 							{
 								App.AddWarning(
-									new RalroVio.Warning(
+									new Warning(
 									String.Format(App.Resources.GetString("EDITING_WARNING_TYPEMISMATCH_CHANGEVARIABLE"), v.Name),
 									String.Format(App.Resources.GetString("EDITING_CONTEXT_FBD"), PLC.Name, PLC.Code, program.Name, Diagram.Name),
 									new FBDMessageFinder(
@@ -173,7 +173,7 @@ namespace PLCSketch
 							if ((!((Pin)Pins[0]).Output) && (!v.Writeable))
 							{
 								App.AddWarning(
-									new RalroVio.Warning(
+									new Warning(
 									String.Format(App.Resources.GetString("EDITING_WARNING_BADDIRECTION_CHANGEVARIABLE"), v.Name),
 									String.Format(App.Resources.GetString("EDITING_CONTEXT_FBD"), PLC.Name, PLC.Code, program.Name, Diagram.Name),
 									new FBDMessageFinder(

@@ -682,7 +682,7 @@ namespace PLCSketch.UI
                 this.Invalidate();
                 // The read length is cast to a byte, so the board can have at most 127 inputs.
                 // Each input is two bytes, decoded in the machine's byte order.
-                if (App.Channel.ReadBoardMemory((Byte)(m_slot), m_board.ADCAddress,
+                if (App.Channel.ReadBoardMemory((Byte)(m_slot), (int)m_board.ADCAddress,
                     (Byte)(m_board.ADCs.Count * 2), ref rxBuffer) == true)
                 {
                     for (int i = 0; i < m_board.ADCs.Count; i++)
@@ -700,7 +700,7 @@ namespace PLCSketch.UI
                 m_actualaveragemeasure++;
                 // DoEvents lets painting and button clicks run between reads, so the state may
                 // change while this loop is still running.
-                Application.DoEvents();
+                System.Windows.Forms.Application.DoEvents();
             }
             for (int i = 0; i < RealValueInMilliVolt.Length; i++)
             {

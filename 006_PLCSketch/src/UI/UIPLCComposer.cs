@@ -165,7 +165,7 @@ namespace PLCSketch.UI
             this.colCode = new System.Windows.Forms.ColumnHeader();
             this.colDescription = new System.Windows.Forms.ColumnHeader();
             this.splitter2 = new System.Windows.Forms.Splitter();
-            this.graphPLC = new PLCSketch.GraphPlc();
+            this.graphPLC = new PLCSketch.UI.GraphPlc();
             this.panel2 = new System.Windows.Forms.Panel();
             this.statusStrip1 = new System.Windows.Forms.StatusStrip();
             this.lblModel = new System.Windows.Forms.ToolStripStatusLabel();

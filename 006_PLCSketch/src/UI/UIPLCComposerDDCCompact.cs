@@ -154,7 +154,7 @@ namespace PLCSketch.UI
       this.colDescription = new System.Windows.Forms.ColumnHeader();
       this.splitter2 = new System.Windows.Forms.Splitter();
       this.panel2 = new System.Windows.Forms.Panel();
-      this.graphPLC = new PLCSketch.GraphPlc();
+      this.graphPLC = new PLCSketch.UI.GraphPlc();
       this.statusStrip1 = new System.Windows.Forms.StatusStrip();
       this.lblModel = new System.Windows.Forms.ToolStripStatusLabel();
       this.tlbLocalCurrent = new System.Windows.Forms.ToolStripStatusLabel();

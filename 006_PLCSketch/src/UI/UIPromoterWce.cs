@@ -46,7 +46,7 @@ namespace PLCSketch.UI
 			InitializeComponent();
 
 			// The first matching branch wins, so each block gets exactly one list and one title.
-			if(block is PLCSketch.UI.MoveBlockWce)
+			if(block is PLCSketch.MoveBlockWce)
 			{
 				cmbType.AddItem(PromoterBlockWce.Types.MOVE_8u_8u,"Byte");
 				cmbType.AddItem(PromoterBlockWce.Types.MOVE_8s_8s,"Signed Byte");

@@ -307,7 +307,7 @@ namespace PLCSketch.UI
 				txtResults.Text += "\r\n";
 				// A stand-alone PLC reports a single current figure. Other PLCs report local and
 				// remote bus current separately.
-				if(plc is SketchSW.Device.StandAlonePLC)
+				if(plc is StandAlonePLC)
 				{
 					txtResults.Text += string.Format("Current       :{0:0} mA",plc.LocalBusCurrentmA()) ;
 				}

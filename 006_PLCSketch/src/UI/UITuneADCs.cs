@@ -1032,7 +1032,7 @@ namespace PLCSketch.UI
 						if (!App.Channel.PingBoard((byte)m_slot)) throw new Exception();
 
 						// Diagnostica
-						if ((App.Channel.ReadBoardMemory( (byte)m_slot, m_board.DiagnosticAddress, 1, ref diag)) &&
+						if ((App.Channel.ReadBoardMemory( (byte)m_slot, (int)m_board.DiagnosticAddress, 1, ref diag)) &&
 							(App.Channel.ReadBoardEEPROM( (byte)m_slot, m_board.InfoAddress, info.Length, ref info )) &&
 							(App.Channel.ReadBoardEEPROM( (byte)m_slot, m_board.TableAddress, table.Length, ref tableBoard )))
 						{
