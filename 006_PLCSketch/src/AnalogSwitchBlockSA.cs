@@ -96,6 +96,13 @@ namespace PLCSketch
 
             SW_A_BC_8s  = 8705,
             SW_A_BC_16s = 8707,      
+
+            // Parts of the values above, as UIAnalogSwitchSA masks them: the AB_C and A_BC layout
+            // bits and the width/sign bits.
+            R_8s = 0x1000,
+            R_1s = 0x2001,
+            R_1s_BC = 0x2001,
+            TYPE_Mask = 0x0302,
         }
 
         [BinSerializable(300)]

@@ -23,6 +23,20 @@ namespace PLCSketch
             TCPIPReverseConnection
         }
 
+        /// <summary>
+        /// Link speed the user picks in UIChannelsSettings, one for all links (None = as fast as
+        /// the device answers).
+        /// </summary>
+        public enum ChannelSpeeds
+        {
+            None,
+            Fast,
+            Normal,
+            Slow
+        }
+
+        public static ChannelSpeeds ChannelSpeed = ChannelSpeeds.None;
+
         private BoardProtocol m_proxyprotocol;
         private IOEngine m_ioengine;
         private IOChannel m_channel;
