@@ -17,6 +17,7 @@ using Scada.Server.Alarms;
 using Scada.Server.NameSpace;
 using StartUpConfiguration = SelriVo.Serialization.StartUpConfiguration;
 using PlantConfiguration = Scada.Server.Configurations.PlantConfiguration;
+using Alarm = Scada.Server.Alarms.Alarm;
 
 namespace SelriVo.Designer
 {

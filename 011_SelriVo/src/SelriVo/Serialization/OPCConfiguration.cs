@@ -75,7 +75,7 @@ namespace SelriVo.Serialization {
     /// <summary>
     /// The copy is made through the XML serializer rather than field by field.
     /// </summary>
-    internal OPCConfiguration Clone() {
+    public OPCConfiguration Clone() {
       return XMLSerializer<OPCConfiguration>.Clone(this);
     }
     #endregion;
