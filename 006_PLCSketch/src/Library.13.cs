@@ -67,6 +67,16 @@ namespace PLCSketch
 			XDI = 50,
 			XDO = 51
 		}
+
+		/// <summary>
+		/// Icons of the fixed-address register blocks (Library.CreateLibrary): short registers and
+		/// single bits, the same images as the matching variables.
+		/// </summary>
+		public enum BlockItemType
+		{
+			RegistroBit = ModuleImages.VarBit,
+			Registro = ModuleImages.VarShort
+		}
 		#endregion
 		/// <summary>
 		/// Writes the fixed-address library blocks for the RTOS memory map into an "RTOS" folder
