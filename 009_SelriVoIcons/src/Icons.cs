@@ -65,8 +65,28 @@ namespace SelriVo.Icons
         public TextDisplay() { Content = IconHelper.TextOf(this, "Text"); }
     }
 
-    /// <summary>A setpoint shown as text.</summary>
-    public class SetpointDisplay : TextDisplay { }
+    /// <summary>A setpoint shown as text, with the images of its up and down buttons.</summary>
+    public class SetpointDisplay : TextDisplay
+    {
+        public static readonly DependencyProperty ImageUpSourceProperty = IconHelper.Register<ImageSource>("ImageUpSource", typeof(SetpointDisplay), null);
+        public static readonly DependencyProperty ImageDwSourceProperty = IconHelper.Register<ImageSource>("ImageDwSource", typeof(SetpointDisplay), null);
+        public ImageSource ImageUpSource { get { return (ImageSource)GetValue(ImageUpSourceProperty); } set { SetValue(ImageUpSourceProperty, value); } }
+        public ImageSource ImageDwSource { get { return (ImageSource)GetValue(ImageDwSourceProperty); } set { SetValue(ImageDwSourceProperty, value); } }
+    }
+
+    /// <summary>A button image that runs ExeCommand (OPEN_SYNOPTIC, OPEN_ALARMS...) with its parameters.</summary>
+    public class Command : IconBase
+    {
+        public static readonly DependencyProperty ImageSourceProperty = IconHelper.Register<ImageSource>("ImageSource", typeof(Command), null);
+        public static readonly DependencyProperty ExeCommandProperty = IconHelper.Register<string>("ExeCommand", typeof(Command), "");
+        public static readonly DependencyProperty Parameters1Property = IconHelper.Register<string>("Parameters1", typeof(Command), "");
+        public static readonly DependencyProperty Parameters2Property = IconHelper.Register<string>("Parameters2", typeof(Command), "");
+        public ImageSource ImageSource { get { return (ImageSource)GetValue(ImageSourceProperty); } set { SetValue(ImageSourceProperty, value); } }
+        public string ExeCommand { get { return (string)GetValue(ExeCommandProperty); } set { SetValue(ExeCommandProperty, value); } }
+        public string Parameters1 { get { return (string)GetValue(Parameters1Property); } set { SetValue(Parameters1Property, value); } }
+        public string Parameters2 { get { return (string)GetValue(Parameters2Property); } set { SetValue(Parameters2Property, value); } }
+        public Command() { Content = IconHelper.ImageOf(this, "ImageSource"); }
+    }
 
     /// <summary>A date/time shown as text (SEDateTimeBinding).</summary>
     public class Clock : TextDisplay { }
