@@ -22,6 +22,8 @@ namespace Embedded.Tests.Server
         public readonly string Address;
         /// <summary>The device stand-in behind channel CH1.</summary>
         public readonly Stubs.Device.Device Device = new Stubs.Device.Device("ABCD");
+        /// <summary>The mail server the alarm notifications go to.</summary>
+        public readonly Stubs.Smtp.SmtpServer Smtp = new Stubs.Smtp.SmtpServer(0);
         readonly Process m_process;
         readonly StringWriter m_output = new StringWriter();
 
@@ -34,6 +36,7 @@ namespace Embedded.Tests.Server
             Address = "net.tcp://localhost:" + FreePort() + "/SelriVo.Server";
             int devicePort = FreePort();
             Device.ListenTcp(devicePort);
+            File.WriteAllText(DataPath + "/Alarms.xml", File.ReadAllText(DataPath + "/Alarms.xml").Replace("<smtpPort>2525</smtpPort>", "<smtpPort>" + Smtp.Port + "</smtpPort>"));
             File.WriteAllText(DataPath + "/Channels.xml", File.ReadAllText(DataPath + "/Channels.xml").Replace("<Port>5020</Port>", "<Port>" + devicePort + "</Port>"));
             ServerConfiguration configuration = ServerConfiguration.Load(DataPath + "/Services.xml");
             configuration.WebEndPoint = Address;
@@ -72,6 +75,7 @@ namespace Embedded.Tests.Server
             m_process.StandardInput.WriteLine("quit");
             if (!m_process.WaitForExit(20000)) m_process.Kill();
             Device.Stop();
+            Smtp.Stop();
             Directory.Delete(DataPath, true);
         }
     }

@@ -145,6 +145,61 @@ namespace Embedded.Tests.Server
             }
         }
 
+        static bool Wait(Func<bool> condition)
+        {
+            for (DateTime end = DateTime.Now.AddSeconds(30); DateTime.Now < end; System.Threading.Thread.Sleep(200))
+                if (condition()) return true;
+            return false;
+        }
+
+        static AlarmDescriptor Alarm(Client c, Func<AlarmDescriptor, bool> condition)
+        {
+            AlarmDescriptor found = null;
+            Assert.True(Wait(() =>
+            {
+                List<AlarmDescriptor> alarms;
+                c.Service.GetAlarms(out alarms);
+                return (found = alarms.FirstOrDefault(a => a.Tag == "CH1:Pump" && condition(a))) != null;
+            }));
+            return found;
+        }
+
+        [Fact]
+        public void AlarmIsDetectedMailedListedAcknowledgedResetAndLogged()
+        {
+            using (Client c = Login())
+            {
+                bool[] results; int group; int[] handles; ItemAttributes[] attributes;
+                var items = new[] { new ItemDescriptor { Path = "CH1:Pump", ClientHandle = 1 } };
+                c.Service.CreateGroup("", 1, 200, true, items, out results, out group, out handles, out attributes);
+                items[0].ServerHandle = handles[0];
+                items[0].Value = true;
+                OPCNetWriteResult[] written;
+                c.Service.Write("", group, items, out written);
+
+                AlarmDescriptor alarm = Alarm(c, a => a.State && !a.Acquired);
+                Assert.True(Wait(() => { lock (m_server.Smtp.Messages) return m_server.Smtp.Messages.Any(m => m.To.Contains("maintenance@plant.example")); }));
+                Assert.Equal(ServiceResult.Success, c.Service.AcquireAlarms(new List<AlarmDescriptor> { alarm }));
+                Alarm(c, a => a.Acquired);
+                bool[] reset;
+                Assert.Equal(ServiceResult.Success, c.Service.ResetAlarms(new List<AlarmDescriptor> { alarm }, out reset));
+                Assert.True(reset[0]);
+                Alarm(c, a => !a.State);
+
+                List<AlarmLogEntryDescriptor> log;
+                Assert.True(Wait(() => c.Service.GetAlarmLog("CH1:Pump", out log) == ServiceResult.Success && log.Count == 4));
+                c.Service.GetAlarmLog("CH1:Pump", out log);
+                var operations = log.Select(e => (Scada.Server.Logs.Logs.AlarmOperations)e.Operation).ToArray();
+                Assert.Equal(new[] { Scada.Server.Logs.Logs.AlarmOperations.ResetAlarmByCommand, Scada.Server.Logs.Logs.AlarmOperations.ResettingAlarm,
+                    Scada.Server.Logs.Logs.AlarmOperations.AcquireAlarm, Scada.Server.Logs.Logs.AlarmOperations.SetAlarm }, operations);
+                Assert.Equal(ServiceResult.Success, c.Service.GetAlarmsLog(out log));
+                Assert.Equal(4, log.Count(e => e.Tag == "CH1:Pump"));
+                List<EventLogEntryDescriptor> events;
+                Assert.Equal(ServiceResult.Success, c.Service.GetEventsLog(true, out events));
+                Assert.Contains(events, e => e.Description == "Login");
+            }
+        }
+
         [Fact]
         public void MaintenanceModeIsSetAndCleared()
         {

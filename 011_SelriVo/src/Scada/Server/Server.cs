@@ -77,16 +77,121 @@ namespace Scada.Server
                     AlarmDispatcher ad = File.Exists(Files.AlarmsFileName(plant.ApplicationName)) ? AlarmDispatcher.Load(Files.AlarmsFileName(plant.ApplicationName)) : new AlarmDispatcher();
                     ad.PlantName = plant.ApplicationName;
                     ad.PlantApplicationName = plant.ApplicationName;
-                    ad.PlantDescription = plant.Description;
+                    ad.PlantDescription = plant.Name;
                     AlarmsList[plant.ApplicationName] = ad;
                 }
                 catch (Exception e) { log.WriteEntry(Resources.ERROR_CONSOLE_CANNOTOPENALARMS + " " + e.Message, System.Diagnostics.EventLogEntryType.Error); }
             }
             OPCNetServer.Start();
+            m_pollingThread = new System.Threading.Thread(Polling) { IsBackground = true, Name = "Alarms" };
+            m_pollingThread.Start();
+        }
+
+        static System.Threading.Thread m_pollingThread;
+        static volatile bool m_stop;
+
+        /// <summary>
+        /// Once a second: closes the expired sessions, brings each plant's alarms up to date from
+        /// their items (CheckState), logs and notifies the alarms that went on, sends the queued
+        /// messages, ends a maintenance period and saves the alarm state when it changed.
+        /// </summary>
+        static void Polling()
+        {
+            while (!m_stop)
+            {
+                lock (Syncro)
+                    foreach (Session expired in Sessions.Where(x => x.IsExpired()).ToArray())
+                    {
+                        expired.Close();
+                        Sessions.Remove(expired);
+                        try { expired.AbortChannel(); } catch { }
+                    }
+                lock (m_AlarmThreadSyncro)
+                    foreach (AlarmDispatcher ad in AlarmsList.Values)
+                    {
+                        try { CheckAlarms(ad); }
+                        catch (Exception e) { Program.WindowsLog.WriteEntry(e.Message, System.Diagnostics.EventLogEntryType.Error); }
+                    }
+                System.Threading.Thread.Sleep(1000);
+            }
+        }
+
+        static void CheckAlarms(AlarmDispatcher ad)
+        {
+            PlantDescriptor plant = PlantsList.GetPlant(ad.PlantName);
+            if (ad.OPCNetGroup == null)
+            {
+                int handle;
+                ad.OPCNetGroup = OPCNetServer.AddGroup("Alarms_" + ad.PlantName, ad.PollingTime, 0, out handle);
+                ad.Handle = handle;
+                foreach (Alarm a in ad.Alarms)
+                {
+                    a.Dispatcher = ad;
+                    a.OPCNetItem = new OPCNetItem(a.Tag, a.Handle);
+                    a.OPCNetItem.Active = true;
+                }
+                ad.OPCNetGroup.AddItems(ad.Alarms.Select(a => a.OPCNetItem).ToArray());
+                ad.OPCNetGroup.Active = true;
+                ad.LoadState();
+                Logs.AddEvent(Resources.EVENT_ALARMSERVERPLANTLOAD, Scada.Server.Logs.Logs.EventCategories.Alarms, ad.PlantName, ad.PlantDescription, null);
+            }
+            if (ad.DisableNotificationTemporary && DateTime.Now - ad.StartDisableNotificationTemporary > ad.IntervalDisableNotificationTemporary)
+            {
+                ad.DisableNotificationTemporary = false;
+                if (plant != null) plant.Maintenance = false;
+                Logs.AddEvent(Resources.EVENT_ALARMNOTIFICATIONENABLED, Scada.Server.Logs.Logs.EventCategories.System, ad.PlantName, ad.PlantDescription, null);
+            }
+            LicenseDescriptor license = LicenseList.GetLicense(plant != null ? plant.LicenseName : "");
+            foreach (Alarm a in ad.Alarms)
+            {
+                a.ErrorMode = a.OPCNetItem.Created != OPCNetCreateResults.Success;
+                a.Value = a.OPCNetItem.Value;
+                a.Quality = a.OPCNetItem.Quality;
+                a.Timestamp = a.OPCNetItem.Timestamp;
+                if (a.Value == null && !a.IsComunicationTestAlarm()) continue;
+                a.CheckState(ad);
+                if (!a.State || a.Notified || a.Duration.TotalSeconds < a.DurationFilter) continue;
+                a.Notified = true;
+                a.Trigger = true;
+                ad.StateChanged = true;
+                Logs.AddAlarm(a, Scada.Server.Logs.Logs.AlarmOperations.SetAlarm, "", ad.PlantName, ad.PlantDescription);
+                if (!a.EnableNotify || !ad.EnableNotify || ad.DisableNotificationTemporary) continue;
+                foreach (Recipient r in ad.GetRecipients(a).Where(r => (byte)a.NotifySecurityCategory >= (byte)r.NotifySecurityCategory))
+                {
+                    if (r.Email != "" && a.EmailNotify && ad.EmailNotify)
+                        ad.ExtraMessages.Enqueue(new EmailAlarmMessage(r.Email, ad.FromEmail, ad.smtpServer, ad.smtpUsername, ad.smtpPassword, r.Name, a.StateTimestamp, a.Tag, ad.smtpPort, ad.smtpUseSSL) { Subject = a.Subject, Body = a.Description, Location = ad.PlantDescription });
+                    if (r.TelephoneNumber != "" && a.SMSNotify && ad.SMSNotify && license.SMSEnabled)
+                        ad.ExtraMessages.Enqueue(new SMSMessage(r.TelephoneNumber, r.Name, ad.smtpServer, ad.FromEmail, ad.smtpUsername, ad.smtpPassword, a.StateTimestamp, a.Tag) { Subject = a.Subject, Body = a.Description, Location = ad.PlantDescription });
+                }
+            }
+            while (ad.ExtraMessages.Count > 0)
+            {
+                Message m = ad.ExtraMessages.Dequeue();
+                string error;
+                if (m is EmailAlarmMessage)
+                {
+                    bool sent = EmailSender.SendAlarmEmail((EmailAlarmMessage)m, out error);
+                    if (sent) ad.TotalEmailSent++;
+                    Logs.AddEvent(string.Format(sent ? Resources.EVENT_ALARMEMAILNOTIFIED : Resources.EVENT_ALARM_CANNOTEMAILNOTIFIED, m.RecipientName, m.Source, error), Scada.Server.Logs.Logs.EventCategories.Alarms, ad.PlantName, ad.PlantDescription, null);
+                }
+                else if (m is SMSMessage && ad.TotalMonthSMSSent < license.SMSperMonth)
+                {
+                    bool sent = SMSSender.Send((SMSMessage)m, out error);
+                    if (sent) { ad.TotalSMSSent++; ad.TotalMonthSMSSent++; }
+                    Logs.AddEvent(string.Format(sent ? Resources.EVENT_ALARMSMSNOTIFIED : Resources.EVENT_ALARM_CANNOTSMSNOTIFIED, m.RecipientName, m.Source, error), Scada.Server.Logs.Logs.EventCategories.Alarms, ad.PlantName, ad.PlantDescription, null);
+                }
+            }
+            if (ad.StateChanged)
+            {
+                ad.StateChanged = false;
+                ad.SaveState();
+            }
         }
 
         public static void Shutdown()
         {
+            m_stop = true;
+            if (m_pollingThread != null) m_pollingThread.Join(5000);
             lock (Syncro)
             {
                 foreach (Session s in Sessions.ToArray()) s.Close();

@@ -321,7 +321,7 @@ namespace Scada.Server.Logs
       {
         // maxelements is built into the SQL text. OLE DB parameters are positional (marked by ?),
         // so the parameter names are ignored and only the order matters.
-        OleDbDataAdapter da = new OleDbDataAdapter(@"SELECT TOP " + maxelements.ToString() + @" * FROM Alarms WHERE Alarms.PlantID=? ORDER BY Alarms.Timestamp DESC;", dbconnection);
+        OleDbDataAdapter da = new OleDbDataAdapter(JetSql.ToSqlite(@"SELECT TOP " + maxelements.ToString() + @" * FROM Alarms WHERE Alarms.PlantID=? ORDER BY Alarms.Timestamp DESC;"), dbconnection);
         da.SelectCommand.Parameters.AddWithValue("@PlantID", plantname ?? "");
 
 
@@ -367,7 +367,7 @@ namespace Scada.Server.Logs
       List<AlarmLogEntryDescriptor> alarms = new List<AlarmLogEntryDescriptor>();
       lock (this)
       {
-        OleDbDataAdapter da = new OleDbDataAdapter(@"SELECT TOP " + maxelements.ToString() + @" * FROM Alarms WHERE Alarms.PlantName=? AND Alarms.Tag=? ORDER BY Alarms.Timestamp DESC;", dbconnection);
+        OleDbDataAdapter da = new OleDbDataAdapter(JetSql.ToSqlite(@"SELECT TOP " + maxelements.ToString() + @" * FROM Alarms WHERE Alarms.PlantName=? AND Alarms.Tag=? ORDER BY Alarms.Timestamp DESC;"), dbconnection);
         da.SelectCommand.Parameters.AddWithValue("@PlantName", plantname ?? "");
         da.SelectCommand.Parameters.AddWithValue("@Tag", alarmsource ?? "");
 
@@ -419,7 +419,7 @@ namespace Scada.Server.Logs
       else
         connString = @"SELECT TOP " + maxelements.ToString() + @" * FROM Events WHERE ((Events.PlantID=? AND  Events.UserCategory<" + usercategory.ToString() + @") OR Events.User=?  ) ORDER BY Events.Timestamp DESC;";
 
-        OleDbDataAdapter da = new OleDbDataAdapter(connString, dbconnection);
+        OleDbDataAdapter da = new OleDbDataAdapter(JetSql.ToSqlite(connString), dbconnection);
         if (!nofilter)
         {
           // These are added in the same order as the ? marks: PlantID first, then User.
