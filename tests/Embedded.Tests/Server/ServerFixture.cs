@@ -1,6 +1,7 @@
 using System;
 using System.Diagnostics;
 using System.IO;
+using System.Linq;
 using System.Net;
 using System.Net.Sockets;
 using System.ServiceModel;
@@ -13,7 +14,7 @@ using Scada.Server.NameSpace;
 namespace Embedded.Tests.Server
 {
     /// <summary>
-    /// Starts "SelriVo Server.exe" on a copy of its sample files (the process, as a user starts it),
+    /// Starts a copy of "SelriVo Server.exe" beside a copy of its sample files (as a user starts it),
     /// on a free loopback port, and connects clients through the server's own contract.
     /// </summary>
     public class ServerFixture : IDisposable
@@ -31,7 +32,10 @@ namespace Embedded.Tests.Server
         {
             string bin = Path.GetDirectoryName(typeof(ServiceResult).Assembly.Location);
             Directory.CreateDirectory(DataPath + "/Xaml");
-            foreach (string f in new[] { "Plants.xml", "Users.xml", "Services.xml", "Channels.xml", "Namespace.xml", "Configuration.xml", "Alarms.xml", "silvereyedb.mdb", "Xaml/Home.xaml" })
+            foreach (string f in Directory.GetFiles(bin, "*.dll").Where(f => Path.GetFileName(f).StartsWith("System.") || Path.GetFileName(f) == "LorleLor.dll")
+                .Concat(new[] { Path.Combine(bin, "SelriVo Server.exe") }))
+                File.Copy(f, Path.Combine(DataPath, Path.GetFileName(f)));
+            foreach (string f in new[] { "Plants.xml", "Users.xml", "Services.xml", "Channels.xml", "Namespace.xml", "Configuration.xml", "Alarms.xml", "silvereyedb.mdb", "Xaml/Home.xaml", "Script.cs" })
                 File.Copy(Path.Combine(bin, f), Path.Combine(DataPath, f));
             Address = "net.tcp://localhost:" + FreePort() + "/SelriVo.Server";
             int devicePort = FreePort();
@@ -47,7 +51,7 @@ namespace Embedded.Tests.Server
             LicenseList.Save(DataPath + "/Licenses.xml", licenses);
 
             var started = new ManualResetEventSlim();
-            m_process = Process.Start(new ProcessStartInfo("mono", "\"" + Path.Combine(bin, "SelriVo Server.exe") + "\" \"" + DataPath + "\"")
+            m_process = Process.Start(new ProcessStartInfo("mono", "\"" + Path.Combine(DataPath, "SelriVo Server.exe") + "\"")
             { UseShellExecute = false, RedirectStandardInput = true, RedirectStandardOutput = true });
             m_process.OutputDataReceived += (s, e) => { lock (m_output) m_output.WriteLine(e.Data); if (e.Data != null && e.Data.Contains("Service host started")) started.Set(); };
             m_process.BeginOutputReadLine();

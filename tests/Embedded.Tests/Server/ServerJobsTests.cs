@@ -201,6 +201,22 @@ namespace Embedded.Tests.Server
         }
 
         [Fact]
+        public void PlantScriptReadsATagIntoTheVirtualChannel()
+        {
+            using (Client c = Login())
+            {
+                bool[] results; int group; int[] handles; ItemAttributes[] attributes;
+                var items = new[] { new ItemDescriptor { Path = "CH1:Temperature", ClientHandle = 1 }, new ItemDescriptor { Path = "CH0:Temperature10", ClientHandle = 2 } };
+                c.Service.CreateGroup("", 1, 200, true, items, out results, out group, out handles, out attributes);
+                var write = new[] { new ItemDescriptor { Path = "CH1:Temperature", ServerHandle = handles[0], Value = 21.5 } };
+                OPCNetWriteResult[] written;
+                c.Service.Write("", group, write, out written);
+                DataValue v;
+                do Assert.True(c.DataChanges.TryTake(out v, 20000), m_server.Output); while (!(v.Value is short && (short)v.Value == 215));
+            }
+        }
+
+        [Fact]
         public void MaintenanceModeIsSetAndCleared()
         {
             using (Client c = Login())

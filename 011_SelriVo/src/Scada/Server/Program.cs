@@ -35,14 +35,14 @@ namespace Scada.Server
         static ServerConfiguration m_configuration;
 
         /// <summary>
-        /// Console start: loads the server files from the program folder (or the folder given as
-        /// the first argument), starts the item server and the service host, then reads commands.
+        /// Console start: loads the server files from the program folder (plant scripts are compiled
+        /// against the program there), starts the item server and the service host, then reads commands.
         /// </summary>
         static void Main(string[] args)
         {
             ConsoleMode = true;
             WindowsLog = new WindowsLog("SEDesktop", 0, ConsoleMode, false);
-            DataPath = Path.GetFullPath(args.Length > 0 ? args[0] : AppDomain.CurrentDomain.BaseDirectory).TrimEnd('/', '\\');
+            DataPath = Path.GetFullPath(AppDomain.CurrentDomain.BaseDirectory).TrimEnd('/', '\\');
             Console.WriteLine(Resources.MESSAGE_WELCOME);
             Server.Boot(DataPath);
             try { m_configuration = ServerConfiguration.Load(Files.ServicesConfigurationFullFileName); }
