@@ -1,0 +1,164 @@
+Imports System.Net
+Imports System.Net.Sockets
+Imports CalvoRix.Common.Network
+Imports CalvoRix.Server
+Imports CalvoRix.Server.Network
+
+Namespace CalvoRix
+    ''' <summary>
+    ''' The data server as its start runs it (LoadServerConfiguration, Initialize, Listen, InitDevices) on
+    ''' loopback, with one serial line (a pseudo-terminal joined by socat to stubs/CalvoRixDevice) driven
+    ''' by IPICIODriver on channel 1. The licence check (HKLM\SOFTWARE\board32, no key here) refuses
+    ''' every client; clients of the mission tests are put in the state acceptance leaves behind it.
+    ''' </summary>
+    Public Class DataServerFixture
+        Implements IDisposable
+
+        Public Const PASSWORD As String = "net-password"
+        Public Port As Integer
+        Private mDir As String = Path.Combine(Path.GetTempPath(), "calvorix" & Guid.NewGuid().ToString("N"))
+        Private mDevice, mSocat As Process
+
+        Private Shared Function FreePort() As Integer
+            Dim l As New TcpListener(IPAddress.Loopback, 0)
+            l.Start()
+            FreePort = CType(l.LocalEndpoint, IPEndPoint).Port
+            l.Stop()
+        End Function
+
+        Public Sub New()
+            Directory.CreateDirectory(mDir)
+            Dim DevicePort As Integer = FreePort()
+            mDevice = Process.Start(New ProcessStartInfo("mono", """" & Path.Combine(Path.GetDirectoryName(GetType(DataServerFixture).Assembly.Location), "CalvoRixDevice.exe") & """ device " & DevicePort) With {.UseShellExecute = False})
+            Threading.Thread.Sleep(1500)
+            mSocat = Process.Start(New ProcessStartInfo("socat", "pty,link=" & mDir & "/COM1,raw,echo=0 tcp:127.0.0.1:" & DevicePort) With {.UseShellExecute = False})
+            While Not File.Exists(mDir & "/COM1")
+                Threading.Thread.Sleep(100)
+            End While
+            Environment.SetEnvironmentVariable("CALVORIX_COM1", mDir & "/COM1")
+
+            Port = FreePort()
+            Dim Config As New ServerConfiguration With {.ListenPort = Port, .ServerIP = "127.0.0.1", .NetPassword = PASSWORD, .DataServerPath = mDir}
+            Config.Devices = New Global.CalvoRix.IO.Devices
+            Config.Drivers = New Global.CalvoRix.IO.Drivers.Drivers
+            Dim Line As New Global.CalvoRix.IO.Device(10) With {.Name = "Linea1", .Configuration = "COM1,9600,n,8,1", .IODevice = New Global.CalvoRix.IO.SerialDevice()}
+            Config.Devices.Add(Line)
+            Config.Drivers.Add(New Global.CalvoRix.IO.Drivers.Driver With {.Channel = 1, .IODeviceName = "Linea1", .IODriver = New Global.CalvoRix.IO.Drivers.IPICIODriver()})
+            ServerEngine.ServerConfiguration = Config
+            ServerEngine.SaveServerConfiguration(mDir & "/Server Configuration.acx")
+            ServerEngine.LoadServerConfiguration(mDir & "/Server Configuration.acx")
+            ServerEngine.Initialize()
+            ServerEngine.Listen()
+            ServerEngine.InitDevices()
+            Threading.Thread.Sleep(500)
+        End Sub
+
+        ''' <summary>What TCPIPServer does once a client passes the licence check: the client is listed and authorized.</summary>
+        Public Shared Sub Accept(ByVal Message As TCPMessage)
+            If Message.Type = "TCPConnectionRequest" Then Exit Sub
+            ServerEngine.ClientsLocker.AcquireWriterLock(-1)
+            If Not ServerEngine.Clients.Contains(Message.Connection.ID) Then
+                ServerEngine.Clients.Add(New Client With {.ID = Message.Connection.ID, .Connection = CType(Message.Connection, ClientConnection), .DNS = "test", .CurrentUserName = ""})
+                Message.Connection.Authorized = True
+            End If
+            ServerEngine.ClientsLocker.ReleaseWriterLock()
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            ServerEngine.Close()
+            For Each p As Process In New Process() {mSocat, mDevice}
+                If Not p.HasExited Then p.Kill()
+            Next
+        End Sub
+    End Class
+
+    ''' <summary>A client on the server's own connection class, gathering what the server sends.</summary>
+    Public Class TestClient
+        Public Connection As ClientConnection
+        Public Received As New List(Of TCPMessage)
+        Public Closed As Boolean
+
+        Public Sub New(ByVal Port As Integer)
+            Connection = New ClientConnection(New TcpClient("127.0.0.1", Port))
+            Connection.Connected = True
+            AddHandler Connection.MessageReceived, Sub(m As TCPMessage)
+                                                       SyncLock Received
+                                                           Received.Add(m)
+                                                       End SyncLock
+                                                   End Sub
+            AddHandler Connection.Disconnected, Sub(c As ConnectionBase) Closed = True
+        End Sub
+
+        Public Function Send(Of T As TCPMessage)(ByVal Message As TCPMessage) As T
+            Connection.SendMessage(Message)
+            Dim Limit As Date = Now.AddSeconds(10)
+            While Now < Limit
+                SyncLock Received
+                    For Each m As TCPMessage In Received
+                        If TypeOf m Is T AndAlso (m.ID = Message.ID OrElse TypeOf m Is TCPEvent) Then Received.Remove(m) : Return CType(m, T)
+                    Next
+                End SyncLock
+                Threading.Thread.Sleep(20)
+            End While
+            Return Nothing
+        End Function
+    End Class
+
+    Public Class DataServerTests
+        Implements IClassFixture(Of DataServerFixture)
+
+        Private mServer As DataServerFixture
+
+        Public Sub New(ByVal Server As DataServerFixture)
+            mServer = Server
+        End Sub
+
+        Private Shared Function Source(ByVal From As Integer, ByVal [To] As Integer) As String
+            Return New Source With {.Channel = 1, .Header = 1, .FromAddress = From, .ToAddress = [To]}.ToString
+        End Function
+
+        Private Function OpenSystem() As TestClient
+            AddHandler ServerEngine.MessageReceived, AddressOf DataServerFixture.Accept
+            Dim Client As New TestClient(mServer.Port)
+            Dim Open As New [Event]([Event].EventGroup.OTHERS) With {.Notify = [Event].NotifyType.SYSTEMOPEN, .SystemName = "Prova", .Argument = "<CH:1>"}
+            Dim Reply As TCPEvent = Client.Send(Of TCPEvent)(Open.CreateTCPMessage())
+            RemoveHandler ServerEngine.MessageReceived, AddressOf DataServerFixture.Accept
+            Assert.Equal([Event].NotifyType.COMINITIALIZED, Reply.Notify)
+            Return Client
+        End Function
+
+        <Fact>
+        Public Sub ServesWritesReadsBitsAndSpecialsFromTheSerialDevice()
+            Dim Client As TestClient = OpenSystem()
+            Dim Write As New TCPWriteBuffer(TCPMessage.TypeOfClients.CLIENT) With {.Source = Source(16, 19), .Buffer = New Byte() {1, 2, 3, 4}}
+            Assert.False(Client.Send(Of TCPWriteBufferResponse)(Write).Invalid)
+            Dim Bit As New TCPWriteBit(TCPMessage.TypeOfClients.CLIENT) With {.Source = Source(17, 17), .NumberOfBit = 7, .BitStatus = True}
+            Assert.False(Client.Send(Of TCPWriteBitResponse)(Bit).Invalid)
+            Dim Read As New TCPReadBuffer(TCPMessage.TypeOfClients.CLIENT) With {.Source = Source(16, 19), .Buffer = New Byte(3) {}}
+            Dim Answer As TCPReadBufferResponse = Client.Send(Of TCPReadBufferResponse)(Read)
+            Assert.False(Answer.Invalid)
+            Assert.Equal(New Byte() {1, 130, 3, 4}, Answer.Buffer)
+            Dim Clock As New TCPSpecial(TCPMessage.TypeOfClients.CLIENT) With {.Source = Source(0, 0), .Code = 13, .BufferToSend = New Byte() {&H45, &H12, &H55, &H63, 25, 64}}
+            Dim Special As TCPSpecialResponse = Client.Send(Of TCPSpecialResponse)(Clock)
+            Assert.False(Special.Invalid)
+            Assert.Equal(Clock.BufferToSend, Special.BufferReceived)
+        End Sub
+
+        <Fact>
+        Public Sub AReadOutsideTheDeviceMemoryComesBackInvalid()
+            Dim Client As TestClient = OpenSystem()
+            Dim Read As New TCPReadBuffer(TCPMessage.TypeOfClients.CLIENT) With {.Source = Source(&HFFFF0, &HFFFFF), .Buffer = New Byte(15) {}}
+            Assert.True(Client.Send(Of TCPReadBufferResponse)(Read).Invalid)
+        End Sub
+
+        <Fact>
+        Public Sub RefusesAWrongPasswordAndTheLicenceRefusesTheRightOne()
+            Dim Wrong As New TestClient(mServer.Port)
+            Dim Refused As TCPConnectionResponse = Wrong.Send(Of TCPConnectionResponse)(New TCPConnectionRequest(TCPMessage.TypeOfClients.CLIENT, "wrong"))
+            Assert.False(Refused.ConnectionAccepted)
+            Dim Right As New TestClient(mServer.Port)
+            Assert.Null(Right.Send(Of TCPConnectionResponse)(New TCPConnectionRequest(TCPMessage.TypeOfClients.CLIENT, DataServerFixture.PASSWORD)))
+            Assert.True(Right.Closed)
+        End Sub
+    End Class
+End Namespace
