@@ -36,6 +36,18 @@ Public Class UIServer
         AddHandler ServerEngine.EventReceived, AddressOf onEventReceived
     End Sub
 
+    Protected Overrides Sub OnFormClosed(ByVal e As FormClosedEventArgs)
+        RemoveHandler ServerEngine.ClientConnected, AddressOf onClientConnected
+        RemoveHandler ServerEngine.ClientDisconnected, AddressOf onClientDisconnected
+        RemoveHandler ServerEngine.EventReceived, AddressOf onEventReceived
+        If mDebugging IsNot Nothing Then
+            RemoveHandler ServerEngine.MessageReceived, AddressOf mDebugging.TCPMessageReceived
+            RemoveHandler ServerEngine.MessageSent, AddressOf mDebugging.TCPMessageSend
+            mDebugging.Dispose()
+        End If
+        MyBase.OnFormClosed(e)
+    End Sub
+
     Private Sub onClientConnected(ByVal Client As CalvoRix.Server.Network.Client)
         BeginInvoke(New Action(Of CalvoRix.Server.Network.Client, String)(AddressOf ShowClient), Client, "Connesso")
     End Sub

@@ -3,6 +3,7 @@ Imports System.Net.Sockets
 Imports CalvoRix.Common.Network
 Imports CalvoRix.Server
 Imports CalvoRix.Server.Network
+Imports CalvoRixServer
 
 Namespace CalvoRix
     ''' <summary>
@@ -92,7 +93,7 @@ Namespace CalvoRix
         Public Function Send(Of T As TCPMessage)(ByVal Message As TCPMessage) As T
             Connection.SendMessage(Message)
             Dim Limit As Date = Now.AddSeconds(10)
-            While Now < Limit
+            While Now < Limit AndAlso Not Closed
                 SyncLock Received
                     For Each m As TCPMessage In Received
                         If TypeOf m Is T AndAlso (m.ID = Message.ID OrElse TypeOf m Is TCPEvent) Then Received.Remove(m) : Return CType(m, T)
@@ -159,6 +160,35 @@ Namespace CalvoRix
             Dim Right As New TestClient(mServer.Port)
             Assert.Null(Right.Send(Of TCPConnectionResponse)(New TCPConnectionRequest(TCPMessage.TypeOfClients.CLIENT, DataServerFixture.PASSWORD)))
             Assert.True(Right.Closed)
+        End Sub
+
+        Private Shared Sub Pump(ByVal Done As Func(Of Boolean))
+            Dim Limit As Date = Now.AddSeconds(10)
+            While Not Done() AndAlso Now < Limit
+                Application.DoEvents()
+                Threading.Thread.Sleep(20)
+            End While
+        End Sub
+
+        <Fact>
+        Public Sub ServerWindowListsARefusedClientByItsAddressAndDebugsTheNetwork()
+            Dim Window As New UIServer
+            Window.Show()
+            Try
+            CType(Window.Controls.OfType(Of Button)().First(), Button).PerformClick()
+            Dim Debugging As Form = Application.OpenForms.OfType(Of Global.CalvoRix.Common.UserInterfaces.UINetworkDebugging)().First()
+            Dim Received As ListBox = CType(Debugging.Controls.Find("lstTCPReceiveMessages", True)(0), ListBox)
+            Dim Intruder As New TestClient(mServer.Port)
+            Intruder.Send(Of TCPConnectionResponse)(New TCPConnectionRequest(TCPMessage.TypeOfClients.CLIENT, "wrong"))
+            Dim Address As String = Intruder.Connection.Socket.Client.LocalEndPoint.ToString
+            Intruder.Connection.SendMessage(New TCPDisconnect(TCPMessage.TypeOfClients.CLIENT))
+            Dim Clients As ListView = Window.Controls.OfType(Of ListView)().First()
+            Pump(Function() Clients.Items.Count > 0 AndAlso Received.Items.Count > 0)
+            Assert.Contains(Clients.Items.Cast(Of ListViewItem)(), Function(i) i.SubItems(1).Text = Address AndAlso i.SubItems(4).Text = "Rifiutato")
+            Assert.Contains(Received.Items.Cast(Of String)(), Function(Line) Line.Contains("TCPConnectionRequest"))
+            Finally
+                Window.Close()
+            End Try
         End Sub
     End Class
 End Namespace
