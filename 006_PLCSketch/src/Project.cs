@@ -1066,7 +1066,7 @@ namespace PLCSketch
 
 				try
 				{
-					project.Historians = HistorianConfiguration.Load(project.Path + "" + "\\historian.xml");
+					project.Historians = HistorianConfiguration.Load(project.Path + "" + "\\Historian.xml");
 					if ((project.WPFProject) != null)
 					{
 						project.WPFProject.Historians = project.Historians;

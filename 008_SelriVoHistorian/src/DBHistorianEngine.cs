@@ -78,18 +78,18 @@ namespace SelriVo.Historian
                 m_reconnectDelaysec = 5;
                
             }
-            else if (m_configuration.SampleAvgTime >= 60)
-            {
-                m_loopms = 5000;
-                m_readAgainNoDataDelaysec = 15;
-                m_reconnectDelaysec = 20;
-            } 
             else if (m_configuration.SampleAvgTime >= 300)
             {
                 m_loopms = 7000;
                 m_readAgainNoDataDelaysec = 30;
                 m_reconnectDelaysec = 40;
             }
+            else if (m_configuration.SampleAvgTime >= 60)
+            {
+                m_loopms = 5000;
+                m_readAgainNoDataDelaysec = 15;
+                m_reconnectDelaysec = 20;
+            } 
             else
             {
                 m_loopms = 10000;

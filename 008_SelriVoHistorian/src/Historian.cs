@@ -74,7 +74,7 @@ namespace SelriVo.Historian
                 {
                     try
                     {
-                        HistorianConfiguration C = HistorianConfiguration.LoadOrCreate(path + "\\Historian.xml");
+                        HistorianConfiguration C = HistorianConfiguration.LoadOrCreate(path + "/Historian.xml");
 
                         if (C.ListenServiceEndPoint != "")
                             Configuration.ListenServiceEndPoint = C.ListenServiceEndPoint;
@@ -151,7 +151,8 @@ namespace SelriVo.Historian
 
                             if (h.HistorianFBEnabled)
                             {
-                                CreateChannels();
+                                if (ioEngine == null)
+                                    CreateChannels();
 
                                 FBHistorianEngine FBE = new FBHistorianEngine(h);
                                 m_FBengines.Add(h.ComunicationTask.TaskID, FBE);

@@ -61,6 +61,9 @@ namespace SelriVo.Historian
             m_columnsDescription[3] = SelriVo.Historian.Resources.Strings.STRING_DATAQUALITY;
             m_columnsFormat[3] = "0";
 
+            m_min = double.MaxValue;
+            m_max = double.MinValue;
+
             base.Init();
         }
 
@@ -71,8 +74,6 @@ namespace SelriVo.Historian
             m_values[1] = m_min;
             m_values[2] = m_max;
 
-            // m_min and m_max start at 0 rather than these sentinels, so the first interval
-            // includes 0 as an extreme.
             m_min = double.MaxValue;
             m_max = double.MinValue;
         }
@@ -80,9 +81,11 @@ namespace SelriVo.Historian
         internal override void FillColumns(int taskn, bool valid, byte[] buffer)
         {
             base.FillColumns(taskn, valid, buffer);
-            // Tracks extremes of m_values[0], which holds the last interval average rather than
-            // the raw read.
-            double val = m_values[0];
+            // Tracks the extremes of the good raw reads of the value coordinate.
+            double val;
+            DataCoordinate c = m_coordinates[0];
+            if (c == null || c.task != taskn || !valid || !GetValue(c, buffer, out val))
+                return;
 
             if (val > m_max)
                 m_max = val;
