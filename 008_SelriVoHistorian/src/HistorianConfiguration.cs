@@ -76,25 +76,25 @@ namespace SelriVo.Historian {
             // only in the third field of TaskRead.
             c.HistorianDataTables[0].ComunicationTask.Tasks.Add(new HistorianTask()
             {
-                TaskRead = "0,MODBUS_TCP,1,100,50"
+                TaskRead = "CH0,MODBUS_TCP,1,100,50"
             }
             );
 
             c.HistorianDataTables[0].ComunicationTask.Tasks.Add(new HistorianTask()
             {
-                TaskRead = "0,MODBUS_TCP,2,100,50"
+                TaskRead = "CH0,MODBUS_TCP,2,100,50"
             }
             );
 
             // The metacolumn lists are not run through Init here, so their coordinate arrays stay
             // unset until Init is called.
             c.HistorianDataTables[0].HistorianMetacolumns.Add(new HistorianMCSingleValue());
-            c.HistorianDataTables[0].HistorianMetacolumns[0].VCoordinates = "0,1,INT16";
+            c.HistorianDataTables[0].HistorianMetacolumns[0].VCoordinates = "READTASK,0,1,INT16";
             c.HistorianDataTables[0].HistorianMetacolumns[0].Formula = "Me/100";
 
 
             c.HistorianDataTables[0].HistorianMetacolumns.Add(new HistorianMCAvgMinMax());
-            c.HistorianDataTables[0].HistorianMetacolumns[1].VCoordinates = "0,1,UINT16";
+            c.HistorianDataTables[0].HistorianMetacolumns[1].VCoordinates = "READTASK,0,1,UINT16";
             c.HistorianDataTables[0].HistorianMetacolumns[1].Formula = "Me/100";
 
             return c;
