@@ -4,6 +4,7 @@ using System.Threading;
 using SelriVo.IO.Drivers;
 using SelriVo.IO.Drivers.Protocols;
 using SelriVo.IO.Drivers.Slave;
+using SelriVo.IO.OPCNet;
 using Stubs.Device;
 using Xunit;
 using P = SelriVo.IO.Drivers.Protocols.Protocols;
@@ -74,6 +75,33 @@ namespace Embedded.Tests.Protocols
             finally
             {
                 slave.Dispose();
+            }
+        }
+
+        [Fact]
+        public void OPCNetServer_BuildsUdpChannelsThatFollowTheirRoutingTable()
+        {
+            int port = ChannelTests.FreePort(), routed = ChannelTests.FreePort();
+            Device device = new Device("ABCD");
+            device.Nodes.Add(2);
+            device.ListenUdp(routed);
+            OPCNetServer server = new OPCNetServer();
+            try
+            {
+                UDPChannelConfiguration cfg = new UDPChannelConfiguration() { Name = "U", DefaultHost = "127.0.0.1", ListenPort = port };
+                cfg.RoutingTable = new System.Collections.Generic.List<string> { "02,127.0.0.1:" + routed };
+                server.AddChannel(cfg);
+                IOChannel ch = server.GetChannel("U");
+                Assert.True(ch.Connect());
+                byte[] data;
+                E err;
+                Assert.True(ch.Read(P.SELRIVO_OVERIP, 2, 0, 4, out data, out err), err.ToString());
+                Assert.Equal("ABCD", System.Text.Encoding.ASCII.GetString(data));
+            }
+            finally
+            {
+                server.Close();
+                device.Stop();
             }
         }
 
