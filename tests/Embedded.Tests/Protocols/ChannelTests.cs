@@ -112,7 +112,7 @@ namespace Embedded.Tests.Protocols
             m_device.ListenTcp(port);
             IOChannel ch = m_engine.CreateIOChannel("localhost", port);
             Assert.True(ch.Connect());
-            RoundTrip(ch, P.MODBUS_TCP, P.SELRIVO_OVERIP, P.MODBUS_RTU, P.EZ80_MODBUS);
+            RoundTrip(ch, P.MODBUS_TCP, P.SELRIVO_OVERIP, P.MODBUS_RTU, P.EZ80_MODBUS, P.EZ80_MODBUS_PLUS, P.SELRIVO_SERIAL, P.MODULO_DRIVER);
         }
 
         [Fact]
@@ -138,7 +138,7 @@ namespace Embedded.Tests.Protocols
             m_device.ListenUdp(port);
             IOChannel ch = m_engine.CreateIOChannel("127.0.0.1", port, new string[0]);
             ch.Connect();
-            RoundTrip(ch, P.MODBUS_TCP, P.SELRIVO_OVERIP, P.MODBUS_RTU);
+            RoundTrip(ch, P.MODBUS_TCP, P.SELRIVO_OVERIP, P.MODBUS_RTU, P.EZ80_MODBUS_PLUS);
         }
 
         [Fact]
