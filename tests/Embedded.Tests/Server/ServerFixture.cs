@@ -21,6 +21,8 @@ namespace Embedded.Tests.Server
     {
         public readonly string DataPath = Path.Combine(Path.GetTempPath(), "selrivo-" + Guid.NewGuid().ToString("N"));
         public readonly string Address;
+        /// <summary>Port of the Modbus TCP slave gateway (ModbusSlave.xml).</summary>
+        public readonly int ModbusPort = FreePort();
         /// <summary>The device stand-in behind channel CH1.</summary>
         public readonly Stubs.Device.Device Device = new Stubs.Device.Device("ABCD");
         /// <summary>The mail server the alarm notifications go to.</summary>
@@ -35,12 +37,13 @@ namespace Embedded.Tests.Server
             foreach (string f in Directory.GetFiles(bin, "*.dll").Where(f => Path.GetFileName(f).StartsWith("System.") || Path.GetFileName(f) == "LorleLor.dll")
                 .Concat(new[] { Path.Combine(bin, "SelriVo Server.exe") }))
                 File.Copy(f, Path.Combine(DataPath, Path.GetFileName(f)));
-            foreach (string f in new[] { "Plants.xml", "Users.xml", "Services.xml", "Channels.xml", "Namespace.xml", "Configuration.xml", "Alarms.xml", "silvereyedb.mdb", "Xaml/Home.xaml", "Script.cs" })
+            foreach (string f in new[] { "Plants.xml", "Users.xml", "Services.xml", "Channels.xml", "Namespace.xml", "Configuration.xml", "Alarms.xml", "silvereyedb.mdb", "Xaml/Home.xaml", "Script.cs", "ModbusSlave.xml" })
                 File.Copy(Path.Combine(bin, f), Path.Combine(DataPath, f));
             Address = "net.tcp://localhost:" + FreePort() + "/SelriVo.Server";
             int devicePort = FreePort();
             Device.ListenTcp(devicePort);
             File.WriteAllText(DataPath + "/Alarms.xml", File.ReadAllText(DataPath + "/Alarms.xml").Replace("<smtpPort>2525</smtpPort>", "<smtpPort>" + Smtp.Port + "</smtpPort>"));
+            File.WriteAllText(DataPath + "/ModbusSlave.xml", File.ReadAllText(DataPath + "/ModbusSlave.xml").Replace("<ListenPort>5502</ListenPort>", "<ListenPort>" + ModbusPort + "</ListenPort>"));
             File.WriteAllText(DataPath + "/Channels.xml", File.ReadAllText(DataPath + "/Channels.xml").Replace("<Port>5020</Port>", "<Port>" + devicePort + "</Port>"));
             ServerConfiguration configuration = ServerConfiguration.Load(DataPath + "/Services.xml");
             configuration.WebEndPoint = Address;

@@ -217,6 +217,33 @@ namespace Embedded.Tests.Server
         }
 
         [Fact]
+        public void ModbusMasterReadsTheChannelThroughTheSlaveGateway()
+        {
+            m_server.Device.Nodes.Add(1);
+            using (Client c = Login())
+            {
+                bool[] results; int group; int[] handles; ItemAttributes[] attributes;
+                var items = new[] { new ItemDescriptor { Path = "CH1:Temperature", ClientHandle = 1, Value = 12.3 } };
+                c.Service.CreateGroup("", 1, 200, true, items, out results, out group, out handles, out attributes);
+                items[0].ServerHandle = handles[0];
+                OPCNetWriteResult[] written;
+                Assert.Equal(ServiceResult.Success, c.Service.Write("", group, items, out written));
+            }
+            using (var master = new System.Net.Sockets.TcpClient("localhost", m_server.ModbusPort))
+            {
+                // Read holding register 400011 (PDU address 10) of node 1: transaction 7, one register.
+                byte[] request = { 0, 7, 0, 0, 0, 6, 1, 3, 0, 10, 0, 1 };
+                master.GetStream().Write(request, 0, request.Length);
+                byte[] reply = new byte[11];
+                int n = 0;
+                master.ReceiveTimeout = 10000;
+                while (n < reply.Length) n += master.GetStream().Read(reply, n, reply.Length - n);
+                Assert.Equal(new byte[] { 0, 7, 0, 0, 0, 5, 1, 3, 2 }, reply.Take(9).ToArray());
+                Assert.Equal(123, reply[9] << 8 | reply[10]);
+            }
+        }
+
+        [Fact]
         public void MaintenanceModeIsSetAndCleared()
         {
             using (Client c = Login())

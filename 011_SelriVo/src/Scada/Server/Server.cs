@@ -4,6 +4,8 @@ using System.IO;
 using System.Linq;
 using System.Net.Mail;
 using Scada.Server.Alarms;
+using Scada.Server.Configuration;
+using Scada.Server.Services;
 using Scada.Server.Configurations;
 using Scada.Server.NameSpace;
 using Scada.Server.Security;
@@ -35,6 +37,7 @@ namespace Scada.Server
         public static OPCNetServer OPCNetServer;
         public static Logs.Logs Logs;
         public static FrameworkEngine Framework = new FrameworkEngine();
+        public static ModbusSlaveService ModbusSlave;
 
         /// <summary>
         /// Loads the server files and starts the item server. Each file that can't be read is told on
@@ -83,6 +86,11 @@ namespace Scada.Server
                 catch (Exception e) { log.WriteEntry(Resources.ERROR_CONSOLE_CANNOTOPENALARMS + " " + e.Message, System.Diagnostics.EventLogEntryType.Error); }
             }
             OPCNetServer.Start();
+            if (File.Exists(Files.ModbusSlaveServiceFullFileName))
+            {
+                try { ModbusSlave = new ModbusSlaveService(ModbusSlaveServiceConfiguration.Load(Files.ModbusSlaveServiceFullFileName), OPCNetServer); }
+                catch (Exception e) { log.WriteEntry(Resources.ERROR_CONSOLE_CANNOTOPENMODBUS + " " + e.Message, System.Diagnostics.EventLogEntryType.Error); }
+            }
             m_pollingThread = new System.Threading.Thread(Polling) { IsBackground = true, Name = "Alarms" };
             m_pollingThread.Start();
         }
@@ -198,6 +206,7 @@ namespace Scada.Server
                 Sessions.Clear();
             }
             Framework.Dispose();
+            if (ModbusSlave != null) ModbusSlave.Close();
             if (OPCNetServer != null) OPCNetServer.Close();
             if (Logs != null) Logs.Close();
         }

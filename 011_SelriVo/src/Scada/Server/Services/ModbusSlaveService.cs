@@ -41,6 +41,8 @@ namespace Scada.Server.Services
                 m_slaveengines.Add(engineContainer);
                 engine.MessageTimeout = mscfg.MessageTimeout;
                 engine.MaxMasters = mscfg.MaxMasters;
+                // Masters speak Modbus TCP to the gateway, except with RTU-to-TCP conversion.
+                engine.Protocol = mscfg.ProtocolConversion == ModbusSlaveConfiguration.ProtocolConversions.RTUTOTCP ? Protocols.ModbusRTU : Protocols.ModbusTCP;
                 engine.ClientConnected += new IOSlaveEngine.ClientConnectedDelegate(engine_ClientConnected);
                 engine.ClientDisconnected += new IOSlaveEngine.ClientDisconnectedDelegate(engine_ClientDisconnected);
                 engine.ProtocolRequest += new IOSlaveEngine.ProtocolRequestDelegate(engine_ProtocolRequest);
@@ -59,7 +61,7 @@ namespace Scada.Server.Services
             {
                 foreach (IOSlaveEngineContainer ec in m_slaveengines)
                 {
-                    ec.Engine.Close();
+                    ec.Engine.Dispose();
                 }
             }
         }
