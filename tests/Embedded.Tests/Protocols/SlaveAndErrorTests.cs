@@ -74,7 +74,7 @@ namespace Embedded.Tests.Protocols
             }
             finally
             {
-                slave.Dispose();
+                slave.Close();
             }
         }
 

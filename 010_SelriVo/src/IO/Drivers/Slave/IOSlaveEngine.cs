@@ -75,6 +75,7 @@ namespace SelriVo.IO.Drivers.Slave
         {
             if (!m_listenerstarted)
             {
+                m_closing = false;
                 m_listener = new SlaveListener(hostName, port, this);
                 m_listenerstarted = true;
             }
@@ -82,6 +83,8 @@ namespace SelriVo.IO.Drivers.Slave
 
         public void Close()
         {
+            // The pending accept completes on the closed listener and must find the engine closing.
+            m_closing = true;
             foreach (SocketState master in m_masters)
             {
                 master.Socket.Disconnect(false);
