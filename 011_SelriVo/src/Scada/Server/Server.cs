@@ -184,7 +184,9 @@ namespace Scada.Server
                 }
                 else if (m is SMSMessage && ad.TotalMonthSMSSent < license.SMSperMonth)
                 {
-                    bool sent = SMSSender.Send((SMSMessage)m, out error);
+                    bool sent;
+                    try { sent = SMSSender.Send((SMSMessage)m, out error); }
+                    catch (Exception e) { sent = false; error = e.Message; }
                     if (sent) { ad.TotalSMSSent++; ad.TotalMonthSMSSent++; }
                     Logs.AddEvent(string.Format(sent ? Resources.EVENT_ALARMSMSNOTIFIED : Resources.EVENT_ALARM_CANNOTSMSNOTIFIED, m.RecipientName, m.Source, error), Scada.Server.Logs.Logs.EventCategories.Alarms, ad.PlantName, ad.PlantDescription, null);
                 }

@@ -6,12 +6,14 @@ using System.Net;
 using System.Threading;
 using System.Net.Mail;
 using System.IO;
+using System.Web.Script.Serialization;
 
 namespace Scada.Server.Alarms
 {
     public class SMSSender
     {
-        public static String BASEURL = "https://smspanel.aruba.it/API/v1.0/REST/";
+        // The SMSBaseURL setting of the program's configuration file points the API elsewhere.
+        public static String BASEURL = System.Configuration.ConfigurationManager.AppSettings["SMSBaseURL"] ?? "https://smspanel.aruba.it/API/v1.0/REST/";
 
         public static String MESSAGE_HIGH_QUALITY = "N";
 
@@ -19,11 +21,20 @@ namespace Scada.Server.Alarms
         {
         }
 
+        /// <summary>
+        /// Posts the request as JSON to the API's "sms" resource with the keys of the login reply
+        /// as headers, and reads the JSON reply.
+        /// </summary>
         private static SMSSent sendSMS(string[] auth, SendSMS sendSMS)
         {
-            SMSSent result = new SMSSent();
-
-            return result;
+            using (WebClient webClient = new WebClient())
+            {
+                webClient.Headers.Add("user_key", auth[0]);
+                webClient.Headers.Add("Session_key", auth[1]);
+                webClient.Headers.Add(HttpRequestHeader.ContentType, "application/json");
+                JavaScriptSerializer json = new JavaScriptSerializer();
+                return json.Deserialize<SMSSent>(webClient.UploadString(BASEURL + "sms", json.Serialize(sendSMS)));
+            }
         }
         public static bool Send(string phonenumber,string body,out string errormessage)
         {
