@@ -42,7 +42,8 @@ namespace Embedded.Tests.Server
             Address = "net.tcp://localhost:" + FreePort() + "/SelriVo.Server";
             int devicePort = FreePort();
             Device.ListenTcp(devicePort);
-            File.WriteAllText(DataPath + "/Alarms.xml", File.ReadAllText(DataPath + "/Alarms.xml").Replace("<smtpPort>2525</smtpPort>", "<smtpPort>" + Smtp.Port + "</smtpPort>"));
+            File.WriteAllText(DataPath + "/Alarms.xml", File.ReadAllText(DataPath + "/Alarms.xml").Replace("<smtpPort>2525</smtpPort>", "<smtpPort>" + Smtp.Port + "</smtpPort>")
+                .Replace("<PollingTime>20000</PollingTime>", "<PollingTime>500</PollingTime>"));
             File.WriteAllText(DataPath + "/ModbusSlave.xml", File.ReadAllText(DataPath + "/ModbusSlave.xml").Replace("<ListenPort>5502</ListenPort>", "<ListenPort>" + ModbusPort + "</ListenPort>"));
             File.WriteAllText(DataPath + "/Channels.xml", File.ReadAllText(DataPath + "/Channels.xml").Replace("<Port>5020</Port>", "<Port>" + devicePort + "</Port>"));
             ServerConfiguration configuration = ServerConfiguration.Load(DataPath + "/Services.xml");

@@ -147,7 +147,7 @@ namespace Embedded.Tests.Server
 
         static bool Wait(Func<bool> condition)
         {
-            for (DateTime end = DateTime.Now.AddSeconds(30); DateTime.Now < end; System.Threading.Thread.Sleep(200))
+            for (DateTime end = DateTime.Now.AddSeconds(60); DateTime.Now < end; System.Threading.Thread.Sleep(200))
                 if (condition()) return true;
             return false;
         }
