@@ -20,7 +20,7 @@ namespace Embedded.Tests.Server
     public class ServerFixture : IDisposable
     {
         public readonly string DataPath = Path.Combine(Path.GetTempPath(), "selrivo-" + Guid.NewGuid().ToString("N"));
-        public readonly string Address;
+        public readonly string Address, ConfigurationAddress;
         /// <summary>Port of the Modbus TCP slave gateway (ModbusSlave.xml).</summary>
         public readonly int ModbusPort = FreePort();
         /// <summary>The device stand-in behind channel CH1.</summary>
@@ -48,6 +48,7 @@ namespace Embedded.Tests.Server
             File.WriteAllText(DataPath + "/Channels.xml", File.ReadAllText(DataPath + "/Channels.xml").Replace("<Port>5020</Port>", "<Port>" + devicePort + "</Port>"));
             ServerConfiguration configuration = ServerConfiguration.Load(DataPath + "/Services.xml");
             configuration.WebEndPoint = Address;
+            configuration.ConfigurationEndPoint = ConfigurationAddress = "http://localhost:" + FreePort() + "/SelriVo.ConfigurationServer";
             ServerConfiguration.Save(DataPath + "/Services.xml", configuration);
             // The licence of every user: the limits the code gives BASICS, with one client per plant.
             LicenseList licenses = new LicenseList();

@@ -244,6 +244,37 @@ namespace Embedded.Tests.Server
         }
 
         [Fact]
+        public void PlantIsUploadedThroughTheConfigurationServiceAndReloaded()
+        {
+            var binding = new System.ServiceModel.BasicHttpBinding { TransferMode = System.ServiceModel.TransferMode.Streamed, MaxReceivedMessageSize = 10000000 };
+            var factory = new System.ServiceModel.ChannelFactory<IConfigurationServices>(binding, m_server.ConfigurationAddress);
+            IConfigurationServices configuration = factory.CreateChannel();
+            Assert.Equal(ServiceResult.UnknownUser, configuration.Login("admin", "wrong"));
+            Assert.Equal(ServiceResult.Success, configuration.Login("admin", "admin"));
+            Assert.Equal(ServiceResult.Success, configuration.SetPlantSlot(new PlantSlotDescriptor { PlantID = "Demo", Name = "Demo", Description = "Uploaded plant" }));
+            SelriVo.IO.OPCNet.Namespace.OPCNetNamespace plant = SelriVo.IO.OPCNet.Namespace.OPCNetNamespace.Load(m_server.DataPath + "/Namespace.xml");
+            var level = new SelriVo.IO.OPCNet.Namespace.OPCNetAnalogElement { ItemID = "CH1:Level", Protocol = SelriVo.IO.Drivers.Protocols.Protocols.MODBUS_TCP, Address = 400021.ToString("X6") };
+            level.NativeDataType = OPCNetTypeCode.Int16;
+            plant.Items.Add(level);
+            var file = new System.IO.MemoryStream();
+            SelriVo.IO.OPCNet.Namespace.OPCNetNamespace.Save(file, plant);
+            file.Position = 0;
+            Assert.Equal(ServiceResult.Success, configuration.UploadOPC(file));
+            Assert.Equal(ServiceResult.Success, configuration.ReloadPlant());
+            factory.Close();
+
+            using (Client c = Login())
+            {
+                List<PlantDescriptor> plants;
+                c.Service.BrowsePlants(out plants);
+                Assert.Equal("Uploaded plant", plants.Single().Description);
+                bool[] results; int group; int[] handles; ItemAttributes[] attributes;
+                c.Service.CreateGroup("", 1, 200, true, new[] { new ItemDescriptor { Path = "CH1:Level", ClientHandle = 1 } }, out results, out group, out handles, out attributes);
+                Assert.True(results[0]);
+            }
+        }
+
+        [Fact]
         public void MaintenanceModeIsSetAndCleared()
         {
             using (Client c = Login())

@@ -31,7 +31,7 @@ namespace Scada.Server
         /// </summary>
         public static WindowsLog WindowsLog = new WindowsLog("SEDesktop",0, ConsoleMode, false); 
 
-        static ServiceHost m_host;
+        static ServiceHost m_host, m_configurationhost;
         static ServerConfiguration m_configuration;
 
         /// <summary>
@@ -100,6 +100,15 @@ namespace Scada.Server
 
                 m_host.Open();
                 WindowsLog.WriteEntry(string.Format(Resources.MESSAGE_SERVICEHOSTSTARTED, address), System.Diagnostics.EventLogEntryType.Information);
+                if (m_configuration.ConfigurationEndPointEnable)
+                {
+                    // The designer uploads plants with a streamed BasicHttpBinding of 10 MB messages.
+                    BasicHttpBinding upload = new BasicHttpBinding { TransferMode = TransferMode.Streamed, MaxReceivedMessageSize = 10000000, MaxBufferSize = 10000000 };
+                    m_configurationhost = new ServiceHost(new ConfigurationServices());
+                    m_configurationhost.AddServiceEndpoint(typeof(IConfigurationServices), upload, m_configuration.ConfigurationEndPoint);
+                    m_configurationhost.Open();
+                    WindowsLog.WriteEntry(string.Format(Resources.MESSAGE_SERVICEHOSTSTARTED, m_configuration.ConfigurationEndPoint), System.Diagnostics.EventLogEntryType.Information);
+                }
             }
             catch (Exception e)
             {
@@ -111,8 +120,10 @@ namespace Scada.Server
         static void StopServiceHost()
         {
             if (m_host == null) { Console.WriteLine(Resources.MESSAGE_NOSERVICEHOSTRUNNING); return; }
-            try { m_host.Close(); } catch { m_host.Abort(); }
-            m_host = null;
+            foreach (ServiceHost host in new[] { m_host, m_configurationhost })
+                if (host != null)
+                    try { host.Close(); } catch { host.Abort(); }
+            m_host = m_configurationhost = null;
             WindowsLog.WriteEntry(Resources.MESSAGE_SERVICEHOSTSTOPPED, System.Diagnostics.EventLogEntryType.Information);
         }
     }

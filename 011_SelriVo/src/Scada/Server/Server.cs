@@ -60,31 +60,7 @@ namespace Scada.Server
             try { OPCNetServer.LoadChannelConfiguration(Files.ChannelsFullFileName); }
             catch (Exception e) { log.WriteEntry(Resources.ERROR_CONSOLE_CANNOTOPENCHANNELS + " " + e.Message, System.Diagnostics.EventLogEntryType.Error); }
             foreach (PlantDescriptor plant in PlantsList.Plants)
-            {
-                if (!OPCNetServer.AddNamespace(plant.ApplicationName, Files.NamespaceFullFileName(plant.ApplicationName)))
-                    log.WriteEntry(Resources.ERROR_CONSOLE_CANNOTOPENNAMESPACE + " " + plant.ApplicationName, System.Diagnostics.EventLogEntryType.Error);
-                OPCNetServer.AddComunicationTasks(plant.ApplicationName, Files.ComunicationTaskFileName(plant.ApplicationName));
-                // The plant's script context owns the memory of the virtual channels whose Source is the plant.
-                Context context = Framework.AddContext(plant.ApplicationName);
-                OPCNetServer.AttachVirtualMemory(plant.ApplicationName, context.VirtualMemory.m_memory);
-                if (File.Exists(Files.ScriptFileName(plant.ApplicationName)))
-                {
-                    string results;
-                    if (context.CompileAndRunScript(File.ReadAllText(Files.ScriptFileName(plant.ApplicationName)), out results))
-                        log.WriteEntry(Resources.MESSAGE_SCRIPTCOMPILEDSUCCESSFULLY + " " + plant.ApplicationName, System.Diagnostics.EventLogEntryType.Information);
-                    else
-                        log.WriteEntry(Resources.ERROR_CONSOLE_CANNOTCOMPILESCRIPT + " " + plant.ApplicationName + Environment.NewLine + results, System.Diagnostics.EventLogEntryType.Error);
-                }
-                try
-                {
-                    AlarmDispatcher ad = File.Exists(Files.AlarmsFileName(plant.ApplicationName)) ? AlarmDispatcher.Load(Files.AlarmsFileName(plant.ApplicationName)) : new AlarmDispatcher();
-                    ad.PlantName = plant.ApplicationName;
-                    ad.PlantApplicationName = plant.ApplicationName;
-                    ad.PlantDescription = plant.Name;
-                    AlarmsList[plant.ApplicationName] = ad;
-                }
-                catch (Exception e) { log.WriteEntry(Resources.ERROR_CONSOLE_CANNOTOPENALARMS + " " + e.Message, System.Diagnostics.EventLogEntryType.Error); }
-            }
+                LoadPlant(plant);
             OPCNetServer.Start();
             if (File.Exists(Files.ModbusSlaveServiceFullFileName))
             {
@@ -93,6 +69,58 @@ namespace Scada.Server
             }
             m_pollingThread = new System.Threading.Thread(Polling) { IsBackground = true, Name = "Alarms" };
             m_pollingThread.Start();
+        }
+
+        /// <summary>
+        /// Loads (or loads again) what a plant runs on: its namespace and communication tasks, its
+        /// script context (which owns the memory of the plant's virtual channels) and its alarms.
+        /// </summary>
+        static void LoadPlant(PlantDescriptor plant)
+        {
+            var log = Program.WindowsLog;
+            if (!OPCNetServer.ReloadNamespace(plant.ApplicationName, Files.NamespaceFullFileName(plant.ApplicationName)))
+                log.WriteEntry(Resources.ERROR_CONSOLE_CANNOTOPENNAMESPACE + " " + plant.ApplicationName, System.Diagnostics.EventLogEntryType.Error);
+            OPCNetServer.AddComunicationTasks(plant.ApplicationName, Files.ComunicationTaskFileName(plant.ApplicationName));
+            // The plant's script context owns the memory of the virtual channels whose Source is the plant.
+            Framework.RemoveContext(plant.ApplicationName);
+            Context context = Framework.AddContext(plant.ApplicationName);
+            OPCNetServer.AttachVirtualMemory(plant.ApplicationName, context.VirtualMemory.m_memory);
+            if (File.Exists(Files.ScriptFileName(plant.ApplicationName)))
+            {
+                string results;
+                if (context.CompileAndRunScript(File.ReadAllText(Files.ScriptFileName(plant.ApplicationName)), out results))
+                    log.WriteEntry(Resources.MESSAGE_SCRIPTCOMPILEDSUCCESSFULLY + " " + plant.ApplicationName, System.Diagnostics.EventLogEntryType.Information);
+                else
+                    log.WriteEntry(Resources.ERROR_CONSOLE_CANNOTCOMPILESCRIPT + " " + plant.ApplicationName + Environment.NewLine + results, System.Diagnostics.EventLogEntryType.Error);
+            }
+            try
+            {
+                AlarmDispatcher ad = File.Exists(Files.AlarmsFileName(plant.ApplicationName)) ? AlarmDispatcher.Load(Files.AlarmsFileName(plant.ApplicationName)) : new AlarmDispatcher();
+                ad.PlantName = plant.ApplicationName;
+                ad.PlantApplicationName = plant.ApplicationName;
+                ad.PlantDescription = plant.Name;
+                AlarmDispatcher old;
+                if (AlarmsList.TryGetValue(plant.ApplicationName, out old) && old.OPCNetGroup != null)
+                    OPCNetServer.RemoveGroup(old.Handle);
+                AlarmsList[plant.ApplicationName] = ad;
+            }
+            catch (Exception e) { log.WriteEntry(Resources.ERROR_CONSOLE_CANNOTOPENALARMS + " " + e.Message, System.Diagnostics.EventLogEntryType.Error); }
+        }
+
+        /// <summary>Reloads the plant list and the plant's files after a configuration upload.</summary>
+        public static bool ReloadPlant(string plantname)
+        {
+            lock (m_AlarmThreadSyncro)
+                lock (Syncro)
+                {
+                    try { PlantsList = PlantsList.Load(Files.PlantListFullFileName); }
+                    catch { return false; }
+                    PlantDescriptor plant = PlantsList.GetPlant(plantname);
+                    if (plant == null) return false;
+                    LoadPlant(plant);
+                    Logs.AddEvent(Resources.EVENT_UPDATEPLANT, Scada.Server.Logs.Logs.EventCategories.System, plant.ApplicationName, plant.Name, null);
+                    return true;
+                }
         }
 
         static System.Threading.Thread m_pollingThread;
