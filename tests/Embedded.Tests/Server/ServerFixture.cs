@@ -20,7 +20,7 @@ namespace Embedded.Tests.Server
     public class ServerFixture : IDisposable
     {
         public readonly string DataPath = Path.Combine(Path.GetTempPath(), "selrivo-" + Guid.NewGuid().ToString("N"));
-        public readonly string Address, ConfigurationAddress;
+        public readonly string Address, ConfigurationAddress, AgentAddress;
         /// <summary>Port of the Modbus TCP slave gateway (ModbusSlave.xml).</summary>
         public readonly int ModbusPort = FreePort();
         /// <summary>The device stand-in behind channel CH1.</summary>
@@ -44,6 +44,8 @@ namespace Embedded.Tests.Server
             Device.ListenTcp(devicePort);
             File.WriteAllText(DataPath + "/Alarms.xml", File.ReadAllText(DataPath + "/Alarms.xml").Replace("<smtpPort>2525</smtpPort>", "<smtpPort>" + Smtp.Port + "</smtpPort>")
                 .Replace("<PollingTime>20000</PollingTime>", "<PollingTime>500</PollingTime>"));
+            AgentAddress = "http://localhost:" + FreePort() + "/SelriVo.Agent";
+            File.WriteAllText(DataPath + "/SelriVo Server.exe.config", File.ReadAllText(DataPath + "/SelriVo Server.exe.config").Replace("http://localhost:9999/SelriVo.Agent", AgentAddress));
             File.WriteAllText(DataPath + "/ModbusSlave.xml", File.ReadAllText(DataPath + "/ModbusSlave.xml").Replace("<ListenPort>5502</ListenPort>", "<ListenPort>" + ModbusPort + "</ListenPort>"));
             File.WriteAllText(DataPath + "/Channels.xml", File.ReadAllText(DataPath + "/Channels.xml").Replace("<Port>5020</Port>", "<Port>" + devicePort + "</Port>"));
             ServerConfiguration configuration = ServerConfiguration.Load(DataPath + "/Services.xml");

@@ -275,6 +275,21 @@ namespace Embedded.Tests.Server
         }
 
         [Fact]
+        public void AgentReportsDiagnosticsAndRestartsTheService()
+        {
+            var factory = new System.ServiceModel.ChannelFactory<SelriVo.Agent.IAgentWebService>(new System.ServiceModel.BasicHttpBinding(), m_server.AgentAddress);
+            SelriVo.Agent.IAgentWebService agent = factory.CreateChannel();
+            Assert.True(Wait(() => agent.GetHMIDiagnostic().Single().ConnectedChannels == 1));
+            SelriVo.Agent.ServerDiagnostic diagnostic = agent.GetHMIDiagnostic().Single();
+            Assert.Equal("SelriVo Server", diagnostic.ServerName);
+            Assert.True(diagnostic.ServerRunning);
+            Assert.Equal("CH1", diagnostic.ChannelStatus.Single().ChannelName);
+            Assert.Equal(SelriVo.Agent.Services.AgentServiceResult.Success, agent.StopAndRestartHMIService("SelriVo Server"));
+            factory.Close();
+            using (Client c = Login()) { }
+        }
+
+        [Fact]
         public void MaintenanceModeIsSetAndCleared()
         {
             using (Client c = Login())

@@ -31,7 +31,9 @@ namespace Scada.Server
         /// </summary>
         public static WindowsLog WindowsLog = new WindowsLog("SEDesktop",0, ConsoleMode, false); 
 
-        static ServiceHost m_host, m_configurationhost;
+        static ServiceHost m_host, m_configurationhost, m_agenthost;
+
+        internal static bool ServiceHostRunning { get { return m_host != null; } }
         static ServerConfiguration m_configuration;
 
         /// <summary>
@@ -48,6 +50,14 @@ namespace Scada.Server
             try { m_configuration = ServerConfiguration.Load(Files.ServicesConfigurationFullFileName); }
             catch { WindowsLog.WriteEntry(Resources.ERROR_CONSOLE_CANNOTOPENSERVICECONFIGURATION, System.Diagnostics.EventLogEntryType.Warning); m_configuration = new ServerConfiguration(); }
             StartServiceHost();
+            // The agent service of the designer, at the AgentEndPoint setting of the configuration file.
+            string agent = System.Configuration.ConfigurationManager.AppSettings["AgentEndPoint"];
+            if (agent != null)
+            {
+                m_agenthost = new ServiceHost(new SelriVo.Agent.AgentWebService());
+                m_agenthost.AddServiceEndpoint(typeof(SelriVo.Agent.IAgentWebService), new BasicHttpBinding(), agent);
+                m_agenthost.Open();
+            }
 
             string line;
             while ((line = Console.ReadLine()) != null && line.Trim().ToLower() != "quit")
@@ -79,6 +89,7 @@ namespace Scada.Server
             if (line == null) System.Threading.Thread.Sleep(System.Threading.Timeout.Infinite);
             Console.WriteLine(Resources.MESSAGE_QUITMESSAGE);
             StopServiceHost();
+            if (m_agenthost != null) m_agenthost.Close();
             Server.Shutdown();
             Console.WriteLine(Resources.MESSAGE_SERVERSTOPPED);
         }
@@ -87,7 +98,7 @@ namespace Scada.Server
         /// Mono's WSDualHttpBinding throws NotImplementedException from CreateBindingElements, so
         /// a net.tcp address (duplex over TCP) is the one that runs there.
         /// </summary>
-        static void StartServiceHost()
+        internal static void StartServiceHost()
         {
             if (m_host != null) { Console.WriteLine(Resources.MESSAGE_SERVICEHOSTSTARTED, m_configuration.WebEndPoint); return; }
             try
@@ -117,7 +128,7 @@ namespace Scada.Server
             }
         }
 
-        static void StopServiceHost()
+        internal static void StopServiceHost()
         {
             if (m_host == null) { Console.WriteLine(Resources.MESSAGE_NOSERVICEHOSTRUNNING); return; }
             foreach (ServiceHost host in new[] { m_host, m_configurationhost })
