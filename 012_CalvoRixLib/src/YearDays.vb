@@ -341,6 +341,26 @@ Partial Public Class YearDays
             End Try
         End Set
     End Property
+    ''' <summary>
+    ''' Reads the boxes back into Dates, StartDates and StopDates (day and month 0 leave a slot empty;
+    ''' the year is the current one). False when a pair is not a date or a period stops before it starts.
+    ''' </summary>
+    Public Function ValidateData() As Boolean
+        Dim ToDate As Func(Of CalvoRixNumericLinkBox, CalvoRixNumericLinkBox, DateTime) = Function(d, m) If(d.Value = 0 AndAlso m.Value = 0, Nothing, New DateTime(Now.Year, CInt(m.Value), CInt(d.Value)))
+        Try
+            For i As Integer = 0 To SPECIALDAYSNUMBER
+                Dates(i) = ToDate(txtDay(i), txtMonth(i))
+            Next
+            For i As Integer = 0 To 2
+                StartDates(i) = ToDate(txtStartDay(i), txtStartMonth(i))
+                StopDates(i) = ToDate(txtStopDay(i), txtStopMonth(i))
+                If StopDates(i) < StartDates(i) Then Return False
+            Next
+        Catch ex As ArgumentOutOfRangeException
+            Return False
+        End Try
+        Return True
+    End Function
     Public Sub New()
         MyBase.New()
 

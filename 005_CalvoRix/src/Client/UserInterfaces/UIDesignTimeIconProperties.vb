@@ -310,6 +310,85 @@ Public Class UIDesignTimeIconProperties
         End Set
     End Property
 
+    ''' <summary>
+    ''' Writes the dialog back into the icon: the reverse of IconToModify, kind by kind.
+    ''' </summary>
+    Private Sub btnApply_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        mIcon.Location = New Point(txtPosX.Value, txtPosY.Value)
+        mIcon.Name = txtName.Text
+        mIcon.Description = txtDescription.Text
+        mIcon.EventLeftClick = txtLeftClick.Text
+        mIcon.EventRigthClick = txtRigthClick.Text
+        mIcon.Font = fntForeground.SelectedFont
+        mIcon.BackgroundImageURL = lstimgBackGround.File
+        mIcon.ForegroundColor = colForeground.SelectedColor
+        mIcon.BackGroundColor = colBackground.SelectedColor
+        mIcon.BordColor = colBord.SelectedColor
+        mIcon.TrasparentBackground = chkTrasparentBackground.Checked
+        mIcon.Bord = chkBord.Checked
+        mIcon.Selectable = chkSelectable.Checked
+        If TypeOf mIcon Is SystemStructure.ModuloIcon Then
+            Dim i As SystemStructure.ModuloIcon = mIcon
+            i.PLCCode = txtPLCCode.Value
+            i.Channel = txtChannel.Value
+        End If
+        If TypeOf mIcon Is SystemStructure.TextIcon Then
+            Dim i As SystemStructure.TextIcon = mIcon
+            i.ColorOfText = colText.SelectedColor
+            i.TextLocation = New Point(txtXText.Value, txtYText.Value)
+        End If
+        If TypeOf mIcon Is SystemStructure.AnalogIcon Then
+            Dim i As SystemStructure.AnalogIcon = mIcon
+            i.Digits = cmbDigits.SelectedIndex
+            i.UM = txtUM.Text
+            i.MinValue = txtMinValue.Value
+            i.MaxValue = txtMaxValue.Value
+            i.Format = cmbFormat.Text
+        End If
+        If TypeOf mIcon Is SystemStructure.SlideIcon Then CType(mIcon, SystemStructure.SlideIcon).TextVisible = chkTextVisible.Checked
+        If TypeOf mIcon Is SystemStructure.DigitalIcon Then
+            Dim i As SystemStructure.DigitalIcon = mIcon
+            i.TrueText = txtTrueText.Text
+            i.FalseText = txtFalseText.Text
+            i.TrueImage = lstimgTrue.File
+            i.FalseImage = lstimgFalse.File
+            i.ZeroLogic = chkInverseLogic.Checked
+        End If
+        If TypeOf mIcon Is SystemStructure.PIDIcon Then
+            Dim i As SystemStructure.PIDIcon = mIcon
+            i.Digits = cmbDigits.SelectedIndex
+            i.ModifyAutoMan = chkModifyAutoMan.Checked
+            i.ParametersSimplified = chkPIDParametersSimplified.Checked
+            i.UM = txtUM.Text
+            i.MinValue = txtMinValue.Value
+            i.MaxValue = txtMaxValue.Value
+            i.Format = cmbFormat.Text
+        End If
+        If TypeOf mIcon Is SystemStructure.CompensatorIcon Then
+            Dim i As SystemStructure.CompensatorIcon = mIcon
+            i.Digits = cmbDigits.SelectedIndex
+            i.OutDigits = cmbDigits2.SelectedIndex
+            i.UM = txtUM.Text
+            i.MinValue = txtMinValue.Value
+            i.MaxValue = txtMaxValue.Value
+            i.Format = cmbFormat.Text
+            i.OutUM = txtUM2.Text
+            i.OutMinValue = txtMinValue2.Value
+            i.OutMaxValue = txtMaxValue2.Value
+            i.OutFormat = cmbFormat2.Text
+        End If
+        If TypeOf mIcon Is SystemStructure.RegOnOffIcon Then
+            Dim i As SystemStructure.RegOnOffIcon = mIcon
+            i.Digits = cmbDigits.SelectedIndex
+            i.ModifyAutoMan = chkModifyAutoMan.Checked
+            i.ZeroLogic = chkInverseLogic.Checked
+            i.UM = txtUM.Text
+            i.MinValue = txtMinValue.Value
+            i.MaxValue = txtMaxValue.Value
+            i.Format = cmbFormat.Text
+        End If
+    End Sub
+
 
     ''' <summary>
     ''' Builds a .NET composite format from the digit count and unit. For example, index 2 and unit

@@ -482,5 +482,25 @@ Partial Public Class UIRunTimeCompensatorIconProperties
 
     End Sub
 
+    ''' <summary>
+    ''' Draws the compensator curve: no correction at the base point, a correction growing with the
+    ''' authority A up to DeltaDX to the right and DeltaSX to the left of it, flat beyond; the input
+    ''' read in red and the output read in green.
+    ''' </summary>
+    Private Sub pic_Paint(ByVal sender As Object, ByVal e As PaintEventArgs)
+        If Not mDraw Then Exit Sub
+        Dim w As Single = pic.Width - 1, h As Single = pic.Height - 1
+        Dim Span As Double = Math.Max(Math.Max(Math.Abs(mDeltaDX), Math.Abs(mDeltaSX)) * 2, 1)
+        Dim Top As Double = Math.Max(Math.Abs(mA) * Span, 1)
+        Dim X As Func(Of Double, Single) = Function(v) CSng((v - mBasePoint + Span) / (2 * Span) * w)
+        Dim Y As Func(Of Double, Single) = Function(v) CSng(h / 2 - v / Top * h / 2)
+        Dim Left As Double = mBasePoint - Math.Abs(mDeltaSX), Right As Double = mBasePoint + Math.Abs(mDeltaDX)
+        e.Graphics.DrawLine(Pens.Gray, 0, h / 2, w, h / 2)
+        e.Graphics.DrawLines(Pens.Blue, New PointF() {New PointF(0, Y(mA * (Left - mBasePoint))), New PointF(X(Left), Y(mA * (Left - mBasePoint))), New PointF(X(Right), Y(mA * (Right - mBasePoint))), New PointF(w, Y(mA * (Right - mBasePoint)))})
+        e.Graphics.DrawString(mBasePoint.ToString, mFont, Brushes.Gray, X(mBasePoint), h / 2, mFormat)
+        If mDrawInput Then e.Graphics.DrawLine(Pens.Red, X(mInput), 0, X(mInput), h)
+        If mDrawOutput Then e.Graphics.DrawLine(Pens.Green, 0, Y(mOutput), w, Y(mOutput))
+    End Sub
+
 End Class
 End Namespace

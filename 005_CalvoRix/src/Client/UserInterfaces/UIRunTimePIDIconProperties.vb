@@ -994,5 +994,24 @@ Public Class UIRunTimePIDIconProperties
     Private Sub trkManualValue_Scroll(ByVal sender As Object, ByVal e As System.EventArgs) Handles trkManualValue.Scroll
         lblManualValue.Text = trkManualValue.Value & "%"
     End Sub
+    ''' <summary>
+    ''' Draws the transfer curve of the proportional part: across the band Bp centred on the set
+    ''' point the output goes from MaxOut to MinOut (the other way round for reverse action); the
+    ''' set point in grey, the input read in red and the output read in green.
+    ''' </summary>
+    Private Sub pic_Paint(ByVal sender As Object, ByVal e As PaintEventArgs)
+        If Not mDraw OrElse mBp <= 0 OrElse mMaxOut <= mMinOut Then Exit Sub
+        Dim w As Single = pic.Width - 1, h As Single = pic.Height - 1
+        Dim x0 As Double = mSetPoint - mBp
+        Dim X As Func(Of Double, Single) = Function(v) CSng((v - x0) / (2 * mBp) * w)
+        Dim Y As Func(Of Double, Single) = Function(v) CSng(h - (v - mMinOut) / (mMaxOut - mMinOut) * h)
+        Dim yLow As Double = IIf(mDirect, mMaxOut, mMinOut), yHigh As Double = IIf(mDirect, mMinOut, mMaxOut)
+        e.Graphics.DrawLines(Pens.Blue, New PointF() {New PointF(0, Y(yLow)), New PointF(X(mSetPoint - mBp / 2), Y(yLow)), New PointF(X(mSetPoint + mBp / 2), Y(yHigh)), New PointF(w, Y(yHigh))})
+        e.Graphics.DrawLine(Pens.Gray, X(mSetPoint), 0, X(mSetPoint), h)
+        e.Graphics.DrawString(mSetPoint.ToString, mFont, Brushes.Gray, X(mSetPoint), 0, mFormat)
+        If mDrawInput Then e.Graphics.DrawLine(Pens.Red, X(mInput), 0, X(mInput), h)
+        If mDrawOutput Then e.Graphics.DrawLine(Pens.Green, 0, Y(mOutput), w, Y(mOutput))
+    End Sub
+
 End Class
 End Namespace

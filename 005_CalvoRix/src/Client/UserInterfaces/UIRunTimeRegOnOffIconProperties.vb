@@ -1263,5 +1263,27 @@ Public Class UIRunTimeRegOnOffIconProperties
     End Property
 
 
+    ''' <summary>
+    ''' Draws the transfer function of the stages: stage k switches on below the set point less its
+    ''' dead zone Xdz and off again a differential Dx higher, one level per stage; the input read in red.
+    ''' </summary>
+    Private Sub picfdt_Paint(ByVal sender As Object, ByVal e As PaintEventArgs)
+        If Not mDraw OrElse mSteps < 1 Then Exit Sub
+        Dim Xdz As Double() = {mXdz1, mXdz2, mXdz3, mXdz4}, Dx As Double() = {mDx1, mDx2, mDx3, mDx4}
+        Dim Span As Double = 1
+        For k As Integer = 0 To mSteps - 1
+            Span = Math.Max(Span, Math.Abs(Xdz(k)) + Math.Abs(Dx(k)))
+        Next
+        Dim w As Single = picFdt.Width - 1, h As Single = picFdt.Height - 1
+        Dim X As Func(Of Double, Single) = Function(v) CSng((v - mSetpoint + 2 * Span) / (3 * Span) * w)
+        e.Graphics.DrawLine(Pens.Gray, X(mSetpoint), 0, X(mSetpoint), h)
+        For k As Integer = 0 To mSteps - 1
+            Dim Level As Single = h - (k + 1) * h / (mSteps + 1), OnAt As Double = mSetpoint - Xdz(k) - Dx(k), OffAt As Double = mSetpoint - Xdz(k)
+            e.Graphics.DrawLines(Pens.Blue, New PointF() {New PointF(0, Level), New PointF(X(OffAt), Level), New PointF(X(OffAt), h), New PointF(w, h)})
+            e.Graphics.DrawLine(Pens.Blue, X(OnAt), Level, X(OnAt), h)
+        Next
+        If mDrawInput Then e.Graphics.DrawLine(Pens.Red, X(mInput), 0, X(mInput), h)
+    End Sub
+
 End Class
 End Namespace
