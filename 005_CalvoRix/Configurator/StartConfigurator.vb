@@ -1,0 +1,14 @@
+' Start of the CalvoRix Configurator (the host program no file held): client configuration,
+' ClientEngine in its Configurator role, the logins, then the main window.
+Imports CalvoRix.Client
+
+Module StartConfigurator
+    Sub Main()
+        Application.EnableVisualStyles()
+        ClientEngine.LoadClientConfiguration()
+        ClientEngine.Initialize(ClientEngine.TypeOfClientEngine.Configurator)
+        ClientEngine.LoadSecurity()
+        Application.Run(New UIConfigurator)
+        ClientEngine.Close()
+    End Sub
+End Module
