@@ -57,7 +57,7 @@ Partial Class UILogins
         '
         Me.iml.ColorDepth = System.Windows.Forms.ColorDepth.Depth24Bit
         Me.iml.ImageSize = New System.Drawing.Size(20, 20)
-        Me.iml.ImageStream = CType(resources.GetObject("iml.ImageStream"), System.Windows.Forms.ImageListStreamer)
+        Global.CalvoRix.Utility.BlankImages.Fill(Me.iml)
         Me.iml.TransparentColor = System.Drawing.Color.Purple
         '
         'btnApply

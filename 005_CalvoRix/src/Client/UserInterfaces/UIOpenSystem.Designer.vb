@@ -72,7 +72,7 @@ Partial Class UIOpenSystem
         '
         'iml
         '
-        Me.iml.ImageStream = CType(resources.GetObject("iml.ImageStream"), System.Windows.Forms.ImageListStreamer)
+        Global.CalvoRix.Utility.BlankImages.Fill(Me.iml)
         Me.iml.TransparentColor = System.Drawing.Color.Purple
         Me.iml.Images.SetKeyName(0, "")
         '

@@ -37,7 +37,7 @@ Namespace Client.UserInterfaces
             '
             'iml
             '
-            Me.iml.ImageStream = CType(resources.GetObject("iml.ImageStream"), System.Windows.Forms.ImageListStreamer)
+            Global.CalvoRix.Utility.BlankImages.Fill(Me.iml)
             Me.iml.Images.SetKeyName(0, "")
             Me.iml.Images.SetKeyName(1, "")
             Me.iml.Images.SetKeyName(2, "")

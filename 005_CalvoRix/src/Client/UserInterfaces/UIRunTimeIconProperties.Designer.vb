@@ -94,7 +94,7 @@ Partial Class UIRunTimeIconProperties
         '
         'iml
         '
-        Me.iml.ImageStream = CType(resources.GetObject("iml.ImageStream"), System.Windows.Forms.ImageListStreamer)
+        Global.CalvoRix.Utility.BlankImages.Fill(Me.iml)
         Me.iml.TransparentColor = System.Drawing.Color.Purple
         Me.iml.Images.SetKeyName(0, "")
         Me.iml.Images.SetKeyName(1, "")

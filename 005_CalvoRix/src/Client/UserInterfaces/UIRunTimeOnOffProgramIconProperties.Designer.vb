@@ -59,7 +59,7 @@ Namespace Client.UserInterfaces
         '
         'iml
         '
-        Me.iml.ImageStream = CType(resources.GetObject("iml.ImageStream"), System.Windows.Forms.ImageListStreamer)
+        Global.CalvoRix.Utility.BlankImages.Fill(Me.iml)
         Me.iml.Images.SetKeyName(0, "")
         Me.iml.Images.SetKeyName(1, "")
         Me.iml.Images.SetKeyName(2, "")
@@ -205,7 +205,7 @@ Namespace Client.UserInterfaces
         '
         'imlExtended
         '
-        Me.imlExtended.ImageStream = CType(resources.GetObject("imlExtended.ImageStream"), System.Windows.Forms.ImageListStreamer)
+        Global.CalvoRix.Utility.BlankImages.Fill(Me.imlExtended)
         Me.imlExtended.TransparentColor = System.Drawing.Color.Purple
         Me.imlExtended.Images.SetKeyName(0, "")
         '

@@ -155,7 +155,7 @@ Namespace Client.UserInterfaces
       '
       'imlTags
       '
-      Me.imlTags.ImageStream = CType(resources.GetObject("imlTags.ImageStream"), System.Windows.Forms.ImageListStreamer)
+      Global.CalvoRix.Utility.BlankImages.Fill(Me.imlTags)
       Me.imlTags.TransparentColor = System.Drawing.Color.Purple
       Me.imlTags.Images.SetKeyName(0, "")
       Me.imlTags.Images.SetKeyName(1, "")

@@ -94,7 +94,7 @@ Partial Class UIEvents
         '
         Me.imlEvents.ColorDepth = System.Windows.Forms.ColorDepth.Depth24Bit
         Me.imlEvents.ImageSize = New System.Drawing.Size(14, 14)
-        Me.imlEvents.ImageStream = CType(resources.GetObject("imlEvents.ImageStream"), System.Windows.Forms.ImageListStreamer)
+        Global.CalvoRix.Utility.BlankImages.Fill(Me.imlEvents)
         Me.imlEvents.TransparentColor = System.Drawing.Color.Purple
         '
         'tlb
@@ -173,7 +173,7 @@ Partial Class UIEvents
         '
         Me.imlToolbar.ColorDepth = System.Windows.Forms.ColorDepth.Depth24Bit
         Me.imlToolbar.ImageSize = New System.Drawing.Size(20, 20)
-        Me.imlToolbar.ImageStream = CType(resources.GetObject("imlToolbar.ImageStream"), System.Windows.Forms.ImageListStreamer)
+        Global.CalvoRix.Utility.BlankImages.Fill(Me.imlToolbar)
         Me.imlToolbar.TransparentColor = System.Drawing.Color.Purple
         '
         'cmbFiles
