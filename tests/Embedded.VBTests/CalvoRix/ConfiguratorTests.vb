@@ -24,5 +24,24 @@ Namespace CalvoRix
             Assert.Equal(Security.LevelOfSecurity.Developer, ClientEngine.Security.CurrentLogin.Level)
             Assert.Throws(Of Global.CalvoRix.Exceptions.UnknowUserException)(Sub() ClientEngine.Security.DeveloperLogin("progettista", "dev1"))
         End Sub
+
+        <Fact>
+        Public Sub SystemIsSavedAndOpenedAgainWithItsPagesAndUnderlinedFonts()
+            Dim Dir As String = Path.Combine(Path.GetTempPath(), "calvorix" & Guid.NewGuid().ToString("N"))
+            Directory.CreateDirectory(Dir)
+            ClientEngine.ClientConfiguration = New ClientConfiguration With {.DataServerPath = Dir}
+            Dim Plant As New SystemStructure.System With {.Name = "Impianto", .Description = "prova"}
+            Dim Home As New SystemStructure.Page With {.Name = "Home"}
+            Dim Temperature As New SystemStructure.AnalogIcon With {.Name = "T1", .Font = New Font("Arial", 10, FontStyle.Underline), .SourceTags = New Specialized.StringCollection}
+            Home.Icons.Add(Temperature)
+            Plant.Pages.Add(Home)
+            ClientEngine.SaveSystem(Plant)
+            ClientEngine.LoadSystem("Impianto")
+
+            Assert.Contains("Impianto", ClientEngine.LoadSystemNames().Cast(Of String)())
+            Assert.Equal("prova", ClientEngine.OpenSystem.Description)
+            Dim Icon As SystemStructure.Icon = ClientEngine.OpenSystem.Pages("Home").Icons("T1")
+            Assert.True(Icon.Font.Underline)
+        End Sub
     End Class
 End Namespace

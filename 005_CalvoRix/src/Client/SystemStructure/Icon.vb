@@ -92,7 +92,7 @@ Namespace Client.SystemStructure
         Public OriginalSize As Boolean
 
         Protected mTags As Tags
-        Protected mSourceTags As ArrayList
+        Protected mSourceTags As New ArrayList
 
         ''' <summary>
         ''' The base accepts no tag types. Subclasses return the type names they accept, and a new
