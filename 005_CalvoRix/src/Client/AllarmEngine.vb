@@ -290,7 +290,7 @@ Public Class AllarmEngine
     Public Shared Function StartServer() As Boolean
         Try
             Dim myProcess As Process = New Process()
-            myProcess.StartInfo.FileName = CalvoRix.Common.Resources.FileResources.FileName(CalvoRix.Common.Resources.FileResources.FileNames.Server)
+            myProcess.StartInfo.FileName = System.IO.Path.Combine(AllarmConfiguration.IOServerPath, CalvoRix.Common.Resources.FileResources.FileName(CalvoRix.Common.Resources.FileResources.FileNames.Server))
             myProcess.StartInfo.WorkingDirectory = AllarmConfiguration.IOServerPath
             myProcess.StartInfo.WindowStyle = ProcessWindowStyle.Minimized
             myProcess.EnableRaisingEvents = False
