@@ -171,6 +171,21 @@ Namespace CalvoRix
         End Sub
 
         <Fact>
+        Public Sub AlarmServerConnectsAndIsTakenAsTheServersAlarmServer()
+            Dim Dir As String = Path.Combine(Path.GetTempPath(), "calvorix" & Guid.NewGuid().ToString("N"))
+            Directory.CreateDirectory(Dir)
+            Global.CalvoRix.Client.AllarmEngine.AllarmConfiguration = New Global.CalvoRix.Client.AlarmServer.AllarmConfiguration With {
+                .IOServerIP = "127.0.0.1", .IOServerListenPort = mServer.Port, .NetPassword = DataServerFixture.PASSWORD, .DataServerPath = Dir}
+            Global.CalvoRix.Client.AllarmEngine.Initialize()
+            Global.CalvoRix.Client.AllarmEngine.ConnectToServer()
+            Pump(Function() ServerEngine.IsServerAllarmConnect())
+            Assert.True(ServerEngine.IsServerAllarmConnect())
+            Global.CalvoRix.Client.AllarmEngine.Close()
+            Pump(Function() Not ServerEngine.IsServerAllarmConnect())
+            Assert.False(ServerEngine.IsServerAllarmConnect())
+        End Sub
+
+        <Fact>
         Public Sub ServerWindowListsARefusedClientByItsAddressAndDebugsTheNetwork()
             Dim Window As New UIServer
             Window.Show()
