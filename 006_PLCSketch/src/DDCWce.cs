@@ -4,10 +4,8 @@ namespace PLCSketch {
     using System.Windows.Forms;
     using System.Collections;
     using LorleLor.Serialization;
-    using HMI;
     using SelriVo.Designer;
     using RalroVio.Controls;
-    using CalvoRix.Localization;
 	using System.Drawing;
 	using LorleLor;
 	using System.Text;
@@ -892,7 +890,7 @@ namespace PLCSketch {
             n1.Address = ADDRESS_CLOCK;
             n1.Type = Pin.Types.TIME;
             n1.CanonicalType = Pin.Types.TIME;
-            n1.AccessRights = AccessRights.Runtime | AccessRights.Only;
+            n1.AccessRights = HMI.AccessRights.Runtime | HMI.AccessRights.Only;
             n1.SamplingTime = 5000;
             n1.Name = "ClockTime";
             n1.Remark = App.Resources.GetString("STRING_HMICLOCK_REMARK");

@@ -6,10 +6,8 @@ using System.ServiceModel;
 using System.Text;
 using System.Xml.Serialization;
 using LorleLor.Serialization;
-using RalroVio.Controls.Drawable;
+using static RalroVio.Controls.Drawable;
 using RalroVio.Controls;
-using RalroVio.Controls.Roller;
-using RalroVio.Templates;
 
 using PLCSketch.Resources;
 

@@ -1,14 +1,9 @@
 using System;
 using System.Text;
 using System.Collections;
-using LorleLor.Algebra;
-using LorleLor.Prog;
 using LorleLor.Serialization;
 using System.Resources;
 using System.Windows.Forms;
-using SelriVo.Assembly;
-using SelriVo.Assembly.RuntimeBranching;
-using SelriVo.HistLib;
 using SelriVo.Icons;
 using RalroVio;
 using RalroVio.Controls;
@@ -785,7 +780,7 @@ namespace PLCSketch
         {
             switch (type)
             {
-                case LorleLor.HMI.ExportTypes.DISPLAY:
+                case HMI.ExportTypes.DISPLAY:
                     return GenerateHMINode2(plc);
             }
             return GenerateHMINode1(plc, page);
@@ -1433,7 +1428,7 @@ namespace PLCSketch
                     hdnode = new HMIDigitalNode();
                     HMINode.HMIID_SetPLCCode(ref hdnode.HMIID, plc.UniqueID);
                     HMINode.HMIID_SetBlockCode(ref hdnode.HMIID, UniqueID);
-                    HMINode.HMIID_SetSubCode(ref hdnode.HMIID, (int)PONOFF_SUBIDS.CODE_Y1 + i);
+                    HMINode.HMIID_SetSubCode(ref hdnode.HMIID, (byte)((int)PONOFF_SUBIDS.CODE_Y1 + i));
                     hdnode.Export = true;
                     hdnode.Name = "Y" + (i + 1).ToString();
                     hdnode.AccessRights = HMI.AccessRights.READABLE;

@@ -12,7 +12,6 @@ using PLCSketch.Resources;
 using System.Windows.Forms;
 using System.Management;
 using SelriVo.Serialization;
-using LorleLor.Miscellaneous;
 using System.Reflection;
 using Scada.Server.Alarms;
 using SelriVo.DataLogger;
@@ -1066,7 +1065,7 @@ namespace PLCSketch
 
 				try
 				{
-					project.Historians = HistorianConfiguration.Load(project.Path + "" + "\\historian.xml");
+					project.Historians = HistorianConfiguration.Load(project.Path + "" + "\\Historian.xml");
 					if ((project.WPFProject) != null)
 					{
 						project.WPFProject.Historians = project.Historians;

@@ -3,7 +3,7 @@ using System.Collections;
 using System.Text;
 using System.Drawing;
 using RalroVio.Controls;
-using RalroVio.Controls.Drawable;
+using static RalroVio.Controls.Drawable;
 using LorleLor.Collections;
 using LorleLor;
 using LorleLor.Serialization;
@@ -652,7 +652,7 @@ namespace PLCSketch
             }
         }
 
-        public static FixedAddressBlock CreateLibrary(Pin.Types type, String blockname, String name, int address, byte bit, bool output)
+        public static FixedAddressBlock CreateLibrary(Pin.Types type, String blockname, String name, int address, byte bit, bool output = false)
         {
             FixedAddressBlock fab = new FixedAddressBlock();
             fab.Name = name;

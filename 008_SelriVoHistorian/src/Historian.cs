@@ -74,7 +74,7 @@ namespace SelriVo.Historian
                 {
                     try
                     {
-                        HistorianConfiguration C = HistorianConfiguration.LoadOrCreate(path + "\\Historian.xml");
+                        HistorianConfiguration C = HistorianConfiguration.LoadOrCreate(path + "/Historian.xml");
 
                         if (C.ListenServiceEndPoint != "")
                             Configuration.ListenServiceEndPoint = C.ListenServiceEndPoint;
@@ -151,7 +151,8 @@ namespace SelriVo.Historian
 
                             if (h.HistorianFBEnabled)
                             {
-                                CreateChannels();
+                                if (ioEngine == null)
+                                    CreateChannels();
 
                                 FBHistorianEngine FBE = new FBHistorianEngine(h);
                                 m_FBengines.Add(h.ComunicationTask.TaskID, FBE);
@@ -400,6 +401,11 @@ namespace SelriVo.Historian
             }
         }
 
+        public static void AddEvent(string message)
+        {
+            AddEvent(message, EventLogEntryType.Information);
+        }
+
         public static void AddEvent(string message, EventLogEntryType type)
         {
             m_log.WriteEntry(message, type, 10);
@@ -553,9 +559,11 @@ namespace SelriVo.Historian
             scheduleTimer.Elapsed += new ElapsedEventHandler(Schedule);
 
             m_comTask = new List<ComTask>();
+            int taskn = -1;
 
             foreach (HistorianTask ht in Configuration.ComunicationTask.Tasks)
             {
+                taskn++;
                 string[] tk = ht.TaskRead.Split(',');
                 
                 int Node;  
@@ -608,6 +616,7 @@ namespace SelriVo.Historian
                             ct.Protocol = Protocols.EZ80_MODBUS;
                         }
 
+                        ct.Task = taskn;
                         ct.Node = Node;
                         ct.Address = Address;
                         ct.Len = Len;
@@ -699,7 +708,7 @@ namespace SelriVo.Historian
                             }
 
                             foreach (HistorianMC M in Configuration.HistorianMetacolumns)
-                                M.FillColumns(i, h.IsGood, h.Buffer);
+                                M.FillColumns(h.Task, h.IsGood, h.Buffer);
 
                             i++;
                         }
@@ -786,6 +795,7 @@ namespace SelriVo.Historian
         public int Node;
         public int Address;
         public int Len;
+        public int Task;
         public byte[] Buffer;
         public bool IsGood;
         public uint Calls;

@@ -13,7 +13,40 @@ namespace RalroVio.Controls
 	[ToolboxBitmap(typeof(ExTextBox),"exTextBox.bmp")]
 	public class ExTextBox : TextBox
 	{
-		public enum Filters {NONE=0,VARIABLE_NAME,FILE_NAME,TELEPHONE_NUMBER,HEX_NUMBER,UINTEGER_NUMBER,INTEGER_NUMBER,USHORT_NUMBER,SHORT_NUMBER,SBYTE_NUMBER,BYTE_NUMBER,REAL_NUMBER,DOUBLE_NUMBER,DOUBLE_POSITIVENUMBER,REAL_POSITIVENUMBER,REAL_NUMBERTABLE,ONLYTEXT,MATHEXPRESSION,BINARY_NUMBER,TRUEFALSE_NUMBER,UNSIGNEDINT_NUMBERTABLE,SIGNEDINT_NUMBERTABLE};	//Vanno aggiunti al fondo
+		public enum Filters {NONE=0,VARIABLE_NAME,FILE_NAME,TELEPHONE_NUMBER,HEX_NUMBER,UINTEGER_NUMBER,INTEGER_NUMBER,USHORT_NUMBER,SHORT_NUMBER,SBYTE_NUMBER,BYTE_NUMBER,REAL_NUMBER,DOUBLE_NUMBER,DOUBLE_POSITIVENUMBER,REAL_POSITIVENUMBER,REAL_NUMBERTABLE,ONLYTEXT,MATHEXPRESSION,BINARY_NUMBER,TRUEFALSE_NUMBER,UNSIGNEDINT_NUMBERTABLE,SIGNEDINT_NUMBERTABLE,	//Vanno aggiunti al fondo
+			// The names 006's dialogs give these same filters.
+			All=NONE, ALLANSIWITHCRLF=NONE, AllExcept=NONE, Allname=NONE, AlphaNumericPlusSpace=NONE, AlphaSpace=NONE,
+			ANSI=NONE, Any=NONE, ASCII=NONE, CodeString=NONE, DEFAULT=NONE, NoFilter=NONE, None=NONE, none=NONE, Normal=NONE,
+			Nothing=NONE, plain=NONE, SplitChar=NONE, Text=NONE, textstring=NONE, Unfiltered=NONE,
+			LetterAndNumberWithoutSpace=VARIABLE_NAME, Name=VARIABLE_NAME, NAME=VARIABLE_NAME, noSpaces=VARIABLE_NAME,
+			ONLY_NAME=VARIABLE_NAME, VariableName=VARIABLE_NAME, Standardpath=FILE_NAME, ByteHex=HEX_NUMBER, Hex=HEX_NUMBER,
+			HEX=HEX_NUMBER, hexa=HEX_NUMBER, Hexadecimal=HEX_NUMBER, HexNumeric=HEX_NUMBER, UnsignedHexadecimal=HEX_NUMBER,
+			BYTE=UINTEGER_NUMBER, Char_1234567890=UINTEGER_NUMBER, decimalOnly=UINTEGER_NUMBER, Digit=UINTEGER_NUMBER,
+			HZ=UINTEGER_NUMBER, INTEGERS=UINTEGER_NUMBER, NATURAL=UINTEGER_NUMBER, NUM_INT=UINTEGER_NUMBER,
+			Number=UINTEGER_NUMBER, NUMBER=UINTEGER_NUMBER, Numbers=UINTEGER_NUMBER, NumberUnsigned=UINTEGER_NUMBER,
+			NumericInteger10000=UINTEGER_NUMBER, NumericInteger255=UINTEGER_NUMBER, NumericInteger4095=UINTEGER_NUMBER,
+			PositiveDecimal=UINTEGER_NUMBER, PositiveInteger=UINTEGER_NUMBER, PositiveIntegers=UINTEGER_NUMBER,
+			UINT=UINTEGER_NUMBER, UNSIGNED_INTEGER=UINTEGER_NUMBER, UnsignedDword=UINTEGER_NUMBER,
+			UnsignedInteger=UINTEGER_NUMBER, unsignedinteger=UINTEGER_NUMBER, UnsignedIntegers=UINTEGER_NUMBER,
+			Dword=INTEGER_NUMBER, SBYTE=INTEGER_NUMBER, signedinteger=INTEGER_NUMBER, UnsignedWord=USHORT_NUMBER,
+			USHORT=USHORT_NUMBER, UShort=USHORT_NUMBER, Ushort=USHORT_NUMBER, Int16=SHORT_NUMBER, Integers=SHORT_NUMBER,
+			Word=SHORT_NUMBER, Bit=BYTE_NUMBER, Digital=BYTE_NUMBER, Percent=BYTE_NUMBER, ANALOG_CUT_DIGIT=REAL_NUMBER,
+			DateTime=REAL_NUMBER, float_num=REAL_NUMBER, REAL=REAL_NUMBER, Double=DOUBLE_NUMBER, DOUBLEREAL=DOUBLE_NUMBER,
+			DoublePositive=DOUBLE_POSITIVENUMBER, DOUBLEPOSITIVEREAL=DOUBLE_POSITIVENUMBER, Alpha=ONLYTEXT,
+			ALPHANUMERIC=ONLYTEXT, Alphanumeric=ONLYTEXT, AlphaNumericsAscii=ONLYTEXT, Code=MATHEXPRESSION,
+			formula=MATHEXPRESSION, Binary=TRUEFALSE_NUMBER, BIT=TRUEFALSE_NUMBER, UnsignedArrays=UNSIGNEDINT_NUMBERTABLE,
+			IntegerArrays=SIGNEDINT_NUMBERTABLE,
+			// Parts the setpoint dialogs OR together; each of their combinations lands on one filter above
+			// (Integer|Unsigned is UINTEGER_NUMBER, SignedNumeric|Dot is REAL_NUMBER, NoSpaces|NoCsvChars is MATHEXPRESSION).
+			ALL=NONE, AllowDecimalPoint=NONE, DECIMAL=NONE, DecimalPoint=NONE, DISALLOWED=NONE, Dot=NONE, Integer=NONE,
+			Negative=NONE, NoCsvChars=NONE, UFloating=NONE, Numeric=TELEPHONE_NUMBER, NUMERIC=UINTEGER_NUMBER,
+			Positive=UINTEGER_NUMBER, Unsigned=UINTEGER_NUMBER, Sign=INTEGER_NUMBER, AllowSign=REAL_NUMBER,
+			Decimal=REAL_NUMBER, Float=REAL_NUMBER, Floating=REAL_NUMBER, IntegerNegative=REAL_NUMBER, Minus=REAL_NUMBER,
+			SignedDecimalPoint=REAL_NUMBER, SignedNumeric=REAL_NUMBER, UnsignedNumeric=REAL_POSITIVENUMBER,
+			NoSpaces=MATHEXPRESSION,
+			// The same for the compensator dialogs: INTEGER|NEGATIVE is INTEGER_NUMBER, INTEGER|FLOAT DOUBLE_NUMBER,
+			// INT|NEGATIVE REAL_NUMBER and INT|POSITIVE DOUBLE_POSITIVENUMBER.
+			INTEGER=4, NEGATIVE=2, FLOAT=8, INT=9, POSITIVE=4};
 		private Filters m_Filter;
 		public delegate void EnterPressDelegate(object sender,EnterPressEventArgs e);
 		public event EnterPressDelegate EnterPress;
@@ -24,10 +57,6 @@ namespace RalroVio.Controls
 		#region Dichiarazioni API
 		[DllImport("user32.dll", EntryPoint="SendMessageA")]
 		private static extern int SendMessage(IntPtr hwnd, int wMsg, IntPtr wParam, object lParam);
-		[DllImport("user32")]
-		private static extern IntPtr GetWindowDC(IntPtr hWnd);
-		[DllImport("user32")]
-		private static extern int ReleaseDC(IntPtr hWnd, IntPtr hDC);
 		#endregion
 		public ExTextBox()
 		{
@@ -609,19 +638,12 @@ namespace RalroVio.Controls
 				return;
 			}
 			
-			// 0xF is WM_PAINT. The base paints first so the border is drawn on top of it. The
-			// window DC is used so drawing can reach the non-client edge.
+			// 0xF is WM_PAINT. The base paints first so the border is drawn on top of it.
 			if(m.Msg==0xf)
 			{
 				base.WndProc(ref m);
-				IntPtr hDC=GetWindowDC(this.Handle);
-				Graphics g;
-				g=Graphics.FromHdc(hDC);
-				
+				Graphics g=CreateGraphics();
 				ControlPaint.DrawBorder(g,this.ClientRectangle,BorderColor,ButtonBorderStyle.Solid);
-				// Every DC taken from GetWindowDC must be released, or the process leaks GDI
-				// handles on each repaint.
-				ReleaseDC(m.HWnd,hDC);
 				g.Dispose();
 			}
 			else

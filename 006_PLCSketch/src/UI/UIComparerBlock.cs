@@ -4,13 +4,12 @@ using System.Drawing;
 using System.Windows.Forms;
 using System.Drawing.Drawing2D;
 using RalroVio.Controls;
-using PLCSketch.BlockInt;
 
 namespace PLCSketch.UI {
 	/// <summary>
 	/// Settings dialog for a comparer block.
 	/// </summary>
-	public class UIComparerBlock : PLCSketch.UI.UICodeBlockBase {
+	public class UIComparerBlock : PLCSketch.UICodeBlockBase {
 		private ComparerBlock m_block;
 		private System.Windows.Forms.Label label2;
 		private RalroVio.Controls.Checker chk1;

@@ -5,17 +5,15 @@ using System.ComponentModel;
 using System.Windows.Forms;
 using RalroVio.Controls;
 using LorleLor;
-using Core;
 using CalvoRix.Lib;
 using System.Text;
 
-using RalroVio.Archive;
 
 namespace PLCSketch.UI {
 	/// <summary>
 	/// Descrizione di riepilogo per UIExchangeIO.
 	/// </summary>
-	public class UIExchangeIO: PLCSketch.UI.UICodeBlockBase {
+	public class UIExchangeIO: PLCSketch.UICodeBlockBase {
 		private System.Windows.Forms.Label label1;
 		private RalroVio.Controls.SelectBox cmbVariables;
 		/// <summary> 

@@ -5,8 +5,6 @@ using System.ComponentModel;
 using System.Windows.Forms;
 using RalroVio.Controls;
 using LorleLor.Protocols;
-using SelriVo.Plc.uPLC.Win.UI;
-using SelriVo.Plc.uPLC.Icons;
 
 namespace PLCSketch.UI
 {
@@ -857,7 +855,7 @@ namespace PLCSketch.UI
 						varW.Formula   = "";
 						
 						// Track
-						RalroVio.Controls.Track track = m_Graph.AddTrack( varW, varW.Name, varW.Format, 
+						DataLoggers.Track track = m_Graph.AddTrack( varW, varW.Name, varW.Format, 
 											varW.EU, varW.Remark );
 						track.MinDevToSample = 1;
 						track.DigitalMode = false;
@@ -1034,7 +1032,7 @@ namespace PLCSketch.UI
 						if (!App.Channel.PingBoard((byte)m_slot)) throw new Exception();
 
 						// Diagnostica
-						if ((App.Channel.ReadBoardMemory( (byte)m_slot, m_board.DiagnosticAddress, 1, ref diag)) &&
+						if ((App.Channel.ReadBoardMemory( (byte)m_slot, (int)m_board.DiagnosticAddress, 1, ref diag)) &&
 							(App.Channel.ReadBoardEEPROM( (byte)m_slot, m_board.InfoAddress, info.Length, ref info )) &&
 							(App.Channel.ReadBoardEEPROM( (byte)m_slot, m_board.TableAddress, table.Length, ref tableBoard )))
 						{
