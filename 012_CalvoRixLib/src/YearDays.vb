@@ -689,4 +689,28 @@ Partial Public Class YearDays
 
     End Sub
 
+    ''' <summary>
+    ''' Reads the boxes back into Dates, StartDates and StopDates (day 0 and month 0 is an empty
+    ''' slot; dates of this year). False at the first pair that is no date.
+    ''' </summary>
+    Public Function ValidateData() As Boolean
+        Dim i As Integer
+        For i = 0 To SPECIALDAYSNUMBER
+            If Not ReadDate(txtDay(i), txtMonth(i), Dates(i)) Then Return False
+        Next
+        For i = 0 To 2
+            If Not ReadDate(txtStartDay(i), txtStartMonth(i), StartDates(i)) Then Return False
+            If Not ReadDate(txtStopDay(i), txtStopMonth(i), StopDates(i)) Then Return False
+        Next
+        Return True
+    End Function
+    Private Function ReadDate(ByVal d As CalvoRixNumericLinkBox, ByVal m As CalvoRixNumericLinkBox, ByRef r As DateTime) As Boolean
+        If d.Value = 0 AndAlso m.Value = 0 Then
+            r = Nothing
+            Return True
+        End If
+        If m.Value < 1 OrElse m.Value > 12 OrElse d.Value < 1 OrElse d.Value > DateTime.DaysInMonth(Now.Year, CInt(m.Value)) Then Return False
+        r = New DateTime(Now.Year, CInt(m.Value), CInt(d.Value))
+        Return True
+    End Function
 End Class

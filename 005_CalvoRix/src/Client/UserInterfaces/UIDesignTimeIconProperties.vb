@@ -524,5 +524,70 @@ Public Class UIDesignTimeIconProperties
         End If
     End Sub
 
+
+    ''' <summary>
+    ''' Writes the boxes back into the icon, the reverse of IconToModify. The page then calls
+    ''' UpdateToGraphic.
+    ''' </summary>
+    Private Sub btnApply_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        mIcon.Location = New Point(CInt(txtPosX.Value), CInt(txtPosY.Value))
+        mIcon.Name = txtName.Text
+        mIcon.Description = txtDescription.Text
+        mIcon.EventLeftClick = txtLeftClick.Text
+        mIcon.EventRigthClick = txtRigthClick.Text
+        mIcon.Font = fntForeground.SelectedFont
+        mIcon.BackgroundImageURL = lstimgBackGround.File
+        mIcon.ForegroundColor = colForeground.SelectedColor
+        mIcon.BackGroundColor = colBackground.SelectedColor
+        mIcon.BordColor = colBord.SelectedColor
+        mIcon.TrasparentBackground = chkTrasparentBackground.Checked
+        mIcon.Bord = chkBord.Checked
+        mIcon.Selectable = chkSelectable.Checked
+        If lblTagName.Text <> "" Then
+            mIcon.SourceTags.Clear()
+            mIcon.SourceTags.Add(lblTagName.Text)
+        End If
+        If TypeOf mIcon Is SystemStructure.ModuloIcon Then
+            CType(mIcon, SystemStructure.ModuloIcon).PLCCode = txtPLCCode.Value
+            CType(mIcon, SystemStructure.ModuloIcon).Channel = txtChannel.Value
+        End If
+        If TypeOf mIcon Is SystemStructure.TextIcon Then
+            CType(mIcon, SystemStructure.TextIcon).ColorOfText = colText.SelectedColor
+            CType(mIcon, SystemStructure.TextIcon).TextLocation = New Point(CInt(txtXText.Value), CInt(txtYText.Value))
+        End If
+        If TypeOf mIcon Is SystemStructure.SlideIcon Then CType(mIcon, SystemStructure.SlideIcon).TextVisible = chkTextVisible.Checked
+        If TypeOf mIcon Is SystemStructure.DigitalIcon Then
+            Dim d As SystemStructure.DigitalIcon = mIcon
+            d.TrueText = txtTrueText.Text
+            d.FalseText = txtFalseText.Text
+            d.TrueImage = lstimgTrue.File
+            d.FalseImage = lstimgFalse.File
+            d.ZeroLogic = chkInverseLogic.Checked
+        End If
+        Dim a As Object = mIcon
+        If TypeOf mIcon Is SystemStructure.AnalogIcon OrElse TypeOf mIcon Is SystemStructure.PIDIcon OrElse _
+           TypeOf mIcon Is SystemStructure.CompensatorIcon OrElse TypeOf mIcon Is SystemStructure.RegOnOffIcon Then
+            a.Digits = cmbDigits.SelectedIndex
+            a.UM = txtUM.Text
+            a.MinValue = txtMinValue.Value
+            a.MaxValue = txtMaxValue.Value
+            a.Format = cmbFormat.Text
+        End If
+        If TypeOf mIcon Is SystemStructure.PIDIcon Then
+            a.ModifyAutoMan = chkModifyAutoMan.Checked
+            a.ParametersSimplified = chkPIDParametersSimplified.Checked
+        End If
+        If TypeOf mIcon Is SystemStructure.RegOnOffIcon Then
+            a.ModifyAutoMan = chkModifyAutoMan.Checked
+            a.ZeroLogic = chkInverseLogic.Checked
+        End If
+        If TypeOf mIcon Is SystemStructure.CompensatorIcon Then
+            a.OutDigits = cmbDigits2.SelectedIndex
+            a.OutUM = txtUM2.Text
+            a.OutMinValue = txtMinValue2.Value
+            a.OutMaxValue = txtMaxValue2.Value
+            a.OutFormat = cmbFormat2.Text
+        End If
+    End Sub
 End Class
 End Namespace

@@ -482,5 +482,23 @@ Partial Public Class UIRunTimeCompensatorIconProperties
 
     End Sub
 
+
+    ''' <summary>
+    ''' Draws the compensation: flat at the base point, moving by the authority over DeltaSX below
+    ''' it and over DeltaDX above it, with the input read last.
+    ''' </summary>
+    Private Sub pic_Paint(ByVal sender As Object, ByVal e As PaintEventArgs)
+        Dim g As Graphics = e.Graphics, w As Single = pic.Width - 1, h As Single = pic.Height - 1
+        g.DrawRectangle(Pens.Gray, 0, 0, w, h)
+        If Not mDraw Then Exit Sub
+        Dim span As Double = Math.Max(mDeltaSX + mDeltaDX, 1) * 1.5
+        Dim x0 As Double = mBasePoint - mDeltaSX - span / 6
+        Dim px As Func(Of Double, Single) = Function(v) CSng((v - x0) / span * w)
+        Dim yb As Single = h / 2, dy As Single = CSng(h * 0.4 * Math.Min(Math.Abs(mA), 1))
+        g.DrawLines(Pens.Blue, New PointF() {New PointF(0, yb - dy), New PointF(px(mBasePoint - mDeltaSX), yb - dy), _
+            New PointF(px(mBasePoint), yb), New PointF(px(mBasePoint + mDeltaDX), yb + dy), New PointF(w, yb + dy)})
+        g.DrawString(mBasePoint.ToString, mFont, Brushes.Black, px(mBasePoint), yb, mFormat)
+        If mDrawInput AndAlso mInput <> Double.MaxValue Then g.DrawLine(Pens.Red, px(mInput), 0, px(mInput), h)
+    End Sub
 End Class
 End Namespace

@@ -994,5 +994,30 @@ Public Class UIRunTimePIDIconProperties
     Private Sub trkManualValue_Scroll(ByVal sender As Object, ByVal e As System.EventArgs) Handles trkManualValue.Scroll
         lblManualValue.Text = trkManualValue.Value & "%"
     End Sub
+
+    ''' <summary>
+    ''' Draws the proportional band: the output goes from MinOut to MaxOut across Bp around the
+    ''' setpoint (falling when the action is direct), with the input and output read last.
+    ''' </summary>
+    Private Sub pic_Paint(ByVal sender As Object, ByVal e As PaintEventArgs)
+        Dim g As Graphics = e.Graphics, w As Single = pic.Width - 1, h As Single = pic.Height - 1
+        g.DrawRectangle(Pens.Gray, 0, 0, w, h)
+        If Not mDraw OrElse mBp <= 0 Then Exit Sub
+        Dim x0 As Double = mSetPoint - mBp, x1 As Double = mSetPoint + mBp
+        Dim y0 As Single = h * 0.9F, y1 As Single = h * 0.1F
+        Dim px As Func(Of Double, Single) = Function(v) CSng((v - x0) / (x1 - x0) * w)
+        Dim pl As Single = px(mSetPoint - mBp / 2), pr As Single = px(mSetPoint + mBp / 2)
+        If mDirect Then
+            g.DrawLines(Pens.Blue, New PointF() {New PointF(0, y1), New PointF(pl, y1), New PointF(pr, y0), New PointF(w, y0)})
+        Else
+            g.DrawLines(Pens.Blue, New PointF() {New PointF(0, y0), New PointF(pl, y0), New PointF(pr, y1), New PointF(w, y1)})
+        End If
+        g.DrawLine(Pens.Green, px(mSetPoint), 0, px(mSetPoint), h)
+        If mDrawInput AndAlso mInput <> Double.MaxValue Then g.DrawLine(Pens.Red, px(mInput), 0, px(mInput), h)
+        If mDrawOutput AndAlso mMaxOut > mMinOut Then
+            Dim yo As Single = CSng(y0 - (mOutput - mMinOut) / (mMaxOut - mMinOut) * (y0 - y1))
+            g.DrawLine(Pens.Red, 0, yo, w, yo)
+        End If
+    End Sub
 End Class
 End Namespace

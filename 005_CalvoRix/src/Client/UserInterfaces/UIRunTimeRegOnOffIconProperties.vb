@@ -1263,5 +1263,29 @@ Public Class UIRunTimeRegOnOffIconProperties
     End Property
 
 
+
+    ''' <summary>
+    ''' Draws each stage's switching band, one row per stage: on at setpoint + dead zone, off again
+    ''' after the differential (the other way for a stage whose Y is on), with the input.
+    ''' </summary>
+    Private Sub picfdt_Paint(ByVal sender As Object, ByVal e As PaintEventArgs)
+        Dim g As Graphics = e.Graphics, w As Single = picFdt.Width - 1, h As Single = picFdt.Height - 1
+        g.DrawRectangle(Pens.Gray, 0, 0, w, h)
+        If Not mDraw Then Exit Sub
+        Dim dz() As Double = {mXdz1, mXdz2, mXdz3, mXdz4}, dx() As Double = {mDx1, mDx2, mDx3, mDx4}
+        Dim ys() As RegOnOffTag.YStatus = {mY1, mY2, mY3, mY4}
+        Dim span As Double = 1
+        For i As Integer = 0 To 3
+            span = Math.Max(span, Math.Abs(dz(i)) + Math.Abs(dx(i)))
+        Next
+        Dim px As Func(Of Double, Single) = Function(v) CSng((v - mSetpoint + span * 1.2) / (span * 2.4) * w)
+        For i As Integer = 0 To 3
+            Dim yOn As Single = h * (i + 0.25F) / 4, yOff As Single = h * (i + 0.9F) / 4
+            Dim a As Double = mSetpoint + dz(i), b As Double = a + If(ys(i) = RegOnOffTag.YStatus.YON, -dx(i), dx(i))
+            g.DrawLines(Pens.Blue, New PointF() {New PointF(px(a), yOff), New PointF(px(a), yOn), New PointF(px(b), yOn), New PointF(px(b), yOff)})
+        Next
+        g.DrawLine(Pens.Green, px(mSetpoint), 0, px(mSetpoint), h)
+        If mDrawInput AndAlso mInput <> Double.MaxValue Then g.DrawLine(Pens.Red, px(mInput), 0, px(mInput), h)
+    End Sub
 End Class
 End Namespace
