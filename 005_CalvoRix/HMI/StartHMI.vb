@@ -1,5 +1,6 @@
-' Start of the CalvoRix HMI run-time (the host program no file held): client configuration, the engine
-' in HMI mode, the logins, the connection to the data server; then the host window, which opens a system.
+' Start of the CalvoRix HMI run time (the host program no file held): client configuration,
+' ClientEngine in its HMI role, the logins, then the main window, which connects to the data server
+' and opens a system.
 Imports CalvoRix.Client
 
 Module StartHMI
@@ -8,7 +9,6 @@ Module StartHMI
         ClientEngine.LoadClientConfiguration()
         ClientEngine.Initialize(ClientEngine.TypeOfClientEngine.HMI)
         ClientEngine.LoadSecurity()
-        ClientEngine.ConnectToServer()
         Application.Run(New UIHMI)
         ClientEngine.Close()
     End Sub

@@ -10,7 +10,8 @@ Namespace CalvoRixHMI
     ''' The HMI run-time as StartHMI runs it (client configuration, Initialize(HMI), LoadSecurity,
     ''' ConnectToServer, the host window) against the data server of the data-server tests, with a system
     ''' "Prova": tag T1 (two bytes at 16 on channel 1), page Home with an analog icon on it, page Second.
-    ''' The licence check refuses every client here, so the client is let in as acceptance would.
+    ''' The licence check (no key here) drops every client it reaches: LetIn lists the client as acceptance
+    ''' would and keeps its request from that check (the server then answers it as refused).
     ''' </summary>
     Public Class HMIFixture
         Implements IDisposable
@@ -37,10 +38,19 @@ Namespace CalvoRixHMI
 
             ClientEngine.Initialize(ClientEngine.TypeOfClientEngine.HMI)
             ClientEngine.LoadSecurity()
-            AddHandler ServerEngine.MessageReceived, AddressOf ServerFixture.Accept
+            AddHandler ServerEngine.MessageReceived, AddressOf LetIn
             ClientEngine.ConnectToServer()
             Host = New Global.CalvoRixHMI.UIHMI
             Dim h As IntPtr = Host.Handle
+        End Sub
+
+        Private Shared Sub LetIn(ByVal Message As Global.CalvoRix.Common.Network.TCPMessage)
+            If TypeOf Message Is Global.CalvoRix.Common.Network.TCPConnectionRequest Then
+                Message.Connection.ID = Global.CalvoRix.Server.Network.Client.GetNewID
+                CType(Message, Global.CalvoRix.Common.Network.TCPConnectionRequest).Password = Nothing
+            Else
+                ServerFixture.Accept(Message)
+            End If
         End Sub
 
         Public Shared Function WaitFor(ByVal Condition As Func(Of Boolean), Optional ByVal Seconds As Integer = 10) As Boolean
@@ -54,7 +64,7 @@ Namespace CalvoRixHMI
         End Function
 
         Public Sub Dispose() Implements IDisposable.Dispose
-            RemoveHandler ServerEngine.MessageReceived, AddressOf ServerFixture.Accept
+            RemoveHandler ServerEngine.MessageReceived, AddressOf LetIn
             Host.Dispose()
             ClientEngine.Close()
             Server.Dispose()
@@ -78,7 +88,7 @@ Namespace CalvoRixHMI
         Public Sub OpensTheSystemAndTheHomePageShowsTheLiveTagValue()
             Dim Home As UIRunTimePage = F.Host.MdiChildren(0)
             Assert.Equal("Home", Home.Page.Name)
-            Assert.Equal(New String() {"Home", "Second"}, F.Host.mnuPages.MenuItems.Cast(Of MenuItem).Select(Function(m) m.Text).ToArray())
+            Assert.Equal(New String() {"Home", "Second"}, F.Host.Menu.MenuItems(1).MenuItems.Cast(Of MenuItem).Select(Function(m) m.Text).ToArray())
             Dim T1 As NumericTag = ClientEngine.OpenSystem.Tags("T1")
             Dim Written As Boolean
             ClientEngine.SendWriteBufferMission(T1, New Byte() {&H34, &H12}, Sub(m) Written = True, Nothing)

@@ -1263,29 +1263,27 @@ Public Class UIRunTimeRegOnOffIconProperties
     End Property
 
 
-
     ''' <summary>
-    ''' Draws each stage's switching band, one row per stage: on at setpoint + dead zone, off again
-    ''' after the differential (the other way for a stage whose Y is on), with the input.
+    ''' Draws the transfer function of the stages: stage k switches on below the set point less its
+    ''' dead zone Xdz and off again a differential Dx higher, one level per stage; the input read in red.
     ''' </summary>
     Private Sub picfdt_Paint(ByVal sender As Object, ByVal e As PaintEventArgs)
-        Dim g As Graphics = e.Graphics, w As Single = picFdt.Width - 1, h As Single = picFdt.Height - 1
-        g.DrawRectangle(Pens.Gray, 0, 0, w, h)
-        If Not mDraw Then Exit Sub
-        Dim dz() As Double = {mXdz1, mXdz2, mXdz3, mXdz4}, dx() As Double = {mDx1, mDx2, mDx3, mDx4}
-        Dim ys() As RegOnOffTag.YStatus = {mY1, mY2, mY3, mY4}
-        Dim span As Double = 1
-        For i As Integer = 0 To 3
-            span = Math.Max(span, Math.Abs(dz(i)) + Math.Abs(dx(i)))
+        If Not mDraw OrElse mSteps < 1 Then Exit Sub
+        Dim Xdz As Double() = {mXdz1, mXdz2, mXdz3, mXdz4}, Dx As Double() = {mDx1, mDx2, mDx3, mDx4}
+        Dim Span As Double = 1
+        For k As Integer = 0 To mSteps - 1
+            Span = Math.Max(Span, Math.Abs(Xdz(k)) + Math.Abs(Dx(k)))
         Next
-        Dim px As Func(Of Double, Single) = Function(v) CSng((v - mSetpoint + span * 1.2) / (span * 2.4) * w)
-        For i As Integer = 0 To 3
-            Dim yOn As Single = h * (i + 0.25F) / 4, yOff As Single = h * (i + 0.9F) / 4
-            Dim a As Double = mSetpoint + dz(i), b As Double = a + If(ys(i) = RegOnOffTag.YStatus.YON, -dx(i), dx(i))
-            g.DrawLines(Pens.Blue, New PointF() {New PointF(px(a), yOff), New PointF(px(a), yOn), New PointF(px(b), yOn), New PointF(px(b), yOff)})
+        Dim w As Single = picFdt.Width - 1, h As Single = picFdt.Height - 1
+        Dim X As Func(Of Double, Single) = Function(v) CSng((v - mSetpoint + 2 * Span) / (3 * Span) * w)
+        e.Graphics.DrawLine(Pens.Gray, X(mSetpoint), 0, X(mSetpoint), h)
+        For k As Integer = 0 To mSteps - 1
+            Dim Level As Single = h - (k + 1) * h / (mSteps + 1), OnAt As Double = mSetpoint - Xdz(k) - Dx(k), OffAt As Double = mSetpoint - Xdz(k)
+            e.Graphics.DrawLines(Pens.Blue, New PointF() {New PointF(0, Level), New PointF(X(OffAt), Level), New PointF(X(OffAt), h), New PointF(w, h)})
+            e.Graphics.DrawLine(Pens.Blue, X(OnAt), Level, X(OnAt), h)
         Next
-        g.DrawLine(Pens.Green, px(mSetpoint), 0, px(mSetpoint), h)
-        If mDrawInput AndAlso mInput <> Double.MaxValue Then g.DrawLine(Pens.Red, px(mInput), 0, px(mInput), h)
+        If mDrawInput Then e.Graphics.DrawLine(Pens.Red, X(mInput), 0, X(mInput), h)
     End Sub
+
 End Class
 End Namespace
