@@ -1,0 +1,27 @@
+using System.Collections.Generic;
+using System.Windows.Forms;
+using PLCSketch.UI;
+using SelriVo.Historian;
+using SelriVo.IO.Drivers;
+using Xunit;
+
+namespace Embedded.Tests.PLCSketch
+{
+    public class FormResourcesTests
+    {
+        // A form of 006 reads its resource set (PLCSketch.UI.UITaskProperties.resources) in InitializeComponent.
+        [Fact]
+        public void HistorianTaskDialogOpensWithItsResources()
+        {
+            var task = new HistorianTask { Description = "Boiler", TaskRead = "ch1,MODBUS_TCP,7,400010,5" };
+            var channels = new List<ChannelConfiguration> { new TCPChannelConfiguration { Name = "ch1" } };
+            using (var form = new UITaskProperties(task, channels))
+            {
+                form.Show();
+                Application.DoEvents();
+                Assert.True(form.Visible);
+                Assert.Equal("Boiler", task.Description);
+            }
+        }
+    }
+}
