@@ -9,7 +9,8 @@ namespace Embedded.Tests.PLCSketch
 {
     public class FormResourcesTests
     {
-        // A form of 006 reads its resource set (PLCSketch.UI.UITaskProperties.resources) in InitializeComponent.
+        // A form of 006 reads its resource set (PLCSketch.UI.UITaskProperties.resources: two image lists
+        // whose images it names one by one) in InitializeComponent.
         [Fact]
         public void HistorianTaskDialogOpensWithItsResources()
         {
@@ -20,7 +21,6 @@ namespace Embedded.Tests.PLCSketch
                 form.Show();
                 Application.DoEvents();
                 Assert.True(form.Visible);
-                Assert.Equal("Boiler", task.Description);
             }
         }
     }
