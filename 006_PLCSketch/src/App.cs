@@ -635,7 +635,7 @@ namespace PLCSketch
                 System.Windows.Forms.Application.EnableVisualStyles();
                 System.Windows.Forms.Application.DoEvents();
                 System.Windows.Forms.Application.DoEvents();
-                MainForm = new PLCSketch.UI.MainForm(args);
+                MainForm = new PLCSketch.MainForm(args);
                 System.Windows.Forms.Application.Run(MainForm);
             }
             else

@@ -17,6 +17,9 @@ namespace PLCSketch
 	[FileVersion("CFG_V01")]
     public class BaseNode : IComparable, ICloneable
     {
+        /// <summary>Offsets added to a block's UniqueID for its setpoint nodes (POnOffBlockWce); the same range as BlockBaseID.</summary>
+        public enum BlockSubCode { PONOFF_SETPOINTS = BlockBaseID.PONOFF_DAY, PONOFF_SETPOINTS1 = BlockBaseID.PONOFF_CONF }
+
         /// <summary>
         /// These numbers are category codes. A member without a value follows the previous one
         /// (ANALOG_OUTPUT = 1, RONOFF_NODE = 101, DIGITAL = 111). Category is serialized, so

@@ -445,7 +445,7 @@ namespace PLCSketch
         /// Returns the wider of the formatted minimum and maximum including units, so it can be
         /// used as the field width.
         /// </summary>
-        public string GetStandardDisplayString()
+        public virtual string GetStandardDisplayString()
         {
             DoubleParser oParser = new DoubleParser();
             string first;

@@ -32,10 +32,24 @@ namespace PLCSketch
         public enum AccessRights { READABLE = 1, WRITEABLE = 2, EXECUTABLE = 4,
             READ = READABLE, WRITABLE = WRITEABLE, WRITEONLY = WRITEABLE,
             READWRITE = READABLE | WRITEABLE, READ_WRITE = READWRITE, READABLE_WRITEABLE = READWRITE,
-            View = READABLE, Modify = READWRITE, MODIFY = READWRITE };
+            View = READABLE, Modify = READWRITE, MODIFY = READWRITE,
+            DELETEABLE = 8, WRITEABLE_DELETEABLE = WRITEABLE | DELETEABLE, UPGRADEABLE = 16,
+            Runtime = READABLE, Only = READABLE, READBOTH = READWRITE, SPORADIC = READWRITE };
+        /// <summary>
+        /// Block codes of the PLC's own panel nodes (PLC.4). No file gives their numbers: they lie in the
+        /// system range of PLC.HMIBlockCodesMask.DIAGNOSTIC, above every block's UniqueID, and the
+        /// Sketch only stores and compares them in the node IDs.
+        /// </summary>
+        public enum BlockCodeType { BLOCKCODE_BASIC_INFO_OS_VERSION_1 = 0x810100, BLOCKCODE_BASIC_INFO_SKETCH_VERSION_1, BLOCKCODE_BASIC_INFO_PROGRAM_VERSION_1,
+            BLOCKCODE_BASIC_INFO_UPLOAD_COMMANDS, BLOCKCODE_DIAGNOSTICS, BLOCKCODE_RUN_PROGRAMS, BLOCKCODE_RESET, BLOCKCODE_SYSTEM_ALARM,
+            BLOCKCODE_DIAGNOSTIC_COM1_RX_FLAG, BLOCKCODE_DIAGNOSTIC_COM2_RX_FLAG, BLOCKCODE_DIAGNOSTIC_SPI_RX_FLAG, BLOCKCODE_DIAGNOSTIC_PLC_CONFIG_FLAG,
+            BLOCKCODE_DIAGNOSTIC_EXEC_CONFIG_FLAG, BLOCKCODE_DIAGNOSTIC_TASK_LIST_FLAG, BLOCKCODE_DIAGNOSTIC_TASK_TYPES_FLAG, BLOCKCODE_DIAGNOSTIC_TASK_CONFIG_FLAG,
+            BLOCKCODE_DIAGNOSTIC_SCHEDULER_TASK_FLAG, BLOCKCODE_DIAGNOSTIC_SCHEDULER_TIMEOUT_FLAG, BLOCKCODE_DIAGNOSTIC_SCHEDULER_WB_FLAG, BLOCKCODE_DIAGNOSTIC_LIB_STACK_FLAG,
+            BLOCKCODE_DIAGNOSTIC_AI_TIMEOUT_FLAG, BLOCKCODE_DIAGNOSTIC_SETTINGS_FLAG, BLOCKCODE_DIAGNOSTIC_BUS_FLAG, BLOCKCODE_DIAGNOSTIC_FACILITY_SETTINGS_FLAG,
+            BLOCKCODE_DIAGNOSTIC_SENSOR_FLAG, BLOCKCODE_DIAGNOSTIC_CONSTANTS_FLAG, BLOCKCODE_DIAGNOSTIC_SLOTS_FLAG };
         public enum Organizations { PLC, FUNCTION };
         public enum ExportTypes { CALVORIX_NET5, OPC_DATABASE, DISPLAY, MOBILE_EXPLORER,OPC_DATABASETELE, THIRD_PART = 128 };
-        public enum HMITypes { Namespace, OperatorPanel };
+        public enum HMITypes { Namespace, OperatorPanel, CYCLIC = Namespace };
 
         [BinSerializable(0)]
         public HMINodeGroup Root;
@@ -1293,16 +1307,16 @@ namespace PLCSketch
 
         private Protocols ConvertProtocol(HMINode.Protocols protocol)
         {
-            if (protocol == HMINode.Protocols.DRIVER_EZ80) return Protocols.DRIVER_SELRIVOOVEREZ80;
-            if (protocol == HMINode.Protocols.DRIVER_EZ80PLUS) return Protocols.DRIVER_SELRIVOOVEREZ80PLUS;
-            if (protocol == HMINode.Protocols.DRIVER_IPIC) return Protocols.DRIVER_IPIC;
-            if (protocol == HMINode.Protocols.DRIVER_MODULO) return Protocols.DRIVER_MODULO;
-            if (protocol == HMINode.Protocols.DRIVER_MODBUSRTU) return Protocols.DRIVER_MODBUSRTU;
-            if (protocol == HMINode.Protocols.DRIVER_MODBUSTCP) return Protocols.DRIVER_MODBUSTCP;
-            if (protocol == HMINode.Protocols.DRIVER_SELRIVOOVERIP) return Protocols.DRIVER_SELRIVOOVERIP;
-            if (protocol == HMINode.Protocols.DRIVER_SELRIVOOVERSERIAL) return Protocols.DRIVER_SELRIVOOVERSERIAL;
+            if (protocol == HMINode.Protocols.DRIVER_EZ80) return Protocols.EZ80_MODBUS;
+            if (protocol == HMINode.Protocols.DRIVER_EZ80PLUS) return Protocols.EZ80_MODBUS_PLUS;
+            if (protocol == HMINode.Protocols.DRIVER_IPIC) return Protocols.IPIC_DRIVER;
+            if (protocol == HMINode.Protocols.DRIVER_MODULO) return Protocols.MODULO_DRIVER;
+            if (protocol == HMINode.Protocols.DRIVER_MODBUSRTU) return Protocols.MODBUS_RTU;
+            if (protocol == HMINode.Protocols.DRIVER_MODBUSTCP) return Protocols.MODBUS_TCP;
+            if (protocol == HMINode.Protocols.DRIVER_SELRIVOOVERIP) return Protocols.SELRIVO_OVERIP;
+            if (protocol == HMINode.Protocols.DRIVER_SELRIVOOVERSERIAL) return Protocols.SELRIVO_SERIAL;
             // Any unlisted protocol maps to eZ80.
-            return Protocols.DRIVER_SELRIVOOVEREZ80;
+            return Protocols.EZ80_MODBUS;
         }
 
         private OPCNetTypeCode ConvertType(Pin.Types type)

@@ -15,6 +15,12 @@ namespace PLCSketch
     /// Flag-style bit values. INPUT_ALL covers only the low 12 bits, so it does not include
     /// INPUT_DIGITAL (0x8000).
     /// </summary>
+    /// <summary>
+    /// Default sensor (EU ID of Library.CreateEUs) a board sets on its inputs for each input kind:
+    /// the voltmeter and 0-10000 ohm meter, else the first sensor compatible with that input.
+    /// </summary>
+    public enum ADCUMInternalID { V = 100, mA = 60, R1700 = 23, R10000 = 201 }
+
     public enum ADCChannelType
     {
       INPUT_010V = 0x0001,

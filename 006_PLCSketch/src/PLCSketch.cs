@@ -71,6 +71,25 @@ namespace PLCSketch {
         
 	}
 
+    /// <summary>
+    /// The tree nodes' names for the project explorer images: each is ProjectExplorerImages' index
+    /// of the same picture.
+    /// </summary>
+    internal enum ImageIndexes : int {
+        PLC = ProjectExplorerImages.PLC, PLCMASTER = ProjectExplorerImages.PLCMaster, PLCRUN = ProjectExplorerImages.PLCRun,
+        PLCPAUSE = ProjectExplorerImages.PLCPause, PLCNODEBUG = ProjectExplorerImages.PLCnoDebug, PLG_SETTINGS = ProjectExplorerImages.PLCSettings,
+        STANDALONEPLC = ProjectExplorerImages.PLCSA, GPANEL = ProjectExplorerImages.PLCSAPANEL, NSTOUCH = ProjectExplorerImages.PLCDA,
+        WCEBECKHOFF = ProjectExplorerImages.PLCBECK, COMPACTMASTER = ProjectExplorerImages.PLCCOMPACT, COMPACTSLAVE = ProjectExplorerImages.SlaveCompact,
+        COMPACT_SOLOSLAVE = ProjectExplorerImages.SoloBoard, TOUCH = ProjectExplorerImages.HMI_PANELTOUCH, FOLDER_CLOSED = ProjectExplorerImages.Folder,
+        IMAGE = ProjectExplorerImages.Program
+    }
+
+    /// <summary>Command byte (offset 7) of a DDCX in-board message: 42, the write that SmartBoardIOMIX22, MLSmartBoardIO44 and DDCModuloWceBoard put there.</summary>
+    public enum InBoardDDCX_Command : byte { WRITE_AO = 42 }
+
+    /// <summary>Count byte (offset 14) of the AA44's analog-output message: its 4 outputs, as MLSmartBoardIO44 gives its 4.</summary>
+    public enum InBoardAOPT_Command : byte { INIT = 4 }
+
 	public interface ICompile {
 		bool Modified { get; }
 	}

@@ -124,7 +124,7 @@ namespace PLCSketch
 							// String addresses from the allocator are offsets into the string
 							// block. Adding STRING_ADDRESS makes them absolute before
 							// CalcCheckSum, so the checksum covers the final address.
-							node.StringAddress += OperatorPanel.STRING_ADDRESS;
+							node.StringAddress = (ushort)(node.StringAddress + OperatorPanel.STRING_ADDRESS);
 							node.CalcCheckSum();
 							byte[] realbuffer = new byte[node.NodeLenToWrite];
 							// Only the first NodeLenToWrite bytes are sent. The same length spaces
@@ -298,7 +298,7 @@ namespace PLCSketch
 					// Progress is set to 60 after the loop.
 					int onepercent = mitemdata.Count > 0 ? 40/mitemdata.Count : 0;
 					foreach(BaseNode node in mitemdata) {
-						node.StringAddress += OperatorPanel.STRING_ADDRESS;
+						node.StringAddress = (ushort)(node.StringAddress + OperatorPanel.STRING_ADDRESS);
 						node.CalcCheckSum();
 						byte[] realbuffer = new byte[node.NodeLenToWrite];
 						Array.Copy(node.ConfigurationBuffer,realbuffer,node.NodeLenToWrite);

@@ -14,6 +14,7 @@ using System.Management;
 using SelriVo.Serialization;
 using System.Reflection;
 using Scada.Server.Alarms;
+using Alarm = Scada.Server.Alarms.Alarm;
 using SelriVo.DataLogger;
 using SelriVo.Historian;
 using System.Linq;
@@ -719,7 +720,7 @@ namespace PLCSketch
 				foreach (Variable v in plc.Variables)
 				{
 					if (v is MemoryVariable)
-						if (((v.Type & Variable.Types.Structure) == Variable.Types.Structure) && v.StructureName == structure.Name)
+						if (((v.Type & Pin.Types.STRUCTURE) == Pin.Types.STRUCTURE) && v.StructureName == structure.Name)
 						{
 							rimuovere.Add(v);
 						}
@@ -741,7 +742,7 @@ namespace PLCSketch
 					foreach (Variable v in prog.Variables)
 					{
 						if (v is MemoryVariable)
-							if (((v.Type & Variable.Types.Structure) == Variable.Types.Structure) && v.StructureName == structure.Name)
+							if (((v.Type & Pin.Types.STRUCTURE) == Pin.Types.STRUCTURE) && v.StructureName == structure.Name)
 							{
 								rimuoveredaplc.Add(v);
 							}
@@ -906,7 +907,7 @@ namespace PLCSketch
 		{
 			foreach (Variable v in this.SharedVariables.Variables)
 			{
-				if (((v.Type & Variable.Types.Structure) == Variable.Types.Structure) && v.StructureName == oldname)
+				if (((v.Type & Pin.Types.STRUCTURE) == Pin.Types.STRUCTURE) && v.StructureName == oldname)
 				{
 					v.StructureName = newname;
 				}
@@ -916,7 +917,7 @@ namespace PLCSketch
 			{
 				foreach (Variable v in plc.Variables)
 				{
-					if (((v.Type & Variable.Types.Structure) == Variable.Types.Structure) && v.StructureName == oldname)
+					if (((v.Type & Pin.Types.STRUCTURE) == Pin.Types.STRUCTURE) && v.StructureName == oldname)
 					{
 						v.StructureName = newname;
 					}
@@ -926,7 +927,7 @@ namespace PLCSketch
 				{
 					foreach (Variable v in prog.Variables)
 					{
-						if (((v.Type & Variable.Types.Structure) == Variable.Types.Structure) && v.StructureName == oldname)
+						if (((v.Type & Pin.Types.STRUCTURE) == Pin.Types.STRUCTURE) && v.StructureName == oldname)
 						{
 							v.StructureName = newname;
 						}

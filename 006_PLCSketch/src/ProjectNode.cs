@@ -3,6 +3,8 @@ using System.Windows.Forms;
 using Scada.Server.Alarms;
 using Scada.Server.Security;
 using SelriVo.Serialization;
+using User = Scada.Server.Security.User;
+using Alarm = Scada.Server.Alarms.Alarm;
 
 namespace PLCSketch
 {

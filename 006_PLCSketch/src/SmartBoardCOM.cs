@@ -14,6 +14,11 @@ namespace PLCSketch
         [BinSerializable(1001)]
         public Boards Boards;
 
+        // The 4 call bytes the compiler copies after this board's slot into the master's
+        // CallSlavesCom; nothing here sets them, so they stay 0.
+        [BinSerializable(1002)]
+        public byte[] CallsBuffer = new byte[4];
+
         public SmartBoardCOM()
         {
             Init();

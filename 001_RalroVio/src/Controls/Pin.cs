@@ -750,6 +750,14 @@ namespace RalroVio.Controls
 		{
 		}
 
+		// Row and column left out: the first row, the first column.
+		public Pin(string text, Types type, bool output, int row = 0) : this(text, type, output, row, 0, PinType.NORMAL)
+		{
+		}
+
+		/// <summary>Number base a value is shown in (stored as the byte of the base).</summary>
+		public enum Bases { DEC = 10, HEX = 16 }
+
 		public Pin(string text, Types type, bool output, int row, int column, PinType shape) 
 		{
 			EU = "";

@@ -28,5 +28,10 @@ namespace LorleLor.IO
         DRIVER_E_ILLEGALDATAADDRESS = unchecked((int)0xC0040A25),
         DRIVER_E_DEVICEBUSY = unchecked((int)0xC0040A26),
         DRIVER_E_SLAVENORESPONSE = unchecked((int)0xC0040A27),
+
+        // 006's names: the same errors, and two it alone raises (read-back differs, flash still protected).
+        Ok = S_OK, GenericalError = E_FAIL, NotHandledError = E_FAIL, NoValidDataRead = DRIVER_E_CRCERROR,
+        ProtocolError = DRIVER_E_FAILED, WCLOSED = DRIVER_E_PORTNOTOPEN, CommunicationError = DRIVER_E_NORESPONSE,
+        DataMismatch = unchecked((int)0xC0040A40), ErrorInFlashProtection = unchecked((int)0xC0040A41),
     }
 }

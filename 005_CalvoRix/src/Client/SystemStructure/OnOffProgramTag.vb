@@ -17,6 +17,9 @@ Public Class OnOffProgramTag
         DAILYWEEKLY = 1
         DAILY = 2
         DAILYWITHOUTMANUAL = 3
+        ' 006's names (HMI export)
+        CONTINUOUS = FULL
+        NO_SCALED = DAILY
     End Enum
 
     Public Mode As ProgramMode

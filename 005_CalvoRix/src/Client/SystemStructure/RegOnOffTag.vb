@@ -35,6 +35,11 @@ Namespace Client.SystemStructure
             STEP2
             STEP3
             STEP4
+            ' 006's names (HMI export): the number of setpoints, H to LL
+            TYPE_H = STEP1
+            TYPE_L = STEP2
+            TYPE_HH = STEP3
+            TYPE_LL = STEP4
         End Enum
         Public Type As RegType
 

@@ -79,7 +79,10 @@ namespace SelriVo.IO.Drivers
             Success = NONE,
             Timeout = DEVICE_TIMEOUT_ERROR,
             CRC = BAD_CRC_ERROR,
-            Protocol = PROTOCOL_ERROR
+            Protocol = PROTOCOL_ERROR,
+            // 006 (PLCSketch.Channel): its names, and two errors no driver here reports.
+            CheckSumMismatch = BAD_CRC_ERROR, GeneralProtocolError = PROTOCOL_ERROR, WClosed = CHANNEL_NOTOPEN,
+            DataMismatch = 7, DualFatalError = 8
         }
 
         public override string ToString()

@@ -127,7 +127,10 @@ namespace Scada.Server.Security
                 // Names of the same levels used by other versions of the callers.
                 GlobalView = Manager,
                 Operator = Maintainer,
-                Undefined = Guest
+                Undefined = Guest,
+                // 006's names (Project, ProjectNode)
+                Administrator = Admin, Assistance = Manager, SystemOperator = Manager, MachineOperator = Supervisor,
+                Inspector = Maintainer, ReadOnly = Guest
 
         }
 

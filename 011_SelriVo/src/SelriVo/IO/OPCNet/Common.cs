@@ -36,7 +36,9 @@ namespace SelriVo.IO.OPCNet
         SWORD = UInt16, UINT = UInt16, UNSIGNED_INT16 = UInt16, Unsigned2 = UInt16, INT24 = Int24, UINT24 = UInt24,
         INT32 = Int32, UINT32 = UInt32, UNSIGNED_INT32 = UInt32, INT64 = Int64, UNSIGNED_INT64 = UInt64,
         REAL = Single, SINGLE = Single, DOUBLE = Double, OPCNetBytes = ByteArray,
-        VTFloat = Double, VTBoolean = Boolean
+        VTFloat = Double, VTBoolean = Boolean,
+        VT_BOOL = Boolean, VT_BSTR = String, VT_UI1 = Byte, VT_I1 = SByte, VT_I2 = Int16, VT_UI2 = UInt16, VT_IL = Int24,
+        VT_UIL = UInt24, VT_I4 = Int32, VT_UI4 = UInt32, VT_I8 = Int64, VT_UI8 = UInt64, VT_R4 = Single, VT_BUFFER = ByteArray, ANYTYPE = Empty
     }
 
     public enum OPCNetCreateResults
