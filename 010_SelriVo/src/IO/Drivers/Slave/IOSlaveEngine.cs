@@ -85,7 +85,7 @@ namespace SelriVo.IO.Drivers.Slave
         {
             // The pending accept completes on the closed listener and must find the engine closing.
             m_closing = true;
-            foreach (SocketState master in m_masters)
+            foreach (SocketState master in m_masters.ToArray())
             {
                 master.Socket.Disconnect(false);
             }
