@@ -104,7 +104,7 @@ Namespace Common.Network
                 SendText("CalvoRix.NET Unauthorized User")
                 Connected = False
                 RaiseEvent Disconnected(Me)
-                mTCPSocket.Close()
+                If mTCPSocket IsNot Nothing Then mTCPSocket.Close()
             End Try
         End Sub
 
@@ -148,7 +148,9 @@ Namespace Common.Network
         End Sub
 
         Sub [Stop]()
+            ' Marked first: a read still pending fails on the closed socket and must not answer on it.
             If Connected Then
+                Connected = False
                 mTCPSocket.Close()
                 mTCPSocket = Nothing
             End If
