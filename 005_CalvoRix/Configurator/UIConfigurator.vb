@@ -15,6 +15,7 @@ Public Class UIConfigurator
         WindowState = FormWindowState.Maximized
         Menu = New MainMenu(New MenuItem() {
             New MenuItem("&Sistema", New MenuItem() {
+                New MenuItem("&Nuovo...", AddressOf NewSystem),
                 New MenuItem("&Apri...", Sub() ClientEngine.LoadSystem(Me)),
                 New MenuItem("&Salva", Sub() If ClientEngine.OpenSystem IsNot Nothing Then ClientEngine.SaveSystem()),
                 New MenuItem("&Chiudi", Sub() ClientEngine.CloseSystem(Me)),
@@ -37,6 +38,16 @@ Public Class UIConfigurator
         Dim Page As UIDesignTimePage = ClientEngine.GetDesignTimeUIPage(CType(sender, MenuItem).Text)
         Page.MdiParent = Me
         Page.Show()
+    End Sub
+
+    ''' <summary>A new, empty system under a name not yet used, saved at once and opened for design.</summary>
+    Private Sub NewSystem(ByVal sender As Object, ByVal e As EventArgs)
+        ClientEngine.CloseSystem(Me)
+        If Not ClientEngine.Login(Me, Access.Security.LevelOfSecurity.Level2) Then Exit Sub
+        Dim Name As String = InputBox("Nome del sistema", Text).Trim()
+        If Name = "" OrElse ClientEngine.SystemExists(Name) Then Exit Sub
+        ClientEngine.OpenSystem = New CalvoRix.Client.SystemStructure.System With {.Name = Name}
+        ClientEngine.SaveSystem()
     End Sub
 
     Private Sub ShowLogins(ByVal sender As Object, ByVal e As EventArgs)
