@@ -4,8 +4,8 @@ Namespace OPC.ClientX
     ''' </summary>
     Public Enum OPCQuality
         ''' <summary>
-        ''' This is the only defined quality, so zero is also the default.
+        ''' The OPC DA quality bits of a good value (&amp;HC0); the tags test them with And.
         ''' </summary>
-        OPCQualityGood = 0
+        OPCQualityGood = &HC0
     End Enum
 End Namespace
