@@ -43,5 +43,28 @@ Namespace CalvoRix
             Dim Icon As SystemStructure.Icon = ClientEngine.OpenSystem.Pages("Home").Icons("T1")
             Assert.True(Icon.Font.Underline)
         End Sub
+
+        <Fact>
+        Public Sub DesignTimePageShowsItsIconsAsMovableGraphics()
+            Dim Dir As String = Path.Combine(Path.GetTempPath(), "calvorix" & Guid.NewGuid().ToString("N"))
+            Directory.CreateDirectory(Dir)
+            ClientEngine.ClientConfiguration = New ClientConfiguration With {.DataServerPath = Dir}
+            Dim Plant As New SystemStructure.System With {.Name = "Disegno"}
+            Dim Home As New SystemStructure.Page With {.Name = "Home"}
+            Home.Icons.Add(New SystemStructure.AnalogIcon With {.Name = "T1", .Font = New Font("Arial", 10), .Location = New Point(40, 30), .Size = New Size(60, 20), .SourceTags = New Specialized.StringCollection})
+            Plant.Pages.Add(Home)
+            ClientEngine.SaveSystem(Plant)
+            ClientEngine.LoadSystem("Disegno")
+            Dim Page As Form = ClientEngine.GetDesignTimeUIPage("Home")
+            Page.Show()
+            Application.DoEvents()
+            Dim Graphics As List(Of Global.CalvoRix.Lib.GraphicModifyIcon) = Descendants(Page).OfType(Of Global.CalvoRix.Lib.GraphicModifyIcon)().ToList()
+            Page.Close()
+            Assert.Single(Graphics)
+        End Sub
+
+        Private Shared Function Descendants(ByVal c As Control) As IEnumerable(Of Control)
+            Return c.Controls.Cast(Of Control)().SelectMany(Function(x) New Control() {x}.Concat(Descendants(x)))
+        End Function
     End Class
 End Namespace
