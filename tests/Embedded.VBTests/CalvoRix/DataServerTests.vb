@@ -171,6 +171,57 @@ Namespace CalvoRix
         End Sub
 
         <Fact>
+        Public Sub HmiOpensASystemAndItsRunTimePageReadsTheDeviceValue()
+            ' The licence check refuses every client here; the test begins behind it, accepting the
+            ' HMI's connection as onClientConnected does once the licence allows one more client.
+            Dim TCPServer As TCPIPServer = CType(GetType(ServerEngine).GetField("mTCPServer", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing), TCPIPServer)
+            Dim Check As TCPIPServer.ConnectionDelegate = TCPServer.ClientConnected
+            TCPServer.ClientConnected = Sub(Request, Response)
+                                            ServerEngine.ClientsLocker.AcquireWriterLock(-1)
+                                            ServerEngine.Clients.Add(New Client With {.ID = Request.ClientID, .Connection = CType(Request.Connection, ClientConnection), .DNS = Request.ClientDNS, .CurrentUserName = Request.ClientCurrentUserName})
+                                            ServerEngine.ClientsLocker.ReleaseWriterLock()
+                                        End Sub
+            Try
+                Dim Device As TestClient = OpenSystem()
+                Device.Send(Of TCPWriteBufferResponse)(New TCPWriteBuffer(TCPMessage.TypeOfClients.CLIENT) With {.Source = Source(32, 33), .Buffer = New Byte() {42, 1}})
+
+                Dim Dir As String = Path.Combine(Path.GetTempPath(), "calvorix" & Guid.NewGuid().ToString("N"))
+                Directory.CreateDirectory(Dir)
+                Global.CalvoRix.Client.ClientEngine.ClientConfiguration = New Global.CalvoRix.Client.ClientConfiguration With {
+                    .DataServerPath = Dir, .IOServerIP = "127.0.0.1", .IOServerListenPort = mServer.Port, .NetPassword = DataServerFixture.PASSWORD}
+                Dim Plant As New Global.CalvoRix.Client.SystemStructure.System With {.Name = "Linea", .TelephoneNumber = ""}
+                Dim Level As New Global.CalvoRix.Client.SystemStructure.NumericTag With {.Name = "Livello"}
+                Level.Source = New Source With {.Channel = 1, .Header = 1, .FromAddress = 32, .ToAddress = 33}
+                Plant.Tags.Add(Level)
+                Dim Home As New Global.CalvoRix.Client.SystemStructure.Page With {.Name = "Home"}
+                Dim Gauge As New Global.CalvoRix.Client.SystemStructure.AnalogIcon With {.Name = "L1", .Font = New Font("Arial", 10), .SourceTags = New Specialized.StringCollection}
+                Gauge.SourceTags.Add("Livello")
+                Home.Icons.Add(Gauge)
+                Plant.Pages.Add(Home)
+                Global.CalvoRix.Client.ClientEngine.SaveSystem(Plant)
+
+                Dim Opened As String = Nothing
+                Global.CalvoRix.Client.ClientEngine.CanOpenSystem = Sub(Name) Opened = Name
+                Global.CalvoRix.Client.ClientEngine.Security = New Global.CalvoRix.Client.Access.Security
+                Global.CalvoRix.Client.ClientEngine.Initialize(Global.CalvoRix.Client.ClientEngine.TypeOfClientEngine.HMI)
+                Global.CalvoRix.Client.ClientEngine.ConnectToServer()
+                Global.CalvoRix.Client.ClientEngine.LoadSystemAndWait("Linea")
+                Pump(Function() Opened IsNot Nothing)
+                Assert.Equal("Linea", Opened)
+                Global.CalvoRix.Client.ClientEngine.LoadSystem("Linea")
+                Dim Page As Form = Global.CalvoRix.Client.ClientEngine.GetRunTimeUIPage("Home")
+                Page.Show()
+                Dim Tag As Global.CalvoRix.Client.SystemStructure.NumericTag = Global.CalvoRix.Client.ClientEngine.OpenSystem.Tags("Livello")
+                Pump(Function() Not Tag.InvalidSource)
+                Page.Close()
+                Assert.Equal(298.0, CDbl(Tag.Value))
+            Finally
+                Global.CalvoRix.Client.ClientEngine.Close()
+                TCPServer.ClientConnected = Check
+            End Try
+        End Sub
+
+        <Fact>
         Public Sub AlarmServerConnectsAndIsTakenAsTheServersAlarmServer()
             Dim Dir As String = Path.Combine(Path.GetTempPath(), "calvorix" & Guid.NewGuid().ToString("N"))
             Directory.CreateDirectory(Dir)
