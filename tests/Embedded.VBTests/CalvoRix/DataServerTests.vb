@@ -171,7 +171,7 @@ Namespace CalvoRix
         End Sub
 
         <Fact>
-        Public Sub HmiOpensASystemAndItsRunTimePageReadsTheDeviceValue()
+        Public Sub HmiOpensASystemAndItsRunTimePageReadsAndWritesTheDeviceValue()
             ' The licence check refuses every client here; the test begins behind it, accepting the
             ' HMI's connection as onClientConnected does once the licence allows one more client.
             Dim TCPServer As TCPIPServer = CType(GetType(ServerEngine).GetField("mTCPServer", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing), TCPIPServer)
@@ -213,8 +213,12 @@ Namespace CalvoRix
                 Page.Show()
                 Dim Tag As Global.CalvoRix.Client.SystemStructure.NumericTag = Global.CalvoRix.Client.ClientEngine.OpenSystem.Tags("Livello")
                 Pump(Function() Not Tag.InvalidSource)
-                Page.Close()
                 Assert.Equal(298.0, CDbl(Tag.Value))
+                Dim Written As Boolean
+                Global.CalvoRix.Client.ClientEngine.SendWriteBufferMission(Tag, New Byte() {7, 0}, Sub(m) Written = True, Nothing)
+                Pump(Function() Written AndAlso CDbl(Tag.Value) = 7.0)
+                Page.Close()
+                Assert.Equal(7.0, CDbl(Tag.Value))
             Finally
                 Global.CalvoRix.Client.ClientEngine.Close()
                 TCPServer.ClientConnected = Check
