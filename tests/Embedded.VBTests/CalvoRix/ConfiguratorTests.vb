@@ -63,6 +63,20 @@ Namespace CalvoRix
             Assert.Single(Graphics)
         End Sub
 
+        <Fact>
+        Public Sub LoginEndsAfterItsAutomaticLogoutTime()
+            Dim Logins As New Security
+            Dim Operator1 As New Login With {.UserName = "operatore", .Password = "op", .Level = Security.LevelOfSecurity.Level2, .AutoLogOut = TimeSpan.FromMilliseconds(300)}
+            Logins.Logins.Add(Operator1)
+            Logins.Login("operatore", "op")
+            Dim Limit As Date = Now.AddSeconds(5)
+            While Logins.CurrentLogin IsNot Nothing AndAlso Now < Limit
+                Application.DoEvents()
+                Threading.Thread.Sleep(20)
+            End While
+            Assert.Null(Logins.CurrentLogin)
+        End Sub
+
         Private Shared Function Descendants(ByVal c As Control) As IEnumerable(Of Control)
             Return c.Controls.Cast(Of Control)().SelectMany(Function(x) New Control() {x}.Concat(Descendants(x)))
         End Function
