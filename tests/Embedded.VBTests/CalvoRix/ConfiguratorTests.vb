@@ -43,5 +43,42 @@ Namespace CalvoRix
             Dim Icon As SystemStructure.Icon = ClientEngine.OpenSystem.Pages("Home").Icons("T1")
             Assert.True(Icon.Font.Underline)
         End Sub
+
+        <Fact>
+        Public Sub DesignTimePageShowsItsIconsAsMovableGraphics()
+            Dim Dir As String = Path.Combine(Path.GetTempPath(), "calvorix" & Guid.NewGuid().ToString("N"))
+            Directory.CreateDirectory(Dir)
+            ClientEngine.ClientConfiguration = New ClientConfiguration With {.DataServerPath = Dir}
+            Dim Plant As New SystemStructure.System With {.Name = "Disegno"}
+            Dim Home As New SystemStructure.Page With {.Name = "Home"}
+            Home.Icons.Add(New SystemStructure.AnalogIcon With {.Name = "T1", .Font = New Font("Arial", 10), .Location = New Point(40, 30), .Size = New Size(60, 20), .SourceTags = New Specialized.StringCollection})
+            Plant.Pages.Add(Home)
+            ClientEngine.SaveSystem(Plant)
+            ClientEngine.LoadSystem("Disegno")
+            Dim Page As Form = ClientEngine.GetDesignTimeUIPage("Home")
+            Page.Show()
+            Application.DoEvents()
+            Dim Graphics As List(Of Global.CalvoRix.Lib.GraphicModifyIcon) = Descendants(Page).OfType(Of Global.CalvoRix.Lib.GraphicModifyIcon)().ToList()
+            Page.Close()
+            Assert.Single(Graphics)
+        End Sub
+
+        <Fact>
+        Public Sub LoginEndsAfterItsAutomaticLogoutTime()
+            Dim Logins As New Security
+            Dim Operator1 As New Login With {.UserName = "operatore", .Password = "op", .Level = Security.LevelOfSecurity.Level2, .AutoLogOut = TimeSpan.FromMilliseconds(300)}
+            Logins.Logins.Add(Operator1)
+            Logins.Login("operatore", "op")
+            Dim Limit As Date = Now.AddSeconds(5)
+            While Logins.CurrentLogin IsNot Nothing AndAlso Now < Limit
+                Application.DoEvents()
+                Threading.Thread.Sleep(20)
+            End While
+            Assert.Null(Logins.CurrentLogin)
+        End Sub
+
+        Private Shared Function Descendants(ByVal c As Control) As IEnumerable(Of Control)
+            Return c.Controls.Cast(Of Control)().SelectMany(Function(x) New Control() {x}.Concat(Descendants(x)))
+        End Function
     End Class
 End Namespace
