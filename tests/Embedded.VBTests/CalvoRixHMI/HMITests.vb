@@ -27,11 +27,19 @@ Namespace CalvoRixHMI
             ClientEngine.SaveSecurity()
             Dim Sys As New SystemStructure.System With {.Name = "Prova"}
             Dim T1 As New NumericTag With {.Name = "T1", .Source = New Global.CalvoRix.Common.Network.Source With {.Channel = 1, .FromAddress = 16, .ToAddress = 17}}
+            T1.WriteTag = True
+            T1.PasswordRequired = False
             Sys.Tags.Add(T1)
+            Dim D1 As New DigitalTag With {.Name = "D1", .NumberOfBit = 3, .PasswordRequired = False, .Source = New Global.CalvoRix.Common.Network.Source With {.Channel = 1, .FromAddress = 20, .ToAddress = 20}}
+            D1.WriteTag = True
+            Sys.Tags.Add(D1)
             Dim Home As New Page With {.Name = "Home"}
             Dim Icon As New AnalogIcon With {.Name = "A1", .SourceTags = New Specialized.StringCollection, .Font = New Font("Arial", 8), .Location = New Point(10, 10), .Size = New Size(80, 30)}
             Icon.SourceTags.Add("T1")
             Home.Icons.Add(Icon)
+            Dim DIcon As New DigitalIcon With {.Name = "D1", .SourceTags = New Specialized.StringCollection, .Font = New Font("Arial", 8), .Location = New Point(10, 50), .Size = New Size(30, 30)}
+            DIcon.SourceTags.Add("D1")
+            Home.Icons.Add(DIcon)
             Sys.Pages.Add(Home)
             Sys.Pages.Add(New Page With {.Name = "Second"})
             ClientEngine.SaveSystem(Sys)
@@ -42,6 +50,15 @@ Namespace CalvoRixHMI
             ClientEngine.ConnectToServer()
             Host = New Global.CalvoRixHMI.UIHMI
             Dim h As IntPtr = Host.Handle
+        End Sub
+
+        ''' <summary>The windows' own message boxes (write done, errors) are answered as a user would: closed.</summary>
+        Private WithEvents Dismiss As New Timer With {.Interval = 200, .Enabled = True}
+
+        Private Sub Dismiss_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles Dismiss.Tick
+            For Each w As Form In Application.OpenForms.Cast(Of Form).ToArray()
+                If w.GetType().Name = "MessageBoxForm" Then w.Close()
+            Next
         End Sub
 
         Private Shared Sub LetIn(ByVal Message As Global.CalvoRix.Common.Network.TCPMessage)
@@ -65,6 +82,7 @@ Namespace CalvoRixHMI
 
         Public Sub Dispose() Implements IDisposable.Dispose
             RemoveHandler ServerEngine.MessageReceived, AddressOf LetIn
+            Dismiss.Dispose()
             Host.Dispose()
             ClientEngine.Close()
             Server.Dispose()
@@ -82,6 +100,58 @@ Namespace CalvoRixHMI
                 F.Host.OpenSystem("Prova")
                 Assert.True(HMIFixture.WaitFor(Function() F.Host.MdiChildren.Length > 0))
             End If
+        End Sub
+
+
+        Private Shared Function Find(ByVal Win As Control, ByVal Name As String) As Control
+            Return Win.Controls.Find(Name, True)(0)
+        End Function
+
+        Private Shared Sub Click(ByVal Win As Control, ByVal Name As String)
+            CType(Find(Win, Name), Button).PerformClick()
+            Application.DoEvents()
+        End Sub
+
+        Private Function HomeIcon(ByVal Name As String) As Icon
+            Return CType(F.Host.MdiChildren(0), UIRunTimePage).Page.Icons(Name)
+        End Function
+
+        <Fact>
+        Public Sub LogsInAndOutAndLogsOutByItselfAfterTheLoginsTime()
+            ClientEngine.Security.Login("operatore", "op")
+            Assert.Equal("operatore", ClientEngine.CurrentLoginUserName())
+            F.Host.Menu.MenuItems(0).MenuItems(2).PerformClick()
+            Assert.Null(ClientEngine.Security.CurrentLogin)
+            ClientEngine.Security.Login("operatore", "op")
+            Assert.True(HMIFixture.WaitFor(Function() ClientEngine.Security.CurrentLogin Is Nothing, 4))
+        End Sub
+
+        <Fact>
+        Public Sub ThePageScriptOpensAPageThroughSysCode()
+            ClientEngine.SysCodeEngine.Execute("OPENPAGE(Second)")
+            Assert.Contains(F.Host.MdiChildren, Function(w) TypeOf w Is UIRunTimePage AndAlso CType(w, UIRunTimePage).Page.Name = "Second")
+        End Sub
+
+        <Fact>
+        Public Sub TheAnalogAndDigitalIconWindowsWriteTheirTags()
+            Dim Analog As UIRunTimeIconProperties = UIRunTimeIconProperties.GetForm(HomeIcon("A1"))
+            Analog.Show()
+            Click(Analog, "btnModify")
+            CType(Find(Analog, "txtValue"), Global.CalvoRix.Lib.CalvoRixDigitalNumber).Value = 300
+            Click(Analog, "btnWrite")
+            Dim T1 As NumericTag = ClientEngine.OpenSystem.Tags("T1")
+            Assert.True(HMIFixture.WaitFor(Function() T1.Value = 300))
+            Analog.Close()
+
+            Dim Digital As UIRunTimeIconProperties = UIRunTimeIconProperties.GetForm(HomeIcon("D1"))
+            Digital.Show()
+            Dim D1 As DigitalTag = ClientEngine.OpenSystem.Tags("D1")
+            Dim Before As Boolean = D1.Value
+            Click(Digital, "btnModify")
+            If Not Before Then Click(Digital, "btnModifyStatus")
+            Click(Digital, "btnWrite")
+            Assert.True(HMIFixture.WaitFor(Function() D1.Value <> Before))
+            Digital.Close()
         End Sub
 
         <Fact>
