@@ -42,6 +42,20 @@ Namespace CalvoRixHMI
             Home.Icons.Add(DIcon)
             Sys.Pages.Add(Home)
             Sys.Pages.Add(New Page With {.Name = "Second"})
+            Dim OPCPage As New Page With {.Name = "OPC"}
+            For Each n As String In New String() {"O1", "O2", "O3"}
+                Dim t As Tag = If(n = "O2", CType(New DigitalTag, Tag), New NumericTag)
+                t.Name = n
+                t.IsOPCItem = True
+                t.OPCItem = "localhost\OPCSimulation.Server\Bucket." & n
+                Sys.Tags.Add(t)
+                Dim i As Icon = If(n = "O2", CType(New DigitalIcon, Icon), New AnalogIcon)
+                i.Name = n
+                i.SourceTags = New Specialized.StringCollection From {n}
+                i.Font = New Font("Arial", 8)
+                OPCPage.Icons.Add(i)
+            Next
+            Sys.Pages.Add(OPCPage)
             ClientEngine.SaveSystem(Sys)
 
             ClientEngine.Initialize(ClientEngine.TypeOfClientEngine.HMI)
@@ -155,10 +169,21 @@ Namespace CalvoRixHMI
         End Sub
 
         <Fact>
+        Public Sub OPCTagsOfAnOpenPageTakeTheServersValuesAndQuality()
+            Dim Sim As New Global.OPCSimulation.Server
+            Sim.Write("Bucket.O1", 42.5)
+            Sim.Write("Bucket.O2", True)
+            F.Host.OpenPage("OPC")
+            Dim O1 As NumericTag = ClientEngine.OpenSystem.Tags("O1"), O2 As DigitalTag = ClientEngine.OpenSystem.Tags("O2")
+            Assert.True(HMIFixture.WaitFor(Function() Not O1.InvalidSource AndAlso O1.Value = 42.5 AndAlso Not O2.InvalidSource AndAlso O2.Value))
+            Assert.True(ClientEngine.OpenSystem.Tags("O3").InvalidSource)
+        End Sub
+
+        <Fact>
         Public Sub OpensTheSystemAndTheHomePageShowsTheLiveTagValue()
             Dim Home As UIRunTimePage = F.Host.MdiChildren(0)
             Assert.Equal("Home", Home.Page.Name)
-            Assert.Equal(New String() {"Home", "Second"}, F.Host.Menu.MenuItems(1).MenuItems.Cast(Of MenuItem).Select(Function(m) m.Text).ToArray())
+            Assert.Equal(New String() {"Home", "Second", "OPC"}, F.Host.Menu.MenuItems(1).MenuItems.Cast(Of MenuItem).Select(Function(m) m.Text).ToArray())
             Dim T1 As NumericTag = ClientEngine.OpenSystem.Tags("T1")
             Dim Written As Boolean
             ClientEngine.SendWriteBufferMission(T1, New Byte() {&H34, &H12}, Sub(m) Written = True, Nothing)

@@ -4,8 +4,8 @@ Namespace OPC.ClientX
     ''' </summary>
     Public Enum OPCQuality
         ''' <summary>
-        ''' This is the only defined quality, so zero is also the default.
+        ''' The OPC quality bits of a good value (&amp;HC0); a bad value has none of them.
         ''' </summary>
-        OPCQualityGood = 0
+        OPCQualityGood = &HC0
     End Enum
 End Namespace
