@@ -4,7 +4,7 @@ Namespace OPC.ClientX
     ''' </summary>
     Public Enum OPCQuality
         ''' <summary>
-        ''' The OPC quality bits of a good value (&amp;HC0); a bad value has none of them.
+        ''' The OPC DA quality bits of a good value (&amp;HC0); the tags test them with And.
         ''' </summary>
         OPCQualityGood = &HC0
     End Enum
