@@ -3,6 +3,7 @@
 ' (CanOpenSystem) it loads the system, fills the pages menu and shows the home page.
 Imports CalvoRix.Client
 Imports CalvoRix.Client.Script
+Imports CalvoRix.Client.UserInterfaces
 
 Public Class UIHMI
     Inherits Form
@@ -60,10 +61,31 @@ Public Class UIHMI
     End Sub
 
     Public Sub OpenPage(ByVal Name As String) Implements IRunnableForm.OpenPage
-        Dim Page As Form = ClientEngine.GetRunTimeUIPage(Name)
+        Dim Page As UIRunTimePage = ClientEngine.GetRunTimeUIPage(Name)
         If Page Is Nothing Then Exit Sub
+        AddHandler Page.ChartRequest, AddressOf onChartRequest
         Page.MdiParent = Me
         Page.Show()
+    End Sub
+
+    ''' <summary>A trend of the icon's main tag (the graph button of its run-time window), fed by the tag's updates.</summary>
+    Private Sub onChartRequest(ByVal Page As UIRunTimePage, ByVal Icon As SystemStructure.Icon)
+        Dim Chart As New CalvoRix.Common.UserInterfaces.UIChart
+        Dim Trend As Trend
+        If TypeOf Icon Is SystemStructure.DigitalIcon Then
+            Trend = New DigitalTrend
+            Trend.AddTrack(CType(Icon, SystemStructure.DigitalIcon))
+            Chart.Digital = True
+        Else
+            Trend = New NumericTrend
+            Trend.AddTrack(CType(Icon, SystemStructure.AnalogIcon))
+        End If
+        Chart.Trend = Trend
+        Dim Tag As SystemStructure.Tag = Icon.GetMainTag
+        AddHandler Tag.IconsTagIsUpdated, AddressOf Trend.UpdateTag
+        AddHandler Chart.Closed, Sub() RemoveHandler Tag.IconsTagIsUpdated, AddressOf Trend.UpdateTag
+        Chart.MdiParent = Me
+        Chart.Show()
     End Sub
 
     Public Sub Shell(ByVal Command As String) Implements IRunnableForm.Shell

@@ -34,7 +34,7 @@ Namespace CalvoRixHMI
             D1.WriteTag = True
             Sys.Tags.Add(D1)
             Dim Home As New Page With {.Name = "Home"}
-            Dim Icon As New AnalogIcon With {.Name = "A1", .SourceTags = New Specialized.StringCollection, .Font = New Font("Arial", 8), .Location = New Point(10, 10), .Size = New Size(80, 30)}
+            Dim Icon As New AnalogIcon With {.Name = "A1", .Selectable = True, .SourceTags = New Specialized.StringCollection, .Font = New Font("Arial", 8), .Location = New Point(10, 10), .Size = New Size(80, 30)}
             Icon.SourceTags.Add("T1")
             Home.Icons.Add(Icon)
             Dim DIcon As New DigitalIcon With {.Name = "D1", .SourceTags = New Specialized.StringCollection, .Font = New Font("Arial", 8), .Location = New Point(10, 50), .Size = New Size(30, 30)}
@@ -177,6 +177,21 @@ Namespace CalvoRixHMI
             Dim O1 As NumericTag = ClientEngine.OpenSystem.Tags("O1"), O2 As DigitalTag = ClientEngine.OpenSystem.Tags("O2")
             Assert.True(HMIFixture.WaitFor(Function() Not O1.InvalidSource AndAlso O1.Value = 42.5 AndAlso Not O2.InvalidSource AndAlso O2.Value))
             Assert.True(ClientEngine.OpenSystem.Tags("O3").InvalidSource)
+        End Sub
+
+        <Fact>
+        Public Sub TheGraphButtonOfAnIconWindowOpensATrendOfItsTag()
+            Dim Home As UIRunTimePage = F.Host.MdiChildren(0)
+            Home.GetType().GetMethod("MouseLeftOnIcon", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Home, New Object() {HomeIcon("A1")})
+            Dim Win As Form = Application.OpenForms.Cast(Of Form).Single(Function(w) TypeOf w Is UIRunTimeAnalogIconProperties)
+            Click(Win, "btnGraph")
+            Dim Chart As Global.CalvoRix.Common.UserInterfaces.UIChart = F.Host.MdiChildren.OfType(Of Global.CalvoRix.Common.UserInterfaces.UIChart).Single()
+            Dim Track As Global.CalvoRix.Lib.Track = Chart.Trend.tracks.ItembyID(0)
+            Assert.Equal("T1", Track.Tag)
+            ClientEngine.SendWriteBufferMission(ClientEngine.OpenSystem.Tags("T1"), New Byte() {7, 0}, Nothing, Nothing)
+            Assert.True(HMIFixture.WaitFor(Function() Track.Count > 0 AndAlso Track.Item(Track.Count - 1).Y = 7))
+            Chart.Close()
+            Win.Close()
         End Sub
 
         <Fact>
