@@ -20,6 +20,7 @@ Public Class UIHMI
                 New MenuItem("&Apri...", Sub() ClientEngine.OpenSystemAndWait(Me)),
                 New MenuItem("&Login...", Sub() ClientEngine.Login(Me, Access.Security.LevelOfSecurity.Level2)),
                 New MenuItem("L&ogout", Sub() ClientEngine.Security.Logout()),
+                New MenuItem("E&venti", Sub() ShowEvents()),
                 New MenuItem("&Esci", Sub() Close())}),
             mnuPages,
             New MenuItem("&Finestre", New MenuItem() {
@@ -66,6 +67,14 @@ Public Class UIHMI
         AddHandler Page.ChartRequest, AddressOf onChartRequest
         Page.MdiParent = Me
         Page.Show()
+    End Sub
+
+    ''' <summary>The event log the data server keeps (Events.evn in the data server's folder).</summary>
+    Private Sub ShowEvents()
+        Dim Events As New CalvoRix.Common.UserInterfaces.UIEvents
+        Events.StoreFile = ClientEngine.ClientConfiguration.DataServerPath & "\" & CalvoRix.Common.Resources.FileResources.FileName(CalvoRix.Common.Resources.FileResources.FileNames.EventsFile)
+        Events.MdiParent = Me
+        Events.Show()
     End Sub
 
     ''' <summary>A trend of the icon's main tag (the graph button of its run-time window), fed by the tag's updates.</summary>

@@ -195,6 +195,18 @@ Namespace CalvoRixHMI
         End Sub
 
         <Fact>
+        Public Sub TheEventLogListsALoginTheDataServerStored()
+            ClientEngine.Security.Login("operatore", "op")
+            ClientEngine.Security.Logout()
+            Threading.Thread.Sleep(1000)
+            F.Host.Menu.MenuItems(0).MenuItems(3).PerformClick()
+            Dim Events As Form = F.Host.MdiChildren.Single(Function(w) TypeOf w Is Global.CalvoRix.Common.UserInterfaces.UIEvents)
+            Dim List As ListView = Find(Events, "lswEvents")
+            Assert.Contains(List.Items.Cast(Of ListViewItem), Function(i) i.SubItems.Cast(Of ListViewItem.ListViewSubItem).Any(Function(s) s.Text = "operatore"))
+            Events.Close()
+        End Sub
+
+        <Fact>
         Public Sub OpensTheSystemAndTheHomePageShowsTheLiveTagValue()
             Dim Home As UIRunTimePage = F.Host.MdiChildren(0)
             Assert.Equal("Home", Home.Page.Name)
