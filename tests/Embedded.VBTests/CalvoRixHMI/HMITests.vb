@@ -40,6 +40,13 @@ Namespace CalvoRixHMI
             Dim DIcon As New DigitalIcon With {.Name = "D1", .SourceTags = New Specialized.StringCollection, .Font = New Font("Arial", 8), .Location = New Point(10, 50), .Size = New Size(30, 30)}
             DIcon.SourceTags.Add("D1")
             Home.Icons.Add(DIcon)
+            Dim P1 As New PICPIDTag With {.Name = "P1", .PasswordRequired = False, .ProgramBufferAddress = 64, .Type = PIDTag.PIDType.PID, .Source = New Global.CalvoRix.Common.Network.Source With {.Channel = 1, .FromAddress = 40, .ToAddress = 41}}
+            P1.Formula = New Global.CalvoRix.Lib.Formula("ME")
+            P1.InvFormula = New Global.CalvoRix.Lib.Formula("ME")
+            P1.WriteTag = True
+            Sys.Tags.Add(P1)
+            Dim PIcon As New PIDIcon With {.Name = "P1", .Selectable = True, .Format = "{0:#0}", .SourceTags = New Specialized.StringCollection From {"P1"}, .Font = New Font("Arial", 8)}
+            Home.Icons.Add(PIcon)
             Sys.Pages.Add(Home)
             Sys.Pages.Add(New Page With {.Name = "Second"})
             Dim OPCPage As New Page With {.Name = "OPC"}
@@ -204,6 +211,26 @@ Namespace CalvoRixHMI
             Dim List As ListView = Find(Events, "lswEvents")
             Assert.Contains(List.Items.Cast(Of ListViewItem), Function(i) i.SubItems.Cast(Of ListViewItem.ListViewSubItem).Any(Function(s) s.Text = "operatore"))
             Events.Close()
+        End Sub
+
+        <Fact>
+        Public Sub ThePIDWindowReadsAndWritesTheControllersParameters()
+            Dim Win As UIRunTimeIconProperties = UIRunTimeIconProperties.GetForm(HomeIcon("P1"))
+            Win.Show()
+            Dim Setpoint As Object = Find(Win, "txtSetpoint"), Bp As Object = Find(Win, "txtBp"), MaxOut As Object = Find(Win, "txtMaxOutput")
+            Assert.True(HMIFixture.WaitFor(Function() Setpoint.Text <> ""))
+            Click(Win, "btnModify")
+            Setpoint.Value = 21
+            Bp.Value = 5
+            MaxOut.Value = 100
+            Click(Win, "btnWrite")
+            HMIFixture.WaitFor(Function() False, 2)
+            Win.Close()
+            Win = UIRunTimeIconProperties.GetForm(HomeIcon("P1"))
+            Win.Show()
+            Setpoint = Find(Win, "txtSetpoint") : Bp = Find(Win, "txtBp")
+            Assert.True(HMIFixture.WaitFor(Function() Setpoint.Text <> "" AndAlso Setpoint.Value = 21 AndAlso Bp.Value = 5))
+            Win.Close()
         End Sub
 
         <Fact>
