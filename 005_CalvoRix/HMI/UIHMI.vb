@@ -3,6 +3,7 @@
 ' (CanOpenSystem) it loads the system, fills the pages menu and shows the home page.
 Imports CalvoRix.Client
 Imports CalvoRix.Client.Script
+Imports CalvoRix.Client.UserInterfaces
 
 Public Class UIHMI
     Inherits Form
@@ -19,6 +20,7 @@ Public Class UIHMI
                 New MenuItem("&Apri...", Sub() ClientEngine.OpenSystemAndWait(Me)),
                 New MenuItem("&Login...", Sub() ClientEngine.Login(Me, Access.Security.LevelOfSecurity.Level2)),
                 New MenuItem("L&ogout", Sub() ClientEngine.Security.Logout()),
+                New MenuItem("E&venti", Sub() ShowEvents()),
                 New MenuItem("&Esci", Sub() Close())}),
             mnuPages,
             New MenuItem("&Finestre", New MenuItem() {
@@ -60,10 +62,39 @@ Public Class UIHMI
     End Sub
 
     Public Sub OpenPage(ByVal Name As String) Implements IRunnableForm.OpenPage
-        Dim Page As Form = ClientEngine.GetRunTimeUIPage(Name)
+        Dim Page As UIRunTimePage = ClientEngine.GetRunTimeUIPage(Name)
         If Page Is Nothing Then Exit Sub
+        AddHandler Page.ChartRequest, AddressOf onChartRequest
         Page.MdiParent = Me
         Page.Show()
+    End Sub
+
+    ''' <summary>The event log the data server keeps (Events.evn in the data server's folder).</summary>
+    Private Sub ShowEvents()
+        Dim Events As New CalvoRix.Common.UserInterfaces.UIEvents
+        Events.StoreFile = ClientEngine.ClientConfiguration.DataServerPath & "\" & CalvoRix.Common.Resources.FileResources.FileName(CalvoRix.Common.Resources.FileResources.FileNames.EventsFile)
+        Events.MdiParent = Me
+        Events.Show()
+    End Sub
+
+    ''' <summary>A trend of the icon's main tag (the graph button of its run-time window), fed by the tag's updates.</summary>
+    Private Sub onChartRequest(ByVal Page As UIRunTimePage, ByVal Icon As SystemStructure.Icon)
+        Dim Chart As New CalvoRix.Common.UserInterfaces.UIChart
+        Dim Trend As Trend
+        If TypeOf Icon Is SystemStructure.DigitalIcon Then
+            Trend = New DigitalTrend
+            Trend.AddTrack(CType(Icon, SystemStructure.DigitalIcon))
+            Chart.Digital = True
+        Else
+            Trend = New NumericTrend
+            Trend.AddTrack(CType(Icon, SystemStructure.AnalogIcon))
+        End If
+        Chart.Trend = Trend
+        Dim Tag As SystemStructure.Tag = Icon.GetMainTag
+        AddHandler Tag.IconsTagIsUpdated, AddressOf Trend.UpdateTag
+        AddHandler Chart.Closed, Sub() RemoveHandler Tag.IconsTagIsUpdated, AddressOf Trend.UpdateTag
+        Chart.MdiParent = Me
+        Chart.Show()
     End Sub
 
     Public Sub Shell(ByVal Command As String) Implements IRunnableForm.Shell
