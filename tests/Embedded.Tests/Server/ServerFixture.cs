@@ -37,7 +37,7 @@ namespace Embedded.Tests.Server
             foreach (string f in Directory.GetFiles(bin, "*.dll").Where(f => Path.GetFileName(f).StartsWith("System.") || Path.GetFileName(f) == "LorleLor.dll")
                 .Concat(new[] { Path.Combine(bin, "SelriVo Server.exe") }))
                 File.Copy(f, Path.Combine(DataPath, Path.GetFileName(f)));
-            foreach (string f in new[] { "Plants.xml", "Users.xml", "Services.xml", "Channels.xml", "Namespace.xml", "Configuration.xml", "Alarms.xml", "silvereyedb.mdb", "Xaml/Home.xaml", "Script.cs", "ModbusSlave.xml", "SelriVo Server.exe.config" })
+            foreach (string f in new[] { "Plants.xml", "Users.xml", "Services.xml", "Channels.xml", "Namespace.xml", "Configuration.xml", "Alarms.xml", "silvereyedb.mdb", "Xaml/Home.xaml", "Script.cs", "ModbusSlave.xml", "SelriVo Server.exe.config", "DataLogger.xml" })
                 File.Copy(Path.Combine(bin, f), Path.Combine(DataPath, f));
             Address = "net.tcp://localhost:" + FreePort() + "/SelriVo.Server";
             int devicePort = FreePort();

@@ -290,6 +290,31 @@ namespace Embedded.Tests.Server
         }
 
         [Fact]
+        public void TrendSamplesAreBrowsedQueriedDownloadedModifiedAndDeleted()
+        {
+            using (Client c = Login())
+            {
+                var query = new QueryTrendDescriptor { StartDate = DateTime.Now.AddHours(-1), EndDate = DateTime.Now.AddHours(1) };
+                int records = 0, id = -1, request;
+                // The engine waits 20 s before its first sample.
+                Assert.True(Wait(() => c.Service.QueryTrend(1, "Temperatures", query, out records, out id, out request) == ServiceResult.Success && records > 0));
+                bool end; byte[] data;
+                Assert.Equal(ServiceResult.Success, c.Service.DownloadTrend(2, id, out end, out data, out request));
+                Assert.NotEmpty(data);
+
+                Assert.Equal(ServiceResult.Success, c.Service.ModifyTrend("Temperatures", 2, "Temperature every 2 s", 0, -1, false,
+                    new[] { false }, new[] { "CH1:Temperature" }, new[] { 0.0 }, new[] { false }, new[] { true }));
+                List<OPCNetElementDescriptor> items; List<TrendDescriptor> trends;
+                Assert.Equal(ServiceResult.Success, c.Service.BrowseDataLogger(3, out items, out trends, out request));
+                Assert.Equal("Temperature every 2 s", trends.Single(t => t.Name == "Temperatures").Description);
+
+                Assert.Equal(ServiceResult.Success, c.Service.DeleteTrend("Temperatures"));
+                c.Service.QueryTrend(4, "Temperatures", query, out records, out id, out request);
+                Assert.True(records < 3);
+            }
+        }
+
+        [Fact]
         public void MaintenanceModeIsSetAndCleared()
         {
             using (Client c = Login())

@@ -59,8 +59,11 @@ namespace Scada.Server
             OPCNetServer = new OPCNetServer();
             try { OPCNetServer.LoadChannelConfiguration(Files.ChannelsFullFileName); }
             catch (Exception e) { log.WriteEntry(Resources.ERROR_CONSOLE_CANNOTOPENCHANNELS + " " + e.Message, System.Diagnostics.EventLogEntryType.Error); }
+            try { DataLogger = new TrendEngine(Files.DataLoggerDataBaseFullFileName(), OPCNetServer); }
+            catch (Exception e) { log.WriteEntry(Resources.ERROR_CONSOLE_CANNOTOPENDATALOGGER + " " + e.Message, System.Diagnostics.EventLogEntryType.Error); }
             foreach (PlantDescriptor plant in PlantsList.Plants)
                 LoadPlant(plant);
+            if (DataLogger != null) DataLogger.Play();
             OPCNetServer.Start();
             if (File.Exists(Files.ModbusSlaveServiceFullFileName))
             {
@@ -73,7 +76,8 @@ namespace Scada.Server
 
         /// <summary>
         /// Loads (or loads again) what a plant runs on: its namespace and communication tasks, its
-        /// script context (which owns the memory of the plant's virtual channels) and its alarms.
+        /// script context (which owns the memory of the plant's virtual channels), its trends and
+        /// its alarms.
         /// </summary>
         static void LoadPlant(PlantDescriptor plant)
         {
@@ -92,6 +96,18 @@ namespace Scada.Server
                     log.WriteEntry(Resources.MESSAGE_SCRIPTCOMPILEDSUCCESSFULLY + " " + plant.ApplicationName, System.Diagnostics.EventLogEntryType.Information);
                 else
                     log.WriteEntry(Resources.ERROR_CONSOLE_CANNOTCOMPILESCRIPT + " " + plant.ApplicationName + Environment.NewLine + results, System.Diagnostics.EventLogEntryType.Error);
+            }
+            if (DataLogger != null && File.Exists(Files.DataLoggerConfigurationFullFileName(plant.ApplicationName)))
+            {
+                try
+                {
+                    lock (DataLogger.DBSyncro)
+                        foreach (Trend trend in DataLogger.Trends.Where(t => t.TrendID == plant.ApplicationName).ToArray())
+                            DataLogger.RemoveNoLockTrend(plant.ApplicationName, trend);
+                    foreach (Trend trend in TrendsNamespace.Load(Files.DataLoggerConfigurationFullFileName(plant.ApplicationName)).Trends)
+                        DataLogger.AddTrend(plant.ApplicationName, trend);
+                }
+                catch (Exception e) { log.WriteEntry(Resources.ERROR_CONSOLE_CANNOTOPENDATALOGGER + " " + e.Message, System.Diagnostics.EventLogEntryType.Error); }
             }
             try
             {
@@ -236,6 +252,7 @@ namespace Scada.Server
                 Sessions.Clear();
             }
             Framework.Dispose();
+            if (DataLogger != null) DataLogger.Stop();
             if (ModbusSlave != null) ModbusSlave.Close();
             if (OPCNetServer != null) OPCNetServer.Close();
             if (Logs != null) Logs.Close();

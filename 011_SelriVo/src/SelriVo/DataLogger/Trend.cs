@@ -1,7 +1,12 @@
 using System;
 using System.Collections.Generic;
 using System.Data;
-using System.Data.OleDb;
+// Jet can't be opened under Mono: the trends run on an SQLite file through Mono.Data.Sqlite, their
+// Jet SQL passed through JetSql; its counts come back as Int64, hence Convert.ToInt32.
+using OleDbConnection = Mono.Data.Sqlite.SqliteConnection;
+using OleDbDataAdapter = Mono.Data.Sqlite.SqliteDataAdapter;
+using OleDbCommand = Mono.Data.Sqlite.SqliteCommand;
+using OleDbCommandBuilder = Mono.Data.Sqlite.SqliteCommandBuilder;
 using System.Globalization;
 using System.IO;
 using System.Linq;
@@ -84,19 +89,19 @@ namespace SelriVo.DataLogger {
         OleDbCommand cmd = new OleDbCommand();
         cmd.Connection = Engine.DBConnection;
         string cmdstr = "SELECT COUNT(*) FROM " + m_tablename;
-        cmd.CommandText = cmdstr;
-        records = (int)cmd.ExecuteScalar();
+        cmd.CommandText = Scada.Server.Logs.JetSql.ToSqlite(cmdstr);
+        records = Convert.ToInt32(cmd.ExecuteScalar());
         cmdstr = "SELECT TOP 1 * FROM " + m_tablename + " ORDER BY [TimeStamp]";
-        cmd.CommandText = cmdstr;
-        OleDbDataAdapter da = new OleDbDataAdapter(cmdstr, Engine.DBConnection);
+        cmd.CommandText = Scada.Server.Logs.JetSql.ToSqlite(cmdstr);
+        OleDbDataAdapter da = new OleDbDataAdapter(Scada.Server.Logs.JetSql.ToSqlite(cmdstr), Engine.DBConnection);
         DataSet ds = new DataSet(m_tablename);
         da.Fill(ds, m_tablename);
         if (ds.Tables[m_tablename].Rows.Count > 0) {
           DataRow dr = ds.Tables[m_tablename].Rows[0];
           startdate = (DateTime)dr["Timestamp"];
           cmdstr = "SELECT TOP 1 * FROM " + m_tablename + " ORDER BY [TimeStamp] DESC";
-          cmd.CommandText = cmdstr;
-          da = new OleDbDataAdapter(cmdstr, Engine.DBConnection);
+          cmd.CommandText = Scada.Server.Logs.JetSql.ToSqlite(cmdstr);
+          da = new OleDbDataAdapter(Scada.Server.Logs.JetSql.ToSqlite(cmdstr), Engine.DBConnection);
           ds = new DataSet(m_tablename);
           da.Fill(ds, m_tablename);
           dr = ds.Tables[m_tablename].Rows[0];
@@ -111,7 +116,7 @@ namespace SelriVo.DataLogger {
           OleDbCommand cmd = new OleDbCommand();
           cmd.Connection = Engine.DBConnection;
           string cmdstr = string.Format("DELETE * FROM [{0}] WHERE (Timestamp={1})  ", m_tablename, DateForSQL(timestamp));
-          cmd.CommandText = cmdstr;
+          cmd.CommandText = Scada.Server.Logs.JetSql.ToSqlite(cmdstr);
           cmd.ExecuteNonQuery();
         } catch {
           return false;
@@ -170,7 +175,7 @@ namespace SelriVo.DataLogger {
           }
           cmdstr += "," + ((int)ts.TTS).ToString();
           cmdstr += ")";
-          cmd.CommandText = cmdstr;
+          cmd.CommandText = Scada.Server.Logs.JetSql.ToSqlite(cmdstr);
           cmd.ExecuteNonQuery();
           ActualDBSize++;
           return true;
@@ -196,7 +201,7 @@ namespace SelriVo.DataLogger {
           OleDbCommand cmd = new OleDbCommand();
           cmd.Connection = Engine.DBConnection;
           string cmdstr = string.Format("DELETE * FROM [{0}]", m_tablename);
-          cmd.CommandText = cmdstr;
+          cmd.CommandText = Scada.Server.Logs.JetSql.ToSqlite(cmdstr);
           cmd.ExecuteNonQuery();
           m_cache.Clear();
           ActualDBSize = 0;
@@ -233,7 +238,7 @@ namespace SelriVo.DataLogger {
               }
               cmdstr += "," + ((int)ts.TTS).ToString();
               cmdstr += ")";
-              cmd.CommandText = cmdstr;
+              cmd.CommandText = Scada.Server.Logs.JetSql.ToSqlite(cmdstr);
               cmd.ExecuteNonQuery();
               ts = m_cache.Dequeue();
               m_LastRecSampleTimeStamp = ts.TimeStamp;
@@ -285,7 +290,7 @@ namespace SelriVo.DataLogger {
             }
             cmdstr += "," + ((int)totage).ToString();
             cmdstr += ")";
-            cmd.CommandText = cmdstr;
+            cmd.CommandText = Scada.Server.Logs.JetSql.ToSqlite(cmdstr);
             cmd.ExecuteNonQuery();
             m_LastRecSampleTimeStamp = dt;
             ActualDBSize++;
@@ -344,7 +349,7 @@ namespace SelriVo.DataLogger {
             }
             cmdstr += "," + 0.ToString();
             cmdstr += ")";
-            cmd.CommandText = cmdstr;
+            cmd.CommandText = Scada.Server.Logs.JetSql.ToSqlite(cmdstr);
             cmd.ExecuteNonQuery();
             m_LastRecSampleTimeStamp = dt;
             ActualDBSize++;
@@ -360,7 +365,7 @@ namespace SelriVo.DataLogger {
           if (ActualDBSize > MaxSamples * 1.2) {
             int todelete = ActualDBSize - MaxSamples;
             string cmdstr = string.Format("DELETE * FROM [{1}] WHERE Count IN (SELECT TOP {0} X.Count FROM {1} AS X ORDER BY [Timestamp])", todelete, m_tablename);
-            cmd.CommandText = cmdstr;
+            cmd.CommandText = Scada.Server.Logs.JetSql.ToSqlite(cmdstr);
             cmd.ExecuteNonQuery();
             ActualDBSize -= todelete;
           }
@@ -376,7 +381,7 @@ namespace SelriVo.DataLogger {
 
     public virtual TrendSample[] GetInterval(DateTime date0, DateTime date1, int maxrecords, int[] columnsfilter) {
       if (columnsfilter == null || columnsfilter.Length == 0) {
-        OleDbDataAdapter da = new OleDbDataAdapter(string.Format("SELECT TOP {0} * FROM {1} WHERE (Timestamp>={2} AND Timestamp<={3}) ORDER BY {1}.Timestamp", maxrecords, m_tablename, DateForSQL(date0), DateForSQL(date1)), Engine.DBConnection);
+        OleDbDataAdapter da = new OleDbDataAdapter(Scada.Server.Logs.JetSql.ToSqlite(string.Format("SELECT TOP {0} * FROM {1} WHERE (Timestamp>={2} AND Timestamp<={3}) ORDER BY {1}.Timestamp", maxrecords, m_tablename, DateForSQL(date0), DateForSQL(date1))), Engine.DBConnection);
         DataSet ds = new DataSet(m_tablename);
         da.Fill(ds, m_tablename);
         TrendSample[] retval = new TrendSample[ds.Tables[m_tablename].Rows.Count];
@@ -409,7 +414,7 @@ namespace SelriVo.DataLogger {
           i++;
         }
         if (filter.EndsWith(",")) { filter = filter.Substring(0, filter.Length - 1); }
-        OleDbDataAdapter da = new OleDbDataAdapter(string.Format("SELECT TOP {0} {4} FROM {1} WHERE (Timestamp>={2} AND Timestamp<={3}) ORDER BY {1}.Timestamp", maxrecords, m_tablename, DateForSQL(date0), DateForSQL(date1), filter), Engine.DBConnection);
+        OleDbDataAdapter da = new OleDbDataAdapter(Scada.Server.Logs.JetSql.ToSqlite(string.Format("SELECT TOP {0} {4} FROM {1} WHERE (Timestamp>={2} AND Timestamp<={3}) ORDER BY {1}.Timestamp", maxrecords, m_tablename, DateForSQL(date0), DateForSQL(date1), filter)), Engine.DBConnection);
         DataSet ds = new DataSet(m_tablename);
         da.Fill(ds, m_tablename);
         TrendSample[] retval = new TrendSample[ds.Tables[m_tablename].Rows.Count];
@@ -442,8 +447,8 @@ namespace SelriVo.DataLogger {
       OleDbCommand scalarCmd = new OleDbCommand();
       string scalarquery = string.Format("SELECT COUNT (*) FROM {0} WHERE (Timestamp>={1} AND Timestamp<={2})", m_tablename, DateForSQL(date0), DateForSQL(date1));
       scalarCmd.Connection = Engine.DBConnection;
-      scalarCmd.CommandText = scalarquery;
-      return (int)scalarCmd.ExecuteScalar();
+      scalarCmd.CommandText = Scada.Server.Logs.JetSql.ToSqlite(scalarquery);
+      return Convert.ToInt32(scalarCmd.ExecuteScalar());
     }
 
 
@@ -454,7 +459,7 @@ namespace SelriVo.DataLogger {
         OleDbCommand scalarCmd = new OleDbCommand();
         string scalarquery = string.Format("SELECT SUM ({0}) FROM {1} WHERE (Timestamp>={2} AND Timestamp<={3})", string.Format("V{0}", tracknumber), m_tablename, DateForSQL(dt1), DateForSQL(dt2));
         scalarCmd.Connection = Engine.DBConnection;
-        scalarCmd.CommandText = scalarquery;
+        scalarCmd.CommandText = Scada.Server.Logs.JetSql.ToSqlite(scalarquery);
         sum = (double)scalarCmd.ExecuteScalar();
       } catch {
         return false;
@@ -464,7 +469,7 @@ namespace SelriVo.DataLogger {
 
 
     public TrendSample[] GetLastSample() {
-      OleDbDataAdapter da = new OleDbDataAdapter("SELECT TOP 1 * FROM " + m_tablename + " ORDER BY [TimeStamp] DESC", Engine.DBConnection);
+      OleDbDataAdapter da = new OleDbDataAdapter(Scada.Server.Logs.JetSql.ToSqlite("SELECT TOP 1 * FROM " + m_tablename + " ORDER BY [TimeStamp] DESC"), Engine.DBConnection);
       DataSet ds = new DataSet(m_tablename);
       da.Fill(ds, m_tablename);
       TrendSample[] retval = new TrendSample[ds.Tables[m_tablename].Rows.Count];
@@ -491,7 +496,7 @@ namespace SelriVo.DataLogger {
 
 
     public TrendSample[] GetFirstSample() {
-      OleDbDataAdapter da = new OleDbDataAdapter("SELECT TOP 1 * FROM " + m_tablename + " ORDER BY [TimeStamp]", Engine.DBConnection);
+      OleDbDataAdapter da = new OleDbDataAdapter(Scada.Server.Logs.JetSql.ToSqlite("SELECT TOP 1 * FROM " + m_tablename + " ORDER BY [TimeStamp]"), Engine.DBConnection);
       DataSet ds = new DataSet(m_tablename);
       da.Fill(ds, m_tablename);
       TrendSample[] retval = new TrendSample[ds.Tables[m_tablename].Rows.Count];
@@ -555,13 +560,13 @@ namespace SelriVo.DataLogger {
             param1 = param1.Replace("DATEPART(year", "DATEPART(\"yyyy\"");
             try {
               if (param2.ToLower() == "scalar") {
-                using (OleDbCommand cmd = new OleDbCommand(param1, Engine.DBConnection)) {
+                using (OleDbCommand cmd = new OleDbCommand(Scada.Server.Logs.JetSql.ToSqlite(param1), Engine.DBConnection)) {
                   cmd.ExecuteScalar();
                   return true;
                 }
               } else if (param2.ToLower() == "table") {
                 // Esegui la query e ottieni il risultato in una DataTable
-                OleDbDataAdapter da = new OleDbDataAdapter(param1, Engine.DBConnection);
+                OleDbDataAdapter da = new OleDbDataAdapter(Scada.Server.Logs.JetSql.ToSqlite(param1), Engine.DBConnection);
                 OleDbCommandBuilder builder = new OleDbCommandBuilder(da);
                 DataTable t = new DataTable { Locale = CultureInfo.InvariantCulture };
                 da.Fill(t);
@@ -605,13 +610,13 @@ namespace SelriVo.DataLogger {
         m_tablename = ParentID + "_" + Name;
         OleDbCommand cmd = new OleDbCommand();
         cmd.Connection = Engine.DBConnection;
-        cmd.CommandText = "SELECT COUNT(*) FROM " + m_tablename;
+        cmd.CommandText = Scada.Server.Logs.JetSql.ToSqlite("SELECT COUNT(*) FROM " + m_tablename);
         try {
-          ActualDBSize = (int)cmd.ExecuteScalar();
+          ActualDBSize = Convert.ToInt32(cmd.ExecuteScalar());
           try {
             Previousvalues = new double[Columns.Count];
             Previousqualities = new Quality[Columns.Count];
-            OleDbDataAdapter da = new OleDbDataAdapter(string.Format("SELECT TOP 1 * FROM {0} ORDER BY {0}.Timestamp DESC;", m_tablename), Engine.DBConnection);
+            OleDbDataAdapter da = new OleDbDataAdapter(Scada.Server.Logs.JetSql.ToSqlite(string.Format("SELECT TOP 1 * FROM {0} ORDER BY {0}.Timestamp DESC;", m_tablename)), Engine.DBConnection);
             DataSet ds = new DataSet(m_tablename);
             da.Fill(ds, m_tablename);
             if (ds.Tables.Count > 0) {
@@ -655,7 +660,7 @@ namespace SelriVo.DataLogger {
         cmdstr += ",[TTS] DOUBLE NOT NULL";
         OleDbCommand cmd = new OleDbCommand();
         cmd.Connection = Engine.DBConnection;
-        cmd.CommandText = "CREATE TABLE " + m_tablename + " (" + cmdstr + ")";
+        cmd.CommandText = Scada.Server.Logs.JetSql.ToSqlite("CREATE TABLE " + m_tablename + " (" + cmdstr + ")");
         cmd.ExecuteNonQuery();
         m_LastSampleTimeStamp = DateTime.Now.Subtract(TimeSpan.FromSeconds(SampleTime * 2));
         return true;
@@ -669,7 +674,7 @@ namespace SelriVo.DataLogger {
       try {
         OleDbCommand cmd = new OleDbCommand();
         cmd.Connection = Engine.DBConnection;
-        cmd.CommandText = "DROP TABLE " + m_tablename;
+        cmd.CommandText = Scada.Server.Logs.JetSql.ToSqlite("DROP TABLE " + m_tablename);
         cmd.ExecuteNonQuery();
         m_LastSampleTimeStamp = DateTime.Now.Subtract(TimeSpan.FromSeconds(SampleTime * 2));
         m_LastRecSampleTimeStamp = DateTime.MinValue;

@@ -2,7 +2,8 @@ using System;
 using System.Collections.Generic;
 using SelriVo.IO.OPCNet;
 using SelriVo.IO.OPCNet.Namespace;
-using System.Data.OleDb;
+// The trends' database is an SQLite file here (see Trend.cs).
+using OleDbConnection = Mono.Data.Sqlite.SqliteConnection;
 using System.Data.SqlClient;
 using System.Threading.Tasks;
 
