@@ -61,7 +61,7 @@ namespace Scada.Server.Services
             {
                 foreach (IOSlaveEngineContainer ec in m_slaveengines)
                 {
-                    ec.Engine.Dispose();
+                    ec.Engine.Close();
                 }
             }
         }
