@@ -63,6 +63,21 @@ namespace Embedded.Tests.Server
         }
 
         [Fact]
+        public void UserCallsBeforeLoginAreRefused()
+        {
+            using (Client c = m_server.Connect())
+            {
+                c.Service.CreateSession("test", "Test client", 60);
+                List<UserDescriptor> users;
+                Assert.Equal(ServiceResult.UnhautorizedUser, c.Service.LoadUsersConfiguration(out users, "Demo"));
+                Assert.Equal(ServiceResult.Failed, c.Service.DeleteUser("admin"));
+                Assert.Equal(ServiceResult.Failed, c.Service.ChangeCredential("admin", "admin", "admin", "secret1"));
+                string output;
+                Assert.Equal(ServiceResult.UnhautorizedUser, c.Service.ExecuteCommand("ver server", out output));
+            }
+        }
+
+        [Fact]
         public void OwnCredentialsAreChanged()
         {
             using (Client admin = Login())

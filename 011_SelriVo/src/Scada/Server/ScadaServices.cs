@@ -891,7 +891,7 @@ namespace Scada.Server
             }
             else
             {
-                Server.Logs.AddEvent(string.Format(Resources.EVENT_FAILEDMODIFYCREDENTIAL, m_session.User.Name), Scada.Server.Logs.Logs.EventCategories.Login, "", "", m_session.GetUser());
+                Server.Logs.AddEvent(string.Format(Resources.EVENT_FAILEDMODIFYCREDENTIAL, m_session.User?.Name ?? username), Scada.Server.Logs.Logs.EventCategories.Login, "", "", m_session.GetUser());
             }
 
             return retresult;
