@@ -2,7 +2,9 @@ namespace SelriVo.OPC.DA
 {
     using OpcRcw.Comn;
     using OpcRcw.Da;
-    using SelriVo.OPC.Exceptions;
+    using LorleLor.OPC;
+    using LorleLor.OPC.DA;
+    using LorleLor.OPC.Exceptions;
     using System;
     using System.Runtime.InteropServices;
 
@@ -133,7 +135,7 @@ namespace SelriVo.OPC.DA
             }
             if (obj2 == null)
             {
-                throw new OPCException(SelriVo.OPC.Exceptions.HRESULT.E_NOINTERFACE, "Interface IOPCGroupStateMgt not supported");
+                throw new OPCException(LorleLor.OPC.Exceptions.HRESULT.E_NOINTERFACE, "Interface IOPCGroupStateMgt not supported");
             }
             // Every group interface is cast from the one object AddGroup returned. The hard casts
             // throw InvalidCastException when the server lacks that interface. Sampling management
@@ -277,7 +279,7 @@ namespace SelriVo.OPC.DA
             }
         }
 
-        public void RemoveItems(int[] serverhandles, ref SelriVo.OPC.Exceptions.HRESULT[] errors)
+        public void RemoveItems(int[] serverhandles, ref LorleLor.OPC.Exceptions.HRESULT[] errors)
         {
             // Without an attached server this returns silently, unlike the sibling methods, which
             // throw CONNECT_E_NOCONNECTION.
@@ -297,7 +299,7 @@ namespace SelriVo.OPC.DA
                             this.m_IOPCItemMgt.RemoveItems(serverhandles.Length, serverhandles, out ppErrors);
                             for (int i = 0; i < serverhandles.Length; i++)
                             {
-                                errors[i] = (SelriVo.OPC.Exceptions.HRESULT)Marshal.ReadInt32(ppErrors, i * 4);
+                                errors[i] = (LorleLor.OPC.Exceptions.HRESULT)Marshal.ReadInt32(ppErrors, i * 4);
                                 // The cached item is updated only for slots that returned S_OK
                                 // (0). S_FALSE and failure codes leave it unchanged.
                                 if (errors[i] == 0)
@@ -323,7 +325,7 @@ namespace SelriVo.OPC.DA
                     }
                     else
                     {
-                        throw new OPCException(SelriVo.OPC.Exceptions.HRESULT.E_NOINTERFACE, "Interface IOPCItemMgt not supported.");
+                        throw new OPCException(LorleLor.OPC.Exceptions.HRESULT.E_NOINTERFACE, "Interface IOPCItemMgt not supported.");
                     }
                 }
             }
@@ -333,7 +335,7 @@ namespace SelriVo.OPC.DA
         /// errors must be at least as long as serverhandles. Only items that returned S_OK get the
         /// new active flag in the cache.
         /// </summary>
-        public void SetActive(int[] serverhandles, bool Active, ref SelriVo.OPC.Exceptions.HRESULT[] errors)
+        public void SetActive(int[] serverhandles, bool Active, ref LorleLor.OPC.Exceptions.HRESULT[] errors)
         {
             if (this.m_OPCServer != null)
             {
@@ -347,7 +349,7 @@ namespace SelriVo.OPC.DA
                             this.m_IOPCItemMgt.SetActiveState(serverhandles.Length, serverhandles, Active ? 1 : 0, out ppErrors);
                             for (int i = 0; i < serverhandles.Length; i++)
                             {
-                                errors[i] = (SelriVo.OPC.Exceptions.HRESULT)Marshal.ReadInt32(ppErrors, i * 4);
+                                errors[i] = (LorleLor.OPC.Exceptions.HRESULT)Marshal.ReadInt32(ppErrors, i * 4);
                                 if (errors[i] == 0)
                                 {
                                     OPCItem byServerHandle = this.Items.GetByServerHandle(serverhandles[i]);
@@ -369,17 +371,17 @@ namespace SelriVo.OPC.DA
                     }
                     else
                     {
-                        throw new OPCException(SelriVo.OPC.Exceptions.HRESULT.E_NOINTERFACE, "Interface IOPCItemMgt not supported.");
+                        throw new OPCException(LorleLor.OPC.Exceptions.HRESULT.E_NOINTERFACE, "Interface IOPCItemMgt not supported.");
                     }
                 }
             }
             else
             {
-                throw new OPCException(SelriVo.OPC.Exceptions.HRESULT.CONNECT_E_NOCONNECTION, "Server not connected.");
+                throw new OPCException(LorleLor.OPC.Exceptions.HRESULT.CONNECT_E_NOCONNECTION, "Server not connected.");
             }
         }
 
-        public void SetClientHandles(int[] serverhandles, int[] clienthandles, ref SelriVo.OPC.Exceptions.HRESULT[] errors)
+        public void SetClientHandles(int[] serverhandles, int[] clienthandles, ref LorleLor.OPC.Exceptions.HRESULT[] errors)
         {
             if (this.m_OPCServer != null)
             {
@@ -393,7 +395,7 @@ namespace SelriVo.OPC.DA
                             this.m_IOPCItemMgt.SetClientHandles(serverhandles.Length, serverhandles, clienthandles, out ppErrors);
                             for (int i = 0; i < serverhandles.Length; i++)
                             {
-                                errors[i] = (SelriVo.OPC.Exceptions.HRESULT)Marshal.ReadInt32(ppErrors, i * 4);
+                                errors[i] = (LorleLor.OPC.Exceptions.HRESULT)Marshal.ReadInt32(ppErrors, i * 4);
                                 if (errors[i] == 0)
                                 {
                                     OPCItem byServerHandle = this.Items.GetByServerHandle(serverhandles[i]);
@@ -418,13 +420,13 @@ namespace SelriVo.OPC.DA
                     }
                     else
                     {
-                        throw new OPCException(SelriVo.OPC.Exceptions.HRESULT.E_NOINTERFACE, "Interface IOPCItemMgt not supported.");
+                        throw new OPCException(LorleLor.OPC.Exceptions.HRESULT.E_NOINTERFACE, "Interface IOPCItemMgt not supported.");
                     }
                 }
             }
             else
             {
-                throw new OPCException(SelriVo.OPC.Exceptions.HRESULT.CONNECT_E_NOCONNECTION, "Server not connected.");
+                throw new OPCException(LorleLor.OPC.Exceptions.HRESULT.CONNECT_E_NOCONNECTION, "Server not connected.");
             }
         }
 
@@ -432,7 +434,7 @@ namespace SelriVo.OPC.DA
         /// errors must be at least as long as serverhandles. The requested type is cached only for
         /// items that returned S_OK.
         /// </summary>
-        public void SetDataType(int[] serverhandles, VarEnum[] requesteddatatype, ref SelriVo.OPC.Exceptions.HRESULT[] errors)
+        public void SetDataType(int[] serverhandles, VarEnum[] requesteddatatype, ref LorleLor.OPC.Exceptions.HRESULT[] errors)
         {
             if (this.m_OPCServer != null)
             {
@@ -452,7 +454,7 @@ namespace SelriVo.OPC.DA
                             this.m_IOPCItemMgt.SetDatatypes(serverhandles.Length, serverhandles, pvtRequestedDatatypes, out ppErrors);
                             for (int j = 0; j < serverhandles.Length; j++)
                             {
-                                errors[j] = (SelriVo.OPC.Exceptions.HRESULT)Marshal.ReadInt32(ppErrors, j * 4);
+                                errors[j] = (LorleLor.OPC.Exceptions.HRESULT)Marshal.ReadInt32(ppErrors, j * 4);
                                 if (errors[j] == 0)
                                 {
                                     OPCItem byServerHandle = this.Items.GetByServerHandle(serverhandles[j]);
@@ -474,13 +476,13 @@ namespace SelriVo.OPC.DA
                     }
                     else
                     {
-                        throw new OPCException(SelriVo.OPC.Exceptions.HRESULT.E_NOINTERFACE, "Interface IOPCItemMgt not supported.");
+                        throw new OPCException(LorleLor.OPC.Exceptions.HRESULT.E_NOINTERFACE, "Interface IOPCItemMgt not supported.");
                     }
                 }
             }
             else
             {
-                throw new OPCException(SelriVo.OPC.Exceptions.HRESULT.CONNECT_E_NOCONNECTION, "Server not connected.");
+                throw new OPCException(LorleLor.OPC.Exceptions.HRESULT.CONNECT_E_NOCONNECTION, "Server not connected.");
             }
         }
 
@@ -488,7 +490,7 @@ namespace SelriVo.OPC.DA
         /// This overload takes raw server handles and matches results back through the client
         /// handle in each returned state.
         /// </summary>
-        public void ReadSync(OPCDATASOURCE source, int[] serverhandles, ref SelriVo.OPC.Exceptions.HRESULT[] errors)
+        public void ReadSync(OPCDATASOURCE source, int[] serverhandles, ref LorleLor.OPC.Exceptions.HRESULT[] errors)
         {
             if (this.m_OPCServer != null)
             {
@@ -503,7 +505,7 @@ namespace SelriVo.OPC.DA
                             this.m_IOPCSyncIO2.Read(source, serverhandles.Length, serverhandles, out zero, out ppErrors);
                             for (int i = 0; i < serverhandles.Length; i++)
                             {
-                                errors[i] = (SelriVo.OPC.Exceptions.HRESULT)Marshal.ReadInt32(ppErrors, i * 4);
+                                errors[i] = (LorleLor.OPC.Exceptions.HRESULT)Marshal.ReadInt32(ppErrors, i * 4);
                                 if (errors[i] == 0)
                                 {
                                     // The server returns one OPCITEMSTATE per handle, laid out
@@ -522,7 +524,7 @@ namespace SelriVo.OPC.DA
                                     }
                                     else
                                     {
-                                        errors[i] = SelriVo.OPC.Exceptions.HRESULT.OPC_E_INVALIDITEMID;
+                                        errors[i] = LorleLor.OPC.Exceptions.HRESULT.OPC_E_INVALIDITEMID;
                                     }
                                 }
                             }
@@ -541,17 +543,17 @@ namespace SelriVo.OPC.DA
                     }
                     else
                     {
-                        throw new OPCException(SelriVo.OPC.Exceptions.HRESULT.E_NOINTERFACE, "Interface IOPCSyncIO2 not supported.");
+                        throw new OPCException(LorleLor.OPC.Exceptions.HRESULT.E_NOINTERFACE, "Interface IOPCSyncIO2 not supported.");
                     }
                 }
             }
             else
             {
-                throw new OPCException(SelriVo.OPC.Exceptions.HRESULT.CONNECT_E_NOCONNECTION, "Server not connected.");
+                throw new OPCException(LorleLor.OPC.Exceptions.HRESULT.CONNECT_E_NOCONNECTION, "Server not connected.");
             }
         }
 
-        public void ReadSync(OPCDATASOURCE source, OPCItem[] items, ref SelriVo.OPC.Exceptions.HRESULT[] errors)
+        public void ReadSync(OPCDATASOURCE source, OPCItem[] items, ref LorleLor.OPC.Exceptions.HRESULT[] errors)
         {
             if (this.m_OPCServer != null)
             {
@@ -571,7 +573,7 @@ namespace SelriVo.OPC.DA
                             this.m_IOPCSyncIO2.Read(source, items.Length, sHandles, out zero, out ppErrors);
                             for (int j = 0; j < items.Length; j++)
                             {
-                                errors[j] = (SelriVo.OPC.Exceptions.HRESULT)Marshal.ReadInt32(ppErrors, j * 4);
+                                errors[j] = (LorleLor.OPC.Exceptions.HRESULT)Marshal.ReadInt32(ppErrors, j * 4);
                                 if (errors[j] == 0)
                                 {
                                     OPCITEMSTATE opcitemstate = (OPCITEMSTATE)Marshal.PtrToStructure((IntPtr)((int)zero + (Marshal.SizeOf(typeof(OPCITEMSTATE)) * j)), typeof(OPCITEMSTATE));
@@ -593,22 +595,22 @@ namespace SelriVo.OPC.DA
                     }
                     else
                     {
-                        throw new OPCException(SelriVo.OPC.Exceptions.HRESULT.E_NOINTERFACE, "Interface IOPCSyncIO2 not supported.");
+                        throw new OPCException(LorleLor.OPC.Exceptions.HRESULT.E_NOINTERFACE, "Interface IOPCSyncIO2 not supported.");
                     }
                 }
             }
             else
             {
-                throw new OPCException(SelriVo.OPC.Exceptions.HRESULT.CONNECT_E_NOCONNECTION, "Server not connected.");
+                throw new OPCException(LorleLor.OPC.Exceptions.HRESULT.CONNECT_E_NOCONNECTION, "Server not connected.");
             }
         }
 
-        public SelriVo.OPC.Exceptions.HRESULT WriteSync(OPCItem[] items, object[] values, ref SelriVo.OPC.Exceptions.HRESULT[] errors)
+        public LorleLor.OPC.Exceptions.HRESULT WriteSync(OPCItem[] items, object[] values, ref LorleLor.OPC.Exceptions.HRESULT[] errors)
         {
             // Without an attached server this reports S_OK and writes nothing.
             if (this.m_OPCServer == null)
             {
-                return SelriVo.OPC.Exceptions.HRESULT.S_OK;
+                return LorleLor.OPC.Exceptions.HRESULT.S_OK;
             }
             int[] serverhandles = new int[items.Length];
             // The lock covers only gathering the handles. The inner WriteSync takes the same lock
@@ -623,18 +625,18 @@ namespace SelriVo.OPC.DA
             try
             {
                 this.WriteSync(serverhandles, values, ref errors);
-                return SelriVo.OPC.Exceptions.HRESULT.S_OK;
+                return LorleLor.OPC.Exceptions.HRESULT.S_OK;
             }
             catch (COMException)
             {
-                return SelriVo.OPC.Exceptions.HRESULT.S_FALSE;
+                return LorleLor.OPC.Exceptions.HRESULT.S_FALSE;
             }
         }
 
         /// <summary>
         /// Slot i of errors reports the write result for serverhandles[i].
         /// </summary>
-        public void WriteSync(int[] serverhandles, object[] values, ref SelriVo.OPC.Exceptions.HRESULT[] errors)
+        public void WriteSync(int[] serverhandles, object[] values, ref LorleLor.OPC.Exceptions.HRESULT[] errors)
         {
             if (this.m_OPCServer != null)
             {
@@ -649,7 +651,7 @@ namespace SelriVo.OPC.DA
                             this.m_IOPCSyncIO.Write(serverhandles.Length, serverhandles, values, out ppErrors);
                             for (int i = 0; i < serverhandles.Length; i++)
                             {
-                                errors[i] = (SelriVo.OPC.Exceptions.HRESULT)Marshal.ReadInt32(ppErrors, i * 4);
+                                errors[i] = (LorleLor.OPC.Exceptions.HRESULT)Marshal.ReadInt32(ppErrors, i * 4);
                             }
                         }
                         catch (COMException exception)
@@ -664,17 +666,17 @@ namespace SelriVo.OPC.DA
                     }
                     else
                     {
-                        throw new OPCException(SelriVo.OPC.Exceptions.HRESULT.E_NOINTERFACE, "Interface IOPCSyncIO2 not supported.");
+                        throw new OPCException(LorleLor.OPC.Exceptions.HRESULT.E_NOINTERFACE, "Interface IOPCSyncIO2 not supported.");
                     }
                 }
             }
             else
             {
-                throw new OPCException(SelriVo.OPC.Exceptions.HRESULT.CONNECT_E_NOCONNECTION, "Server not connected.");
+                throw new OPCException(LorleLor.OPC.Exceptions.HRESULT.CONNECT_E_NOCONNECTION, "Server not connected.");
             }
         }
 
-        public void ReadAsync(OPCItem[] items, int transactionID, out int CancelID, ref SelriVo.OPC.Exceptions.HRESULT[] errors)
+        public void ReadAsync(OPCItem[] items, int transactionID, out int CancelID, ref LorleLor.OPC.Exceptions.HRESULT[] errors)
         {
             // CancelID must be assigned before the early exit. Without an attached server the
             // caller gets 0 and no exception, unlike the int[] overload.
@@ -694,7 +696,7 @@ namespace SelriVo.OPC.DA
             }
         }
 
-        public void ReadAsync(int[] serverhandles, int transactionID, out int CancelID, ref SelriVo.OPC.Exceptions.HRESULT[] errors)
+        public void ReadAsync(int[] serverhandles, int transactionID, out int CancelID, ref LorleLor.OPC.Exceptions.HRESULT[] errors)
         {
             if (this.m_OPCServer != null)
             {
@@ -710,7 +712,7 @@ namespace SelriVo.OPC.DA
                             this.m_IOPCAsyncIO2.Read(serverhandles.Length, serverhandles, transactionID, out CancelID, out ppErrors);
                             for (int i = 0; i < serverhandles.Length; i++)
                             {
-                                errors[i] = (SelriVo.OPC.Exceptions.HRESULT)Marshal.ReadInt32(ppErrors, i * 4);
+                                errors[i] = (LorleLor.OPC.Exceptions.HRESULT)Marshal.ReadInt32(ppErrors, i * 4);
                             }
                         }
                         catch (COMException exception)
@@ -724,17 +726,17 @@ namespace SelriVo.OPC.DA
                     }
                     else
                     {
-                        throw new OPCException(SelriVo.OPC.Exceptions.HRESULT.E_NOINTERFACE, "Interface IOPCAsyncIO2 not supported.");
+                        throw new OPCException(LorleLor.OPC.Exceptions.HRESULT.E_NOINTERFACE, "Interface IOPCAsyncIO2 not supported.");
                     }
                 }
             }
             else
             {
-                throw new OPCException(SelriVo.OPC.Exceptions.HRESULT.CONNECT_E_NOCONNECTION, "Server not connected.");
+                throw new OPCException(LorleLor.OPC.Exceptions.HRESULT.CONNECT_E_NOCONNECTION, "Server not connected.");
             }
         }
 
-        public void WriteAsync(OPCItem[] items, object[] values, int transactionID, out int CancelID, ref SelriVo.OPC.Exceptions.HRESULT[] errors)
+        public void WriteAsync(OPCItem[] items, object[] values, int transactionID, out int CancelID, ref LorleLor.OPC.Exceptions.HRESULT[] errors)
         {
             CancelID = 0;
             if (this.m_OPCServer != null)
@@ -752,7 +754,7 @@ namespace SelriVo.OPC.DA
             }
         }
 
-        public void WriteAsync(int[] serverhandles, object[] values, int transactionID, out int CancelID, ref SelriVo.OPC.Exceptions.HRESULT[] errors)
+        public void WriteAsync(int[] serverhandles, object[] values, int transactionID, out int CancelID, ref LorleLor.OPC.Exceptions.HRESULT[] errors)
         {
             if (this.m_OPCServer != null)
             {
@@ -767,7 +769,7 @@ namespace SelriVo.OPC.DA
                             this.m_IOPCAsyncIO2.Write(serverhandles.Length, serverhandles, values, transactionID, out CancelID, out ppErrors);
                             for (int i = 0; i < serverhandles.Length; i++)
                             {
-                                errors[i] = (SelriVo.OPC.Exceptions.HRESULT)Marshal.ReadInt32(ppErrors, i * 4);
+                                errors[i] = (LorleLor.OPC.Exceptions.HRESULT)Marshal.ReadInt32(ppErrors, i * 4);
                             }
                         }
                         catch (COMException exception)
@@ -781,13 +783,13 @@ namespace SelriVo.OPC.DA
                     }
                     else
                     {
-                        throw new OPCException(SelriVo.OPC.Exceptions.HRESULT.E_NOINTERFACE, "Interface IOPCSyncIO2 not supported.");
+                        throw new OPCException(LorleLor.OPC.Exceptions.HRESULT.E_NOINTERFACE, "Interface IOPCSyncIO2 not supported.");
                     }
                 }
             }
             else
             {
-                throw new OPCException(SelriVo.OPC.Exceptions.HRESULT.CONNECT_E_NOCONNECTION, "Server not connected.");
+                throw new OPCException(LorleLor.OPC.Exceptions.HRESULT.CONNECT_E_NOCONNECTION, "Server not connected.");
             }
         }
 
@@ -812,13 +814,13 @@ namespace SelriVo.OPC.DA
                     }
                     else
                     {
-                        throw new OPCException(SelriVo.OPC.Exceptions.HRESULT.E_NOINTERFACE, "Interface IOPCAsyncIO2 not supported.");
+                        throw new OPCException(LorleLor.OPC.Exceptions.HRESULT.E_NOINTERFACE, "Interface IOPCAsyncIO2 not supported.");
                     }
                 }
             }
             else
             {
-                throw new OPCException(SelriVo.OPC.Exceptions.HRESULT.CONNECT_E_NOCONNECTION, "Server not connected.");
+                throw new OPCException(LorleLor.OPC.Exceptions.HRESULT.CONNECT_E_NOCONNECTION, "Server not connected.");
             }
         }
 
@@ -841,10 +843,10 @@ namespace SelriVo.OPC.DA
                             throw new OPCException(exception.ErrorCode, this.m_OPCServer.Translate(exception.ErrorCode));
                         }
                     }
-                    throw new OPCException(SelriVo.OPC.Exceptions.HRESULT.E_NOINTERFACE, "Interface IOPCAsyncIO2 not supported.");
+                    throw new OPCException(LorleLor.OPC.Exceptions.HRESULT.E_NOINTERFACE, "Interface IOPCAsyncIO2 not supported.");
                 }
             }
-            throw new OPCException(SelriVo.OPC.Exceptions.HRESULT.CONNECT_E_NOCONNECTION, "Server not connected.");
+            throw new OPCException(LorleLor.OPC.Exceptions.HRESULT.CONNECT_E_NOCONNECTION, "Server not connected.");
         }
 
         private void AdviseIOPCDataCallback()
@@ -872,7 +874,7 @@ namespace SelriVo.OPC.DA
                 DataChangeEventArgs args = new DataChangeEventArgs();
                 // The master quality arrives as an int and is narrowed to short.
                 args.masterQuality = (short)hrMasterquality;
-                args.masterError = (SelriVo.OPC.Exceptions.HRESULT)hrMastererror;
+                args.masterError = (LorleLor.OPC.Exceptions.HRESULT)hrMastererror;
                 args.groupHandleClient = hGroup;
                 args.transactionID = dwTransid;
                 args.DataValues = new object[dwCount];
@@ -909,7 +911,7 @@ namespace SelriVo.OPC.DA
         {
             ReadCompleteEventArgs args = new ReadCompleteEventArgs();
             args.masterQuality = (short)hrMasterquality;
-            args.masterError = (SelriVo.OPC.Exceptions.HRESULT)hrMastererror;
+            args.masterError = (LorleLor.OPC.Exceptions.HRESULT)hrMastererror;
             args.groupHandleClient = hGroup;
             args.transactionID = dwTransid;
             args.items = new OPCItem[dwCount];
@@ -936,7 +938,7 @@ namespace SelriVo.OPC.DA
         public void OnWriteComplete(int dwTransid, int hGroup, int hrMastererr, int dwCount, int[] pClienthandles, int[] pErrors)
         {
             WriteCompleteEventArgs args = new WriteCompleteEventArgs();
-            args.masterError = (SelriVo.OPC.Exceptions.HRESULT)hrMastererr;
+            args.masterError = (LorleLor.OPC.Exceptions.HRESULT)hrMastererr;
             args.groupHandleClient = hGroup;
             args.transactionID = dwTransid;
             // result[i] mirrors the server's entry i. args.item is reassigned on each pass, so
@@ -944,7 +946,7 @@ namespace SelriVo.OPC.DA
             args.result = new OPCWriteResults[dwCount];
             for (int i = 0; i < dwCount; i++)
             {
-                args.result[i].Error = (SelriVo.OPC.Exceptions.HRESULT)pErrors[i];
+                args.result[i].Error = (LorleLor.OPC.Exceptions.HRESULT)pErrors[i];
                 args.result[i].ClientHandle = pClienthandles[i];
                 args.item = this.Items.GetByClientHandle(pClienthandles[i]);
             }
@@ -954,7 +956,7 @@ namespace SelriVo.OPC.DA
             }
         }
 
-        public void SetItemPercentDeadband(int[] serverhandles, float[] percentdeadbands, ref SelriVo.OPC.Exceptions.HRESULT[] errors)
+        public void SetItemPercentDeadband(int[] serverhandles, float[] percentdeadbands, ref LorleLor.OPC.Exceptions.HRESULT[] errors)
         {
             if (this.m_OPCServer != null)
             {
@@ -972,7 +974,7 @@ namespace SelriVo.OPC.DA
                             this.m_IOPCItemDeadbandMgt.SetItemDeadband(serverhandles.Length, serverhandles, percentdeadbands, out ppErrors);
                             for (int i = 0; i < serverhandles.Length; i++)
                             {
-                                errors[i] = (SelriVo.OPC.Exceptions.HRESULT)Marshal.ReadInt32(ppErrors, i * 4);
+                                errors[i] = (LorleLor.OPC.Exceptions.HRESULT)Marshal.ReadInt32(ppErrors, i * 4);
                                 if (errors[i] == 0)
                                 {
                                     OPCItem byServerHandle = this.Items.GetByServerHandle(serverhandles[i]);
@@ -994,24 +996,24 @@ namespace SelriVo.OPC.DA
                     }
                     else
                     {
-                        throw new OPCException(SelriVo.OPC.Exceptions.HRESULT.E_NOINTERFACE, "Required Interface IOPCItemDeadbandMgt not supported.");
+                        throw new OPCException(LorleLor.OPC.Exceptions.HRESULT.E_NOINTERFACE, "Required Interface IOPCItemDeadbandMgt not supported.");
                     }
                 }
                 else
                 {
                     for (int j = 0; j < serverhandles.Length; j++)
                     {
-                        errors[j] = SelriVo.OPC.Exceptions.HRESULT.E_NOINTERFACE;
+                        errors[j] = LorleLor.OPC.Exceptions.HRESULT.E_NOINTERFACE;
                     }
                 }
             }
             else
             {
-                throw new OPCException(SelriVo.OPC.Exceptions.HRESULT.CONNECT_E_NOCONNECTION, "Server not connected.");
+                throw new OPCException(LorleLor.OPC.Exceptions.HRESULT.CONNECT_E_NOCONNECTION, "Server not connected.");
             }
         }
 
-        public void GetItemPercentDeadband(int[] serverhandles, ref float[] percentdeadbands, ref SelriVo.OPC.Exceptions.HRESULT[] errors)
+        public void GetItemPercentDeadband(int[] serverhandles, ref float[] percentdeadbands, ref LorleLor.OPC.Exceptions.HRESULT[] errors)
         {
             if (this.m_OPCServer != null)
             {
@@ -1026,7 +1028,7 @@ namespace SelriVo.OPC.DA
                             this.m_IOPCItemDeadbandMgt.GetItemDeadband(serverhandles.Length, serverhandles, out ppPercentDeadband, out ppErrors);
                             for (int i = 0; i < serverhandles.Length; i++)
                             {
-                                errors[i] = (SelriVo.OPC.Exceptions.HRESULT)Marshal.ReadInt32(ppErrors, i * 4);
+                                errors[i] = (LorleLor.OPC.Exceptions.HRESULT)Marshal.ReadInt32(ppErrors, i * 4);
                                 if (errors[i] == 0)
                                 {
                                     OPCItem byServerHandle = this.Items.GetByServerHandle(serverhandles[i]);
@@ -1055,7 +1057,7 @@ namespace SelriVo.OPC.DA
                     }
                     else
                     {
-                        throw new OPCException(SelriVo.OPC.Exceptions.HRESULT.E_NOINTERFACE, "Required Interface IOPCItemDeadbandMgt not supported.");
+                        throw new OPCException(LorleLor.OPC.Exceptions.HRESULT.E_NOINTERFACE, "Required Interface IOPCItemDeadbandMgt not supported.");
                     }
                 }
                 else
@@ -1065,17 +1067,17 @@ namespace SelriVo.OPC.DA
                         // For servers below DA 3.00, every item reports the group's cached
                         // deadband, without a server call.
                         percentdeadbands[j] = this.m_PercentDeadband;
-                        errors[j] = SelriVo.OPC.Exceptions.HRESULT.E_NOINTERFACE;
+                        errors[j] = LorleLor.OPC.Exceptions.HRESULT.E_NOINTERFACE;
                     }
                 }
             }
             else
             {
-                throw new OPCException(SelriVo.OPC.Exceptions.HRESULT.CONNECT_E_NOCONNECTION, "Server not connected.");
+                throw new OPCException(LorleLor.OPC.Exceptions.HRESULT.CONNECT_E_NOCONNECTION, "Server not connected.");
             }
         }
 
-        public void SetItemSamplingRate(int[] serverhandles, int[] samplingrates, ref int[] revisedsamplingrates, ref SelriVo.OPC.Exceptions.HRESULT[] errors)
+        public void SetItemSamplingRate(int[] serverhandles, int[] samplingrates, ref int[] revisedsamplingrates, ref LorleLor.OPC.Exceptions.HRESULT[] errors)
         {
             if (this.m_OPCServer != null)
             {
@@ -1093,7 +1095,7 @@ namespace SelriVo.OPC.DA
                             this.m_IOPCItemSamplingMgt.SetItemSamplingRate(serverhandles.Length, serverhandles, samplingrates, out ppRevisedSamplingRate, out ppErrors);
                             for (int i = 0; i < serverhandles.Length; i++)
                             {
-                                errors[i] = (SelriVo.OPC.Exceptions.HRESULT)Marshal.ReadInt32(ppErrors, i * 4);
+                                errors[i] = (LorleLor.OPC.Exceptions.HRESULT)Marshal.ReadInt32(ppErrors, i * 4);
                                 // The revised rate is copied for every slot, including failed
                                 // ones. The cached item is updated only on S_OK.
                                 revisedsamplingrates[i] = Marshal.ReadInt32(ppRevisedSamplingRate, i * 4);
@@ -1121,20 +1123,20 @@ namespace SelriVo.OPC.DA
                     }
                     else
                     {
-                        throw new OPCException(SelriVo.OPC.Exceptions.HRESULT.E_NOINTERFACE, "Required Interface IOPCItemSamplingMgt not supported.");
+                        throw new OPCException(LorleLor.OPC.Exceptions.HRESULT.E_NOINTERFACE, "Required Interface IOPCItemSamplingMgt not supported.");
                     }
                 }
                 else
                 {
                     for (int j = 0; j < serverhandles.Length; j++)
                     {
-                        errors[j] = SelriVo.OPC.Exceptions.HRESULT.E_NOINTERFACE;
+                        errors[j] = LorleLor.OPC.Exceptions.HRESULT.E_NOINTERFACE;
                     }
                 }
             }
             else
             {
-                throw new OPCException(SelriVo.OPC.Exceptions.HRESULT.CONNECT_E_NOCONNECTION, "Server not connected.");
+                throw new OPCException(LorleLor.OPC.Exceptions.HRESULT.CONNECT_E_NOCONNECTION, "Server not connected.");
             }
         }
 

@@ -1,6 +1,8 @@
 using System;
 using System.Runtime.InteropServices;
-using SelriVo.OPC.Exceptions;
+using LorleLor.OPC;
+using LorleLor.OPC.DA;
+using LorleLor.OPC.Exceptions;
 
 namespace SelriVo.OPC.DA
 {

@@ -2,7 +2,9 @@ using System;
 using System.Runtime.InteropServices;
 using OpcRcw.Da;
 using OpcRcw.Comn;
-using SelriVo.OPC.Exceptions;
+using LorleLor.OPC;
+using LorleLor.OPC.DA;
+using LorleLor.OPC.Exceptions;
 
 namespace SelriVo.OPC.DA
 {
