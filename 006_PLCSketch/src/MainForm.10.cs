@@ -664,7 +664,7 @@ namespace PLCSketch
 						w.Address = string.Format("WB(+{0:X2}H)",prop.Address);
 						w.AbsoluteAddress = (Int32)prop.Address+cb.PrimitiveModule.WorkingBufferAddress;
 					}
-					else if(prop.MemoryArea==Property.MemoryAreas.SETPOINTS_AREA)
+					else if(prop.MemoryArea==Property.MemoryAreas.SETPOINT_AREA)
 					{
 						w.Address = string.Format("SP(+{0:X2}H)",prop.Address);
 						w.AbsoluteAddress = (Int32)prop.Address+cb.PrimitiveModule.SetpointsBufferAddress;

@@ -21,14 +21,14 @@ namespace PLCSketch
             UIExternalHMIWizard dlg = new UIExternalHMIWizard(true);
             if (dlg.ShowDialog() == DialogResult.OK)
             {
-                SelriVo.Designer.c.HMI hmi = null;
+                PLCSketch.HMI hmi = null;
                 if (trwExplorer.SelectedNode is HMIsNode)
                     hmi = CreateThirdPartHMI();
                 else if (trwExplorer.SelectedNode is HMITreeNode)
-                    hmi = ((HMITreeNode)trwExplorer.SelectedNode).Tag as SelriVo.Designer.c.HMI;
+                    hmi = ((HMITreeNode)trwExplorer.SelectedNode).Tag as PLCSketch.HMI;
                 // hmi stays null when the selected node is neither an HMIsNode nor an HMITreeNode,
                 // or when the tag is not an HMI, and this line then throws.
-                hmi.Root.Protocol = SelriVo.Designer.c.HMINode.Protocols.DRIVER_MODBUSRTU;
+                hmi.Root.Protocol = PLCSketch.HMINode.Protocols.DRIVER_MODBUSRTU;
 
                 // One group is built per code from CodeL to CodeH inclusive. If CodeL is greater
                 // than CodeH, no group is added, but the protocol on hmi.Root has already been
@@ -36,14 +36,14 @@ namespace PLCSketch
                 for (int i = dlg.CodeL; i <= dlg.CodeH; i++)
                 {
                     HMINodeGroup group = new HMINodeGroup();
-                    group.Protocol = SelriVo.Designer.c.HMINode.Protocols.DRIVER_MODBUSRTU;
+                    group.Protocol = PLCSketch.HMINode.Protocols.DRIVER_MODBUSRTU;
                     if (sender == m_mnuHMIAddExternal_4Noks_Gateway485)
                     {
                         group.Name = "Gateway_" + string.Format("{0}", i);
                         hmi.Root.AddNode(group);
 
                         HMIAnalogNode node = new HMIAnalogNode();
-                        node.AccessRights = SelriVo.Designer.c.HMI.AccessRights.READABLE;
+                        node.AccessRights = PLCSketch.HMI.AccessRights.READABLE;
                         // "Me-100" shifts the raw word down by 100, so a raw 65 reads as -35 dB.
                         // Because of that shift the canonical type is set to a signed INT below.
                         node.Formula = "Me-100";
@@ -67,7 +67,7 @@ namespace PLCSketch
                         group.AddNode(node);
 
                         node = new HMIAnalogNode();
-                        node.AccessRights = SelriVo.Designer.c.HMI.AccessRights.READABLE;
+                        node.AccessRights = PLCSketch.HMI.AccessRights.READABLE;
                         node.Formula = "Me";
                         node.MinValue = 0;
                         node.MaxValue = 65535;
@@ -85,7 +85,7 @@ namespace PLCSketch
                         group.AddNode(node);
 
                         node = new HMIAnalogNode();
-                        node.AccessRights = SelriVo.Designer.c.HMI.AccessRights.READABLE;
+                        node.AccessRights = PLCSketch.HMI.AccessRights.READABLE;
                         node.Formula = "";
                         node.MinValue = 0;
                         node.MaxValue = 65535;
@@ -101,7 +101,7 @@ namespace PLCSketch
                         group.AddNode(node);
 
                         node = new HMIAnalogNode();
-                        node.AccessRights = SelriVo.Designer.c.HMI.AccessRights.READABLE;
+                        node.AccessRights = PLCSketch.HMI.AccessRights.READABLE;
                         node.Formula = "";
                         node.MinValue = 0;
                         node.MaxValue = 65535;
@@ -117,7 +117,7 @@ namespace PLCSketch
                         group.AddNode(node);
 
                         node = new HMIAnalogNode();
-                        node.AccessRights = SelriVo.Designer.c.HMI.AccessRights.READABLE;
+                        node.AccessRights = PLCSketch.HMI.AccessRights.READABLE;
                         node.Formula = "";
                         node.MinValue = 0;
                         node.MaxValue = 65535;
@@ -133,7 +133,7 @@ namespace PLCSketch
                         group.AddNode(node);
 
                         node = new HMIAnalogNode();
-                        node.AccessRights = SelriVo.Designer.c.HMI.AccessRights.READABLE;
+                        node.AccessRights = PLCSketch.HMI.AccessRights.READABLE;
                         node.Formula = "";
                         node.MinValue = 0;
                         node.MaxValue = 65535;
@@ -149,7 +149,7 @@ namespace PLCSketch
                         group.AddNode(node);
 
                         node = new HMIAnalogNode();
-                        node.AccessRights = SelriVo.Designer.c.HMI.AccessRights.READABLE;
+                        node.AccessRights = PLCSketch.HMI.AccessRights.READABLE;
                         node.Formula = "";
                         node.MinValue = 0;
                         node.MaxValue = 65535;
@@ -165,7 +165,7 @@ namespace PLCSketch
                         group.AddNode(node);
 
                         node = new HMIAnalogNode();
-                        node.AccessRights = SelriVo.Designer.c.HMI.AccessRights.READABLE;
+                        node.AccessRights = PLCSketch.HMI.AccessRights.READABLE;
                         node.Formula = "";
                         node.MinValue = 0;
                         node.MaxValue = 65535;
@@ -181,7 +181,7 @@ namespace PLCSketch
                         group.AddNode(node);
 
                         node = new HMIAnalogNode();
-                        node.AccessRights = SelriVo.Designer.c.HMI.AccessRights.READABLE;
+                        node.AccessRights = PLCSketch.HMI.AccessRights.READABLE;
                         node.Formula = "";
                         node.MinValue = 0;
                         node.MaxValue = 65535;
@@ -204,7 +204,7 @@ namespace PLCSketch
                             group.AddNode(subgroup);
 
                             node = new HMIAnalogNode();
-                            node.AccessRights = SelriVo.Designer.c.HMI.AccessRights.READABLE;
+                            node.AccessRights = PLCSketch.HMI.AccessRights.READABLE;
                             node.Formula = "";
                             node.MinValue = 0;
                             node.MaxValue = 65535;
@@ -223,7 +223,7 @@ namespace PLCSketch
                             subgroup.AddNode(node);
 
                             node = new HMIAnalogNode();
-                            node.AccessRights = SelriVo.Designer.c.HMI.AccessRights.READABLE;
+                            node.AccessRights = PLCSketch.HMI.AccessRights.READABLE;
                             node.Formula = "";
                             node.MinValue = 0;
                             node.MaxValue = 65535;
@@ -241,7 +241,7 @@ namespace PLCSketch
                             subgroup.AddNode(node);
 
                             node = new HMIAnalogNode();
-                            node.AccessRights = SelriVo.Designer.c.HMI.AccessRights.READABLE;
+                            node.AccessRights = PLCSketch.HMI.AccessRights.READABLE;
                             node.Formula = "";
                             node.MinValue = 0;
                             node.MaxValue = 65535;
@@ -257,7 +257,7 @@ namespace PLCSketch
                             subgroup.AddNode(node);
 
                             node = new HMIAnalogNode();
-                            node.AccessRights = SelriVo.Designer.c.HMI.AccessRights.READABLE;
+                            node.AccessRights = PLCSketch.HMI.AccessRights.READABLE;
                             node.Formula = "";
                             node.MinValue = 0;
                             node.MaxValue = 65535;
@@ -273,7 +273,7 @@ namespace PLCSketch
                             subgroup.AddNode(node);
 
                             node = new HMIAnalogNode();
-                            node.AccessRights = SelriVo.Designer.c.HMI.AccessRights.READABLE;
+                            node.AccessRights = PLCSketch.HMI.AccessRights.READABLE;
                             node.Formula = "";
                             node.MinValue = 0;
                             node.MaxValue = 65535;
@@ -289,7 +289,7 @@ namespace PLCSketch
                             subgroup.AddNode(node);
 
                             node = new HMIAnalogNode();
-                            node.AccessRights = SelriVo.Designer.c.HMI.AccessRights.READABLE;
+                            node.AccessRights = PLCSketch.HMI.AccessRights.READABLE;
                             node.Formula = "";
                             node.MinValue = 0;
                             node.MaxValue = 65535;
@@ -305,7 +305,7 @@ namespace PLCSketch
                             subgroup.AddNode(node);
 
                             node = new HMIAnalogNode();
-                            node.AccessRights = SelriVo.Designer.c.HMI.AccessRights.READABLE;
+                            node.AccessRights = PLCSketch.HMI.AccessRights.READABLE;
                             node.Formula = "Me-100";
                             node.MinValue = 0;
                             node.MaxValue = 100;
@@ -332,7 +332,7 @@ namespace PLCSketch
                         hmi.Root.AddNode(group);
 
                         HMIAnalogNode node = new HMIAnalogNode();
-                        node.AccessRights = SelriVo.Designer.c.HMI.AccessRights.READABLE;
+                        node.AccessRights = PLCSketch.HMI.AccessRights.READABLE;
                         node.Formula = "Me-100";
                         node.MinValue = 0;
                         node.MaxValue = 100;
@@ -350,7 +350,7 @@ namespace PLCSketch
                         group.AddNode(node);
 
                         node = new HMIAnalogNode();
-                        node.AccessRights = SelriVo.Designer.c.HMI.AccessRights.READABLE;
+                        node.AccessRights = PLCSketch.HMI.AccessRights.READABLE;
                         node.Formula = "Me-100";
                         node.MinValue = 0;
                         node.MaxValue = 100;
@@ -368,7 +368,7 @@ namespace PLCSketch
                         group.AddNode(node);
 
                         node = new HMIAnalogNode();
-                        node.AccessRights = SelriVo.Designer.c.HMI.AccessRights.READABLE;
+                        node.AccessRights = PLCSketch.HMI.AccessRights.READABLE;
                         // "Me/1000" turns millivolts into volts, so a raw 3600 becomes 3.600 V.
                         // Digits = 3 keeps all three decimals.
                         node.Formula = "Me/1000";
@@ -388,7 +388,7 @@ namespace PLCSketch
                         group.AddNode(node);
 
                         node = new HMIAnalogNode();
-                        node.AccessRights = SelriVo.Designer.c.HMI.AccessRights.READABLE;
+                        node.AccessRights = PLCSketch.HMI.AccessRights.READABLE;
                         // "Me/10" reads tenths of a degree, so a raw 215 becomes 21.5 °C, shown
                         // with one decimal.
                         node.Formula = "Me/10";
@@ -408,7 +408,7 @@ namespace PLCSketch
                         group.AddNode(node);
 
                         node = new HMIAnalogNode();
-                        node.AccessRights = SelriVo.Designer.c.HMI.AccessRights.READABLE;
+                        node.AccessRights = PLCSketch.HMI.AccessRights.READABLE;
                         node.Formula = "Me/10";
                         node.MinValue = 0;
                         node.MaxValue = 10000;
@@ -426,7 +426,7 @@ namespace PLCSketch
                         group.AddNode(node);
 
                         node = new HMIAnalogNode();
-                        node.AccessRights = SelriVo.Designer.c.HMI.AccessRights.READABLE;
+                        node.AccessRights = PLCSketch.HMI.AccessRights.READABLE;
                         node.Formula = "Me";
                         node.MinValue = 0;
                         node.MaxValue = 65535;
@@ -444,7 +444,7 @@ namespace PLCSketch
                         group.AddNode(node);
 
                         node = new HMIAnalogNode();
-                        node.AccessRights = SelriVo.Designer.c.HMI.AccessRights.READABLE;
+                        node.AccessRights = PLCSketch.HMI.AccessRights.READABLE;
                         node.Formula = "Me";
                         node.MinValue = 0;
                         node.MaxValue = 65535;
@@ -466,7 +466,7 @@ namespace PLCSketch
                         // the 300000 range that the read-only values use. It is limited to
                         // 1..60000 and polled every 5 s, while the other sensor values are polled
                         // every 1 s.
-                        node.AccessRights = SelriVo.Designer.c.HMI.AccessRights.READABLE | SelriVo.Designer.c.HMI.AccessRights.WRITABLE;
+                        node.AccessRights = PLCSketch.HMI.AccessRights.READABLE | PLCSketch.HMI.AccessRights.WRITABLE;
                         node.Formula = "";
                         node.MinValue = 1;
                         node.MaxValue = 60000;
@@ -489,7 +489,7 @@ namespace PLCSketch
                         hmi.Root.AddNode(group);
 
                         HMIAnalogNode node = new HMIAnalogNode();
-                        node.AccessRights = SelriVo.Designer.c.HMI.AccessRights.READABLE;
+                        node.AccessRights = PLCSketch.HMI.AccessRights.READABLE;
                         node.Formula = "Me-100";
                         node.MinValue = 0;
                         node.MaxValue = 100;
@@ -507,7 +507,7 @@ namespace PLCSketch
                         group.AddNode(node);
 
                         node = new HMIAnalogNode();
-                        node.AccessRights = SelriVo.Designer.c.HMI.AccessRights.READABLE;
+                        node.AccessRights = PLCSketch.HMI.AccessRights.READABLE;
                         node.Formula = "Me-100";
                         node.MinValue = 0;
                         node.MaxValue = 100;
@@ -525,7 +525,7 @@ namespace PLCSketch
                         group.AddNode(node);
 
                         node = new HMIAnalogNode();
-                        node.AccessRights = SelriVo.Designer.c.HMI.AccessRights.READABLE;
+                        node.AccessRights = PLCSketch.HMI.AccessRights.READABLE;
                         node.Formula = "Me/1000";
                         node.MinValue = 0;
                         node.MaxValue = 10000;
@@ -543,7 +543,7 @@ namespace PLCSketch
                         group.AddNode(node);
 
                         node = new HMIAnalogNode();
-                        node.AccessRights = SelriVo.Designer.c.HMI.AccessRights.READABLE;
+                        node.AccessRights = PLCSketch.HMI.AccessRights.READABLE;
                         node.Formula = "Me/10";
                         node.MinValue = 0;
                         node.MaxValue = 10000;
@@ -561,7 +561,7 @@ namespace PLCSketch
                         group.AddNode(node);
 
                         node = new HMIAnalogNode();
-                        node.AccessRights = SelriVo.Designer.c.HMI.AccessRights.READABLE;
+                        node.AccessRights = PLCSketch.HMI.AccessRights.READABLE;
                         node.Formula = "Me";
                         node.MinValue = 0;
                         node.MaxValue = 65535;
@@ -579,7 +579,7 @@ namespace PLCSketch
                         group.AddNode(node);
 
                         node = new HMIAnalogNode();
-                        node.AccessRights = SelriVo.Designer.c.HMI.AccessRights.READABLE;
+                        node.AccessRights = PLCSketch.HMI.AccessRights.READABLE;
                         node.Formula = "Me";
                         node.MinValue = 0;
                         node.MaxValue = 65535;
@@ -597,7 +597,7 @@ namespace PLCSketch
                         group.AddNode(node);
 
                         node = new HMIAnalogNode();
-                        node.AccessRights = SelriVo.Designer.c.HMI.AccessRights.READABLE | SelriVo.Designer.c.HMI.AccessRights.WRITABLE;
+                        node.AccessRights = PLCSketch.HMI.AccessRights.READABLE | PLCSketch.HMI.AccessRights.WRITABLE;
                         node.Formula = "";
                         node.MinValue = 1;
                         node.MaxValue = 60000;
@@ -619,7 +619,7 @@ namespace PLCSketch
                         if (sender == m_mnuHMIAddExternal_4Noks_TH || sender == m_mnuHMIAddExternal_4Noks_THL)
                         {
                             node = new HMIAnalogNode();
-                            node.AccessRights = SelriVo.Designer.c.HMI.AccessRights.READABLE;
+                            node.AccessRights = PLCSketch.HMI.AccessRights.READABLE;
                             node.Formula = "Me";
                             node.MinValue = 0;
                             node.MaxValue = 100;
@@ -640,7 +640,7 @@ namespace PLCSketch
                         if (sender == m_mnuHMIAddExternal_4Noks_THL)
                         {
                             node = new HMIAnalogNode();
-                            node.AccessRights = SelriVo.Designer.c.HMI.AccessRights.READABLE;
+                            node.AccessRights = PLCSketch.HMI.AccessRights.READABLE;
                             node.Formula = "Me";
                             node.MinValue = 0;
                             // The luminosity range stops at 32767 rather than 65535.
@@ -662,8 +662,8 @@ namespace PLCSketch
                     // This loop forces Modbus RTU on every direct child of the group. Router
                     // subgroups get the same value, but their own child nodes are not reached by
                     // this loop.
-                    foreach (SelriVo.Designer.c.HMINode n in group.Nodes)
-                        ((SelriVo.Designer.c.HMINode)n).Protocol = SelriVo.Designer.c.HMINode.Protocols.DRIVER_MODBUSRTU;
+                    foreach (PLCSketch.HMINode n in group.Nodes)
+                        ((PLCSketch.HMINode)n).Protocol = PLCSketch.HMINode.Protocols.DRIVER_MODBUSRTU;
                 }
             }
         }
@@ -674,7 +674,7 @@ namespace PLCSketch
         private void m_mnuHMIAdd_Click(object sender, System.EventArgs e)
         {
             HMITreeNode node;
-            SelriVo.Designer.c.HMI hmi;
+            PLCSketch.HMI hmi;
 
             bool exist = false;
             int i = 1;
@@ -689,7 +689,7 @@ namespace PLCSketch
                 newname = name + "_" + i.ToString();
                 i++;
                 exist = true;
-                foreach (SelriVo.Designer.c.HMI el1 in Project.HMIs)
+                foreach (PLCSketch.HMI el1 in Project.HMIs)
                 {
                     if (el1.Name.ToLower() == newname.ToLower())
                     {
@@ -715,24 +715,24 @@ namespace PLCSketch
                 }
                 else
                 {
-                    hmi = new SelriVo.Designer.c.HMI();
+                    hmi = new PLCSketch.HMI();
                     hmi.Name = newname;
                     node = new HMITreeNode(hmi);
                     trwExplorer.SelectedNode.Parent.Nodes.Add(node);
                 }
                 Project.HMIs.Add(hmi);
-                SelriVo.Designer.c.HMI h = new SelriVo.Designer.c.HMI();
+                PLCSketch.HMI h = new PLCSketch.HMI();
                 // The function-organized display export is generated into a separate HMI and then
                 // merged in. Export file names are copied across explicitly after the merge.
-                m_project.GenerateHMIbyFunction(ref h, SelriVo.Designer.c.HMI.ExportTypes.DISPLAY, true);
+                m_project.GenerateHMIbyFunction(ref h, PLCSketch.HMI.ExportTypes.DISPLAY, true);
                 trwExplorer.SelectedNode = node;
                 hmi.Merge(h);
-                hmi.ExportType = SelriVo.Designer.c.HMI.ExportTypes.DISPLAY;
+                hmi.ExportType = PLCSketch.HMI.ExportTypes.DISPLAY;
                 hmi.ExportFileName = h.ExportFileName;
                 hmi.ExportFileName1 = h.ExportFileName1;
-                hmi.HMIType = SelriVo.Designer.c.HMI.HMITypes.OperatorPanel;
-                SelriVo.Designer.c.HMI.CompleteIcon(hmi, node);
-                hmi.Organization = SelriVo.Designer.c.HMI.Organizations.FUNCTION;
+                hmi.HMIType = PLCSketch.HMI.HMITypes.OperatorPanel;
+                PLCSketch.HMI.CompleteIcon(hmi, node);
+                hmi.Organization = PLCSketch.HMI.Organizations.FUNCTION;
                 node.ImageIndex = 26;
                 node.SelectedImageIndex = node.ImageIndex;
                 // The label shows the display code as two hex digits, so code 10 shows as "(0AH)
@@ -742,7 +742,7 @@ namespace PLCSketch
             }
             else
             {
-                hmi = new SelriVo.Designer.c.HMI();
+                hmi = new PLCSketch.HMI();
                 hmi.Name = newname;
                 node = new HMITreeNode(hmi);
                 if (trwExplorer.SelectedNode is HMIsNode)
@@ -753,16 +753,16 @@ namespace PLCSketch
                 // The HMI joins the project before the wizard runs. If the wizard is cancelled,
                 // the empty HMI and its tree node remain, and properties still open.
                 Project.HMIs.Add(hmi);
-                SelriVo.Designer.c.HMI r = new SelriVo.Designer.c.HMI();
+                PLCSketch.HMI r = new PLCSketch.HMI();
                 UIHMIWizard dlg = new UIHMIWizard(ref r, m_project);
                 if (dlg.ShowDialog() == DialogResult.OK)
                 {
                     hmi.Merge(r);
                     hmi.ExportType = r.ExportType;
-                    hmi.HMIType = SelriVo.Designer.c.HMI.HMITypes.Namespace;
+                    hmi.HMIType = PLCSketch.HMI.HMITypes.Namespace;
                     hmi.ExportFileName = r.ExportFileName;
                     hmi.ExportFileName1 = r.ExportFileName1;
-                    SelriVo.Designer.c.HMI.CompleteIcon(hmi, node);
+                    PLCSketch.HMI.CompleteIcon(hmi, node);
                     node.SelectedImageIndex = node.ImageIndex;
                 }
                 m_mnuHMIProperties.PerformClick();

@@ -362,7 +362,9 @@ namespace PLCSketch
 			NOTVOLATILE = 2,
 			ROM = 3,
 			SHARED = 4,
-			FIXED = 5
+			FIXED = 5,
+			// Compared by the explorer's variable lists (MainForm.5); nothing here gives a variable this type.
+			CONTEXT = 6
 		}
 		#endregion
 

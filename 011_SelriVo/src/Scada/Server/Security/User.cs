@@ -130,7 +130,7 @@ namespace Scada.Server.Security
                 Undefined = Guest,
                 // 006's names (Project, ProjectNode)
                 Administrator = Admin, Assistance = Manager, SystemOperator = Manager, MachineOperator = Supervisor,
-                Inspector = Maintainer, ReadOnly = Guest
+                Inspector = Maintainer, ReadOnly = Guest, User = Maintainer
 
         }
 
