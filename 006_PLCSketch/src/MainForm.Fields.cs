@@ -73,7 +73,7 @@ namespace PLCSketch
         internal Thread m_debugThread;
         internal System.Collections.ArrayList m_debugblocks = new System.Collections.ArrayList();
         internal Board m_debugselectedboard;
-        internal System.Windows.Forms.Timer m_demotimer;
+        internal System.Timers.Timer m_demotimer;
         internal System.Collections.ArrayList m_diagnostics = new System.Collections.ArrayList();
         internal bool m_diagnosticupdate;
         internal bool m_endDebugThread;

@@ -1,0 +1,101 @@
+namespace PLCSketch.UI
+{
+    using System;
+    using System.Drawing;
+    using System.Windows.Forms;
+
+    /// <summary>
+    /// New controller (written from its caller, MainForm.m_mnuAddPLC_Click): the user picks a
+    /// controller class of this program, a name and a code unused in the project, and an area. OK
+    /// builds the controller in PLC, bound to the project; the caller adds and saves it.
+    /// </summary>
+    public class CreatePLCForm : Form
+    {
+        private Project m_project;
+        private ComboBox cmbType;
+        private TextBox txtName;
+        private NumericUpDown numCode;
+        private TextBox txtArea;
+
+        public object PLC;
+
+        public CreatePLCForm(Project project)
+        {
+            m_project = project;
+            cmbType = new ComboBox();
+            cmbType.DropDownStyle = ComboBoxStyle.DropDownList;
+            foreach (Type t in typeof(PLC).Assembly.GetTypes())
+                if (typeof(PLC).IsAssignableFrom(t) && !t.IsAbstract && t.GetConstructor(Type.EmptyTypes) != null)
+                    cmbType.Items.Add(t.Name);
+            cmbType.Sorted = true;
+            cmbType.SelectedItem = "PLC";
+            txtName = new TextBox();
+            int n = project.PLCs.Count + 1;
+            while (NameUsed("PLC" + n)) n++;
+            txtName.Text = "PLC" + n;
+            numCode = new NumericUpDown();
+            numCode.Minimum = 1;
+            numCode.Maximum = 254;
+            numCode.Value = project.GetNextAvailableDDCCode();
+            txtArea = new TextBox();
+            Add("Tipo", cmbType, 12);
+            Add("Nome", txtName, 40);
+            Add("Codice", numCode, 68);
+            Add("Area", txtArea, 96);
+
+            Button ok = new Button();
+            ok.Text = "OK";
+            ok.SetBounds(172, 132, 75, 25);
+            ok.Click += new EventHandler(ok_Click);
+            Button cancel = new Button();
+            cancel.Text = "Annulla";
+            cancel.DialogResult = DialogResult.Cancel;
+            cancel.SetBounds(253, 132, 75, 25);
+            Controls.Add(ok);
+            Controls.Add(cancel);
+            AcceptButton = ok;
+            CancelButton = cancel;
+            ClientSize = new Size(340, 169);
+            FormBorderStyle = FormBorderStyle.FixedDialog;
+            StartPosition = FormStartPosition.CenterParent;
+            MaximizeBox = MinimizeBox = false;
+            Text = App.Resources.GetString("MENU_PROJECT_ADDPLC");
+        }
+
+        private void Add(string caption, Control box, int top)
+        {
+            Label label = new Label();
+            label.Text = caption;
+            label.SetBounds(12, top + 3, 80, 20);
+            box.SetBounds(100, top, 228, 20);
+            Controls.Add(label);
+            Controls.Add(box);
+        }
+
+        private bool NameUsed(string name)
+        {
+            foreach (PLC plc in m_project.PLCs)
+                if (plc.Name.ToLower() == name.ToLower()) return true;
+            return false;
+        }
+
+        private void ok_Click(object sender, EventArgs e)
+        {
+            string name = txtName.Text.Trim();
+            byte code = (byte)numCode.Value;
+            if (name == "" || NameUsed(name) || m_project.GetPLCByCode(code) != null || cmbType.SelectedItem == null)
+            {
+                MessageBox.Show(this, name == "" || NameUsed(name) ? "Nome già usato o vuoto" : "Codice già usato", Text, MessageBoxButtons.OK, MessageBoxIcon.Warning);
+                return;
+            }
+            PLC plc = (PLC)Activator.CreateInstance(typeof(PLC).Assembly.GetType("PLCSketch." + cmbType.SelectedItem));
+            plc.Project = m_project;
+            plc.Name = name;
+            plc.Code = code;
+            plc.Area = txtArea.Text.Trim();
+            plc.Master = m_project.PLCs.Count == 0;
+            PLC = plc;
+            DialogResult = DialogResult.OK;
+        }
+    }
+}
