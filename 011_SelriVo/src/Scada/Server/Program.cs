@@ -48,6 +48,7 @@ namespace Scada.Server
             try { m_configuration = ServerConfiguration.Load(Files.ServicesConfigurationFullFileName); }
             catch { WindowsLog.WriteEntry(Resources.ERROR_CONSOLE_CANNOTOPENSERVICECONFIGURATION, System.Diagnostics.EventLogEntryType.Warning); m_configuration = new ServerConfiguration(); }
             StartServiceHost();
+            StartConfigurationHosts();
 
             string line;
             while ((line = Console.ReadLine()) != null && line.Trim().ToLower() != "quit")
@@ -87,9 +88,11 @@ namespace Scada.Server
         /// Mono's WSDualHttpBinding throws NotImplementedException from CreateBindingElements, so
         /// a net.tcp address (duplex over TCP) is the one that runs there.
         /// </summary>
-        static void StartServiceHost()
+        internal static bool ServiceHostRunning { get { return m_host != null; } }
+
+        internal static bool StartServiceHost()
         {
-            if (m_host != null) { Console.WriteLine(Resources.MESSAGE_SERVICEHOSTSTARTED, m_configuration.WebEndPoint); return; }
+            if (m_host != null) { Console.WriteLine(Resources.MESSAGE_SERVICEHOSTSTARTED, m_configuration.WebEndPoint); return true; }
             try
             {
                 WindowsLog.WriteEntry(string.Format(Resources.MESSAGE_STARTSERVICEHOST, m_configuration.WebEndPoint), System.Diagnostics.EventLogEntryType.Information);
@@ -100,15 +103,44 @@ namespace Scada.Server
 
                 m_host.Open();
                 WindowsLog.WriteEntry(string.Format(Resources.MESSAGE_SERVICEHOSTSTARTED, address), System.Diagnostics.EventLogEntryType.Information);
+                return true;
             }
             catch (Exception e)
             {
                 m_host = null;
                 WindowsLog.WriteEntry(Resources.MESSAGE_CANNOTSTARTSERVICEHOST + " " + e.Message, System.Diagnostics.EventLogEntryType.Error);
+                return false;
             }
         }
 
-        static void StopServiceHost()
+        /// <summary>
+        /// The configuration service (uploads of the designer) and the agent, over streamed BasicHttpBinding as
+        /// their clients in 006 call them. They live as long as the program.
+        /// </summary>
+        static void StartConfigurationHosts()
+        {
+            BasicHttpBinding binding = new BasicHttpBinding { MaxReceivedMessageSize = 10000000, MaxBufferSize = 10000000, TransferMode = TransferMode.Streamed };
+            if (m_configuration.ConfigurationEndPointEnable)
+                OpenHost(new ServiceHost(new ConfigurationServices()), typeof(PLCSketch.ConfigurationService.IConfigurationServices), binding, m_configuration.ConfigurationEndPoint);
+            if (m_configuration.AgentEndPointEnable)
+                OpenHost(new ServiceHost(new AgentWebService()), typeof(PLCSketch.AgentService.IAgentWebService), binding, m_configuration.AgentEndPoint);
+        }
+
+        static void OpenHost(ServiceHost host, Type contract, Binding binding, string address)
+        {
+            try
+            {
+                host.AddServiceEndpoint(contract, binding, address);
+                host.Open();
+                WindowsLog.WriteEntry(string.Format(Resources.MESSAGE_SERVICEHOSTSTARTED, address), System.Diagnostics.EventLogEntryType.Information);
+            }
+            catch (Exception e)
+            {
+                WindowsLog.WriteEntry(Resources.MESSAGE_CANNOTSTARTSERVICEHOST + " " + address + " " + e.Message, System.Diagnostics.EventLogEntryType.Error);
+            }
+        }
+
+        internal static void StopServiceHost()
         {
             if (m_host == null) { Console.WriteLine(Resources.MESSAGE_NOSERVICEHOSTRUNNING); return; }
             try { m_host.Close(); } catch { m_host.Abort(); }

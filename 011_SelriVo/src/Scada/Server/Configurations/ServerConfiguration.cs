@@ -21,6 +21,9 @@ namespace Scada.Server.Configurations
         public bool ConfigurationEndPointEnable { get; set; }
 
         public string WebServerEndPoint { get; set; }
+
+        public string AgentEndPoint { get; set; }
+        public bool AgentEndPointEnable { get; set; }
         public bool WebServerEndPointEnable { get; set; }
 
         public string AngularServerEndPoint { get; set; }
@@ -53,6 +56,8 @@ namespace Scada.Server.Configurations
             WebServerEndPoint = "http://localhost:9008/SelriVo.WebServer";
             ConfigurationEndPoint = "http://localhost:9005/SelriVo.ConfigurationServer";
             AngularServerEndPoint = "http://localhost:9006/SelriVo.AngularServer";
+            AgentEndPoint = "http://localhost:9999/SelriVo.Agent";
+            AgentEndPointEnable = true;
             // The SSL endpoint default uses http and starts disabled.
             AngularServerSSLEndPoint = "http://localhost:9007/SelriVo.AngularServer";
 
