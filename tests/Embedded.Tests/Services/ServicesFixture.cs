@@ -25,7 +25,10 @@ namespace Embedded.Tests.Services
         readonly Process m_process;
         readonly StringWriter m_output = new StringWriter();
 
-        public ServicesFixture()
+        public ServicesFixture() : this(null) { }
+
+        /// <summary>prepare changes the copied files before the server starts.</summary>
+        internal ServicesFixture(Action<string> prepare)
         {
             string bin = Path.GetDirectoryName(typeof(ServiceResult).Assembly.Location);
             foreach (string f in new[] { "Plants.xml", "Users.xml", "Services.xml", "Channels.xml", "Namespace.xml", "Configuration.xml", "Alarms.xml", "silvereyedb.mdb", "Xaml/Home.xaml", "Developer Slots/Slots.xml", "ModbusSlave.xml", "DataLogger.xml", "datalogger.mdb", "Script.cs" })
@@ -48,6 +51,7 @@ namespace Embedded.Tests.Services
             licenses.Licenses.Add(new LicenseDescriptor { Name = "BASICS", MaxClients = 5 });
             LicenseList.Save(DataPath + "/Licenses.xml", licenses);
 
+            prepare?.Invoke(DataPath);
             var started = new ManualResetEventSlim();
             m_process = Process.Start(new ProcessStartInfo("mono", "\"" + Path.Combine(bin, "SelriVo Server.exe") + "\" \"" + DataPath + "\"")
             { UseShellExecute = false, RedirectStandardInput = true, RedirectStandardOutput = true });

@@ -798,8 +798,8 @@ namespace SelriVo.Framework
             compileparams.CompilerOptions = "/optimize";
 
             // The script references the server executable so it can use the Context, Trends and
-            // Channels types.
-            string strPath = Scada.Server.Server.StartupPath + "/SelriVo Server.exe";
+            // Channels types. The executable's own path: the server's files may lie in another folder.
+            string strPath = typeof(Context).Assembly.Location;
 
             string[] refs = new String[] { "System.dll", strPath };
 
