@@ -1,6 +1,7 @@
 using System;
 using System.Diagnostics;
 using System.IO;
+using System.Linq;
 using System.Net;
 using System.Net.Sockets;
 using System.ServiceModel;
@@ -13,7 +14,7 @@ using Embedded.Tests.Server;
 namespace Embedded.Tests.Services
 {
     /// <summary>
-    /// Starts "SelriVo Server.exe" on a copy of all its sample files, every endpoint on a free loopback port, with the
+    /// Starts a copy of "SelriVo Server.exe" beside a copy of its sample files, every endpoint on a free loopback port, with the
     /// device stand-in behind channel CH1, and waits until the agent endpoint, the last one opened, is up.
     /// </summary>
     public class ServicesFixture : IDisposable
@@ -25,12 +26,13 @@ namespace Embedded.Tests.Services
         readonly Process m_process;
         readonly StringWriter m_output = new StringWriter();
 
-        public ServicesFixture() : this(null) { }
-
-        /// <summary>prepare changes the copied files before the server starts.</summary>
-        internal ServicesFixture(Action<string> prepare)
+        public ServicesFixture()
         {
             string bin = Path.GetDirectoryName(typeof(ServiceResult).Assembly.Location);
+            Directory.CreateDirectory(DataPath);
+            foreach (string f in Directory.GetFiles(bin, "*.dll").Where(f => Path.GetFileName(f).StartsWith("System.") || Path.GetFileName(f) == "LorleLor.dll")
+                .Concat(new[] { Path.Combine(bin, "SelriVo Server.exe") }))
+                File.Copy(f, Path.Combine(DataPath, Path.GetFileName(f)));
             foreach (string f in new[] { "Plants.xml", "Users.xml", "Services.xml", "Channels.xml", "Namespace.xml", "Configuration.xml", "Alarms.xml", "silvereyedb.mdb", "Xaml/Home.xaml", "Developer Slots/Slots.xml", "ModbusSlave.xml", "DataLogger.xml", "datalogger.mdb", "Script.cs" })
                 if (File.Exists(Path.Combine(bin, f)))
                 {
@@ -51,9 +53,8 @@ namespace Embedded.Tests.Services
             licenses.Licenses.Add(new LicenseDescriptor { Name = "BASICS", MaxClients = 5 });
             LicenseList.Save(DataPath + "/Licenses.xml", licenses);
 
-            prepare?.Invoke(DataPath);
             var started = new ManualResetEventSlim();
-            m_process = Process.Start(new ProcessStartInfo("mono", "\"" + Path.Combine(bin, "SelriVo Server.exe") + "\" \"" + DataPath + "\"")
+            m_process = Process.Start(new ProcessStartInfo("mono", "\"" + Path.Combine(DataPath, "SelriVo Server.exe") + "\"")
             { UseShellExecute = false, RedirectStandardInput = true, RedirectStandardOutput = true });
             m_process.OutputDataReceived += (s, e) => { lock (m_output) m_output.WriteLine(e.Data); if (e.Data != null && e.Data.Contains(Configuration.AgentEndPoint)) started.Set(); };
             m_process.BeginOutputReadLine();
