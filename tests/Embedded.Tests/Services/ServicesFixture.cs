@@ -43,7 +43,7 @@ namespace Embedded.Tests.Services
             Device.ListenTcp(devicePort);
             File.WriteAllText(DataPath + "/Channels.xml", File.ReadAllText(DataPath + "/Channels.xml").Replace("<Port>5020</Port>", "<Port>" + devicePort + "</Port>"));
             if (File.Exists(DataPath + "/ModbusSlave.xml"))
-                File.WriteAllText(DataPath + "/ModbusSlave.xml", File.ReadAllText(DataPath + "/ModbusSlave.xml").Replace("<ListenPort>502</ListenPort>", "<ListenPort>" + ModbusPort + "</ListenPort>"));
+                File.WriteAllText(DataPath + "/ModbusSlave.xml", File.ReadAllText(DataPath + "/ModbusSlave.xml").Replace("<ListenPort>5502</ListenPort>", "<ListenPort>" + ModbusPort + "</ListenPort>"));
             Configuration = ServerConfiguration.Load(DataPath + "/Services.xml");
             Configuration.WebEndPoint = "net.tcp://localhost:" + FreePort() + "/SelriVo.Server";
             Configuration.ConfigurationEndPoint = "http://localhost:" + FreePort() + "/SelriVo.ConfigurationServer";
