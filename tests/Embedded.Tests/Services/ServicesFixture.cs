@@ -23,6 +23,8 @@ namespace Embedded.Tests.Services
         public readonly ServerConfiguration Configuration;
         public readonly Stubs.Device.Device Device = new Stubs.Device.Device("ABCD");
         public readonly int ModbusPort = FreePort();
+        /// <summary>The SMS service the alarms of CH1:Pump are sent through (to the recipient's number +390000000001).</summary>
+        public readonly Stubs.Sms.SmsServer Sms = new Stubs.Sms.SmsServer(FreePort());
         readonly Process m_process;
         readonly StringWriter m_output = new StringWriter();
 
@@ -44,13 +46,17 @@ namespace Embedded.Tests.Services
             File.WriteAllText(DataPath + "/Channels.xml", File.ReadAllText(DataPath + "/Channels.xml").Replace("<Port>5020</Port>", "<Port>" + devicePort + "</Port>"));
             if (File.Exists(DataPath + "/ModbusSlave.xml"))
                 File.WriteAllText(DataPath + "/ModbusSlave.xml", File.ReadAllText(DataPath + "/ModbusSlave.xml").Replace("<ListenPort>5502</ListenPort>", "<ListenPort>" + ModbusPort + "</ListenPort>"));
+            File.WriteAllText(DataPath + "/Alarms.xml", File.ReadAllText(DataPath + "/Alarms.xml").Replace("<TelephoneNumber />", "<TelephoneNumber>+390000000001</TelephoneNumber>")
+                .Replace("<SMSNotify>false</SMSNotify>", "<SMSNotify>true</SMSNotify>").Replace("<PollingTime>20000</PollingTime>", "<PollingTime>1000</PollingTime>"));
+            string config = DataPath + "/SelriVo Server.exe.config";
+            File.WriteAllText(config, File.ReadAllText(Path.Combine(bin, "SelriVo Server.exe.config")).Replace("<startup>", "<appSettings><add key=\"SMSBaseUrl\" value=\"" + Sms.BaseUrl + "\" /></appSettings><startup>"));
             Configuration = ServerConfiguration.Load(DataPath + "/Services.xml");
             Configuration.WebEndPoint = "net.tcp://localhost:" + FreePort() + "/SelriVo.Server";
             Configuration.ConfigurationEndPoint = "http://localhost:" + FreePort() + "/SelriVo.ConfigurationServer";
             Configuration.AgentEndPoint = "http://localhost:" + FreePort() + "/SelriVo.Agent";
             ServerConfiguration.Save(DataPath + "/Services.xml", Configuration);
             LicenseList licenses = new LicenseList();
-            licenses.Licenses.Add(new LicenseDescriptor { Name = "BASICS", MaxClients = 5 });
+            licenses.Licenses.Add(new LicenseDescriptor { Name = "BASICS", MaxClients = 5, SMSEnabled = true });
             LicenseList.Save(DataPath + "/Licenses.xml", licenses);
 
             var started = new ManualResetEventSlim();
@@ -95,6 +101,7 @@ namespace Embedded.Tests.Services
             m_process.StandardInput.WriteLine("quit");
             if (!m_process.WaitForExit(20000)) m_process.Kill();
             Device.Stop();
+            Sms.Stop();
             Directory.Delete(DataPath, true);
         }
     }

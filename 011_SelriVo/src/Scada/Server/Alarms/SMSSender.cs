@@ -11,7 +11,8 @@ namespace Scada.Server.Alarms
 {
     public class SMSSender
     {
-        public static String BASEURL = "https://smspanel.aruba.it/API/v1.0/REST/";
+        /// <summary>The SMS service; the appSettings key SMSBaseUrl of the program's .config points it elsewhere.</summary>
+        public static String BASEURL = System.Configuration.ConfigurationManager.AppSettings["SMSBaseUrl"] ?? "https://smspanel.aruba.it/API/v1.0/REST/";
 
         public static String MESSAGE_HIGH_QUALITY = "N";
 
@@ -19,11 +20,20 @@ namespace Scada.Server.Alarms
         {
         }
 
+        /// <summary>
+        /// Posts the request as JSON to the service's "sms" resource, with the two keys the login gave
+        /// as headers, and reads the reply (result "OK" when sent).
+        /// </summary>
         private static SMSSent sendSMS(string[] auth, SendSMS sendSMS)
         {
-            SMSSent result = new SMSSent();
-
-            return result;
+            var json = new System.Web.Script.Serialization.JavaScriptSerializer();
+            using (WebClient webClient = new WebClient())
+            {
+                webClient.Headers.Add("user_key", auth[0]);
+                webClient.Headers.Add("Session_key", auth[1]);
+                webClient.Headers[HttpRequestHeader.ContentType] = "application/json";
+                return json.Deserialize<SMSSent>(webClient.UploadString(BASEURL + "sms", json.Serialize(sendSMS)));
+            }
         }
         public static bool Send(string phonenumber,string body,out string errormessage)
         {
@@ -38,6 +48,8 @@ namespace Scada.Server.Alarms
             String[] auth = null;
             String username = "<SMS_USERNAME>";
             String password = "<SMS_PASSWORD>";
+            try
+            {
             using (WebClient webClient = new WebClient())
             {
                 // The login reply is split on ';' into the auth parts that are passed to sendSMS.
@@ -71,6 +83,12 @@ namespace Scada.Server.Alarms
             }
             else
             {
+                return false;
+            }
+            }
+            catch (Exception e)
+            {
+                errormessage = e.Message;
                 return false;
             }
         }
