@@ -49,6 +49,7 @@ namespace Scada.Server
             catch { WindowsLog.WriteEntry(Resources.ERROR_CONSOLE_CANNOTOPENSERVICECONFIGURATION, System.Diagnostics.EventLogEntryType.Warning); m_configuration = new ServerConfiguration(); }
             StartServiceHost();
             StartConfigurationHosts();
+            StartDataLogger();
 
             string line;
             while ((line = Console.ReadLine()) != null && line.Trim().ToLower() != "quit")
@@ -80,6 +81,7 @@ namespace Scada.Server
             if (line == null) System.Threading.Thread.Sleep(System.Threading.Timeout.Infinite);
             Console.WriteLine(Resources.MESSAGE_QUITMESSAGE);
             StopServiceHost();
+            if (Server.DataLogger != null) Server.DataLogger.Stop();
             Server.Shutdown();
             Console.WriteLine(Resources.MESSAGE_SERVERSTOPPED);
         }
@@ -124,6 +126,24 @@ namespace Scada.Server
                 OpenHost(new ServiceHost(new ConfigurationServices()), typeof(PLCSketch.ConfigurationService.IConfigurationServices), binding, m_configuration.ConfigurationEndPoint);
             if (m_configuration.AgentEndPointEnable)
                 OpenHost(new ServiceHost(new AgentWebService()), typeof(PLCSketch.AgentService.IAgentWebService), binding, m_configuration.AgentEndPoint);
+        }
+
+        /// <summary>The data logger: the trends of each plant's DataLogger.xml, sampled into datalogger.mdb.</summary>
+        static void StartDataLogger()
+        {
+            try
+            {
+                Server.DataLogger = new SelriVo.DataLogger.TrendEngine(Files.DataLoggerDataBaseFullFileName(), Server.OPCNetServer);
+                foreach (Scada.Server.NameSpace.PlantDescriptor plant in Server.PlantsList.Plants)
+                    if (File.Exists(Files.DataLoggerConfigurationFullFileName(plant.ApplicationName)))
+                        foreach (SelriVo.DataLogger.Trend trend in SelriVo.DataLogger.TrendsNamespace.Load(Files.DataLoggerConfigurationFullFileName(plant.ApplicationName)).Trends)
+                            Server.DataLogger.AddTrend(plant.ApplicationName, trend);
+                Server.DataLogger.Play();
+            }
+            catch (Exception e)
+            {
+                WindowsLog.WriteEntry(Resources.ERROR_CONSOLE_CANNOTOPENDATALOGGER + " " + e.Message, System.Diagnostics.EventLogEntryType.Error);
+            }
         }
 
         static void OpenHost(ServiceHost host, Type contract, Binding binding, string address)

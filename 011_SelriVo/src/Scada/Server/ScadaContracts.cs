@@ -308,6 +308,9 @@ namespace Scada.Server
         [OperationContract]
         ServiceResult DeleteTrend(string Name);
 
+        [OperationContract]
+        ServiceResult QueryDB(string trendname, string command, string param1, string param2, string param3, out string jsonObject);
+
         // Runtime diagnostics
         [OperationContract]
         ServiceResult GetChannelsStatus(out List<NameSpace.ChannelStatusDescriptor> channels);

@@ -1,7 +1,13 @@
 using System;
 using System.Collections.Generic;
 using System.Data;
-using System.Data.OleDb;
+// Jet can't be opened under Mono: the same code runs on an SQLite file through Mono.Data.Sqlite, its
+// Jet SQL passed through Scada.Server.Logs.JetSql (table layout: sample/datalogger.sql).
+using OleDbConnection = Mono.Data.Sqlite.SqliteConnection;
+using OleDbDataAdapter = Mono.Data.Sqlite.SqliteDataAdapter;
+using OleDbCommand = Mono.Data.Sqlite.SqliteCommand;
+using OleDbCommandBuilder = Mono.Data.Sqlite.SqliteCommandBuilder;
+using Scada.Server.Logs;
 using System.Globalization;
 using System.IO;
 using System.Linq;
@@ -84,19 +90,19 @@ namespace SelriVo.DataLogger {
         OleDbCommand cmd = new OleDbCommand();
         cmd.Connection = Engine.DBConnection;
         string cmdstr = "SELECT COUNT(*) FROM " + m_tablename;
-        cmd.CommandText = cmdstr;
-        records = (int)cmd.ExecuteScalar();
+        cmd.CommandText = JetSql.ToSqlite(cmdstr);
+        records = Convert.ToInt32(cmd.ExecuteScalar());
         cmdstr = "SELECT TOP 1 * FROM " + m_tablename + " ORDER BY [TimeStamp]";
-        cmd.CommandText = cmdstr;
-        OleDbDataAdapter da = new OleDbDataAdapter(cmdstr, Engine.DBConnection);
+        cmd.CommandText = JetSql.ToSqlite(cmdstr);
+        OleDbDataAdapter da = new OleDbDataAdapter(JetSql.ToSqlite(cmdstr), Engine.DBConnection);
         DataSet ds = new DataSet(m_tablename);
         da.Fill(ds, m_tablename);
         if (ds.Tables[m_tablename].Rows.Count > 0) {
           DataRow dr = ds.Tables[m_tablename].Rows[0];
           startdate = (DateTime)dr["Timestamp"];
           cmdstr = "SELECT TOP 1 * FROM " + m_tablename + " ORDER BY [TimeStamp] DESC";
-          cmd.CommandText = cmdstr;
-          da = new OleDbDataAdapter(cmdstr, Engine.DBConnection);
+          cmd.CommandText = JetSql.ToSqlite(cmdstr);
+          da = new OleDbDataAdapter(JetSql.ToSqlite(cmdstr), Engine.DBConnection);
           ds = new DataSet(m_tablename);
           da.Fill(ds, m_tablename);
           dr = ds.Tables[m_tablename].Rows[0];
@@ -111,7 +117,7 @@ namespace SelriVo.DataLogger {
           OleDbCommand cmd = new OleDbCommand();
           cmd.Connection = Engine.DBConnection;
           string cmdstr = string.Format("DELETE * FROM [{0}] WHERE (Timestamp={1})  ", m_tablename, DateForSQL(timestamp));
-          cmd.CommandText = cmdstr;
+          cmd.CommandText = JetSql.ToSqlite(cmdstr);
           cmd.ExecuteNonQuery();
         } catch {
           return false;
@@ -170,7 +176,7 @@ namespace SelriVo.DataLogger {
           }
           cmdstr += "," + ((int)ts.TTS).ToString();
           cmdstr += ")";
-          cmd.CommandText = cmdstr;
+          cmd.CommandText = JetSql.ToSqlite(cmdstr);
           cmd.ExecuteNonQuery();
           ActualDBSize++;
           return true;
@@ -196,7 +202,7 @@ namespace SelriVo.DataLogger {
           OleDbCommand cmd = new OleDbCommand();
           cmd.Connection = Engine.DBConnection;
           string cmdstr = string.Format("DELETE * FROM [{0}]", m_tablename);
-          cmd.CommandText = cmdstr;
+          cmd.CommandText = JetSql.ToSqlite(cmdstr);
           cmd.ExecuteNonQuery();
           m_cache.Clear();
           ActualDBSize = 0;
@@ -233,7 +239,7 @@ namespace SelriVo.DataLogger {
               }
               cmdstr += "," + ((int)ts.TTS).ToString();
               cmdstr += ")";
-              cmd.CommandText = cmdstr;
+              cmd.CommandText = JetSql.ToSqlite(cmdstr);
               cmd.ExecuteNonQuery();
               ts = m_cache.Dequeue();
               m_LastRecSampleTimeStamp = ts.TimeStamp;
@@ -285,7 +291,7 @@ namespace SelriVo.DataLogger {
             }
             cmdstr += "," + ((int)totage).ToString();
             cmdstr += ")";
-            cmd.CommandText = cmdstr;
+            cmd.CommandText = JetSql.ToSqlite(cmdstr);
             cmd.ExecuteNonQuery();
             m_LastRecSampleTimeStamp = dt;
             ActualDBSize++;
@@ -344,7 +350,7 @@ namespace SelriVo.DataLogger {
             }
             cmdstr += "," + 0.ToString();
             cmdstr += ")";
-            cmd.CommandText = cmdstr;
+            cmd.CommandText = JetSql.ToSqlite(cmdstr);
             cmd.ExecuteNonQuery();
             m_LastRecSampleTimeStamp = dt;
             ActualDBSize++;
@@ -360,7 +366,7 @@ namespace SelriVo.DataLogger {
           if (ActualDBSize > MaxSamples * 1.2) {
             int todelete = ActualDBSize - MaxSamples;
             string cmdstr = string.Format("DELETE * FROM [{1}] WHERE Count IN (SELECT TOP {0} X.Count FROM {1} AS X ORDER BY [Timestamp])", todelete, m_tablename);
-            cmd.CommandText = cmdstr;
+            cmd.CommandText = JetSql.ToSqlite(cmdstr);
             cmd.ExecuteNonQuery();
             ActualDBSize -= todelete;
           }
@@ -376,7 +382,7 @@ namespace SelriVo.DataLogger {
 
     public virtual TrendSample[] GetInterval(DateTime date0, DateTime date1, int maxrecords, int[] columnsfilter) {
       if (columnsfilter == null || columnsfilter.Length == 0) {
-        OleDbDataAdapter da = new OleDbDataAdapter(string.Format("SELECT TOP {0} * FROM {1} WHERE (Timestamp>={2} AND Timestamp<={3}) ORDER BY {1}.Timestamp", maxrecords, m_tablename, DateForSQL(date0), DateForSQL(date1)), Engine.DBConnection);
+        OleDbDataAdapter da = new OleDbDataAdapter(JetSql.ToSqlite(string.Format("SELECT TOP {0} * FROM {1} WHERE (Timestamp>={2} AND Timestamp<={3}) ORDER BY {1}.Timestamp", maxrecords, m_tablename, DateForSQL(date0), DateForSQL(date1))), Engine.DBConnection);
         DataSet ds = new DataSet(m_tablename);
         da.Fill(ds, m_tablename);
         TrendSample[] retval = new TrendSample[ds.Tables[m_tablename].Rows.Count];
@@ -409,7 +415,7 @@ namespace SelriVo.DataLogger {
           i++;
         }
         if (filter.EndsWith(",")) { filter = filter.Substring(0, filter.Length - 1); }
-        OleDbDataAdapter da = new OleDbDataAdapter(string.Format("SELECT TOP {0} {4} FROM {1} WHERE (Timestamp>={2} AND Timestamp<={3}) ORDER BY {1}.Timestamp", maxrecords, m_tablename, DateForSQL(date0), DateForSQL(date1), filter), Engine.DBConnection);
+        OleDbDataAdapter da = new OleDbDataAdapter(JetSql.ToSqlite(string.Format("SELECT TOP {0} {4} FROM {1} WHERE (Timestamp>={2} AND Timestamp<={3}) ORDER BY {1}.Timestamp", maxrecords, m_tablename, DateForSQL(date0), DateForSQL(date1), filter)), Engine.DBConnection);
         DataSet ds = new DataSet(m_tablename);
         da.Fill(ds, m_tablename);
         TrendSample[] retval = new TrendSample[ds.Tables[m_tablename].Rows.Count];
@@ -442,8 +448,8 @@ namespace SelriVo.DataLogger {
       OleDbCommand scalarCmd = new OleDbCommand();
       string scalarquery = string.Format("SELECT COUNT (*) FROM {0} WHERE (Timestamp>={1} AND Timestamp<={2})", m_tablename, DateForSQL(date0), DateForSQL(date1));
       scalarCmd.Connection = Engine.DBConnection;
-      scalarCmd.CommandText = scalarquery;
-      return (int)scalarCmd.ExecuteScalar();
+      scalarCmd.CommandText = JetSql.ToSqlite(scalarquery);
+      return Convert.ToInt32(scalarCmd.ExecuteScalar());
     }
 
 
@@ -454,7 +460,7 @@ namespace SelriVo.DataLogger {
         OleDbCommand scalarCmd = new OleDbCommand();
         string scalarquery = string.Format("SELECT SUM ({0}) FROM {1} WHERE (Timestamp>={2} AND Timestamp<={3})", string.Format("V{0}", tracknumber), m_tablename, DateForSQL(dt1), DateForSQL(dt2));
         scalarCmd.Connection = Engine.DBConnection;
-        scalarCmd.CommandText = scalarquery;
+        scalarCmd.CommandText = JetSql.ToSqlite(scalarquery);
         sum = (double)scalarCmd.ExecuteScalar();
       } catch {
         return false;
@@ -464,7 +470,7 @@ namespace SelriVo.DataLogger {
 
 
     public TrendSample[] GetLastSample() {
-      OleDbDataAdapter da = new OleDbDataAdapter("SELECT TOP 1 * FROM " + m_tablename + " ORDER BY [TimeStamp] DESC", Engine.DBConnection);
+      OleDbDataAdapter da = new OleDbDataAdapter(JetSql.ToSqlite("SELECT TOP 1 * FROM " + m_tablename + " ORDER BY [TimeStamp] DESC"), Engine.DBConnection);
       DataSet ds = new DataSet(m_tablename);
       da.Fill(ds, m_tablename);
       TrendSample[] retval = new TrendSample[ds.Tables[m_tablename].Rows.Count];
@@ -491,7 +497,7 @@ namespace SelriVo.DataLogger {
 
 
     public TrendSample[] GetFirstSample() {
-      OleDbDataAdapter da = new OleDbDataAdapter("SELECT TOP 1 * FROM " + m_tablename + " ORDER BY [TimeStamp]", Engine.DBConnection);
+      OleDbDataAdapter da = new OleDbDataAdapter(JetSql.ToSqlite("SELECT TOP 1 * FROM " + m_tablename + " ORDER BY [TimeStamp]"), Engine.DBConnection);
       DataSet ds = new DataSet(m_tablename);
       da.Fill(ds, m_tablename);
       TrendSample[] retval = new TrendSample[ds.Tables[m_tablename].Rows.Count];
@@ -555,16 +561,17 @@ namespace SelriVo.DataLogger {
             param1 = param1.Replace("DATEPART(year", "DATEPART(\"yyyy\"");
             try {
               if (param2.ToLower() == "scalar") {
-                using (OleDbCommand cmd = new OleDbCommand(param1, Engine.DBConnection)) {
-                  cmd.ExecuteScalar();
+                using (OleDbCommand cmd = new OleDbCommand(JetSql.ToSqlite(param1), Engine.DBConnection)) {
+                  jsonObject = new System.Web.Script.Serialization.JavaScriptSerializer().Serialize(cmd.ExecuteScalar());
                   return true;
                 }
               } else if (param2.ToLower() == "table") {
                 // Esegui la query e ottieni il risultato in una DataTable
-                OleDbDataAdapter da = new OleDbDataAdapter(param1, Engine.DBConnection);
+                OleDbDataAdapter da = new OleDbDataAdapter(JetSql.ToSqlite(param1), Engine.DBConnection);
                 OleDbCommandBuilder builder = new OleDbCommandBuilder(da);
                 DataTable t = new DataTable { Locale = CultureInfo.InvariantCulture };
                 da.Fill(t);
+                jsonObject = new System.Web.Script.Serialization.JavaScriptSerializer().Serialize(t.Rows.Cast<DataRow>().Select(r => t.Columns.Cast<DataColumn>().ToDictionary(c => c.ColumnName, c => r[c])));
                 return true;
               } else {
                 return false;
@@ -607,11 +614,11 @@ namespace SelriVo.DataLogger {
         cmd.Connection = Engine.DBConnection;
         cmd.CommandText = "SELECT COUNT(*) FROM " + m_tablename;
         try {
-          ActualDBSize = (int)cmd.ExecuteScalar();
+          ActualDBSize = Convert.ToInt32(cmd.ExecuteScalar());
           try {
             Previousvalues = new double[Columns.Count];
             Previousqualities = new Quality[Columns.Count];
-            OleDbDataAdapter da = new OleDbDataAdapter(string.Format("SELECT TOP 1 * FROM {0} ORDER BY {0}.Timestamp DESC;", m_tablename), Engine.DBConnection);
+            OleDbDataAdapter da = new OleDbDataAdapter(JetSql.ToSqlite(string.Format("SELECT TOP 1 * FROM {0} ORDER BY {0}.Timestamp DESC;", m_tablename)), Engine.DBConnection);
             DataSet ds = new DataSet(m_tablename);
             da.Fill(ds, m_tablename);
             if (ds.Tables.Count > 0) {
@@ -655,7 +662,7 @@ namespace SelriVo.DataLogger {
         cmdstr += ",[TTS] DOUBLE NOT NULL";
         OleDbCommand cmd = new OleDbCommand();
         cmd.Connection = Engine.DBConnection;
-        cmd.CommandText = "CREATE TABLE " + m_tablename + " (" + cmdstr + ")";
+        cmd.CommandText = JetSql.ToSqlite("CREATE TABLE " + m_tablename + " (" + cmdstr + ")");
         cmd.ExecuteNonQuery();
         m_LastSampleTimeStamp = DateTime.Now.Subtract(TimeSpan.FromSeconds(SampleTime * 2));
         return true;

@@ -2,7 +2,9 @@ using System;
 using System.Collections.Generic;
 using SelriVo.IO.OPCNet;
 using SelriVo.IO.OPCNet.Namespace;
-using System.Data.OleDb;
+// Jet can't be opened under Mono: the same code runs on an SQLite file through Mono.Data.Sqlite, its
+// Jet SQL passed through Scada.Server.Logs.JetSql (table layout: sample/datalogger.sql).
+using OleDbConnection = Mono.Data.Sqlite.SqliteConnection;
 using System.Data.SqlClient;
 using System.Threading.Tasks;
 
