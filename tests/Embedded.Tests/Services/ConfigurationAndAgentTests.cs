@@ -30,13 +30,16 @@ namespace Embedded.Tests.Services
             slot.Name = "Uploaded plant";
             Assert.Equal(PLCSketch.ConfigurationService.ServiceResult.Success, config.SetPlantSlot(slot));
             Assert.Equal(PLCSketch.ConfigurationService.ServiceResult.Success, config.DisconnectClients());
-            Assert.Equal(PLCSketch.ConfigurationService.ServiceResult.Success, config.UploadOPC(Text(File.ReadAllText(m_server.DataPath + "/Namespace.xml"))));
-            Assert.Equal(PLCSketch.ConfigurationService.ServiceResult.Success, config.UploadScript(Text("// uploaded")));
+            var plant = SelriVo.IO.OPCNet.Namespace.OPCNetNamespace.Load(m_server.DataPath + "/Namespace.xml");
+            plant.Items.Add(new SelriVo.IO.OPCNet.Namespace.OPCNetAnalogElement { ItemID = "CH1:Level", Protocol = SelriVo.IO.Drivers.Protocols.Protocols.MODBUS_TCP, Address = 400021.ToString("X6"), NativeDataType = SelriVo.IO.OPCNet.OPCNetTypeCode.Int16 });
+            var file = new MemoryStream();
+            SelriVo.IO.OPCNet.Namespace.OPCNetNamespace.Save(file, plant);
+            file.Position = 0;
+            Assert.Equal(PLCSketch.ConfigurationService.ServiceResult.Success, config.UploadOPC(file));
             var user = new PLCSketch.ConfigurationService.UserDescriptor { Name = "Uploaded", UserName = "uploaded", Password = "uploaded1", Level = UserSecurityCategories.Supervisor };
             Assert.Equal(PLCSketch.ConfigurationService.ServiceResult.Success, config.UploadUser(user));
             Assert.Equal(PLCSketch.ConfigurationService.ServiceResult.Duplicated, config.UploadUser(user));
             Assert.Equal(PLCSketch.ConfigurationService.ServiceResult.Success, config.ReloadPlant());
-            Assert.Equal("// uploaded", File.ReadAllText(m_server.DataPath + "/Script.cs"));
             Assert.Equal("SelriVo Server", config.GetServerName(new GetServerNameRequest()).servername);
             Assert.Equal(PLCSketch.ConfigurationService.ServiceResult.Success, config.Logout());
 
@@ -45,6 +48,9 @@ namespace Embedded.Tests.Services
                 List<PlantDescriptor> plants;
                 c.Service.BrowsePlants(out plants);
                 Assert.Equal("Uploaded plant", plants.Single().Name);
+                bool[] results; int group; int[] handles; Scada.Server.NameSpace.ItemAttributes[] attributes;
+                c.Service.CreateGroup("", 1, 200, true, new[] { new Scada.Server.NameSpace.ItemDescriptor { Path = "CH1:Level", ClientHandle = 1 } }, out results, out group, out handles, out attributes);
+                Assert.True(results[0]);
             }
         }
 

@@ -6,13 +6,14 @@ using System.Net;
 using System.Threading;
 using System.Net.Mail;
 using System.IO;
+using System.Web.Script.Serialization;
 
 namespace Scada.Server.Alarms
 {
     public class SMSSender
     {
-        /// <summary>The SMS service; the appSettings key SMSBaseUrl of the program's .config points it elsewhere.</summary>
-        public static String BASEURL = System.Configuration.ConfigurationManager.AppSettings["SMSBaseUrl"] ?? "https://smspanel.aruba.it/API/v1.0/REST/";
+        // The SMSBaseURL setting of the program's configuration file points the API elsewhere.
+        public static String BASEURL = System.Configuration.ConfigurationManager.AppSettings["SMSBaseURL"] ?? "https://smspanel.aruba.it/API/v1.0/REST/";
 
         public static String MESSAGE_HIGH_QUALITY = "N";
 
@@ -21,17 +22,17 @@ namespace Scada.Server.Alarms
         }
 
         /// <summary>
-        /// Posts the request as JSON to the service's "sms" resource, with the two keys the login gave
-        /// as headers, and reads the reply (result "OK" when sent).
+        /// Posts the request as JSON to the API's "sms" resource with the keys of the login reply
+        /// as headers, and reads the JSON reply.
         /// </summary>
         private static SMSSent sendSMS(string[] auth, SendSMS sendSMS)
         {
-            var json = new System.Web.Script.Serialization.JavaScriptSerializer();
             using (WebClient webClient = new WebClient())
             {
                 webClient.Headers.Add("user_key", auth[0]);
                 webClient.Headers.Add("Session_key", auth[1]);
-                webClient.Headers[HttpRequestHeader.ContentType] = "application/json";
+                webClient.Headers.Add(HttpRequestHeader.ContentType, "application/json");
+                JavaScriptSerializer json = new JavaScriptSerializer();
                 return json.Deserialize<SMSSent>(webClient.UploadString(BASEURL + "sms", json.Serialize(sendSMS)));
             }
         }
@@ -48,8 +49,6 @@ namespace Scada.Server.Alarms
             String[] auth = null;
             String username = "<SMS_USERNAME>";
             String password = "<SMS_PASSWORD>";
-            try
-            {
             using (WebClient webClient = new WebClient())
             {
                 // The login reply is split on ';' into the auth parts that are passed to sendSMS.
@@ -83,12 +82,6 @@ namespace Scada.Server.Alarms
             }
             else
             {
-                return false;
-            }
-            }
-            catch (Exception e)
-            {
-                errormessage = e.Message;
                 return false;
             }
         }

@@ -2,7 +2,6 @@ using System;
 using System.IO;
 using System.Linq;
 using System.ServiceModel;
-using Scada.Server.Alarms;
 using Scada.Server.Configurations;
 using Scada.Server.NameSpace;
 using Scada.Server.Security;
@@ -127,37 +126,25 @@ namespace Scada.Server.Services
         }
 
         /// <summary>
-        /// Puts the uploaded files in force: the plant enters Plants.xml (or takes the slot's name), and its
-        /// namespace and alarms are read again.
+        /// Puts the uploaded files in force: the plant enters Plants.xml (or takes the slot's name and description),
+        /// then the server loads it again (namespace, script, alarms).
         /// </summary>
         public ServiceResult ReloadPlant()
         {
             if (m_slot == null) return ServiceResult.UnhautorizedUser;
-            string plant = m_slot.PlantID;
             try
             {
                 lock (Server.Syncro)
                 {
-                    PlantDescriptor pd = Server.PlantsList.GetPlant(plant);
-                    if (pd == null) Server.PlantsList.Plants.Add(pd = new PlantDescriptor { ApplicationName = plant, LicenseName = m_slot.LicenseName });
+                    PlantDescriptor pd = Server.PlantsList.GetPlant(m_slot.PlantID);
+                    if (pd == null) Server.PlantsList.Plants.Add(pd = new PlantDescriptor { ApplicationName = m_slot.PlantID, LicenseName = m_slot.LicenseName });
                     pd.Name = m_slot.Name;
                     pd.Description = m_slot.Description;
                     PlantsList.Save(Files.PlantListFullFileName, Server.PlantsList);
-                    if (!Server.OPCNetServer.ReloadNamespace(plant, Files.NamespaceFullFileName(plant)))
-                        Server.OPCNetServer.AddNamespace(plant, Files.NamespaceFullFileName(plant));
-                    AlarmDispatcher ad = File.Exists(Files.AlarmsFileName(plant)) ? AlarmDispatcher.Load(Files.AlarmsFileName(plant)) : new AlarmDispatcher();
-                    ad.PlantName = ad.PlantApplicationName = plant;
-                    ad.PlantDescription = pd.Description;
-                    Server.AlarmsList[plant] = ad;
                 }
-                Program.WindowsLog.WriteEntry(Resources.EVENT_UPDATEPLANT + " " + plant, System.Diagnostics.EventLogEntryType.Information);
-                return ServiceResult.Success;
+                return Server.ReloadPlant(m_slot.PlantID) ? ServiceResult.Success : ServiceResult.Failed;
             }
-            catch (Exception e)
-            {
-                Program.WindowsLog.WriteEntry(e.Message, System.Diagnostics.EventLogEntryType.Error);
-                return ServiceResult.Failed;
-            }
+            catch { return ServiceResult.Failed; }
         }
 
         public GetServerNameResponse GetServerName(GetServerNameRequest request)
