@@ -32,6 +32,11 @@ namespace Embedded.Tests.Services
                 for (int i = 0; i < 60 && (trend == null || trend.Points < 3); i++, Thread.Sleep(1000)) trend = Browse(c);
                 Assert.True(trend.Points >= 3, "samples: " + trend.Points);
                 Assert.Equal("CH1:Temperature", trend.Columns.Single().ItemID);
+                using (var db = new Mono.Data.Sqlite.SqliteConnection("Data Source=" + m_server.DataPath + "/datalogger.mdb"))
+                {
+                    db.Open();
+                    Assert.True(Convert.ToInt32(new Mono.Data.Sqlite.SqliteCommand("SELECT COUNT(*) FROM Demo_Temperature", db).ExecuteScalar()) >= 3, "samples stored in the file");
+                }
 
                 int records, serverID, id;
                 var query = new QueryTrendDescriptor { StartDate = DateTime.Now.AddHours(-1), EndDate = DateTime.Now.AddHours(1), Aggregation = TrendAggregationType.None, QueryType = TrendQueryType.None };

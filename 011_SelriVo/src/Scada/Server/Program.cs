@@ -47,9 +47,10 @@ namespace Scada.Server
             Server.Boot(DataPath);
             try { m_configuration = ServerConfiguration.Load(Files.ServicesConfigurationFullFileName); }
             catch { WindowsLog.WriteEntry(Resources.ERROR_CONSOLE_CANNOTOPENSERVICECONFIGURATION, System.Diagnostics.EventLogEntryType.Warning); m_configuration = new ServerConfiguration(); }
+            // Before the hosts: under Mono an SQLite connection opened after them kept its writes in a transaction never committed.
+            StartDataLogger();
             StartServiceHost();
             StartConfigurationHosts();
-            StartDataLogger();
 
             string line;
             while ((line = Console.ReadLine()) != null && line.Trim().ToLower() != "quit")
