@@ -36,6 +36,7 @@ namespace Embedded.Tests.Services
             SelriVo.IO.OPCNet.Namespace.OPCNetNamespace.Save(file, plant);
             file.Position = 0;
             Assert.Equal(PLCSketch.ConfigurationService.ServiceResult.Success, config.UploadOPC(file));
+            Assert.Equal(PLCSketch.ConfigurationService.ServiceResult.Success, config.UploadTrends(Text(File.ReadAllText(m_server.DataPath + "/DataLogger.xml").Replace("<Name>Temperature</Name>", "<Name>Level</Name>").Replace("CH1:Temperature", "CH1:Level"))));
             var user = new PLCSketch.ConfigurationService.UserDescriptor { Name = "Uploaded", UserName = "uploaded", Password = "uploaded1", Level = UserSecurityCategories.Supervisor };
             Assert.Equal(PLCSketch.ConfigurationService.ServiceResult.Success, config.UploadUser(user));
             Assert.Equal(PLCSketch.ConfigurationService.ServiceResult.Duplicated, config.UploadUser(user));
@@ -51,6 +52,9 @@ namespace Embedded.Tests.Services
                 bool[] results; int group; int[] handles; Scada.Server.NameSpace.ItemAttributes[] attributes;
                 c.Service.CreateGroup("", 1, 200, true, new[] { new Scada.Server.NameSpace.ItemDescriptor { Path = "CH1:Level", ClientHandle = 1 } }, out results, out group, out handles, out attributes);
                 Assert.True(results[0]);
+                List<OPCNetElementDescriptor> items; List<TrendDescriptor> trends; int id;
+                c.Service.BrowseDataLogger(1, out items, out trends, out id);
+                Assert.Equal("Level", trends.Single().Name);
             }
         }
 

@@ -5,6 +5,7 @@ using System.ServiceModel;
 using Scada.Server.Configurations;
 using Scada.Server.NameSpace;
 using Scada.Server.Security;
+using SelriVo.DataLogger;
 using SelriVo.Runtime;
 using PLCSketch.ConfigurationService;
 
@@ -127,7 +128,7 @@ namespace Scada.Server.Services
 
         /// <summary>
         /// Puts the uploaded files in force: the plant enters Plants.xml (or takes the slot's name and description),
-        /// then the server loads it again (namespace, script, alarms).
+        /// then the server loads it again (namespace, script, alarms) and the data logger takes its trends anew.
         /// </summary>
         public ServiceResult ReloadPlant()
         {
@@ -142,7 +143,17 @@ namespace Scada.Server.Services
                     pd.Description = m_slot.Description;
                     PlantsList.Save(Files.PlantListFullFileName, Server.PlantsList);
                 }
-                return Server.ReloadPlant(m_slot.PlantID) ? ServiceResult.Success : ServiceResult.Failed;
+                if (!Server.ReloadPlant(m_slot.PlantID)) return ServiceResult.Failed;
+                string trends = Files.DataLoggerConfigurationFullFileName(m_slot.PlantID);
+                lock (Server.DataLogger.DBSyncro)
+                {
+                    foreach (Trend t in Server.DataLogger.Trends.Where(t => t.TrendID == m_slot.PlantID).ToArray())
+                        Server.DataLogger.RemoveNoLockTrend(m_slot.PlantID, t);
+                    if (File.Exists(trends))
+                        foreach (Trend t in TrendsNamespace.Load(trends).Trends)
+                            Server.DataLogger.AddNoLockTrend(m_slot.PlantID, t);
+                }
+                return ServiceResult.Success;
             }
             catch { return ServiceResult.Failed; }
         }
