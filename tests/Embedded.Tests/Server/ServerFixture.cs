@@ -54,7 +54,7 @@ namespace Embedded.Tests.Server
             ServerConfiguration.Save(DataPath + "/Services.xml", configuration);
             // The licence of every user: the limits the code gives BASICS, with one client per plant.
             LicenseList licenses = new LicenseList();
-            licenses.Licenses.Add(new LicenseDescriptor { Name = "BASICS", MaxClients = 1 });
+            licenses.Licenses.Add(License());
             LicenseList.Save(DataPath + "/Licenses.xml", licenses);
 
             var started = new ManualResetEventSlim();
@@ -63,6 +63,11 @@ namespace Embedded.Tests.Server
             m_process.OutputDataReceived += (s, e) => { lock (m_output) m_output.WriteLine(e.Data); if (e.Data != null && e.Data.Contains("Service host started")) started.Set(); };
             m_process.BeginOutputReadLine();
             if (!started.Wait(60000)) throw new Exception("server did not start: " + Output);
+        }
+
+        protected virtual LicenseDescriptor License()
+        {
+            return new LicenseDescriptor { Name = "BASICS", MaxClients = 1 };
         }
 
         static int FreePort()
