@@ -36,7 +36,7 @@ namespace Embedded.Tests.Services
             SelriVo.IO.OPCNet.Namespace.OPCNetNamespace.Save(file, plant);
             file.Position = 0;
             Assert.Equal(PLCSketch.ConfigurationService.ServiceResult.Success, config.UploadOPC(file));
-            Assert.Equal(PLCSketch.ConfigurationService.ServiceResult.Success, config.UploadTrends(Text(File.ReadAllText(m_server.DataPath + "/DataLogger.xml").Replace("<Name>Temperature</Name>", "<Name>Level</Name>").Replace("CH1:Temperature", "CH1:Level"))));
+            Assert.Equal(PLCSketch.ConfigurationService.ServiceResult.Success, config.UploadTrends(Text(File.ReadAllText(m_server.DataPath + "/DataLogger.xml").Replace("<Name>Temperatures</Name>", "<Name>Level</Name>").Replace("CH1:Temperature", "CH1:Level"))));
             var user = new PLCSketch.ConfigurationService.UserDescriptor { Name = "Uploaded", UserName = "uploaded", Password = "uploaded1", Level = UserSecurityCategories.Supervisor };
             Assert.Equal(PLCSketch.ConfigurationService.ServiceResult.Success, config.UploadUser(user));
             Assert.Equal(PLCSketch.ConfigurationService.ServiceResult.Duplicated, config.UploadUser(user));
