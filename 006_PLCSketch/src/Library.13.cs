@@ -8,7 +8,7 @@ namespace PLCSketch
 	using RalroVio.Controls;
 
 	#region class: Library
-	public class Library
+	public partial class Library
 	#region empty
 	{
 		public static string LibraryFolder = "";
@@ -66,6 +66,16 @@ namespace PLCSketch
 			XO = 49,
 			XDI = 50,
 			XDO = 51
+		}
+
+		/// <summary>
+		/// Icons of the fixed-address register blocks (Library.CreateLibrary): short registers and
+		/// single bits, the same images as the matching variables.
+		/// </summary>
+		public enum BlockItemType
+		{
+			RegistroBit = ModuleImages.VarBit,
+			Registro = ModuleImages.VarShort
 		}
 		#endregion
 		/// <summary>

@@ -3,7 +3,7 @@ using System.Collections;
 using System.Windows;
 
 using RalroVio.Controls;
-using RalroVio.Controls.Drawable;
+using static RalroVio.Controls.Drawable;
 using LorleLor.Serialization;
 using LorleLor.Collections;
 using SelriVo.Designer;
@@ -50,7 +50,7 @@ namespace PLCSketch
 		/// <summary>
 		///  Range de EU
 		/// </summary>
-		[BinSerializableAttribute(300)]
+		[BinSerializable(300)]
 		public EU.Ranges			EURange;
 
 		public override int			SetpointAddress

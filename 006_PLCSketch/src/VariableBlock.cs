@@ -5,10 +5,8 @@ using RalroVio;
 using LorleLor;
 using LorleLor.Serialization;
 using RalroVio.Controls;
-using RalroVio.Controls.Drawable;
+using static RalroVio.Controls.Drawable;
 using SelriVo.Designer;
-using Message = RalroVio.Message;
-using Warning = RalroVio.Warning;
 
 namespace PLCSketch
 {
@@ -127,7 +125,7 @@ namespace PLCSketch
 							{
 								((Pin)Pins[0]).Type = v.Type;
 								App.AddMessage(
-									new RalroVio.Message(
+									new Message(
 									String.Format(App.Resources.GetString("EDITING_MESSAGE_TYPEMISMATCH_CHANGEVARIABLE"), v.Name),
 									String.Format(App.Resources.GetString("EDITING_CONTEXT_FBD"), PLC.Name, PLC.Code, program.Name, Diagram.Name),
 									new FBDMessageFinder(
@@ -143,7 +141,7 @@ namespace PLCSketch
 								// reader.
 								Change();
 								App.AddMessage(
-									new RalroVio.Message(
+									new Message(
 									String.Format(App.Resources.GetString("EDITING_MESSAGE_BADDIRECTION_CHANGEVARIABLE"), v.Name),
 									String.Format(App.Resources.GetString("EDITING_CONTEXT_FBD"), PLC.Name, PLC.Code, program.Name, Diagram.Name),
 									new FBDMessageFinder(
@@ -158,7 +156,7 @@ namespace PLCSketch
 							if (((Pin)Pins[0]).Type != v.Type)
 							{
 								App.AddWarning(
-									new RalroVio.Warning(
+									new Warning(
 									String.Format(App.Resources.GetString("EDITING_WARNING_TYPEMISMATCH_CHANGEVARIABLE"), v.Name),
 									String.Format(App.Resources.GetString("EDITING_CONTEXT_FBD"), PLC.Name, PLC.Code, program.Name, Diagram.Name),
 									new FBDMessageFinder(
@@ -175,7 +173,7 @@ namespace PLCSketch
 							if ((!((Pin)Pins[0]).Output) && (!v.Writeable))
 							{
 								App.AddWarning(
-									new RalroVio.Warning(
+									new Warning(
 									String.Format(App.Resources.GetString("EDITING_WARNING_BADDIRECTION_CHANGEVARIABLE"), v.Name),
 									String.Format(App.Resources.GetString("EDITING_CONTEXT_FBD"), PLC.Name, PLC.Code, program.Name, Diagram.Name),
 									new FBDMessageFinder(

@@ -40,7 +40,7 @@ namespace SelriVo.Historian
         string m_insertcommandText;
         DateTime m_lastbackupcheck;
 
-        SelriVo.Historian.DBDiagnostic m_DBDiagnostic;
+        DBDiagnostic m_DBDiagnostic;
 
         SelriVo.Historian.HistorianServiceClient.HistorianServiceClient m_serviceclient;
      
@@ -78,18 +78,18 @@ namespace SelriVo.Historian
                 m_reconnectDelaysec = 5;
                
             }
+            else if (m_configuration.SampleAvgTime < 300)
+            {
+                m_loopms = 5000;
+                m_readAgainNoDataDelaysec = 15;
+                m_reconnectDelaysec = 20;
+            } 
             else if (m_configuration.SampleAvgTime >= 300)
             {
                 m_loopms = 7000;
                 m_readAgainNoDataDelaysec = 30;
                 m_reconnectDelaysec = 40;
             }
-            else if (m_configuration.SampleAvgTime >= 60)
-            {
-                m_loopms = 5000;
-                m_readAgainNoDataDelaysec = 15;
-                m_reconnectDelaysec = 20;
-            } 
             else
             {
                 m_loopms = 10000;
@@ -98,7 +98,7 @@ namespace SelriVo.Historian
             }
 
             // Create diagnostic
-            m_DBDiagnostic = new SelriVo.Historian.DBDiagnostic();
+            m_DBDiagnostic = new DBDiagnostic();
 
 
             //START SCHEDULE TIMER            
@@ -250,7 +250,7 @@ namespace SelriVo.Historian
                             {
                                 try
                                 {
-                                     SelriVo.Historian.SampleCache sample;
+                                     SampleCache sample;
                                     // Read sample from FB
                                     SelriVo.Historian.HistorianServiceClient.HistorianServiceResult result = m_serviceclient.Pop(m_configuration.ComunicationTask.TaskID, m_DBDiagnostic, out sample);
 
@@ -405,7 +405,7 @@ namespace SelriVo.Historian
                     new EndpointAddress(endpoint));
 
                 m_serviceclient.Open();
-                SelriVo.Historian.SampleCache sample;
+                SampleCache sample;
                 m_serviceclient.Pop("", m_DBDiagnostic,out sample);
                 return true;
             }

@@ -6,8 +6,8 @@ namespace SelriVo.Historian
 
     public class HistorianMCAvgMinMax : HistorianMC
     {
-        protected double m_min;
-        protected double m_max;
+        protected double m_min = double.MaxValue;
+        protected double m_max = double.MinValue;
         protected double m_averagetotal;
         protected int m_averagesamples;
 
@@ -61,18 +61,16 @@ namespace SelriVo.Historian
             m_columnsDescription[3] = SelriVo.Historian.Resources.Strings.STRING_DATAQUALITY;
             m_columnsFormat[3] = "0";
 
-            m_min = double.MaxValue;
-            m_max = double.MinValue;
-
             base.Init();
         }
 
         internal override void CalcColumn()
         {
             base.CalcColumn();
-            // Takes the extremes gathered since the last interval and then resets them.
-            m_values[1] = m_min;
-            m_values[2] = m_max;
+            // Takes the extremes gathered since the last interval (the average when there were
+            // none) and then resets them.
+            m_values[1] = m_min <= m_max ? m_min : m_values[0];
+            m_values[2] = m_min <= m_max ? m_max : m_values[0];
 
             m_min = double.MaxValue;
             m_max = double.MinValue;
@@ -81,7 +79,7 @@ namespace SelriVo.Historian
         internal override void FillColumns(int taskn, bool valid, byte[] buffer)
         {
             base.FillColumns(taskn, valid, buffer);
-            // Tracks the extremes of the good raw reads of the value coordinate.
+            // Tracks extremes of the good reads of the value coordinate.
             double val;
             DataCoordinate c = m_coordinates[0];
             if (c == null || c.task != taskn || !valid || !GetValue(c, buffer, out val))

@@ -15,6 +15,9 @@ using Scada.Server.Configurations;
 using Scada.Server.Security;
 using Scada.Server.Alarms;
 using Scada.Server.NameSpace;
+using StartUpConfiguration = SelriVo.Serialization.StartUpConfiguration;
+using PlantConfiguration = Scada.Server.Configurations.PlantConfiguration;
+using Alarm = Scada.Server.Alarms.Alarm;
 
 namespace SelriVo.Designer
 {
@@ -42,7 +45,7 @@ namespace SelriVo.Designer
         public AccessPolicy UserConfiguration;
         public AlarmDispatcher AlarmConfiguration;
         internal Dictionary<string, string> m_images;
-        public List<Dashboard> Dashboards;
+        public List<SelriVo.Serialization.Dashboard> Dashboards;
         #endregion
 
         #region Constructor\Destructor
@@ -63,7 +66,7 @@ namespace SelriVo.Designer
             AlarmConfiguration = new AlarmDispatcher();
             StartUpConfiguration = new StartUpConfiguration();
             UserConfiguration.CreateDefaultUser();
-            this.Dashboards = new List<Dashboard>(); 
+            this.Dashboards = new List<SelriVo.Serialization.Dashboard>(); 
         }
         /// <summary>
         /// Only these four configurations are created here. The path is not stored, so ProjectPath
@@ -160,9 +163,8 @@ namespace SelriVo.Designer
             // A fresh engine on every load keeps state from a previously loaded project out of the
             // new one.
             this.m_engine = new Engine();
-            // Gives this editor session a random instance number from 0 to 65535554. The seed is
-            // the current millisecond, so it can repeat across sessions.
-            App.AppInstance = new Random(DateTime.Now.Millisecond).Next(0, 65535555);
+            // Gives this editor session a random instance number from 0 to 65535554.
+            App.AppInstance = new Random(Guid.NewGuid().GetHashCode()).Next(0, 65535555);
             this.m_vsproject = new Microsoft.Build.BuildEngine.Project(this.m_engine);
             try
             {
@@ -231,7 +233,7 @@ namespace SelriVo.Designer
                             {
                                 try
                                 {
-                                    Dashboard d = Dashboard.Load(fi.FullName);
+                                    SelriVo.Serialization.Dashboard d = SelriVo.Serialization.Dashboard.Load(fi.FullName);
                                     // The dashboard's name is its file name without the extension.
                                     // For example, "Line1.xml" becomes "Line1".
                                     d.FileName = Path.GetFileNameWithoutExtension(fi.Name);
@@ -277,7 +279,7 @@ namespace SelriVo.Designer
                     string s = rd.ReadToEnd();
                     rd.Close();
                     //cerca il parametro di ordine
-                    Regex order = new Regex("Order=\"(?<value>[a-zA-z0-9 _]+)\"", RegexOptions.IgnoreCase);
+                    Regex order = new Regex("Order=\"(?<value>[a-zA-Z0-9 _]+)\"", RegexOptions.IgnoreCase);
                     Match m = order.Match(s);
                     if (m.Success)
                     {
@@ -289,7 +291,7 @@ namespace SelriVo.Designer
                         catch { }
                     }
                     //cerca il parametro di area
-                    Regex area = new Regex("Group=\"(?<value>[a-zA-z0-9 _]+)\"", RegexOptions.IgnoreCase);
+                    Regex area = new Regex("Group=\"(?<value>[a-zA-Z0-9 _]+)\"", RegexOptions.IgnoreCase);
                     m = area.Match(s);
                     if (m.Success)
                     {
@@ -375,7 +377,7 @@ namespace SelriVo.Designer
                     // The name is the include path without folders or extension. For example,
                     // "Pages\Main.xaml" gives "main". The name is lowercase because path was
                     // lowercased.
-                    string name = Path.GetFileName(path.Substring(0, item.Include.IndexOf(".xaml")));
+                    string name = Path.GetFileName(path.Substring(0, path.IndexOf(".xaml")));
                     result.Add(new WPFSynoptic(name, remark, this.m_projectpath.FullName));
                 }
             }
@@ -423,7 +425,7 @@ namespace SelriVo.Designer
                         string s = rd.ReadToEnd();
                         rd.Close();
                         //cerca le immagini referenziate
-                        Regex order = new Regex(@"/SelriVo;component/(Images/[a-zA-z0-9 _]+(.png|.jpg|.bmp|.gif))", RegexOptions.IgnoreCase);
+                        Regex order = new Regex(@"/SelriVo;component/(Images/[a-zA-Z0-9 _]+(.png|.jpg|.bmp|.gif))", RegexOptions.IgnoreCase);
                         // Each match adds one image. For example,
                         // "/SelriVo;component/Images/Pump.png" is stored under the key
                         // "images/pump.png" with the value "Images\Pump.png".
@@ -545,10 +547,7 @@ namespace SelriVo.Designer
                         if (!td.Exists)
                             td.Create();                        
                         foreach(FileInfo fi in tdsrc.GetFiles("*.xaml"))
-                            if(fi.Name.ToLower() !="app.xml")
-                                fi.CopyTo(td + @"\" + fi.Name, true);
-                        foreach (FileInfo fi in tdsrc.GetFiles("*.xaml"))
-                            if (fi.Name.ToLower() != "app.xml")
+                            if(fi.Name.ToLower() !="app.xaml")
                                 fi.CopyTo(td + @"\" + fi.Name, true);
                     }
                     catch { }
@@ -675,7 +674,7 @@ namespace SelriVo.Designer
                     string s = rd.ReadToEnd();
                     rd.Close();
                     //cerca il parametro di ordine e lo cambia con quello richiesto
-                    Regex order = new Regex(" Order=\"[a-zA-z0-9 _]*\"", RegexOptions.IgnoreCase);
+                    Regex order = new Regex(" Order=\"[a-zA-Z0-9 _]*\"", RegexOptions.IgnoreCase);
                     if (order.IsMatch(s))
                     {
                         s = order.Replace(s, " Order=\"" + synoptic.Order.ToString() + "\"");
@@ -684,7 +683,7 @@ namespace SelriVo.Designer
                         wr.Close();
                     }
                     //cerca il parametro di area e lo cambia con quello richiesto
-                    order = new Regex(" Group=\"[a-zA-z0-9 _]*\"", RegexOptions.IgnoreCase);
+                    order = new Regex(" Group=\"[a-zA-Z0-9 _]*\"", RegexOptions.IgnoreCase);
                     if (order.IsMatch(s))
                     {
                         s = order.Replace(s, " Group=\"" + synoptic.Area + "\"");
@@ -725,7 +724,8 @@ namespace SelriVo.Designer
                     if (xf != null)
                     {
                         bool changed = false;
-                        xf.m_root.ModifyProperty("Group", newarea, ref changed);
+                        if (synoptic.Area == newarea)
+                            xf.m_root.ModifyProperty("Group", newarea, ref changed);
                         if (changed)
                             xf.Save();
                     }
@@ -1180,7 +1180,7 @@ namespace SelriVo.Designer
 
                 // Saved under the same file name as Save uses, with different casing. Windows
                 // treats them as one file.
-                project.m_vsproject.Save(project.m_projectpath + "\\scada45.csproj");
+                project.m_vsproject.Save(project.m_projectpath + "\\Scada45.csproj");
             }
             catch
             {
@@ -1346,7 +1346,7 @@ namespace SelriVo.Designer
                     this.m_vsproject.RemoveItem(xamlcs);
                 }
                 //salva il file di progetto
-                this.m_vsproject.Save(this.m_projectpath.FullName + "\\scada45.csproj");
+                this.m_vsproject.Save(this.m_projectpath.FullName + "\\Scada45.csproj");
                 
                 this.Synoptics.Remove(syn);
                 // The open-file cache is keyed by XAML path.

@@ -1,7 +1,6 @@
 using System;
 using System.IO;
 using System.ServiceModel;
-using System.Text;
 using System.Threading;
 using SelriVo.Historian;
 using SelriVo.Historian.HistorianServiceClient;
@@ -10,146 +9,181 @@ using Stubs.Device;
 using Xunit;
 using Client = SelriVo.Historian.HistorianServiceClient.HistorianServiceClient;
 using P = SelriVo.IO.Drivers.Protocols.Protocols;
+using ServiceResult = SelriVo.Historian.HistorianServiceClient.HistorianServiceResult;
 
 namespace Embedded.Tests.Historian
 {
     /// <summary>
-    /// The Historian started as its console start does (Init on a folder holding Historian.xml),
-    /// polling the device stand-in: registers 400001 = 1234, 400002 counting 10 to 109 every 200 ms, 400003-4 a
-    /// 32-bit counter 66036. Init runs once per process, so the tests share it.
+    /// The historian as its start runs it: a Historian.xml in a folder, HistorianLibrary.Init, Exit at the end.
+    /// One table polls the device stand-in over Modbus TCP every second and closes a sample every 2 s.
+    /// HistorianLibrary is static, so Init runs once for all the tests.
     /// </summary>
     public class HistorianFixture : IDisposable
     {
-        public readonly string Url;
-        public readonly StringBuilder Log = new StringBuilder();
-        public FBHistorianDiagnostic Diagnostic;
-        readonly Device m_device = new Device("ABCD");
-        readonly IOEngine m_engine = new IOEngine();
-        readonly TextWriter m_console = Console.Out;
-        volatile bool m_stop;
-        readonly Thread m_cycler;
-
-        class Tee : TextWriter
-        {
-            readonly TextWriter m_out; readonly StringBuilder m_log;
-            public Tee(TextWriter o, StringBuilder log) { m_out = o; m_log = log; }
-            public override Encoding Encoding { get { return m_out.Encoding; } }
-            public override void Write(char value) { lock (m_log) m_log.Append(value); m_out.Write(value); }
-        }
+        public readonly Device Device = new Device("ABCD");
+        public readonly IOEngine Engine = new IOEngine();
+        public readonly IOChannel Writer;
+        public readonly string Dir = Path.Combine(Path.GetTempPath(), "historian-" + Guid.NewGuid().ToString("N"));
+        public readonly string EndPoint;
+        public readonly StringWriter Log = new StringWriter();
+        public readonly SampleCache First;
+        readonly TextWriter m_out = Console.Out;
 
         public HistorianFixture()
         {
-            int devport = Protocols.ChannelTests.FreePort();
-            Url = "http://localhost:" + Protocols.ChannelTests.FreePort() + "/Selrivo.Historian";
-            m_device.ListenTcp(devport);
-            IOChannel writer = m_engine.CreateIOChannel("localhost", devport);
-            writer.Connect();
-            IOChannel.IOChannelComunicationErrors err;
-            writer.Write(P.MODBUS_TCP, 1, 400001, new byte[] { 0xD2, 0x04, 10, 0, 0xF4, 0x01, 1, 0 }, out err);
-            m_cycler = new Thread(() =>
-            {
-                for (int i = 0; !m_stop; i++)
-                {
-                    writer.Write(P.MODBUS_TCP, 1, 400002, new byte[] { (byte)(10 + i % 100), 0 }, out err);
-                    Thread.Sleep(200);
-                }
-            });
-            m_cycler.Start();
+            int port = Protocols.ChannelTests.FreePort();
+            Device.ListenTcp(port);
+            Writer = Engine.CreateIOChannel("localhost", port);
+            Writer.Connect();
+            // Registers come low byte first through 010: INT16 -1234, UINT16 250, UINT32 100000 (high word first).
+            Write(400001, 0x2E, 0xFB, 250, 0, 1, 0, 0xA0, 0x86);
 
-            HistorianConfiguration c = new HistorianConfiguration() { ListenServiceEndPoint = Url };
-            c.Channels.Add(new TCPChannelConfiguration() { Name = "CH0", Address = "localhost", Port = devport, ProtocolsParameters = "" });
-            HistorianDataTable t = new HistorianDataTable()
-            {
-                Name = "T1", SampleTime = 1, SampleAvgTime = 3, ServiceEndPoint = Url, DBName = "127.0.0.1,1"
-            };
-            t.ComunicationTask.Tasks.Add(new HistorianTask() { TaskRead = "CH0,MODBUS_TCP,1,400001,6" });
-            t.HistorianMetacolumns.Add(new HistorianMCSingleValue() { VCoordinates = "READTASK,0,0,UINT16", Formula = "Me/10" });
-            t.HistorianMetacolumns.Add(new HistorianMCAvgMinMax() { VCoordinates = "READTASK,0,2,UINT16", Formula = "" });
-            t.HistorianMetacolumns.Add(new HistorianMCEnergyCounter() { VCoordinates = "READTASK,0,4,UINT32", Formula = "" });
+            EndPoint = "http://localhost:" + Protocols.ChannelTests.FreePort() + "/Selrivo.Historian";
+            HistorianDataTable t = new HistorianDataTable { SampleTime = 1, SampleAvgTime = 2, ServiceEndPoint = EndPoint, DBBackupEnabled = true, DBBackupPath = Dir };
+            // Task 0 names node 0, so it is left out; the coordinates still read task 1.
+            t.ComunicationTask.Tasks.Add(new HistorianTask { TaskRead = "CH0,MODBUS_TCP,0,400001,4" });
+            t.ComunicationTask.Tasks.Add(new HistorianTask { TaskRead = "CH0,MODBUS_TCP,1,400001,4" });
+            t.HistorianMetacolumns.Add(new HistorianMCSingleValue { VCoordinates = "READTASK,1,0,INT16", Formula = "Me/100" });
+            t.HistorianMetacolumns.Add(new HistorianMCAvgMinMax { VCoordinates = "READTASK,1,2,UINT16" });
+            t.HistorianMetacolumns.Add(new HistorianMCEnergyCounter { VCoordinates = "READTASK,1,4,UINT32nx" });
+            HistorianConfiguration c = new HistorianConfiguration { ListenServiceEndPoint = EndPoint };
             c.HistorianDataTables.Add(t);
-            string dir = Path.Combine(Path.GetTempPath(), "hist" + Guid.NewGuid().ToString("N"));
-            Directory.CreateDirectory(dir);
-            HistorianConfiguration.Save(dir + "/Historian.xml", c);
+            c.Channels.Add(new TCPChannelConfiguration { Name = "CH0", Address = "localhost", Port = port, IDMatchResponse = "" });
+            Directory.CreateDirectory(Dir);
+            HistorianConfiguration.Save(Path.Combine(Dir, "Historian.xml"), c);
 
-            HistorianLibrary.DiagnosticChanged += (s, e) => Diagnostic = e;
-            Console.SetOut(new Tee(m_console, Log));
-            Assert.True(HistorianLibrary.Init(new[] { dir }, false, true, null));
+            Console.SetOut(TextWriter.Synchronized(Log));
+            Assert.True(HistorianLibrary.Init(new[] { Dir }, false, true, null));
+            First = Next(30);
         }
 
-        public Client NewClient()
+        public void Write(int address, params byte[] data)
         {
-            return new Client(new BasicHttpBinding(), new EndpointAddress(Url));
+            IOChannel.IOChannelComunicationErrors err;
+            Assert.True(Writer.Write(P.MODBUS_TCP, 1, address, data, out err), err.ToString());
+        }
+
+        /// <summary>The next sample of the poller, taken as the service hands it out.</summary>
+        public SampleCache Next(int seconds = 10)
+        {
+            SampleCache s = null;
+            for (int i = 0; i < seconds * 10 && s == null; i++)
+            {
+                if (new HistorianService().Pop("TASK_1", new DBDiagnostic(), out s) != SelriVo.Historian.HistorianServiceResult.SuccessDataExists)
+                    Thread.Sleep(100);
+            }
+            Assert.NotNull(s);
+            return s;
         }
 
         public void Dispose()
         {
-            m_stop = true;
-            m_cycler.Join();
             HistorianLibrary.Exit();
-            Console.SetOut(m_console);
-            m_engine.Dispose();
-            m_device.Stop();
+            Console.SetOut(m_out);
+            Engine.Dispose();
+            Device.Stop();
+            Directory.Delete(Dir, true);
         }
     }
 
     public class HistorianTests : IClassFixture<HistorianFixture>
     {
-        readonly HistorianFixture m_h;
+        readonly HistorianFixture m_f;
 
-        public HistorianTests(HistorianFixture h)
+        public HistorianTests(HistorianFixture f) { m_f = f; }
+
+        static void Equal(double[] expected, double[] actual)
         {
-            m_h = h;
+            Assert.Equal(expected.Length, actual.Length);
+            for (int i = 0; i < expected.Length; i++) Assert.Equal(expected[i], actual[i], 6);
         }
 
         [Fact]
-        public void Poller_TurnsDeviceRegistersIntoSamples_ServedOverWcf()
+        public void Poller_TurnsDeviceRegistersIntoSingleValueAvgMinMaxAndEnergySamples()
         {
-            Client client = m_h.NewClient();
-            SampleCache s = null;
-            DateTime until = DateTime.Now.AddSeconds(30);
-            // Columns: C1 Avg,Q; C2 Avg,Min,Max,Q; C3 Counter,Price,Q. Min and Max come from the
-            // reads within the interval, so they differ while the register counts.
-            while (DateTime.Now < until && (s == null || !(s.V[3] < s.V[4])))
+            // C1 Avg,Q (formula Me/100); C2 Avg,Min,Max,Q; C3 Counter,Price (CONSTVAL 0.25 by default),Q.
+            Equal(new double[] { -12.34, 100, 250, 250, 250, 100, 100000, 0.25, 100 }, m_f.First.V);
+            Assert.Equal(0, m_f.First.TimeStamp.Second % 2);
+        }
+
+        [Fact]
+        public void AvgMinMax_TakesTheExtremesOfTheReadsOfItsInterval()
+        {
+            ManualResetEvent read = new ManualResetEvent(false);
+            ulong reads = 0;
+            HistorianLibrary.DiagnosticChangedEventHandler h = (s, e) => { if (e.GoodComunications != reads) { reads = e.GoodComunications; read.Set(); } };
+            HistorianLibrary.DiagnosticChanged += h;
+            try
             {
-                SampleCache got;
-                if (client.Pop("TASK_1", new DBDiagnostic(), out got) == SelriVo.Historian.HistorianServiceClient.HistorianServiceResult.SuccessDataExists)
-                    s = got;
-                else
-                    Thread.Sleep(500);
+                while (new HistorianService().Pop("TASK_1", new DBDiagnostic(), out SampleCache old) == SelriVo.Historian.HistorianServiceResult.SuccessDataExists) { }
+                // A new value after every read: the two reads of an interval see values 10 apart.
+                for (int v = 100; v < 160; v += 10)
+                {
+                    read.Reset();
+                    Assert.True(read.WaitOne(5000));
+                    m_f.Write(400002, (byte)v, 0);
+                }
             }
-            Assert.NotNull(s);
-            Assert.Equal(9, s.V.Length);
-            Assert.Equal(123.4, s.V[0], 6);
-            Assert.Equal(100, s.V[1]);
-            Assert.True(s.V[3] < s.V[4], "min " + s.V[3] + " max " + s.V[4]);
-            Assert.InRange(s.V[2], s.V[3], s.V[4]);
-            Assert.InRange(s.V[3], 10, 109);
-            Assert.InRange(s.V[4], 10, 109);
-            Assert.Equal(66036, s.V[6]);
-            Assert.Equal(0.25, s.V[7]);
-            Assert.Equal(0, (s.TimeStamp.Ticks / TimeSpan.TicksPerSecond) % 3);
+            finally { HistorianLibrary.DiagnosticChanged -= h; }
+            bool spread = false;
+            SampleCache s;
+            while (new HistorianService().Pop("TASK_1", new DBDiagnostic(), out s) == SelriVo.Historian.HistorianServiceResult.SuccessDataExists)
+            {
+                Assert.True(s.V[3] <= s.V[2] && s.V[2] <= s.V[4]);
+                spread |= s.V[4] - s.V[3] == 10 && s.V[2] == s.V[3] + 5;
+            }
+            Assert.True(spread);
         }
 
         [Fact]
-        public void Pop_ReportsDiagnostics_AndFailsForAnUnknownTask()
+        public void Service_AnswersPopOnLoopbackToHistorianServiceClient()
         {
-            Client client = m_h.NewClient();
-            SampleCache got;
-            Assert.NotEqual(SelriVo.Historian.HistorianServiceClient.HistorianServiceResult.Failed,
-                client.Pop("TASK_1", new DBDiagnostic() { DBSize = 77, DBMaxSamples = 1000 }, out got));
-            FBHistorianDiagnostic d = m_h.Diagnostic;
-            Assert.Equal(77, d.DBdiagnostic.DBSize);
-            Assert.True(d.ServicePops > 0 && d.GoodComunications > 0 && d.BadComunications == 0);
-            Assert.Equal(SelriVo.Historian.HistorianServiceClient.HistorianServiceResult.Failed, client.Pop("TASK_9", new DBDiagnostic(), out got));
-        }
-
-        [Fact]
-        public void DBEngine_RunsUpToTheConnectionAndReportsItsFailure()
-        {
-            DateTime until = DateTime.Now.AddSeconds(10);
-            while (DateTime.Now < until && !m_h.Log.ToString().Contains("Database 127.0.0.1,1 connect failed"))
+            Client client = new Client(new BasicHttpBinding(), new EndpointAddress(m_f.EndPoint));
+            SampleCache s = null;
+            for (int i = 0; i < 50 && client.Pop("TASK_1", new DBDiagnostic(), out s) != ServiceResult.SuccessDataExists; i++)
                 Thread.Sleep(200);
-            Assert.Contains("Historian T1, Database 127.0.0.1,1 connect failed", m_h.Log.ToString());
+            Assert.NotNull(s);
+            Equal(new double[] { -12.34, 100 }, new[] { s.V[0], s.V[1] });
+            Assert.Equal(ServiceResult.Failed, client.Pop("TASK_9", new DBDiagnostic(), out s));
+            client.Close();
+        }
+
+        [Fact]
+        public void Diagnostics_ReportCommunicationQueueAndTheDatabaseStateOfThePop()
+        {
+            FBHistorianDiagnostic d = null;
+            HistorianLibrary.DiagnosticChangedEventHandler h = (s, e) => { if (e.DBdiagnostic != null && e.DBdiagnostic.DBSize == 7) d = e; };
+            HistorianLibrary.DiagnosticChanged += h;
+            Client client = new Client(new BasicHttpBinding(), new EndpointAddress(m_f.EndPoint));
+            client.Pop("TASK_1", new DBDiagnostic { DBSize = 7, DBMaxSamples = 70, AvgTime = 2 }, out SampleCache s);
+            client.Close();
+            HistorianLibrary.DiagnosticChanged -= h;
+            Assert.NotNull(d);
+            Assert.Equal(70, d.DBdiagnostic.DBMaxSamples);
+            Assert.True(d.ServicePops > 0 && d.GoodComunications > 0 && d.BadComunications == 0);
+            Assert.True(d.Tasks[0].GoodCalls > 0);
+        }
+
+        [Fact]
+        public void DBEngine_NamesItsColumnsAndRunsUpToTheSqlServerConnectionAndSqlcmd()
+        {
+            HistorianDataTable t = HistorianLibrary.GentDataTableConfig("TASK_1");
+            string[] names = new string[t.GetTotalColumns()];
+            for (int i = 0; i < names.Length; i++) names[i] = t.GetColumnName(i);
+            Assert.Equal("C1_Avg C1_Q C2_Avg C2_Min C2_Max C2_Q C3_Counter C3_Price C3_Q", string.Join(" ", names));
+            string log = m_f.Log.ToString();
+            Assert.Contains("Historian Historian1, Database SELRIVO-BMS\\SQLEXPRESS connect failed", log);
+            Assert.Contains("Impossibile effettuare il backup DB sul file " + m_f.Dir + "\\Start Backup.bak", log);
+        }
+
+        [Fact]
+        public void LoadOrCreate_WritesASampleWhoseTasksReadItsChannel()
+        {
+            string file = Path.Combine(m_f.Dir, "sample.xml");
+            HistorianConfiguration.LoadOrCreate(file);
+            HistorianConfiguration c = HistorianConfiguration.Load(file);
+            Assert.All(c.HistorianDataTables[0].ComunicationTask.Tasks, k => Assert.StartsWith(c.Channels[0].Name + ",", k.TaskRead));
+            Assert.All(c.HistorianDataTables[0].HistorianMetacolumns, m => Assert.StartsWith("READTASK,", m.VCoordinates));
         }
     }
 }

@@ -22,27 +22,27 @@ namespace Embedded.Tests.Services
         public void PlantIsUploadedAndReloaded()
         {
             var config = m_server.Open<IConfigurationServices>(m_server.Configuration.ConfigurationEndPoint);
-            Assert.Equal(PLCSketch.ConfigurationService.ServiceResult.UnknownUser, config.Login("admin", "wrong"));
-            Assert.Equal(PLCSketch.ConfigurationService.ServiceResult.Success, config.Login("admin", "admin"));
+            Assert.Equal(global::PLCSketch.ConfigurationService.ServiceResult.UnknownUser, config.Login("admin", "wrong"));
+            Assert.Equal(global::PLCSketch.ConfigurationService.ServiceResult.Success, config.Login("admin", "admin"));
             GetPlantSlotsResponse slots = config.GetPlantSlots(new GetPlantSlotsRequest());
-            PLCSketch.ConfigurationService.PlantSlotDescriptor slot = slots.slots.Single(s => s.PlantID == "Demo");
-            Assert.Equal(PLCSketch.ConfigurationService.ServiceResult.UnhautorizedUser, config.UploadOPC(Text("")));
+            global::PLCSketch.ConfigurationService.PlantSlotDescriptor slot = slots.slots.Single(s => s.PlantID == "Demo");
+            Assert.Equal(global::PLCSketch.ConfigurationService.ServiceResult.UnhautorizedUser, config.UploadOPC(Text("")));
             slot.Name = "Uploaded plant";
-            Assert.Equal(PLCSketch.ConfigurationService.ServiceResult.Success, config.SetPlantSlot(slot));
-            Assert.Equal(PLCSketch.ConfigurationService.ServiceResult.Success, config.DisconnectClients());
+            Assert.Equal(global::PLCSketch.ConfigurationService.ServiceResult.Success, config.SetPlantSlot(slot));
+            Assert.Equal(global::PLCSketch.ConfigurationService.ServiceResult.Success, config.DisconnectClients());
             var plant = SelriVo.IO.OPCNet.Namespace.OPCNetNamespace.Load(m_server.DataPath + "/Namespace.xml");
             plant.Items.Add(new SelriVo.IO.OPCNet.Namespace.OPCNetAnalogElement { ItemID = "CH1:Level", Protocol = SelriVo.IO.Drivers.Protocols.Protocols.MODBUS_TCP, Address = 400021.ToString("X6"), NativeDataType = SelriVo.IO.OPCNet.OPCNetTypeCode.Int16 });
             var file = new MemoryStream();
             SelriVo.IO.OPCNet.Namespace.OPCNetNamespace.Save(file, plant);
             file.Position = 0;
-            Assert.Equal(PLCSketch.ConfigurationService.ServiceResult.Success, config.UploadOPC(file));
-            Assert.Equal(PLCSketch.ConfigurationService.ServiceResult.Success, config.UploadTrends(Text(File.ReadAllText(m_server.DataPath + "/DataLogger.xml").Replace("<Name>Temperatures</Name>", "<Name>Level</Name>").Replace("CH1:Temperature", "CH1:Level"))));
-            var user = new PLCSketch.ConfigurationService.UserDescriptor { Name = "Uploaded", UserName = "uploaded", Password = "uploaded1", Level = UserSecurityCategories.Supervisor };
-            Assert.Equal(PLCSketch.ConfigurationService.ServiceResult.Success, config.UploadUser(user));
-            Assert.Equal(PLCSketch.ConfigurationService.ServiceResult.Duplicated, config.UploadUser(user));
-            Assert.Equal(PLCSketch.ConfigurationService.ServiceResult.Success, config.ReloadPlant());
+            Assert.Equal(global::PLCSketch.ConfigurationService.ServiceResult.Success, config.UploadOPC(file));
+            Assert.Equal(global::PLCSketch.ConfigurationService.ServiceResult.Success, config.UploadTrends(Text(File.ReadAllText(m_server.DataPath + "/DataLogger.xml").Replace("<Name>Temperatures</Name>", "<Name>Level</Name>").Replace("CH1:Temperature", "CH1:Level"))));
+            var user = new global::PLCSketch.ConfigurationService.UserDescriptor { Name = "Uploaded", UserName = "uploaded", Password = "uploaded1", Level = UserSecurityCategories.Supervisor };
+            Assert.Equal(global::PLCSketch.ConfigurationService.ServiceResult.Success, config.UploadUser(user));
+            Assert.Equal(global::PLCSketch.ConfigurationService.ServiceResult.Duplicated, config.UploadUser(user));
+            Assert.Equal(global::PLCSketch.ConfigurationService.ServiceResult.Success, config.ReloadPlant());
             Assert.Equal("SelriVo Server", config.GetServerName(new GetServerNameRequest()).servername);
-            Assert.Equal(PLCSketch.ConfigurationService.ServiceResult.Success, config.Logout());
+            Assert.Equal(global::PLCSketch.ConfigurationService.ServiceResult.Success, config.Logout());
 
             using (var c = m_server.Login("uploaded", "uploaded1"))
             {
@@ -62,7 +62,7 @@ namespace Embedded.Tests.Services
         public void AgentReportsDiagnosticsAndRestartsTheService()
         {
             var agent = m_server.Open<IAgentWebService>(m_server.Configuration.AgentEndPoint);
-            PLCSketch.AgentService.ServerDiagnostic d = agent.GetHMIDiagnostic().Single();
+            global::PLCSketch.AgentService.ServerDiagnostic d = agent.GetHMIDiagnostic().Single();
             Assert.Equal("SelriVo Server", d.ServerName);
             Assert.True(d.ServerRunning);
             Assert.Contains(d.ChannelStatus, c => c.ChannelName == "CH1");
