@@ -45,16 +45,16 @@ namespace Embedded.Tests.Server
             File.WriteAllText(DataPath + "/Alarms.xml", File.ReadAllText(DataPath + "/Alarms.xml").Replace("<smtpPort>2525</smtpPort>", "<smtpPort>" + Smtp.Port + "</smtpPort>")
                 .Replace("<PollingTime>20000</PollingTime>", "<PollingTime>500</PollingTime>"));
             AgentAddress = "http://localhost:" + FreePort() + "/SelriVo.Agent";
-            File.WriteAllText(DataPath + "/SelriVo Server.exe.config", File.ReadAllText(DataPath + "/SelriVo Server.exe.config").Replace("http://localhost:9999/SelriVo.Agent", AgentAddress));
             File.WriteAllText(DataPath + "/ModbusSlave.xml", File.ReadAllText(DataPath + "/ModbusSlave.xml").Replace("<ListenPort>5502</ListenPort>", "<ListenPort>" + ModbusPort + "</ListenPort>"));
             File.WriteAllText(DataPath + "/Channels.xml", File.ReadAllText(DataPath + "/Channels.xml").Replace("<Port>5020</Port>", "<Port>" + devicePort + "</Port>"));
             ServerConfiguration configuration = ServerConfiguration.Load(DataPath + "/Services.xml");
             configuration.WebEndPoint = Address;
+            configuration.AgentEndPoint = AgentAddress;
             configuration.ConfigurationEndPoint = ConfigurationAddress = "http://localhost:" + FreePort() + "/SelriVo.ConfigurationServer";
             ServerConfiguration.Save(DataPath + "/Services.xml", configuration);
             // The licence of every user: the limits the code gives BASICS, with one client per plant.
             LicenseList licenses = new LicenseList();
-            licenses.Licenses.Add(new LicenseDescriptor { Name = "BASICS", MaxClients = 1 });
+            licenses.Licenses.Add(License());
             LicenseList.Save(DataPath + "/Licenses.xml", licenses);
 
             var started = new ManualResetEventSlim();
@@ -63,6 +63,11 @@ namespace Embedded.Tests.Server
             m_process.OutputDataReceived += (s, e) => { lock (m_output) m_output.WriteLine(e.Data); if (e.Data != null && e.Data.Contains("Service host started")) started.Set(); };
             m_process.BeginOutputReadLine();
             if (!started.Wait(60000)) throw new Exception("server did not start: " + Output);
+        }
+
+        protected virtual LicenseDescriptor License()
+        {
+            return new LicenseDescriptor { Name = "BASICS", MaxClients = 1 };
         }
 
         static int FreePort()

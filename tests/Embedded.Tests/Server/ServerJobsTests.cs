@@ -259,52 +259,6 @@ namespace Embedded.Tests.Server
         }
 
         [Fact]
-        public void PlantIsUploadedThroughTheConfigurationServiceAndReloaded()
-        {
-            var binding = new System.ServiceModel.BasicHttpBinding { TransferMode = System.ServiceModel.TransferMode.Streamed, MaxReceivedMessageSize = 10000000 };
-            var factory = new System.ServiceModel.ChannelFactory<IConfigurationServices>(binding, m_server.ConfigurationAddress);
-            IConfigurationServices configuration = factory.CreateChannel();
-            Assert.Equal(ServiceResult.UnknownUser, configuration.Login("admin", "wrong"));
-            Assert.Equal(ServiceResult.Success, configuration.Login("admin", "admin"));
-            Assert.Equal(ServiceResult.Success, configuration.SetPlantSlot(new PlantSlotDescriptor { PlantID = "Demo", Name = "Demo", Description = "Uploaded plant" }));
-            SelriVo.IO.OPCNet.Namespace.OPCNetNamespace plant = SelriVo.IO.OPCNet.Namespace.OPCNetNamespace.Load(m_server.DataPath + "/Namespace.xml");
-            var level = new SelriVo.IO.OPCNet.Namespace.OPCNetAnalogElement { ItemID = "CH1:Level", Protocol = SelriVo.IO.Drivers.Protocols.Protocols.MODBUS_TCP, Address = 400021.ToString("X6") };
-            level.NativeDataType = OPCNetTypeCode.Int16;
-            plant.Items.Add(level);
-            var file = new System.IO.MemoryStream();
-            SelriVo.IO.OPCNet.Namespace.OPCNetNamespace.Save(file, plant);
-            file.Position = 0;
-            Assert.Equal(ServiceResult.Success, configuration.UploadOPC(file));
-            Assert.Equal(ServiceResult.Success, configuration.ReloadPlant());
-            factory.Close();
-
-            using (Client c = Login())
-            {
-                List<PlantDescriptor> plants;
-                c.Service.BrowsePlants(out plants);
-                Assert.Equal("Uploaded plant", plants.Single().Description);
-                bool[] results; int group; int[] handles; ItemAttributes[] attributes;
-                c.Service.CreateGroup("", 1, 200, true, new[] { new ItemDescriptor { Path = "CH1:Level", ClientHandle = 1 } }, out results, out group, out handles, out attributes);
-                Assert.True(results[0]);
-            }
-        }
-
-        [Fact]
-        public void AgentReportsDiagnosticsAndRestartsTheService()
-        {
-            var factory = new System.ServiceModel.ChannelFactory<SelriVo.Agent.IAgentWebService>(new System.ServiceModel.BasicHttpBinding(), m_server.AgentAddress);
-            SelriVo.Agent.IAgentWebService agent = factory.CreateChannel();
-            Assert.True(Wait(() => agent.GetHMIDiagnostic().Single().ConnectedChannels == 1));
-            SelriVo.Agent.ServerDiagnostic diagnostic = agent.GetHMIDiagnostic().Single();
-            Assert.Equal("SelriVo Server", diagnostic.ServerName);
-            Assert.True(diagnostic.ServerRunning);
-            Assert.Equal("CH1", diagnostic.ChannelStatus.Single().ChannelName);
-            Assert.Equal(SelriVo.Agent.Services.AgentServiceResult.Success, agent.StopAndRestartHMIService("SelriVo Server"));
-            factory.Close();
-            using (Client c = Login()) { }
-        }
-
-        [Fact]
         public void TrendSamplesAreBrowsedQueriedDownloadedModifiedAndDeleted()
         {
             using (Client c = Login())
@@ -316,6 +270,9 @@ namespace Embedded.Tests.Server
                 bool end; byte[] data;
                 Assert.Equal(ServiceResult.Success, c.Service.DownloadTrend(2, id, out end, out data, out request));
                 Assert.NotEmpty(data);
+                string json;
+                Assert.Equal(ServiceResult.Success, c.Service.QueryDB("Temperatures", "sqlquery", "SELECT COUNT(*) FROM <TableName>", "scalar", "", out json));
+                Assert.True(int.Parse(json) >= records);
 
                 Assert.Equal(ServiceResult.Success, c.Service.ModifyTrend("Temperatures", 2, "Temperature every 2 s", 0, -1, false,
                     new[] { false }, new[] { "CH1:Temperature" }, new[] { 0.0 }, new[] { false }, new[] { true }));

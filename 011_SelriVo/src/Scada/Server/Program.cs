@@ -31,9 +31,7 @@ namespace Scada.Server
         /// </summary>
         public static WindowsLog WindowsLog = new WindowsLog("SEDesktop",0, ConsoleMode, false); 
 
-        static ServiceHost m_host, m_configurationhost, m_agenthost;
-
-        internal static bool ServiceHostRunning { get { return m_host != null; } }
+        static ServiceHost m_host;
         static ServerConfiguration m_configuration;
 
         /// <summary>
@@ -50,14 +48,7 @@ namespace Scada.Server
             try { m_configuration = ServerConfiguration.Load(Files.ServicesConfigurationFullFileName); }
             catch { WindowsLog.WriteEntry(Resources.ERROR_CONSOLE_CANNOTOPENSERVICECONFIGURATION, System.Diagnostics.EventLogEntryType.Warning); m_configuration = new ServerConfiguration(); }
             StartServiceHost();
-            // The agent service of the designer, at the AgentEndPoint setting of the configuration file.
-            string agent = System.Configuration.ConfigurationManager.AppSettings["AgentEndPoint"];
-            if (agent != null)
-            {
-                m_agenthost = new ServiceHost(new SelriVo.Agent.AgentWebService());
-                m_agenthost.AddServiceEndpoint(typeof(SelriVo.Agent.IAgentWebService), new BasicHttpBinding(), agent);
-                m_agenthost.Open();
-            }
+            StartConfigurationHosts();
 
             string line;
             while ((line = Console.ReadLine()) != null && line.Trim().ToLower() != "quit")
@@ -89,7 +80,6 @@ namespace Scada.Server
             if (line == null) System.Threading.Thread.Sleep(System.Threading.Timeout.Infinite);
             Console.WriteLine(Resources.MESSAGE_QUITMESSAGE);
             StopServiceHost();
-            if (m_agenthost != null) m_agenthost.Close();
             Server.Shutdown();
             Console.WriteLine(Resources.MESSAGE_SERVERSTOPPED);
         }
@@ -98,9 +88,11 @@ namespace Scada.Server
         /// Mono's WSDualHttpBinding throws NotImplementedException from CreateBindingElements, so
         /// a net.tcp address (duplex over TCP) is the one that runs there.
         /// </summary>
-        internal static void StartServiceHost()
+        internal static bool ServiceHostRunning { get { return m_host != null; } }
+
+        internal static bool StartServiceHost()
         {
-            if (m_host != null) { Console.WriteLine(Resources.MESSAGE_SERVICEHOSTSTARTED, m_configuration.WebEndPoint); return; }
+            if (m_host != null) { Console.WriteLine(Resources.MESSAGE_SERVICEHOSTSTARTED, m_configuration.WebEndPoint); return true; }
             try
             {
                 WindowsLog.WriteEntry(string.Format(Resources.MESSAGE_STARTSERVICEHOST, m_configuration.WebEndPoint), System.Diagnostics.EventLogEntryType.Information);
@@ -111,30 +103,48 @@ namespace Scada.Server
 
                 m_host.Open();
                 WindowsLog.WriteEntry(string.Format(Resources.MESSAGE_SERVICEHOSTSTARTED, address), System.Diagnostics.EventLogEntryType.Information);
-                if (m_configuration.ConfigurationEndPointEnable)
-                {
-                    // The designer uploads plants with a streamed BasicHttpBinding of 10 MB messages.
-                    BasicHttpBinding upload = new BasicHttpBinding { TransferMode = TransferMode.Streamed, MaxReceivedMessageSize = 10000000, MaxBufferSize = 10000000 };
-                    m_configurationhost = new ServiceHost(new ConfigurationServices());
-                    m_configurationhost.AddServiceEndpoint(typeof(IConfigurationServices), upload, m_configuration.ConfigurationEndPoint);
-                    m_configurationhost.Open();
-                    WindowsLog.WriteEntry(string.Format(Resources.MESSAGE_SERVICEHOSTSTARTED, m_configuration.ConfigurationEndPoint), System.Diagnostics.EventLogEntryType.Information);
-                }
+                return true;
             }
             catch (Exception e)
             {
                 m_host = null;
                 WindowsLog.WriteEntry(Resources.MESSAGE_CANNOTSTARTSERVICEHOST + " " + e.Message, System.Diagnostics.EventLogEntryType.Error);
+                return false;
+            }
+        }
+
+        /// <summary>
+        /// The configuration service (uploads of the designer) and the agent, over streamed BasicHttpBinding as
+        /// their clients in 006 call them. They live as long as the program.
+        /// </summary>
+        static void StartConfigurationHosts()
+        {
+            BasicHttpBinding binding = new BasicHttpBinding { MaxReceivedMessageSize = 10000000, MaxBufferSize = 10000000, TransferMode = TransferMode.Streamed };
+            if (m_configuration.ConfigurationEndPointEnable)
+                OpenHost(new ServiceHost(new ConfigurationServices()), typeof(PLCSketch.ConfigurationService.IConfigurationServices), binding, m_configuration.ConfigurationEndPoint);
+            if (m_configuration.AgentEndPointEnable)
+                OpenHost(new ServiceHost(new AgentWebService()), typeof(PLCSketch.AgentService.IAgentWebService), binding, m_configuration.AgentEndPoint);
+        }
+
+        static void OpenHost(ServiceHost host, Type contract, Binding binding, string address)
+        {
+            try
+            {
+                host.AddServiceEndpoint(contract, binding, address);
+                host.Open();
+                WindowsLog.WriteEntry(string.Format(Resources.MESSAGE_SERVICEHOSTSTARTED, address), System.Diagnostics.EventLogEntryType.Information);
+            }
+            catch (Exception e)
+            {
+                WindowsLog.WriteEntry(Resources.MESSAGE_CANNOTSTARTSERVICEHOST + " " + address + " " + e.Message, System.Diagnostics.EventLogEntryType.Error);
             }
         }
 
         internal static void StopServiceHost()
         {
             if (m_host == null) { Console.WriteLine(Resources.MESSAGE_NOSERVICEHOSTRUNNING); return; }
-            foreach (ServiceHost host in new[] { m_host, m_configurationhost })
-                if (host != null)
-                    try { host.Close(); } catch { host.Abort(); }
-            m_host = m_configurationhost = null;
+            try { m_host.Close(); } catch { m_host.Abort(); }
+            m_host = null;
             WindowsLog.WriteEntry(Resources.MESSAGE_SERVICEHOSTSTOPPED, System.Diagnostics.EventLogEntryType.Information);
         }
     }

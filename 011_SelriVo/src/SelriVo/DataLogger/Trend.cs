@@ -561,7 +561,7 @@ namespace SelriVo.DataLogger {
             try {
               if (param2.ToLower() == "scalar") {
                 using (OleDbCommand cmd = new OleDbCommand(Scada.Server.Logs.JetSql.ToSqlite(param1), Engine.DBConnection)) {
-                  cmd.ExecuteScalar();
+                  jsonObject = new System.Web.Script.Serialization.JavaScriptSerializer().Serialize(cmd.ExecuteScalar());
                   return true;
                 }
               } else if (param2.ToLower() == "table") {
@@ -570,6 +570,7 @@ namespace SelriVo.DataLogger {
                 OleDbCommandBuilder builder = new OleDbCommandBuilder(da);
                 DataTable t = new DataTable { Locale = CultureInfo.InvariantCulture };
                 da.Fill(t);
+                jsonObject = new System.Web.Script.Serialization.JavaScriptSerializer().Serialize(t.Rows.Cast<DataRow>().Select(r => t.Columns.Cast<DataColumn>().ToDictionary(c => c.ColumnName, c => r[c])));
                 return true;
               } else {
                 return false;

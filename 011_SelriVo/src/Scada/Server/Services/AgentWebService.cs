@@ -1,100 +1,104 @@
 using System;
-using System.Collections.Generic;
 using System.Diagnostics;
 using System.Linq;
 using System.ServiceModel;
-using Scada.Server;
-using Scada.Server.NameSpace;
-using SelriVo.Agent.Services;
+using System.Threading.Tasks;
+using PLCSketch.AgentService;
 using SelriVo.IO.Drivers;
 
-namespace SelriVo.Agent.Services
+namespace Scada.Server.Services
 {
-    public enum AgentServiceResult
-    {
-        Success,
-        Failed,
-        ServiceNotInstalled,
-    }
-}
-
-namespace SelriVo.Agent
-{
-    /// <summary>State of an HMI server as the agent reports it (006 AgentService).</summary>
-    public class ServerDiagnostic
-    {
-        public string ServerName;
-        public bool ServiceInstalled;
-        public bool ServerRunning;
-        public DateTime Start;
-        public string Version;
-        public int Threads;
-        public long WorkingSet, PeakWorkingSet, VirtualMemorySize, PeakVirtualMemorySize;
-        public int TotalChannels, ConnectedChannels;
-        public ChannelStatusDescriptor[] ChannelStatus;
-    }
-
-    /// <summary>The DDC (soft PLC) service is not part of this program: it is never installed here.</summary>
-    public class DDCServiceDiagnostic
-    {
-        public bool ServiceInstalled;
-        public bool ServiceRunning;
-    }
-
     /// <summary>
-    /// The agent service of the designer (006 AgentService, "SelriVo.Agent"): diagnostics of this
-    /// HMI server and the restart of its service host.
+    /// The agent endpoint ("SelriVo.Agent") that the designer (006 UIExportWeb) calls after an upload: the diagnostic
+    /// of this server (process, channels) and the stop, start and restart of its HMI service host, the
+    /// ScadaServices host. This server runs no DDC service, so the DDC operations answer ServiceNotInstalled.
     /// </summary>
-    [ServiceContract(Namespace = "Agent")]
-    public interface IAgentWebService
-    {
-        [OperationContract] [return: MessageParameter(Name = "diagnostics")] ServerDiagnostic[] GetHMIDiagnostic();
-        [OperationContract] void ResetStatistics(string servername);
-        [OperationContract] [return: MessageParameter(Name = "diagnostic")] DDCServiceDiagnostic GetDDCServiceDiagnostic();
-        [OperationContract] AgentServiceResult StartDDCService();
-        [OperationContract] AgentServiceResult StopDDCService();
-        [OperationContract] AgentServiceResult StartHMIService(string servername);
-        [OperationContract] AgentServiceResult StopHMIService(string servername);
-        [OperationContract] AgentServiceResult StopAndRestartHMIService(string servername);
-    }
-
-    [ServiceBehavior(InstanceContextMode = InstanceContextMode.Single, ConcurrencyMode = ConcurrencyMode.Single)]
+    [ServiceBehavior(InstanceContextMode = InstanceContextMode.Single)]
     internal class AgentWebService : IAgentWebService
     {
+        int m_restarts;
+        string m_lastRestartReason = "";
+
+        public AgentDiagnostic GetAgentDiagnostic() { return new AgentDiagnostic(); }
+
         public ServerDiagnostic[] GetHMIDiagnostic()
         {
             Process p = Process.GetCurrentProcess();
-            List<ChannelStatusDescriptor> channels;
-            new ScadaServices { Session = new Session("SelriVo Agent", "SelriVo Agent", 0, null, null) }.GetDiagnotics(out _, out channels);
+            p.Refresh();
+            ChannelStatusDescriptor[] channels = Server.OPCNetServer.GetStatistics().Select(cs => new ChannelStatusDescriptor
+            {
+                ChannelName = cs.ChannelName, Connected = cs.Connected, ConnectionStart = cs.ConnectionStart,
+                TotalDataSent = cs.TotalDataSent, TotalDataReceived = cs.TotalDataReceived, TotalRequests = cs.TotalRequests,
+                TotalTimeoutResponses = cs.TotalTimeoutResponses, TotalResponses = cs.TotalResponses, TotalGoodResponses = cs.TotalGoodResponses,
+                TotalBadResponses = cs.TotalBadResponses, Reconnections = cs.Reconnections, AverageTimeResponse = cs.AverageTimeResponse,
+                StatisticsStart = cs.StatisticsStart, MinTimeResponse = cs.MinTimeResponse, MaxTimeResponse = cs.MaxTimeResponse,
+                TotalExtraTimeouts = cs.TotalExtraTimeouts, QueueActions = cs.QueueActions, MaxQueueActions = cs.MaxQueueActions,
+                LastDisconnection = cs.LastDisconnection, Disconnections = cs.Disconnections, Info = cs.Info, ActualServerTime = DateTime.Now
+            }).ToArray();
             return new[] { new ServerDiagnostic
             {
-                ServerName = Scada.Server.Server.Name, ServiceInstalled = true, ServerRunning = Program.ServiceHostRunning,
-                Start = p.StartTime, Version = typeof(AgentWebService).Assembly.GetName().Version.ToString(), Threads = p.Threads.Count,
-                WorkingSet = p.WorkingSet64, PeakWorkingSet = p.PeakWorkingSet64, VirtualMemorySize = p.VirtualMemorySize64, PeakVirtualMemorySize = p.PeakVirtualMemorySize64,
-                TotalChannels = channels.Count, ConnectedChannels = channels.Count(c => c.Connected), ChannelStatus = channels.ToArray()
+                ServerName = Server.Name, ServiceInstalled = true, ServerRunning = Program.ServiceHostRunning,
+                Start = p.StartTime, Version = typeof(Server).Assembly.GetName().Version.ToString(), Threads = p.Threads.Count,
+                WorkingSet = p.WorkingSet64, PeakWorkingSet = p.PeakWorkingSet64, VirtualMemorySize = p.VirtualMemorySize64,
+                PeakVirtualMemorySize = p.PeakVirtualMemorySize64, Restarts = m_restarts, LastRestartReason = m_lastRestartReason,
+                ChannelStatus = channels, TotalChannels = channels.Length, ConnectedChannels = channels.Count(c => c.Connected), LastTest = DateTime.Now
             } };
         }
 
         public void ResetStatistics(string servername)
         {
-            foreach (var s in Scada.Server.Server.OPCNetServer.GetStatistics())
-                Scada.Server.Server.OPCNetServer.ResetChannelStatistics(s.ChannelName);
+            if (servername != Server.Name) return;
+            foreach (ChannelStatistics cs in Server.OPCNetServer.GetStatistics())
+                Server.OPCNetServer.ResetChannelStatistics(cs.ChannelName);
         }
 
-        public DDCServiceDiagnostic GetDDCServiceDiagnostic() { return new DDCServiceDiagnostic(); }
+        /// <summary>Nothing to refresh: the diagnostic is read when asked.</summary>
+        public void Update() { }
+
+        public AgentServiceResult StartHMIService(string servername)
+        {
+            if (servername != Server.Name) return AgentServiceResult.ServiceNotInstalled;
+            return Program.StartServiceHost() ? AgentServiceResult.Success : AgentServiceResult.Failed;
+        }
+
+        public AgentServiceResult StopHMIService(string servername)
+        {
+            if (servername != Server.Name) return AgentServiceResult.ServiceNotInstalled;
+            Program.StopServiceHost();
+            return AgentServiceResult.Success;
+        }
+
+        public AgentServiceResult StopAndRestartHMIService(string servername)
+        {
+            if (servername != Server.Name) return AgentServiceResult.ServiceNotInstalled;
+            Program.StopServiceHost();
+            m_restarts++;
+            m_lastRestartReason = "Agent";
+            return Program.StartServiceHost() ? AgentServiceResult.Success : AgentServiceResult.Failed;
+        }
+
+        public DDCServiceDiagnostic GetDDCServiceDiagnostic() { return null; }
+        public byte[] GetDDCLog() { return new byte[0]; }
         public AgentServiceResult StartDDCService() { return AgentServiceResult.ServiceNotInstalled; }
         public AgentServiceResult StopDDCService() { return AgentServiceResult.ServiceNotInstalled; }
+        public AgentServiceResult StopAndRestartDDCService() { return AgentServiceResult.ServiceNotInstalled; }
+        public AgentServiceResult RunDDC() { return AgentServiceResult.ServiceNotInstalled; }
+        public AgentServiceResult StopDDC() { return AgentServiceResult.ServiceNotInstalled; }
 
-        public AgentServiceResult StartHMIService(string servername) { return HMIService(servername, false, true); }
-        public AgentServiceResult StopHMIService(string servername) { return HMIService(servername, true, false); }
-        public AgentServiceResult StopAndRestartHMIService(string servername) { return HMIService(servername, true, true); }
-
-        static AgentServiceResult HMIService(string servername, bool stop, bool start)
-        {
-            if (servername != Scada.Server.Server.Name) return AgentServiceResult.ServiceNotInstalled;
-            if (stop) Program.StopServiceHost();
-            if (start) Program.StartServiceHost();
-            return Program.ServiceHostRunning == start ? AgentServiceResult.Success : AgentServiceResult.Failed;
-        }
+        // The Task forms of the contract are the client's; the service answers through the methods above.
+        public Task<AgentDiagnostic> GetAgentDiagnosticAsync() { throw new NotSupportedException(); }
+        public Task<ServerDiagnostic[]> GetHMIDiagnosticAsync() { throw new NotSupportedException(); }
+        public Task ResetStatisticsAsync(string servername) { throw new NotSupportedException(); }
+        public Task UpdateAsync() { throw new NotSupportedException(); }
+        public Task<DDCServiceDiagnostic> GetDDCServiceDiagnosticAsync() { throw new NotSupportedException(); }
+        public Task<byte[]> GetDDCLogAsync() { throw new NotSupportedException(); }
+        public Task<AgentServiceResult> StartDDCServiceAsync() { throw new NotSupportedException(); }
+        public Task<AgentServiceResult> StopDDCServiceAsync() { throw new NotSupportedException(); }
+        public Task<AgentServiceResult> StopAndRestartDDCServiceAsync() { throw new NotSupportedException(); }
+        public Task<AgentServiceResult> RunDDCAsync() { throw new NotSupportedException(); }
+        public Task<AgentServiceResult> StopDDCAsync() { throw new NotSupportedException(); }
+        public Task<AgentServiceResult> StartHMIServiceAsync(string servername) { throw new NotSupportedException(); }
+        public Task<AgentServiceResult> StopHMIServiceAsync(string servername) { throw new NotSupportedException(); }
+        public Task<AgentServiceResult> StopAndRestartHMIServiceAsync(string servername) { throw new NotSupportedException(); }
     }
 }
