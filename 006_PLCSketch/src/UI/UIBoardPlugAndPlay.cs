@@ -2,7 +2,6 @@ using System;
 using System.Windows.Forms;
 using RalroVio.Controls;
 using System.Runtime.CompilerServices;
-using GraphPlc;
 
 namespace PLCSketch.UI
 {

@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.Windows.Forms;
 using SelriVo.Designer;
-using SelriVo.Designer.SynopticEditor;
 using SelriVo.Designer.Dashboard;
 using SelriVo.Serialization;
 using SelriVo.Icons;

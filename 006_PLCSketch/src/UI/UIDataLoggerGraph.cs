@@ -9,6 +9,7 @@ using RalroVio.Controls;
 using PLCSketch.Properties;
 using SelriVo.Designer;
 using Timer = System.Windows.Forms.Timer;
+using Track = DataLoggers.Track;
 
 namespace PLCSketch.UI
 {
