@@ -85,6 +85,7 @@ namespace PLCSketch
             toend = m_endDebugThread;
             toupdate = m_DebugUpdate;
             Monitor.Exit(DebugSemaphore);
+            PLC plc;
             // Formulas on watches and pins are evaluated with the raw value bound to the variable
             // "Me". It is registered once here and updated before every Evaluate call.
             DoubleParser parser = new DoubleParser();

@@ -12,7 +12,7 @@ namespace RalroVio.Controls
     /// </summary>
     public class NumericLinkText : TextBox
     {
-        public enum AcceptFilter { Base10,Hexadecimal,Binary,AllLetter,DisplayLetter}
+        public enum AcceptFilter { Base10,Hexadecimal,Binary,AllLetter,DisplayLetter, Interi = Base10 }
 
         private long mMinValue;
         private long mMaxValue;

@@ -21,6 +21,10 @@ namespace RalroVio.Controls
 		public Color ButtonEndColor { get { return m_endColor; } set { m_endColor = value; Invalidate(); } }
 		public Color ButtonBorderColor { get { return m_borderColor; } set { m_borderColor = value; Invalidate(); } }
 		public Color TrasparentColor { get { return m_trasparentColor; } set { m_trasparentColor = value; Invalidate(); } }
+		// Scrolling settings 006's form designers still set on their buttons; a button does not scroll.
+		public bool AutoScroll { get; set; }
+		public Size AutoScrollMargin { get; set; }
+		public Size AutoScrollMinSize { get; set; }
 
 		protected override void OnPaint(PaintEventArgs e)
 		{

@@ -55,11 +55,11 @@ namespace PLCSketch.UI
 
 		private void Init()
 		{
-			cmbProtocol.AddItem(Protocols.PROTOCOL_MODBUSRTU,ResStrings.STRING_PROTOCOL_MODBUSRTU);
-			cmbProtocol.AddItem(Protocols.PROTOCOL_MODBUSTCP,ResStrings.STRING_PROTOCOL_MODBUSTCP);
-			cmbProtocol.AddItem(Protocols.PROTOCOL_EZ80PLUS,ResStrings.STRING_PROTOCOL_EZ80PLUS);
-			cmbProtocol.AddItem(Protocols.PROTOCOL_EZ80PLUS_TCP,ResStrings.SELRIVO_OVERIP);
-			cmbProtocol.SelectedItem = Protocols.PROTOCOL_MODBUSRTU;
+			cmbProtocol.AddItem(Protocols.MODBUS_RTU,ResStrings.STRING_PROTOCOL_MODBUSRTU);
+			cmbProtocol.AddItem(Protocols.MODBUS_TCP,ResStrings.STRING_PROTOCOL_MODBUSTCP);
+			cmbProtocol.AddItem(Protocols.EZ80_MODBUS_PLUS,ResStrings.STRING_PROTOCOL_EZ80PLUS);
+			cmbProtocol.AddItem(Protocols.SELRIVO_OVERIP,ResStrings.SELRIVO_OVERIP);
+			cmbProtocol.SelectedItem = Protocols.MODBUS_RTU;
 			cmbProtocol.SelectIndexChanged +=new RalroVio.Controls.SelectBox.SelectIndexChangedDelegate(cmbProtocol_SelectIndexChanged);
 
 			cmbModbusRegisters.AddItem(0,"Coils");
@@ -85,7 +85,7 @@ namespace PLCSketch.UI
 		{
 			Protocols dn = (Protocols)cmbProtocol.SelectedItem;
 
-			if(dn == Protocols.PROTOCOL_MODBUSRTU || dn == Protocols.PROTOCOL_MODBUSTCP)
+			if(dn == Protocols.MODBUS_RTU || dn == Protocols.MODBUS_TCP)
 			{
 				txtAddress.Filter = RalroVio.Controls.ExTextBox.Filters.NumericInteger10000;
 				txtAddress.MaxLength = 5;
@@ -118,12 +118,12 @@ namespace PLCSketch.UI
 				return;
 			}
 			// Indirizzamento Modbus non può iniziare da 0
-			else if((prot == Protocols.PROTOCOL_MODBUSRTU || prot == Protocols.PROTOCOL_MODBUSTCP) && address < 1  )
+			else if((prot == Protocols.MODBUS_RTU || prot == Protocols.MODBUS_TCP) && address < 1  )
 			{
 				txtRead.Text = "Troppi dati o indirizzo errato";
 				return;
 			}
-			else if((prot != Protocols.PROTOCOL_MODBUSRTU && prot != Protocols.PROTOCOL_MODBUSTCP) && address < 0  )
+			else if((prot != Protocols.MODBUS_RTU && prot != Protocols.MODBUS_TCP) && address < 0  )
 			{
 				txtRead.Text = "Troppi dati o indirizzo errato";
 				return;
@@ -141,7 +141,7 @@ namespace PLCSketch.UI
 
 			// Inidirizzamento Modbus...
 			byte[] data;
-			if(prot == Protocols.PROTOCOL_MODBUSRTU || prot == Protocols.PROTOCOL_MODBUSTCP)
+			if(prot == Protocols.MODBUS_RTU || prot == Protocols.MODBUS_TCP)
 			{
 				// Adds the register-bank base to the typed address, so holding register 40 becomes
 				// 400040. Input (300000) and holding (400000) banks hold 16-bit registers and need
@@ -178,7 +178,7 @@ namespace PLCSketch.UI
 		{
 			Protocols prot = (Protocols)cmbProtocol.SelectedItem;
 			System.Text.StringBuilder s = new System.Text.StringBuilder();
-			if(prot == Protocols.PROTOCOL_MODBUSRTU || prot == Protocols.PROTOCOL_MODBUSTCP)
+			if(prot == Protocols.MODBUS_RTU || prot == Protocols.MODBUS_TCP)
 			{
 				if((int)cmbModbusRegisters.SelectedItem >= 300000)
 				{
