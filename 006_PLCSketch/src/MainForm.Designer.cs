@@ -311,6 +311,12 @@ namespace PLCSketch
             dashboardHost.Dock = DockStyle.Fill;
             dashboardHost.Child = toolboxdashboard;
             panDashboardDesigner.Controls.Add(dashboardHost);
+            widgetpropertiesHosted = new SelriVo.Designer.Dashboard.PropertyWidgetEditor();
+            System.Windows.Forms.Integration.ElementHost widgetHost = new System.Windows.Forms.Integration.ElementHost();
+            widgetHost.Dock = DockStyle.Bottom;
+            widgetHost.Height = 120;
+            widgetHost.Child = widgetpropertiesHosted;
+            panDashboardDesigner.Controls.Add(widgetHost);
             foreach (Panel p in new Panel[] { panLibrary, panResources, panTele, panHMIDesigner, panDashboardDesigner })
             {
                 p.Dock = DockStyle.Bottom;

@@ -305,6 +305,7 @@ namespace PLCSketch
         internal ToolBarButton tltResources;
         internal ToolBarButton tltTele;
         internal SelriVo.Designer.Dashboard.ToolboxDashboard toolboxdashboard;
+        internal SelriVo.Designer.Dashboard.PropertyWidgetEditor widgetpropertiesHosted;
         internal Panel toolsBoards;
         internal SplitContainer toolsBottomContainer;
         internal TreeView trwFavourites;
