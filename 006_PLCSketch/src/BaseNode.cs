@@ -49,6 +49,8 @@ namespace PLCSketch
         {
             ITEMLIST = 0,
             PAGELIST = 1,
+            // Compared by the variables editor (one-row display lengths); no node here is given it.
+            SEA = 2,
         }
 
         public const int DisplayCharacters = 24;

@@ -14,10 +14,21 @@ namespace PLCSketch.UI
         protected Display display;
         protected exButton btnOK;
         protected exButton btnCancel;
+        // The page the editors of particular nodes fill, and the panel's picture beside the display.
+        protected TabControl tabs;
+        protected TabPage tabVariables;
+        protected PictureBox pictureBox1;
 
         public UIPanelNodeEditBase()
         {
             display = new Display();
+            tabs = new TabControl();
+            tabVariables = new TabPage("Variabili");
+            pictureBox1 = new PictureBox();
+            tabs.TabPages.Add(tabVariables);
+            tabs.SetBounds(8, 120, ClientSize.Width - 16, ClientSize.Height - 160);
+            tabs.Anchor = AnchorStyles.Top | AnchorStyles.Bottom | AnchorStyles.Left | AnchorStyles.Right;
+            pictureBox1.Visible = false;
             btnOK = new exButton();
             btnCancel = new exButton();
             display.Location = new System.Drawing.Point(8, 8);
@@ -27,7 +38,7 @@ namespace PLCSketch.UI
             btnCancel.DialogResult = DialogResult.Cancel;
             btnOK.Location = new System.Drawing.Point(ClientSize.Width - 170, ClientSize.Height - 32);
             btnCancel.Location = new System.Drawing.Point(ClientSize.Width - 85, ClientSize.Height - 32);
-            Controls.AddRange(new Control[] { display, btnOK, btnCancel });
+            Controls.AddRange(new Control[] { display, pictureBox1, tabs, btnOK, btnCancel });
             CancelButton = btnCancel;
             FormBorderStyle = FormBorderStyle.FixedDialog;
             StartPosition = FormStartPosition.CenterParent;

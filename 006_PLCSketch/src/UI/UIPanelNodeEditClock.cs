@@ -164,7 +164,7 @@ namespace PLCSketch.UI
             this.label3 = new Label();
             this.tabs.SuspendLayout();
             this.tabVariables.SuspendLayout();
-            this.pictureBox1.BeginInit();
+            ((System.ComponentModel.ISupportInitialize)this.pictureBox1).BeginInit();
             base.SuspendLayout();
             this.tabVariables.Controls.Add(this.label3);
             this.tabVariables.Controls.Add(this.txtTime);
@@ -260,7 +260,7 @@ namespace PLCSketch.UI
             this.tabs.ResumeLayout(false);
             this.tabVariables.ResumeLayout(false);
             this.tabVariables.PerformLayout();
-            this.pictureBox1.EndInit();
+            ((System.ComponentModel.ISupportInitialize)this.pictureBox1).EndInit();
             base.ResumeLayout(false);
         }
 

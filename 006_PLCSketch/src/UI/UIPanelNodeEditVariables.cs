@@ -315,7 +315,7 @@ namespace PLCSketch.UI
 			cmbBits.AddItem(7, "Bit 7");
 			// The selectable string length depends on the display type: 1 to 23 characters for
 			// SEA, 1 to 47 otherwise.
-			if (m_node.DisplayViewType == DisplayViewTypes.SEA)
+			if (m_node.DisplayViewType == BaseNode.DisplayViewTypes.SEA)
 			{
 				for (byte i = 1; i < 24; i++)
 				{
