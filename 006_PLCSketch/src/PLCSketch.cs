@@ -84,6 +84,12 @@ namespace PLCSketch {
         IMAGE = ProjectExplorerImages.Program
     }
 
+    /// <summary>
+    /// Pictures of the HMI tree in the variable picker: the same image list as UIModifyHMITree's
+    /// TreeImages (group 0, analog 1, digital 2, clock 3, aggregation 9); a page takes the special-node picture.
+    /// </summary>
+    internal enum NodeIconType : int { GROUP = 0, ANALOG = 1, DIGITAL = 2, CLOCK = 3, PAGE = 4, UDT = 9 }
+
     /// <summary>Command byte (offset 7) of a DDCX in-board message: 42, the write that SmartBoardIOMIX22, MLSmartBoardIO44 and DDCModuloWceBoard put there.</summary>
     public enum InBoardDDCX_Command : byte { WRITE_AO = 42 }
 

@@ -1355,6 +1355,8 @@ namespace PLCSketch.UI
 		{
 			COUNTER,
 			DATETIME,
+			// UIDataLoggerGraph's name for points counted by record
+			RECORD = COUNTER,
 		}
 
         public delegate void DoSomethingDelegate(UIGraph caller);

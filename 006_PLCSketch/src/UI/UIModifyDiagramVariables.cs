@@ -268,7 +268,7 @@ namespace PLCSketch.UI
                             created.Remark = block.Remark;
                         }
                         // StructureName is copied only when the type carries the Structure flag.
-                        if ((created.Type & VariableType.Structure) == VariableType.Structure)
+                        if ((created.Type & Pin.Types.STRUCTURE) == Pin.Types.STRUCTURE)
                         {
                             ((Pin)block.Pins[0]).StructureName = created.StructureName;
                         }
@@ -331,7 +331,7 @@ namespace PLCSketch.UI
                     {
                         selected.Remark = block.Remark;
                     }
-                    if ((selected.Type & VariableType.Structure) == VariableType.Structure)
+                    if ((selected.Type & Pin.Types.STRUCTURE) == Pin.Types.STRUCTURE)
                     {
                         ((Pin)block.Pins[0]).StructureName = selected.StructureName;
                     }
@@ -369,7 +369,7 @@ namespace PLCSketch.UI
                     if (candidate.Name == newName)
                     {
                         template = candidate;
-                        if ((template.Type & VariableType.Structure) == VariableType.Structure)
+                        if ((template.Type & Pin.Types.STRUCTURE) == Pin.Types.STRUCTURE)
                         {
                             foreach (StructType structType in structs)
                             {
