@@ -4,6 +4,8 @@ using System.IO;
 using System.Linq;
 using System.Net.Mail;
 using Scada.Server.Alarms;
+using Scada.Server.Configuration;
+using Scada.Server.Services;
 using Scada.Server.Configurations;
 using Scada.Server.NameSpace;
 using Scada.Server.Security;
@@ -35,6 +37,7 @@ namespace Scada.Server
         public static OPCNetServer OPCNetServer;
         public static Logs.Logs Logs;
         public static FrameworkEngine Framework = new FrameworkEngine();
+        public static ModbusSlaveService ModbusSlave;
 
         /// <summary>
         /// Loads the server files and starts the item server. Each file that can't be read is told on
@@ -56,35 +59,84 @@ namespace Scada.Server
             OPCNetServer = new OPCNetServer();
             try { OPCNetServer.LoadChannelConfiguration(Files.ChannelsFullFileName); }
             catch (Exception e) { log.WriteEntry(Resources.ERROR_CONSOLE_CANNOTOPENCHANNELS + " " + e.Message, System.Diagnostics.EventLogEntryType.Error); }
+            try { DataLogger = new TrendEngine(Files.DataLoggerDataBaseFullFileName(), OPCNetServer); }
+            catch (Exception e) { log.WriteEntry(Resources.ERROR_CONSOLE_CANNOTOPENDATALOGGER + " " + e.Message, System.Diagnostics.EventLogEntryType.Error); }
             foreach (PlantDescriptor plant in PlantsList.Plants)
-            {
-                if (!OPCNetServer.AddNamespace(plant.ApplicationName, Files.NamespaceFullFileName(plant.ApplicationName)))
-                    log.WriteEntry(Resources.ERROR_CONSOLE_CANNOTOPENNAMESPACE + " " + plant.ApplicationName, System.Diagnostics.EventLogEntryType.Error);
-                OPCNetServer.AddComunicationTasks(plant.ApplicationName, Files.ComunicationTaskFileName(plant.ApplicationName));
-                // The plant's script context owns the memory of the virtual channels whose Source is the plant.
-                Context context = Framework.AddContext(plant.ApplicationName);
-                OPCNetServer.AttachVirtualMemory(plant.ApplicationName, context.VirtualMemory.m_memory);
-                if (File.Exists(Files.ScriptFileName(plant.ApplicationName)))
-                {
-                    string results;
-                    if (context.CompileAndRunScript(File.ReadAllText(Files.ScriptFileName(plant.ApplicationName)), out results))
-                        log.WriteEntry(Resources.MESSAGE_SCRIPTCOMPILEDSUCCESSFULLY + " " + plant.ApplicationName, System.Diagnostics.EventLogEntryType.Information);
-                    else
-                        log.WriteEntry(Resources.ERROR_CONSOLE_CANNOTCOMPILESCRIPT + " " + plant.ApplicationName + Environment.NewLine + results, System.Diagnostics.EventLogEntryType.Error);
-                }
-                try
-                {
-                    AlarmDispatcher ad = File.Exists(Files.AlarmsFileName(plant.ApplicationName)) ? AlarmDispatcher.Load(Files.AlarmsFileName(plant.ApplicationName)) : new AlarmDispatcher();
-                    ad.PlantName = plant.ApplicationName;
-                    ad.PlantApplicationName = plant.ApplicationName;
-                    ad.PlantDescription = plant.Name;
-                    AlarmsList[plant.ApplicationName] = ad;
-                }
-                catch (Exception e) { log.WriteEntry(Resources.ERROR_CONSOLE_CANNOTOPENALARMS + " " + e.Message, System.Diagnostics.EventLogEntryType.Error); }
-            }
+                LoadPlant(plant);
+            if (DataLogger != null) DataLogger.Play();
             OPCNetServer.Start();
+            if (File.Exists(Files.ModbusSlaveServiceFullFileName))
+            {
+                try { ModbusSlave = new ModbusSlaveService(ModbusSlaveServiceConfiguration.Load(Files.ModbusSlaveServiceFullFileName), OPCNetServer); }
+                catch (Exception e) { log.WriteEntry(Resources.ERROR_CONSOLE_CANNOTOPENMODBUS + " " + e.Message, System.Diagnostics.EventLogEntryType.Error); }
+            }
             m_pollingThread = new System.Threading.Thread(Polling) { IsBackground = true, Name = "Alarms" };
             m_pollingThread.Start();
+        }
+
+        /// <summary>
+        /// Loads (or loads again) what a plant runs on: its namespace and communication tasks, its
+        /// script context (which owns the memory of the plant's virtual channels), its trends and
+        /// its alarms.
+        /// </summary>
+        static void LoadPlant(PlantDescriptor plant)
+        {
+            var log = Program.WindowsLog;
+            if (!OPCNetServer.ReloadNamespace(plant.ApplicationName, Files.NamespaceFullFileName(plant.ApplicationName)))
+                log.WriteEntry(Resources.ERROR_CONSOLE_CANNOTOPENNAMESPACE + " " + plant.ApplicationName, System.Diagnostics.EventLogEntryType.Error);
+            OPCNetServer.AddComunicationTasks(plant.ApplicationName, Files.ComunicationTaskFileName(plant.ApplicationName));
+            // The plant's script context owns the memory of the virtual channels whose Source is the plant.
+            Framework.RemoveContext(plant.ApplicationName);
+            Context context = Framework.AddContext(plant.ApplicationName);
+            OPCNetServer.AttachVirtualMemory(plant.ApplicationName, context.VirtualMemory.m_memory);
+            if (File.Exists(Files.ScriptFileName(plant.ApplicationName)))
+            {
+                string results;
+                if (context.CompileAndRunScript(File.ReadAllText(Files.ScriptFileName(plant.ApplicationName)), out results))
+                    log.WriteEntry(Resources.MESSAGE_SCRIPTCOMPILEDSUCCESSFULLY + " " + plant.ApplicationName, System.Diagnostics.EventLogEntryType.Information);
+                else
+                    log.WriteEntry(Resources.ERROR_CONSOLE_CANNOTCOMPILESCRIPT + " " + plant.ApplicationName + Environment.NewLine + results, System.Diagnostics.EventLogEntryType.Error);
+            }
+            if (DataLogger != null && File.Exists(Files.DataLoggerConfigurationFullFileName(plant.ApplicationName)))
+            {
+                try
+                {
+                    lock (DataLogger.DBSyncro)
+                        foreach (Trend trend in DataLogger.Trends.Where(t => t.TrendID == plant.ApplicationName).ToArray())
+                            DataLogger.RemoveNoLockTrend(plant.ApplicationName, trend);
+                    foreach (Trend trend in TrendsNamespace.Load(Files.DataLoggerConfigurationFullFileName(plant.ApplicationName)).Trends)
+                        DataLogger.AddTrend(plant.ApplicationName, trend);
+                }
+                catch (Exception e) { log.WriteEntry(Resources.ERROR_CONSOLE_CANNOTOPENDATALOGGER + " " + e.Message, System.Diagnostics.EventLogEntryType.Error); }
+            }
+            try
+            {
+                AlarmDispatcher ad = File.Exists(Files.AlarmsFileName(plant.ApplicationName)) ? AlarmDispatcher.Load(Files.AlarmsFileName(plant.ApplicationName)) : new AlarmDispatcher();
+                ad.PlantName = plant.ApplicationName;
+                ad.PlantApplicationName = plant.ApplicationName;
+                ad.PlantDescription = plant.Name;
+                AlarmDispatcher old;
+                if (AlarmsList.TryGetValue(plant.ApplicationName, out old) && old.OPCNetGroup != null)
+                    OPCNetServer.RemoveGroup(old.Handle);
+                AlarmsList[plant.ApplicationName] = ad;
+            }
+            catch (Exception e) { log.WriteEntry(Resources.ERROR_CONSOLE_CANNOTOPENALARMS + " " + e.Message, System.Diagnostics.EventLogEntryType.Error); }
+        }
+
+        /// <summary>Reloads the plant list and the plant's files after a configuration upload.</summary>
+        public static bool ReloadPlant(string plantname)
+        {
+            lock (m_AlarmThreadSyncro)
+                lock (Syncro)
+                {
+                    try { PlantsList = PlantsList.Load(Files.PlantListFullFileName); }
+                    catch { return false; }
+                    PlantDescriptor plant = PlantsList.GetPlant(plantname);
+                    if (plant == null) return false;
+                    LoadPlant(plant);
+                    Logs.AddEvent(Resources.EVENT_UPDATEPLANT, Scada.Server.Logs.Logs.EventCategories.System, plant.ApplicationName, plant.Name, null);
+                    return true;
+                }
         }
 
         static System.Threading.Thread m_pollingThread;
@@ -176,7 +228,9 @@ namespace Scada.Server
                 }
                 else if (m is SMSMessage && ad.TotalMonthSMSSent < license.SMSperMonth)
                 {
-                    bool sent = SMSSender.Send((SMSMessage)m, out error);
+                    bool sent;
+                    try { sent = SMSSender.Send((SMSMessage)m, out error); }
+                    catch (Exception e) { sent = false; error = e.Message; }
                     if (sent) { ad.TotalSMSSent++; ad.TotalMonthSMSSent++; }
                     Logs.AddEvent(string.Format(sent ? Resources.EVENT_ALARMSMSNOTIFIED : Resources.EVENT_ALARM_CANNOTSMSNOTIFIED, m.RecipientName, m.Source, error), Scada.Server.Logs.Logs.EventCategories.Alarms, ad.PlantName, ad.PlantDescription, null);
                 }
@@ -198,6 +252,8 @@ namespace Scada.Server
                 Sessions.Clear();
             }
             Framework.Dispose();
+            if (DataLogger != null) DataLogger.Stop();
+            if (ModbusSlave != null) ModbusSlave.Close();
             if (OPCNetServer != null) OPCNetServer.Close();
             if (Logs != null) Logs.Close();
         }

@@ -1,0 +1,247 @@
+Imports CalvoRix.Client
+Imports CalvoRix.Client.Access
+Imports CalvoRix.Client.SystemStructure
+Imports CalvoRix.Client.UserInterfaces
+Imports CalvoRix.Server
+Imports ServerFixture = Embedded.VBTests.CalvoRix.DataServerFixture
+
+Namespace CalvoRixHMI
+    ''' <summary>
+    ''' The HMI run-time as StartHMI runs it (client configuration, Initialize(HMI), LoadSecurity,
+    ''' ConnectToServer, the host window) against the data server of the data-server tests, with a system
+    ''' "Prova": tag T1 (two bytes at 16 on channel 1), page Home with an analog icon on it, page Second.
+    ''' The licence check (no key here) drops every client it reaches: LetIn lists the client as acceptance
+    ''' would and keeps its request from that check (the server then answers it as refused).
+    ''' </summary>
+    Public Class HMIFixture
+        Implements IDisposable
+
+        Public Server As New ServerFixture
+        Public Host As Global.CalvoRixHMI.UIHMI
+
+        Public Sub New()
+            ClientEngine.ClientConfiguration = New ClientConfiguration With {.DataServerPath = ServerEngine.ServerConfiguration.DataServerPath, _
+                .IOServerIP = "127.0.0.1", .IOServerListenPort = Server.Port, .NetPassword = ServerFixture.PASSWORD, .OpenLoginRequested = False}
+            ClientEngine.Security = New Security
+            ClientEngine.Security.Logins.Add(New Login With {.UserName = "operatore", .Password = "op", .Level = Security.LevelOfSecurity.Level1, .AutoLogOut = TimeSpan.FromSeconds(1)})
+            ClientEngine.SaveSecurity()
+            Dim Sys As New SystemStructure.System With {.Name = "Prova"}
+            Dim T1 As New NumericTag With {.Name = "T1", .Source = New Global.CalvoRix.Common.Network.Source With {.Channel = 1, .FromAddress = 16, .ToAddress = 17}}
+            T1.WriteTag = True
+            T1.PasswordRequired = False
+            Sys.Tags.Add(T1)
+            Dim D1 As New DigitalTag With {.Name = "D1", .NumberOfBit = 3, .PasswordRequired = False, .Source = New Global.CalvoRix.Common.Network.Source With {.Channel = 1, .FromAddress = 20, .ToAddress = 20}}
+            D1.WriteTag = True
+            Sys.Tags.Add(D1)
+            Dim Home As New Page With {.Name = "Home"}
+            Dim Icon As New AnalogIcon With {.Name = "A1", .Selectable = True, .SourceTags = New Specialized.StringCollection, .Font = New Font("Arial", 8), .Location = New Point(10, 10), .Size = New Size(80, 30)}
+            Icon.SourceTags.Add("T1")
+            Home.Icons.Add(Icon)
+            Dim DIcon As New DigitalIcon With {.Name = "D1", .SourceTags = New Specialized.StringCollection, .Font = New Font("Arial", 8), .Location = New Point(10, 50), .Size = New Size(30, 30)}
+            DIcon.SourceTags.Add("D1")
+            Home.Icons.Add(DIcon)
+            Dim P1 As New PICPIDTag With {.Name = "P1", .PasswordRequired = False, .ProgramBufferAddress = 64, .Type = PIDTag.PIDType.PID, .Source = New Global.CalvoRix.Common.Network.Source With {.Channel = 1, .FromAddress = 40, .ToAddress = 41}}
+            P1.Formula = New Global.CalvoRix.Lib.Formula("ME")
+            P1.InvFormula = New Global.CalvoRix.Lib.Formula("ME")
+            P1.WriteTag = True
+            Sys.Tags.Add(P1)
+            Dim PIcon As New PIDIcon With {.Name = "P1", .Selectable = True, .Format = "{0:#0}", .SourceTags = New Specialized.StringCollection From {"P1"}, .Font = New Font("Arial", 8)}
+            Home.Icons.Add(PIcon)
+            Sys.Pages.Add(Home)
+            Sys.Pages.Add(New Page With {.Name = "Second"})
+            Dim OPCPage As New Page With {.Name = "OPC"}
+            For Each n As String In New String() {"O1", "O2", "O3"}
+                Dim t As Tag = If(n = "O2", CType(New DigitalTag, Tag), New NumericTag)
+                t.Name = n
+                t.IsOPCItem = True
+                t.OPCItem = "localhost\OPCSimulation.Server\Bucket." & n
+                Sys.Tags.Add(t)
+                Dim i As Icon = If(n = "O2", CType(New DigitalIcon, Icon), New AnalogIcon)
+                i.Name = n
+                i.SourceTags = New Specialized.StringCollection From {n}
+                i.Font = New Font("Arial", 8)
+                OPCPage.Icons.Add(i)
+            Next
+            Sys.Pages.Add(OPCPage)
+            ClientEngine.SaveSystem(Sys)
+
+            ClientEngine.Initialize(ClientEngine.TypeOfClientEngine.HMI)
+            ClientEngine.LoadSecurity()
+            AddHandler ServerEngine.MessageReceived, AddressOf LetIn
+            ClientEngine.ConnectToServer()
+            Host = New Global.CalvoRixHMI.UIHMI
+            Dim h As IntPtr = Host.Handle
+        End Sub
+
+        ''' <summary>The windows' own message boxes (write done, errors) are answered as a user would: closed.</summary>
+        Private WithEvents Dismiss As New Timer With {.Interval = 200, .Enabled = True}
+
+        Private Sub Dismiss_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles Dismiss.Tick
+            For Each w As Form In Application.OpenForms.Cast(Of Form).ToArray()
+                If w.GetType().Name = "MessageBoxForm" Then w.Close()
+            Next
+        End Sub
+
+        Private Shared Sub LetIn(ByVal Message As Global.CalvoRix.Common.Network.TCPMessage)
+            If TypeOf Message Is Global.CalvoRix.Common.Network.TCPConnectionRequest Then
+                Message.Connection.ID = Global.CalvoRix.Server.Network.Client.GetNewID
+                CType(Message, Global.CalvoRix.Common.Network.TCPConnectionRequest).Password = Nothing
+            Else
+                ServerFixture.Accept(Message)
+            End If
+        End Sub
+
+        Public Shared Function WaitFor(ByVal Condition As Func(Of Boolean), Optional ByVal Seconds As Integer = 10) As Boolean
+            Dim Limit As Date = Now.AddSeconds(Seconds)
+            While Now < Limit
+                Application.DoEvents()
+                If Condition() Then Return True
+                Threading.Thread.Sleep(20)
+            End While
+            Return Condition()
+        End Function
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            RemoveHandler ServerEngine.MessageReceived, AddressOf LetIn
+            Dismiss.Dispose()
+            Host.Dispose()
+            ClientEngine.Close()
+            Server.Dispose()
+        End Sub
+    End Class
+
+    Public Class HMITests
+        Implements IClassFixture(Of HMIFixture)
+
+        Private F As HMIFixture
+
+        Public Sub New(ByVal Fixture As HMIFixture)
+            F = Fixture
+            If ClientEngine.OpenSystem Is Nothing Then
+                F.Host.OpenSystem("Prova")
+                Assert.True(HMIFixture.WaitFor(Function() F.Host.MdiChildren.Length > 0))
+            End If
+        End Sub
+
+
+        Private Shared Function Find(ByVal Win As Control, ByVal Name As String) As Control
+            Return Win.Controls.Find(Name, True)(0)
+        End Function
+
+        Private Shared Sub Click(ByVal Win As Control, ByVal Name As String)
+            CType(Find(Win, Name), Button).PerformClick()
+            Application.DoEvents()
+        End Sub
+
+        Private Function HomeIcon(ByVal Name As String) As Icon
+            Return CType(F.Host.MdiChildren(0), UIRunTimePage).Page.Icons(Name)
+        End Function
+
+        <Fact>
+        Public Sub LogsInAndOutAndLogsOutByItselfAfterTheLoginsTime()
+            ClientEngine.Security.Login("operatore", "op")
+            Assert.Equal("operatore", ClientEngine.CurrentLoginUserName())
+            F.Host.Menu.MenuItems(0).MenuItems(2).PerformClick()
+            Assert.Null(ClientEngine.Security.CurrentLogin)
+            ClientEngine.Security.Login("operatore", "op")
+            Assert.True(HMIFixture.WaitFor(Function() ClientEngine.Security.CurrentLogin Is Nothing, 4))
+        End Sub
+
+        <Fact>
+        Public Sub ThePageScriptOpensAPageThroughSysCode()
+            ClientEngine.SysCodeEngine.Execute("OPENPAGE(Second)")
+            Assert.Contains(F.Host.MdiChildren, Function(w) TypeOf w Is UIRunTimePage AndAlso CType(w, UIRunTimePage).Page.Name = "Second")
+        End Sub
+
+        <Fact>
+        Public Sub TheAnalogAndDigitalIconWindowsWriteTheirTags()
+            Dim Analog As UIRunTimeIconProperties = UIRunTimeIconProperties.GetForm(HomeIcon("A1"))
+            Analog.Show()
+            Click(Analog, "btnModify")
+            CType(Find(Analog, "txtValue"), Global.CalvoRix.Lib.CalvoRixDigitalNumber).Value = 300
+            Click(Analog, "btnWrite")
+            Dim T1 As NumericTag = ClientEngine.OpenSystem.Tags("T1")
+            Assert.True(HMIFixture.WaitFor(Function() T1.Value = 300))
+            Analog.Close()
+
+            Dim Digital As UIRunTimeIconProperties = UIRunTimeIconProperties.GetForm(HomeIcon("D1"))
+            Digital.Show()
+            Dim D1 As DigitalTag = ClientEngine.OpenSystem.Tags("D1")
+            Dim Before As Boolean = D1.Value
+            Click(Digital, "btnModify")
+            If Not Before Then Click(Digital, "btnModifyStatus")
+            Click(Digital, "btnWrite")
+            Assert.True(HMIFixture.WaitFor(Function() D1.Value <> Before))
+            Digital.Close()
+        End Sub
+
+        <Fact>
+        Public Sub OPCTagsOfAnOpenPageTakeTheServersValuesAndQuality()
+            Dim Sim As New Global.OPCSimulation.Server
+            Sim.Write("Bucket.O1", 42.5)
+            Sim.Write("Bucket.O2", True)
+            F.Host.OpenPage("OPC")
+            Dim O1 As NumericTag = ClientEngine.OpenSystem.Tags("O1"), O2 As DigitalTag = ClientEngine.OpenSystem.Tags("O2")
+            Assert.True(HMIFixture.WaitFor(Function() Not O1.InvalidSource AndAlso O1.Value = 42.5 AndAlso Not O2.InvalidSource AndAlso O2.Value))
+            Assert.True(ClientEngine.OpenSystem.Tags("O3").InvalidSource)
+        End Sub
+
+        <Fact>
+        Public Sub TheGraphButtonOfAnIconWindowOpensATrendOfItsTag()
+            Dim Home As UIRunTimePage = F.Host.MdiChildren(0)
+            Home.GetType().GetMethod("MouseLeftOnIcon", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Home, New Object() {HomeIcon("A1")})
+            Dim Win As Form = Application.OpenForms.Cast(Of Form).Single(Function(w) TypeOf w Is UIRunTimeAnalogIconProperties)
+            Click(Win, "btnGraph")
+            Dim Chart As Global.CalvoRix.Common.UserInterfaces.UIChart = F.Host.MdiChildren.OfType(Of Global.CalvoRix.Common.UserInterfaces.UIChart).Single()
+            Dim Track As Global.CalvoRix.Lib.Track = Chart.Trend.tracks.ItembyID(0)
+            Assert.Equal("T1", Track.Tag)
+            ClientEngine.SendWriteBufferMission(ClientEngine.OpenSystem.Tags("T1"), New Byte() {7, 0}, Nothing, Nothing)
+            Assert.True(HMIFixture.WaitFor(Function() Track.Count > 0 AndAlso Track.Item(Track.Count - 1).Y = 7))
+            Chart.Close()
+            Win.Close()
+        End Sub
+
+        <Fact>
+        Public Sub TheEventLogListsALoginTheDataServerStored()
+            ClientEngine.Security.Login("operatore", "op")
+            ClientEngine.Security.Logout()
+            Threading.Thread.Sleep(1000)
+            F.Host.Menu.MenuItems(0).MenuItems(3).PerformClick()
+            Dim Events As Form = F.Host.MdiChildren.Single(Function(w) TypeOf w Is Global.CalvoRix.Common.UserInterfaces.UIEvents)
+            Dim List As ListView = Find(Events, "lswEvents")
+            Assert.Contains(List.Items.Cast(Of ListViewItem), Function(i) i.SubItems.Cast(Of ListViewItem.ListViewSubItem).Any(Function(s) s.Text = "operatore"))
+            Events.Close()
+        End Sub
+
+        <Fact>
+        Public Sub ThePIDWindowReadsAndWritesTheControllersParameters()
+            Dim Win As UIRunTimeIconProperties = UIRunTimeIconProperties.GetForm(HomeIcon("P1"))
+            Win.Show()
+            Dim Setpoint As Object = Find(Win, "txtSetpoint"), Bp As Object = Find(Win, "txtBp"), MaxOut As Object = Find(Win, "txtMaxOutput")
+            Assert.True(HMIFixture.WaitFor(Function() Setpoint.Text <> ""))
+            Click(Win, "btnModify")
+            Setpoint.Value = 21
+            Bp.Value = 5
+            MaxOut.Value = 100
+            Click(Win, "btnWrite")
+            HMIFixture.WaitFor(Function() False, 2)
+            Win.Close()
+            Win = UIRunTimeIconProperties.GetForm(HomeIcon("P1"))
+            Win.Show()
+            Setpoint = Find(Win, "txtSetpoint") : Bp = Find(Win, "txtBp")
+            Assert.True(HMIFixture.WaitFor(Function() Setpoint.Text <> "" AndAlso Setpoint.Value = 21 AndAlso Bp.Value = 5))
+            Win.Close()
+        End Sub
+
+        <Fact>
+        Public Sub OpensTheSystemAndTheHomePageShowsTheLiveTagValue()
+            Dim Home As UIRunTimePage = F.Host.MdiChildren(0)
+            Assert.Equal("Home", Home.Page.Name)
+            Assert.Equal(New String() {"Home", "Second", "OPC"}, F.Host.Menu.MenuItems(1).MenuItems.Cast(Of MenuItem).Select(Function(m) m.Text).ToArray())
+            Dim T1 As NumericTag = ClientEngine.OpenSystem.Tags("T1")
+            Dim Written As Boolean
+            ClientEngine.SendWriteBufferMission(T1, New Byte() {&H34, &H12}, Sub(m) Written = True, Nothing)
+            Assert.True(HMIFixture.WaitFor(Function() Written AndAlso Not T1.InvalidSource AndAlso T1.Value = &H1234))
+        End Sub
+    End Class
+End Namespace
