@@ -226,7 +226,7 @@ Namespace Client.UserInterfaces
                     tab.TabPages.Add(Me.tabAllarms)
                 End If
 
-                If TypeOf mTag Is PICClockTag Then
+                If TypeOf mTag Is PICClockTag OrElse TypeOf mTag Is EXPClockTag Then
                     Dim tagc As ClockTag = CType(mTag, ClockTag)
                     Me.Text = StringResources.StringName(StringResources.StringNames.ClockTag)
                     Me.cmbBytesNumber.Visible = False

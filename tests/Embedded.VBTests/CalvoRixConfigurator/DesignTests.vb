@@ -1,0 +1,51 @@
+Imports CalvoRix.Client
+Imports CalvoRix.Client.UserInterfaces
+
+Namespace CalvoRixConfigurator
+    Public Class DesignTests
+        ''' <summary>Answers the next modal dialog of type T: Fill sets its fields, then the button named Button is clicked.</summary>
+        Private Shared Sub Answer(Of T As Form)(ByVal Fill As Action(Of T), ByVal Button As String)
+            Dim Timer As New Timer With {.Interval = 50}
+            AddHandler Timer.Tick, Sub()
+                                       Dim Dialog As T = Application.OpenForms.OfType(Of T)().LastOrDefault(Function(x) x.Visible AndAlso Not x.IsDisposed)
+                                       If Dialog Is Nothing Then Exit Sub
+                                       Timer.Stop()
+                                       Fill(Dialog)
+                                       CType(Dialog.Controls.Find(Button, True)(0), Button).PerformClick()
+                                   End Sub
+            Timer.Start()
+        End Sub
+
+        Private Shared Function Find(Of T As Control)(ByVal f As Control, ByVal Name As String) As T
+            Return CType(f.Controls.Find(Name, True)(0), T)
+        End Function
+
+        ''' <summary>A designer field of a form (Friend in the library).</summary>
+        Private Shared Function Field(Of T)(ByVal f As Object, ByVal Name As String) As T
+            Return CType(f.GetType().GetProperty(Name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f), T)
+        End Function
+
+        <Fact>
+        Public Sub TagsOfEachKindAreAddedAndEditedThroughTheTagsList()
+            ClientEngine.OpenSystem = New SystemStructure.System With {.Name = "Tags"}
+            Dim List As New UITagsList With {.Tags = ClientEngine.OpenSystem.Tags}
+            List.Show()
+            Dim Menus As MenuItem() = {"NumericTag", "DigitalTag", "PICPID", "ExpPID", "PICRegOnOff", "ExpRegOnOff", "PICCompensator", "PICClock",
+                "ExpClock", "PICOnOffProgram", "ExpOnOffProgram", "DataLogger", "TagFormula", "PICTimeTag"}.Select(Function(x) Field(Of MenuItem)(List, "mnuAdd" & x)).ToArray()
+            For i As Integer = 0 To Menus.Length - 1
+                Dim n As Integer = i
+                Answer(Of UITagProperties)(Sub(f) Find(Of TextBox)(f, "txtName").Text = "T" & n, "btnApply")
+                Menus(i).PerformClick()
+            Next
+            Assert.Equal(Menus.Length, ClientEngine.OpenSystem.Tags.Count)
+            Assert.IsType(Of SystemStructure.EXPPIDTag)(ClientEngine.OpenSystem.Tags("T3"))
+            Assert.IsType(Of SystemStructure.DataLoggerTag)(ClientEngine.OpenSystem.Tags("T11"))
+
+            Field(Of ListView)(List, "lswTags").Items.Cast(Of ListViewItem).First(Function(x) x.Text = "T0").Selected = True
+            Answer(Of UITagProperties)(Sub(f) Find(Of TextBox)(f, "txtDescription").Text = "Temperatura", "btnApply")
+            Field(Of Button)(List, "btnModify").PerformClick()
+            List.Close()
+            Assert.Equal("Temperatura", ClientEngine.OpenSystem.Tags("T0").Description)
+        End Sub
+    End Class
+End Namespace
