@@ -1,13 +1,18 @@
 ' The Configurator main window (no file held it): an MDI frame whose menus open the dialogs the
 ' library has: open, save and close a system, its design-time pages, the tags, the logins, the client
-' configuration and the info window.
+' configuration and the info window. A palette at the left lists the icons of the page templates in
+' <DataServerPath>\Templates; dragging one onto a design-time page places a copy with its tags.
 Imports CalvoRix.Client
+Imports System.IO
+Imports CalvoRix.Client.Templates
+Imports CalvoRix.Client.Serializer
 Imports CalvoRix.Client.UserInterfaces
 
 Public Class UIConfigurator
     Inherits Form
 
-    Friend mnuPages As New MenuItem("&Pagine")
+    Friend mnuPages As New MenuItem("&Apri")
+    Friend lswTemplates As New ListView With {.Dock = DockStyle.Left, .Width = 160, .View = View.List}
 
     Public Sub New()
         Text = "CalvoRix.NET Configurator"
@@ -20,18 +25,106 @@ Public Class UIConfigurator
                 New MenuItem("&Salva", Sub() If ClientEngine.OpenSystem IsNot Nothing Then ClientEngine.SaveSystem()),
                 New MenuItem("&Chiudi", Sub() ClientEngine.CloseSystem(Me)),
                 New MenuItem("&Esci", Sub() Close())}),
-            mnuPages,
-            New MenuItem("&Tag", Sub() If ClientEngine.OpenSystem IsNot Nothing Then ClientEngine.ShowTags(Me)),
+            New MenuItem("&Pagine", New MenuItem() {mnuPages,
+                New MenuItem("&Nuova", AddressOf NewPage),
+                New MenuItem("&Rinomina...", AddressOf RenamePage),
+                New MenuItem("&Elimina", AddressOf DeletePage),
+                New MenuItem("Salva come &template...", AddressOf SaveTemplate)}),
+            New MenuItem("&Tag", New MenuItem() {
+                New MenuItem("&Elenco tag...", Sub() If ClientEngine.OpenSystem IsNot Nothing Then ClientEngine.ShowTags(Me))}),
             New MenuItem("S&trumenti", New MenuItem() {
                 New MenuItem("&Login...", AddressOf ShowLogins),
                 New MenuItem("&Configurazione...", AddressOf ShowConfiguration),
                 New MenuItem("&Info...", Sub() Call New UIInfo().ShowDialog(Me))})})
+        Controls.Add(lswTemplates)
+        AddHandler lswTemplates.ItemDrag, AddressOf DragTemplateIcon
         AddHandler ClientEngine.ChangeSystem, AddressOf onChangeSystem
+    End Sub
+
+    Protected Overrides Sub OnFormClosed(ByVal e As FormClosedEventArgs)
+        RemoveHandler ClientEngine.ChangeSystem, AddressOf onChangeSystem
+        MyBase.OnFormClosed(e)
     End Sub
 
     Private Sub onChangeSystem(ByRef ClosedSystem As CalvoRix.Client.SystemStructure.System, ByRef OpenSystem As CalvoRix.Client.SystemStructure.System)
         mnuPages.MenuItems.Clear()
         If OpenSystem IsNot Nothing Then ClientEngine.FillPagesMenù(mnuPages, AddressOf OpenPage)
+        FillTemplates()
+    End Sub
+
+    Private ReadOnly Property TemplatesPath() As String
+        Get
+            Return Path.Combine(ClientEngine.ClientConfiguration.DataServerPath, "Templates")
+        End Get
+    End Property
+
+    ''' <summary>One palette entry per icon of each template file (*.tlt).</summary>
+    Friend Sub FillTemplates()
+        lswTemplates.Items.Clear()
+        If Not Directory.Exists(TemplatesPath) Then Exit Sub
+        For Each File As String In Directory.GetFiles(TemplatesPath, "*.tlt")
+            Dim fs As New FileStream(File, FileMode.Open, FileAccess.Read)
+            Dim Template As Template = XmlTemplateSerializer.Deserialize(fs)
+            fs.Close()
+            For Each Icon As SystemStructure.Icon In Template.Icons
+                lswTemplates.Items.Add(New ListViewItem(Template.Name & ": " & Icon.Name) With {.Tag = New Object() {Template, Icon}})
+            Next
+        Next
+    End Sub
+
+    ''' <summary>A copy of the template icon and of its tags, as a design-time page takes it on drop.</summary>
+    Public Shared Function TemplateIconToDrop(ByVal Item As ListViewItem) As SystemStructure.IconDragAndDrop
+        Dim Drop As New SystemStructure.IconDragAndDrop
+        ClientEngine.CreateCopyIcon(Item.Tag(0), Item.Tag(1), Drop.Icon, Drop.Tags)
+        Return Drop
+    End Function
+
+    Private Sub DragTemplateIcon(ByVal sender As Object, ByVal e As ItemDragEventArgs)
+        lswTemplates.DoDragDrop(New DataObject(TemplateIconToDrop(e.Item)), DragDropEffects.Copy)
+    End Sub
+
+    ''' <summary>The icons of the active page and the tags they use, saved as Templates\<name>.tlt.</summary>
+    Private Sub SaveTemplate(ByVal sender As Object, ByVal e As EventArgs)
+        Dim Page As UIDesignTimePage = TryCast(ActiveMdiChild, UIDesignTimePage)
+        If Page Is Nothing Then Exit Sub
+        Dim Template As New Template With {.Name = InputBox("Nome del template", Text, Page.Page.Name).Trim()}
+        If Template.Name = "" Then Exit Sub
+        For Each Icon As SystemStructure.Icon In Page.Page.Icons
+            Template.Icons.Add(Icon)
+            For Each TagName As String In Icon.SourceTags
+                If ClientEngine.OpenSystem.Tags.Contains(TagName) AndAlso Not Template.Tags.Contains(TagName) Then Template.Tags.Add(ClientEngine.OpenSystem.Tags(TagName))
+            Next
+        Next
+        Directory.CreateDirectory(TemplatesPath)
+        Dim fs As New FileStream(Path.Combine(TemplatesPath, Template.Name & ".tlt"), FileMode.Create)
+        Call New XmlTemplateSerializer().Serialize(fs, Template)
+        fs.Close()
+        FillTemplates()
+    End Sub
+
+    Private Sub NewPage(ByVal sender As Object, ByVal e As EventArgs)
+        If ClientEngine.OpenSystem Is Nothing Then Exit Sub
+        ClientEngine.OpenSystem.Pages.Add(New SystemStructure.Page With {.Name = ClientEngine.OpenSystem.Pages.GetNewName()})
+        ClientEngine.FillPagesMenù(mnuPages, AddressOf OpenPage)
+    End Sub
+
+    Private Sub RenamePage(ByVal sender As Object, ByVal e As EventArgs)
+        Dim Page As UIDesignTimePage = TryCast(ActiveMdiChild, UIDesignTimePage)
+        If Page Is Nothing Then Exit Sub
+        Dim Name As String = InputBox("Nome della pagina", Text, Page.Page.Name).Trim()
+        If Name = "" OrElse ClientEngine.OpenSystem.Pages.Contains(Name) Then Exit Sub
+        Page.Page.Name = Name
+        Page.Text = Name
+        ClientEngine.FillPagesMenù(mnuPages, AddressOf OpenPage)
+    End Sub
+
+    Private Sub DeletePage(ByVal sender As Object, ByVal e As EventArgs)
+        Dim Page As UIDesignTimePage = TryCast(ActiveMdiChild, UIDesignTimePage)
+        If Page Is Nothing Then Exit Sub
+        Dim Name As String = Page.Page.Name
+        Page.Close()
+        ClientEngine.DeletePage(Name)
+        ClientEngine.FillPagesMenù(mnuPages, AddressOf OpenPage)
     End Sub
 
     Private Sub OpenPage(ByVal sender As Object, ByVal e As EventArgs)

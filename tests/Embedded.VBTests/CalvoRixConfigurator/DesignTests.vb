@@ -3,26 +3,32 @@ Imports CalvoRix.Client.UserInterfaces
 
 Namespace CalvoRixConfigurator
     Public Class DesignTests
-        ''' <summary>Answers the next modal dialog of type T: Fill sets its fields, then the button named Button is clicked.</summary>
-        Private Shared Sub Answer(Of T As Form)(ByVal Fill As Action(Of T), ByVal Button As String)
+        ''' <summary>Answers the next modal dialog of type T: Fill sets its fields, then the button named Button (else its accept button) is clicked.</summary>
+        Friend Shared Sub Answer(Of T As Form)(ByVal Fill As Action(Of T), Optional ByVal Button As String = Nothing)
             Dim Timer As New Timer With {.Interval = 50}
             AddHandler Timer.Tick, Sub()
-                                       Dim Dialog As T = Application.OpenForms.OfType(Of T)().LastOrDefault(Function(x) x.Visible AndAlso Not x.IsDisposed)
+                                       Dim Dialog As T = Application.OpenForms.OfType(Of T)().LastOrDefault(Function(x) x.Modal AndAlso x.Visible AndAlso Not x.IsDisposed)
                                        If Dialog Is Nothing Then Exit Sub
                                        Timer.Stop()
                                        Fill(Dialog)
-                                       CType(Dialog.Controls.Find(Button, True)(0), Button).PerformClick()
+                                       CType(If(Button Is Nothing, Dialog.AcceptButton, Dialog.Controls.Find(Button, True)(0)), IButtonControl).PerformClick()
                                    End Sub
             Timer.Start()
         End Sub
 
-        Private Shared Function Find(Of T As Control)(ByVal f As Control, ByVal Name As String) As T
+        Friend Shared Function Find(Of T As Control)(ByVal f As Control, ByVal Name As String) As T
             Return CType(f.Controls.Find(Name, True)(0), T)
         End Function
 
         ''' <summary>A designer field of a form (Friend in the library).</summary>
-        Private Shared Function Field(Of T)(ByVal f As Object, ByVal Name As String) As T
-            Return CType(f.GetType().GetProperty(Name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f), T)
+        Friend Shared Function Field(Of T)(ByVal f As Object, ByVal Name As String) As T
+            Dim Flags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance
+            Dim p As Reflection.PropertyInfo = f.GetType().GetProperty(Name, Flags)
+            Return CType(If(p IsNot Nothing, p.GetValue(f), f.GetType().GetField(Name, Flags).GetValue(f)), T)
+        End Function
+
+        Friend Shared Function Descendants(ByVal c As Control) As IEnumerable(Of Control)
+            Return c.Controls.Cast(Of Control)().SelectMany(Function(x) New Control() {x}.Concat(Descendants(x)))
         End Function
 
         <Fact>

@@ -1,0 +1,65 @@
+Imports CalvoRix.Client
+Imports CalvoRix.Client.UserInterfaces
+
+Namespace CalvoRixConfigurator
+    Public Class ConfiguratorWindowTests
+        Private Shared Function Menu(ByVal w As Form, ByVal ParamArray Path As String()) As MenuItem
+            Dim Items As Menu.MenuItemCollection = w.Menu.MenuItems
+            Dim Item As MenuItem = Nothing
+            For Each p As String In Path
+                Item = Items.Cast(Of MenuItem)().First(Function(x) x.Text = p)
+                Items = Item.MenuItems
+            Next
+            Return Item
+        End Function
+
+        Private Shared Function NewWindow(ByVal Plant As SystemStructure.System) As Global.CalvoRixConfigurator.UIConfigurator
+            ClientEngine.ClientConfiguration = New ClientConfiguration With {.DataServerPath = Path.Combine(Path.GetTempPath(), "calvorix" & Guid.NewGuid().ToString("N"))}
+            ClientEngine.Security = New Access.Security
+            Dim Window As New Global.CalvoRixConfigurator.UIConfigurator
+            Window.Show()
+            ClientEngine.OpenSystem = Plant
+            Return Window
+        End Function
+
+        <Fact>
+        Public Sub PagesAreAddedRenamedAndDeletedFromThePagesMenu()
+            Dim Window As Global.CalvoRixConfigurator.UIConfigurator = NewWindow(New SystemStructure.System With {.Name = "Impianto"})
+            Menu(Window, "&Pagine", "&Nuova").PerformClick()
+            Menu(Window, "&Pagine", "&Nuova").PerformClick()
+            Assert.Equal({"(1)Nuova Pagina", "(2)Nuova Pagina"}, Menu(Window, "&Pagine", "&Apri").MenuItems.Cast(Of MenuItem).Select(Function(x) x.Text))
+            Menu(Window, "&Pagine", "&Apri", "(2)Nuova Pagina").PerformClick()
+            DesignTests.Answer(Of Form)(Sub(f) DesignTests.Descendants(f).OfType(Of TextBox)().First().Text = "Caldaia")
+            Menu(Window, "&Pagine", "&Rinomina...").PerformClick()
+            Assert.NotNull(ClientEngine.OpenSystem.Pages("Caldaia"))
+            Menu(Window, "&Pagine", "&Elimina").PerformClick()
+            Window.Close()
+            Assert.Equal({"(1)Nuova Pagina"}, ClientEngine.OpenSystem.Pages.Cast(Of SystemStructure.Page).Select(Function(x) x.Name))
+        End Sub
+
+        <Fact>
+        Public Sub PageSavedAsTemplateIsDroppedWithItsTagsOnAnotherPage()
+            Dim Plant As New SystemStructure.System With {.Name = "Impianto"}
+            Plant.Tags.Add(New SystemStructure.NumericTag With {.Name = "Temperatura"})
+            Dim Boiler As New SystemStructure.Page With {.Name = "Caldaia"}
+            Boiler.Icons.Add(New SystemStructure.AnalogIcon With {.Name = "T1", .Font = New Font("Arial", 10), .Size = New Size(60, 20), .SourceTags = New Specialized.StringCollection From {"Temperatura"}})
+            Plant.Pages.Add(Boiler)
+            Plant.Pages.Add(New SystemStructure.Page With {.Name = "Vuota"})
+            Dim Window As Global.CalvoRixConfigurator.UIConfigurator = NewWindow(Plant)
+            Menu(Window, "&Pagine", "&Apri", "Caldaia").PerformClick()
+            DesignTests.Answer(Of Form)(Sub(f) DesignTests.Descendants(f).OfType(Of TextBox)().First().Text = "Caldaia")
+            Menu(Window, "&Pagine", "Salva come &template...").PerformClick()
+            Assert.True(File.Exists(Path.Combine(ClientEngine.ClientConfiguration.DataServerPath, "Templates", "Caldaia.tlt")))
+
+            Plant.Tags.Remove("Temperatura")
+            Menu(Window, "&Pagine", "&Apri", "Vuota").PerformClick()
+            Dim Page As UIDesignTimePage = CType(Window.ActiveMdiChild, UIDesignTimePage)
+            Dim Item As ListViewItem = DesignTests.Field(Of ListView)(Window, "lswTemplates").Items.Cast(Of ListViewItem).Single()
+            Dim Drop As New DragEventArgs(New DataObject(Global.CalvoRixConfigurator.UIConfigurator.TemplateIconToDrop(Item)), 0, 0, 0, DragDropEffects.Copy, DragDropEffects.Copy)
+            Page.GetType().GetMethod("mPicture_DragDrop", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Page, New Object() {Nothing, Drop})
+            Window.Close()
+            Assert.Equal("T1", Plant.Pages("Vuota").Icons.Cast(Of SystemStructure.Icon).Single().Name)
+            Assert.IsType(Of SystemStructure.NumericTag)(Plant.Tags("Temperatura"))
+        End Sub
+    End Class
+End Namespace
