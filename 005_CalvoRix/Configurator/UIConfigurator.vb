@@ -32,6 +32,9 @@ Public Class UIConfigurator
                 New MenuItem("Salva come &template...", AddressOf SaveTemplate)}),
             New MenuItem("&Tag", New MenuItem() {
                 New MenuItem("&Elenco tag...", Sub() If ClientEngine.OpenSystem IsNot Nothing Then ClientEngine.ShowTags(Me))}),
+            New MenuItem("&Visualizza", New MenuItem() {
+                New MenuItem("&Griglia", AddressOf ToggleGrid),
+                New MenuItem("&Aggancia alla griglia", AddressOf ToggleSnap)}),
             New MenuItem("S&trumenti", New MenuItem() {
                 New MenuItem("&Login...", AddressOf ShowLogins),
                 New MenuItem("&Configurazione...", AddressOf ShowConfiguration),
@@ -100,6 +103,16 @@ Public Class UIConfigurator
         Call New XmlTemplateSerializer().Serialize(fs, Template)
         fs.Close()
         FillTemplates()
+    End Sub
+
+    Private Sub ToggleGrid(ByVal sender As Object, ByVal e As EventArgs)
+        Dim Page As UIDesignTimePage = TryCast(ActiveMdiChild, UIDesignTimePage)
+        If Page IsNot Nothing Then Page.ShowGrid = Not Page.ShowGrid
+    End Sub
+
+    Private Sub ToggleSnap(ByVal sender As Object, ByVal e As EventArgs)
+        Dim Page As UIDesignTimePage = TryCast(ActiveMdiChild, UIDesignTimePage)
+        If Page IsNot Nothing Then Page.Snap = Not Page.Snap
     End Sub
 
     Private Sub NewPage(ByVal sender As Object, ByVal e As EventArgs)

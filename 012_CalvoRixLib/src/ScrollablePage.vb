@@ -14,7 +14,7 @@ Public Class ScrollablePage
     Private mImage As Image
     Private mStretch As Boolean
     Private mGrid As Boolean
-    Private mGridSize As Size
+    Private mGridSize As Size = New Size(10, 10)
     Private OldImage As Image
 #End Region
 

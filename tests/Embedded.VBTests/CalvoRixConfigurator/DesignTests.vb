@@ -53,5 +53,44 @@ Namespace CalvoRixConfigurator
             List.Close()
             Assert.Equal("Temperatura", ClientEngine.OpenSystem.Tags("T0").Description)
         End Sub
+
+        Private Shared Sub Mouse(ByVal c As Control, ByVal Name As String, ByVal x As Integer, ByVal y As Integer)
+            GetType(Control).GetMethod(Name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(c, New Object() {New MouseEventArgs(MouseButtons.Left, 1, x, y, 0)})
+        End Sub
+
+        <Fact>
+        Public Sub IconIsMovedResizedOnTheGridAndBoundToATagThroughItsProperties()
+            ClientEngine.Security = New Access.Security
+            ClientEngine.ClientConfiguration = New ClientConfiguration With {.DataServerPath = Path.GetTempPath()}
+            ClientEngine.OpenSystem = New SystemStructure.System With {.Name = "Icone"}
+            ClientEngine.OpenSystem.Tags.Add(New SystemStructure.NumericTag With {.Name = "Livello", .Description = "Livello vasca"})
+            Dim Home As New SystemStructure.Page With {.Name = "Home"}
+            Dim Icon As New SystemStructure.AnalogIcon With {.Name = "A1", .Font = New Font("Arial", 10), .Location = New Point(40, 30), .Size = New Size(60, 40), .SourceTags = New Specialized.StringCollection}
+            Home.Icons.Add(Icon)
+            ClientEngine.OpenSystem.Pages.Add(Home)
+            Dim Page As UIDesignTimePage = ClientEngine.GetDesignTimeUIPage("Home")
+            Page.Show()
+            Page.Snap = True
+            Dim Flags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+            Page.GetType().GetMethod("MouseLeftOnIcon", Flags).Invoke(Page, New Object() {Icon})
+            Dim UI As Control = Icon.UI
+            Mouse(UI, "OnMouseDown", 5, 5) : Mouse(UI, "OnMouseMove", 28, 22) : Mouse(UI, "OnMouseUp", 28, 22)
+            Mouse(UI, "OnMouseDown", UI.Width - 1, UI.Height - 1) : Mouse(UI, "OnMouseMove", UI.Width + 12, UI.Height - 14) : Mouse(UI, "OnMouseUp", 0, 0)
+
+            Dim Moved As Rectangle = UI.Bounds
+            Answer(Of UIDesignTimeIconProperties)(Sub(f)
+                                                       Answer(Of UITagsList)(Sub(l) Field(Of ListView)(l, "lswTags").Items(0).Selected = True, "btnApply")
+                                                       Dim AddTag As Button = Field(Of Button)(f, "btnAddTag")
+                                                       CType(AddTag.Parent.Parent, TabControl).SelectedTab = CType(AddTag.Parent, TabPage)
+                                                       AddTag.PerformClick()
+                                                   End Sub, "btnApply")
+            Page.GetType().GetMethod("DoubleClickOnIcon", Flags, Nothing, New Type() {GetType(SystemStructure.Icon).MakeByRefType()}, Nothing).Invoke(Page, New Object() {Icon})
+            Page.GetType().GetMethod("SelectIcon", Flags).Invoke(Page, New Object() {Nothing})
+            Page.Close()
+            Assert.Equal(Moved, New Rectangle(Icon.Location, Icon.Size))
+            Assert.Equal(Rectangle.Empty, New Rectangle(Moved.X Mod 10, Moved.Y Mod 10, Moved.Width Mod 10, Moved.Height Mod 10))
+            Assert.Equal("Livello", Icon.SourceTags(0))
+            Assert.Equal("Livello vasca", Icon.Name)
+        End Sub
     End Class
 End Namespace

@@ -327,6 +327,10 @@ Public Class UIDesignTimeIconProperties
         mIcon.TrasparentBackground = chkTrasparentBackground.Checked
         mIcon.Bord = chkBord.Checked
         mIcon.Selectable = chkSelectable.Checked
+        ' The tag picked with btnAddTag or btnCreateTag becomes the icon's main (first) source tag.
+        If lblTagName.Text <> "" Then
+            If mIcon.SourceTags.Count = 0 Then mIcon.SourceTags.Add(lblTagName.Text) Else mIcon.SourceTags(0) = lblTagName.Text
+        End If
         If TypeOf mIcon Is SystemStructure.ModuloIcon Then
             Dim i As SystemStructure.ModuloIcon = mIcon
             i.PLCCode = txtPLCCode.Value

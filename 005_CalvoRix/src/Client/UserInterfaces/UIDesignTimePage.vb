@@ -235,6 +235,8 @@ Public Class UIDesignTimePage
     End Sub
 
     Private Sub ShowIconProperties(ByVal Icon As Icon)
+        ' Moves and resizes made on screen reach the model first, or UpdateToGraphic below undoes them.
+        UpdateIcon(Icon)
         Dim dlg As New UIDesignTimeIconProperties
         dlg.IconToModify = Icon
         If dlg.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
