@@ -61,5 +61,15 @@ Namespace CalvoRixConfigurator
             Assert.Equal("T1", Plant.Pages("Vuota").Icons.Cast(Of SystemStructure.Icon).Single().Name)
             Assert.IsType(Of SystemStructure.NumericTag)(Plant.Tags("Temperatura"))
         End Sub
+
+        <Fact>
+        Public Sub ConfigurationDialogChangesTheClientConfiguration()
+            Dim Window As Global.CalvoRixConfigurator.UIConfigurator = NewWindow(New SystemStructure.System With {.Name = "Impianto"})
+            ' Through the dialog itself: the menu also saves the file beside the running program.
+            DesignTests.Answer(Of UIClientConfiguration)(Sub(f) DesignTests.Find(Of TextBox)(f, "txtIOServerIP").Text = "127.0.0.1", "btnApply")
+            Assert.Equal(DialogResult.OK, New UIClientConfiguration With {.ClientConfigurationToModify = ClientEngine.ClientConfiguration}.ShowDialog(Window))
+            Assert.Equal("127.0.0.1", ClientEngine.ClientConfiguration.IOServerIP)
+            Window.Close()
+        End Sub
     End Class
 End Namespace
