@@ -162,6 +162,30 @@ namespace SelriVo.Runtime
         }
         public delegate void LoginCompletedDelegate(object sender, LoginCompletedArgs e);
         public event LoginCompletedDelegate LoginCompleted;
+        public delegate void LoadAlarmsConfigurationCompletedDelegate(object sender, LoadAlarmsConfigurationCompletedEventArgs e);
+        public event LoadAlarmsConfigurationCompletedDelegate LoadAlarmsConfigurationCompleted;
+        public class LoadAlarmsConfigurationCompletedEventArgs : EventArgs
+        {
+            public List<AlarmConfigDescriptor> Alarms;
+            public List<RecipientDescriptor> Recipients;
+            public bool Result;
+            public LoadAlarmsConfigurationCompletedEventArgs(List<AlarmConfigDescriptor> alarms, List<RecipientDescriptor> recipients, bool result)
+            {
+                Alarms = alarms;
+                Recipients = recipients;
+                Result = result;
+            }
+        }
+        public delegate void SaveAlarmsConfigurationCompletedDelegate(object sender, SaveAlarmsConfigurationCompletedEventArgs e);
+        public event SaveAlarmsConfigurationCompletedDelegate SaveAlarmsConfigurationCompleted;
+        public class SaveAlarmsConfigurationCompletedEventArgs : EventArgs
+        {
+            public bool Result;
+            public SaveAlarmsConfigurationCompletedEventArgs(bool result)
+            {
+                Result = result;
+            }
+        }
         public class LoginCompletedArgs : EventArgs
         {
             public readonly bool Success;
@@ -680,6 +704,62 @@ namespace SelriVo.Runtime
             else
             {
                 if (AlarmsReadCompleted != null) AlarmsReadCompleted(this, new AlarmsReadCompletedEventArgs(null, false));
+            }
+        }
+
+        public void LoadAlarmsConfiguration()
+        {
+            m_ServiceProxy.LoadAlarmsConfigurationCompleted += new EventHandler<ScadaServices.LoadAlarmsConfigurationCompletedEventArgs>(EndLoadAlarmsConfigurationCompleted);
+            m_ServiceProxy.LoadAlarmsConfigurationAsync();
+        }
+
+        void EndLoadAlarmsConfigurationCompleted(object sender, ScadaServices.LoadAlarmsConfigurationCompletedEventArgs e)
+        {
+            m_ServiceProxy.LoadAlarmsConfigurationCompleted -= new EventHandler<ScadaServices.LoadAlarmsConfigurationCompletedEventArgs>(EndLoadAlarmsConfigurationCompleted);
+            if (e.Error == null && e.Result == ServiceResult.Success)
+            {
+                if (LoadAlarmsConfigurationCompleted != null)
+                {
+                    List<AlarmConfigDescriptor> alarms = new List<AlarmConfigDescriptor>();
+                    foreach (AlarmConfigDescriptor desc in e.alarms)
+                    {
+                        alarms.Add(desc);
+                    }
+                    List<RecipientDescriptor> recipients = new List<RecipientDescriptor>();
+                    foreach (RecipientDescriptor desc in e.recipients)
+                    {
+                        recipients.Add(desc);
+                    }
+                    LoadAlarmsConfigurationCompleted(this, new LoadAlarmsConfigurationCompletedEventArgs(alarms, recipients, true));
+                }
+            }
+            else
+            {
+                if (LoadAlarmsConfigurationCompleted != null) LoadAlarmsConfigurationCompleted(this, new LoadAlarmsConfigurationCompletedEventArgs(null, null, false));
+            }
+        }
+
+        public void SaveAlarmsConfiguration(List<AlarmConfigDescriptor> alarms, List<RecipientDescriptor> recipients)
+        {
+            m_ServiceProxy.SaveAlarmsConfigurationCompleted += new EventHandler<ScadaServices.SaveAlarmsConfigurationCompletedEventArgs>(EndSaveAlarmsConfigurationCompleted);
+            ObservableCollection<AlarmConfigDescriptor> alarmsDesc = new ObservableCollection<AlarmConfigDescriptor>();
+            ObservableCollection<RecipientDescriptor> recipDesc = new ObservableCollection<RecipientDescriptor>();
+            foreach (AlarmConfigDescriptor desc in alarms) alarmsDesc.Add(desc);
+            foreach (RecipientDescriptor desc in recipients) recipDesc.Add(desc);
+            m_ServiceProxy.SaveAlarmsConfigurationAsync(alarmsDesc, recipDesc);
+        }
+
+        void EndSaveAlarmsConfigurationCompleted(object sender, ScadaServices.SaveAlarmsConfigurationCompletedEventArgs e)
+        {
+            m_ServiceProxy.SaveAlarmsConfigurationCompleted -= new EventHandler<ScadaServices.SaveAlarmsConfigurationCompletedEventArgs>(EndSaveAlarmsConfigurationCompleted);
+
+            if (e.Error == null && e.Result == ServiceResult.Success)
+            {
+                if (SaveAlarmsConfigurationCompleted != null) SaveAlarmsConfigurationCompleted(this, new SaveAlarmsConfigurationCompletedEventArgs(true));
+            }
+            else
+            {
+                if (SaveAlarmsConfigurationCompleted != null) SaveAlarmsConfigurationCompleted(this, new SaveAlarmsConfigurationCompletedEventArgs(false));
             }
         }
 

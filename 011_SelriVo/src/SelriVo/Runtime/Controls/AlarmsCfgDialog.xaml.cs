@@ -1,6 +1,5 @@
 using System;
 using System.Windows;
-using System.Windows.Browser;
 using System.Windows.Controls;
 using System.Windows.Documents;
 using System.Windows.Ink;
@@ -15,7 +14,7 @@ namespace SelriVo.Runtime.Controls
     /// <summary>
     /// Finestra di dialogo utilizzata per la configurazione degli allarmi
     /// </summary>
-    public partial class AlarmsCfgDialog : ChildWindow
+    public partial class AlarmsCfgDialog : Window
     {
         //--- Variabili specifiche per il componente --------
         private MessageBox m_MessageBox;
@@ -132,17 +131,17 @@ namespace SelriVo.Runtime.Controls
             // Only one error is shown per click, duplicates first, then e-mail, then phone.
             if (dup)
             {
-                m_MessageBox.ShowDialog(Strings.ERROR_RECIPIENTALREADYEXISTS, Strings.CAPTION_RECIPIENTS, MessageBox.MessageBoxButtons.OK, MessageBox.MessageBoxIcons.Error);
+                (m_MessageBox = new MessageBox()).ShowDialog(Strings.ERROR_RECIPIENTALREADYEXISTS, Strings.CAPTION_RECIPIENTS, MessageBox.MessageBoxButtons.OK, MessageBox.MessageBoxIcons.Error);
                 m_confirming = false;
             }
             else if(wrongmail)
             {
-                m_MessageBox.ShowDialog(Strings.ERROR_RECIPIENTBADEMAIL, Strings.CAPTION_RECIPIENTS, MessageBox.MessageBoxButtons.OK, MessageBox.MessageBoxIcons.Error);
+                (m_MessageBox = new MessageBox()).ShowDialog(Strings.ERROR_RECIPIENTBADEMAIL, Strings.CAPTION_RECIPIENTS, MessageBox.MessageBoxButtons.OK, MessageBox.MessageBoxIcons.Error);
                 m_confirming = false;
             }
             else if(wrongtel)
             {
-                m_MessageBox.ShowDialog(Strings.ERROR_RECIPIENTBADTELEPHONE, Strings.CAPTION_RECIPIENTS, MessageBox.MessageBoxButtons.OK, MessageBox.MessageBoxIcons.Error);
+                (m_MessageBox = new MessageBox()).ShowDialog(Strings.ERROR_RECIPIENTBADTELEPHONE, Strings.CAPTION_RECIPIENTS, MessageBox.MessageBoxButtons.OK, MessageBox.MessageBoxIcons.Error);
                 m_confirming = false;
             }
             else
@@ -173,11 +172,11 @@ namespace SelriVo.Runtime.Controls
                 // closes.
                 this.DialogResult = true;
 
-                m_MessageBox.ShowDialog(Strings.MESSAGE_ALARMCONFIGURATIONMODIFIED, Strings.CAPTION_ALARMCONFIGURATION, MessageBox.MessageBoxButtons.OK, MessageBox.MessageBoxIcons.Info);
+                (m_MessageBox = new MessageBox()).ShowDialog(Strings.MESSAGE_ALARMCONFIGURATIONMODIFIED, Strings.CAPTION_ALARMCONFIGURATION, MessageBox.MessageBoxButtons.OK, MessageBox.MessageBoxIcons.Info);
             }
             else
             {
-                m_MessageBox.ShowDialog(Strings.ERROR_CANNOTSAVEALARMCONFIGURATION, Strings.CAPTION_ALARMCONFIGURATION, MessageBox.MessageBoxButtons.OK, MessageBox.MessageBoxIcons.Error);
+                (m_MessageBox = new MessageBox()).ShowDialog(Strings.ERROR_CANNOTSAVEALARMCONFIGURATION, Strings.CAPTION_ALARMCONFIGURATION, MessageBox.MessageBoxButtons.OK, MessageBox.MessageBoxIcons.Error);
             }
         }
 
@@ -205,7 +204,7 @@ namespace SelriVo.Runtime.Controls
             }
             else
             {
-                m_MessageBox.ShowDialog(Strings.ERROR_INVALIDLICENSE, Strings.CAPTION_LICENSE, MessageBox.MessageBoxButtons.OK, MessageBox.MessageBoxIcons.Error);
+                (m_MessageBox = new MessageBox()).ShowDialog(Strings.ERROR_INVALIDLICENSE, Strings.CAPTION_LICENSE, MessageBox.MessageBoxButtons.OK, MessageBox.MessageBoxIcons.Error);
             }
         }
 
@@ -213,8 +212,8 @@ namespace SelriVo.Runtime.Controls
         {
             if (null != grdRecipients.SelectedItem)
             {
-                // The message box is shared, so the handler is removed in the callback to avoid
-                // stacking handlers on repeated deletes.
+                // A closed WPF window cannot be shown again, so each message takes a new box.
+                m_MessageBox = new MessageBox();
                 m_MessageBox.Closed += new EventHandler(DeleteRecipient_Closed);
                 m_MessageBox.ShowDialog(Strings.QUESTION_DELETERECIPIENT, Strings.CAPTION_RECIPIENTS, MessageBox.MessageBoxButtons.YesNo, MessageBox.MessageBoxIcons.Question);
             }
