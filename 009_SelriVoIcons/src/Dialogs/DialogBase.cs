@@ -9,11 +9,11 @@ using System.Windows.Media.Animation;
 using SelriVo.Runtime;
 using System.IO.IsolatedStorage;
 using SelriVo.Runtime.Controls;
-using OPC = SelriVo.IO.OPCNet;
 using MessageBox = SelriVo.Runtime.Controls.MessageBox;
 
 namespace SelriVo.Icons.Dialogs
 {
+    using OPC = SelriVo.IO.OPCNet;
     /// <summary>
     /// Shared helper for every pop-up dialog. It adds the progress panel and the error list to the
     /// window's root Grid and sends the four command buttons to one handler. It also drives modify

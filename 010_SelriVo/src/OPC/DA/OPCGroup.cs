@@ -918,7 +918,7 @@ namespace SelriVo.OPC.DA
             for (int i = 0; i < dwCount; i++)
             {
                 args.items[i] = this.Items.GetByClientHandle(phClientItems[i]);
-                args.items[i].internalFill(pvValues[i], pwQualities[i], OPCUtility.ConvertFromFileTime(pftTimeStamps[i]));
+                ((OPCItem)args.items[i]).internalFill(pvValues[i], pwQualities[i], OPCUtility.ConvertFromFileTime(pftTimeStamps[i]));
             }
             if (this.ReadCompleted != null)
             {
