@@ -1,0 +1,83 @@
+Imports CalvoRix.Client
+Imports CalvoRix.Client.SystemStructure
+Imports CalvoRix.Server
+Imports ServerFixture = Embedded.VBTests.CalvoRix.DataServerFixture
+
+Namespace CalvoRixAlarms
+    ''' <summary>
+    ''' The alarm server as StartAlarms runs it (configuration with the GSM modem of stubs/CalvoRixDevice on
+    ''' COM5, Initialize, ConnectToServer, OpenSystem) against the data server of the data-server tests.
+    ''' The licence check drops every client: its requests are taken as acceptance would (ServerFixture.Accept).
+    ''' </summary>
+    Public Class AlarmTests
+        Implements IClassFixture(Of ServerFixture)
+
+        Private F As ServerFixture
+
+        Public Sub New(ByVal Fixture As ServerFixture)
+            F = Fixture
+        End Sub
+
+        Private Shared Function WaitFor(ByVal Condition As Func(Of Boolean), ByVal Seconds As Integer) As Boolean
+            Dim Limit As Date = Now.AddSeconds(Seconds)
+            While Now < Limit AndAlso Not Condition()
+                Application.DoEvents()
+                Threading.Thread.Sleep(20)
+            End While
+            Return Condition()
+        End Function
+
+        <Fact>
+        Public Sub RaisesAnAlarmFromTheTagsValueSavesItsStatusSendsAnSMSAndClearsItWhenTheValueReenters()
+            Dim Dir As String = ServerEngine.ServerConfiguration.DataServerPath
+            Dim l As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+            l.Start()
+            Dim Port As Integer = CType(l.LocalEndpoint, Net.IPEndPoint).Port
+            l.Stop()
+            Dim Modem As Process = Process.Start(New ProcessStartInfo("mono", """" & Path.Combine(Path.GetDirectoryName(GetType(AlarmTests).Assembly.Location), "CalvoRixDevice.exe") & """ modem " & Port) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+            Dim Socat As Process = Nothing
+            AddHandler ServerEngine.MessageReceived, AddressOf ServerFixture.Accept
+            Try
+                Modem.StandardOutput.ReadLine()
+                Socat = Process.Start(New ProcessStartInfo("socat", "pty,link=" & Dir & "/COM5,raw,echo=0 tcp:127.0.0.1:" & Port) With {.UseShellExecute = False})
+                While Not File.Exists(Dir & "/COM5")
+                    Threading.Thread.Sleep(100)
+                End While
+                Environment.SetEnvironmentVariable("CALVORIX_COM5", Dir & "/COM5")
+
+                AllarmEngine.AllarmConfiguration = New AlarmServer.AllarmConfiguration With {.IOServerIP = "127.0.0.1", .IOServerListenPort = F.Port, _
+                    .NetPassword = ServerFixture.PASSWORD, .DataServerPath = Dir, .GSMEnabled = True, .GSMConfiguration = "COM5,19200,n,8,1", _
+                    .GSMStartTime = New Date(2000, 1, 1, 0, 0, 0), .GSMStopTime = New Date(2000, 1, 1, 23, 59, 0)}
+                AllarmEngine.Initialize()
+                Dim Sys As New SystemStructure.System With {.Name = "Allarmi"}
+                Dim T1 As New NumericTag With {.Name = "T1", .Description = "Caldaia", .Allarm = True, .SMSAllarm = True, .MinValue = 0, .MaxValue = 1000, _
+                    .AllarmThresholdMinValue = 0, .AllarmThresholdMaxValue = 100, .Source = New Global.CalvoRix.Common.Network.Source With {.Channel = 1, .FromAddress = 24, .ToAddress = 25}}
+                T1.WriteTag = True
+                Sys.Tags.Add(T1)
+                Sys.Signalations.Add(New Signalation With {.Address = "3331234567", .Alarm = True})
+                ClientEngine.SaveSystem(Sys)
+                AllarmEngine.ConnectToServer()
+                Assert.True(WaitFor(Function() ServerEngine.IsServerAllarmConnect(), 10))
+                Dim Hmi As New Global.Embedded.VBTests.CalvoRix.TestClient(F.Port)
+                Hmi.Send(Of Global.CalvoRix.Common.Network.TCPEvent)(New Global.CalvoRix.Common.Network.Event(Global.CalvoRix.Common.Network.Event.EventGroup.OTHERS) With {.Notify = Global.CalvoRix.Common.Network.Event.NotifyType.SYSTEMOPEN, .SystemName = "Allarmi", .Argument = "<CH:1>"}.CreateTCPMessage())
+                Assert.True(WaitFor(Function() AllarmEngine.UpdatingSystems("Allarmi") IsNot Nothing, 10))
+                Dim Opened As AlarmServer.SystemAllarm = AllarmEngine.UpdatingSystems("Allarmi")
+                Assert.True(WaitFor(Function() File.Exists(AlarmServer.SystemAllarm.StatusFileByName("Allarmi")), 10))
+
+                AllarmEngine.SendWriteBufferMission(Opened.Tags("T1"), New Byte() {44, 1}, Nothing, Nothing)
+                Assert.True(WaitFor(Function() Opened.Tags("T1").AlarmStatus, 10))
+                Assert.True(WaitFor(Function() AllarmEngine.LoadSystemStatus("Allarmi")("T1").Alarm, 10))
+                Dim Sms As Threading.Tasks.Task(Of String) = Modem.StandardOutput.ReadLineAsync()
+                Assert.True(WaitFor(Function() Sms.IsCompleted, 15))
+                Assert.StartsWith("SMS to 3331234567: ", Sms.Result)
+                AllarmEngine.SendWriteBufferMission(Opened.Tags("T1"), New Byte() {50, 0}, Nothing, Nothing)
+                Assert.True(WaitFor(Function() Not AllarmEngine.LoadSystemStatus("Allarmi")("T1").Alarm, 10))
+            Finally
+                RemoveHandler ServerEngine.MessageReceived, AddressOf ServerFixture.Accept
+                AllarmEngine.Close()
+                If Socat IsNot Nothing AndAlso Not Socat.HasExited Then Socat.Kill()
+                If Not Modem.HasExited Then Modem.Kill()
+            End Try
+        End Sub
+    End Class
+End Namespace
