@@ -75,6 +75,10 @@ Namespace CalvoRixAlarms
             Finally
                 RemoveHandler ServerEngine.MessageReceived, AddressOf ServerFixture.Accept
                 AllarmEngine.Close()
+                WaitFor(Function() Not ServerEngine.IsServerAllarmConnect(), 10)
+                For Each t As String In New String() {"mTimer", "mAlarmTimer", "mSMSSchedulerTimer"} ' the program ends here; the test run goes on
+                    CType(GetType(AllarmEngine).GetProperty(t, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing), Timer).Stop()
+                Next
                 If Socat IsNot Nothing AndAlso Not Socat.HasExited Then Socat.Kill()
                 If Not Modem.HasExited Then Modem.Kill()
             End Try

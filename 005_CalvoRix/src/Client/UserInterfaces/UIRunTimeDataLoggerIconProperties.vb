@@ -341,7 +341,7 @@ Public Class UIRunTimeDataLoggerIconProperties
     ''' <summary>
     ''' Index 0 is always an empty entry, with Tag Nothing. RunThreadSafeReadPointers, FindTag and
     ''' the write checks rely on that position. Only tags from the same controller (Source.Header)
-    ''' are listed. BOOL tracks list digital tags; other tracks list numeric tags whose
+    ''' are listed (tags with no source, such as OPC items, are skipped). BOOL tracks list digital tags; other tracks list numeric tags whose
     ''' Source.Length equals GetTypeLen(track).
     ''' </summary>
     Private Sub FillTags(ByVal track As Integer, ByVal type As String, ByRef combo As ComboBox, ByVal dl As DataLoggerTag)
@@ -354,6 +354,7 @@ Public Class UIRunTimeDataLoggerIconProperties
         tags.Add(item)
 
         For Each tag As Tag In ClientEngine.OpenSystem.Tags
+            If Not tag.HasSource() Then Continue For
             If dl.Source.Header = tag.Source.Header And type = "BOOL" And TypeOf tag Is DigitalTag Then
                 item = New TagState
                 item.Tag = tag
