@@ -28,7 +28,7 @@ Namespace CalvoRixAlarms
         End Function
 
         <Fact>
-        Public Sub RaisesAnAlarmFromTheTagsValueSavesItsStatusSendsAnSMSAndClearsItWhenTheValueReenters()
+        Public Sub RaisesAnAlarmFromTheTagsValueSavesItsStatusSendsAnSMSWritesTheHTMLReportAndClearsItWhenTheValueReenters()
             Dim Dir As String = ServerEngine.ServerConfiguration.DataServerPath
             Dim l As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
             l.Start()
@@ -56,6 +56,8 @@ Namespace CalvoRixAlarms
                 Sys.Tags.Add(T1)
                 Sys.Signalations.Add(New Signalation With {.Address = "3331234567", .Alarm = True})
                 ClientEngine.SaveSystem(Sys)
+                Directory.CreateDirectory(Dir & "/Reports")
+                File.WriteAllText(Sys.ConfigurationURL & "/Rapporto.htm", "<html><title>R</title><syscupdatetime>1</syscupdatetime><syscwebfile>r.htm</syscwebfile>T1=<sysctag><source>T1</source></sysctag></html>")
                 AllarmEngine.ConnectToServer()
                 Assert.True(WaitFor(Function() ServerEngine.IsServerAllarmConnect(), 10))
                 Dim Hmi As New Global.Embedded.VBTests.CalvoRix.TestClient(F.Port)
@@ -70,6 +72,7 @@ Namespace CalvoRixAlarms
                 Dim Sms As Threading.Tasks.Task(Of String) = Modem.StandardOutput.ReadLineAsync()
                 Assert.True(WaitFor(Function() Sms.IsCompleted, 15))
                 Assert.StartsWith("SMS to 3331234567: ", Sms.Result)
+                Assert.True(WaitFor(Function() File.Exists(Dir & "/Reports/r.htm") AndAlso File.ReadAllText(Dir & "/Reports/r.htm").Contains("T1=300"), 15))
                 AllarmEngine.SendWriteBufferMission(Opened.Tags("T1"), New Byte() {50, 0}, Nothing, Nothing)
                 Assert.True(WaitFor(Function() Not AllarmEngine.LoadSystemStatus("Allarmi")("T1").Alarm, 10))
             Finally
