@@ -28,7 +28,7 @@ Namespace CalvoRixAlarms
         End Function
 
         <Fact>
-        Public Sub RaisesAnAlarmFromTheTagsValueSavesItsStatusSendsAnSMSWritesTheHTMLReportAndClearsItWhenTheValueReenters()
+        Public Sub RaisesAnAlarmFromTheTagsValueSavesItsStatusListsItInTheEventLogSendsAnSMSWritesTheHTMLReportAndClearsItWhenTheValueReenters()
             Dim Dir As String = ServerEngine.ServerConfiguration.DataServerPath
             Dim l As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
             l.Start()
@@ -69,6 +69,12 @@ Namespace CalvoRixAlarms
                 AllarmEngine.SendWriteBufferMission(Opened.Tags("T1"), New Byte() {44, 1}, Nothing, Nothing)
                 Assert.True(WaitFor(Function() Opened.Tags("T1").AlarmStatus, 10))
                 Assert.True(WaitFor(Function() AllarmEngine.LoadSystemStatus("Allarmi")("T1").Alarm, 10))
+                Dim Log As New Global.CalvoRix.Common.UserInterfaces.UIEvents ' the event log window lists the alarm in red
+                Assert.True(WaitFor(Function()
+                                        Log.StoreFile = Dir & "\" & Global.CalvoRix.Common.Resources.FileResources.FileName(Global.CalvoRix.Common.Resources.FileResources.FileNames.EventsFile)
+                                        Return CType(Log.Controls.Find("lswEvents", True)(0), ListView).Items.Cast(Of ListViewItem)().Any(Function(i) i.ForeColor = Color.Red AndAlso i.Text.EndsWith("(T1)"))
+                                    End Function, 10))
+                Log.Dispose()
                 Dim Sms As Threading.Tasks.Task(Of String) = Modem.StandardOutput.ReadLineAsync()
                 Assert.True(WaitFor(Function() Sms.IsCompleted, 15))
                 Assert.StartsWith("SMS to 3331234567: ", Sms.Result)
