@@ -3337,7 +3337,7 @@ namespace RalroVio.Controls
 
 		#endregion 
 
-		public enum BorderType{None,Solid,ISOEN}
+		public enum BorderType{None,Solid,ISOEN, Line = Solid}
 
 		//MOVE
 		internal enum MoveStates{Wait,Selecting,Moving,Paste}
