@@ -1,0 +1,92 @@
+namespace PLCSketch.UI
+{
+    using System;
+    using System.Drawing;
+    using System.Reflection;
+    using System.Windows.Forms;
+
+    /// <summary>
+    /// A block's own settings one a row (the public fields its class adds, of text, number, switch
+    /// or list type), taken back on OK.
+    /// </summary>
+    public class UIBlockSettings : Form
+    {
+        private object m_block;
+        private DataGridView grid = new DataGridView();
+
+        public UIBlockSettings(CodeBlock block)
+        {
+            m_block = block;
+            grid.SetBounds(0, 0, 420, 340);
+            grid.Anchor = AnchorStyles.Top | AnchorStyles.Bottom | AnchorStyles.Left | AnchorStyles.Right;
+            grid.AllowUserToAddRows = grid.AllowUserToDeleteRows = false;
+            grid.RowHeadersVisible = false;
+            grid.Columns.Add("name", "");
+            grid.Columns.Add("value", "");
+            grid.Columns[0].ReadOnly = true;
+            grid.Columns[0].Width = 160;
+            grid.Columns[1].AutoSizeMode = DataGridViewAutoSizeColumnMode.Fill;
+            foreach (FieldInfo f in Fields())
+                grid.Rows.Add(f.Name, Convert.ToString(f.GetValue(block)));
+            Button ok = new Button();
+            ok.Text = "OK";
+            ok.Anchor = AnchorStyles.Bottom | AnchorStyles.Right;
+            ok.SetBounds(252, 350, 75, 25);
+            ok.Click += new EventHandler(ok_Click);
+            Button cancel = new Button();
+            cancel.Text = "Annulla";
+            cancel.Anchor = AnchorStyles.Bottom | AnchorStyles.Right;
+            cancel.DialogResult = DialogResult.Cancel;
+            cancel.SetBounds(333, 350, 75, 25);
+            Controls.AddRange(new Control[] { grid, ok, cancel });
+            CancelButton = cancel;
+            ClientSize = new Size(420, 385);
+            StartPosition = FormStartPosition.CenterParent;
+            Text = block.Name;
+        }
+
+        private System.Collections.Generic.List<FieldInfo> Fields()
+        {
+            System.Collections.Generic.List<FieldInfo> list = new System.Collections.Generic.List<FieldInfo>();
+            foreach (FieldInfo f in m_block.GetType().GetFields(BindingFlags.Public | BindingFlags.Instance))
+                if (f.DeclaringType.IsSubclassOf(typeof(CodeBlock))
+                    && (f.FieldType == typeof(string) || f.FieldType.IsPrimitive || f.FieldType.IsEnum))
+                    list.Add(f);
+            return list;
+        }
+
+        private void ok_Click(object sender, EventArgs e)
+        {
+            int row = 0;
+            try
+            {
+                foreach (FieldInfo f in Fields())
+                {
+                    string text = Convert.ToString(grid.Rows[row++].Cells[1].Value) ?? "";
+                    f.SetValue(m_block, f.FieldType.IsEnum ? Enum.Parse(f.FieldType, text, true) : Convert.ChangeType(text, f.FieldType));
+                }
+            }
+            catch (Exception ex)
+            {
+                MessageBox.Show(this, ex.Message, Text, MessageBoxButtons.OK, MessageBoxIcon.Warning);
+                return;
+            }
+            DialogResult = DialogResult.OK;
+        }
+    }
+
+    /// <summary>
+    /// The live setpoints of a Modulo ROnOff block (written from its caller, UIFBDProgram, which
+    /// reads them from the device into the block first and writes them back after OK).
+    /// </summary>
+    public class UISPROnOff : UIBlockSettings
+    {
+        public UISPROnOff(ROnOffBlock block) : base(block) { }
+    }
+
+    /// <summary>The tuning settings of a PID block (written from its caller, UIFBDProgram's PID menu).</summary>
+    public class UITunePid : UIBlockSettings
+    {
+        public UITunePid(PIDBlock block) : base(block) { }
+    }
+}
