@@ -89,7 +89,7 @@ namespace PLCSketch.UI.HMIDesigner
                 if( serverip.Contains(":"))
                     endpoint ="http://" + serverip + "/SelriVo.ConfigurationServer";
                 else
-                    endpoint ="http://" + serverip + ":8005/SelriVo.ConfigurationServer";
+                    endpoint ="http://" + serverip + ":9005/SelriVo.ConfigurationServer";
                 m_serviceclient = new ConfigurationServicesClient(bind,
                    new EndpointAddress(endpoint));
                 m_serviceclient.Logout();
@@ -135,7 +135,7 @@ namespace PLCSketch.UI.HMIDesigner
                 if (m_serviceclient.Login(
                     App.CurrentProject.WPFProject.OPCConfiguration.SelriVoServerUsername,
                     App.CurrentProject.WPFProject.OPCConfiguration.SelriVoServerPassword
-                    )== ServiceResult.Ok)
+                    )== ServiceResult.Success)
                 {
                     this.m_servername = servername;
                     this.Invoke(new MethodInvoker(() =>
@@ -183,13 +183,13 @@ namespace PLCSketch.UI.HMIDesigner
                 if (serverip == "") serverip = "localhost";
                 string endpoint = "";
                 if (serverip.Contains(":"))
-                    endpoint = "http://" + serverip + "/SelriVo.ConfigurationServer";
+                    endpoint = "http://" + serverip.Split(':')[0] + ":9999/SelriVo.Agent";
                 else
                     endpoint = "http://" + serverip + ":9999/SelriVo.Agent";
                 agent = new AgentWebServiceClient(bind, new EndpointAddress(endpoint));
                 agent.Open();
 
-                if (agent.StopAndRestartHMIService(m_servername) == ServiceResult.Ok)
+                if (agent.StopAndRestartHMIService(m_servername) == AgentServiceResult.Success)
                 {
                     this.Invoke(new MethodInvoker(() =>
                     {
@@ -241,7 +241,7 @@ namespace PLCSketch.UI.HMIDesigner
                 this.lstDownloadOperations.Items.Add(itm);
             }));
 
-            if (m_serviceclient.Logout() == ServiceResult.Ok)
+            if (m_serviceclient.Logout() == ServiceResult.Success)
             {
                 this.Invoke(new MethodInvoker(() =>
                 {
@@ -273,7 +273,7 @@ namespace PLCSketch.UI.HMIDesigner
                 this.lstDownloadOperations.Items.Add(itm);
             }));
 
-            if (m_serviceclient.DisconnectClients() == ServiceResult.Ok)
+            if (m_serviceclient.DisconnectClients() == ServiceResult.Success)
             {
                 this.Invoke(new MethodInvoker(() =>
                 {
@@ -306,7 +306,7 @@ namespace PLCSketch.UI.HMIDesigner
                 this.lstDownloadOperations.Items.Add(itm);
                 PlantSlotDescriptor[] slots;
 
-                if (m_serviceclient.GetPlantSlots(out slots) == ServiceResult.Ok)
+                if (m_serviceclient.GetPlantSlots(out slots) == ServiceResult.Success)
                 {
                     m_slots = new List<PlantSlotDescriptor>(slots);
                     if (m_slots.Count > 0)
@@ -494,7 +494,7 @@ namespace PLCSketch.UI.HMIDesigner
                 ms.Position = 0;
 
                 var rs = m_serviceclient.UploadConfigurationPlant(ms);
-                if ( rs == ServiceResult.Ok)
+                if ( rs == ServiceResult.Success)
                 {
                     ms.Close();
                     stream.Close();
@@ -567,7 +567,7 @@ namespace PLCSketch.UI.HMIDesigner
                 ms.Position = 0;
 
                 var rs = m_serviceclient.UploadScript(ms);
-                if (rs == ServiceResult.Ok)
+                if (rs == ServiceResult.Success)
                 {
                     ms.Close();
                     stream.Close();
@@ -647,8 +647,8 @@ namespace PLCSketch.UI.HMIDesigner
                     ms.Flush();
                     ms.Position = 0;
 
-                    if (m_serviceclient.SetDashboardFileName(fi.Name) == ServiceResult.Ok &&
-                        m_serviceclient.UploadDashboard(ms) == ServiceResult.Ok)
+                    if (m_serviceclient.SetDashboardFileName(fi.Name) == ServiceResult.Success &&
+                        m_serviceclient.UploadDashboard(ms) == ServiceResult.Success)
                     {
                         ms.Close();
                         stream.Close();
@@ -727,7 +727,7 @@ namespace PLCSketch.UI.HMIDesigner
                 xs.Serialize(ms, hist);
                 ms.Position = 0;
 
-                if (m_serviceclient.UploadHistorian(ms) == ServiceResult.Ok)
+                if (m_serviceclient.UploadHistorian(ms) == ServiceResult.Success)
                 {
                     this.Invoke(new MethodInvoker(() =>
                     {
@@ -821,7 +821,7 @@ namespace PLCSketch.UI.HMIDesigner
                 xs.Serialize(ms, gl);
                 ms.Position = 0;
 
-                if (m_serviceclient.UploadTrends(ms) == ServiceResult.Ok)
+                if (m_serviceclient.UploadTrends(ms) == ServiceResult.Success)
                 {
                     this.Invoke(new MethodInvoker(() =>
                     {
@@ -893,8 +893,8 @@ namespace PLCSketch.UI.HMIDesigner
                         ms.Flush();
                         ms.Position = 0;
 
-                        if (m_serviceclient.WPSetXamlFileName(fi.Name) == ServiceResult.Ok &&
-                           m_serviceclient.WPUploadXamlFile(ms) == ServiceResult.Ok)
+                        if (m_serviceclient.WPSetXamlFileName(fi.Name) == ServiceResult.Success &&
+                           m_serviceclient.WPUploadXamlFile(ms) == ServiceResult.Success)
                         {
                             ms.Close();
                             stream.Close();
@@ -998,8 +998,8 @@ namespace PLCSketch.UI.HMIDesigner
                         ms.Flush();
                         ms.Position = 0;
 
-                        if (m_serviceclient.WPSetResourceFileName(fi.Name) == ServiceResult.Ok &&
-                           m_serviceclient.WPUploadResourceFile(ms) == ServiceResult.Ok)
+                        if (m_serviceclient.WPSetResourceFileName(fi.Name) == ServiceResult.Success &&
+                           m_serviceclient.WPUploadResourceFile(ms) == ServiceResult.Success)
                         {
                             ms.Close();
                             stream.Close();
@@ -1060,7 +1060,7 @@ namespace PLCSketch.UI.HMIDesigner
             slot.Name = App.CurrentProject.WPFProject.OPCConfiguration.PlantName;
             slot.Description = App.CurrentProject.WPFProject.OPCConfiguration.PlantDescription;
 
-            if (m_serviceclient.SetPlantSlot(slot) == ServiceResult.Ok)
+            if (m_serviceclient.SetPlantSlot(slot) == ServiceResult.Success)
             {
                 if (DisconnectClients())
                 {
@@ -1224,7 +1224,7 @@ namespace PLCSketch.UI.HMIDesigner
                             OPCNetNamespace.Save(ms, newnamespace);
                             ms.Position = 0;
                             var rs = m_serviceclient.UploadOPC(ms);
-                            if (rs == ServiceResult.Ok)
+                            if (rs == ServiceResult.Success)
                             {
                                 this.Invoke(new MethodInvoker(() =>
                                 {
@@ -1356,7 +1356,7 @@ namespace PLCSketch.UI.HMIDesigner
                         ms.Position = 0;
                         stream.Close();
 
-                        if (m_serviceclient.UploadAlarms(ms) == ServiceResult.Ok)
+                        if (m_serviceclient.UploadAlarms(ms) == ServiceResult.Success)
                         {
                             this.Invoke(new MethodInvoker(() =>
                             {
@@ -1384,7 +1384,7 @@ namespace PLCSketch.UI.HMIDesigner
                                 efile.ClientTimeout = file.ClientTimeout;
                                 efile.CanExpired = file.CanExpired;
                                 var result = m_serviceclient.UploadUser(efile);
-                                if (result == ServiceResult.Ok)
+                                if (result == ServiceResult.Success)
                                 {
                                     this.Invoke(new MethodInvoker(() =>
                                     {
@@ -1428,7 +1428,7 @@ namespace PLCSketch.UI.HMIDesigner
                         }
                         if (DownloadTrends() && DownloadHistorian() && DownloadDashboards() && DownloadScripts() && DownloadPlantConfiguration() && DownloadWindowsPhone())
                         {
-                            if (m_serviceclient.ReloadPlant() == ServiceResult.Ok)
+                            if (m_serviceclient.ReloadPlant() == ServiceResult.Success)
                             {
                                 this.Invoke(new MethodInvoker(() =>
                                 {
