@@ -134,7 +134,7 @@ namespace PLCSketch.UI
             this.btnOk.DialogResult = System.Windows.Forms.DialogResult.None;
             this.btnOk.Font = new System.Drawing.Font("Microsoft Sans Serif", 8.25F);
             this.btnOk.ForeColor = System.Drawing.Color.White;
-            this.btnOk.Image = ((System.Drawing.Image)(Resources.check2));
+            this.btnOk.Image = global::PLCSketch.Properties.Resources.check2;
             this.btnOk.Location = new System.Drawing.Point(12, 8);
             this.btnOk.Name = "btnOk";
             this.btnOk.Radius = 7;

@@ -942,15 +942,15 @@ namespace PLCSketch.UI
 						foreach (DataLoggers.Track t in chart.Tracks)
 						{
 							if (m_selectedtrack == t)
-								t.PointMarkers = Track.Markers.DOTRECT;
+								t.PointMarkers = Track.Markers.SQUARE_MARKER;
 							else
-								t.PointMarkers = Track.Markers.NOTHING;
+								t.PointMarkers = Track.Markers.NORMAL_MARKER;
 						}			
 					}
 					else
 					{
 						foreach (DataLoggers.Track t in chart.Tracks)
-							t.PointMarkers = Track.Markers.NOTHING;		
+							t.PointMarkers = Track.Markers.NORMAL_MARKER;		
 					}
 					
 					m_selectedtrack.ShowStatistic = true;
