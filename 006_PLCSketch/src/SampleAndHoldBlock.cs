@@ -39,11 +39,11 @@ namespace PLCSketch
 			b.Pins = new ArrayList();
 
 			b.Pins.Clear();
-			b.Pins.Add(new Pin("E", Pin.Types.BOOL, false, Pin.Orientations.W, Pin.Directions.INPUT, Pin.PinType.Standard));
-			b.Pins.Add(new Pin("ET", Pin.Types.BOOL, true, Pin.Orientations.N, Pin.Directions.OUTPUT, Pin.PinType.Standard));
-			b.Pins.Add(new Pin("S", Pin.Types.BOOL, false, Pin.Orientations.N, Pin.Directions.INPUT, Pin.PinType.ECLK));
-			b.Pins.Add(new Pin("X", Pin.Types.INT, false, Pin.Orientations.S, Pin.Directions.INPUT, Pin.PinType.Standard));
-			b.Pins.Add(new Pin("Y", Pin.Types.INT, true, Pin.Orientations.S, Pin.Directions.OUTPUT, Pin.PinType.Standard));
+			b.Pins.Add(new Pin("E", Pin.Types.BOOL, false, 3, 0, Pin.PinType.Standard));
+			b.Pins.Add(new Pin("ET", Pin.Types.BOOL, true, 2, 3, Pin.PinType.Standard));
+			b.Pins.Add(new Pin("S", Pin.Types.BOOL, false, 2, 0, Pin.PinType.ECLK));
+			b.Pins.Add(new Pin("X", Pin.Types.INT, false, 0, 0, Pin.PinType.Standard));
+			b.Pins.Add(new Pin("Y", Pin.Types.INT, true, 0, 3, Pin.PinType.Standard));
 
 			// The ET output is created but hidden, so by default it takes the dummy-true branch
 			// during analysis.

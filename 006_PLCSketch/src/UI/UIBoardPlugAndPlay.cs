@@ -152,7 +152,7 @@ namespace PLCSketch.UI
                                 // shown as "0A".
                                 lblBoardInfo.Text = string.Format("Scheda {0} - codice {1:X2}", board.Name,
                                     board.Slot);
-                                var resObject = ImagesResource.GetObject(board.Image);
+                                var resObject = GraphPlc.ImagesResource.GetObject(board.Image);
                                 // The resource named by board.Image must hold a Bitmap, or this
                                 // cast throws.
                                 var bmp = (System.Drawing.Bitmap) resObject;

@@ -461,7 +461,7 @@ namespace PLCSketch.UI
             this.tmrPolling = new Timer(this.components);
             this.panVals = new Panel();
             this.lblresults = new Label();
-            this.pictureBox1.BeginInit();
+            ((System.ComponentModel.ISupportInitialize)(this.pictureBox1)).BeginInit();
             this.panBottom.SuspendLayout();
             this.panVals.SuspendLayout();
             this.SuspendLayout();
@@ -556,7 +556,7 @@ namespace PLCSketch.UI
             this.Controls.Add(this.pictureBox1);
             this.FormBorderStyle = FormBorderStyle.FixedDialog;
             this.Name = "UIDACRemoteTuning";
-            this.pictureBox1.EndInit();
+            ((System.ComponentModel.ISupportInitialize)(this.pictureBox1)).EndInit();
             this.panBottom.ResumeLayout(false);
             this.panVals.ResumeLayout(false);
             this.panVals.PerformLayout();

@@ -45,13 +45,13 @@ namespace PLCSketch.UI
 
 				cmbStructures.AddItem(structure, structure.Name);
 
-				if ((BlockC)m_block is CreateStructureBlockc && m_block.GetPin("Y").StructureName == structure.Name)
+				if ((CodeBlockc)m_block is CreateStructureBlockc && m_block.GetPin("Y").StructureName == structure.Name)
 				{
 					// Count - 1 is the entry just added.
 					index = cmbStructures.Count - 1;
 				}
 
-				if ((BlockC)m_block is SplitStructureBlockc && m_block.GetPin("X").StructureName == structure.Name)
+				if ((CodeBlockc)m_block is SplitStructureBlockc && m_block.GetPin("X").StructureName == structure.Name)
 				{
 					index = cmbStructures.Count - 1;
 				}

@@ -912,19 +912,19 @@ namespace PLCSketch.UI
 					// Bus Expansion o Remote
 					if ((!m_board.Remote) && (!(m_board is ADC4Board)))
 					{
-						res = App.Channel.ReadBoardMemory( (byte)m_slot, ADCBoard.ADC_BUS_ADDRESS, m_board.ADCs.Count * 2, ref buffer );						
+						res = App.Channel.ReadBoardMemory( (byte)m_slot, (int)ADCBoard.ADC_BUS_ADDRESS, m_board.ADCs.Count * 2, ref buffer );						
 					}
 					else // Remote e BusExp non modbus 2. 0
 					{
 						// Read ADCs
-						res = App.Channel.ReadBoardMemory( (byte)m_slot, m_board.ADCAddress, m_board.ADCs.Count * 2, ref buffer );
+						res = App.Channel.ReadBoardMemory( (byte)m_slot, (int)m_board.ADCAddress, m_board.ADCs.Count * 2, ref buffer );
 					}
 
 				}
 				else
 				{
 					byte[] bufferApp = new byte[1 + m_board.ADCs.Count*2];
-					res = m_protocol.ReadMemory( m_board.LocalRemoteSlot, m_board.ADCAddress, 1 + m_board.ADCs.Count * 2, ref bufferApp, true);
+					res = m_protocol.ReadMemory( m_board.LocalRemoteSlot, (int)m_board.ADCAddress, 1 + m_board.ADCs.Count * 2, ref bufferApp, true);
 					// Protocol reads return one leading byte ahead of the samples, so the copy
 					// starts at offset 1 and requests 1 + 2 bytes per channel.
 					Array.Copy( bufferApp, 1, buffer, 0, buffer.Length ); 

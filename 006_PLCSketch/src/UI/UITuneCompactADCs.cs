@@ -596,7 +596,7 @@ namespace PLCSketch.UI
             watch.EU="";
             watch.Type=RalroVio.Controls.Pin.Types.SINT;
             watch.Formula="";
-            Track t=m_Graph.AddTrack(watch, watch.Name, watch.Format, watch.EU, watch.Remark);
+            DataLoggers.Track t=m_Graph.AddTrack(watch, watch.Name, watch.Format, watch.EU, watch.Remark);
             t.MinDevToSample=1;
             t.DigitalMode=false;
             t.ShowStatistic=false;
