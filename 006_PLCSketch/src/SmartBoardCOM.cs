@@ -117,5 +117,18 @@ namespace PLCSketch
         {
             Remark = "Accoppiatore di scambio dati";
         }
+
+        /// <summary>
+        /// Gives each slave under the coupler the exchange variables of the DDC it is linked to.
+        /// </summary>
+        internal void AdjustExVariables()
+        {
+            foreach (Board board in Boards)
+            {
+                MRSmartBoardGeneric slave = board as MRSmartBoardGeneric;
+                DDCCompact linked = slave != null ? slave.GetPLCLinked() : null;
+                if (linked != null) slave.SynchroExchange(linked);
+            }
+        }
     }
 }
