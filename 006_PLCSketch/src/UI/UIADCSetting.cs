@@ -12,7 +12,6 @@ namespace PLCSketch.UI
     public class UIADCSetting : Form
     {
         private ADCSetting m_setting;
-        private PLC m_plc;
         private ComboBox cmbType;
         private TextBox txtA;
         private TextBox txtB;
@@ -24,7 +23,6 @@ namespace PLCSketch.UI
         {
             InitializeComponent();
             m_setting = setting;
-            m_plc = plc;
             Text = name;
             foreach (ADCSetting.ADCChannelType t in Enum.GetValues(typeof(ADCSetting.ADCChannelType)))
                 cmbType.Items.Add(t);
