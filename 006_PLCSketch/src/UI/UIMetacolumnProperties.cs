@@ -87,8 +87,8 @@ namespace PLCSketch.UI
 
                 cmbPriceFormat.SelectedItem = mcEnergy.PriceFormat;
 
-                cmbTType.AddItem(HistorianMCEnergyCounter.PriceType.Normal, ResStrings.STRING_ENERGY_FNORMAL);
-                cmbTType.AddItem(HistorianMCEnergyCounter.PriceType.Fita3, ResStrings.STRING_ENERGY_FITA_3);
+                cmbTType.AddItem(HistorianMCEnergyCounter.PriceType.NORMAL, ResStrings.STRING_ENERGY_FNORMAL);
+                cmbTType.AddItem(HistorianMCEnergyCounter.PriceType.ITA_3, ResStrings.STRING_ENERGY_FITA_3);
 
                 // The handler is attached after the initial selection is set, so that selection
                 // raises no event. The explicit call below applies the matching band visibility
@@ -107,7 +107,7 @@ namespace PLCSketch.UI
         /// </summary>
         private void CmbTType_SelectIndexChanged(object sender, EventArgs e)
         {
-            if ((HistorianMCEnergyCounter.PriceType)cmbTType.SelectedItem == HistorianMCEnergyCounter.PriceType.Normal)
+            if ((HistorianMCEnergyCounter.PriceType)cmbTType.SelectedItem == HistorianMCEnergyCounter.PriceType.NORMAL)
             {
                 this.txtF2.Visible = false;
                 this.txtF3.Visible = false;
@@ -118,7 +118,7 @@ namespace PLCSketch.UI
                 this.btnF2.Visible = false;
                 this.btnF3.Visible = false;
             }
-            else if ((HistorianMCEnergyCounter.PriceType)cmbTType.SelectedItem == HistorianMCEnergyCounter.PriceType.Fita3)
+            else if ((HistorianMCEnergyCounter.PriceType)cmbTType.SelectedItem == HistorianMCEnergyCounter.PriceType.ITA_3)
             {
                 this.txtF2.Visible = true;
                 this.txtF3.Visible = true;

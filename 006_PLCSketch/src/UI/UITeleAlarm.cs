@@ -77,11 +77,11 @@ namespace PLCSketch.UI
             cmbTFilter.SelectedItem = m_alarm.DurationFilter;
 
             // Keys are SecurityCategories values, cast back from SelectedItem in btnOK_Click.
-            cmbUserLevel.AddItem(Scada.Server.Security.User.SecurityCategories.SecAdministrator, ResStrings.STRING_SECURITY_ADMIN);
-            cmbUserLevel.AddItem(Scada.Server.Security.User.SecurityCategories.SecPlantManager, ResStrings.STRING_SECURITY_MANAGER);
-            cmbUserLevel.AddItem(Scada.Server.Security.User.SecurityCategories.SecShiftChief, ResStrings.STRING_SECURITY_SUPERVISOR);
-            cmbUserLevel.AddItem(Scada.Server.Security.User.SecurityCategories.SecMaintainer, ResStrings.STRING_SECURITY_MANTAINER);
-            cmbUserLevel.AddItem(Scada.Server.Security.User.SecurityCategories.SecGuests, ResStrings.STRING_SECURITY_GUEST);
+            cmbUserLevel.AddItem(Scada.Server.Security.User.SecurityCategories.Admin, ResStrings.STRING_SECURITY_ADMIN);
+            cmbUserLevel.AddItem(Scada.Server.Security.User.SecurityCategories.Manager, ResStrings.STRING_SECURITY_MANAGER);
+            cmbUserLevel.AddItem(Scada.Server.Security.User.SecurityCategories.Supervisor, ResStrings.STRING_SECURITY_SUPERVISOR);
+            cmbUserLevel.AddItem(Scada.Server.Security.User.SecurityCategories.Maintainer, ResStrings.STRING_SECURITY_MANTAINER);
+            cmbUserLevel.AddItem(Scada.Server.Security.User.SecurityCategories.Guest, ResStrings.STRING_SECURITY_GUEST);
             cmbUserLevel.SelectedItem = m_alarm.NotifySecurityCategory;            
 
             cmbCondition.AddItem("SET", ResStrings.STRING_ALARMCONDITION_SET);

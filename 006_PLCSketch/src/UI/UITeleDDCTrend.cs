@@ -77,16 +77,16 @@ namespace PLCSketch.UI
 
 
             // Riempie la lista delle modalita' di archiviazione
-            cmbCacheMode.AddItem(SelriVo.DataLogger.CacheMode.NONE, PLCSketch.Resources.ResStrings.STRING_CACHEMODENONE);
-            cmbCacheMode.AddItem(SelriVo.DataLogger.CacheMode.AVERAGE, PLCSketch.Resources.ResStrings.STRING_CACHEMODEAVERAGE);
-            cmbCacheMode.AddItem(SelriVo.DataLogger.CacheMode.AVERAGEIN, PLCSketch.Resources.ResStrings.STRING_CACHEMODEAVERAGEN);
+            cmbCacheMode.AddItem(SelriVo.DataLogger.CacheMode.Normal, PLCSketch.Resources.ResStrings.STRING_CACHEMODENONE);
+            cmbCacheMode.AddItem(SelriVo.DataLogger.CacheMode.Average, PLCSketch.Resources.ResStrings.STRING_CACHEMODEAVERAGE);
+            cmbCacheMode.AddItem(SelriVo.DataLogger.CacheMode.AverageN, PLCSketch.Resources.ResStrings.STRING_CACHEMODEAVERAGEN);
             cmbCacheMode.SelectedItem = m_trend.CacheMode;
             cmbCacheMode.SelectIndexChanged += new RalroVio.Controls.SelectBox.SelectIndexChangedDelegate(cmbCacheMode_SelectIndexChanged);
 
             // Riempie la lista delle modalita' di archiviazione del tempo
-            cmbTimeStoreMode.AddItem(SelriVo.DataLogger.TimeStoreMode.NORMAL, PLCSketch.Resources.ResStrings.STRING_TIMESTOREMODE_NORMAL);
-            cmbTimeStoreMode.AddItem(SelriVo.DataLogger.TimeStoreMode.APPROXSECOND, PLCSketch.Resources.ResStrings.STRING_TIMESTOREMODE_APPROXMIN);
-            cmbTimeStoreMode.AddItem(SelriVo.DataLogger.TimeStoreMode.APPROXMINUTE, PLCSketch.Resources.ResStrings.STRING_TIMESTOREMODE_APPROXHOUR);
+            cmbTimeStoreMode.AddItem(SelriVo.DataLogger.TimeStoreMode.Normal, PLCSketch.Resources.ResStrings.STRING_TIMESTOREMODE_NORMAL);
+            cmbTimeStoreMode.AddItem(SelriVo.DataLogger.TimeStoreMode.ApproxToMinute, PLCSketch.Resources.ResStrings.STRING_TIMESTOREMODE_APPROXMIN);
+            cmbTimeStoreMode.AddItem(SelriVo.DataLogger.TimeStoreMode.ApproxToHour, PLCSketch.Resources.ResStrings.STRING_TIMESTOREMODE_APPROXHOUR);
             cmbTimeStoreMode.SelectedItem = m_trend.TimeStoreMode;
 
             // Riempie la lista del numero delle tracce
@@ -122,7 +122,7 @@ namespace PLCSketch.UI
         void cmbCacheMode_SelectIndexChanged(object sender, EventArgs e)
         {
             // Verifica se e' necessario abilitare o disabilitare la visibilita' della lista delle modalita' di conservazione secondo il tempo
-            if (cmbCacheMode.SelectedItem != null && (SelriVo.DataLogger.CacheMode)cmbCacheMode.SelectedItem == SelriVo.DataLogger.CacheMode.AVERAGEIN)
+            if (cmbCacheMode.SelectedItem != null && (SelriVo.DataLogger.CacheMode)cmbCacheMode.SelectedItem == SelriVo.DataLogger.CacheMode.AverageN)
             {
                 // The time store mode can be chosen only with the AVERAGEIN cache mode.
                 cmbTimeStoreMode.Enabled = true;

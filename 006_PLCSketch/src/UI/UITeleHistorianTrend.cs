@@ -166,9 +166,9 @@ namespace PLCSketch.UI {
 			}
 			cmbCacheSize.SelectedItem = m_trend.CacheSize;
 
-			cmbCacheMode.AddItem(CacheMode.NoCache, ResStrings.STRING_CACHEMODENONE);
-			cmbCacheMode.AddItem(CacheMode.Cache, ResStrings.STRING_CACHEMODEAVERAGE);
-			cmbCacheMode.AddItem(CacheMode.CacheMultiple, ResStrings.STRING_CACHEMODEAVERAGEN);
+			cmbCacheMode.AddItem(CacheMode.Normal, ResStrings.STRING_CACHEMODENONE);
+			cmbCacheMode.AddItem(CacheMode.Average, ResStrings.STRING_CACHEMODEAVERAGE);
+			cmbCacheMode.AddItem(CacheMode.AverageN, ResStrings.STRING_CACHEMODEAVERAGEN);
 			cmbCacheMode.SelectedItem = m_trend.CacheMode;
 			// The handler is attached after the loaded value is selected, so it is called once by
 			// hand at the end of the constructor.
@@ -176,8 +176,8 @@ namespace PLCSketch.UI {
 
 			
 			cmbTimeStoreMode.AddItem(TimeStoreMode.Normal, ResStrings.STRING_TIMESTOREMODE_NORMAL);
-			cmbTimeStoreMode.AddItem(TimeStoreMode.ApproxMinute, ResStrings.STRING_TIMESTOREMODE_APPROXMIN);
-			cmbTimeStoreMode.AddItem(TimeStoreMode.ApproxHour, ResStrings.STRING_TIMESTOREMODE_APPROXHOUR);
+			cmbTimeStoreMode.AddItem(TimeStoreMode.ApproxToMinute, ResStrings.STRING_TIMESTOREMODE_APPROXMIN);
+			cmbTimeStoreMode.AddItem(TimeStoreMode.ApproxToHour, ResStrings.STRING_TIMESTOREMODE_APPROXHOUR);
 			cmbTimeStoreMode.SelectedItem = m_trend.TimeStoreMode;
 
 			for(int n = 1; n < 8; n+= 1)
@@ -212,7 +212,7 @@ namespace PLCSketch.UI {
 		/// </summary>
 		private void cmbCacheMode_SelectIndexChanged(object sender, EventArgs e) 
 		{
-			if (cmbCacheMode.SelectedItem != null && (CacheMode) cmbCacheMode.SelectedItem == CacheMode.CacheMultiple)
+			if (cmbCacheMode.SelectedItem != null && (CacheMode) cmbCacheMode.SelectedItem == CacheMode.AverageN)
 				cmbTimeStoreMode.Enabled = true;
 			else
 			{

@@ -153,18 +153,18 @@ namespace PLCSketch.UI
       cmbCacheSize.SelectedItem=m_trend.CacheSize;
 
       //--
-      cmbCacheMode.AddItem(SelriVo.DataLogger.CacheMode.CacheMode_NOCACHE,PLCSketch.Resources.ResStrings.STRING_CACHEMODENONE);
-      cmbCacheMode.AddItem(SelriVo.DataLogger.CacheMode.CacheMode_AVERAGE,PLCSketch.Resources.ResStrings.STRING_CACHEMODEAVERAGE);
-      cmbCacheMode.AddItem(SelriVo.DataLogger.CacheMode.CacheMode_AVERAGEN,PLCSketch.Resources.ResStrings.STRING_CACHEMODEAVERAGEN);
+      cmbCacheMode.AddItem(SelriVo.DataLogger.CacheMode.Normal,PLCSketch.Resources.ResStrings.STRING_CACHEMODENONE);
+      cmbCacheMode.AddItem(SelriVo.DataLogger.CacheMode.Average,PLCSketch.Resources.ResStrings.STRING_CACHEMODEAVERAGE);
+      cmbCacheMode.AddItem(SelriVo.DataLogger.CacheMode.AverageN,PLCSketch.Resources.ResStrings.STRING_CACHEMODEAVERAGEN);
 		  cmbCacheMode.SelectedItem=m_trend.CacheMode;
 			// Subscribed only after the stored cache mode has been selected, so loading the
 			// starting value goes through the explicit call at the end of the constructor.
 			cmbCacheMode.SelectIndexChanged+=new RalroVio.Controls.SelectBox.SelectIndexChangedDelegate(cmbCacheMode_SelectIndexChanged);
 			
 			//---
-			cmbTimeStoreMode.AddItem(SelriVo.DataLogger.TimeStoreMode.TimeMode_DEFAULT,PLCSketch.Resources.ResStrings.STRING_TIMESTOREMODE_NORMAL);
-			cmbTimeStoreMode.AddItem(SelriVo.DataLogger.TimeStoreMode.TimeMode_APPROXMIN,PLCSketch.Resources.ResStrings.STRING_TIMESTOREMODE_APPROXMIN);
-			cmbTimeStoreMode.AddItem(SelriVo.DataLogger.TimeStoreMode.TimeMode_APPROXHOUR,PLCSketch.Resources.ResStrings.STRING_TIMESTOREMODE_APPROXHOUR);
+			cmbTimeStoreMode.AddItem(SelriVo.DataLogger.TimeStoreMode.Normal,PLCSketch.Resources.ResStrings.STRING_TIMESTOREMODE_NORMAL);
+			cmbTimeStoreMode.AddItem(SelriVo.DataLogger.TimeStoreMode.ApproxToMinute,PLCSketch.Resources.ResStrings.STRING_TIMESTOREMODE_APPROXMIN);
+			cmbTimeStoreMode.AddItem(SelriVo.DataLogger.TimeStoreMode.ApproxToHour,PLCSketch.Resources.ResStrings.STRING_TIMESTOREMODE_APPROXHOUR);
 			cmbTimeStoreMode.SelectedItem=m_trend.TimeStoreMode;
 
 			// Up to seven tracks can be shown at once (values 1 to 7).
@@ -182,11 +182,11 @@ namespace PLCSketch.UI
 			cmbAggregationPermitted.AddItem("Integration_PerDay,IntegrationAverage_PerDay,IntegrationAverage_PerMonth",PLCSketch.Resources.ResStrings.STRING_PERMITTEDAGG_ENERGY);
 			cmbAggregationPermitted.SelectedItem=m_trend.PermittedAggregation;
 			//
-      cmbDefaultAggregation.AddItem(Scada.Server.NameSpace.TrendAggregationType.TA_Normal,PLCSketch.Resources.ResStrings.STRING_TYPEAGG_NORMAL);
+      cmbDefaultAggregation.AddItem(Scada.Server.NameSpace.TrendAggregationType.Normal,PLCSketch.Resources.ResStrings.STRING_TYPEAGG_NORMAL);
 		  cmbDefaultAggregation.SelectedItem=m_trend.QueryAggregationDefault;
 			chkAllGoods.Checked=m_trend.QualitiesAllGood;
       //--
-      cmbQueryType.AddItem(Scada.Server.NameSpace.TrendQueryType.QT_Interval,PLCSketch.Resources.ResStrings.STRING_QUERYTYPE_INTERVAL);
+      cmbQueryType.AddItem(Scada.Server.NameSpace.TrendQueryType.Interval,PLCSketch.Resources.ResStrings.STRING_QUERYTYPE_INTERVAL);
 		  cmbQueryType.SelectedItem=m_trend.QueryTypeDefault;
 
 			// Runs the cache mode handler once by hand to set the starting enabled state of
@@ -197,7 +197,7 @@ namespace PLCSketch.UI
 
 		private void cmbCacheMode_SelectIndexChanged(object sender, System.EventArgs e)
 		{
-			if((cmbCacheMode.SelectedItem!=null) && ((SelriVo.DataLogger.CacheMode)cmbCacheMode.SelectedItem)==SelriVo.DataLogger.CacheMode.CacheMode_AVERAGEN)
+			if((cmbCacheMode.SelectedItem!=null) && ((SelriVo.DataLogger.CacheMode)cmbCacheMode.SelectedItem)==SelriVo.DataLogger.CacheMode.AverageN)
 			{
 				this.cmbTimeStoreMode.Enabled=true;
 			}

@@ -40,6 +40,8 @@ namespace PLCSketch.UI.HMIDesigner
         private Label label1;
         private PictureBox pictureBox1;
         private Label txtIP;
+        // Indexes of the images in iml (refresh, check2, error, warning).
+        enum Icons { ANIM_SAVING, ICO_INFO, ICO_ERROR, ICO_WARNING }
 
         public UIExportWeb()
         {
@@ -1378,7 +1380,7 @@ namespace PLCSketch.UI.HMIDesigner
                                 efile.Name = file.Name;
                                 efile.Password = file.Password;
                                 efile.UserName = file.UserName;
-                                efile.Level = file.Category;
+                                efile.Level = (UserSecurityCategories)file.Category;
                                 efile.ForceExpired = file.ForceExpired;
                                 efile.ExpiredDays = file.ExpiredDays;
                                 efile.ClientTimeout = file.ClientTimeout;
