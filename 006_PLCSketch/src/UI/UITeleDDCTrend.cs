@@ -124,13 +124,13 @@ namespace PLCSketch.UI
             // Verifica se e' necessario abilitare o disabilitare la visibilita' della lista delle modalita' di conservazione secondo il tempo
             if (cmbCacheMode.SelectedItem != null && (SelriVo.DataLogger.CacheMode)cmbCacheMode.SelectedItem == SelriVo.DataLogger.CacheMode.AverageN)
             {
-                // The time store mode can be chosen only with the AVERAGEIN cache mode.
+                // The time store mode can be chosen only with the AverageN cache mode.
                 cmbTimeStoreMode.Enabled = true;
             }
             else
             {
                 // Index 0 is NORMAL, the first time store mode added, so any cache mode other than
-                // AVERAGEIN forces normal time storage.
+                // AverageN forces normal time storage.
                 cmbTimeStoreMode.SelectedIndex = 0;
                 cmbTimeStoreMode.Enabled = false;
             }

@@ -201,14 +201,14 @@ namespace PLCSketch.UI {
 			cmbQueryType.SelectedItem = m_trend.QueryTypeDefault;
 			
 			// This must run after cmbTimeStoreMode is filled and selected. Unless the cache mode
-			// is CacheMultiple, it resets the loaded time store mode to its first item, Normal.
+			// is AverageN, it resets the loaded time store mode to its first item, Normal.
 			cmbCacheMode_SelectIndexChanged(null, null);
 		}
 
 		
 		/// <summary>
-		/// Time store mode can only be chosen with CacheMultiple caching. Otherwise it is forced to
-		/// the first item and locked. A null selection counts as not CacheMultiple.
+		/// Time store mode can only be chosen with AverageN caching. Otherwise it is forced to
+		/// the first item and locked. A null selection counts as not AverageN.
 		/// </summary>
 		private void cmbCacheMode_SelectIndexChanged(object sender, EventArgs e) 
 		{

@@ -203,8 +203,8 @@ namespace PLCSketch.UI
 			}
 			else
 			{
-				// Index 0 is TimeMode_DEFAULT, the first item added. Any cache mode other than
-				// AVERAGEN therefore forces the default time store mode and locks the box.
+				// Index 0 is TimeStoreMode.Normal, the first item added. Any cache mode other than
+				// AverageN therefore forces the default time store mode and locks the box.
 				cmbTimeStoreMode.SelectedIndex=0;
 				this.cmbTimeStoreMode.Enabled=false;
 			}
