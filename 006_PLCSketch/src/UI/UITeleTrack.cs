@@ -3,7 +3,6 @@ using System.Drawing;
 using System.Globalization;
 using System.Windows.Forms;
 using RalroVio.Controls;
-using PLCSketch.Resources;
 
 namespace PLCSketch.UI
 {
