@@ -166,9 +166,9 @@ namespace PLCSketch.UI {
 			}
 			cmbCacheSize.SelectedItem = m_trend.CacheSize;
 
-			cmbCacheMode.AddItem(CacheMode.NoCache, ResStrings.STRING_CACHEMODENONE);
-			cmbCacheMode.AddItem(CacheMode.Cache, ResStrings.STRING_CACHEMODEAVERAGE);
-			cmbCacheMode.AddItem(CacheMode.CacheMultiple, ResStrings.STRING_CACHEMODEAVERAGEN);
+			cmbCacheMode.AddItem(CacheMode.Normal, ResStrings.STRING_CACHEMODENONE);
+			cmbCacheMode.AddItem(CacheMode.Average, ResStrings.STRING_CACHEMODEAVERAGE);
+			cmbCacheMode.AddItem(CacheMode.AverageN, ResStrings.STRING_CACHEMODEAVERAGEN);
 			cmbCacheMode.SelectedItem = m_trend.CacheMode;
 			// The handler is attached after the loaded value is selected, so it is called once by
 			// hand at the end of the constructor.
@@ -176,8 +176,8 @@ namespace PLCSketch.UI {
 
 			
 			cmbTimeStoreMode.AddItem(TimeStoreMode.Normal, ResStrings.STRING_TIMESTOREMODE_NORMAL);
-			cmbTimeStoreMode.AddItem(TimeStoreMode.ApproxMinute, ResStrings.STRING_TIMESTOREMODE_APPROXMIN);
-			cmbTimeStoreMode.AddItem(TimeStoreMode.ApproxHour, ResStrings.STRING_TIMESTOREMODE_APPROXHOUR);
+			cmbTimeStoreMode.AddItem(TimeStoreMode.ApproxToMinute, ResStrings.STRING_TIMESTOREMODE_APPROXMIN);
+			cmbTimeStoreMode.AddItem(TimeStoreMode.ApproxToHour, ResStrings.STRING_TIMESTOREMODE_APPROXHOUR);
 			cmbTimeStoreMode.SelectedItem = m_trend.TimeStoreMode;
 
 			for(int n = 1; n < 8; n+= 1)
@@ -201,18 +201,18 @@ namespace PLCSketch.UI {
 			cmbQueryType.SelectedItem = m_trend.QueryTypeDefault;
 			
 			// This must run after cmbTimeStoreMode is filled and selected. Unless the cache mode
-			// is CacheMultiple, it resets the loaded time store mode to its first item, Normal.
+			// is AverageN, it resets the loaded time store mode to its first item, Normal.
 			cmbCacheMode_SelectIndexChanged(null, null);
 		}
 
 		
 		/// <summary>
-		/// Time store mode can only be chosen with CacheMultiple caching. Otherwise it is forced to
-		/// the first item and locked. A null selection counts as not CacheMultiple.
+		/// Time store mode can only be chosen with AverageN caching. Otherwise it is forced to
+		/// the first item and locked. A null selection counts as not AverageN.
 		/// </summary>
 		private void cmbCacheMode_SelectIndexChanged(object sender, EventArgs e) 
 		{
-			if (cmbCacheMode.SelectedItem != null && (CacheMode) cmbCacheMode.SelectedItem == CacheMode.CacheMultiple)
+			if (cmbCacheMode.SelectedItem != null && (CacheMode) cmbCacheMode.SelectedItem == CacheMode.AverageN)
 				cmbTimeStoreMode.Enabled = true;
 			else
 			{
