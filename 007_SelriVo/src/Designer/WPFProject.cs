@@ -1178,8 +1178,6 @@ namespace SelriVo.Designer
                 item = group.AddNewItem("Compile", name + ".xaml.cs");
                 item.SetMetadata("DependentUpon", name + ".xaml");
 
-                // Saved under the same file name as Save uses, with different casing. Windows
-                // treats them as one file.
                 project.m_vsproject.Save(project.m_projectpath + "\\Scada45.csproj");
             }
             catch
