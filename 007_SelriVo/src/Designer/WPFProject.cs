@@ -632,6 +632,15 @@ namespace SelriVo.Designer
                 }
                 catch { result = false; }
 
+                // The dashboards go back to Dashboards\*.xml, where Load reads them.
+                try
+                {
+                    Directory.CreateDirectory(m_projectpath.FullName + "\\Dashboards");
+                    foreach (SelriVo.Serialization.Dashboard d in Dashboards)
+                        SelriVo.Serialization.Dashboard.Save(m_projectpath.FullName + "\\Dashboards\\" + (d.FileName ?? d.Name) + ".xml", d);
+                }
+                catch { result = false; }
+
                 //salva la configurazione di start up
                 result &= StartUpConfiguration.Save(m_projectpath.FullName + "\\Exe\\startup.xml");
 
