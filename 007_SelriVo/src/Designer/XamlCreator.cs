@@ -54,8 +54,8 @@ namespace SelriVo.Designer
          COMMAND_WRITE_MULTIDATA,
               STATUSIMAGE,
          // 006's names of the same pictures (the HMI nodes of its blocks, boards and PLCs).
-         Value = TEXT_VARIABLES, Analogica = TEXT_VARIABLES, AnalogicaSetpoint = TEXT_MODIFYVARIABLES, STRING = TEXT_VARIABLES,
-         floatlabelparameter = TEXT_VARIABLES, floateditparameter = TEXT_MODIFYVARIABLES, TextBoxR = TEXT_VARIABLES, TextBoxW = TEXT_MODIFYVARIABLES,
+         Value = TEXT_VARIABLES, Analogica = TEXT_VARIABLES, AnalogicaSetpoint = TEXT_MODIFYVARIABLES, STRING = CLOCK,
+         floatlabelparameter = TEXT_VARIABLES, floateditparameter = TEXT_MODIFYVARIABLES, TextBoxR = LIGHT_GREEN, TextBoxW = SELECTOR,
          EditTextBoxR = TEXT_VARIABLES, EditTextBoxW = TEXT_MODIFYVARIABLES, OPC_DATATELE = TEXT_VARIABLES, OPC_DATATELE_FLOAT = TEXT_VARIABLES,
          DI = LIGHT_GREEN, Light = LIGHT_GREEN, Digitalica = LIGHT_GREEN, boollabelparameter = LIGHT_GREEN, OPC_DATATELE_BOOL = LIGHT_GREEN,
          DigitalSetPoint = SELECTOR, booleantextlabelparameter = SELECTOR, OPC_DATATELE_BOOLMARK = SELECTOR, OPC_ALARM_RESET = COMMAND_WRITE_DATA,

@@ -1,4 +1,5 @@
 using System.Linq;
+using System.Text.RegularExpressions;
 using System.Xml.Linq;
 using SelriVo.Designer;
 using Xunit;
@@ -24,6 +25,28 @@ namespace Embedded.Tests.Designer
             Assert.Equal("C", (string)binding.Attribute("UM"));
             Assert.Equal("0.0", (string)binding.Attribute("Format"));
             Assert.Equal("120", (string)binding.Attribute("MaxValue"));
+        }
+
+        // Each 006 node type fills its template with as many values as the node gives, when made
+        // (Variable.cs, DDCWce.cs, POnOffBlockWce.cs) and when dropped (MainForm.plcmenu: the path, or
+        // ten for a PID): the template must ask for no more, and the dropped icon binds the tag.
+        [Theory]
+        [InlineData(XamlCreator.ObjType.TextBoxW, 3, 1)]
+        [InlineData(XamlCreator.ObjType.TextBoxR, 0, 1)]
+        [InlineData(XamlCreator.ObjType.STRING, 0, 1)]
+        [InlineData(XamlCreator.ObjType.PONOFFSA, 9, 1)]
+        [InlineData(XamlCreator.ObjType.HMI_PID_DATA, 0, 10)]
+        public void HmiNodeTemplatesTakeTheValuesTheNodeGives(XamlCreator.ObjType type, int made, int dropped)
+        {
+            string xaml = XamlCreator.GetParametrizedXaml(type, "Node");
+            if (made > 0)
+                xaml = string.Format(xaml, new object[] { "{0}" }.Concat(Enumerable.Repeat((object)"1", made - 1)).ToArray());
+            xaml = string.Format(xaml, new object[] { "PLC_01H[T1]" }.Concat(Enumerable.Repeat((object)"1", dropped - 1)).ToArray());
+
+            xaml = Regex.Replace(xaml, "<DEFIMG>.*?</DEFIMG>", "\"\""); // as the editor does for a missing image
+
+            XElement icon = XElement.Parse("<p xmlns:sei=\"i\" xmlns:ser=\"r\">" + xaml + "</p>").Elements().Single();
+            Assert.Contains(icon.Descendants(), e => (string)e.Attribute("ItemID") == "PLC_01H[T1]");
         }
     }
 }
