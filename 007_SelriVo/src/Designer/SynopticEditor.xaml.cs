@@ -1860,7 +1860,7 @@ namespace SelriVo.Designer {
             return Load(m_projectpath, m_path,m_synoptic);
         }
         public void ReplaceAreas(string oldarea, string newarea) {
-            if (m_containercanvas != null) {
+            if (m_containercanvas != null && m_containercanvas.Group == oldarea) {
                 m_containercanvas.Group = newarea;
                 m_synoptic.Area=newarea;
                 ClearSelection();
