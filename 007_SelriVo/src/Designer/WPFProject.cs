@@ -632,6 +632,15 @@ namespace SelriVo.Designer
                 }
                 catch { result = false; }
 
+                // The dashboards go back to Dashboards\*.xml, where Load reads them.
+                try
+                {
+                    Directory.CreateDirectory(m_projectpath.FullName + "\\Dashboards");
+                    foreach (SelriVo.Serialization.Dashboard d in Dashboards)
+                        SelriVo.Serialization.Dashboard.Save(m_projectpath.FullName + "\\Dashboards\\" + (d.FileName ?? d.Name) + ".xml", d);
+                }
+                catch { result = false; }
+
                 //salva la configurazione di start up
                 result &= StartUpConfiguration.Save(m_projectpath.FullName + "\\Exe\\startup.xml");
 
@@ -1178,8 +1187,6 @@ namespace SelriVo.Designer
                 item = group.AddNewItem("Compile", name + ".xaml.cs");
                 item.SetMetadata("DependentUpon", name + ".xaml");
 
-                // Saved under the same file name as Save uses, with different casing. Windows
-                // treats them as one file.
                 project.m_vsproject.Save(project.m_projectpath + "\\Scada45.csproj");
             }
             catch
