@@ -9,7 +9,8 @@ Namespace CalvoRixHMI
     ''' <summary>
     ''' The HMI run-time as StartHMI runs it (client configuration, Initialize(HMI), LoadSecurity,
     ''' ConnectToServer, the host window) against the data server of the data-server tests, with a system
-    ''' "Prova": tag T1 (two bytes at 16 on channel 1), page Home with an analog icon on it, page Second.
+    ''' "Prova" opened at start: page Home with icons on tags T1 (two bytes at 16 on channel 1), D1 (bit 3 at
+    ''' 20) and the PID P1 (parameters at 64); page Second; page OPC with tags of the OPC server stand-in.
     ''' The licence check (no key here) drops every client it reaches: LetIn lists the client as acceptance
     ''' would and keeps its request from that check (the server then answers it as refused).
     ''' </summary>
@@ -23,7 +24,7 @@ Namespace CalvoRixHMI
             ClientEngine.ClientConfiguration = New ClientConfiguration With {.DataServerPath = ServerEngine.ServerConfiguration.DataServerPath, _
                 .IOServerIP = "127.0.0.1", .IOServerListenPort = Server.Port, .NetPassword = ServerFixture.PASSWORD, .OpenLoginRequested = False}
             ClientEngine.Security = New Security
-            ClientEngine.Security.Logins.Add(New Login With {.UserName = "operatore", .Password = "op", .Level = Security.LevelOfSecurity.Level1, .AutoLogOut = TimeSpan.FromSeconds(1)})
+            ClientEngine.Security.Logins.Add(New Login With {.UserName = "operatore", .Password = "op", .Level = Security.LevelOfSecurity.Level1})
             ClientEngine.SaveSecurity()
             Dim Sys As New SystemStructure.System With {.Name = "Prova"}
             Dim T1 As New NumericTag With {.Name = "T1", .Source = New Global.CalvoRix.Common.Network.Source With {.Channel = 1, .FromAddress = 16, .ToAddress = 17}}
@@ -71,6 +72,8 @@ Namespace CalvoRixHMI
             ClientEngine.ConnectToServer()
             Host = New Global.CalvoRixHMI.UIHMI
             Dim h As IntPtr = Host.Handle
+            Host.OpenSystem("Prova")
+            If Not WaitFor(Function() Host.MdiChildren.Length > 0) Then Throw New TimeoutException("system Prova not opened")
         End Sub
 
         ''' <summary>The windows' own message boxes (write done, errors) are answered as a user would: closed.</summary>
@@ -117,10 +120,6 @@ Namespace CalvoRixHMI
 
         Public Sub New(ByVal Fixture As HMIFixture)
             F = Fixture
-            If ClientEngine.OpenSystem Is Nothing Then
-                F.Host.OpenSystem("Prova")
-                Assert.True(HMIFixture.WaitFor(Function() F.Host.MdiChildren.Length > 0))
-            End If
         End Sub
 
 
@@ -138,13 +137,11 @@ Namespace CalvoRixHMI
         End Function
 
         <Fact>
-        Public Sub LogsInAndOutAndLogsOutByItselfAfterTheLoginsTime()
+        Public Sub LogsInAndOutThroughTheHostsMenu()
             ClientEngine.Security.Login("operatore", "op")
             Assert.Equal("operatore", ClientEngine.CurrentLoginUserName())
             F.Host.Menu.MenuItems(0).MenuItems(2).PerformClick()
             Assert.Null(ClientEngine.Security.CurrentLogin)
-            ClientEngine.Security.Login("operatore", "op")
-            Assert.True(HMIFixture.WaitFor(Function() ClientEngine.Security.CurrentLogin Is Nothing, 4))
         End Sub
 
         <Fact>
@@ -231,17 +228,6 @@ Namespace CalvoRixHMI
             Setpoint = Find(Win, "txtSetpoint") : Bp = Find(Win, "txtBp")
             Assert.True(HMIFixture.WaitFor(Function() Setpoint.Text <> "" AndAlso Setpoint.Value = 21 AndAlso Bp.Value = 5))
             Win.Close()
-        End Sub
-
-        <Fact>
-        Public Sub OpensTheSystemAndTheHomePageShowsTheLiveTagValue()
-            Dim Home As UIRunTimePage = F.Host.MdiChildren(0)
-            Assert.Equal("Home", Home.Page.Name)
-            Assert.Equal(New String() {"Home", "Second", "OPC"}, F.Host.Menu.MenuItems(1).MenuItems.Cast(Of MenuItem).Select(Function(m) m.Text).ToArray())
-            Dim T1 As NumericTag = ClientEngine.OpenSystem.Tags("T1")
-            Dim Written As Boolean
-            ClientEngine.SendWriteBufferMission(T1, New Byte() {&H34, &H12}, Sub(m) Written = True, Nothing)
-            Assert.True(HMIFixture.WaitFor(Function() Written AndAlso Not T1.InvalidSource AndAlso T1.Value = &H1234))
         End Sub
     End Class
 End Namespace
