@@ -48,6 +48,10 @@ Namespace CalvoRixHMI
             Sys.Tags.Add(P1)
             Dim PIcon As New PIDIcon With {.Name = "P1", .Selectable = True, .Format = "{0:#0}", .SourceTags = New Specialized.StringCollection From {"P1"}, .Font = New Font("Arial", 8)}
             Home.Icons.Add(PIcon)
+            Dim C1 As New PICCompensatorTag With {.Name = "C1", .PasswordRequired = False, .ProgramBufferAddress = 96, .Formula = New Global.CalvoRix.Lib.Formula("ME"), .InvFormula = New Global.CalvoRix.Lib.Formula("ME"), .Source = New Global.CalvoRix.Common.Network.Source With {.Channel = 1, .FromAddress = 44, .ToAddress = 45}}
+            C1.WriteTag = True
+            Sys.Tags.Add(C1)
+            Home.Icons.Add(New CompensatorIcon With {.Name = "C1", .Format = "{0:#0}", .OutFormat = "{0:#0}", .SourceTags = New Specialized.StringCollection From {"C1"}, .Font = New Font("Arial", 8)})
             Sys.Pages.Add(Home)
             Sys.Pages.Add(New Page With {.Name = "Second"})
             Dim OPCPage As New Page With {.Name = "OPC"}
@@ -210,24 +214,30 @@ Namespace CalvoRixHMI
             Events.Close()
         End Sub
 
-        <Fact>
-        Public Sub ThePIDWindowReadsAndWritesTheControllersParameters()
-            Dim Win As UIRunTimeIconProperties = UIRunTimeIconProperties.GetForm(HomeIcon("P1"))
+        ''' <summary>Opens the icon's window, waits for its read, writes Values (box name, value) and reads them back in a new window.</summary>
+        Private Sub WritesAndReadsBack(ByVal IconName As String, ByVal Values As Dictionary(Of String, Double))
+            Dim Win As UIRunTimeIconProperties = UIRunTimeIconProperties.GetForm(HomeIcon(IconName))
             Win.Show()
-            Dim Setpoint As Object = Find(Win, "txtSetpoint"), Bp As Object = Find(Win, "txtBp"), MaxOut As Object = Find(Win, "txtMaxOutput")
-            Assert.True(HMIFixture.WaitFor(Function() Setpoint.Text <> ""))
+            Dim First As Control = Find(Win, Values.Keys.First())
+            Assert.True(HMIFixture.WaitFor(Function() First.Text <> ""))
             Click(Win, "btnModify")
-            Setpoint.Value = 21
-            Bp.Value = 5
-            MaxOut.Value = 100
+            For Each v In Values
+                CObj(Find(Win, v.Key)).Value = v.Value
+            Next
             Click(Win, "btnWrite")
             HMIFixture.WaitFor(Function() False, 2)
             Win.Close()
-            Win = UIRunTimeIconProperties.GetForm(HomeIcon("P1"))
+            Win = UIRunTimeIconProperties.GetForm(HomeIcon(IconName))
             Win.Show()
-            Setpoint = Find(Win, "txtSetpoint") : Bp = Find(Win, "txtBp")
-            Assert.True(HMIFixture.WaitFor(Function() Setpoint.Text <> "" AndAlso Setpoint.Value = 21 AndAlso Bp.Value = 5))
+            Dim Read As Control = Find(Win, Values.Keys.First())
+            Assert.True(HMIFixture.WaitFor(Function() Read.Text <> "" AndAlso Values.All(Function(v) CObj(Find(Win, v.Key)).Value = v.Value)), IconName)
             Win.Close()
+        End Sub
+
+        <Fact>
+        Public Sub ThePIDAndCompensatorWindowsReadAndWriteTheirParameters()
+            WritesAndReadsBack("P1", New Dictionary(Of String, Double) From {{"txtSetpoint", 21}, {"txtBp", 5}, {"txtMaxOutput", 100}})
+            WritesAndReadsBack("C1", New Dictionary(Of String, Double) From {{"txtBasePoint", 18}, {"txtDeltaDX", 100}, {"txtDeltaSX", 50}, {"txtA", 50}})
         End Sub
     End Class
 End Namespace
