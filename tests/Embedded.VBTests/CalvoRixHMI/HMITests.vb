@@ -51,6 +51,10 @@ Namespace CalvoRixHMI
             Dim C1 As New PICCompensatorTag With {.Name = "C1", .PasswordRequired = False, .ProgramBufferAddress = 96, .Formula = New Global.CalvoRix.Lib.Formula("ME"), .InvFormula = New Global.CalvoRix.Lib.Formula("ME"), .Source = New Global.CalvoRix.Common.Network.Source With {.Channel = 1, .FromAddress = 44, .ToAddress = 45}}
             C1.WriteTag = True
             Sys.Tags.Add(C1)
+            Dim R1 As New PICRegOnOffTag With {.Name = "R1", .PasswordRequired = False, .ProgramBufferAddress = 128, .Formula = New Global.CalvoRix.Lib.Formula("ME"), .InvFormula = New Global.CalvoRix.Lib.Formula("ME"), .Source = New Global.CalvoRix.Common.Network.Source With {.Channel = 1, .FromAddress = 48, .ToAddress = 49}}
+            R1.WriteTag = True
+            Sys.Tags.Add(R1)
+            Home.Icons.Add(New RegOnOffIcon With {.Name = "R1", .Format = "{0:#0}", .SourceTags = New Specialized.StringCollection From {"R1"}, .Font = New Font("Arial", 8)})
             Home.Icons.Add(New CompensatorIcon With {.Name = "C1", .Format = "{0:#0}", .OutFormat = "{0:#0}", .SourceTags = New Specialized.StringCollection From {"C1"}, .Font = New Font("Arial", 8)})
             Sys.Pages.Add(Home)
             Sys.Pages.Add(New Page With {.Name = "Second"})
@@ -235,9 +239,10 @@ Namespace CalvoRixHMI
         End Sub
 
         <Fact>
-        Public Sub ThePIDAndCompensatorWindowsReadAndWriteTheirParameters()
+        Public Sub ThePIDCompensatorAndRegOnOffWindowsReadAndWriteTheirParameters()
             WritesAndReadsBack("P1", New Dictionary(Of String, Double) From {{"txtSetpoint", 21}, {"txtBp", 5}, {"txtMaxOutput", 100}})
             WritesAndReadsBack("C1", New Dictionary(Of String, Double) From {{"txtBasePoint", 18}, {"txtDeltaDX", 100}, {"txtDeltaSX", 50}, {"txtA", 50}})
+            WritesAndReadsBack("R1", New Dictionary(Of String, Double) From {{"txtSetpoint", 22}, {"txtXdz1", 40}, {"txtDx1", 60}})
         End Sub
     End Class
 End Namespace
