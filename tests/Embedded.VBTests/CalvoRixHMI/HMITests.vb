@@ -55,6 +55,10 @@ Namespace CalvoRixHMI
             R1.WriteTag = True
             Sys.Tags.Add(R1)
             Home.Icons.Add(New RegOnOffIcon With {.Name = "R1", .Format = "{0:#0}", .SourceTags = New Specialized.StringCollection From {"R1"}, .Font = New Font("Arial", 8)})
+            Dim W1 As New PICOnOffProgramTag With {.Name = "W1", .PasswordRequired = False, .ProgramBufferAddress = 160, .Source = New Global.CalvoRix.Common.Network.Source With {.Channel = 1, .FromAddress = 52, .ToAddress = 52}}
+            W1.WriteTag = True
+            Sys.Tags.Add(W1)
+            Home.Icons.Add(New OnOffProgramIcon With {.Name = "W1", .SourceTags = New Specialized.StringCollection From {"W1"}, .Font = New Font("Arial", 8)})
             Home.Icons.Add(New CompensatorIcon With {.Name = "C1", .Format = "{0:#0}", .OutFormat = "{0:#0}", .SourceTags = New Specialized.StringCollection From {"C1"}, .Font = New Font("Arial", 8)})
             Sys.Pages.Add(Home)
             Sys.Pages.Add(New Page With {.Name = "Second"})
@@ -235,6 +239,23 @@ Namespace CalvoRixHMI
             Win.Show()
             Dim Read As Control = Find(Win, Values.Keys.First())
             Assert.True(HMIFixture.WaitFor(Function() Read.Text <> "" AndAlso Values.All(Function(v) CObj(Find(Win, v.Key)).Value = v.Value)), IconName)
+            Win.Close()
+        End Sub
+
+        <Fact>
+        Public Sub TheOnOffProgramWindowReadsAndWritesItsProgram()
+            Dim Win As UIRunTimeIconProperties = UIRunTimeIconProperties.GetForm(HomeIcon("W1"))
+            Win.Show()
+            HMIFixture.WaitFor(Function() False, 2)
+            Click(Win, "btnModify")
+            CType(Find(Win, "rdbMan"), RadioButton).Checked = True
+            CType(Find(Win, "chkOutput"), CheckBox).Checked = True
+            Click(Win, "btnWrite")
+            HMIFixture.WaitFor(Function() False, 2)
+            Win.Close()
+            Win = UIRunTimeIconProperties.GetForm(HomeIcon("W1"))
+            Win.Show()
+            Assert.True(HMIFixture.WaitFor(Function() CType(Find(Win, "rdbMan"), RadioButton).Checked AndAlso CType(Find(Win, "chkOutput"), CheckBox).Checked))
             Win.Close()
         End Sub
 
