@@ -59,6 +59,10 @@ Namespace CalvoRixHMI
             W1.WriteTag = True
             Sys.Tags.Add(W1)
             Home.Icons.Add(New OnOffProgramIcon With {.Name = "W1", .SourceTags = New Specialized.StringCollection From {"W1"}, .Font = New Font("Arial", 8)})
+            Dim K1 As New PICClockTag With {.Name = "K1", .PasswordRequired = False}
+            K1.WriteTag = True
+            Sys.Tags.Add(K1)
+            Home.Icons.Add(New ClockIcon With {.Name = "K1", .SourceTags = New Specialized.StringCollection From {"K1"}, .Font = New Font("Arial", 8)})
             Home.Icons.Add(New CompensatorIcon With {.Name = "C1", .Format = "{0:#0}", .OutFormat = "{0:#0}", .SourceTags = New Specialized.StringCollection From {"C1"}, .Font = New Font("Arial", 8)})
             Sys.Pages.Add(Home)
             Sys.Pages.Add(New Page With {.Name = "Second"})
@@ -239,6 +243,24 @@ Namespace CalvoRixHMI
             Win.Show()
             Dim Read As Control = Find(Win, Values.Keys.First())
             Assert.True(HMIFixture.WaitFor(Function() Read.Text <> "" AndAlso Values.All(Function(v) CObj(Find(Win, v.Key)).Value = v.Value)), IconName)
+            Win.Close()
+        End Sub
+
+        <Fact>
+        Public Sub TheClockWindowShowsTheControllersClockAndSetsIt()
+            ClientEngine.SendWriteBufferMission(ClientEngine.OpenSystem.Tags("K1"), New Byte() {&H30, &H12, &H15, &H6, 26, 0}, Nothing, Nothing)
+            Dim Win As UIRunTimeIconProperties = UIRunTimeIconProperties.GetForm(HomeIcon("K1"))
+            Win.Show()
+            Dim Hours As Object = Find(Win, "txtHours"), Days As Object = Find(Win, "txtDays"), Year As Object = Find(Win, "txtYear")
+            Assert.True(HMIFixture.WaitFor(Function() Hours.Value = 12 AndAlso Days.Value = 15 AndAlso Year.Value = 2026))
+            Dim Events As New List(Of String)
+            Dim Handler As ClientEngine.EventHappensEventHandler = Sub(ev) Events.Add(ev.Description)
+            AddHandler ClientEngine.EventHappens, Handler
+            Click(Win, "btnModify")
+            Hours.Value = 9
+            Click(Win, "btnWrite")
+            Assert.True(HMIFixture.WaitFor(Function() Events.Any(Function(d) d.Contains("(K1)") AndAlso d.Contains("09:30"))))
+            RemoveHandler ClientEngine.EventHappens, Handler
             Win.Close()
         End Sub
 
