@@ -63,6 +63,21 @@ namespace Embedded.Tests.Server
         }
 
         [Fact]
+        public void UserCallsBeforeLoginAreRefused()
+        {
+            using (Client c = m_server.Connect())
+            {
+                c.Service.CreateSession("test", "Test client", 60);
+                List<UserDescriptor> users;
+                Assert.Equal(ServiceResult.UnhautorizedUser, c.Service.LoadUsersConfiguration(out users, "Demo"));
+                Assert.Equal(ServiceResult.Failed, c.Service.DeleteUser("admin"));
+                Assert.Equal(ServiceResult.Failed, c.Service.ChangeCredential("admin", "admin", "admin", "secret1"));
+                string output;
+                Assert.Equal(ServiceResult.UnhautorizedUser, c.Service.ExecuteCommand("ver server", out output));
+            }
+        }
+
+        [Fact]
         public void OwnCredentialsAreChanged()
         {
             using (Client admin = Login())
@@ -142,6 +157,175 @@ namespace Embedded.Tests.Server
                 Assert.Equal(ServiceResult.Success, c.Service.Write("", group, items, out written));
                 Assert.Equal(OPCNetWriteResult.Success, written[0]);
                 do Assert.True(c.DataChanges.TryTake(out v, 20000)); while (Convert.ToDouble(v.Value) != 25.5);
+            }
+        }
+
+        static bool Wait(Func<bool> condition)
+        {
+            for (DateTime end = DateTime.Now.AddSeconds(60); DateTime.Now < end; System.Threading.Thread.Sleep(200))
+                if (condition()) return true;
+            return false;
+        }
+
+        static AlarmDescriptor Alarm(Client c, Func<AlarmDescriptor, bool> condition)
+        {
+            AlarmDescriptor found = null;
+            Assert.True(Wait(() =>
+            {
+                List<AlarmDescriptor> alarms;
+                c.Service.GetAlarms(out alarms);
+                return (found = alarms.FirstOrDefault(a => a.Tag == "CH1:Pump" && condition(a))) != null;
+            }));
+            return found;
+        }
+
+        [Fact]
+        public void AlarmIsDetectedMailedListedAcknowledgedResetAndLogged()
+        {
+            using (Client c = Login())
+            {
+                bool[] results; int group; int[] handles; ItemAttributes[] attributes;
+                var items = new[] { new ItemDescriptor { Path = "CH1:Pump", ClientHandle = 1 } };
+                c.Service.CreateGroup("", 1, 200, true, items, out results, out group, out handles, out attributes);
+                items[0].ServerHandle = handles[0];
+                items[0].Value = true;
+                OPCNetWriteResult[] written;
+                c.Service.Write("", group, items, out written);
+
+                AlarmDescriptor alarm = Alarm(c, a => a.State && !a.Acquired);
+                Assert.True(Wait(() => { lock (m_server.Smtp.Messages) return m_server.Smtp.Messages.Any(m => m.To.Contains("maintenance@plant.example")); }));
+                Assert.Equal(ServiceResult.Success, c.Service.AcquireAlarms(new List<AlarmDescriptor> { alarm }));
+                Alarm(c, a => a.Acquired);
+                bool[] reset;
+                Assert.Equal(ServiceResult.Success, c.Service.ResetAlarms(new List<AlarmDescriptor> { alarm }, out reset));
+                Assert.True(reset[0]);
+                Alarm(c, a => !a.State);
+
+                List<AlarmLogEntryDescriptor> log;
+                Assert.True(Wait(() => c.Service.GetAlarmLog("CH1:Pump", out log) == ServiceResult.Success && log.Count == 4));
+                c.Service.GetAlarmLog("CH1:Pump", out log);
+                var operations = log.Select(e => (Scada.Server.Logs.Logs.AlarmOperations)e.Operation).ToArray();
+                Assert.Equal(new[] { Scada.Server.Logs.Logs.AlarmOperations.ResetAlarmByCommand, Scada.Server.Logs.Logs.AlarmOperations.ResettingAlarm,
+                    Scada.Server.Logs.Logs.AlarmOperations.AcquireAlarm, Scada.Server.Logs.Logs.AlarmOperations.SetAlarm }, operations);
+                Assert.Equal(ServiceResult.Success, c.Service.GetAlarmsLog(out log));
+                Assert.Equal(4, log.Count(e => e.Tag == "CH1:Pump"));
+                List<EventLogEntryDescriptor> events;
+                Assert.Equal(ServiceResult.Success, c.Service.GetEventsLog(true, out events));
+                Assert.Contains(events, e => e.Description == "Login");
+            }
+        }
+
+        [Fact]
+        public void PlantScriptReadsATagIntoTheVirtualChannel()
+        {
+            using (Client c = Login())
+            {
+                bool[] results; int group; int[] handles; ItemAttributes[] attributes;
+                var items = new[] { new ItemDescriptor { Path = "CH1:Temperature", ClientHandle = 1 }, new ItemDescriptor { Path = "CH0:Temperature10", ClientHandle = 2 } };
+                c.Service.CreateGroup("", 1, 200, true, items, out results, out group, out handles, out attributes);
+                var write = new[] { new ItemDescriptor { Path = "CH1:Temperature", ServerHandle = handles[0], Value = 21.5 } };
+                OPCNetWriteResult[] written;
+                c.Service.Write("", group, write, out written);
+                DataValue v;
+                do Assert.True(c.DataChanges.TryTake(out v, 20000), m_server.Output); while (!(v.Value is short && (short)v.Value == 215));
+            }
+        }
+
+        [Fact]
+        public void ModbusMasterReadsTheChannelThroughTheSlaveGateway()
+        {
+            m_server.Device.Nodes.Add(1);
+            using (Client c = Login())
+            {
+                bool[] results; int group; int[] handles; ItemAttributes[] attributes;
+                var items = new[] { new ItemDescriptor { Path = "CH1:Temperature", ClientHandle = 1, Value = 12.3 } };
+                c.Service.CreateGroup("", 1, 200, true, items, out results, out group, out handles, out attributes);
+                items[0].ServerHandle = handles[0];
+                OPCNetWriteResult[] written;
+                Assert.Equal(ServiceResult.Success, c.Service.Write("", group, items, out written));
+            }
+            using (var master = new System.Net.Sockets.TcpClient("localhost", m_server.ModbusPort))
+            {
+                // Read holding register 400011 (PDU address 10) of node 1: transaction 7, one register.
+                byte[] request = { 0, 7, 0, 0, 0, 6, 1, 3, 0, 10, 0, 1 };
+                master.GetStream().Write(request, 0, request.Length);
+                byte[] reply = new byte[11];
+                int n = 0;
+                master.ReceiveTimeout = 10000;
+                while (n < reply.Length) n += master.GetStream().Read(reply, n, reply.Length - n);
+                Assert.Equal(new byte[] { 0, 7, 0, 0, 0, 5, 1, 3, 2 }, reply.Take(9).ToArray());
+                Assert.Equal(123, reply[9] << 8 | reply[10]);
+            }
+        }
+
+        [Fact]
+        public void PlantIsUploadedThroughTheConfigurationServiceAndReloaded()
+        {
+            var binding = new System.ServiceModel.BasicHttpBinding { TransferMode = System.ServiceModel.TransferMode.Streamed, MaxReceivedMessageSize = 10000000 };
+            var factory = new System.ServiceModel.ChannelFactory<IConfigurationServices>(binding, m_server.ConfigurationAddress);
+            IConfigurationServices configuration = factory.CreateChannel();
+            Assert.Equal(ServiceResult.UnknownUser, configuration.Login("admin", "wrong"));
+            Assert.Equal(ServiceResult.Success, configuration.Login("admin", "admin"));
+            Assert.Equal(ServiceResult.Success, configuration.SetPlantSlot(new PlantSlotDescriptor { PlantID = "Demo", Name = "Demo", Description = "Uploaded plant" }));
+            SelriVo.IO.OPCNet.Namespace.OPCNetNamespace plant = SelriVo.IO.OPCNet.Namespace.OPCNetNamespace.Load(m_server.DataPath + "/Namespace.xml");
+            var level = new SelriVo.IO.OPCNet.Namespace.OPCNetAnalogElement { ItemID = "CH1:Level", Protocol = SelriVo.IO.Drivers.Protocols.Protocols.MODBUS_TCP, Address = 400021.ToString("X6") };
+            level.NativeDataType = OPCNetTypeCode.Int16;
+            plant.Items.Add(level);
+            var file = new System.IO.MemoryStream();
+            SelriVo.IO.OPCNet.Namespace.OPCNetNamespace.Save(file, plant);
+            file.Position = 0;
+            Assert.Equal(ServiceResult.Success, configuration.UploadOPC(file));
+            Assert.Equal(ServiceResult.Success, configuration.ReloadPlant());
+            factory.Close();
+
+            using (Client c = Login())
+            {
+                List<PlantDescriptor> plants;
+                c.Service.BrowsePlants(out plants);
+                Assert.Equal("Uploaded plant", plants.Single().Description);
+                bool[] results; int group; int[] handles; ItemAttributes[] attributes;
+                c.Service.CreateGroup("", 1, 200, true, new[] { new ItemDescriptor { Path = "CH1:Level", ClientHandle = 1 } }, out results, out group, out handles, out attributes);
+                Assert.True(results[0]);
+            }
+        }
+
+        [Fact]
+        public void AgentReportsDiagnosticsAndRestartsTheService()
+        {
+            var factory = new System.ServiceModel.ChannelFactory<SelriVo.Agent.IAgentWebService>(new System.ServiceModel.BasicHttpBinding(), m_server.AgentAddress);
+            SelriVo.Agent.IAgentWebService agent = factory.CreateChannel();
+            Assert.True(Wait(() => agent.GetHMIDiagnostic().Single().ConnectedChannels == 1));
+            SelriVo.Agent.ServerDiagnostic diagnostic = agent.GetHMIDiagnostic().Single();
+            Assert.Equal("SelriVo Server", diagnostic.ServerName);
+            Assert.True(diagnostic.ServerRunning);
+            Assert.Equal("CH1", diagnostic.ChannelStatus.Single().ChannelName);
+            Assert.Equal(SelriVo.Agent.Services.AgentServiceResult.Success, agent.StopAndRestartHMIService("SelriVo Server"));
+            factory.Close();
+            using (Client c = Login()) { }
+        }
+
+        [Fact]
+        public void TrendSamplesAreBrowsedQueriedDownloadedModifiedAndDeleted()
+        {
+            using (Client c = Login())
+            {
+                var query = new QueryTrendDescriptor { StartDate = DateTime.Now.AddHours(-1), EndDate = DateTime.Now.AddHours(1) };
+                int records = 0, id = -1, request;
+                // The engine waits 20 s before its first sample.
+                Assert.True(Wait(() => c.Service.QueryTrend(1, "Temperatures", query, out records, out id, out request) == ServiceResult.Success && records > 0));
+                bool end; byte[] data;
+                Assert.Equal(ServiceResult.Success, c.Service.DownloadTrend(2, id, out end, out data, out request));
+                Assert.NotEmpty(data);
+
+                Assert.Equal(ServiceResult.Success, c.Service.ModifyTrend("Temperatures", 2, "Temperature every 2 s", 0, -1, false,
+                    new[] { false }, new[] { "CH1:Temperature" }, new[] { 0.0 }, new[] { false }, new[] { true }));
+                List<OPCNetElementDescriptor> items; List<TrendDescriptor> trends;
+                Assert.Equal(ServiceResult.Success, c.Service.BrowseDataLogger(3, out items, out trends, out request));
+                Assert.Equal("Temperature every 2 s", trends.Single(t => t.Name == "Temperatures").Description);
+
+                Assert.Equal(ServiceResult.Success, c.Service.DeleteTrend("Temperatures"));
+                c.Service.QueryTrend(4, "Temperatures", query, out records, out id, out request);
+                Assert.True(records < 3);
             }
         }
 

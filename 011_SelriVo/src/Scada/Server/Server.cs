@@ -4,6 +4,8 @@ using System.IO;
 using System.Linq;
 using System.Net.Mail;
 using Scada.Server.Alarms;
+using Scada.Server.Configuration;
+using Scada.Server.Services;
 using Scada.Server.Configurations;
 using Scada.Server.NameSpace;
 using Scada.Server.Security;
@@ -35,6 +37,7 @@ namespace Scada.Server
         public static OPCNetServer OPCNetServer;
         public static Logs.Logs Logs;
         public static FrameworkEngine Framework = new FrameworkEngine();
+        public static ModbusSlaveService ModbusSlave;
 
         /// <summary>
         /// Loads the server files and starts the item server. Each file that can't be read is told on
@@ -56,43 +59,201 @@ namespace Scada.Server
             OPCNetServer = new OPCNetServer();
             try { OPCNetServer.LoadChannelConfiguration(Files.ChannelsFullFileName); }
             catch (Exception e) { log.WriteEntry(Resources.ERROR_CONSOLE_CANNOTOPENCHANNELS + " " + e.Message, System.Diagnostics.EventLogEntryType.Error); }
+            try { DataLogger = new TrendEngine(Files.DataLoggerDataBaseFullFileName(), OPCNetServer); }
+            catch (Exception e) { log.WriteEntry(Resources.ERROR_CONSOLE_CANNOTOPENDATALOGGER + " " + e.Message, System.Diagnostics.EventLogEntryType.Error); }
             foreach (PlantDescriptor plant in PlantsList.Plants)
+                LoadPlant(plant);
+            if (DataLogger != null) DataLogger.Play();
+            OPCNetServer.Start();
+            if (File.Exists(Files.ModbusSlaveServiceFullFileName))
             {
-                if (!OPCNetServer.AddNamespace(plant.ApplicationName, Files.NamespaceFullFileName(plant.ApplicationName)))
-                    log.WriteEntry(Resources.ERROR_CONSOLE_CANNOTOPENNAMESPACE + " " + plant.ApplicationName, System.Diagnostics.EventLogEntryType.Error);
-                OPCNetServer.AddComunicationTasks(plant.ApplicationName, Files.ComunicationTaskFileName(plant.ApplicationName));
-                // The plant's script context owns the memory of the virtual channels whose Source is the plant.
-                Context context = Framework.AddContext(plant.ApplicationName);
-                OPCNetServer.AttachVirtualMemory(plant.ApplicationName, context.VirtualMemory.m_memory);
-                if (File.Exists(Files.ScriptFileName(plant.ApplicationName)))
-                {
-                    string results;
-                    if (context.CompileAndRunScript(File.ReadAllText(Files.ScriptFileName(plant.ApplicationName)), out results))
-                        log.WriteEntry(Resources.MESSAGE_SCRIPTCOMPILEDSUCCESSFULLY + " " + plant.ApplicationName, System.Diagnostics.EventLogEntryType.Information);
-                    else
-                        log.WriteEntry(Resources.ERROR_CONSOLE_CANNOTCOMPILESCRIPT + " " + plant.ApplicationName + Environment.NewLine + results, System.Diagnostics.EventLogEntryType.Error);
-                }
+                try { ModbusSlave = new ModbusSlaveService(ModbusSlaveServiceConfiguration.Load(Files.ModbusSlaveServiceFullFileName), OPCNetServer); }
+                catch (Exception e) { log.WriteEntry(Resources.ERROR_CONSOLE_CANNOTOPENMODBUS + " " + e.Message, System.Diagnostics.EventLogEntryType.Error); }
+            }
+            m_pollingThread = new System.Threading.Thread(Polling) { IsBackground = true, Name = "Alarms" };
+            m_pollingThread.Start();
+        }
+
+        /// <summary>
+        /// Loads (or loads again) what a plant runs on: its namespace and communication tasks, its
+        /// script context (which owns the memory of the plant's virtual channels), its trends and
+        /// its alarms.
+        /// </summary>
+        static void LoadPlant(PlantDescriptor plant)
+        {
+            var log = Program.WindowsLog;
+            if (!OPCNetServer.ReloadNamespace(plant.ApplicationName, Files.NamespaceFullFileName(plant.ApplicationName)))
+                log.WriteEntry(Resources.ERROR_CONSOLE_CANNOTOPENNAMESPACE + " " + plant.ApplicationName, System.Diagnostics.EventLogEntryType.Error);
+            OPCNetServer.AddComunicationTasks(plant.ApplicationName, Files.ComunicationTaskFileName(plant.ApplicationName));
+            // The plant's script context owns the memory of the virtual channels whose Source is the plant.
+            Framework.RemoveContext(plant.ApplicationName);
+            Context context = Framework.AddContext(plant.ApplicationName);
+            OPCNetServer.AttachVirtualMemory(plant.ApplicationName, context.VirtualMemory.m_memory);
+            if (File.Exists(Files.ScriptFileName(plant.ApplicationName)))
+            {
+                string results;
+                if (context.CompileAndRunScript(File.ReadAllText(Files.ScriptFileName(plant.ApplicationName)), out results))
+                    log.WriteEntry(Resources.MESSAGE_SCRIPTCOMPILEDSUCCESSFULLY + " " + plant.ApplicationName, System.Diagnostics.EventLogEntryType.Information);
+                else
+                    log.WriteEntry(Resources.ERROR_CONSOLE_CANNOTCOMPILESCRIPT + " " + plant.ApplicationName + Environment.NewLine + results, System.Diagnostics.EventLogEntryType.Error);
+            }
+            if (DataLogger != null && File.Exists(Files.DataLoggerConfigurationFullFileName(plant.ApplicationName)))
+            {
                 try
                 {
-                    AlarmDispatcher ad = File.Exists(Files.AlarmsFileName(plant.ApplicationName)) ? AlarmDispatcher.Load(Files.AlarmsFileName(plant.ApplicationName)) : new AlarmDispatcher();
-                    ad.PlantName = plant.ApplicationName;
-                    ad.PlantApplicationName = plant.ApplicationName;
-                    ad.PlantDescription = plant.Description;
-                    AlarmsList[plant.ApplicationName] = ad;
+                    lock (DataLogger.DBSyncro)
+                        foreach (Trend trend in DataLogger.Trends.Where(t => t.TrendID == plant.ApplicationName).ToArray())
+                            DataLogger.RemoveNoLockTrend(plant.ApplicationName, trend);
+                    foreach (Trend trend in TrendsNamespace.Load(Files.DataLoggerConfigurationFullFileName(plant.ApplicationName)).Trends)
+                        DataLogger.AddTrend(plant.ApplicationName, trend);
                 }
-                catch (Exception e) { log.WriteEntry(Resources.ERROR_CONSOLE_CANNOTOPENALARMS + " " + e.Message, System.Diagnostics.EventLogEntryType.Error); }
+                catch (Exception e) { log.WriteEntry(Resources.ERROR_CONSOLE_CANNOTOPENDATALOGGER + " " + e.Message, System.Diagnostics.EventLogEntryType.Error); }
             }
-            OPCNetServer.Start();
+            try
+            {
+                AlarmDispatcher ad = File.Exists(Files.AlarmsFileName(plant.ApplicationName)) ? AlarmDispatcher.Load(Files.AlarmsFileName(plant.ApplicationName)) : new AlarmDispatcher();
+                ad.PlantName = plant.ApplicationName;
+                ad.PlantApplicationName = plant.ApplicationName;
+                ad.PlantDescription = plant.Name;
+                AlarmDispatcher old;
+                if (AlarmsList.TryGetValue(plant.ApplicationName, out old) && old.OPCNetGroup != null)
+                    OPCNetServer.RemoveGroup(old.Handle);
+                AlarmsList[plant.ApplicationName] = ad;
+            }
+            catch (Exception e) { log.WriteEntry(Resources.ERROR_CONSOLE_CANNOTOPENALARMS + " " + e.Message, System.Diagnostics.EventLogEntryType.Error); }
+        }
+
+        /// <summary>Reloads the plant list and the plant's files after a configuration upload.</summary>
+        public static bool ReloadPlant(string plantname)
+        {
+            lock (m_AlarmThreadSyncro)
+                lock (Syncro)
+                {
+                    try { PlantsList = PlantsList.Load(Files.PlantListFullFileName); }
+                    catch { return false; }
+                    PlantDescriptor plant = PlantsList.GetPlant(plantname);
+                    if (plant == null) return false;
+                    LoadPlant(plant);
+                    Logs.AddEvent(Resources.EVENT_UPDATEPLANT, Scada.Server.Logs.Logs.EventCategories.System, plant.ApplicationName, plant.Name, null);
+                    return true;
+                }
+        }
+
+        static System.Threading.Thread m_pollingThread;
+        static volatile bool m_stop;
+
+        /// <summary>
+        /// Once a second: closes the expired sessions, brings each plant's alarms up to date from
+        /// their items (CheckState), logs and notifies the alarms that went on, sends the queued
+        /// messages, ends a maintenance period and saves the alarm state when it changed.
+        /// </summary>
+        static void Polling()
+        {
+            while (!m_stop)
+            {
+                lock (Syncro)
+                    foreach (Session expired in Sessions.Where(x => x.IsExpired()).ToArray())
+                    {
+                        expired.Close();
+                        Sessions.Remove(expired);
+                        try { expired.AbortChannel(); } catch { }
+                    }
+                lock (m_AlarmThreadSyncro)
+                    foreach (AlarmDispatcher ad in AlarmsList.Values)
+                    {
+                        try { CheckAlarms(ad); }
+                        catch (Exception e) { Program.WindowsLog.WriteEntry(e.Message, System.Diagnostics.EventLogEntryType.Error); }
+                    }
+                System.Threading.Thread.Sleep(1000);
+            }
+        }
+
+        static void CheckAlarms(AlarmDispatcher ad)
+        {
+            PlantDescriptor plant = PlantsList.GetPlant(ad.PlantName);
+            if (ad.OPCNetGroup == null)
+            {
+                int handle;
+                ad.OPCNetGroup = OPCNetServer.AddGroup("Alarms_" + ad.PlantName, ad.PollingTime, 0, out handle);
+                ad.Handle = handle;
+                foreach (Alarm a in ad.Alarms)
+                {
+                    a.Dispatcher = ad;
+                    a.OPCNetItem = new OPCNetItem(a.Tag, a.Handle);
+                    a.OPCNetItem.Active = true;
+                }
+                ad.OPCNetGroup.AddItems(ad.Alarms.Select(a => a.OPCNetItem).ToArray());
+                ad.OPCNetGroup.Active = true;
+                ad.LoadState();
+                Logs.AddEvent(Resources.EVENT_ALARMSERVERPLANTLOAD, Scada.Server.Logs.Logs.EventCategories.Alarms, ad.PlantName, ad.PlantDescription, null);
+            }
+            if (ad.DisableNotificationTemporary && DateTime.Now - ad.StartDisableNotificationTemporary > ad.IntervalDisableNotificationTemporary)
+            {
+                ad.DisableNotificationTemporary = false;
+                if (plant != null) plant.Maintenance = false;
+                Logs.AddEvent(Resources.EVENT_ALARMNOTIFICATIONENABLED, Scada.Server.Logs.Logs.EventCategories.System, ad.PlantName, ad.PlantDescription, null);
+            }
+            LicenseDescriptor license = LicenseList.GetLicense(plant != null ? plant.LicenseName : "");
+            foreach (Alarm a in ad.Alarms)
+            {
+                a.ErrorMode = a.OPCNetItem.Created != OPCNetCreateResults.Success;
+                a.Value = a.OPCNetItem.Value;
+                a.Quality = a.OPCNetItem.Quality;
+                a.Timestamp = a.OPCNetItem.Timestamp;
+                if (a.Value == null && !a.IsComunicationTestAlarm()) continue;
+                a.CheckState(ad);
+                if (!a.State || a.Notified || a.Duration.TotalSeconds < a.DurationFilter) continue;
+                a.Notified = true;
+                a.Trigger = true;
+                ad.StateChanged = true;
+                Logs.AddAlarm(a, Scada.Server.Logs.Logs.AlarmOperations.SetAlarm, "", ad.PlantName, ad.PlantDescription);
+                if (!a.EnableNotify || !ad.EnableNotify || ad.DisableNotificationTemporary) continue;
+                foreach (Recipient r in ad.GetRecipients(a).Where(r => (byte)a.NotifySecurityCategory >= (byte)r.NotifySecurityCategory))
+                {
+                    if (r.Email != "" && a.EmailNotify && ad.EmailNotify)
+                        ad.ExtraMessages.Enqueue(new EmailAlarmMessage(r.Email, ad.FromEmail, ad.smtpServer, ad.smtpUsername, ad.smtpPassword, r.Name, a.StateTimestamp, a.Tag, ad.smtpPort, ad.smtpUseSSL) { Subject = a.Subject, Body = a.Description, Location = ad.PlantDescription });
+                    if (r.TelephoneNumber != "" && a.SMSNotify && ad.SMSNotify && license.SMSEnabled)
+                        ad.ExtraMessages.Enqueue(new SMSMessage(r.TelephoneNumber, r.Name, ad.smtpServer, ad.FromEmail, ad.smtpUsername, ad.smtpPassword, a.StateTimestamp, a.Tag) { Subject = a.Subject, Body = a.Description, Location = ad.PlantDescription });
+                }
+            }
+            while (ad.ExtraMessages.Count > 0)
+            {
+                Message m = ad.ExtraMessages.Dequeue();
+                string error;
+                if (m is EmailAlarmMessage)
+                {
+                    bool sent = EmailSender.SendAlarmEmail((EmailAlarmMessage)m, out error);
+                    if (sent) ad.TotalEmailSent++;
+                    Logs.AddEvent(string.Format(sent ? Resources.EVENT_ALARMEMAILNOTIFIED : Resources.EVENT_ALARM_CANNOTEMAILNOTIFIED, m.RecipientName, m.Source, error), Scada.Server.Logs.Logs.EventCategories.Alarms, ad.PlantName, ad.PlantDescription, null);
+                }
+                else if (m is SMSMessage && ad.TotalMonthSMSSent < license.SMSperMonth)
+                {
+                    bool sent;
+                    try { sent = SMSSender.Send((SMSMessage)m, out error); }
+                    catch (Exception e) { sent = false; error = e.Message; }
+                    if (sent) { ad.TotalSMSSent++; ad.TotalMonthSMSSent++; }
+                    Logs.AddEvent(string.Format(sent ? Resources.EVENT_ALARMSMSNOTIFIED : Resources.EVENT_ALARM_CANNOTSMSNOTIFIED, m.RecipientName, m.Source, error), Scada.Server.Logs.Logs.EventCategories.Alarms, ad.PlantName, ad.PlantDescription, null);
+                }
+            }
+            if (ad.StateChanged)
+            {
+                ad.StateChanged = false;
+                ad.SaveState();
+            }
         }
 
         public static void Shutdown()
         {
+            m_stop = true;
+            if (m_pollingThread != null) m_pollingThread.Join(5000);
             lock (Syncro)
             {
                 foreach (Session s in Sessions.ToArray()) s.Close();
                 Sessions.Clear();
             }
             Framework.Dispose();
+            if (DataLogger != null) DataLogger.Stop();
+            if (ModbusSlave != null) ModbusSlave.Close();
             if (OPCNetServer != null) OPCNetServer.Close();
             if (Logs != null) Logs.Close();
         }
