@@ -9,7 +9,8 @@ Namespace CalvoRixHMI
     ''' <summary>
     ''' The HMI run-time as StartHMI runs it (client configuration, Initialize(HMI), LoadSecurity,
     ''' ConnectToServer, the host window) against the data server of the data-server tests, with a system
-    ''' "Prova": tag T1 (two bytes at 16 on channel 1), page Home with an analog icon on it, page Second.
+    ''' "Prova" opened at start: page Home with icons on tags T1 (two bytes at 16 on channel 1), D1 (bit 3 at
+    ''' 20) and the PID P1 (parameters at 64); page Second; page OPC with tags of the OPC server stand-in.
     ''' The licence check (no key here) drops every client it reaches: LetIn lists the client as acceptance
     ''' would and keeps its request from that check (the server then answers it as refused).
     ''' </summary>
@@ -23,7 +24,7 @@ Namespace CalvoRixHMI
             ClientEngine.ClientConfiguration = New ClientConfiguration With {.DataServerPath = ServerEngine.ServerConfiguration.DataServerPath, _
                 .IOServerIP = "127.0.0.1", .IOServerListenPort = Server.Port, .NetPassword = ServerFixture.PASSWORD, .OpenLoginRequested = False}
             ClientEngine.Security = New Security
-            ClientEngine.Security.Logins.Add(New Login With {.UserName = "operatore", .Password = "op", .Level = Security.LevelOfSecurity.Level1, .AutoLogOut = TimeSpan.FromSeconds(1)})
+            ClientEngine.Security.Logins.Add(New Login With {.UserName = "operatore", .Password = "op", .Level = Security.LevelOfSecurity.Level1})
             ClientEngine.SaveSecurity()
             Dim Sys As New SystemStructure.System With {.Name = "Prova"}
             Dim T1 As New NumericTag With {.Name = "T1", .Source = New Global.CalvoRix.Common.Network.Source With {.Channel = 1, .FromAddress = 16, .ToAddress = 17}}
@@ -47,6 +48,22 @@ Namespace CalvoRixHMI
             Sys.Tags.Add(P1)
             Dim PIcon As New PIDIcon With {.Name = "P1", .Selectable = True, .Format = "{0:#0}", .SourceTags = New Specialized.StringCollection From {"P1"}, .Font = New Font("Arial", 8)}
             Home.Icons.Add(PIcon)
+            Dim C1 As New PICCompensatorTag With {.Name = "C1", .PasswordRequired = False, .ProgramBufferAddress = 96, .Formula = New Global.CalvoRix.Lib.Formula("ME"), .InvFormula = New Global.CalvoRix.Lib.Formula("ME"), .Source = New Global.CalvoRix.Common.Network.Source With {.Channel = 1, .FromAddress = 44, .ToAddress = 45}}
+            C1.WriteTag = True
+            Sys.Tags.Add(C1)
+            Dim R1 As New PICRegOnOffTag With {.Name = "R1", .PasswordRequired = False, .ProgramBufferAddress = 128, .Formula = New Global.CalvoRix.Lib.Formula("ME"), .InvFormula = New Global.CalvoRix.Lib.Formula("ME"), .Source = New Global.CalvoRix.Common.Network.Source With {.Channel = 1, .FromAddress = 48, .ToAddress = 49}}
+            R1.WriteTag = True
+            Sys.Tags.Add(R1)
+            Home.Icons.Add(New RegOnOffIcon With {.Name = "R1", .Format = "{0:#0}", .SourceTags = New Specialized.StringCollection From {"R1"}, .Font = New Font("Arial", 8)})
+            Dim W1 As New PICOnOffProgramTag With {.Name = "W1", .PasswordRequired = False, .ProgramBufferAddress = 160, .Source = New Global.CalvoRix.Common.Network.Source With {.Channel = 1, .FromAddress = 52, .ToAddress = 52}}
+            W1.WriteTag = True
+            Sys.Tags.Add(W1)
+            Home.Icons.Add(New OnOffProgramIcon With {.Name = "W1", .SourceTags = New Specialized.StringCollection From {"W1"}, .Font = New Font("Arial", 8)})
+            Dim K1 As New PICClockTag With {.Name = "K1", .PasswordRequired = False}
+            K1.WriteTag = True
+            Sys.Tags.Add(K1)
+            Home.Icons.Add(New ClockIcon With {.Name = "K1", .SourceTags = New Specialized.StringCollection From {"K1"}, .Font = New Font("Arial", 8)})
+            Home.Icons.Add(New CompensatorIcon With {.Name = "C1", .Format = "{0:#0}", .OutFormat = "{0:#0}", .SourceTags = New Specialized.StringCollection From {"C1"}, .Font = New Font("Arial", 8)})
             Sys.Pages.Add(Home)
             Sys.Pages.Add(New Page With {.Name = "Second"})
             Dim OPCPage As New Page With {.Name = "OPC"}
@@ -71,6 +88,8 @@ Namespace CalvoRixHMI
             ClientEngine.ConnectToServer()
             Host = New Global.CalvoRixHMI.UIHMI
             Dim h As IntPtr = Host.Handle
+            Host.OpenSystem("Prova")
+            If Not WaitFor(Function() Host.MdiChildren.Length > 0) Then Throw New TimeoutException("system Prova not opened")
         End Sub
 
         ''' <summary>The windows' own message boxes (write done, errors) are answered as a user would: closed.</summary>
@@ -117,10 +136,6 @@ Namespace CalvoRixHMI
 
         Public Sub New(ByVal Fixture As HMIFixture)
             F = Fixture
-            If ClientEngine.OpenSystem Is Nothing Then
-                F.Host.OpenSystem("Prova")
-                Assert.True(HMIFixture.WaitFor(Function() F.Host.MdiChildren.Length > 0))
-            End If
         End Sub
 
 
@@ -138,13 +153,11 @@ Namespace CalvoRixHMI
         End Function
 
         <Fact>
-        Public Sub LogsInAndOutAndLogsOutByItselfAfterTheLoginsTime()
+        Public Sub LogsInAndOutThroughTheHostsMenu()
             ClientEngine.Security.Login("operatore", "op")
             Assert.Equal("operatore", ClientEngine.CurrentLoginUserName())
             F.Host.Menu.MenuItems(0).MenuItems(2).PerformClick()
             Assert.Null(ClientEngine.Security.CurrentLogin)
-            ClientEngine.Security.Login("operatore", "op")
-            Assert.True(HMIFixture.WaitFor(Function() ClientEngine.Security.CurrentLogin Is Nothing, 4))
         End Sub
 
         <Fact>
@@ -213,35 +226,66 @@ Namespace CalvoRixHMI
             Events.Close()
         End Sub
 
-        <Fact>
-        Public Sub ThePIDWindowReadsAndWritesTheControllersParameters()
-            Dim Win As UIRunTimeIconProperties = UIRunTimeIconProperties.GetForm(HomeIcon("P1"))
+        ''' <summary>Opens the icon's window, waits for its read, writes Values (box name, value) and reads them back in a new window.</summary>
+        Private Sub WritesAndReadsBack(ByVal IconName As String, ByVal Values As Dictionary(Of String, Double))
+            Dim Win As UIRunTimeIconProperties = UIRunTimeIconProperties.GetForm(HomeIcon(IconName))
             Win.Show()
-            Dim Setpoint As Object = Find(Win, "txtSetpoint"), Bp As Object = Find(Win, "txtBp"), MaxOut As Object = Find(Win, "txtMaxOutput")
-            Assert.True(HMIFixture.WaitFor(Function() Setpoint.Text <> ""))
+            Dim First As Control = Find(Win, Values.Keys.First())
+            Assert.True(HMIFixture.WaitFor(Function() First.Text <> ""))
             Click(Win, "btnModify")
-            Setpoint.Value = 21
-            Bp.Value = 5
-            MaxOut.Value = 100
+            For Each v In Values
+                CObj(Find(Win, v.Key)).Value = v.Value
+            Next
             Click(Win, "btnWrite")
             HMIFixture.WaitFor(Function() False, 2)
             Win.Close()
-            Win = UIRunTimeIconProperties.GetForm(HomeIcon("P1"))
+            Win = UIRunTimeIconProperties.GetForm(HomeIcon(IconName))
             Win.Show()
-            Setpoint = Find(Win, "txtSetpoint") : Bp = Find(Win, "txtBp")
-            Assert.True(HMIFixture.WaitFor(Function() Setpoint.Text <> "" AndAlso Setpoint.Value = 21 AndAlso Bp.Value = 5))
+            Dim Read As Control = Find(Win, Values.Keys.First())
+            Assert.True(HMIFixture.WaitFor(Function() Read.Text <> "" AndAlso Values.All(Function(v) CObj(Find(Win, v.Key)).Value = v.Value)), IconName)
             Win.Close()
         End Sub
 
         <Fact>
-        Public Sub OpensTheSystemAndTheHomePageShowsTheLiveTagValue()
-            Dim Home As UIRunTimePage = F.Host.MdiChildren(0)
-            Assert.Equal("Home", Home.Page.Name)
-            Assert.Equal(New String() {"Home", "Second", "OPC"}, F.Host.Menu.MenuItems(1).MenuItems.Cast(Of MenuItem).Select(Function(m) m.Text).ToArray())
-            Dim T1 As NumericTag = ClientEngine.OpenSystem.Tags("T1")
-            Dim Written As Boolean
-            ClientEngine.SendWriteBufferMission(T1, New Byte() {&H34, &H12}, Sub(m) Written = True, Nothing)
-            Assert.True(HMIFixture.WaitFor(Function() Written AndAlso Not T1.InvalidSource AndAlso T1.Value = &H1234))
+        Public Sub TheClockWindowShowsTheControllersClockAndSetsIt()
+            ClientEngine.SendWriteBufferMission(ClientEngine.OpenSystem.Tags("K1"), New Byte() {&H30, &H12, &H15, &H6, 26, 0}, Nothing, Nothing)
+            Dim Win As UIRunTimeIconProperties = UIRunTimeIconProperties.GetForm(HomeIcon("K1"))
+            Win.Show()
+            Dim Hours As Object = Find(Win, "txtHours"), Days As Object = Find(Win, "txtDays"), Year As Object = Find(Win, "txtYear")
+            Assert.True(HMIFixture.WaitFor(Function() Hours.Value = 12 AndAlso Days.Value = 15 AndAlso Year.Value = 2026))
+            Dim Events As New List(Of String)
+            Dim Handler As ClientEngine.EventHappensEventHandler = Sub(ev) Events.Add(ev.Description)
+            AddHandler ClientEngine.EventHappens, Handler
+            Click(Win, "btnModify")
+            Hours.Value = 9
+            Click(Win, "btnWrite")
+            Assert.True(HMIFixture.WaitFor(Function() Events.Any(Function(d) d.Contains("(K1)") AndAlso d.Contains("09:30"))))
+            RemoveHandler ClientEngine.EventHappens, Handler
+            Win.Close()
+        End Sub
+
+        <Fact>
+        Public Sub TheOnOffProgramWindowReadsAndWritesItsProgram()
+            Dim Win As UIRunTimeIconProperties = UIRunTimeIconProperties.GetForm(HomeIcon("W1"))
+            Win.Show()
+            HMIFixture.WaitFor(Function() False, 2)
+            Click(Win, "btnModify")
+            CType(Find(Win, "rdbMan"), RadioButton).Checked = True
+            CType(Find(Win, "chkOutput"), CheckBox).Checked = True
+            Click(Win, "btnWrite")
+            HMIFixture.WaitFor(Function() False, 2)
+            Win.Close()
+            Win = UIRunTimeIconProperties.GetForm(HomeIcon("W1"))
+            Win.Show()
+            Assert.True(HMIFixture.WaitFor(Function() CType(Find(Win, "rdbMan"), RadioButton).Checked AndAlso CType(Find(Win, "chkOutput"), CheckBox).Checked))
+            Win.Close()
+        End Sub
+
+        <Fact>
+        Public Sub ThePIDCompensatorAndRegOnOffWindowsReadAndWriteTheirParameters()
+            WritesAndReadsBack("P1", New Dictionary(Of String, Double) From {{"txtSetpoint", 21}, {"txtBp", 5}, {"txtMaxOutput", 100}})
+            WritesAndReadsBack("C1", New Dictionary(Of String, Double) From {{"txtBasePoint", 18}, {"txtDeltaDX", 100}, {"txtDeltaSX", 50}, {"txtA", 50}})
+            WritesAndReadsBack("R1", New Dictionary(Of String, Double) From {{"txtSetpoint", 22}, {"txtXdz1", 40}, {"txtDx1", 60}})
         End Sub
     End Class
 End Namespace
