@@ -226,6 +226,31 @@ Namespace CalvoRixHMI
             Events.Close()
         End Sub
 
+        <Fact>
+        Public Sub TheDetailsWindowShowsTheTagAndFollowsItsValue()
+            Dim T1 As NumericTag = ClientEngine.OpenSystem.Tags("T1")
+            ClientEngine.SendWriteBufferMission(T1, New Byte() {&H34, &H12}, Nothing, Nothing)
+            Dim Win As UIRunTimeIconProperties = UIRunTimeIconProperties.GetForm(HomeIcon("A1"))
+            Win.Show()
+            Assert.True(HMIFixture.WaitFor(Function() T1.Value = &H1234))
+            Dim Shown As New List(Of String)
+            Dim Watch As New Timer With {.Interval = 100}
+            AddHandler Watch.Tick, Sub()
+                                       Dim Details As Form = Application.OpenForms.OfType(Of UIIconDetails)().FirstOrDefault()
+                                       If Details Is Nothing Then Return
+                                       Shown.Add(Find(Details, "txtDetails").Text)
+                                       If Shown.Count = 1 Then ClientEngine.SendWriteBufferMission(T1, New Byte() {7, 0}, Nothing, Nothing)
+                                       If Shown.Last().Contains("Dec:" & vbTab & vbTab & "7" & vbCrLf) OrElse Shown.Count > 100 Then Details.Close()
+                                   End Sub
+            Watch.Start()
+            Click(Win, "btnDetails")
+            Watch.Dispose()
+            Win.Close()
+            Assert.Contains("Tag:" & vbTab & "T1", Shown.First())
+            Assert.Contains("Dec:" & vbTab & vbTab & "4660" & vbCrLf, Shown.First())
+            Assert.Contains("Dec:" & vbTab & vbTab & "7" & vbCrLf, Shown.Last())
+        End Sub
+
         ''' <summary>Opens the icon's window, waits for its read, writes Values (box name, value) and reads them back in a new window.</summary>
         Private Sub WritesAndReadsBack(ByVal IconName As String, ByVal Values As Dictionary(Of String, Double))
             Dim Win As UIRunTimeIconProperties = UIRunTimeIconProperties.GetForm(HomeIcon(IconName))
