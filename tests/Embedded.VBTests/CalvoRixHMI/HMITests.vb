@@ -214,6 +214,29 @@ Namespace CalvoRixHMI
             Win.Close()
         End Sub
 
+        ''' <summary>The trend's print button prints its chart on the default printer: the PDF file printer .ci/run sets up (cups-pdf, into ~/PDF).</summary>
+        <Fact>
+        Public Sub TheTrendWindowPrintsItsChartOnThePrinter()
+            Dim Home As UIRunTimePage = F.Host.MdiChildren(0)
+            Home.GetType().GetMethod("MouseLeftOnIcon", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Home, New Object() {HomeIcon("A1")})
+            Dim Win As Form = Application.OpenForms.Cast(Of Form).Single(Function(w) TypeOf w Is UIRunTimeAnalogIconProperties)
+            Click(Win, "btnGraph")
+            Dim Chart As Form = F.Host.MdiChildren.OfType(Of Global.CalvoRix.Common.UserInterfaces.UIChart).Single()
+            Dim Pdfs As String = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), "PDF"), Start As Date = Now.AddSeconds(-1)
+            Dim Answer As New Timer With {.Interval = 200}
+            AddHandler Answer.Tick, Sub()
+                                        Dim Dialog As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(w) w.GetType().Name = "DialogForm" AndAlso w.Text = "Print")
+                                        If Dialog IsNot Nothing Then Dialog.Controls.OfType(Of Button).Single(Function(b) b.Text = "OK").PerformClick()
+                                    End Sub
+            Answer.Start()
+            Dim Bar As ToolBar = Find(Chart, "tlb")
+            GetType(ToolBar).GetMethod("OnButtonClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Bar, New Object() {New ToolBarButtonClickEventArgs(Bar.Buttons.Cast(Of ToolBarButton).Single(Function(b) b.ToolTipText = "Stampa"))})
+            Answer.Dispose()
+            Chart.Close()
+            Win.Close()
+            Assert.True(HMIFixture.WaitFor(Function() IO.Directory.Exists(Pdfs) AndAlso IO.Directory.GetFiles(Pdfs, "*.pdf").Any(Function(f) IO.File.GetLastWriteTime(f) >= Start), 30))
+        End Sub
+
         <Fact>
         Public Sub TheEventLogListsALoginTheDataServerStored()
             ClientEngine.Security.Login("operatore", "op")
