@@ -338,7 +338,6 @@ Public Class TYChart : Inherits Chart
     g.ResetClip()
     g.ResetTransform()
     g.DrawString(System.Windows.Forms.Application.ProductName & "  " & Now.ToLongDateString & " " & Now.ToShortTimeString, mobjLabelFont, Brushes.Black, 40, e.PageSettings.Bounds.Width - 45)
-    g.Dispose()
     mobjXLegendColor = LegendColor
     mobjYLegendColor = YLegendColor
     mobjXLabelColor = LabelColor
