@@ -31,7 +31,16 @@ Namespace CalvoRix
             Directory.CreateDirectory(mDir)
             Dim DevicePort As Integer = FreePort()
             mDevice = Process.Start(New ProcessStartInfo("mono", """" & Path.Combine(Path.GetDirectoryName(GetType(DataServerFixture).Assembly.Location), "CalvoRixDevice.exe") & """ device " & DevicePort) With {.UseShellExecute = False})
-            Threading.Thread.Sleep(1500)
+            Dim Limit As Date = Now.AddSeconds(30)
+            Do
+                Try
+                    Using Probe As New TcpClient("127.0.0.1", DevicePort)
+                    End Using
+                    Exit Do
+                Catch ex As SocketException When Now < Limit
+                    Threading.Thread.Sleep(100)
+                End Try
+            Loop
             mSocat = Process.Start(New ProcessStartInfo("socat", "pty,link=" & mDir & "/COM1,raw,echo=0 tcp:127.0.0.1:" & DevicePort) With {.UseShellExecute = False})
             While Not File.Exists(mDir & "/COM1")
                 Threading.Thread.Sleep(100)
