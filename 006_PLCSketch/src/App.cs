@@ -629,7 +629,6 @@ namespace PLCSketch
 
                 // Sensor definitions are loaded before MainForm is built.
                 LoadEUs();
-                SelriVo.Icons.IconBase.DesignMode = true;
                 // EnableVisualStyles has to run before any control is created to take effect, so
                 // it comes before MainForm.
                 System.Windows.Forms.Application.EnableVisualStyles();

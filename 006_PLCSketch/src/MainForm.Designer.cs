@@ -14,10 +14,6 @@ namespace PLCSketch
         private void InitializeComponent()
         {
             components = new System.ComponentModel.Container();
-            PropertyEditor = new SelriVo.Designer.PropertyEditor();
-            PropertyEditorHost = new System.Windows.Forms.Integration.ElementHost();
-            Toolbox = new SelriVo.Designer.Toolbox();
-            ToolboxHost = new System.Windows.Forms.Integration.ElementHost();
             btnDebugProject = new ToolBarButton();
             btnDebugResetAlarms = new ToolBarButton();
             btnDebugResetDiagnostic = new ToolBarButton();
@@ -126,7 +122,6 @@ namespace PLCSketch
             tltLibrary = new ToolBarButton();
             tltResources = new ToolBarButton();
             tltTele = new ToolBarButton();
-            toolboxdashboard = new SelriVo.Designer.Dashboard.ToolboxDashboard();
             toolsBoards = new Panel();
             toolsBottomContainer = new SplitContainer();
             trwFavourites = new TreeView();
@@ -244,8 +239,6 @@ namespace PLCSketch
             tabDiagnostic.Controls.Add(lswDiagnostic);
             tabDownload.Text = "Download";
             tabBlockProperties.Text = "Block Properties";
-            PropertyEditorHost.Dock = DockStyle.Fill;
-            tabBlockProperties.Controls.Add(PropertyEditorHost);
             tabDebug.Text = "Debug";
             toolsBottomContainer.Dock = DockStyle.Fill;
             tabDebug.Controls.Add(toolsBottomContainer);
@@ -287,10 +280,8 @@ namespace PLCSketch
             splBottom.Dock = DockStyle.Bottom;
             toolsBottomContainer.Panel1.Controls.Add(plcGraphDebug);
             plcGraphDebug.Dock = DockStyle.Fill;
-            foreach (Control c in new Control[] { lswADCs, lswDACs, lswDIs, lswDOs, lswWatches, lswPropertyWatches, txtDACModifier, txtDOModifier, txtWatchModifier, txtPropertyWatchModifier, txtBoardName, txtBoardIO })
+            foreach (Control c in new Control[] { lswADCs, lswDACs, lswDIs, lswDOs, lswWatches, lswPropertyWatches, txtBoardName, txtBoardIO })
                 panDebug.Controls.Add(c);
-            foreach (Control c in new Control[] { txtDACModifier, txtDOModifier, txtWatchModifier, txtPropertyWatchModifier })
-                c.Visible = false;
             panDebug.Dock = DockStyle.Fill;
             toolsBottomContainer.Panel2.Controls.Add(panDebug);
             toolsBoards.Dock = DockStyle.Top;
@@ -303,20 +294,6 @@ namespace PLCSketch
             panLibrary.Controls.Add(trwLibrary);
             panResources.Controls.Add(trwResources);
             panTele.Controls.Add(trwTele);
-            panHMIDesigner.Controls.Add(ToolboxHost);
-            ToolboxHost.Dock = DockStyle.Fill;
-            ToolboxHost.Child = Toolbox;
-            PropertyEditorHost.Child = PropertyEditor;
-            System.Windows.Forms.Integration.ElementHost dashboardHost = new System.Windows.Forms.Integration.ElementHost();
-            dashboardHost.Dock = DockStyle.Fill;
-            dashboardHost.Child = toolboxdashboard;
-            panDashboardDesigner.Controls.Add(dashboardHost);
-            widgetpropertiesHosted = new SelriVo.Designer.Dashboard.PropertyWidgetEditor();
-            System.Windows.Forms.Integration.ElementHost widgetHost = new System.Windows.Forms.Integration.ElementHost();
-            widgetHost.Dock = DockStyle.Bottom;
-            widgetHost.Height = 120;
-            widgetHost.Child = widgetpropertiesHosted;
-            panDashboardDesigner.Controls.Add(widgetHost);
             foreach (Panel p in new Panel[] { panLibrary, panResources, panTele, panHMIDesigner, panDashboardDesigner })
             {
                 p.Dock = DockStyle.Bottom;
@@ -331,8 +308,6 @@ namespace PLCSketch
             panLeft.Width = 240;
             splitterDX.Dock = DockStyle.Left;
             splitterCenter.Dock = DockStyle.Left;
-            m_cmbZoom.DropDownStyle = ComboBoxStyle.DropDownList;
-            m_cmbZoom.Items.AddRange(new object[] { "50%", "75%", "100%", "150%", "200%" });
             help.HelpNamespace = "help.chm";
             AutoScaleMode = AutoScaleMode.Font;
             ClientSize = new Size(1024, 740);
@@ -342,6 +317,47 @@ namespace PLCSketch
             Controls.AddRange(new Control[] { splitterDX, panLeft, splBottom, panBottom, panTop, stb });
             ResumeLayout(false);
             PerformLayout();
+        }
+
+        // The WPF editors of the HMI and dashboard designers (the toolboxes, the property editors and
+        // their hosts), made where first used: WPF does not load under Mono, and the main window opens
+        // without them. The icons' design mode, the synoptic editor built once in a host and the
+        // toolbox libraries, which the start did, come with them.
+        private void CreateDesigners()
+        {
+            if (m_propertyEditor != null) return;
+            SelriVo.Icons.IconBase.DesignMode = true;
+            System.Windows.Forms.Integration.ElementHost temp = new System.Windows.Forms.Integration.ElementHost();
+            temp.Child = new SelriVo.Designer.SynopticEditor();
+            temp.Dispose();
+            System.Windows.Forms.Integration.ElementHost propertyEditorHost = new System.Windows.Forms.Integration.ElementHost();
+            System.Windows.Forms.Integration.ElementHost toolboxHost = new System.Windows.Forms.Integration.ElementHost();
+            SelriVo.Designer.Toolbox toolbox = new SelriVo.Designer.Toolbox();
+            SelriVo.Designer.Dashboard.ToolboxDashboard dashboard = new SelriVo.Designer.Dashboard.ToolboxDashboard();
+            SelriVo.Designer.Dashboard.PropertyWidgetEditor widgetproperties = new SelriVo.Designer.Dashboard.PropertyWidgetEditor();
+            m_toolbox = toolbox;
+            m_toolboxdashboard = dashboard;
+            m_widgetpropertiesHosted = widgetproperties;
+            m_propertyEditorHost = propertyEditorHost;
+            m_toolboxHost = toolboxHost;
+            m_propertyEditor = new SelriVo.Designer.PropertyEditor();
+            propertyEditorHost.Dock = DockStyle.Fill;
+            tabBlockProperties.Controls.Add(propertyEditorHost);
+            panHMIDesigner.Controls.Add(toolboxHost);
+            toolboxHost.Dock = DockStyle.Fill;
+            toolboxHost.Child = toolbox;
+            propertyEditorHost.Child = (SelriVo.Designer.PropertyEditor)m_propertyEditor;
+            System.Windows.Forms.Integration.ElementHost dashboardHost = new System.Windows.Forms.Integration.ElementHost();
+            dashboardHost.Dock = DockStyle.Fill;
+            dashboardHost.Child = dashboard;
+            panDashboardDesigner.Controls.Add(dashboardHost);
+            System.Windows.Forms.Integration.ElementHost widgetHost = new System.Windows.Forms.Integration.ElementHost();
+            widgetHost.Dock = DockStyle.Bottom;
+            widgetHost.Height = 120;
+            widgetHost.Child = widgetproperties;
+            panDashboardDesigner.Controls.Add(widgetHost);
+            dashboard.LoadLibrary();
+            toolbox.LoadLibrary();
         }
 
         private void CreateMainMenu()

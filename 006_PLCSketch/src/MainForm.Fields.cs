@@ -18,12 +18,18 @@ namespace PLCSketch
 
         internal System.Collections.ArrayList ChartWatches = new System.Collections.ArrayList();
         internal object DebugSemaphore = new object();
-        internal SelriVo.Designer.PropertyEditor PropertyEditor;
-        internal System.Windows.Forms.Integration.ElementHost PropertyEditorHost;
+        // The WPF editors of the HMI and dashboard designers are made where first used
+        // (CreateDesigners): fields of WPF types would keep MainForm from loading where WPF does not (Mono).
+        object m_propertyEditor, m_toolbox, m_toolboxdashboard, m_widgetpropertiesHosted;
+        Control m_propertyEditorHost, m_toolboxHost;
+        internal SelriVo.Designer.PropertyEditor PropertyEditor { get { CreateDesigners(); return (SelriVo.Designer.PropertyEditor)m_propertyEditor; } }
+        internal SelriVo.Designer.Toolbox Toolbox { get { CreateDesigners(); return (SelriVo.Designer.Toolbox)m_toolbox; } }
+        internal SelriVo.Designer.Dashboard.ToolboxDashboard toolboxdashboard { get { CreateDesigners(); return (SelriVo.Designer.Dashboard.ToolboxDashboard)m_toolboxdashboard; } }
+        internal SelriVo.Designer.Dashboard.PropertyWidgetEditor widgetpropertiesHosted { get { CreateDesigners(); return (SelriVo.Designer.Dashboard.PropertyWidgetEditor)m_widgetpropertiesHosted; } }
+        internal Control PropertyEditorHost { get { CreateDesigners(); return m_propertyEditorHost; } }
+        internal Control ToolboxHost { get { CreateDesigners(); return m_toolboxHost; } }
         internal System.Collections.ArrayList PropertyWatches = new System.Collections.ArrayList();
         internal RalroVio.Forms.SplashForm Splash;
-        internal SelriVo.Designer.Toolbox Toolbox;
-        internal System.Windows.Forms.Integration.ElementHost ToolboxHost;
         private ModifierType WatchModifierType;
         internal ToolBarButton btnDebugProject;
         internal ToolBarButton btnDebugResetAlarms;
@@ -304,8 +310,6 @@ namespace PLCSketch
         internal ToolBarButton tltLibrary;
         internal ToolBarButton tltResources;
         internal ToolBarButton tltTele;
-        internal SelriVo.Designer.Dashboard.ToolboxDashboard toolboxdashboard;
-        internal SelriVo.Designer.Dashboard.PropertyWidgetEditor widgetpropertiesHosted;
         internal Panel toolsBoards;
         internal SplitContainer toolsBottomContainer;
         internal TreeView trwFavourites;

@@ -58,8 +58,8 @@ namespace PLCSketch
 			
 			// Major version 6 covers Vista and every later 6.x release, and also newer Windows
 			// versions that report 6.2 to applications without a compatibility manifest. All of
-			// these take the Vista path.
-			if( Environment.OSVersion.Version.Major == 6 ) {
+			// these take the Vista path (not Linux, whose kernel version is read here).
+			if( Environment.OSVersion.Platform == PlatformID.Win32NT && Environment.OSVersion.Version.Major == 6 ) {
 				m_os = OSs.VISTA;
 			} else {
 				m_os = OSs.OTHERS;
@@ -72,14 +72,6 @@ namespace PLCSketch
 				this.splitterDX.MouseMove += new MouseEventHandler(splitterDX_MouseMove);
 				this.splitterCenter.MouseMove += new MouseEventHandler(splitterDX_MouseMove);
 			}
-
-			ElementHost temp = new ElementHost();
-			SynopticEditor se = new SynopticEditor();
-			temp.Child = se;
-			
-			// The host is disposed at once and no reference to the editor is kept, so this builds
-			// a WPF editor inside an ElementHost once during startup and shows nothing.
-			temp.Dispose();
 
 			this.plcGraphDebug.ClickOnSlot += new GraphPlc.ClickOnSlotDelegate(PlcGraphDebug_ClickOnSlot);
 			this.plcGraphDebug.ClickOnBlank += new GraphPlc.ClickOnSlotDelegate(PlcGraphDebug_ClickOnBlank);
@@ -217,12 +209,6 @@ namespace PLCSketch
 					
 			} catch {
 			}
-			toolboxdashboard.LoadLibrary();
-
-			
-			Toolbox.LoadLibrary();
-
-			
 			// A resource manager that is already set is kept. The two managers read from different
 			// folders: the startup path and App.GetExecutionPath().
 			if( PLCSketch.UI.GraphPlc.ImagesResource == null ) {

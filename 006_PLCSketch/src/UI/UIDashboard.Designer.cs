@@ -22,8 +22,10 @@ namespace PLCSketch.UI
             }
             base.Dispose(disposing);
         }
-        private System.Windows.Forms.Integration.ElementHost DashboardContainerHost;
-        internal SelriVo.Designer.Dashboard.DashboardEditor DashboardContainer;
+        // Held as object, so that the form's type loads where WPF does not (Mono: MainForm tests "is UIDashboard").
+        private object m_host, m_container;
+        private System.Windows.Forms.Integration.ElementHost DashboardContainerHost { get { return (System.Windows.Forms.Integration.ElementHost)m_host; } set { m_host = value; } }
+        internal SelriVo.Designer.Dashboard.DashboardEditor DashboardContainer { get { return (SelriVo.Designer.Dashboard.DashboardEditor)m_container; } set { m_container = value; } }
         private HelpProvider help;
         
          const int WS_CLIPCHILDREN = 0x02000000;

@@ -26,8 +26,10 @@ namespace PLCSketch.UI
         public WPFSynoptic Synoptic; 
         #endregion
 
-        private ElementHost SynopticContainerHost;
-        internal SynopticEditor SynopticContainer;
+        // Held as object, so that the form's type loads where WPF does not (Mono: MainForm tests "is UISynoptic").
+        private object m_host, m_container;
+        private ElementHost SynopticContainerHost { get { return (ElementHost)m_host; } set { m_host = value; } }
+        internal SynopticEditor SynopticContainer { get { return (SynopticEditor)m_container; } set { m_container = value; } }
         private const int WS_CLIPCHILDREN = 0x02000000;
         private const int WS_CLIPSIBLINGS = 0x04000000;
         private System.ComponentModel.IContainer components = null;
