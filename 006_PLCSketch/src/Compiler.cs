@@ -69,11 +69,11 @@ namespace PLCSketch
             fInc = 100;
             if (compileoneplc == null)
             {
-                fInc = 100;
+                fInc = 100f / project.PLCs.Count;
             }
             else
             {
-                fInc = 100 / project.PLCs.Count;
+                fInc = 100;
             }
 
             fProgress = 0;
@@ -1068,8 +1068,9 @@ namespace PLCSketch
             catch (FileNotFoundException)
             {
                 //File non trovato -> Viene creato uno di esempio.
-                plc.CreateDefaultLinkerFile(m_project.Path + "\\" + plc.Name);
+                plc.CreateDefaultLinkerFile(plc.Path);
                 App.AddMessage(new Message(App.Resources.GetString("REBUILD_MESSAGE_CREATEDEFAULTLINKERFILE"), plc.Name));
+                iniFile.ReadFile(file);
             }
             catch
             {
@@ -1077,8 +1078,6 @@ namespace PLCSketch
                 // the exception and logs it.
                 throw new ApplicationException(string.Format(App.Resources.GetString("REBUILD_ERROR_CANNOTREADLINKERFILE"), file));
             }
-            // After a missing file a default linker file is created, but the symbols still come
-            // from the failed read. Symbol lookups then report missing entries.
             symbols = iniFile.Symbols;
         }
 
@@ -1614,6 +1613,7 @@ namespace PLCSketch
                     {
                         App.AddError(new Error(string.Format(App.Resources.GetString("REBUILD_ERROR_CANNOTLOADPROGRAM"), Program.GetFileName(plc, name)),
                                                string.Format(App.Resources.GetString("REBUILD_CONTEXT_COMPILINGPLC"), plc.Name, plc.Code)));
+                        i++;
                         continue;
                     }
                 }
@@ -3896,6 +3896,7 @@ namespace PLCSketch
                     {
                         App.AddError(new Error(string.Format(App.Resources.GetString("REBUILD_ERROR_CANNOTLOADPROGRAM"), Program.GetFileName(plc, name)),
                                                string.Format(App.Resources.GetString("REBUILD_CONTEXT_COMPILINGPLC"), plc.Name, plc.Code)));
+                        i++;
                         continue;
                     }
                 }
@@ -4937,6 +4938,7 @@ namespace PLCSketch
                     {
                         App.AddError(new Error(string.Format(App.Resources.GetString("REBUILD_ERROR_CANNOTLOADPROGRAM"), Program.GetFileName(plc, name)),
                                                string.Format(App.Resources.GetString("REBUILD_CONTEXT_COMPILINGPLC"), plc.Name, plc.Code)));
+                        i++;
                         continue;
                     }
                 }

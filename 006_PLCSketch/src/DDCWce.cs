@@ -107,7 +107,7 @@ namespace PLCSketch {
             SetMask(0, 2, 255);
             SetMask(0, 3, 0);
             SetNetworkToRuntime(0, false);
-            SetDHCP(1, true);
+            SetDHCP(0, true);
             SetIP(1, 0, 192);
             SetIP(1, 1, 168);
             SetIP(1, 2, 2);

@@ -79,7 +79,7 @@ namespace PLCSketch
 		public void Download(OperatorPanel panel) {
 
 			// calcola la percentuale di progresso del download
-			float onepercent = 100/((panel.ConfigurationDownload?5:0) + (panel.MenuDownload?mitemdata.Count:0) + (panel.EUsDownload?mEUsarray.Count:0) + (panel.StringsDownload?5:0) + (panel.BitmapDownload?5:0));
+			float onepercent = 100f/((panel.ConfigurationDownload?5:0) + (panel.MenuDownload?mitemdata.Count:0) + (panel.EUsDownload?mEUsarray.Count:0) + (panel.StringsDownload?5:0) + (panel.BitmapDownload?5:0));
 			float currentpercent = 0;
 
             App.Abort = false;

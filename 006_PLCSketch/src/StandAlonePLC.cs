@@ -23,6 +23,18 @@ namespace PLCSketch
             get { return (Boards.boardslist[0] as BoardBase).CoreBufferLen; }
         }
 
+        /// <summary>
+        /// PLC() leaves the stand-alone models to build their contents (as DDCCompact and DDCWce do):
+        /// eight events (the StandAlone library's EV1_8 block; the last one is EV.7.7) and a
+        /// scheduler program list of 14 entries and its CRC (Compiler.FillScheduler).
+        /// </summary>
+        public StandAlonePLC()
+        {
+            MaxAlarms = 8;
+            InitPLC();
+            SchedulerProgramList = new byte[16];
+        }
+
         /// <summary>Address of the constant area, as the linker file sets it.</summary>
         public new int CVAREA_ADDRESS
         {
@@ -41,9 +53,18 @@ namespace PLCSketch
             return buffer;
         }
 
+        /// <summary>
+        /// The CPU board; its analog inputs take the first ADC settings, typed as the board's
+        /// channels (as DDCCompact.AddBoard does).
+        /// </summary>
         protected bool AddBoard(Board newBoard)
         {
             Boards.Add(newBoard);
+            for (int i = 0; i < newBoard.ADCs.Count; i++)
+            {
+                ((ADCSetting)Settings.ADCsSettings[i]).Type = ((ADC)newBoard.ADCs[i]).CompatibleHardwareType;
+                ((ADCSetting)Settings.ADCsSettings[i]).SetDefault();
+            }
             return true;
         }
     }

@@ -75,10 +75,11 @@ namespace PLCSketch.UI
                 MessageBox.Show(this, App.Resources.GetString("MESSAGE_NAMEMISSING"), Text, MessageBoxButtons.OK, MessageBoxIcon.Warning);
                 return;
             }
-            Directory.CreateDirectory(path);
             Project = new Project();
             Project.Name = name;
             Project.Path = path;
+            // The project folder with its Bin, Output (the compiled HEX files) and HMI folders.
+            Project.CreateDirectory();
             DialogResult = DialogResult.OK;
         }
     }

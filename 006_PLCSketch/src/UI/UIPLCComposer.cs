@@ -828,7 +828,7 @@ namespace PLCSketch.UI
             boardelement.Name = board.Name;
             boardelement.Description = board.Remark;
             boardelement.GroupType = Board.GroupTypes.Mix;
-            boardelement.Class = "PLCSketch.MLA2O2XR55K";
+            boardelement.Class = "PLCSketch.MLA2O2R55K";
             BoardLibrary.Add(boardelement);
 
             board = new MRA2O2010V();
@@ -864,7 +864,7 @@ namespace PLCSketch.UI
             boardelement.Name = board.Name;
             boardelement.Description = board.Remark;
             boardelement.GroupType = Board.GroupTypes.Mix;
-            boardelement.Class = "PLCSketch.MRA2O2XR55K";
+            boardelement.Class = "PLCSketch.MRA2O2R55K";
             BoardLibrary.Add(boardelement);
 
             board = new MLIO44();
