@@ -629,6 +629,10 @@ namespace PLCSketch
 
                 // Sensor definitions are loaded before MainForm is built.
                 LoadEUs();
+                // The block library, like the sensors, is generated on first run: without it the
+                // library tree is empty.
+                if (!System.IO.Directory.Exists(GetDocumentsPath() + "\\" + LIBRARY_PATH))
+                    Library.CreateLibrary();
                 SelriVo.Icons.IconBase.DesignMode = true;
                 // EnableVisualStyles has to run before any control is created to take effect, so
                 // it comes before MainForm.

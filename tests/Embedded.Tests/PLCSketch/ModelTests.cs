@@ -221,5 +221,89 @@ namespace Embedded.Tests.PLCSketch
             Assert.Equal(0x18C00, plc.CVArea.Address);
             Assert.Empty(App.Errors);
         }
+
+        [Fact]
+        public void StandAloneModelCarriesItsBoardAndCoreBuffer()
+        {
+            PLC_A202R10K plc = new PLC_A202R10K();
+            NewProject(plc);
+            plc.Code = 0x21;
+            Assert.Equal(1, plc.Boards.Count);
+            Assert.Equal(22, ((ADC)plc.Boards.ADCs[0]).SensorID);
+            Assert.Equal(((ADC)plc.Boards.ADCs[1]).CompatibleHardwareType, ((ADCSetting)plc.Settings.ADCsSettings[1]).Type);
+            Assert.Equal("EV.7.7", plc.GetVariableByName("EV.7.7").Name);
+            byte[] core = plc.GetCoreBuffer();
+            Assert.Equal(plc.COREEEPROMBUFFER_LEN, core.Length);
+            Assert.Equal(0x21, core[plc.COREEEPROMBUFFER_CODEOFFSET]);
+            Assert.Equal(plc.CVArea.Address, plc.CVAREA_ADDRESS);
+        }
+
+        [Fact]
+        public void LibraryIsGeneratedAndItsBlocksLoad()
+        {
+            Directory.CreateDirectory(m_dir);
+            Library.LibraryFolder = m_dir;
+            try { Library.CreateLibrary(); }
+            finally { Library.LibraryFolder = ""; }
+            string root = Path.Combine(m_dir, "Libreria");
+            foreach (string family in new[] { "StandAlone", "DDCWce", "DDCCompact" })
+                Assert.NotEmpty(Directory.GetFiles(Path.Combine(root, family), "*.lib", SearchOption.AllDirectories));
+            string[] libs = Directory.GetFiles(root, "*.lib", SearchOption.AllDirectories);
+            Assert.True(libs.Length > 100, libs.Length.ToString());
+            // As MainForm.LoadLibrary loads each file of the tree. The serializer finds the blocks'
+            // classes in the entry assembly, which is PLCSketch.exe in the program and xunit's here:
+            // the domain's type resolution stands in for it.
+            ResolveEventHandler program = (sender, e) => typeof(PLC).Assembly;
+            AppDomain.CurrentDomain.TypeResolve += program;
+            try
+            {
+                Diagram timer = Diagram.Load(Array.Find(libs, f => Path.GetFileName(f).StartsWith("Timer")));
+                Assert.IsAssignableFrom<CodeBlock>(timer.Blocks[0]);
+            }
+            finally { AppDomain.CurrentDomain.TypeResolve -= program; }
+        }
+
+        // Project.Save writes the project and each PLC folder; Project.Load reads each Plc.cfg
+        // back with PLC.Load (the serializer picks the concrete class) and the programs by name.
+        [Fact]
+        public void ProjectSavesAndLoadsBack()
+        {
+            PLC plc = new PLC();
+            DDCCompact ddc = new CPUC_IO44();
+            Project project = NewProject(plc, ddc);
+            AddProgram(plc, "Main", TimerBlock.CreateForLibrary(TimerBlock.TimerTypes.Type01));
+            Project.Save(project);
+            Assert.True(File.Exists(project.FileName));
+
+            PLC first, second;
+            PLC.Load(plc.ConfigurationFilePath, out first);
+            PLC.Load(ddc.ConfigurationFilePath, out second);
+            Assert.IsType<PLC>(first);
+            Assert.IsType<CPUC_IO44>(second);
+            Assert.Equal(new object[] { "Main" }, first.ProgramsFile.ToArray());
+            Assert.Equal(plc.CVArea.Address, first.CVArea.Address);
+            FBDProgram prg = FBDProgram.Load(global::PLCSketch.Program.GetFileName(plc, "Main"));
+            Assert.IsType<TimerBlock>(((Diagram)prg.Diagrams[0]).Blocks[0]);
+        }
+
+        [Fact]
+        public void HMITreeOfAPLCHoldsItsNodes()
+        {
+            PLC plc = new PLC();
+            Project project = NewProject(plc);
+            HMI hmi = new HMI();
+            hmi.Organization = HMI.Organizations.PLC;
+            project.GenerateHMIbyPLC(ref hmi);
+            HMINodeGroup group = (HMINodeGroup)hmi.Root.Nodes[0];
+            Assert.Contains(plc.Code.ToString("X2"), group.Name);
+            Assert.True(Find(group, "ClockTime"), "no clock node");
+        }
+
+        static bool Find(HMINodeGroup group, string name)
+        {
+            foreach (HMINode node in group.Nodes)
+                if (node.Name == name || (node is HMINodeGroup && Find((HMINodeGroup)node, name))) return true;
+            return false;
+        }
     }
 }
