@@ -134,6 +134,8 @@ namespace PLCSketch
 
         public override string GetStandardDisplayString()
         {
+            // Base 255 is text (a password), one character a byte of the type, as PanelVariable shows it.
+            if (Base == byte.MaxValue) return "".PadLeft(Pin.TypeLen[(int)Type], 'A');
             string s = Convert.ToString((long)MaxValue, Base);
             return Padding ? s : Convert.ToString((long)MinValue, Base).Length > s.Length ? Convert.ToString((long)MinValue, Base) : s;
         }

@@ -299,6 +299,25 @@ namespace Embedded.Tests.PLCSketch
             Assert.True(Find(group, "ClockTime"), "no clock node");
         }
 
+        // A panel linked to the project gets its tree at rebuild (UpdatePanelTrees); the user puts
+        // nodes of it in the menu to download, which PanelCompiler lays out at the panel's node
+        // addresses with their EUs.
+        [Fact]
+        public void OperatorPanelTreeBuildsAndCompiles()
+        {
+            Project project = NewProject(new PLC());
+            OperatorPanel panel = new OperatorPanel();
+            panel.LinkToProject = true;
+            project.Panels.Add(panel);
+            project.UpdatePanelTrees();
+            Assert.NotEmpty(panel.Root.Nodes);
+            foreach (BaseNode node in panel.Root.Nodes) panel.RootToDownload.AddNode((BaseNode)node.Clone());
+            new PanelCompiler().Compile(panel);
+            BaseNode first = (BaseNode)panel.RootToDownload.Nodes[0], second = (BaseNode)panel.RootToDownload.Nodes[1];
+            Assert.Equal(0x0100, first.MyAddress);
+            Assert.Equal(first.MyAddress + first.NodeLenToWrite, second.MyAddress);
+        }
+
         static bool Find(HMINodeGroup group, string name)
         {
             foreach (HMINode node in group.Nodes)
