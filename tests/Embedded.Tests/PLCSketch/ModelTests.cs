@@ -146,18 +146,20 @@ namespace Embedded.Tests.PLCSketch
         // they take constants) and checks the HEX files (a DDC Compact's field data goes to its
         // boards' buffers, no Field file), the block's configuration in the program file, and the
         // 1234 (D2 04) a timer's internal setpoint puts at byte spAt of it.
-        static void Rebuild(PLC plc, CodeBlock block, int spAt)
+        static void Rebuild(PLC plc, CodeBlock block, int spAt, Action<PLC> more = null, Action<PLC> first = null, int errors = 0)
         {
             string failure = "";
             ModelTests t = new ModelTests();
             try
             {
                 t.NewProject(plc);
+                if (first != null) first(plc);
                 foreach (Pin p in block.Pins) if (p.HaveToConnect) p.Hide = true;
                 AddProgram(plc, "Main", block);
                 float progress = 0;
                 new Compiler().RebuildPLC(plc, ref progress, 100);
-                if (App.Errors.Count != 0) failure = Errors();
+                if (App.Errors.Count != errors) failure = Errors();
+                if (errors > 0) return;
                 foreach (string file in new[] { plc.ConfigurationHEXFilePath, plc.ProgramsHEXFilePath, plc.SetpointsHEXFilePath, plc is DDCCompact ? plc.ProgramsHEXFilePath : plc.FieldHEXFilePath })
                     if (!File.Exists(file)) failure += "missing " + file;
                 if (failure == "")
@@ -168,11 +170,15 @@ namespace Embedded.Tests.PLCSketch
                     AssertInHex(ReadHex(plc.ProgramsHEXFilePath), cb.PrimitiveModule.ConfigurationBuffer);
                     if (spAt >= 0)
                         Assert.Equal(new byte[] { 0xD2, 0x04 }, new[] { cb.PrimitiveModule.ConfigurationBuffer[spAt], cb.PrimitiveModule.ConfigurationBuffer[spAt + 1] });
+                    if (more != null) more(plc);
                 }
             }
             catch (Exception e) { failure += e.ToString(); }
-            finally { t.Dispose(); }
-            AppDomain.CurrentDomain.SetData("failure", failure);
+            finally
+            {
+                t.Dispose();
+                AppDomain.CurrentDomain.SetData("failure", failure);
+            }
         }
 
         static void RebuildModulo()
@@ -187,6 +193,38 @@ namespace Embedded.Tests.PLCSketch
             TimerBlockC timer = TimerBlockC.CreateForLibrary(TimerBlockC.TimerTypes.Type01);
             timer.Setpoint = 1234;
             Rebuild(new CPUC_IO44(), timer, 5);
+        }
+
+        // A stand-alone CPU takes its core block (code, selector) in the board EEPROM image at
+        // COREEEPROMBUFFER_ADDRESS, with its CRC16.
+        static void RebuildStandAlone()
+        {
+            TimerBlock timer = TimerBlock.CreateForLibrary(TimerBlock.TimerTypes.Type01);
+            timer.Setpoint = 1234;
+            Rebuild(new PLC_IO44(), timer, 14, plc =>
+            {
+                StandAlonePLC sa = (StandAlonePLC)plc;
+                Hashtable configuration = ReadHex(plc.ConfigurationHEXFilePath);
+                Assert.Equal(plc.Code, (byte)configuration[sa.COREEEPROMBUFFER_ADDRESS + sa.COREEEPROMBUFFER_CODEOFFSET]);
+                byte[] core = new byte[sa.COREEEPROMBUFFER_LEN];
+                for (int i = 0; i < core.Length; i++) core[i] = (byte)configuration[sa.COREEEPROMBUFFER_ADDRESS + i];
+                Assert.Equal(global::LorleLor.Protocols.Modbus.CRC16(core, core.Length - 2), BitConverter.ToUInt16(core, core.Length - 2));
+            });
+        }
+
+        // The compiler loads FBD programs only: a C program before it is reported and skipped, and
+        // the FBD program after it still reads its own type (one error, not two; with errors no
+        // HEX file is written).
+        static void RebuildAfterACProgram()
+        {
+            TimerBlock timer = TimerBlock.CreateForLibrary(TimerBlock.TimerTypes.Type01);
+            timer.Setpoint = 1234;
+            Rebuild(new PLC(), timer, 14, null, plc =>
+            {
+                CProgram c = new CProgram();
+                c.Name = "Legacy";
+                plc.AddProgram(c);
+            }, 1);
         }
 
         static void RebuildDDCWce()
@@ -204,6 +242,18 @@ namespace Embedded.Tests.PLCSketch
         public void DDCCompactProjectCompilesATimerIntoItsHexFiles()
         {
             InOwnDomain(RebuildDDCCompact);
+        }
+
+        [Fact]
+        public void StandAloneProjectCompilesATimerIntoItsHexFiles()
+        {
+            InOwnDomain(RebuildStandAlone);
+        }
+
+        [Fact]
+        public void FBDProgramAfterACProgramStillCompiles()
+        {
+            InOwnDomain(RebuildAfterACProgram);
         }
 
         [Fact]
