@@ -262,6 +262,44 @@ namespace Embedded.Tests.PLCSketch
             InOwnDomain(RebuildDDCWce);
         }
 
+        // The rules the variable areas rest on: first fit (a freed block or bit is taken again,
+        // a block fits only a gap as long as it), and a full area refuses.
+        [Fact]
+        public void AllocatorsReuseFreedSpaceAndRefuseWhenFull()
+        {
+            DynamicAllocator bytes = new DynamicAllocator();
+            bytes.MaxLength = 8;
+            int at, a, b, c, d;
+            Assert.True(bytes.Allocate(2, out at, out a));
+            Assert.True(bytes.Allocate(4, out at, out b));
+            Assert.Equal(2, at);
+            Assert.True(bytes.Allocate(2, out at, out c));
+            Assert.False(bytes.Allocate(1, out at, out d));
+            bytes.Deallocate(b);
+            Assert.True(bytes.Allocate(3, out at, out d));
+            Assert.Equal(2, at);
+            bytes.Deallocate(a);
+            Assert.False(bytes.Allocate(3, out at, out a));
+            Assert.True(bytes.Allocate(2, out at, out a));
+            Assert.Equal(0, at);
+
+            DynamicBitAllocator bits = new DynamicBitAllocator();
+            bits.MaxLength = 2;
+            byte bit;
+            int[] refs = new int[16];
+            for (int i = 0; i < 16; i++)
+            {
+                Assert.True(bits.Allocate(out at, out bit, out refs[i]));
+                Assert.Equal(i / 8, at);
+                Assert.Equal(i % 8, bit);
+            }
+            Assert.False(bits.Allocate(out at, out bit, out a));
+            bits.Deallocate(refs[10]);
+            Assert.True(bits.Allocate(out at, out bit, out a));
+            Assert.Equal(1, at);
+            Assert.Equal(2, bit);
+        }
+
         [Fact]
         public void NewPLCGetsTheDefaultLinkerFileAndItsMemoryMap()
         {
