@@ -633,7 +633,6 @@ namespace PLCSketch
                 // library tree is empty.
                 if (!System.IO.Directory.Exists(GetDocumentsPath() + "\\" + LIBRARY_PATH))
                     Library.CreateLibrary();
-                SelriVo.Icons.IconBase.DesignMode = true;
                 // EnableVisualStyles has to run before any control is created to take effect, so
                 // it comes before MainForm.
                 System.Windows.Forms.Application.EnableVisualStyles();
