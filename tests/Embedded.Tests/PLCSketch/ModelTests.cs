@@ -353,6 +353,7 @@ namespace Embedded.Tests.PLCSketch
 
         // Project.Save writes the project and each PLC folder; Project.Load reads each Plc.cfg
         // back with PLC.Load (the serializer picks the concrete class) and the programs by name.
+        // (Project.Load itself goes on to the WPF supervision project, which Mono can't load.)
         [Fact]
         public void ProjectSavesAndLoadsBack()
         {
