@@ -78,8 +78,10 @@ namespace PLCSketch.UI
             Project = new Project();
             Project.Name = name;
             Project.Path = path;
-            // The project folder with its Bin, Output (the compiled HEX files) and HMI folders.
+            // The project folder with its Bin, Output (the compiled HEX files) and HMI folders, and
+            // its supervision project (the main window shows its alarms, channels and trends).
             Project.CreateDirectory();
+            Project.CreateVSProject();
             DialogResult = DialogResult.OK;
         }
     }
