@@ -300,13 +300,16 @@ namespace Embedded.Tests.PLCSketch
             Assert.Equal(2, bit);
         }
 
+        // Adding a PLC writes its family's default Linker.lin and reads the memory map from it.
         [Fact]
         public void NewPLCGetsTheDefaultLinkerFileAndItsMemoryMap()
         {
-            PLC plc = new PLC();
-            NewProject(plc);
-            Assert.True(File.Exists(plc.LinkerFilePath));
-            Assert.Equal(0x18C00, plc.CVArea.Address);
+            PLC modulo = new PLC(), compact = new CPUC_IO44(), wce = new DDCWce();
+            NewProject(modulo, compact, wce);
+            Assert.True(File.Exists(modulo.LinkerFilePath));
+            Assert.Equal(0x18C00, modulo.CVArea.Address);
+            Assert.Equal(0x3C0, compact.CVArea.Address);
+            Assert.Equal(0x18C00, wce.CVArea.Address);
             Assert.Empty(App.Errors);
         }
 
