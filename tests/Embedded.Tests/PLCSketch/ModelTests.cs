@@ -126,11 +126,10 @@ namespace Embedded.Tests.PLCSketch
         static void InOwnDomain(CrossAppDomainDelegate job)
         {
             string bin = Path.GetDirectoryName(typeof(ModelTests).Assembly.Location);
-            string entry = Path.Combine(Path.GetTempPath(), "plcsketch-entry.exe");
-            if (!File.Exists(entry))
-                new Microsoft.CSharp.CSharpCodeProvider().CompileAssemblyFromSource(
-                    new System.CodeDom.Compiler.CompilerParameters { GenerateExecutable = true, OutputAssembly = entry },
-                    "class Entry { static void Main() { } }");
+            string entry = Path.Combine(Path.GetTempPath(), "plcsketch-entry-" + Guid.NewGuid().ToString("N") + ".exe");
+            new Microsoft.CSharp.CSharpCodeProvider().CompileAssemblyFromSource(
+                new System.CodeDom.Compiler.CompilerParameters { GenerateExecutable = true, OutputAssembly = entry },
+                "class Entry { static void Main() { } }");
             AppDomain domain = AppDomain.CreateDomain("PLCSketch", null, new AppDomainSetup { ApplicationBase = bin });
             try
             {
@@ -139,7 +138,11 @@ namespace Embedded.Tests.PLCSketch
                 string failure = (string)domain.GetData("failure");
                 Assert.True(failure == "", failure);
             }
-            finally { AppDomain.Unload(domain); }
+            finally
+            {
+                AppDomain.Unload(domain);
+                File.Delete(entry);
+            }
         }
 
         // Compiles a project whose PLC runs one program with the block (its wiring pins hidden, so
