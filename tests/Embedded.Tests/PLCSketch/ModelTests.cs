@@ -413,6 +413,26 @@ namespace Embedded.Tests.PLCSketch
             Assert.Equal(first.MyAddress + first.NodeLenToWrite, second.MyAddress);
         }
 
+        // The composers list their boards by class name and make the dropped one by reflection:
+        // each name must name a board class.
+        [Fact]
+        public void ComposersNameBoardClassesThatExist()
+        {
+            PLC modulo = new PLC();
+            DDCCompact compact = new CPUC_IO44();
+            DDCWce wce = new DDCWce();
+            NewProject(modulo, compact, wce);
+            foreach (Form composer in new Form[] { new global::PLCSketch.UI.UIPLCComposer(modulo),
+                new global::PLCSketch.UI.UIPLCComposerDDCCompact(compact), new global::PLCSketch.UI.UIPLCComposerWce(wce) })
+                using (composer)
+                {
+                    ArrayList library = (ArrayList)composer.GetType().GetField("BoardLibrary", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).GetValue(composer);
+                    Assert.NotEmpty(library);
+                    foreach (global::PLCSketch.UI.BoardElement element in library)
+                        Assert.True(typeof(Board).IsAssignableFrom(typeof(PLC).Assembly.GetType(element.Class)), composer.GetType().Name + ": " + element.Class);
+                }
+        }
+
         static bool Find(HMINodeGroup group, string name)
         {
             foreach (HMINode node in group.Nodes)
