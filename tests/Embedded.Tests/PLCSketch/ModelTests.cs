@@ -344,15 +344,18 @@ namespace Embedded.Tests.PLCSketch
                 Assert.NotEmpty(Directory.GetFiles(Path.Combine(root, family), "*.lib", SearchOption.AllDirectories));
             string[] libs = Directory.GetFiles(root, "*.lib", SearchOption.AllDirectories);
             Assert.True(libs.Length > 100, libs.Length.ToString());
-            // As MainForm.LoadLibrary loads each file of the tree. The serializer finds the blocks'
+            // Each file of the tree loads as MainForm.LoadLibrary loads it. The serializer finds the blocks'
             // classes in the entry assembly, which is PLCSketch.exe in the program and xunit's here:
             // the domain's type resolution stands in for it.
             ResolveEventHandler program = (sender, e) => typeof(PLC).Assembly;
             AppDomain.CurrentDomain.TypeResolve += program;
             try
             {
-                Diagram timer = Diagram.Load(Array.Find(libs, f => Path.GetFileName(f).StartsWith("Timer")));
-                Assert.IsAssignableFrom<CodeBlock>(timer.Blocks[0]);
+                string failed = "";
+                foreach (string lib in libs)
+                    try { if (Diagram.Load(lib).Blocks.Count == 0 && !lib.Contains("Moduli Utente")) failed += lib + " (empty); "; }
+                    catch (Exception e) { failed += lib + ": " + e.Message + "; "; }
+                Assert.True(failed == "", failed);
             }
             finally { AppDomain.CurrentDomain.TypeResolve -= program; }
         }
