@@ -281,9 +281,10 @@ namespace PLCSketch
         {
             return System.Environment.GetFolderPath(Environment.SpecialFolder.Personal) + "\\" + APPLICATION_PATH;
         }
+        // The program's own folder, also where another program hosts it (Mono's StartupPath is the host's).
         public static string GetExecutionPath()
         {
-            return Application.StartupPath;
+            return System.IO.Path.GetDirectoryName(typeof(App).Assembly.Location);
         }
         public static string GetDocumentsConfigPath()
         {

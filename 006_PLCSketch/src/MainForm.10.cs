@@ -425,7 +425,7 @@ namespace PLCSketch
 		/// </summary>
 		public void StartSplash()
 		{
-			Splash = new SplashForm(Image.FromFile(System.IO.Path.Combine(Application.StartupPath, "splash.png")), 4);
+			Splash = new SplashForm(Image.FromFile(System.IO.Path.Combine(App.GetExecutionPath(), "splash.png")), 4);
 		
 			Splash.Start();
 			// Pauses half a second so the splash form is up before startup continues.

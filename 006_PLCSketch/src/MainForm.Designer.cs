@@ -14,6 +14,7 @@ namespace PLCSketch
         private void InitializeComponent()
         {
             components = new System.ComponentModel.Container();
+            mnuMain = new MainMenu(components);
             btnDebugProject = new ToolBarButton();
             btnDebugResetAlarms = new ToolBarButton();
             btnDebugResetDiagnostic = new ToolBarButton();
@@ -363,7 +364,6 @@ namespace PLCSketch
         private void CreateMainMenu()
         {
             GraphicMenuItem item;
-            mnuMain = new MainMenu();
             GraphicMenuItem menuFile = new GraphicMenuItem("File", null, SystemInformation.MenuFont);
             mnuMain.MenuItems.Add(menuFile);
             m_mnuGlobalVariables = new GraphicMenuItem("Global Variables", null, SystemInformation.MenuFont);
