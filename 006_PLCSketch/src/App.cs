@@ -281,9 +281,10 @@ namespace PLCSketch
         {
             return System.Environment.GetFolderPath(Environment.SpecialFolder.Personal) + "\\" + APPLICATION_PATH;
         }
+        // The program's own folder, also where another program hosts it (Mono's StartupPath is the host's).
         public static string GetExecutionPath()
         {
-            return Application.StartupPath;
+            return System.IO.Path.GetDirectoryName(typeof(App).Assembly.Location);
         }
         public static string GetDocumentsConfigPath()
         {
@@ -629,6 +630,10 @@ namespace PLCSketch
 
                 // Sensor definitions are loaded before MainForm is built.
                 LoadEUs();
+                // The block library, like the sensors, is generated on first run: without it the
+                // library tree is empty.
+                if (!System.IO.Directory.Exists(GetDocumentsPath() + "\\" + LIBRARY_PATH))
+                    Library.CreateLibrary();
                 // EnableVisualStyles has to run before any control is created to take effect, so
                 // it comes before MainForm.
                 System.Windows.Forms.Application.EnableVisualStyles();

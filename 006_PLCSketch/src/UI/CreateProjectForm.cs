@@ -75,10 +75,13 @@ namespace PLCSketch.UI
                 MessageBox.Show(this, App.Resources.GetString("MESSAGE_NAMEMISSING"), Text, MessageBoxButtons.OK, MessageBoxIcon.Warning);
                 return;
             }
-            Directory.CreateDirectory(path);
             Project = new Project();
             Project.Name = name;
             Project.Path = path;
+            // The project folder with its Bin, Output (the compiled HEX files) and HMI folders, and
+            // its supervision project (the main window shows its alarms, channels and trends).
+            Project.CreateDirectory();
+            Project.CreateVSProject();
             DialogResult = DialogResult.OK;
         }
     }
