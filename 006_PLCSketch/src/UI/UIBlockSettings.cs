@@ -38,9 +38,11 @@ namespace PLCSketch.UI
             cancel.Anchor = AnchorStyles.Bottom | AnchorStyles.Right;
             cancel.DialogResult = DialogResult.Cancel;
             cancel.SetBounds(333, 350, 75, 25);
-            Controls.AddRange(new Control[] { grid, ok, cancel });
-            CancelButton = cancel;
             ClientSize = new Size(420, 385);
+            Controls.AddRange(new Control[] { grid, ok, cancel });
+            AutoScaleDimensions = new SizeF(6F, 13F);
+            AutoScaleMode = AutoScaleMode.Font;
+            CancelButton = cancel;
             StartPosition = FormStartPosition.CenterParent;
             Text = block.Name;
         }

@@ -47,9 +47,11 @@ namespace PLCSketch.UI
             close.Anchor = AnchorStyles.Bottom | AnchorStyles.Right;
             close.DialogResult = DialogResult.OK;
             close.SetBounds(433, 330, 75, 25);
-            Controls.AddRange(new Control[] { lswDOs, modify, close });
-            CancelButton = close;
             ClientSize = new Size(520, 365);
+            Controls.AddRange(new Control[] { lswDOs, modify, close });
+            AutoScaleDimensions = new SizeF(6F, 13F);
+            AutoScaleMode = AutoScaleMode.Font;
+            CancelButton = close;
             StartPosition = FormStartPosition.CenterParent;
             Text = plc.Name;
         }

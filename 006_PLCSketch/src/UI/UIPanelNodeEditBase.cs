@@ -21,6 +21,8 @@ namespace PLCSketch.UI
 
         public UIPanelNodeEditBase()
         {
+            // Laid out for the size its editors (Clock, Variables) give the form.
+            ClientSize = new System.Drawing.Size(662, 605);
             display = new Display();
             tabs = new TabControl();
             tabVariables = new TabPage("Variabili");
@@ -28,6 +30,8 @@ namespace PLCSketch.UI
             tabs.TabPages.Add(tabVariables);
             tabs.SetBounds(8, 120, ClientSize.Width - 16, ClientSize.Height - 160);
             tabs.Anchor = AnchorStyles.Top | AnchorStyles.Bottom | AnchorStyles.Left | AnchorStyles.Right;
+            // The page has its size before the editors anchor their controls on it.
+            tabVariables.Size = tabs.DisplayRectangle.Size;
             pictureBox1.Visible = false;
             btnOK = new exButton();
             btnCancel = new exButton();

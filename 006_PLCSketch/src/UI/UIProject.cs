@@ -104,10 +104,12 @@ namespace PLCSketch.UI
             cancel.Anchor = AnchorStyles.Bottom | AnchorStyles.Right;
             cancel.DialogResult = DialogResult.Cancel;
             cancel.SetBounds(373, 340, 75, 25);
+            ClientSize = new Size(460, 375);
             Controls.AddRange(new Control[] { tabs, ok, cancel });
+            AutoScaleDimensions = new SizeF(6F, 13F);
+            AutoScaleMode = AutoScaleMode.Font;
             AcceptButton = ok;
             CancelButton = cancel;
-            ClientSize = new Size(460, 375);
             StartPosition = FormStartPosition.CenterParent;
             MinimizeBox = false;
             Text = project.Name;
