@@ -47,14 +47,14 @@ namespace SelriVo.Designer
         //internals
         private static WPFProject m_project;
         private static SilverlightProject m_SLproject;
-        private static SynopticEditor m_currentsynoptic;
+        private static object m_currentsynoptic;   // object: a SynopticEditor field type would stop Mono loading this class without WPF
 
         public static object ModuloSketchProject;
 
         //properties
         public static SynopticEditor CurrentSynoptic
         {
-            get { return EditorHelper.m_currentsynoptic; }
+            get { return (SynopticEditor)EditorHelper.m_currentsynoptic; }
             set { EditorHelper.m_currentsynoptic = value; }
         }
         public static WPFProject CurrentProject
@@ -163,18 +163,18 @@ namespace SelriVo.Designer
 
         public static void StartSimulation()
         {
-            m_currentsynoptic.Simulate = true;
+            ((SynopticEditor)m_currentsynoptic).Simulate = true;
         }
         public static void StopSimulation()
         {
-            m_currentsynoptic.Simulate = false;
+            ((SynopticEditor)m_currentsynoptic).Simulate = false;
         }
 
         // workaround for (focus bug) RadDocking docking control during drag & drop
         internal static void LostFocus(FrameworkElement element)
         {
             if (EditorHelper.m_currentsynoptic != null)
-                EditorHelper.m_currentsynoptic.Focus();
+                ((SynopticEditor)EditorHelper.m_currentsynoptic).Focus();
         }
 
         internal static void PerformModifyBinding(SelriVo.Runtime.SEBinding newbinding, string oldxml)

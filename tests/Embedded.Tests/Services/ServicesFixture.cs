@@ -26,7 +26,10 @@ namespace Embedded.Tests.Services
         readonly Process m_process;
         readonly StringWriter m_output = new StringWriter();
 
-        public ServicesFixture()
+        public ServicesFixture() : this(FreePort()) { }
+
+        /// <summary>The agent on the given port (006's UIExportWeb asks for it at the server's host, port 9999).</summary>
+        protected ServicesFixture(int agentPort)
         {
             string bin = Path.GetDirectoryName(typeof(ServiceResult).Assembly.Location);
             Directory.CreateDirectory(DataPath);
@@ -47,7 +50,7 @@ namespace Embedded.Tests.Services
             Configuration = ServerConfiguration.Load(DataPath + "/Services.xml");
             Configuration.WebEndPoint = "net.tcp://localhost:" + FreePort() + "/SelriVo.Server";
             Configuration.ConfigurationEndPoint = "http://localhost:" + FreePort() + "/SelriVo.ConfigurationServer";
-            Configuration.AgentEndPoint = "http://localhost:" + FreePort() + "/SelriVo.Agent";
+            Configuration.AgentEndPoint = "http://localhost:" + agentPort + "/SelriVo.Agent";
             ServerConfiguration.Save(DataPath + "/Services.xml", Configuration);
             LicenseList licenses = new LicenseList();
             licenses.Licenses.Add(new LicenseDescriptor { Name = "BASICS", MaxClients = 5 });

@@ -1,0 +1,164 @@
+using System;
+using System.IO;
+using System.Linq;
+using System.Reflection;
+using System.Windows.Forms;
+using global::PLCSketch;
+using global::PLCSketch.UI;
+using System.Collections.Generic;
+using System.Threading;
+using Embedded.Tests.Services;
+using global::PLCSketch.UI.HMIDesigner;
+using Xunit;
+
+namespace Embedded.Tests.PLCSketch
+{
+    // The HMI, operator-panel and supervision jobs, driven through the dialogs and project objects as MainForm's handlers do.
+    public class SupervisionJobsTests
+    {
+        // A project in a fresh folder with one controller, made current as MainForm makes it.
+        internal static Project NewProject()
+        {
+            var project = new Project { Name = "Plant", Path = Path.Combine(Path.GetTempPath(), "s23-" + Guid.NewGuid().ToString("N")) };
+            Directory.CreateDirectory(project.Path);
+            var plc = new PLC { Project = project, Name = "PLC1", Code = 10, Master = true };
+            project.PLCs.Add(plc);
+            App.CurrentProject = project;
+            return project;
+        }
+
+        // Answers the dialogs a job opens: Yes where asked, else the accept (OK) button; their names are kept.
+        internal class Answerer : IDisposable
+        {
+            public readonly List<string> Dialogs = new List<string>();
+            readonly System.Windows.Forms.Timer m_timer = new System.Windows.Forms.Timer { Interval = 100 };
+            public Answerer(params Form[] own)
+            {
+                m_timer.Tick += delegate
+                {
+                    foreach (Form f in Application.OpenForms.Cast<Form>().ToList())
+                        if (f.Visible && f.Modal && !own.Contains(f))
+                        {
+                            var buttons = Descendants(f).OfType<Button>().ToList();
+                            Button b = buttons.FirstOrDefault(x => x.DialogResult == DialogResult.Yes) ?? f.AcceptButton as Button ?? buttons.FirstOrDefault(x => x.DialogResult == DialogResult.OK);
+                            if (b == null) continue;
+                            Dialogs.Add(f.GetType().Name + ": " + f.Text);
+                            b.PerformClick();
+                        }
+                };
+                m_timer.Start();
+            }
+            static IEnumerable<Control> Descendants(Control c)
+            {
+                foreach (Control x in c.Controls) { yield return x; foreach (Control y in Descendants(x)) yield return y; }
+            }
+            public Func<string> State = () => "";
+            public void Until(Func<bool> done, int seconds = 90)
+            {
+                DateTime end = DateTime.Now.AddSeconds(seconds);
+                while (!done())
+                {
+                    if (DateTime.Now > end) throw new TimeoutException("dialogs: " + string.Join(" | ", Dialogs) + "; " + State());
+                    Application.DoEvents();
+                    Thread.Sleep(10);
+                }
+            }
+            public void Dispose() { m_timer.Stop(); }
+        }
+
+        internal static T Get<T>(object o, string field)
+        {
+            return (T)o.GetType().GetField(field, BindingFlags.NonPublic | BindingFlags.Instance | BindingFlags.Public).GetValue(o);
+        }
+
+        internal static void Click(Form form, string button)
+        {
+            Get<Button>(form, button).PerformClick();
+            Application.DoEvents();
+        }
+
+        [Fact]
+        public void HMIWizardGeneratesTheNamespaceOfThePLCs()
+        {
+            Project project = NewProject();
+            HMI r = new HMI();
+            using (var dlg = new UIHMIWizard(ref r, project))
+            {
+                dlg.Show();
+                Click(dlg, "btnNext");
+                Get<RadioButton>(dlg, "rdbOPCServer").Checked = true;
+                Click(dlg, "btnNext");
+                Click(dlg, "btnNext");
+                Click(dlg, "btnClose");
+                Assert.Equal(DialogResult.OK, dlg.DialogResult);
+            }
+            Assert.Equal(HMI.ExportTypes.OPC_DATABASE, r.ExportType);
+            Assert.Equal("Plant.opc", r.ExportFileName);
+            var plcgroup = r.Root.Nodes.Cast<HMINode>().Single();
+            Assert.Equal("PLC_0AH", plcgroup.Name);
+            Assert.NotEmpty(((HMINodeGroup)plcgroup).Nodes);
+        }
+    }
+}
+
+namespace Embedded.Tests.PLCSketch
+{
+    // The server with its agent where UIExportWeb looks for it: the server's host, port 9999.
+    public class AgentOn9999 : ServicesFixture { public AgentOn9999() : base(9999) { } }
+
+    public class UploadToServerTests : IClassFixture<AgentOn9999>
+    {
+        readonly AgentOn9999 m_server;
+        public UploadToServerTests(AgentOn9999 server) { m_server = server; }
+
+        static string Res(string name)
+        {
+            return (string)typeof(App).Assembly.GetType("PLCSketch.Resources.ResStrings").GetProperty(name, BindingFlags.Static | BindingFlags.NonPublic | BindingFlags.Public).GetValue(null);
+        }
+
+        // File > Supervision > upload: UIExportWeb logs in, picks the slot, uploads plant, OPC namespace of the tele HMI,
+        // users and trends, reloads the plant, logs out and has the agent restart the HMI service.
+        [Fact]
+        public void SupervisionProjectIsUploadedToTheServer()
+        {
+            Project project = SupervisionJobsTests.NewProject();
+            // The supervision project as Project.Load leaves it (EditorHelper's and the project's): WPFProject.Load and
+            // CreateProject can't run under Mono (App is a WPF Application; the designer's resources carry a WPF attribute).
+            var wpf = new SelriVo.Designer.WPFProject();
+            Directory.CreateDirectory(Path.Combine(project.Path, "Supervision", "Images"));
+            typeof(SelriVo.Designer.WPFProject).GetField("m_projectpath", BindingFlags.NonPublic | BindingFlags.Instance).SetValue(wpf, new DirectoryInfo(Path.Combine(project.Path, "Supervision")));
+            typeof(SelriVo.Designer.EditorHelper).GetField("m_project", BindingFlags.NonPublic | BindingFlags.Static).SetValue(null, wpf);
+            project.WPFProject = wpf;
+            project.Historians = wpf.Historians = new SelriVo.Historian.HistorianConfiguration();
+            HMI tele = (HMI)project.HMIs[0];
+            project.GenerateHMIbyPLC(ref tele);
+            var opc = project.WPFProject.OPCConfiguration;
+            opc.SelriVoServerIP = new Uri(m_server.Configuration.ConfigurationEndPoint).Authority;
+            opc.SelriVoServerUsername = "admin";
+            opc.SelriVoServerPassword = "admin";
+            opc.PlantName = "Plant";
+            opc.PlantDescription = "Uploaded plant";
+            project.WPFProject.UserConfiguration.Users.Add(new Scada.Server.Security.User("Operator", "operator", "operator1", Scada.Server.Security.User.SecurityCategories.Supervisor));
+
+            using (var dlg = new UIExportWeb())
+            using (var answer = new SupervisionJobsTests.Answerer(dlg))
+            {
+                dlg.Show();
+                SupervisionJobsTests.Click(dlg, "btnUpload");
+                var list = SupervisionJobsTests.Get<ListView>(dlg, "lstDownloadOperations");
+                Func<string> last = () => list.Items.Count == 0 ? "" : list.Items[list.Items.Count - 1].Text;
+                answer.State = () => string.Join(" | ", list.Items.Cast<ListViewItem>().Select(i => i.Text));
+                answer.Until(() => last() == Res("STRING_EXPORTWEB_SUCCESS") || last() == Res("STRING_EXPORTWEB_FAILED"));
+                Assert.True(last() == Res("STRING_EXPORTWEB_SUCCESS"), string.Join("\n", list.Items.Cast<ListViewItem>().Select(i => i.Text)));
+            }
+            Assert.Contains("<Name>Plant</Name>", File.ReadAllText(m_server.DataPath + "/Plants.xml"));
+            // The tele HMI's points, on the slot's channel, addressed to the controller's code.
+            var items = SelriVo.IO.OPCNet.Namespace.OPCNetNamespace.Load(m_server.DataPath + "/Namespace.xml").Items;
+            Assert.NotEmpty(items);
+            Assert.All(items, i => { Assert.StartsWith("CH1:", i.ItemID); Assert.Equal(10, i.Node); });
+            Assert.Contains("operator", File.ReadAllText(m_server.DataPath + "/Users.xml"));
+            var agent = m_server.Open<global::PLCSketch.AgentService.IAgentWebService>(m_server.Configuration.AgentEndPoint);
+            Assert.Equal(1, agent.GetHMIDiagnostic().Single().Restarts);
+        }
+    }
+}
