@@ -31,6 +31,8 @@ namespace Embedded.Tests.PLCSketch
         internal class Answerer : IDisposable
         {
             public readonly List<string> Dialogs = new List<string>();
+            // What the user types into a dialog of that type before it is answered.
+            public readonly Dictionary<Type, Action<Form>> Fill = new Dictionary<Type, Action<Form>>();
             readonly System.Windows.Forms.Timer m_timer = new System.Windows.Forms.Timer { Interval = 100 };
             public Answerer(params Form[] own)
             {
@@ -43,6 +45,7 @@ namespace Embedded.Tests.PLCSketch
                             Button b = buttons.FirstOrDefault(x => x.DialogResult == DialogResult.Yes) ?? f.AcceptButton as Button ?? buttons.FirstOrDefault(x => x.DialogResult == DialogResult.OK);
                             if (b == null) continue;
                             Dialogs.Add(f.GetType().Name + ": " + f.Text);
+                            if (Fill.ContainsKey(f.GetType())) Fill[f.GetType()](f);
                             b.PerformClick();
                         }
                 };
@@ -75,6 +78,54 @@ namespace Embedded.Tests.PLCSketch
         {
             Get<Button>(form, button).PerformClick();
             Application.DoEvents();
+        }
+
+        // Supervision > tele-alarms > properties (m_mnuAlarmProperty_Click): UITeleAlarm edits the alarm in place on OK.
+        [Fact]
+        public void TeleAlarmIsEdited()
+        {
+            NewProject();
+            var alarm = new Scada.Server.Alarms.Alarm { Description = "New alarm", Tag = "Tele:PLC_0AH[Level]" };
+            using (var dlg = new UITeleAlarm(alarm))
+            {
+                dlg.Show();
+                Get<global::RalroVio.Controls.ExTextBox>(dlg, "txtDescription").Text = "Tank high";
+                Get<global::RalroVio.Controls.SelectBox>(dlg, "cmbCondition").SelectedItem = "VALUEGT";
+                Get<global::RalroVio.Controls.ExTextBox>(dlg, "txtParams").Text = "80";
+                Get<global::RalroVio.Controls.SelectBox>(dlg, "cmbTFilter").SelectedItem = 30;
+                Click(dlg, "btnOK");
+                Assert.Equal(DialogResult.OK, dlg.DialogResult);
+            }
+            Assert.Equal("Tank high", alarm.Description);
+            Assert.Equal("VALUEGT(80)", alarm.Condition);
+            Assert.Equal(30, alarm.DurationFilter);
+            Assert.Equal("Tele:PLC_0AH[Level]", alarm.Tag);
+        }
+
+        // Supervision > tele-trends: add (m_mnuSupervisionAddTrend_Click makes a ServerTrend), then properties:
+        // UITeleTrend on a clone, a track added through UITeleTrack, OK hands back the edited trend.
+        [Fact]
+        public void TeleTrendGetsATrack()
+        {
+            Project project = NewProject();
+            var trend = new SelriVo.DataLogger.ServerTrend { Name = "Trend1", Description = "Trend" };
+            project.DataLogger.Trends.Add(trend);
+            using (var dlg = new UITeleTrend((SelriVo.DataLogger.Trend)trend.Clone()))
+            using (var answer = new Answerer(dlg))
+            {
+                answer.Fill[typeof(UITeleTrack)] = f => { Get<global::RalroVio.Controls.ExTextBox>(f, "txtItemID").Text = "Tele:PLC_0AH[Level]"; Get<global::RalroVio.Controls.ExTextBox>(f, "txtFilter").Text = "0.5"; };
+                dlg.Show();
+                Get<global::RalroVio.Controls.ExTextBox>(dlg, "txtDescription").Text = "Levels";
+                Click(dlg, "btnAdd");
+                Assert.Equal(1, Get<ListView>(dlg, "lstTracks").Items.Count);
+                Click(dlg, "btnOK");
+                Assert.Equal(DialogResult.OK, dlg.DialogResult);
+                var column = (SelriVo.DataLogger.TrendColumnBase)dlg.Trend.Columns.Cast<object>().Single();
+                Assert.Equal("Tele:PLC_0AH[Level]", column.ItemID);
+                Assert.Equal(0.5, column.ValueFilter);
+                Assert.Equal("Levels", dlg.Trend.Description);
+                Assert.Empty(trend.Columns);
+            }
         }
 
         [Fact]
