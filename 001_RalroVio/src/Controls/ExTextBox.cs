@@ -14,7 +14,8 @@ namespace RalroVio.Controls
 	public class ExTextBox : TextBox
 	{
 		public enum Filters {NONE=0,VARIABLE_NAME,FILE_NAME,TELEPHONE_NUMBER,HEX_NUMBER,UINTEGER_NUMBER,INTEGER_NUMBER,USHORT_NUMBER,SHORT_NUMBER,SBYTE_NUMBER,BYTE_NUMBER,REAL_NUMBER,DOUBLE_NUMBER,DOUBLE_POSITIVENUMBER,REAL_POSITIVENUMBER,REAL_NUMBERTABLE,ONLYTEXT,MATHEXPRESSION,BINARY_NUMBER,TRUEFALSE_NUMBER,UNSIGNEDINT_NUMBERTABLE,SIGNEDINT_NUMBERTABLE,	//Vanno aggiunti al fondo
-			// The names 006's dialogs give these same filters.
+			// The names 006's dialogs give these same filters (signedinteger and unsignedinteger: the panel variable
+			// editor reads their Value as double and ushort).
 			All=NONE, ALLANSIWITHCRLF=NONE, AllExcept=NONE, Allname=NONE, AlphaNumericPlusSpace=NONE, AlphaSpace=NONE,
 			ANSI=NONE, Any=NONE, ASCII=NONE, CodeString=NONE, DEFAULT=NONE, NoFilter=NONE, None=NONE, none=NONE, Normal=NONE,
 			Nothing=NONE, plain=NONE, SplitChar=NONE, Text=NONE, textstring=NONE, Unfiltered=NONE,
@@ -27,8 +28,8 @@ namespace RalroVio.Controls
 			NumericInteger10000=UINTEGER_NUMBER, NumericInteger255=UINTEGER_NUMBER, NumericInteger4095=UINTEGER_NUMBER,
 			PositiveDecimal=UINTEGER_NUMBER, PositiveInteger=UINTEGER_NUMBER, PositiveIntegers=UINTEGER_NUMBER,
 			UINT=UINTEGER_NUMBER, UNSIGNED_INTEGER=UINTEGER_NUMBER, UnsignedDword=UINTEGER_NUMBER,
-			UnsignedInteger=UINTEGER_NUMBER, unsignedinteger=UINTEGER_NUMBER, UnsignedIntegers=UINTEGER_NUMBER,
-			Dword=INTEGER_NUMBER, SBYTE=INTEGER_NUMBER, signedinteger=INTEGER_NUMBER, UnsignedWord=USHORT_NUMBER,
+			UnsignedInteger=UINTEGER_NUMBER, unsignedinteger=USHORT_NUMBER, UnsignedIntegers=UINTEGER_NUMBER,
+			Dword=INTEGER_NUMBER, SBYTE=INTEGER_NUMBER, signedinteger=DOUBLE_NUMBER, UnsignedWord=USHORT_NUMBER,
 			USHORT=USHORT_NUMBER, UShort=USHORT_NUMBER, Ushort=USHORT_NUMBER, Int16=SHORT_NUMBER, Integers=SHORT_NUMBER,
 			Word=SHORT_NUMBER, Bit=BYTE_NUMBER, Digital=BYTE_NUMBER, Percent=BYTE_NUMBER, ANALOG_CUT_DIGIT=REAL_NUMBER,
 			DateTime=REAL_NUMBER, float_num=REAL_NUMBER, REAL=REAL_NUMBER, Double=DOUBLE_NUMBER, DOUBLEREAL=DOUBLE_NUMBER,

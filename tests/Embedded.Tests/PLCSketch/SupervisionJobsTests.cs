@@ -42,7 +42,7 @@ namespace Embedded.Tests.PLCSketch
                         if (f.Visible && f.Modal && !own.Contains(f))
                         {
                             var buttons = Descendants(f).OfType<Button>().ToList();
-                            Button b = buttons.FirstOrDefault(x => x.DialogResult == DialogResult.Yes) ?? f.AcceptButton as Button ?? buttons.FirstOrDefault(x => x.DialogResult == DialogResult.OK);
+                            Button b = buttons.FirstOrDefault(x => x.DialogResult == DialogResult.Yes) ?? f.GetType().GetField("btnOK", BindingFlags.NonPublic | BindingFlags.Public | BindingFlags.Instance)?.GetValue(f) as Button ?? f.AcceptButton as Button ?? buttons.FirstOrDefault(x => x.DialogResult == DialogResult.OK);
                             if (b == null) continue;
                             Dialogs.Add(f.GetType().Name + ": " + f.Text);
                             if (Fill.ContainsKey(f.GetType())) Fill[f.GetType()](f);
@@ -126,6 +126,53 @@ namespace Embedded.Tests.PLCSketch
                 Assert.Equal("Levels", dlg.Trend.Description);
                 Assert.Empty(trend.Columns);
             }
+        }
+
+        static void Menu(Form form, string item)
+        {
+            Get<MenuItem>(form, item).PerformClick();
+            Application.DoEvents();
+        }
+
+        // Panels > add (m_mnuPanelAdd_Click) then properties (m_mnuPanelProperties_Click): UIModifyPanelMenu2 builds the
+        // menu to download: a group, a variables node in it (its node editor answered OK), a copy of it pasted into the
+        // group, a deleted node; OK keeps the edited menu, Cancel puts the old one back.
+        [Fact]
+        public void OperatorPanelMenuIsEdited()
+        {
+            Project project = NewProject();
+            var panel = new OperatorPanel { LinkToProject = true };
+            project.Panels.Add(panel);
+            using (var dlg = new UIModifyPanelMenu2(panel, project))
+            using (var answer = new Answerer(dlg))
+            {
+                dlg.Show();
+                var trw = Get<TreeView>(dlg, "trw");
+                Menu(dlg, "m_mnuAddGroupNode");
+                TreeNode group = trw.SelectedNode;
+                Menu(dlg, "m_mnuAddVariablesNode");
+                Menu(dlg, "m_mnuProperties");
+                Menu(dlg, "m_mnuCopy");
+                trw.SelectedNode = group;
+                Menu(dlg, "m_mnuPaste");
+                Menu(dlg, "m_mnuAddClockNode");
+                Menu(dlg, "m_mnuDelete");
+                Click(dlg, "btnOK");
+                Assert.Equal(DialogResult.OK, dlg.DialogResult);
+                Assert.Contains(answer.Dialogs, d => d.StartsWith("UIPanelNodeEditVariables"));
+            }
+            var g = (GroupNode)panel.RootToDownload.Nodes.Cast<BaseNode>().Single();
+            Assert.Equal(2, g.Nodes.Count);
+            Assert.All(g.Nodes.Cast<BaseNode>(), n => Assert.IsType<VariablesNode>(n));
+            Assert.NotSame(g.Nodes[0], g.Nodes[1]);
+
+            using (var dlg = new UIModifyPanelMenu2(panel, project))
+            {
+                dlg.Show();
+                Menu(dlg, "m_mnuAddGroupNode");
+                Click(dlg, "btnCancel");
+            }
+            Assert.Same(g, panel.RootToDownload.Nodes.Cast<BaseNode>().Single());
         }
 
         [Fact]
