@@ -1151,6 +1151,8 @@ namespace PLCSketch.UI
 			}
 			else
 			{//If selected node an HMINODE(BASE CLASS) add to parent
+				foreach (HMINode node in newlist)
+					((HMINode)trw.SelectedNode.Tag).Parent.AddNode(node);
 				FillTree(trw.SelectedNode.Parent.Nodes,newlist,-1);
 				trw.SelectedNode.Expand();
 			}
@@ -1190,6 +1192,8 @@ namespace PLCSketch.UI
 			}
 			else
 			{//If selected node an HMINODE(BASE CLASS) add to parent
+				foreach (HMINode node in newlist)
+					((HMINode)trw.SelectedNode.Tag).Parent.AddNode(node);
 				FillTree(trw.SelectedNode.Parent.Nodes,newlist,-1);
 				trw.SelectedNode.Expand();
 			}
@@ -1584,6 +1588,8 @@ namespace PLCSketch.UI
 			}
 			else
 			{//If selected node an HMINODE(BASE CLASS) add to parent
+				foreach (HMINode node in newlist)
+					((HMINode)trw.SelectedNode.Tag).Parent.AddNode(node);
 				FillTree(trw.SelectedNode.Parent.Nodes,newlist,-1);
 				trw.SelectedNode.Expand();
 			}
@@ -1613,6 +1619,8 @@ namespace PLCSketch.UI
 			}
 			else
 			{//If selected node an HMINODE(BASE CLASS) add to parent
+				foreach (HMINode node in newlist)
+					((HMINode)trw.SelectedNode.Tag).Parent.AddNode(node);
 				FillTree(trw.SelectedNode.Parent.Nodes,newlist,-1);
 				trw.SelectedNode.Expand();
 			}

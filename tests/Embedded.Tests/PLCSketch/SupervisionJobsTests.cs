@@ -32,7 +32,8 @@ namespace Embedded.Tests.PLCSketch
         {
             public readonly List<string> Dialogs = new List<string>();
             // What the user types into a dialog of that type before it is answered.
-            public readonly Dictionary<Type, Action<Form>> Fill = new Dictionary<Type, Action<Form>>();
+            public string FileName;
+            public readonly Dictionary<string, Action<Form>> Fill = new Dictionary<string, Action<Form>>();
             readonly System.Windows.Forms.Timer m_timer = new System.Windows.Forms.Timer { Interval = 100 };
             public Answerer(params Form[] own)
             {
@@ -42,10 +43,12 @@ namespace Embedded.Tests.PLCSketch
                         if (f.Visible && f.Modal && !own.Contains(f))
                         {
                             var buttons = Descendants(f).OfType<Button>().ToList();
-                            Button b = buttons.FirstOrDefault(x => x.DialogResult == DialogResult.Yes) ?? f.GetType().GetField("btnOK", BindingFlags.NonPublic | BindingFlags.Public | BindingFlags.Instance)?.GetValue(f) as Button ?? f.AcceptButton as Button ?? buttons.FirstOrDefault(x => x.DialogResult == DialogResult.OK);
+                            Button b = buttons.FirstOrDefault(x => x.DialogResult == DialogResult.Yes) ?? f.GetType().GetField("btnOK", BindingFlags.NonPublic | BindingFlags.Public | BindingFlags.Instance)?.GetValue(f) as Button ?? f.AcceptButton as Button ?? buttons.FirstOrDefault(x => x.DialogResult == DialogResult.OK) ?? buttons.FirstOrDefault(x => x.Text == "OK");
                             if (b == null) continue;
                             Dialogs.Add(f.GetType().Name + ": " + f.Text);
-                            if (Fill.ContainsKey(f.GetType())) Fill[f.GetType()](f);
+                            if (Fill.ContainsKey(f.GetType().Name)) Fill[f.GetType().Name](f);
+                            ComboBox name = buttons.Count == 0 ? null : Descendants(f).OfType<ComboBox>().FirstOrDefault(c => c.GetType() == typeof(ComboBox) && c.DropDownStyle == ComboBoxStyle.DropDown);
+                            if (name != null && FileName != null) name.Text = FileName;   // a file dialog
                             b.PerformClick();
                         }
                 };
@@ -76,7 +79,8 @@ namespace Embedded.Tests.PLCSketch
 
         internal static void Click(Form form, string button)
         {
-            Get<Button>(form, button).PerformClick();
+            object b = Get<object>(form, button);
+            if (b is ToolStripItem) ((ToolStripItem)b).PerformClick(); else ((Button)b).PerformClick();
             Application.DoEvents();
         }
 
@@ -113,7 +117,7 @@ namespace Embedded.Tests.PLCSketch
             using (var dlg = new UITeleTrend((SelriVo.DataLogger.Trend)trend.Clone()))
             using (var answer = new Answerer(dlg))
             {
-                answer.Fill[typeof(UITeleTrack)] = f => { Get<global::RalroVio.Controls.ExTextBox>(f, "txtItemID").Text = "Tele:PLC_0AH[Level]"; Get<global::RalroVio.Controls.ExTextBox>(f, "txtFilter").Text = "0.5"; };
+                answer.Fill["UITeleTrack"] = f => { Get<global::RalroVio.Controls.ExTextBox>(f, "txtItemID").Text = "Tele:PLC_0AH[Level]"; Get<global::RalroVio.Controls.ExTextBox>(f, "txtFilter").Text = "0.5"; };
                 dlg.Show();
                 Get<global::RalroVio.Controls.ExTextBox>(dlg, "txtDescription").Text = "Levels";
                 Click(dlg, "btnAdd");
@@ -173,6 +177,71 @@ namespace Embedded.Tests.PLCSketch
                 Click(dlg, "btnCancel");
             }
             Assert.Same(g, panel.RootToDownload.Nodes.Cast<BaseNode>().Single());
+        }
+
+        // PLC > Modbus mapping (m_mnuPLCModbusMapping_Click): the controller's Modbus map as a third-party HMI, shown in
+        // UIModifyHMITree and exported from there to CSV (var_name,address,data_type,description).
+        [Fact]
+        public void ModbusMapOfAPLCIsExportedToCSV()
+        {
+            Project project = NewProject();
+            var plc = new DDCCompact { Project = project, Name = "DDC", Code = 12 };
+            project.PLCs.Add(plc);
+            HMI hmi = new HMI { Name = "Modbus", UseTele = true, Organization = HMI.Organizations.PLC, HMIType = HMI.HMITypes.Namespace, ExportType = HMI.ExportTypes.THIRD_PART };
+            Assert.True(plc.GenerateHMIModbusbyPLC(ref hmi));
+            string csv = Path.Combine(project.Path, "modbus.csv");
+            using (var dlg = new UIModifyHMITree(hmi, project))
+            using (var answer = new Answerer(dlg) { FileName = csv })
+            {
+                dlg.Show();
+                Assert.Contains(Get<TreeView>(dlg, "trw").Nodes[0].Nodes.Cast<TreeNode>(), n => n.Text.Contains("System"));
+                Click(dlg, "btnExport");
+                answer.Until(() => File.Exists(csv) && answer.Dialogs.Count == 2);
+            }
+            string[] lines = File.ReadAllLines(csv);
+            Assert.Contains(lines, l => l.Split(',')[1] == "HR7169" && l.Split(',')[2] == "BOOL");
+        }
+
+        static void Select(TreeView trw, Func<TreeNode, bool> which)
+        {
+            Func<TreeNodeCollection, TreeNode> find = null;
+            find = nodes => nodes.Cast<TreeNode>().Select(n => which(n) ? n : find(n.Nodes)).FirstOrDefault(n => n != null);
+            trw.SelectedNode = find(trw.Nodes);
+        }
+
+        // HMI > properties (m_mnuHMIProperties_Click): UIModifyHMITree edits a clone of the tele HMI: an analog tag added
+        // beside a point, renamed in its node editor, copied and pasted into the group, the copy deleted; OK hands the
+        // edited clone back (the caller puts it in the project in place of the old one).
+        [Fact]
+        public void HMIPropertiesAreEdited()
+        {
+            Project project = NewProject();
+            HMI tele = (HMI)project.HMIs[0];
+            project.GenerateHMIbyPLC(ref tele);
+            using (var dlg = new UIModifyHMITree(tele, project))
+            using (var answer = new Answerer(dlg))
+            {
+                answer.Fill["UIHMINodeEdit"] = f => { var grid = f.Controls.OfType<DataGridView>().Single(); grid.Rows.Cast<DataGridViewRow>().Single(r => (string)r.Cells[0].Value == "Name").Cells[1].Value = "Level"; };
+                dlg.Show();
+                var trw = Get<TreeView>(dlg, "trw");
+                Select(trw, n => n.Tag is HMIBaseNode);
+                HMINodeGroup group = ((HMINode)trw.SelectedNode.Tag).Parent as HMINodeGroup;
+                int points = group.Nodes.Count;
+                Menu(dlg, "m_mnuAddAnalogTag");
+                Select(trw, n => n.Tag is HMINode && ((HMINode)n.Tag).Name == "New");
+                Menu(dlg, "m_mnuProperties");
+                Menu(dlg, "m_mnuCopy");
+                Menu(dlg, "m_mnuPaste");
+                Select(trw, n => n.Tag is HMINode && ((HMINode)n.Tag).Name == "Level" && n != trw.SelectedNode);
+                Menu(dlg, "m_mnuDelete");
+                Click(dlg, "btnOK");
+                Assert.Equal(DialogResult.OK, dlg.DialogResult);
+                Assert.Equal(points + 1, group.Nodes.Count);
+                HMINode level = group.Nodes.Cast<HMINode>().Single(n => n.Name == "Level");
+                Assert.IsType<HMIAnalogNode>(level);
+                Assert.Same(group, level.Parent);
+                Assert.DoesNotContain(tele.Root.Nodes.Cast<HMINode>(), n => n == group);
+            }
         }
 
         [Fact]
