@@ -47,7 +47,7 @@ namespace SelriVo.Designer
         //internals
         private static WPFProject m_project;
         private static SilverlightProject m_SLproject;
-        private static object m_currentsynoptic;   // object: a SynopticEditor field type would stop Mono loading this class without WPF
+        private static object m_currentsynoptic; // object, so that EditorHelper loads where WPF does not (Mono)
 
         public static object ModuloSketchProject;
 
@@ -163,18 +163,18 @@ namespace SelriVo.Designer
 
         public static void StartSimulation()
         {
-            ((SynopticEditor)m_currentsynoptic).Simulate = true;
+            CurrentSynoptic.Simulate = true;
         }
         public static void StopSimulation()
         {
-            ((SynopticEditor)m_currentsynoptic).Simulate = false;
+            CurrentSynoptic.Simulate = false;
         }
 
         // workaround for (focus bug) RadDocking docking control during drag & drop
         internal static void LostFocus(FrameworkElement element)
         {
             if (EditorHelper.m_currentsynoptic != null)
-                ((SynopticEditor)EditorHelper.m_currentsynoptic).Focus();
+                CurrentSynoptic.Focus();
         }
 
         internal static void PerformModifyBinding(SelriVo.Runtime.SEBinding newbinding, string oldxml)
