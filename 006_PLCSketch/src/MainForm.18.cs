@@ -29,9 +29,9 @@ namespace PLCSketch {
                     {
                         hmi = (HMI)m_copyhmi.Clone();
                         // Each paste adds a further "Copy " prefix to the name, and the name is
-                        // not checked against Project.HMIs. The pasted HMI is also never added to
-                        // Project.HMIs, unlike the other ways of adding an HMI in this file.
+                        // not checked against Project.HMIs.
                         hmi.Name = "Copy " + hmi.Name;
+                        this.Project.HMIs.Add(hmi);
                         HMITreeNode node = new HMITreeNode( hmi);
                         if (this.trwExplorer.SelectedNode is HMIsNode)
                             this.trwExplorer.SelectedNode.Nodes.Add( node);

@@ -46,7 +46,7 @@ namespace PLCSketch
             {
                 OperatorPanel panel = (OperatorPanel)m_copypanel.Clone();
                 panel.Name = "Copy " + panel.Name;
-                // The pasted clone is added to the tree only, not to the project's panel list.
+                Project.Panels.Add(panel);
                 PanelTreeNode node = new PanelTreeNode(panel);
                 if (trwExplorer.SelectedNode is PanelsNode)
                     trwExplorer.SelectedNode.Nodes.Add(node);

@@ -67,7 +67,7 @@ namespace PLCSketch
 					node.Expand();
 				}
 			}
-			PropertyEditor.ItemsCollection = GetFlatTeleItems();
+			EditorHelper.ItemsCollection = GetFlatTeleItems();
 			if (oldvisiblenode != "" ){
 				TreeNode matchnode=null;
 				LookPath(oldvisiblenode,trwTele.Nodes,ref matchnode);

@@ -50,6 +50,8 @@ namespace SelriVo.Designer
         private static object m_currentsynoptic; // object, so that EditorHelper loads where WPF does not (Mono)
 
         public static object ModuloSketchProject;
+        // The tele items the property editors offer (PropertyEditor.ItemsCollection).
+        public static Dictionary<string, SelriVo.Serialization.OPCItemElement> ItemsCollection = null;
 
         //properties
         public static SynopticEditor CurrentSynoptic

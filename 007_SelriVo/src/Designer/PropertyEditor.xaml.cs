@@ -23,7 +23,8 @@ namespace SelriVo.Designer
     /// </summary>
     public partial class PropertyEditor : UserControl,IPropertyEditor
     {
-        public static Dictionary<string, OPCItemElement> ItemsCollection = null;
+        // Kept in EditorHelper, which loads without WPF, so that 006 fills it where WPF does not load (Mono).
+        public static Dictionary<string, OPCItemElement> ItemsCollection { get { return EditorHelper.ItemsCollection; } set { EditorHelper.ItemsCollection = value; } }
         #region --- CUSTOM EVENTS ---
 
         // create a delegate
