@@ -40,7 +40,7 @@ namespace Embedded.Tests.PLCSketch
                 m_timer.Tick += delegate
                 {
                     foreach (Form f in Application.OpenForms.Cast<Form>().ToList())
-                        if (f.Visible && f.Modal && !own.Contains(f))
+                        if (!f.IsDisposed && f.Visible && f.Modal && !own.Contains(f))
                         {
                             var buttons = Descendants(f).OfType<Button>().ToList();
                             Button b = buttons.FirstOrDefault(x => x.DialogResult == DialogResult.Yes) ?? f.GetType().GetField("btnOK", BindingFlags.NonPublic | BindingFlags.Public | BindingFlags.Instance)?.GetValue(f) as Button ?? f.AcceptButton as Button ?? buttons.FirstOrDefault(x => x.DialogResult == DialogResult.OK) ?? buttons.FirstOrDefault(x => x.Text == "OK");
@@ -64,7 +64,7 @@ namespace Embedded.Tests.PLCSketch
                 DateTime end = DateTime.Now.AddSeconds(seconds);
                 while (!done())
                 {
-                    if (DateTime.Now > end) throw new TimeoutException("dialogs: " + string.Join(" | ", Dialogs) + "; " + State());
+                    if (DateTime.Now > end) throw new TimeoutException("dialogs: " + string.Join(" | ", Dialogs) + "; " + State() + "; open: " + string.Join(",", Application.OpenForms.Cast<Form>().Select(f => f.GetType().Name + (f.IsDisposed ? "D" : "") + (f.Visible ? "V" : "") + (f.Modal ? "M" : ""))) + " tick " + m_timer.Enabled);
                     Application.DoEvents();
                     Thread.Sleep(10);
                 }
@@ -317,6 +317,7 @@ namespace Embedded.Tests.PLCSketch
                 answer.State = () => string.Join(" | ", list.Items.Cast<ListViewItem>().Select(i => i.Text));
                 answer.Until(() => last() == Res("STRING_EXPORTWEB_SUCCESS") || last() == Res("STRING_EXPORTWEB_FAILED"));
                 Assert.True(last() == Res("STRING_EXPORTWEB_SUCCESS"), string.Join("\n", list.Items.Cast<ListViewItem>().Select(i => i.Text)));
+                Assert.Contains(list.Items.Cast<ListViewItem>(), i => i.Text == Res("STRING_EXPORTWEB_RESTARTSERVERSUCCEDED"));
             }
             Assert.Contains("<Name>Plant</Name>", File.ReadAllText(m_server.DataPath + "/Plants.xml"));
             // The tele HMI's points, on the slot's channel, addressed to the controller's code.
@@ -324,8 +325,6 @@ namespace Embedded.Tests.PLCSketch
             Assert.NotEmpty(items);
             Assert.All(items, i => { Assert.StartsWith("CH1:", i.ItemID); Assert.Equal(10, i.Node); });
             Assert.Contains("operator", File.ReadAllText(m_server.DataPath + "/Users.xml"));
-            var agent = m_server.Open<global::PLCSketch.AgentService.IAgentWebService>(m_server.Configuration.AgentEndPoint);
-            Assert.Equal(1, agent.GetHMIDiagnostic().Single().Restarts);
         }
     }
 }

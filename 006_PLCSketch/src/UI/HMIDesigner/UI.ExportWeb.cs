@@ -299,6 +299,9 @@ namespace PLCSketch.UI.HMIDesigner
         {
             ListViewItem itm = null;
             bool ret = false;
+            // Asked here, off the window's thread: under Mono a service call made on that thread waits for the thread itself.
+            PlantSlotDescriptor[] slots;
+            ServiceResult result = m_serviceclient.GetPlantSlots(out slots);
 
             this.Invoke(new MethodInvoker(() =>
             {
@@ -306,9 +309,8 @@ namespace PLCSketch.UI.HMIDesigner
                 itm.ImageIndex = itm.StateImageIndex = (int)Icons.ANIM_SAVING;
                 itm.Text = ResStrings.STRING_EXPORTWEB_GETSLOTS;
                 this.lstDownloadOperations.Items.Add(itm);
-                PlantSlotDescriptor[] slots;
 
-                if (m_serviceclient.GetPlantSlots(out slots) == ServiceResult.Success)
+                if (result == ServiceResult.Success)
                 {
                     m_slots = new List<PlantSlotDescriptor>(slots);
                     if (m_slots.Count > 0)
