@@ -43,7 +43,7 @@ namespace Embedded.Tests.PLCSketch
                         if (!f.IsDisposed && f.Visible && f.Modal && !own.Contains(f))
                         {
                             var buttons = Descendants(f).OfType<Button>().ToList();
-                            Button b = buttons.FirstOrDefault(x => x.DialogResult == DialogResult.Yes) ?? f.GetType().GetField("btnOK", BindingFlags.NonPublic | BindingFlags.Public | BindingFlags.Instance)?.GetValue(f) as Button ?? f.AcceptButton as Button ?? buttons.FirstOrDefault(x => x.DialogResult == DialogResult.OK) ?? buttons.FirstOrDefault(x => x.Text == "OK");
+                            Button b = buttons.FirstOrDefault(x => x.DialogResult == DialogResult.Yes) ?? f.GetType().GetField("btnOK", BindingFlags.NonPublic | BindingFlags.Public | BindingFlags.Instance)?.GetValue(f) as Button ?? f.GetType().GetField("btnOk", BindingFlags.NonPublic | BindingFlags.Instance)?.GetValue(f) as Button ?? f.AcceptButton as Button ?? buttons.FirstOrDefault(x => x.DialogResult == DialogResult.OK) ?? buttons.FirstOrDefault(x => x.Text == "OK");
                             if (b == null) continue;
                             Dialogs.Add(f.GetType().Name + ": " + f.Text);
                             if (Fill.ContainsKey(f.GetType().Name)) Fill[f.GetType().Name](f);
@@ -241,6 +241,39 @@ namespace Embedded.Tests.PLCSketch
                 Assert.IsType<HMIAnalogNode>(level);
                 Assert.Same(group, level.Parent);
                 Assert.DoesNotContain(tele.Root.Nodes.Cast<HMINode>(), n => n == group);
+            }
+        }
+
+        // HMI > save to file / add from file (UIModifyHMITree): a device's group saved as an HMI file, then loaded back
+        // into the HMI; its points carry one code, so UIExternalHMIWizard asks a code range and a copy is made per code.
+        [Fact]
+        public void HMIFileIsSavedAndLoadedForACodeRange()
+        {
+            Project project = NewProject();
+            var hmi = new HMI { Name = "Devices", UseTele = true, HMIType = HMI.HMITypes.Namespace, ExportType = HMI.ExportTypes.THIRD_PART };
+            var inverter = new HMINodeGroup("Inverter");
+            hmi.Root.AddNode(inverter);
+            inverter.AddNode(new HMIAnalogNode { Name = "Fout", Code = 5, Address = 300200, Len = 2 });
+            inverter.AddNode(new HMIAnalogNode { Name = "Iout", Code = 5, Address = 300201, Len = 2 });
+            string file = Path.Combine(project.Path, "inverter.hmi");
+            using (var dlg = new UIModifyHMITree(hmi, project))
+            using (var answer = new Answerer(dlg) { FileName = file })
+            {
+                answer.Fill["UIExternalHMIWizard"] = f => { Get<NumericUpDown>(f, "udCodeL").Value = 3; Get<NumericUpDown>(f, "udCodeH").Value = 4; };
+                dlg.Show();
+                var trw = Get<TreeView>(dlg, "trw");
+                Select(trw, n => n.Tag is HMINodeGroup && ((HMINode)n.Tag).Name == "Inverter");
+                Menu(dlg, "m_mnuHMISaveToFile");
+                Assert.True(File.Exists(file));
+                trw.SelectedNode = trw.Nodes[0];
+                Menu(dlg, "m_mnuHMIAddFromFile");
+                Click(dlg, "btnOK");
+                Assert.Contains(answer.Dialogs, d => d.StartsWith("UIExternalHMIWizard"));
+                var groups = dlg.HMI.Root.Nodes.Cast<HMINodeGroup>().ToList();
+                Assert.Equal(new[] { "Inverter", "Dev_03H", "Dev_04H" }, groups.Select(g => g.Name));
+                Assert.All(groups[1].Nodes.Cast<HMIBaseNode>(), n => Assert.Equal(3, n.Code));
+                Assert.All(groups[2].Nodes.Cast<HMIBaseNode>(), n => Assert.Equal(4, n.Code));
+                Assert.Equal(new[] { "Fout", "Iout" }, groups[2].Nodes.Cast<HMINode>().Select(n => n.Name));
             }
         }
 
