@@ -347,14 +347,21 @@ namespace PLCSketch
 					this.mnu_SynopticZoom100.Checked = true;
 				}
 
-				// The grid and snap buttons mirror the activated synoptic's canvas state.
-				tlbDesShowGrid.Pushed = synoptic.SynopticContainer.ContainerCanvas.ShowGrid;
-				tlbDesSnap.Pushed = synoptic.SynopticContainer.ContainerCanvas.Snap;
+				SynopticGridButtons(synoptic);
 				this.MainForm_Resize(null, null);
 				return;
 			}
 
 			this.MainForm_Resize(null, null);
+		}
+
+		// Apart, because the synoptic's canvas is a WPF type: the handler above runs for every child window, also where
+		// WPF does not load (Mono).
+		private void SynopticGridButtons(UISynoptic synoptic)
+		{
+				// The grid and snap buttons mirror the activated synoptic's canvas state.
+				tlbDesShowGrid.Pushed = synoptic.SynopticContainer.ContainerCanvas.ShowGrid;
+				tlbDesSnap.Pushed = synoptic.SynopticContainer.ContainerCanvas.Snap;
 		}
 
 		private void MainForm_Resize(object sender, System.EventArgs e)

@@ -277,6 +277,25 @@ namespace Embedded.Tests.PLCSketch
             }
         }
 
+        // Supervision > scripts (double click): UIScriptEditor starts a project without a script from the entry code and
+        // hands the edited text back to the project when it closes.
+        [Fact]
+        public void ProjectScriptIsEdited()
+        {
+            Project project = NewProject();
+            project.Script = "";
+            using (var dlg = new global::PLCSketch.ScriptEditor.UIScriptEditor())
+            {
+                dlg.Show();
+                var code = dlg.Controls.Cast<Control>().SelectMany(c => new[] { c }.Concat(c.Controls.Cast<Control>())).OfType<TextBoxBase>().Single();
+                Assert.NotEqual("", code.Text);
+                Assert.Equal(code.Text, project.Script);
+                code.Text += "\n// pumps";
+                dlg.Close();
+            }
+            Assert.EndsWith("// pumps", project.Script);
+        }
+
         [Fact]
         public void HMIWizardGeneratesTheNamespaceOfThePLCs()
         {
