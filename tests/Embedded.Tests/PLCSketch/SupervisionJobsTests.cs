@@ -72,6 +72,18 @@ namespace Embedded.Tests.PLCSketch
             public void Dispose() { m_timer.Stop(); }
         }
 
+        // The supervision project as Project.Load leaves it (EditorHelper's and the project's): WPFProject.Load and
+        // CreateProject can't run under Mono (App is a WPF Application; the designer's resources carry a WPF attribute).
+        internal static void WithSupervision(Project project)
+        {
+            var wpf = new SelriVo.Designer.WPFProject();
+            Directory.CreateDirectory(Path.Combine(project.Path, "Supervision", "Images"));
+            typeof(SelriVo.Designer.WPFProject).GetField("m_projectpath", BindingFlags.NonPublic | BindingFlags.Instance).SetValue(wpf, new DirectoryInfo(Path.Combine(project.Path, "Supervision")));
+            typeof(SelriVo.Designer.EditorHelper).GetField("m_project", BindingFlags.NonPublic | BindingFlags.Static).SetValue(null, wpf);
+            project.WPFProject = wpf;
+            project.Historians = wpf.Historians = new SelriVo.Historian.HistorianConfiguration();
+        }
+
         internal static T Get<T>(object o, string field)
         {
             return (T)o.GetType().GetField(field, BindingFlags.NonPublic | BindingFlags.Instance | BindingFlags.Public).GetValue(o);
@@ -341,14 +353,7 @@ namespace Embedded.Tests.PLCSketch
         public void SupervisionProjectIsUploadedToTheServer()
         {
             Project project = SupervisionJobsTests.NewProject();
-            // The supervision project as Project.Load leaves it (EditorHelper's and the project's): WPFProject.Load and
-            // CreateProject can't run under Mono (App is a WPF Application; the designer's resources carry a WPF attribute).
-            var wpf = new SelriVo.Designer.WPFProject();
-            Directory.CreateDirectory(Path.Combine(project.Path, "Supervision", "Images"));
-            typeof(SelriVo.Designer.WPFProject).GetField("m_projectpath", BindingFlags.NonPublic | BindingFlags.Instance).SetValue(wpf, new DirectoryInfo(Path.Combine(project.Path, "Supervision")));
-            typeof(SelriVo.Designer.EditorHelper).GetField("m_project", BindingFlags.NonPublic | BindingFlags.Static).SetValue(null, wpf);
-            project.WPFProject = wpf;
-            project.Historians = wpf.Historians = new SelriVo.Historian.HistorianConfiguration();
+            SupervisionJobsTests.WithSupervision(project);
             HMI tele = (HMI)project.HMIs[0];
             project.GenerateHMIbyPLC(ref tele);
             var opc = project.WPFProject.OPCConfiguration;
