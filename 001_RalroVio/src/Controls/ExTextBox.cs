@@ -14,7 +14,8 @@ namespace RalroVio.Controls
 	public class ExTextBox : TextBox
 	{
 		public enum Filters {NONE=0,VARIABLE_NAME,FILE_NAME,TELEPHONE_NUMBER,HEX_NUMBER,UINTEGER_NUMBER,INTEGER_NUMBER,USHORT_NUMBER,SHORT_NUMBER,SBYTE_NUMBER,BYTE_NUMBER,REAL_NUMBER,DOUBLE_NUMBER,DOUBLE_POSITIVENUMBER,REAL_POSITIVENUMBER,REAL_NUMBERTABLE,ONLYTEXT,MATHEXPRESSION,BINARY_NUMBER,TRUEFALSE_NUMBER,UNSIGNEDINT_NUMBERTABLE,SIGNEDINT_NUMBERTABLE,	//Vanno aggiunti al fondo
-			// The names 006's dialogs give these same filters.
+			// The names 006's dialogs give these same filters (signedinteger and unsignedinteger: the panel variable
+			// editor reads their Value as double and ushort).
 			All=NONE, ALLANSIWITHCRLF=NONE, AllExcept=NONE, Allname=NONE, AlphaNumericPlusSpace=NONE, AlphaSpace=NONE,
 			ANSI=NONE, Any=NONE, ASCII=NONE, CodeString=NONE, DEFAULT=NONE, NoFilter=NONE, None=NONE, none=NONE, Normal=NONE,
 			Nothing=NONE, plain=NONE, SplitChar=NONE, Text=NONE, textstring=NONE, Unfiltered=NONE,
