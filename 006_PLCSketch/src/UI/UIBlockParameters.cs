@@ -1,6 +1,7 @@
 namespace PLCSketch.UI
 {
     using System;
+    using System.Collections.Generic;
     using System.Drawing;
     using System.Reflection;
     using System.Windows.Forms;
@@ -9,56 +10,86 @@ namespace PLCSketch.UI
     /// <summary>
     /// Parameters of a block (written from its caller, UIFBDProgram, for the blocks whose own
     /// dialog is not in the project): UICodeBlockBase's name and remark, and below them the
-    /// block's own settings (the public fields its class adds, of text, number, switch or list
-    /// type) one a row, taken back when OK is pressed.
+    /// block's own settings (the public fields and read/write properties its class adds, of
+    /// text, number, switch or list type) one a row, taken back when OK is pressed.
     /// </summary>
     public class UIBlockParameters : UICodeBlockBase
     {
-        private Block m_block;
-        private DataGridView grid = new DataGridView();
+        private ParameterGrid grid;
 
         public UIBlockParameters(Block block, FBDProgram program) : base(block, program)
         {
-            m_block = block;
-            grid.AllowUserToAddRows = grid.AllowUserToDeleteRows = false;
-            grid.RowHeadersVisible = false;
-            grid.Columns.Add("name", "");
-            grid.Columns.Add("value", "");
-            grid.Columns[0].ReadOnly = true;
-            grid.Columns[0].Width = 160;
-            grid.Columns[1].AutoSizeMode = DataGridViewAutoSizeColumnMode.Fill;
-            foreach (FieldInfo f in Fields())
-                grid.Rows.Add(f.Name, Convert.ToString(f.GetValue(block)));
+            grid = new ParameterGrid(block, t => t.IsSubclassOf(typeof(SketchBlock)) && t != typeof(CodeBlock) && t != typeof(CodeBlockc));
             grid.Dock = DockStyle.Bottom;
             grid.Height = Math.Min(300, 24 + grid.Rows.Count * 22);
             Height += grid.Height;
             Controls.Add(grid);
-            btnOK.Click += new EventHandler(btnOK_TakeParameters);
+            btnOK.Click += delegate { grid.Take(this, Text); };
         }
+    }
 
-        private System.Collections.Generic.List<FieldInfo> Fields()
-        {
-            System.Collections.Generic.List<FieldInfo> list = new System.Collections.Generic.List<FieldInfo>();
-            foreach (FieldInfo f in m_block.GetType().GetFields(BindingFlags.Public | BindingFlags.Instance))
-                if (f.DeclaringType.IsSubclassOf(typeof(SketchBlock)) && f.DeclaringType != typeof(CodeBlock)
-                    && (f.FieldType == typeof(string) || f.FieldType.IsPrimitive || f.FieldType.IsEnum))
-                    list.Add(f);
-            return list;
-        }
+    /// <summary>
+    /// The own settings of an object (a block or a board) one a row: the public fields and
+    /// read/write properties of simple type that the classes chosen by own declare (an override
+    /// belongs to the class that first declared it). Take writes back the values that were changed.
+    /// </summary>
+    public class ParameterGrid : DataGridView
+    {
+        private object m_target;
+        private List<MemberInfo> m_members = new List<MemberInfo>();
 
-        private void btnOK_TakeParameters(object sender, EventArgs e)
+        public ParameterGrid(object target, Predicate<Type> own)
         {
-            int row = 0;
-            foreach (FieldInfo f in Fields())
+            m_target = target;
+            AllowUserToAddRows = AllowUserToDeleteRows = false;
+            RowHeadersVisible = false;
+            Columns.Add("name", "");
+            Columns.Add("value", "");
+            Columns[0].ReadOnly = true;
+            Columns[0].Width = 160;
+            Columns[1].AutoSizeMode = DataGridViewAutoSizeColumnMode.Fill;
+            foreach (MemberInfo m in target.GetType().GetMembers(BindingFlags.Public | BindingFlags.Instance))
             {
-                string text = Convert.ToString(grid.Rows[row++].Cells[1].Value) ?? "";
+                PropertyInfo p = m as PropertyInfo;
+                if (!(m is FieldInfo) && (p == null || !p.CanRead || p.GetSetMethod() == null || p.GetIndexParameters().Length > 0
+                    || p.GetGetMethod().GetBaseDefinition().DeclaringType != p.DeclaringType))
+                    continue;
+                Type type = TypeOf(m);
+                if (own(m.DeclaringType) && (type == typeof(string) || type.IsPrimitive || type.IsEnum))
+                {
+                    m_members.Add(m);
+                    string text = Convert.ToString(m is FieldInfo ? ((FieldInfo)m).GetValue(target) : p.GetValue(target, null));
+                    Rows[Rows.Add(m.Name, text)].Cells[1].Tag = text;
+                }
+            }
+        }
+
+        private static Type TypeOf(MemberInfo m)
+        {
+            return m is FieldInfo ? ((FieldInfo)m).FieldType : ((PropertyInfo)m).PropertyType;
+        }
+
+        public void Take(IWin32Window owner, string caption)
+        {
+            EndEdit();
+            for (int row = 0; row < m_members.Count; row++)
+            {
+                MemberInfo m = m_members[row];
+                Type type = TypeOf(m);
+                string text = Convert.ToString(Rows[row].Cells[1].Value) ?? "";
+                if (text == (string)Rows[row].Cells[1].Tag)
+                    continue;
                 try
                 {
-                    f.SetValue(m_block, f.FieldType.IsEnum ? Enum.Parse(f.FieldType, text, true) : Convert.ChangeType(text, f.FieldType));
+                    object value = type.IsEnum ? Enum.Parse(type, text, true) : Convert.ChangeType(text, type);
+                    if (m is FieldInfo)
+                        ((FieldInfo)m).SetValue(m_target, value);
+                    else
+                        ((PropertyInfo)m).SetValue(m_target, value, null);
                 }
                 catch (Exception)
                 {
-                    MessageBox.Show(this, f.Name + ": " + text, Text, MessageBoxButtons.OK, MessageBoxIcon.Warning);
+                    MessageBox.Show(owner, m.Name + ": " + text, caption, MessageBoxButtons.OK, MessageBoxIcon.Warning);
                 }
             }
         }
