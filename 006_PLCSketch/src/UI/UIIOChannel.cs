@@ -7,13 +7,16 @@ namespace PLCSketch.UI
     /// <summary>
     /// Properties of one I/O channel of a controller (written from their caller, MainForm.2, which
     /// then renames the boards and carries the remark and the sensor into the channel's variable):
-    /// the channel's remark, and for an analog input its sensor among the EUs fit for its input.
+    /// the channel's remark; for an analog input its sensor among the EUs fit for its input and its
+    /// average samples, for an analog output whether its actuator is digital (what the lists show).
     /// </summary>
     public class UIIOChannel : Form
     {
         protected IO m_io;
         private TextBox txtRemark;
         private ComboBox cmbSensor;
+        private NumericUpDown numSamples;
+        private CheckBox chkDigital;
         private System.Collections.Generic.List<EU> m_sensors = new System.Collections.Generic.List<EU>();
 
         public UIIOChannel(IO io, PLC plc)
@@ -36,20 +39,31 @@ namespace PLCSketch.UI
                         if (eu.ID == adc.SensorID) cmbSensor.SelectedIndex = cmbSensor.Items.Count - 1;
                     }
                 Add("Sensore", cmbSensor, 40);
+                numSamples = new NumericUpDown();
+                numSamples.Maximum = 255;
+                numSamples.Value = adc.Samples;
+                Add("Media", numSamples, 68);
+            }
+            DAC dac = io as DAC;
+            if (dac != null)
+            {
+                chkDigital = new CheckBox();
+                chkDigital.Checked = dac.Digital;
+                Add("Digitale", chkDigital, 40);
             }
             Button ok = new Button();
             ok.Text = "OK";
-            ok.SetBounds(252, 76, 75, 25);
+            ok.SetBounds(252, 104, 75, 25);
             ok.Click += new EventHandler(ok_Click);
             Button cancel = new Button();
             cancel.Text = "Annulla";
             cancel.DialogResult = DialogResult.Cancel;
-            cancel.SetBounds(333, 76, 75, 25);
+            cancel.SetBounds(333, 104, 75, 25);
             Controls.Add(ok);
             Controls.Add(cancel);
             AcceptButton = ok;
             CancelButton = cancel;
-            ClientSize = new Size(420, 113);
+            ClientSize = new Size(420, 141);
             FormBorderStyle = FormBorderStyle.FixedDialog;
             StartPosition = FormStartPosition.CenterParent;
             MaximizeBox = MinimizeBox = false;
@@ -70,6 +84,10 @@ namespace PLCSketch.UI
             m_io.Remark = txtRemark.Text;
             if (cmbSensor != null && cmbSensor.SelectedIndex >= 0)
                 ((ADC)m_io).SensorID = m_sensors[cmbSensor.SelectedIndex].ID;
+            if (numSamples != null)
+                ((ADC)m_io).Samples = (byte)numSamples.Value;
+            if (chkDigital != null)
+                ((DAC)m_io).Digital = chkDigital.Checked;
             DialogResult = DialogResult.OK;
         }
     }
