@@ -106,9 +106,7 @@ namespace PLCSketch.UI
     public class UIMath2Args : UIBlockParameters { public UIMath2Args(Math2ArgsBlock b, FBDProgram p) : base(b, p) { } }
     public class UIPromoter : UIBlockParameters { public UIPromoter(PromoterBlock b, FBDProgram p) : base(b, p) { } }
     public class UIMasterC : UIBlockParameters { public UIMasterC(ComMasterC b, FBDProgram p) : base(b, p) { } }
-    public class UIVariable : UIBlockParameters { public UIVariable(VariableBlock b, FBDProgram p) : base(b, p) { } }
     public class UICompensator : UIBlockParameters { public UICompensator(CompensatorBlock b, FBDProgram p) : base(b, p) { } }
     public class UIPWM : UIBlockParameters { public UIPWM(PWMBlock b, FBDProgram p) : base(b, p) { } }
     public class UIProperty : UIBlockParameters { public UIProperty(PropertyAddressBlock b, FBDProgram p) : base(b, p) { } }
-    public class UIFixedAddress : UIBlockParameters { public UIFixedAddress(FixedCustomAddressBlock b, FBDProgram p) : base(b, p) { } }
 }
