@@ -3,7 +3,6 @@ using System.Collections;
 using System.IO;
 using System.Linq;
 using System.Reflection;
-using System.Threading;
 using System.Windows.Forms;
 using global::PLCSketch;
 using global::PLCSketch.UI;
@@ -13,8 +12,8 @@ using Xunit;
 namespace Embedded.Tests.PLCSketch
 {
     // The block and board jobs of the PLC editor, driven through the program's own objects as the
-    // main window drives them: a project with a PLC, an FBD program open in its editor, blocks
-    // dropped from library diagrams, their dialogs answered by a timer.
+    // main window drives them: a project with a PLC, its FBD editor, composers and board lists;
+    // each dialog is answered by a timer.
     public class BlockJobsTests
     {
         static readonly BindingFlags Any = BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Instance;
@@ -77,24 +76,6 @@ namespace Embedded.Tests.PLCSketch
         static void Set(ParameterGrid grid, string name, string value)
         {
             grid.Rows.Cast<DataGridViewRow>().First(r => (string)r.Cells[0].Value == name).Cells[1].Value = value;
-        }
-
-        // Drops a library diagram on the open sheet as the library tree's drag does.
-        static Block Drop(UIFBDProgram ui, Diagram lib)
-        {
-            FBD fbd = ui.Controls.OfType<Control>().SelectMany(Flatten).OfType<FBD>().First();
-            FBD.m_compatiblecopysource = "plc"; // what MainForm.LoadLibrary sets for the general library
-            var data = new DataObject();
-            data.SetData(lib);
-            typeof(FBD).GetMethod("FBD_DragDrop", Any).Invoke(fbd, new object[] { fbd, new DragEventArgs(data, 0, 10, 10, DragDropEffects.All, DragDropEffects.All) });
-            return (Block)((Diagram)ui.Program.Diagrams[0]).Blocks[((Diagram)ui.Program.Diagrams[0]).Blocks.Count - 1];
-        }
-
-        static System.Collections.Generic.IEnumerable<Control> Flatten(Control c)
-        {
-            yield return c;
-            foreach (Control x in c.Controls)
-                foreach (Control y in Flatten(x)) yield return y;
         }
 
         static void Invoke(object o, string method, params object[] args)
@@ -202,6 +183,47 @@ namespace Embedded.Tests.PLCSketch
             using (var list = new UIDOList(plc)) EditFirst<UIDO>(list, "lswDOs", "pump");
             Assert.Equal(new[] { "boiler", "valve", "pump on", "pump" },
                 new[] { plc.Boards.ADCs[0], plc.Boards.DACs[0], plc.Boards.DIs[0], plc.Boards.DOs[0] }.Cast<IO>().Select(io => io.Remark));
+        }
+
+        // A block of the sheet opened as UIFBDProgram opens it on a double click
+        // (ShowWindowCodeBlock picks the block's own dialog); its dialog is answered by set.
+        static void Edit<T>(UIFBDProgram ui, Block block, Action<T> set) where T : Form
+        {
+            ((Diagram)ui.Program.Diagrams[0]).AddBlock(block);
+            Answer(set);
+            Invoke(ui, "ShowWindowCodeBlock", block);
+        }
+
+        [Fact]
+        public void BlockFamiliesTakeTheirParametersFromTheirDialogs()
+        {
+            PLC plc = NewPLC();
+            FBDProgram prg = NewProgram(plc);
+            var run = new MemoryVariable { Name = "Run", Type = Pin.Types.Bool, Address = "VM.000010" };
+            plc.Variables.Add(run);
+            using (var ui = new UIFBDProgram(prg))
+            {
+                var timer = TimerBlock.CreateForLibrary(TimerBlock.TimerTypes.Type01);
+                Edit<UITimer>(ui, timer, f =>
+                {
+                    var grid = f.Controls.OfType<ParameterGrid>().Single();
+                    Set(grid, "TimerType", "Type02");
+                    Set(grid, "SPinternal", "True");
+                    Set(grid, "Setpoint", "1500");
+                });
+                Assert.Equal(TimerBlock.TimerTypes.Type02, timer.TimerType);
+                Assert.Equal(4, timer.PrimitiveModule.ISC);
+                Assert.Equal(1500, timer.Setpoint);
+                Assert.NotEqual(0, timer.PrimitiveModule.ConfigurationBuffer[8] & (1 << 3));
+
+                var variable = new VariableBlock("Bool?", new ArrayList { new Pin("Y", Pin.Types.Bool, true, 0, 999, Pin.PinType.Input) });
+                Edit<UIVariable>(ui, variable, f => ((SelectBox)FindField(f, "cmbVariables")).SelectedItem = run);
+                Assert.Equal(new object[] { "Run", run.ID, false, "VM.000010" }, new object[] { variable.Name, variable.VariableID, variable.Local, ((Pin)variable.Pins[0]).Address });
+
+                var fixedAddress = FixedCustomAddressBlock.CreateLibrary(Pin.Types.Bool, "Bool", "000000H:0", 0, 0, true);
+                Edit<UIFixedAddress>(ui, fixedAddress, f => ((Control)FindField(f, "txtName")).Text = "00012AH:3");
+                Assert.Equal(new object[] { 0x12A, (byte)3, "VI.00012a" }, new object[] { fixedAddress.YPin.AbsoluteAddress, fixedAddress.YPin.Bit, fixedAddress.YPin.Address });
+            }
         }
     }
 }
