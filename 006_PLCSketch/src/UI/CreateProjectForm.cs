@@ -8,7 +8,8 @@ namespace PLCSketch.UI
     /// <summary>
     /// New project (written from its caller, MainForm.m_mnuNewProject_Click): a name and the
     /// folder it goes in (the documents' projects folder at first). OK makes the project's own
-    /// folder there and gives the new Project, which the caller shows and saves.
+    /// folder there (Project.CreateDirectory) with its supervision project (CreateVSProject) and gives
+    /// the new Project, which the caller shows and saves.
     /// </summary>
     public class CreateProjectForm : Form
     {
@@ -70,15 +71,16 @@ namespace PLCSketch.UI
         {
             string name = txtName.Text.Trim();
             string path = txtFolder.Text.Trim() + "\\" + name;
-            if (name == "" || name.IndexOfAny(System.IO.Path.GetInvalidFileNameChars()) >= 0 || File.Exists(path + "\\" + name + ".prj"))
+            if (name == "" || name.IndexOfAny(System.IO.Path.GetInvalidFileNameChars()) >= 0 || Directory.Exists(path))
             {
                 MessageBox.Show(this, App.Resources.GetString("MESSAGE_NAMEMISSING"), Text, MessageBoxButtons.OK, MessageBoxIcon.Warning);
                 return;
             }
-            Directory.CreateDirectory(path);
             Project = new Project();
             Project.Name = name;
             Project.Path = path;
+            Project.CreateDirectory();
+            Project.CreateVSProject();
             DialogResult = DialogResult.OK;
         }
     }

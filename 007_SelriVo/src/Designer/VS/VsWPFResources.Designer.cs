@@ -26,7 +26,7 @@ namespace SelriVo.Designer.VS {
         internal static global::System.Resources.ResourceManager ResourceManager {
             get {
                 if (object.ReferenceEquals(resourceMan, null)) {
-                    global::System.Resources.ResourceManager temp = new global::System.Resources.ResourceManager("SelriVo.Designer.VS.VsWPFResources", typeof(VsWPFResources).Assembly);
+                    global::System.Resources.ResourceManager temp = new AssemblyResources("SelriVo.Designer.VS.VsWPFResources");
                     resourceMan = temp;
                 }
                 return resourceMan;
