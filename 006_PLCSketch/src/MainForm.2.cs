@@ -840,7 +840,7 @@ namespace PLCSketch
 
             // The property editor's item list is rebuilt on every fill, so it matches the tree
             // shown.
-            SelriVo.Designer.PropertyEditor.ItemsCollection = this.GetFlatTeleItems();
+            WPF(() => SelriVo.Designer.PropertyEditor.ItemsCollection = this.GetFlatTeleItems());
 
             if (selectedpath != "")
             {

@@ -738,7 +738,7 @@ namespace PLCSketch
                     RefillTeleAllarm();
                     RefillPLC();
                     RefillSynoptics();
-                    App.MainForm.PropertyEditor.SetAreas(m_project.AreasConfiguration.GetAreasList());
+                    WPF(() => App.MainForm.PropertyEditor.SetAreas(m_project.AreasConfiguration.GetAreasList()));
                 }
             }
             

@@ -22,6 +22,10 @@ namespace PLCSketch
         // (CreateDesigners): fields of WPF types would keep MainForm from loading where WPF does not (Mono).
         object m_propertyEditor, m_toolbox, m_toolboxdashboard, m_widgetpropertiesHosted;
         Control m_propertyEditorHost, m_toolboxHost;
+        // Steps that reach the WPF editors' classes run through WPF(), in a method of their own, and
+        // only where WPF loads: under Mono the rest of their caller runs without them.
+        internal static readonly bool WPFLoads = System.Type.GetType("System.Windows.Application, PresentationFramework, Version=4.0.0.0, Culture=neutral, PublicKeyToken=31bf3856ad364e35") != null;
+        internal static void WPF(System.Action step) { if (WPFLoads) step(); }
         internal SelriVo.Designer.PropertyEditor PropertyEditor { get { CreateDesigners(); return (SelriVo.Designer.PropertyEditor)m_propertyEditor; } }
         internal SelriVo.Designer.Toolbox Toolbox { get { CreateDesigners(); return (SelriVo.Designer.Toolbox)m_toolbox; } }
         internal SelriVo.Designer.Dashboard.ToolboxDashboard toolboxdashboard { get { CreateDesigners(); return (SelriVo.Designer.Dashboard.ToolboxDashboard)m_toolboxdashboard; } }

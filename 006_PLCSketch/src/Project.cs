@@ -1000,7 +1000,8 @@ namespace PLCSketch
 					project.AreasConfiguration = PLCSketch.AreasConfiguration.Load(d.FullName + "" + "\\Areas.xml");
                     // If the areas file is missing, the exception skips this line too, and the
                     // project keeps the empty configuration set in the constructor.
-                    App.MainForm.PropertyEditor.SetAreas(project.AreasConfiguration.GetAreasList());
+                    List<string> areas = project.AreasConfiguration.GetAreasList();
+                    MainForm.WPF(() => App.MainForm.PropertyEditor.SetAreas(areas));
 				}
 				catch { }
 

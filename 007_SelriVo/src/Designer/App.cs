@@ -9,6 +9,7 @@ namespace SelriVo.Designer
 
         }
 
-        public static int AppInstance = new Random(Guid.NewGuid().GetHashCode()).Next(0, 65535555);
+        // Kept in EditorHelper, which WPFProject.Load reaches also where this WPF class does not load (Mono).
+        public static int AppInstance { get { return EditorHelper.AppInstance; } set { EditorHelper.AppInstance = value; } }
     }
 }

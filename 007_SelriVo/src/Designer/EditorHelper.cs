@@ -50,6 +50,7 @@ namespace SelriVo.Designer
         private static object m_currentsynoptic; // object, so that EditorHelper loads where WPF does not (Mono)
 
         public static object ModuloSketchProject;
+        internal static int AppInstance = new Random(Guid.NewGuid().GetHashCode()).Next(0, 65535555);
 
         //properties
         public static SynopticEditor CurrentSynoptic

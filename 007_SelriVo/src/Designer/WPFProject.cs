@@ -164,7 +164,7 @@ namespace SelriVo.Designer
             // new one.
             this.m_engine = new Engine();
             // Gives this editor session a random instance number from 0 to 65535554.
-            App.AppInstance = new Random(Guid.NewGuid().GetHashCode()).Next(0, 65535555);
+            EditorHelper.AppInstance = new Random(Guid.NewGuid().GetHashCode()).Next(0, 65535555);
             this.m_vsproject = new Microsoft.Build.BuildEngine.Project(this.m_engine);
             try
             {
