@@ -52,6 +52,7 @@ namespace SelriVo.Designer
         public static object ModuloSketchProject;
         // The tele items the property editors offer (PropertyEditor.ItemsCollection).
         public static Dictionary<string, SelriVo.Serialization.OPCItemElement> ItemsCollection = null;
+        internal static int AppInstance = new Random(Guid.NewGuid().GetHashCode()).Next(0, 65535555);
 
         //properties
         public static SynopticEditor CurrentSynoptic
