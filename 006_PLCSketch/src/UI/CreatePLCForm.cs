@@ -6,12 +6,14 @@ namespace PLCSketch.UI
 
     /// <summary>
     /// New controller (written from its caller, MainForm.m_mnuAddPLC_Click): the user picks a
-    /// controller class of this program, a name and a code unused in the project, and an area. OK
+    /// family (PLC or a class derived straight from it) and a model of it (the family's class or one
+    /// derived from it), a name and a code unused in the project, and an area. OK
     /// builds the controller in PLC, bound to the project; the caller adds and saves it.
     /// </summary>
     public class CreatePLCForm : Form
     {
         private Project m_project;
+        private ComboBox cmbFamily;
         private ComboBox cmbType;
         private TextBox txtName;
         private NumericUpDown numCode;
@@ -22,13 +24,26 @@ namespace PLCSketch.UI
         public CreatePLCForm(Project project)
         {
             m_project = project;
+            cmbFamily = new ComboBox();
+            cmbFamily.DropDownStyle = ComboBoxStyle.DropDownList;
+            cmbFamily.Sorted = true;
             cmbType = new ComboBox();
             cmbType.DropDownStyle = ComboBoxStyle.DropDownList;
-            foreach (Type t in typeof(PLC).Assembly.GetTypes())
-                if (typeof(PLC).IsAssignableFrom(t) && !t.IsAbstract && t.GetConstructor(Type.EmptyTypes) != null)
-                    cmbType.Items.Add(t.Name);
             cmbType.Sorted = true;
-            cmbType.SelectedItem = "PLC";
+            foreach (Type t in typeof(PLC).Assembly.GetTypes())
+                if (t == typeof(PLC) || t.BaseType == typeof(PLC))
+                    cmbFamily.Items.Add(t.Name);
+            cmbFamily.SelectedIndexChanged += delegate
+            {
+                Type family = typeof(PLC).Assembly.GetType("PLCSketch." + cmbFamily.SelectedItem);
+                cmbType.Items.Clear();
+                foreach (Type t in typeof(PLC).Assembly.GetTypes())
+                    if ((t == family || (family != typeof(PLC) && family.IsAssignableFrom(t))) && !t.IsAbstract && t.GetConstructor(Type.EmptyTypes) != null)
+                        cmbType.Items.Add(t.Name);
+                cmbType.SelectedItem = family.Name;
+                if (cmbType.SelectedIndex < 0 && cmbType.Items.Count > 0) cmbType.SelectedIndex = 0;
+            };
+            cmbFamily.SelectedItem = "PLC";
             txtName = new TextBox();
             int n = project.PLCs.Count + 1;
             while (NameUsed("PLC" + n)) n++;
@@ -38,24 +53,25 @@ namespace PLCSketch.UI
             numCode.Maximum = 254;
             numCode.Value = project.GetNextAvailableDDCCode();
             txtArea = new TextBox();
-            Add("Tipo", cmbType, 12);
-            Add("Nome", txtName, 40);
-            Add("Codice", numCode, 68);
-            Add("Area", txtArea, 96);
+            Add("Famiglia", cmbFamily, 12);
+            Add("Modello", cmbType, 40);
+            Add("Nome", txtName, 68);
+            Add("Codice", numCode, 96);
+            Add("Area", txtArea, 124);
 
             Button ok = new Button();
             ok.Text = "OK";
-            ok.SetBounds(172, 132, 75, 25);
+            ok.SetBounds(172, 160, 75, 25);
             ok.Click += new EventHandler(ok_Click);
             Button cancel = new Button();
             cancel.Text = "Annulla";
             cancel.DialogResult = DialogResult.Cancel;
-            cancel.SetBounds(253, 132, 75, 25);
+            cancel.SetBounds(253, 160, 75, 25);
             Controls.Add(ok);
             Controls.Add(cancel);
             AcceptButton = ok;
             CancelButton = cancel;
-            ClientSize = new Size(340, 169);
+            ClientSize = new Size(340, 197);
             FormBorderStyle = FormBorderStyle.FixedDialog;
             StartPosition = FormStartPosition.CenterParent;
             MaximizeBox = MinimizeBox = false;

@@ -19,6 +19,7 @@ namespace Embedded.Tests.PLCSketch
         static Control invoker;
         public static MainForm Form;
         static readonly Queue<Action<Form>> answers = new Queue<Action<Form>>();
+        static readonly Dictionary<Form, DateTime> answered = new Dictionary<Form, DateTime>();
         public static readonly List<string> Seen = new List<string>();
         public static readonly string Root = Path.Combine(Path.GetTempPath(), "plcsketch-jobs-" + Guid.NewGuid().ToString("N").Substring(0, 6));
 
@@ -31,7 +32,7 @@ namespace Embedded.Tests.PLCSketch
             ui.SetApartmentState(ApartmentState.STA);
             ui.IsBackground = true;
             ui.Start();
-            for (int i = 0; i < 600 && (Form == null || !Form.IsHandleCreated || !Form.Visible); i++) { Thread.Sleep(100); Form = App.MainForm; }
+            for (int i = 0; i < 600 && (Form == null || !Form.IsHandleCreated); i++) { Thread.Sleep(100); Form = App.MainForm; }
             invoker = Form;
             // The splash runs a timer on a thread of its own: the jobs start when it has gone.
             for (int i = 0; i < 150; i++)
@@ -47,18 +48,35 @@ namespace Embedded.Tests.PLCSketch
                 t.Tick += delegate { AnswerDialogs(); };
                 t.Start();
             });
+            // The jobs start when the start-up's own questions (the last project reopened) are answered.
+            for (int quiet = 0, i = 0; quiet < 3 && i < 300; i++)
+            {
+                Thread.Sleep(200);
+                bool busy = (bool)invoker.Invoke((Func<bool>)(() => Application.OpenForms.Cast<Form>().Any(f => f != Form && f.Visible && !f.IsMdiChild)));
+                quiet = busy ? 0 : quiet + 1;
+            }
         }
 
         static void AnswerDialogs()
         {
             foreach (Form f in Application.OpenForms.Cast<Form>().ToList())
             {
-                if (f == Form || !f.Visible || !f.Modal) continue;
-                Seen.Add(f.GetType().Name + ": " + f.Text);
-                if (answers.Count > 0 && !f.GetType().FullName.StartsWith("System.Windows.Forms.MessageBox"))
-                    answers.Dequeue()(f);
-                else
-                    Press(f, DialogResult.Yes, DialogResult.OK);
+                if (f == Form || !f.Visible || f.IsMdiChild || f.InvokeRequired) continue;
+                string seen = f.GetType().Name + (f.Modal ? "" : " (not modal)") + ": " + f.Text;
+                if (Seen.Count == 0 || Seen[Seen.Count - 1] != seen) Seen.Add(seen);
+                // A dialog still open 3 s after its answer (a message box that missed the click) is answered again.
+                bool box = f.GetType().FullName.StartsWith("System.Windows.Forms.MessageBox");
+                if (!(f.Modal || box) || (answered.ContainsKey(f) && answered[f] > DateTime.Now.AddSeconds(-3))) continue;
+                bool again = answered.ContainsKey(f);
+                answered[f] = DateTime.Now;
+                // Answered from the message loop, not in the timer's tick: a message box that the
+                // answer opens gets answered too.
+                Action<Form> answer = box ? Yes : answers.Count > 0 && !again ? answers.Dequeue() : Ok;
+                f.BeginInvoke((MethodInvoker)delegate
+                {
+                    try { answer(f); }
+                    catch (Exception e) { Seen.Add("answer failed: " + e.Message + " in " + string.Join(",", Controls(f).Select(c => c.GetType().Name + " " + c.Name + " " + c.Text))); }
+                });
             }
         }
 
@@ -66,13 +84,16 @@ namespace Embedded.Tests.PLCSketch
         public static T Run<T>(Func<T> job)
         {
             Start();
+            Seen.Clear();
+            answers.Clear();
             T result = default(T);
             Exception failed = null;
-            invoker.Invoke((MethodInvoker)delegate
+            IAsyncResult done = invoker.BeginInvoke((MethodInvoker)delegate
             {
                 try { result = job(); } catch (Exception e) { failed = e; }
             });
-            if (failed != null) throw new Exception("job failed; dialogs: " + string.Join(" | ", Seen), failed);
+            if (!done.AsyncWaitHandle.WaitOne(120000)) failed = new TimeoutException();
+            if (failed != null) throw new Exception("job failed; windows: " + string.Join(" | ", Seen), failed);
             return result;
         }
 
@@ -122,18 +143,46 @@ namespace Embedded.Tests.PLCSketch
         // A control of a dialog by its field name.
         public static T Get<T>(Form f, string name) { return Field<T>(f, name); }
 
+        // A message box's Yes, else its OK: the box ends with that result.
+        static void Yes(Form box)
+        {
+            box.DialogResult = Controls(box).OfType<Button>().Any(b => b.Text.Replace("&", "") == "Yes") ? DialogResult.Yes : DialogResult.OK;
+        }
+
+
         public static void Press(Form f, params DialogResult[] results)
         {
             foreach (DialogResult r in results)
                 foreach (Button b in Controls(f).OfType<Button>())
-                    if (b.DialogResult == r && b.Visible) { b.PerformClick(); return; }
+                    if ((b.DialogResult == r || b.Text.Replace("&", "") == r.ToString()) && b.Visible) { b.PerformClick(); return; }
             ((Button)f.AcceptButton).PerformClick();
         }
 
+        // A file dialog: the file name typed in its name box, then Open.
+        public static void Open(Form f, string file)
+        {
+            Controls(f).OfType<ComboBox>().First(c => c.GetType() == typeof(ComboBox) && c.DropDownStyle == ComboBoxStyle.DropDown).Text = file;
+            Ok(f);
+        }
+
+        // The dialog's OK: its btnOK (a Button or the library's exButton), else its accept button.
         public static void Ok(Form f)
         {
-            if (f.AcceptButton != null) ((Button)f.AcceptButton).PerformClick();
-            else Press(f, DialogResult.OK);
+            Control ok = null;
+            for (Type t = f.GetType(); t != null && ok == null; t = t.BaseType)
+            {
+                FieldInfo fi = t.GetField("btnOK", BindingFlags.NonPublic | BindingFlags.Instance | BindingFlags.Public);
+                if (fi != null) ok = fi.GetValue(f) as Control;
+            }
+            if (ok == null && f.AcceptButton != null) ok = (Control)f.AcceptButton;
+            if (ok == null) { Press(f, DialogResult.OK); return; }
+            Click(ok);
+        }
+
+        public static void Click(Control c)
+        {
+            if (c is Button) ((Button)c).PerformClick();
+            else typeof(Control).GetMethod("OnClick", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(c, new object[] { EventArgs.Empty });
         }
 
         public static IEnumerable<Control> Controls(Control c)
