@@ -11,7 +11,7 @@ namespace SelriVo.Designer
             get
             {
                 if (resourceMan == null)
-                    resourceMan = new AssemblyResources("SelriVo.Designer.DesignerIconResources");
+                    resourceMan = new global::System.Resources.ResourceManager("SelriVo.Designer.DesignerIconResources", typeof(DesignerIconResources).Assembly);
                 return resourceMan;
             }
         }
@@ -481,20 +481,5 @@ namespace SelriVo.Designer
         internal static string VERTICAL_ALIGNMENT_BOTTOM { get { return ResourceManager.GetString("VERTICAL_ALIGNMENT_BOTTOM", Culture); } }
         internal static string VERTICAL_ALIGNMENT_CENTER { get { return ResourceManager.GetString("VERTICAL_ALIGNMENT_CENTER", Culture); } }
         internal static string VERTICAL_ALIGNMENT_TOP { get { return ResourceManager.GetString("VERTICAL_ALIGNMENT_TOP", Culture); } }
-    }
-
-    // ResourceManager(baseName, assembly) reads this assembly's attributes, and Mono can't load
-    // ThemeInfo's (its type is WPF's): this one reads the embedded .resources straight.
-    internal class AssemblyResources : global::System.Resources.ResourceManager
-    {
-        private readonly global::System.Resources.ResourceSet set;
-
-        public AssemblyResources(string baseName)
-        {
-            set = new global::System.Resources.ResourceSet(typeof(AssemblyResources).Assembly.GetManifestResourceStream(baseName + ".resources"));
-        }
-
-        public override string GetString(string name, global::System.Globalization.CultureInfo culture) { return set.GetString(name); }
-        public override object GetObject(string name, global::System.Globalization.CultureInfo culture) { return set.GetObject(name); }
     }
 }

@@ -26,7 +26,7 @@ namespace SelriVo.Designer.VS {
         internal static global::System.Resources.ResourceManager ResourceManager {
             get {
                 if (object.ReferenceEquals(resourceMan, null)) {
-                    global::System.Resources.ResourceManager temp = new AssemblyResources("SelriVo.Designer.VS.VsWPFResources");
+                    global::System.Resources.ResourceManager temp = new global::System.Resources.ResourceManager("SelriVo.Designer.VS.VsWPFResources", typeof(VsWPFResources).Assembly);
                     resourceMan = temp;
                 }
                 return resourceMan;
