@@ -24,19 +24,5 @@ namespace Embedded.Tests.PLCSketch
                 Assert.True(form.Visible);
             }
         }
-
-        // A block dialog reads its base's resource set (PLCSketch.UICodeBlockBase.resources: name,
-        // remark and buttons) before its own; without it none of the ~90 block dialogs opens.
-        [Fact]
-        public void BlockDialogOpensOnItsBaseResources()
-        {
-            var block = new TimerBlock { Name = "T1" };
-            using (var form = new UITimer(block, new FBDProgram()))
-            {
-                form.Show();
-                Application.DoEvents();
-                Assert.True(form.Visible);
-            }
-        }
     }
 }

@@ -6,7 +6,7 @@ using PLCSketch;
 using RalroVio.Controls;
 using Xunit;
 
-namespace Embedded.Tests.PLCSketch
+namespace Embedded.Tests.PLCSketchModel
 {
     // The model of 006 (controllers, boards, blocks, compiler, library) driven as the main window
     // drives it: App's output and activity views set, a project folder, PLCs added as

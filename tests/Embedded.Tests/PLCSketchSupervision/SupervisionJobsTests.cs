@@ -11,7 +11,7 @@ using Embedded.Tests.Services;
 using global::PLCSketch.UI.HMIDesigner;
 using Xunit;
 
-namespace Embedded.Tests.PLCSketch
+namespace Embedded.Tests.PLCSketchSupervision
 {
     // The HMI, operator-panel and supervision jobs, driven through the dialogs and project objects as MainForm's handlers do.
     public class SupervisionJobsTests
@@ -332,7 +332,7 @@ namespace Embedded.Tests.PLCSketch
     }
 }
 
-namespace Embedded.Tests.PLCSketch
+namespace Embedded.Tests.PLCSketchSupervision
 {
     // The server with its agent where UIExportWeb looks for it: the server's host, port 9999.
     public class AgentOn9999 : ServicesFixture { public AgentOn9999() : base(9999) { } }

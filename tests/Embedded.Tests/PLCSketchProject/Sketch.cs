@@ -7,12 +7,19 @@ using System.Threading;
 using System.Windows.Forms;
 using global::PLCSketch;
 
-namespace Embedded.Tests.PLCSketch
+namespace Embedded.Tests.PLCSketchProject
 {
     // The main window as a user drives it: it is started once (as App.Main starts it) on its own
     // UI thread; a test picks a menu entry (a MainForm handler) with a tree node selected, and the
     // dialogs that open are answered in turn by the actions queued with Answer (a message box with
     // its Yes/OK button when none is queued).
+    // The main window is closed as a user closes it (its closing ends the I/O engine's thread), so
+    // that the test process can end.
+    public sealed class SketchExit : IDisposable
+    {
+        public void Dispose() { Sketch.Close(); }
+    }
+
     static class Sketch
     {
         static Thread ui;
@@ -22,6 +29,14 @@ namespace Embedded.Tests.PLCSketch
         static readonly Dictionary<Form, DateTime> answered = new Dictionary<Form, DateTime>();
         public static readonly List<string> Seen = new List<string>();
         public static readonly string Root = Path.Combine(Path.GetTempPath(), "plcsketch-jobs-" + Guid.NewGuid().ToString("N").Substring(0, 6));
+
+        public static void Close()
+        {
+            if (Form == null) return;
+            Form.BeginInvoke(new Action(Form.Close));
+            ui.Join(30000);
+            typeof(Channel).GetMethod("Exit", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(App.Channel, null);
+        }
 
         static void Start()
         {

@@ -5,11 +5,11 @@ using System.Windows.Forms;
 using global::PLCSketch;
 using Xunit;
 
-namespace Embedded.Tests.PLCSketch
+namespace Embedded.Tests.PLCSketchProject
 {
     // The project, controller, program and tool jobs of the main window, each picked from its menu
     // (the MainForm handler) with the explorer node selected that the menu belongs to.
-    public class ProjectJobsTests
+    public class ProjectJobsTests : IClassFixture<SketchExit>
     {
         static int count;
 

@@ -9,7 +9,7 @@ using global::PLCSketch.UI;
 using RalroVio.Controls;
 using Xunit;
 
-namespace Embedded.Tests.PLCSketch
+namespace Embedded.Tests.PLCSketchBlocks
 {
     // The block and board jobs of the PLC editor, driven through the program's own objects as the
     // main window drives them: a project with a PLC, its FBD editor, composers and board lists;
