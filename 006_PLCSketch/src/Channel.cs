@@ -550,17 +550,15 @@ namespace PLCSketch
                 {
 
                     bool result;
-                    // Payloads over 64 bytes go out in 64-byte chunks at rising addresses. The
-                    // last chunk reuses the 64-byte array, so bytes left over from the previous
-                    // chunk are sent too. For example, a 100-byte write sends 64 bytes, then 36
-                    // new bytes plus 28 stale ones.
+                    // Payloads over 64 bytes go out in 64-byte chunks at rising addresses; the
+                    // last chunk holds what is left.
                     if (buffer.Length > 64)
                     {
                         int startlocaladdress = 0;
-                        byte[] localbuffer = new byte[64];
                         while (startlocaladdress < buffer.Length)
                         {
                             int lengthdatatowrite = Math.Min(64, buffer.Length - startlocaladdress);
+                            byte[] localbuffer = new byte[lengthdatatowrite];
                             Array.Copy(buffer, startlocaladdress, localbuffer, 0, lengthdatatowrite);
                             result = m_channel.WriteConstantMemory(protocol, code, address + startlocaladdress, localbuffer, out error);
                             if (result == false)

@@ -149,8 +149,8 @@ namespace PLCSketch
                     // For example, "1F40" becomes 8000.
                     pCnfgVersions = Convert.ToInt32(((string)properties["CONFIGURATIONBUFFERVERSIONS_ADDRESS"]), 16);
 
-                    byte[] buffer = new byte[16];
-                    byte[] buffeRTOS = new byte[3];
+                    byte[] buffer = new byte[0x20];
+                    byte[] buffeRTOS = new byte[9];
                     // lettura BUFFER versioni
 
                     if (App.Channel.ReadMemory(plc.Code, pCnfgVersions, 0x20, ref buffer) && //lettura versioni

@@ -73,8 +73,8 @@ namespace PLCSketch
                         deviceaddress = (byte)(1 | (plc.Boards.boardslist[0] as BoardBase).SlotMask);
                     }
 
-                    // Is StandAlonePLC ?
-                    else if (plc is StandAlonePLC)
+                    // Is DDCCompact ?
+                    else if (plc is DDCCompact)
                     {
                         // Yes
 

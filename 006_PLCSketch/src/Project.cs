@@ -2708,12 +2708,12 @@ namespace PLCSketch
 			SelriVo.IO.Drivers.Protocols.Protocols proto =  SelriVo.IO.Drivers.Protocols.Protocols.ADDRESSDECODER;
 			foreach (PLC plc in this.PLCs)
 			{
-				// Controllers of this type follow the application connection type: 0 means IP,
-				// anything else means serial. Any other PLC with the code gets the address
+				// Controllers of this type follow the application connection type: 0 (serial)
+				// means serial, anything else means IP. Any other PLC with the code gets the address
 				// decoder, which is also the answer when the code is unknown.
 				if (plc.Code == code && (plc as DDCWce) != null)
 				{
-					if((int)App.ConnectionType == 0)
+					if((int)App.ConnectionType != 0)
 					{
 						return SelriVo.IO.Drivers.Protocols.Protocols.MULTIPROTOCOL_SELRIVOOVERIP;
 					}

@@ -10,9 +10,11 @@ namespace PLCSketch
     /// download of one or all controllers after UploadConfigurationForm, MainForm.12's calibration
     /// ("farm") block, MainForm.PLC's check that reads the linker symbols). Each image goes to flash
     /// the way MainForm.plcmenu writes a configuration: the controller's OS and scheduler stopped,
-    /// the 1024-byte pages under the image erased, the image written, the controller reset.
-    /// The boards' own images of a DDC Compact (UploadConfigurationBoards, UploadFieldBoards) are not
-    /// written: no file shows how they reach the boards.
+    /// the 1024-byte pages under the image erased, the image written, the controller reset. The
+    /// setpoints lie in RAM (the setpoint dialogs write them with WriteRam) and are written there.
+    /// Communication errors are reported in the output window, as the other PLC commands do
+    /// (the callers catch nothing). The boards' own images of a DDC Compact (UploadConfigurationBoards,
+    /// UploadFieldBoards) are not written: no file shows how they reach the boards.
     /// </summary>
     public class Uploader
     {
@@ -39,22 +41,35 @@ namespace PLCSketch
                 foreach (PLC plc in plcs)
                 {
                     if (plc == null || !plc.Upload) continue;
-                    if (App.Abort) throw new UserInterruptException();
+                    if (App.Abort) break;
                     App.SetAction(plc.Name);
-                    if (!App.Channel.Ping(plc.Code))
+                    try
                     {
-                        App.AddOutputString(string.Format("{0} ({1:X2}H): no answer", plc.Name, plc.Code));
-                        continue;
+                        if (!App.Channel.Ping(plc.Code))
+                        {
+                            App.AddOutputString(string.Format(App.Resources.GetString("UPLOAD_ERROR_PLCNOTCONNECT"), plc.Name, plc.Code, App.Channel.Port));
+                            continue;
+                        }
+                        plc.StopOS();
+                        plc.StopPrograms();
+                        if (plc.Settings.Upload) WriteImage(plc, plc.ConfigurationHEXFilePath, true);
+                        if (plc.UploadField) WriteImage(plc, plc.FieldHEXFilePath, true);
+                        if (plc.UploadPrograms) WriteImage(plc, plc.ProgramsHEXFilePath, true);
+                        if (plc.UploadSetpoints) WriteImage(plc, plc.SetpointsHEXFilePath, false);
+                        plc.Reset();
+                        plc.DownloadDate = DateTime.Now;
+                        App.AddOutputString(string.Format("{0} ({1:X2}H): {2} {3}", plc.Name, plc.Code, App.Resources.GetString("UPLOAD_SUCCEDEED"), DateTime.Now.ToLongTimeString()));
                     }
-                    plc.StopOS();
-                    plc.StopPrograms();
-                    if (plc.Settings.Upload) WriteImage(plc, plc.ConfigurationHEXFilePath);
-                    if (plc.UploadField) WriteImage(plc, plc.FieldHEXFilePath);
-                    if (plc.UploadPrograms) WriteImage(plc, plc.ProgramsHEXFilePath);
-                    if (plc.UploadSetpoints) WriteImage(plc, plc.SetpointsHEXFilePath);
-                    plc.Reset();
-                    plc.DownloadDate = DateTime.Now;
-                    App.AddOutputString(string.Format("{0} ({1:X2}H): {2}", plc.Name, plc.Code, DateTime.Now.ToLongTimeString()));
+                    catch (LorleLor.IO.IOException e)
+                    {
+                        App.OutputComChannelError(e, plc);
+                        App.AddOutputString(string.Format("{0} ({1:X2}H): {2}", plc.Name, plc.Code, App.Resources.GetString("UPLOAD_FAILED")));
+                    }
+                    catch (UserInterruptException)
+                    {
+                        App.AddOutputString(string.Format("{0} ({1:X2}H): {2}", plc.Name, plc.Code, App.Resources.GetString("UPLOAD_FAILED")));
+                        break;
+                    }
                 }
             }
             finally
@@ -78,6 +93,12 @@ namespace PLCSketch
                 App.Channel.EraseFlash(plc.Code, address / FLASH_PAGE, (buffer.Length + FLASH_PAGE - 1) / FLASH_PAGE);
                 App.Channel.WriteFlash(plc.Code, address, buffer);
                 plc.Reset();
+                App.AddOutputString(string.Format("{0} ({1:X2}H): FARM_BLOCK {2}", plc.Name, plc.Code, App.Resources.GetString("UPLOAD_SUCCEDEED")));
+            }
+            catch (LorleLor.IO.IOException e)
+            {
+                App.OutputComChannelError(e, plc);
+                App.AddOutputString(string.Format("{0} ({1:X2}H): FARM_BLOCK {2}", plc.Name, plc.Code, App.Resources.GetString("UPLOAD_FAILED")));
             }
             finally
             {
@@ -85,9 +106,9 @@ namespace PLCSketch
             }
         }
 
-        // One HEX image: its records laid out from the lowest address (gaps stay 0xFF, as erased
-        // flash reads), the pages it spans erased, then written.
-        private void WriteImage(PLC plc, string path)
+        // One HEX image: to flash, the pages it spans erased first; to RAM as it is. Each run of
+        // contiguous records is written as one block.
+        private void WriteImage(PLC plc, string path, bool flash)
         {
             if (!File.Exists(path))
             {
@@ -99,19 +120,16 @@ namespace PLCSketch
             try
             {
                 int start = 0, end = 0;
-                if (!inhx.ReadFile(path) || !inhx.GetAddressBounds(ref start, ref end)) return;
-                byte[] image = new byte[end - start + 1];
-                for (int i = 0; i < image.Length; i++) image[i] = 0xFF;
-                while (!inhx.EndOfFile())
+                if (!inhx.ReadFile(path) || !inhx.GetAddressBounds(ref start, ref end) || end < start) return;
+                if (flash) App.Channel.EraseFlash(plc.Code, start / FLASH_PAGE, end / FLASH_PAGE - start / FLASH_PAGE + 1);
+                int address;
+                byte[] buffer;
+                while (inhx.GetBufferExtended(out address, out buffer))
                 {
-                    int address;
-                    byte[] buffer;
-                    inhx.GetBuffer(out address, out buffer);
-                    Array.Copy(buffer, 0, image, address - start, buffer.Length);
+                    if (App.Abort) throw new UserInterruptException();
+                    if (flash) App.Channel.WriteFlash(plc.Code, address, buffer);
+                    else App.Channel.WriteRam(plc.Code, address, buffer);
                 }
-                int firstpage = start / FLASH_PAGE;
-                App.Channel.EraseFlash(plc.Code, firstpage, end / FLASH_PAGE - firstpage + 1);
-                App.Channel.WriteFlash(plc.Code, start, image);
             }
             finally
             {

@@ -2,7 +2,8 @@
 // product. It answers Modbus RTU/TCP and the boards' own frame (eZ80, SelriVo serial, SelriVo over
 // IP, Modulo: see 010 eZ80Protocol.cs) from its own memory: RAM, constant memory (EEPROM), flash,
 // registers, coils and holding registers (discrete inputs mirror the coils, input registers the
-// holding registers). What is written is what is read back. It listens on TCP and UDP, serves a
+// holding registers). What is written is what is read back. Constant memory lies in the RAM
+// address space, as the eZ80's flash does: a RAM read where RAM was never written reads it. It listens on TCP and UDP, serves a
 // serial line (one end of a socat pty pair), and can connect in to a reverse-TCP listener.
 //   mono Device.exe [--tcp PORT] [--udp PORT] [--serial PATH] [--connect HOST:PORT]
 //                   [--id TEXT] [--nodes 1,2] [--crcfault NODE]
@@ -244,6 +245,13 @@ namespace Stubs.Device
             return r;
         }
 
+        byte[] Mem(long a, int n)
+        {
+            byte[] r = new byte[n];
+            for (int i = 0; i < n; i++) { byte v; r[i] = m_ram.TryGetValue(a + i, out v) || m_eeprom.TryGetValue(a + i, out v) ? v : (byte)0; }
+            return r;
+        }
+
         static void Set(Dictionary<long, byte> m, long a, byte[] f, int o, int n)
         {
             for (int i = 0; i < n; i++) m[a + i] = f[o + i];
@@ -295,9 +303,9 @@ namespace Stubs.Device
             {
                 case 0x64:
                     List<byte> all = new List<byte>();
-                    for (int i = 0; i < f[o + 1]; i++) all.AddRange(Get(m_ram, Addr(f, o + 2 + 4 * i, 3), f[o + 5 + 4 * i], 0));
+                    for (int i = 0; i < f[o + 1]; i++) all.AddRange(Mem(Addr(f, o + 2 + 4 * i, 3), f[o + 5 + 4 * i]));
                     return Data(fc, all.ToArray());
-                case 0x65: return Data(fc, Get(m_ram, Addr(f, o + 1, 3), f[o + 4], 0));
+                case 0x65: return Data(fc, Mem(Addr(f, o + 1, 3), f[o + 4]));
                 case 0x66: Set(m_ram, Addr(f, o + 1, 3), f, o + 5, f[o + 4]); return Data(fc, new byte[0]);
                 case 0x67:
                     long ba = Addr(f, o + 1, 3);

@@ -78,12 +78,8 @@ namespace PLCSketch.UI
 		public UIChannelsSettings()
 		{ 
 			InitializeComponent();
-			List<string> LstCOM = new List<string>(30);
-			// X runs from 1 to 29, giving COM1 to COM29, which is 29 entries.
-			for (Int32 X=1; X<30; X++)
-			{
-				LstCOM.Add("COM" + X.ToString());
-			}
+			// The serial ports this machine has.
+			List<string> LstCOM = new List<string>(SerialPort.GetPortNames());
 			cmbCom.DataSource = new BindingSource(LstCOM,null);
 			List<Int32> LstBaudRate = new List<int>() { 300, 600, 1200, 2400, 4800, 9600, 19200, 38400, 57600, 115200 };
 			cmbBaudRate.DataSource = new BindingSource(LstBaudRate,null);

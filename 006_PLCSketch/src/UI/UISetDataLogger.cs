@@ -991,7 +991,7 @@ namespace PLCSketch.UI
 			dl.PLCCode = m_block.GetPLC().Code;
 
 			// Comunicatore COM
-			SerialCom com = new SerialCom (App.Channel, new object());
+			SerialCom com = new SerialCom (App.Channel, App.MainForm.DebugSemaphore);
 			// Form grafico
 			DataLoggers.UIDataLogger form = new DataLoggers.UIDataLogger (dl, com);
 			// The chart opens as a non-modal MDI child of the main window and stays open after
