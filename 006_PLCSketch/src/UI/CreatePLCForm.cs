@@ -92,6 +92,7 @@ namespace PLCSketch.UI
             plc.Project = m_project;
             plc.Name = name;
             plc.Code = code;
+            plc.LastWrittenCode = code;
             plc.Area = txtArea.Text.Trim();
             plc.Master = m_project.PLCs.Count == 0;
             PLC = plc;

@@ -35,13 +35,18 @@ namespace Embedded.Tests.PLCSketch
                     project = Sketch.Form.Project;
                     plc = project.PLCs[0];
                     Sketch.Form.CurrentPLC = plc;
-                    Sketch.Click("m_mnuPLCCompile_Click");
+                    // The compiler's long log goes to a window of its own: Mono's TextBox, scrolling
+                    // it under Xvfb, waits on X (XIfEvent) for good.
+                    TextBox output = App.OutputWindow;
+                    App.OutputWindow = new TextBox();
+                    try { Sketch.Click("m_mnuPLCCompile_Click"); } finally { App.OutputWindow = output; }
                 }
                 if (Sketch.Form.Project != project) Sketch.Form.Project = project;
                 Sketch.Form.CurrentPLC = plc;
                 App.TcpIpChannelSettings.Address = "127.0.0.1";
                 App.TcpIpChannelSettings.Port = port;
                 App.ConnectionType = global::PLCSketch.Channel.ConnectionTypes.TCPIPConnection;
+                App.OutputWindow.Text = "";
             });
         }
 
@@ -80,7 +85,7 @@ namespace Embedded.Tests.PLCSketch
         public void DownloadToTheCurrentPLC()
         {
             Sketch.Run(() => Sketch.Click("m_mnuPLCDownload_Click"));
-            Assert.Contains("CPU (01H): Succeeded", Output);
+            Assert.True(Output.Contains("CPU (01H): Succeeded"), Output);
             byte[] config = Hex(plc.ConfigurationHEXFilePath, out int caddress), field = Hex(plc.FieldHEXFilePath, out int faddress);
             Assert.Equal(config, Memory(caddress, config.Length));
             Assert.Equal(field, Memory(faddress, field.Length));
