@@ -9,7 +9,8 @@ namespace Embedded.Tests.PLCSketchProject
 {
     // The project, controller, program and tool jobs of the main window, each picked from its menu
     // (the MainForm handler) with the explorer node selected that the menu belongs to.
-    public class ProjectJobsTests : IClassFixture<SketchExit>
+    [Collection("Sketch")]
+    public class ProjectJobsTests
     {
         static int count;
 

@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using Xunit;
 using System.IO;
 using System.Linq;
 using System.Reflection;
@@ -19,6 +20,9 @@ namespace Embedded.Tests.PLCSketchProject
     {
         public void Dispose() { Sketch.Close(); }
     }
+
+    [CollectionDefinition("Sketch")]
+    public class SketchCollection : ICollectionFixture<SketchExit> { }
 
     static class Sketch
     {

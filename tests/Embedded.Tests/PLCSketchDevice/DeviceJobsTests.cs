@@ -6,14 +6,16 @@ using global::PLCSketch;
 using LorleLor.Serialization;
 using Stubs.Device;
 using Xunit;
+using Embedded.Tests.PLCSketchProject;
 
-namespace Embedded.Tests.PLCSketch
+namespace Embedded.Tests.PLCSketchDevice
 {
     /// <summary>
     /// The PLC menu's device jobs from the main window against the device stand-in: a project with
     /// one controller (code 1) compiled into its HEX images, the TCP channel setting pointing at the
     /// stand-in on loopback.
     /// </summary>
+    [Collection("Sketch")]
     public class DeviceJobsTests : IDisposable
     {
         static Project project;
