@@ -520,7 +520,7 @@ namespace PLCSketch
 					client.DownloadStringCompleted += client_DownloadStringCompleted;
 					// The result arrives later in client_DownloadStringCompleted; the settings are
 					// saved now, before the download finishes.
-					client.DownloadStringAsync (new Uri (App.Settings.UpdateUrl));
+					client.DownloadStringAsync (new Uri ("http://updates.example//Software//UpdateModuloSketch6.xml"));
 					App.Settings.LastUpdateCheck = DateTime.Now;
 				}
 				catch

@@ -17,9 +17,6 @@ namespace PLCSketch
 
         public bool CheckUpdate { get; set; }
 
-        // Where the once-a-day check reads the latest version (MainForm_Load); Settings.xml can point it elsewhere.
-        public string UpdateUrl { get; set; }
-
         #endregion
 
         #region Costructors
@@ -31,7 +28,6 @@ namespace PLCSketch
         {
             LastUpdateCheck = DateTime.MinValue;
             CheckUpdate = true;
-            UpdateUrl = "http://updates.example//Software//UpdateModuloSketch6.xml";
         }
 
         #endregion

@@ -6,7 +6,7 @@ using Xunit;
 namespace Embedded.Tests.PLCSketch
 {
     // Settings.xml as App.Main reads it: a missing file throws (Main then writes the defaults), and a
-    // file from before the update URL was a setting keeps the URL the code names, with checking on.
+    // file that lacks a setting keeps its default (update checking on).
     public class StartSettingsTests
     {
         [Fact]
@@ -19,7 +19,6 @@ namespace Embedded.Tests.PLCSketch
             File.Delete(file);
             Assert.Equal(new DateTime(2020, 1, 2), s.LastUpdateCheck);
             Assert.True(s.CheckUpdate);
-            Assert.Equal(new ModuloSketchAppSettings().UpdateUrl, s.UpdateUrl);
         }
     }
 }
