@@ -23,7 +23,7 @@ namespace PLCSketch
 			if (flat)
 			{
 				// Cerco sempre come salvare il nodo della libreria utente
-				if (m_usernode == null && librarydir.FullName == App.GetDocumentsPath() + @"\Libreria\Moduli Utente")
+				if (m_usernode == null && librarydir.FullName == new DirectoryInfo(App.GetDocumentsPath() + @"\Libreria\Moduli Utente").FullName)
 					m_usernode = librarynode;
 
 				// Scorro tutte le sottodirectory
@@ -65,7 +65,7 @@ namespace PLCSketch
 			librarynode.Tag = librarydir.FullName;
 
 			// Cerco sempre come salvare il nodo della libreria utente
-			if (m_usernode == null && librarydir.FullName == App.GetDocumentsPath() + @"\Libreria\Moduli Utente")
+			if (m_usernode == null && librarydir.FullName == new DirectoryInfo(App.GetDocumentsPath() + @"\Libreria\Moduli Utente").FullName)
 				m_usernode = librarynode;
 
 			// Scorro tutte le sottodirectory
@@ -176,7 +176,7 @@ namespace PLCSketch
 						// The node is removed before it is inserted so it is never in the
 						// collection twice. Lines that match nothing do not advance index.
 						nodes.RemoveAt(relseindex);
-						nodes.Insert(index, relnode);
+						nodes.Insert(Math.Min(index, nodes.Count), relnode);
 						if (strings.Length == 2)
 						{
 							// A non-numeric image part throws FormatException out of this method.

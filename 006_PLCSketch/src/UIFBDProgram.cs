@@ -636,7 +636,7 @@ namespace PLCSketch
 			{
 				// messaggio di avviso esportazione nella libreria globale
 				DialogResult dr = DialogResult.Yes;
-				string docdir = App.GetDocumentsPath()+"\\Libreria";
+				string docdir = new DirectoryInfo(App.GetDocumentsPath()+"\\Libreria").FullName;
 				// Asks for confirmation when the chosen file is not under the documents library
 				// folder. The test is a case-sensitive prefix comparison of the path.
 				if(exportdlg.FileName.Length<docdir.Length || exportdlg.FileName.Substring(0,docdir.Length)!=docdir)
