@@ -86,25 +86,6 @@ namespace Embedded.Tests.PLCSketchBlocks
             o.GetType().GetMethod(method, Any).Invoke(o, args);
         }
 
-        [Fact]
-        public void ComposerSetsABoardsPropertiesInItsDialog()
-        {
-            PLC plc = NewPLC();
-            using (var composer = new UIPLCComposer(plc))
-            {
-                composer.Show();
-                var graph = (GraphPlc)FindField(composer, "graphPLC");
-                var com = new ML_COMBoard(plc);
-                graph.AddBoard(com, null);
-                var modbus = new ModbusBoard(plc);
-                graph.AddBoard(modbus, com);
-                Answer<UIModbusBoard>(f => ((DataGridView)FindField(f, "grid")).Rows.Add((byte)3, 100, 4, ModbusBoard.MapType.AI, false));
-                Invoke(composer, "graphPLC_DoubleClickOnSlot", new GraphPlc.ClickOnSlotArgs(modbus, com));
-                Assert.Equal(new byte[] { 1, 3, 99, 0, 4, 0, 0 }, modbus.ConfigurationBuffer1.Take(7).ToArray());
-                Assert.Equal(4, modbus.ADCs.Count);
-            }
-        }
-
         static void DoubleClick(Form composer, Board board, Board parent)
         {
             Invoke(composer, "graphPLC_DoubleClickOnSlot", new GraphPlc.ClickOnSlotArgs(board, parent));
@@ -230,12 +211,12 @@ namespace Embedded.Tests.PLCSketchBlocks
         }
     }
 
-    // The sheet jobs from the main window: a project with a PLC and a program whose sheet is open,
-    // worked with the mouse and the sheet's menu as a user works it. (Blocks dragged from the
+    // The jobs from the main window: a project with a PLC and a program whose sheet is open, worked
+    // with the PLC menu, the mouse and the sheet's menu as a user works them. (Blocks dragged from the
     // library tree are pasted as clones, which the serializer makes from the entry assembly's
     // classes: PLCSketch.exe in the program, xunit's here; so the blocks are put on the sheet.)
     [Collection("Sketch")]
-    public class SheetJobsTests
+    public class MainWindowJobsTests
     {
         static readonly BindingFlags Any = BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Instance;
         static FBD sheet;
@@ -256,7 +237,7 @@ namespace Embedded.Tests.PLCSketchBlocks
             {
                 Sketch.Answer(f => { Sketch.Get<TextBox>(f, "txtName").Text = "Blocks"; Sketch.Get<TextBox>(f, "txtFolder").Text = Sketch.Root; Sketch.Ok(f); });
                 Sketch.Click("m_mnuNewProject_Click");
-                Sketch.Answer(f => { Sketch.Get<TextBox>(f, "txtName").Text = "CPU"; Sketch.Ok(f); });
+                Sketch.Answer(f => { Sketch.Get<ComboBox>(f, "cmbFamily").SelectedItem = "PLC"; Sketch.Get<TextBox>(f, "txtName").Text = "CPU"; Sketch.Ok(f); });
                 Sketch.Click("m_mnuAddPLC_Click");
                 Sketch.Select(n => n is PLCNode);
                 Sketch.Answer(Sketch.Ok);
@@ -312,6 +293,37 @@ namespace Embedded.Tests.PLCSketchBlocks
             Assert.Equal("Run", c.FindStartPin.Parent.Name);
             Assert.IsType<TimerBlock>(c.EndPin.Parent);
             Assert.True(c.EndPin.Connected);
+        }
+
+        [Fact]
+        public void ComposesTheBoardsFromThePLCMenu()
+        {
+            Sheet();
+            ModbusBoard modbus = Sketch.Run(() =>
+            {
+                Sketch.Select(n => n is PLCNode);
+                PLC plc = Sketch.Form.CurrentPLC;
+                var board = new ModbusBoard(plc);
+                // PLC > Composer: a COM board and a Modbus board on it, whose slot is double-clicked
+                // (its dialog takes one message), then OK.
+                Sketch.Answer(f =>
+                {
+                    var graph = Sketch.Get<GraphPlc>(f, "graphPLC");
+                    var com = new ML_COMBoard(plc);
+                    graph.AddBoard(com, null);
+                    graph.AddBoard(board, com);
+                    f.GetType().GetMethod("graphPLC_DoubleClickOnSlot", Any).Invoke(f, new object[] { new GraphPlc.ClickOnSlotArgs(board, com) });
+                    Sketch.Ok(f);
+                }, f =>
+                {
+                    Sketch.Get<DataGridView>(f, "grid").Rows.Add((byte)3, 100, 4, ModbusBoard.MapType.AI, false);
+                    Sketch.Ok(f);
+                });
+                Sketch.Click("m_mnuPLCComposer_Click");
+                return board;
+            });
+            Assert.Equal(new byte[] { 1, 3, 99, 0, 4, 0, 0 }, modbus.ConfigurationBuffer1.Take(7).ToArray());
+            Assert.Equal(4, modbus.ADCs.Count);
         }
 
         [Fact]
