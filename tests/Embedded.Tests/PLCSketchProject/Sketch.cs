@@ -51,11 +51,17 @@ namespace Embedded.Tests.PLCSketchProject
             ui.SetApartmentState(ApartmentState.STA);
             ui.IsBackground = true;
             ui.Start();
-            for (int i = 0; i < 600 && (Form == null || !Form.IsHandleCreated); i++) { Thread.Sleep(100); Form = App.MainForm; }
+            for (int i = 0; i < 600 && (Form == null || !Form.IsHandleCreated || !Form.Visible); i++)
+            {
+                Thread.Sleep(100);
+                Form = App.MainForm;
+                AnswerLoad();
+            }
             invoker = Form;
             // The splash runs a timer on a thread of its own: the jobs start when it has gone.
             for (int i = 0; i < 150; i++)
             {
+                AnswerLoad();
                 Form splash = Field<Form>(Form, "Splash");
                 if (splash == null || splash.IsDisposed || !splash.Visible) break;
                 Thread.Sleep(100);
@@ -74,6 +80,13 @@ namespace Embedded.Tests.PLCSketchProject
                 bool busy = (bool)invoker.Invoke((Func<bool>)(() => Application.OpenForms.Cast<Form>().Any(f => f != Form && f.Visible && !f.IsMdiChild)));
                 quiet = busy ? 0 : quiet + 1;
             }
+        }
+
+        // The message boxes of the window's Load (it opens args[1], here the test assembly, as a project).
+        static void AnswerLoad()
+        {
+            foreach (Form f in Application.OpenForms.Cast<Form>().ToList())
+                if (f != Form && f.Modal && f.Visible && f.IsHandleCreated) f.BeginInvoke((MethodInvoker)(() => Press(f, DialogResult.Yes, DialogResult.OK)));
         }
 
         static void AnswerDialogs()
