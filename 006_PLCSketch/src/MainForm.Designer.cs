@@ -192,6 +192,14 @@ namespace PLCSketch
             tlbDebug.AutoSize = false;
             tlbDebug.Width = 300;
             tlbDebug.ButtonClick += new ToolBarButtonClickEventHandler(tlbDebug_ButtonClick);
+            // The debug bar's reset and diagnostic buttons have handlers of their own (MainForm.21).
+            tlbDebug.ButtonClick += delegate(object s, ToolBarButtonClickEventArgs e)
+            {
+                if (e.Button == tlbReset) btnReset_Click(s, e);
+                else if (e.Button == btnResetSlot) btnResetSlot_Click(s, e);
+                else if (e.Button == btnDiagnosticSlave) btnDiasnoticSlave_Click(s, e);
+                else if (e.Button == btnDiagnosticCPU) btnDiagnosticCPU_Click(s, e);
+            };
             tlbBringBack.ToolTipText = "Bring Back";
             tlbBringFront.ToolTipText = "Bring Front";
             tlbDesShowGrid.Style = ToolBarButtonStyle.ToggleButton;
@@ -233,6 +241,7 @@ namespace PLCSketch
             tabAlarms.Text = "Alarms";
             lswAlarms.Dock = DockStyle.Fill;
             tabAlarms.Controls.Add(lswAlarms);
+            lswAlarms.ContextMenu = new ContextMenu(new MenuItem[] { new MenuItem("Reset Alarm", mnuResetAlarm_Click), new MenuItem("Reset All Alarms", mnuResetAllAlarms_Click) });
             tabDiagnostic.Text = "Diagnostic";
             lswOtherDiagnostic.Dock = DockStyle.Fill;
             tabDiagnostic.Controls.Add(lswOtherDiagnostic);
@@ -669,6 +678,17 @@ namespace PLCSketch
             m_mnuArrangeIcons = new GraphicMenuItem("Arrange Icons", null, SystemInformation.MenuFont);
             m_mnuArrangeIcons.Click += new EventHandler(m_mnuWindows_Click);
             m_mnuWindow.MenuItems.Add(m_mnuArrangeIcons);
+            // The synoptic editor's zoom (MainForm.11 checks the one the active synoptic shows).
+            GraphicMenuItem menuZoom = new GraphicMenuItem("Zoom", null, SystemInformation.MenuFont);
+            m_mnuWindow.MenuItems.Add(menuZoom);
+            MenuItem[] zooms = { mnu_SynopticZoom50, mnu_SynopticZoom75, mnu_SynopticZoom100, mnu_SynopticZoom150, mnu_SynopticZoom200 };
+            string[] zoomTexts = { "50%", "75%", "100%", "150%", "200%" };
+            for (int i = 0; i < zooms.Length; i++)
+            {
+                zooms[i].Text = zoomTexts[i];
+                zooms[i].Click += new EventHandler(mnu_SynopticZoom_Click);
+                menuZoom.MenuItems.Add(zooms[i]);
+            }
             m_mnuBuild = new GraphicMenuItem("Build", null, SystemInformation.MenuFont);
             m_mnuPLCModbusMappingsep = new GraphicMenuItem("-", null, SystemInformation.MenuFont);
             m_mnuPLCSetMasterSep = new GraphicMenuItem("-", null, SystemInformation.MenuFont);

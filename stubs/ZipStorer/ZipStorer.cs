@@ -14,7 +14,8 @@ public class ZipStorer
     public static ZipStorer Create(string filename, string comment)
     {
         ZipStorer zip = new ZipStorer();
-        zip.m_archive = ZipFile.Open(filename, ZipArchiveMode.Create);
+        // A backup made again within the same second (same name) replaces the earlier one.
+        zip.m_archive = new ZipArchive(File.Create(filename), ZipArchiveMode.Create);
         return zip;
     }
 
