@@ -307,11 +307,20 @@ namespace PLCSketch
             foreach (Panel p in new Panel[] { panLibrary, panResources, panTele, panHMIDesigner, panDashboardDesigner })
             {
                 p.Dock = DockStyle.Bottom;
-                p.Height = 200;
+                p.Height = 120;
                 panLeft.Controls.Add(p);
             }
+            // The explorer on top, then the favourites; the library (or the supervision tree)
+            // fills what the open window's panels leave (MainForm.9 docks it to fill).
             panLeft.Controls.Add(trwFavourites);
+            panLeft.Controls.Add(new Splitter { Dock = DockStyle.Top });
             panLeft.Controls.Add(trwExplorer);
+            trwExplorer.Dock = DockStyle.Top;
+            trwExplorer.Height = 200;
+            // Shown with the window: under Mono a tree that scrolls (ExpandAll) before the window is
+            // on screen waits for ever on X11, as when Load opens the project named on the command line.
+            trwExplorer.Visible = false;
+            Shown += delegate { trwExplorer.Visible = true; };
             trwFavourites.Dock = DockStyle.Top;
             trwFavourites.Height = 80;
             panLeft.Dock = DockStyle.Left;
