@@ -138,6 +138,28 @@ namespace Embedded.Tests.PLCSketchStart
             Assert.Empty(new[] { "ProjectNode", "PLCNode", "ProgramsNode", "HMIsNode", "PanelsNode", "SynopticsNode" }.Except(kinds));
         }
 
+        // Window > Tile and Cascade arrange the open windows (two trend windows here, their file
+        // dialogs cancelled).
+        [Fact]
+        public void WindowsTileAndCascade()
+        {
+            string layout = Sketch.Run(() =>
+            {
+                NewProject();
+                for (int i = 0; i < 2; i++) { Sketch.Answer(f => Sketch.Press(f, DialogResult.Cancel)); Sketch.Click("m_mnuNewGraph_Click"); }
+                Form[] w = Sketch.Form.MdiChildren;
+                Sketch.Field<MenuItem>(Sketch.Form, "m_mnuTileVertical").PerformClick();
+                bool vertical = w[0].Top == w[1].Top && w[0].Left != w[1].Left;
+                Sketch.Field<MenuItem>(Sketch.Form, "m_mnuTileHorizontal").PerformClick();
+                bool horizontal = w[0].Left == w[1].Left && w[0].Top != w[1].Top;
+                Sketch.Field<MenuItem>(Sketch.Form, "m_mnuCascade").PerformClick();
+                bool cascade = w[0].Left != w[1].Left && w[0].Top != w[1].Top;
+                foreach (Form f in w) f.Close();
+                return w.Length + " " + vertical + " " + horizontal + " " + cascade;
+            });
+            Assert.Equal("2 True True True", layout);
+        }
+
         // Help > About opens the about window.
         [Fact]
         public void HelpAbout()
