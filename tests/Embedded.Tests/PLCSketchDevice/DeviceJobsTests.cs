@@ -1,5 +1,6 @@
 using System;
 using System.Collections;
+using System.Diagnostics;
 using System.Threading;
 using System.IO;
 using System.Linq;
@@ -23,11 +24,11 @@ namespace Embedded.Tests.PLCSketchDevice
         static Project project;
         static PLC plc;
         readonly Device m_device = new Device("ABCD");
+        readonly int m_port = Protocols.ChannelTests.FreePort();
 
         public DeviceJobsTests()
         {
-            int port = Protocols.ChannelTests.FreePort();
-            m_device.ListenTcp(port);
+            m_device.ListenTcp(m_port);
             Sketch.Run(() =>
             {
                 if (log == null) log = new TextBox();
@@ -46,12 +47,18 @@ namespace Embedded.Tests.PLCSketchDevice
                 }
                 if (Sketch.Form.Project != project) Sketch.Form.Project = project;
                 Sketch.Form.CurrentPLC = plc;
-                App.TcpIpChannelSettings.Address = "127.0.0.1";
-                App.TcpIpChannelSettings.Port = port;
-                App.ConnectionType = global::PLCSketch.Channel.ConnectionTypes.TCPIPConnection;
                 App.OutputWindow = log;
-                App.OutputWindow.Text = "";
+                ToTheDevice();
             });
+        }
+
+        // The project's TCP channel setting points at the stand-in.
+        void ToTheDevice()
+        {
+            App.TcpIpChannelSettings.Address = "127.0.0.1";
+            App.TcpIpChannelSettings.Port = m_port;
+            App.ConnectionType = global::PLCSketch.Channel.ConnectionTypes.TCPIPConnection;
+            App.OutputWindow.Text = "";
         }
 
         public void Dispose() { m_device.Stop(); if (window != log) App.OutputWindow = window; }
@@ -98,6 +105,35 @@ namespace Embedded.Tests.PLCSketchDevice
             byte[] config = Hex(plc.ConfigurationHEXFilePath, out int caddress), field = Hex(plc.FieldHEXFilePath, out int faddress);
             Assert.Equal(config, Memory(caddress, config.Length));
             Assert.Equal(field, Memory(faddress, field.Length));
+        }
+
+        // The same download over the serial channel: its port setting points at one end of a socat pty
+        // pair, a controller of its own serves the other end.
+        [Fact]
+        public void DownloadOverSerial()
+        {
+            string dir = Path.Combine(Sketch.Root, "pty");
+            Directory.CreateDirectory(dir);
+            Process socat = Process.Start(new ProcessStartInfo("socat", $"pty,raw,echo=0,link={dir}/a pty,raw,echo=0,link={dir}/b") { UseShellExecute = false });
+            var serial = new Device("ABCD");
+            string port = App.SerialChannelSettings.PortName;
+            try
+            {
+                for (int i = 0; i < 50 && !(File.Exists(dir + "/a") && File.Exists(dir + "/b")); i++) Thread.Sleep(100);
+                serial.OpenSerial(dir + "/b");
+                Sketch.Run(() => { App.SerialChannelSettings.PortName = dir + "/a"; App.ConnectionType = global::PLCSketch.Channel.ConnectionTypes.SerialConnection; });
+                Sketch.Run(() => Sketch.Click("m_mnuPLCDownload_Click"));
+                Assert.True(Output.Contains("CPU (01H): Succeeded"), Output);
+                byte[] config = Hex(plc.ConfigurationHEXFilePath, out int caddress);
+                Assert.Equal(config, Memory(caddress, config.Length));
+            }
+            finally
+            {
+                Sketch.Run(() => App.SerialChannelSettings.PortName = port);
+                serial.Stop();
+                socat.Kill();
+                socat.WaitForExit();
+            }
         }
 
         [Fact]
@@ -196,12 +232,97 @@ namespace Embedded.Tests.PLCSketchDevice
                 Sketch.Get<TextBox>(f, "txtPassword").Text = password;
                 Sketch.Ok(f);
             });
-            login(plc.AdvancedPassword + "x");
-            Sketch.Run(() => Sketch.Click("m_mnuPLCDownloadFarmSettings_Click"));
+            Sketch.Run(() => { login(plc.AdvancedPassword + "x"); Sketch.Click("m_mnuPLCDownloadFarmSettings_Click"); });
             Assert.NotEqual(plc.FarmBuffer.Skip(1022), Memory(farm + 1022, 2));
-            login(plc.AdvancedPassword);
-            Sketch.Run(() => Sketch.Click("m_mnuPLCDownloadFarmSettings_Click"));
+            Sketch.Run(() => { login(plc.AdvancedPassword); Sketch.Click("m_mnuPLCDownloadFarmSettings_Click"); });
+            Assert.Equal(plc.FarmBuffer.Skip(1022), Memory(farm + 1022, 2));
             Assert.Equal(plc.FarmBuffer.Take(64), Memory(farm, 64));
         }
-    }
+
+        // Bus code change: the controller answers on code 1, the project now gives it 5: the scan
+        // finds it and writes 5 into its configuration block.
+        [Fact]
+        public void ChangeTheBusCode()
+        {
+            Hashtable symbols;
+            new Compiler().ReadLinkerFile(plc, out symbols);
+            int block = Convert.ToInt32((string)symbols["CONFIGURATION_BLOCK"], 16);
+            Sketch.Run(() => { plc.Code = 5; try { Sketch.Click("m_mnuPLCModifyCode_Click"); } finally { plc.Code = 1; } });
+            Assert.True(Output.Contains(", 1"), Output);
+            Assert.Equal(5, Memory(block, 1)[0]);
+        }
+
+        static Project ddcProject;
+        static DDCWce ddc;
+
+        // A DDC of its own project (code 1), as downloaded once (it answers on its last written code).
+        DDCWce Ddc()
+        {
+            Sketch.Run(() =>
+            {
+                if (ddc == null)
+                {
+                    Sketch.Answer(f => { Sketch.Get<TextBox>(f, "txtName").Text = "Ddc"; Sketch.Get<TextBox>(f, "txtFolder").Text = Sketch.Root; Sketch.Ok(f); });
+                    Sketch.Click("m_mnuNewProject_Click");
+                    Sketch.Answer(f =>
+                    {
+                        Sketch.Get<ComboBox>(f, "cmbFamily").SelectedItem = "DDCWce";
+                        Sketch.Get<ComboBox>(f, "cmbType").SelectedItem = "DDCWce";
+                        Sketch.Get<TextBox>(f, "txtName").Text = "DDC";
+                        Sketch.Ok(f);
+                    });
+                    Sketch.Click("m_mnuAddPLC_Click");
+                    ddcProject = Sketch.Form.Project;
+                    ddc = (DDCWce)ddcProject.PLCs[0];
+                    ddc.LastWrittenCode = ddc.Code;
+                }
+                if (Sketch.Form.Project != ddcProject) Sketch.Form.Project = ddcProject;
+                Sketch.Form.CurrentPLC = ddc;
+                ToTheDevice();
+            });
+            return ddc;
+        }
+
+        // Reboot sets the DDC's hard-reset bit; stopping the runtime (behind the advanced login) its stop bit.
+        [Fact]
+        public void RebootAndStopTheRuntime()
+        {
+            DDCWce d = Ddc();
+            Sketch.Run(() => Sketch.Click("m_mnuPLCReboot_Click"));
+            Assert.Equal(1 << d.PROGRAM_RESETHARD_BIT, Memory(d.PROGRAM_START_ADDRESS, 1)[0]);
+            Sketch.Run(() =>
+            {
+                Sketch.Answer(f =>
+                {
+                    Sketch.Get<TextBox>(f, "txtUserName").Text = d.AdvancedUsername;
+                    Sketch.Get<TextBox>(f, "txtPassword").Text = d.AdvancedPassword;
+                    Sketch.Ok(f);
+                });
+                Sketch.Click("m_mnuPLCStopRuntime_Click");
+            });
+            Assert.Equal(1 << d.PROGRAM_RESETHARD_BIT | 1 << d.PROGRAM_STOPRUNTIME_BIT, Memory(d.PROGRAM_START_ADDRESS, 1)[0]);
+        }
+
+        // The DDC log dialog lists the controller's log records (24 bytes each from offset 2), newest first.
+        [Fact]
+        public void ReadTheDdcLog()
+        {
+            DDCWce d = Ddc();
+            byte[] log = new byte[2 + 2 * 24];
+            for (int r = 0; r < 2; r++)
+            {
+                int i = 2 + r * 24;
+                log[i] = (byte)(6 + r);
+                BitConverter.GetBytes((ushort)2024).CopyTo(log, i + 8);
+                log[i + 10] = 5; log[i + 14] = 1; log[i + 16] = (byte)(10 + r);
+            }
+            Sketch.Run(() => { App.Channel.Open(App.ConnectionType); App.Channel.WriteRam(d.Code, d.ADDRESS_LOG, log); App.Channel.Close(); });
+            string[] shown = null;
+            Sketch.Run(() =>
+            {
+                Sketch.Answer(f => { shown = Sketch.Get<ListView>(f, "lswEvents").Items.Cast<ListViewItem>().Select(li => li.SubItems[1].Text).ToArray(); f.Close(); });
+                Sketch.Click("m_mnuPLCGetLog_Click");
+            });
+            Assert.Equal(new[] { "Stop del Runtime", "Reboot del DDC" }, shown);
+        }    }
 }
