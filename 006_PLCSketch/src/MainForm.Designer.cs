@@ -273,6 +273,9 @@ namespace PLCSketch
                 lv.Columns.Add("", 200);
                 lv.Columns.Add("", 300);
             }
+            // The I/O lists show name, state, value, manual/automatic and remark (debug edits the value and manual cells).
+            foreach (ListView lv in new ListView[] { lswADCs, lswDACs, lswDIs, lswDOs })
+                for (int i = 0; i < 5; i++) lv.Columns.Add("", i == 0 ? 150 : 100);
             tab.Controls.AddRange(new Control[] { tabOutput, tabActivities });
             tab.Dock = DockStyle.Fill;
             panBottom.Controls.Add(tab);

@@ -1,5 +1,6 @@
 using System;
 using System.Collections;
+using System.Collections.Generic;
 using System.Diagnostics;
 using System.Threading;
 using System.IO;
@@ -252,42 +253,42 @@ namespace Embedded.Tests.PLCSketchDevice
             Assert.Equal(5, Memory(block, 1)[0]);
         }
 
-        static Project ddcProject;
-        static DDCWce ddc;
+        static readonly Dictionary<string, Tuple<Project, PLC>> others = new Dictionary<string, Tuple<Project, PLC>>();
 
-        // A DDC of its own project (code 1), as downloaded once (it answers on its last written code).
-        DDCWce Ddc()
+        // A controller of the given model in a project of its own (code 1), as downloaded once
+        // (it answers on its last written code).
+        T Other<T>(string family) where T : PLC
         {
-            Sketch.Run(() =>
+            string model = typeof(T).Name;
+            return Sketch.Run(() =>
             {
-                if (ddc == null)
+                if (!others.ContainsKey(model))
                 {
-                    Sketch.Answer(f => { Sketch.Get<TextBox>(f, "txtName").Text = "Ddc"; Sketch.Get<TextBox>(f, "txtFolder").Text = Sketch.Root; Sketch.Ok(f); });
+                    Sketch.Answer(f => { Sketch.Get<TextBox>(f, "txtName").Text = model; Sketch.Get<TextBox>(f, "txtFolder").Text = Sketch.Root; Sketch.Ok(f); });
                     Sketch.Click("m_mnuNewProject_Click");
                     Sketch.Answer(f =>
                     {
-                        Sketch.Get<ComboBox>(f, "cmbFamily").SelectedItem = "DDCWce";
-                        Sketch.Get<ComboBox>(f, "cmbType").SelectedItem = "DDCWce";
-                        Sketch.Get<TextBox>(f, "txtName").Text = "DDC";
+                        Sketch.Get<ComboBox>(f, "cmbFamily").SelectedItem = family;
+                        Sketch.Get<ComboBox>(f, "cmbType").SelectedItem = model;
+                        Sketch.Get<TextBox>(f, "txtName").Text = model;
                         Sketch.Ok(f);
                     });
                     Sketch.Click("m_mnuAddPLC_Click");
-                    ddcProject = Sketch.Form.Project;
-                    ddc = (DDCWce)ddcProject.PLCs[0];
-                    ddc.LastWrittenCode = ddc.Code;
+                    others[model] = Tuple.Create(Sketch.Form.Project, Sketch.Form.Project.PLCs[0]);
+                    others[model].Item2.LastWrittenCode = others[model].Item2.Code;
                 }
-                if (Sketch.Form.Project != ddcProject) Sketch.Form.Project = ddcProject;
-                Sketch.Form.CurrentPLC = ddc;
+                if (Sketch.Form.Project != others[model].Item1) Sketch.Form.Project = others[model].Item1;
+                Sketch.Form.CurrentPLC = others[model].Item2;
                 ToTheDevice();
+                return (T)others[model].Item2;
             });
-            return ddc;
         }
 
         // Reboot sets the DDC's hard-reset bit; stopping the runtime (behind the advanced login) its stop bit.
         [Fact]
         public void RebootAndStopTheRuntime()
         {
-            DDCWce d = Ddc();
+            DDCWce d = Other<DDCWce>("DDCWce");
             Sketch.Run(() => Sketch.Click("m_mnuPLCReboot_Click"));
             Assert.Equal(1 << d.PROGRAM_RESETHARD_BIT, Memory(d.PROGRAM_START_ADDRESS, 1)[0]);
             Sketch.Run(() =>
@@ -307,7 +308,7 @@ namespace Embedded.Tests.PLCSketchDevice
         [Fact]
         public void ReadTheDdcLog()
         {
-            DDCWce d = Ddc();
+            DDCWce d = Other<DDCWce>("DDCWce");
             byte[] log = new byte[2 + 2 * 24];
             for (int r = 0; r < 2; r++)
             {
@@ -324,5 +325,6 @@ namespace Embedded.Tests.PLCSketchDevice
                 Sketch.Click("m_mnuPLCGetLog_Click");
             });
             Assert.Equal(new[] { "Stop del Runtime", "Reboot del DDC" }, shown);
-        }    }
+        }
+    }
 }
