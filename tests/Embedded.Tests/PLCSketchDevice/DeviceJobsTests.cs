@@ -32,8 +32,6 @@ namespace Embedded.Tests.PLCSketchDevice
             m_device.ListenTcp(m_port);
             Sketch.Run(() =>
             {
-                if (log == null) log = new TextBox();
-                window = App.OutputWindow;
                 if (project == null)
                 {
                     Sketch.Answer(f => { Sketch.Get<TextBox>(f, "txtName").Text = "Device"; Sketch.Get<TextBox>(f, "txtFolder").Text = Sketch.Root; Sketch.Ok(f); });
@@ -43,12 +41,10 @@ namespace Embedded.Tests.PLCSketchDevice
                     project = Sketch.Form.Project;
                     plc = project.PLCs[0];
                     Sketch.Form.CurrentPLC = plc;
-                    App.OutputWindow = log;
                     Sketch.Click("m_mnuPLCCompile_Click");
                 }
                 if (Sketch.Form.Project != project) Sketch.Form.Project = project;
                 Sketch.Form.CurrentPLC = plc;
-                App.OutputWindow = log;
                 ToTheDevice();
             });
         }
@@ -62,12 +58,8 @@ namespace Embedded.Tests.PLCSketchDevice
             App.OutputWindow.Text = "";
         }
 
-        public void Dispose() { m_device.Stop(); if (window != log) App.OutputWindow = window; }
+        public void Dispose() { m_device.Stop(); }
 
-        // The jobs log into a text box of their own: Mono's TextBox, scrolling in the main window
-        // under Xvfb once the log outgrows it, waits on X (XIfEvent) for good.
-        static TextBox log;
-        TextBox window;
 
         static string Output { get { return App.OutputWindow.Text; } }
 
