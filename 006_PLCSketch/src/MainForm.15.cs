@@ -330,10 +330,10 @@ namespace PLCSketch
                     {
                         if (plc is StandAlonePLC)
                         {
-                            // Byte count for this model is DOs.Count % 8 + 1. The output-area
-                            // length is one byte more than that.
+                            // Byte count for this model is DOs.Count % 8 + 1. The manual area is read
+                            // with the switch bits that follow its MaxDO/8 bytes.
                             debugger.AddUpdateData(cocode, plc.DOAREA_ADDRESS, plc.Boards.DOs.Count % 8 + 1);
-                            debugger.AddUpdateData(cocode, plc.DOBAREA_ADDRESS, plc.Boards.DOs.Count % 8 + 1 + 1);
+                            debugger.AddUpdateData(cocode, plc.DOBAREA_ADDRESS, plc.MaxDO / 8 + plc.Boards.DOs.Count % 8 + 1);
                         }
                         else if (plc is DDCWce)
                         {
@@ -1122,7 +1122,7 @@ namespace PLCSketch
                             // Outputs of this model are taken in list order, not by address. The
                             // switch bits start MaxDO/8 bytes into the manual area.
                             buffer = debugger.GetData(cocode, plc.DOAREA_ADDRESS, plc.Boards.DOs.Count % 8 + 1, out result);
-                            buffer1 = debugger.GetData(cocode, plc.DOBAREA_ADDRESS, plc.Boards.DOs.Count % 8 + 1 + 1, out result);
+                            buffer1 = debugger.GetData(cocode, plc.DOBAREA_ADDRESS, plc.MaxDO / 8 + plc.Boards.DOs.Count % 8 + 1, out result);
                             if (result)
                             {
                                 int k1 = 0;

@@ -318,5 +318,26 @@ namespace Embedded.Tests.PLCSketchDevice
             });
             Assert.Equal(new[] { "Stop del Runtime", "Reboot del DDC" }, shown);
         }
+
+        // Forcing in debug: an output set to 1 goes to manual (its bit in the switch area) with its
+        // bit set in the DO area; a DAC set to manual sets its bit in the AO switch area.
+        [Fact]
+        public void ForceOutputs()
+        {
+            PLC io = Other<PLC_IO22MIX010V>("StandAlonePLC");
+            Sketch.Run(() =>
+            {
+                Sketch.Click("m_mnuPLCDebugActivate_Click");
+                Sketch.Field<ListView>(Sketch.Form, "lswDOs").Items[0].Selected = true;
+                Sketch.Field<ListView>(Sketch.Form, "lswDACs").Items[0].Selected = true;
+                Sketch.Click("m_mnuDOSetOne_Click");
+                Sketch.Click("m_mnuDACSetManual_Click");
+            });
+            Thread.Sleep(2000);
+            Sketch.Run(() => Sketch.Click("m_mnuDebugDeactivate_Click"));
+            Assert.Equal(1, Memory(io.DOSWAREA_ADDRESS, 1)[0]);
+            Assert.Equal(1, Memory(io.DOBAREA_ADDRESS, 1)[0]);
+            Assert.Equal(1, Memory(io.AOSWAREA_ADDRESS, 1)[0]);
+        }
     }
 }
