@@ -339,5 +339,27 @@ namespace Embedded.Tests.PLCSketchDevice
             Assert.Equal(1, Memory(io.DOBAREA_ADDRESS, 1)[0]);
             Assert.Equal(1, Memory(io.AOSWAREA_ADDRESS, 1)[0]);
         }
+
+        // Raw memory monitor: protocol, address and count typed in, Read lists the controller's bytes.
+        [Fact]
+        public void RawMemoryMonitor()
+        {
+            Sketch.Run(() => { App.Channel.Open(App.ConnectionType); App.Channel.WriteRam(plc.Code, 256, new byte[] { 0x12, 0x34 }); App.Channel.Close(); });
+            string shown = null;
+            Sketch.Run(() =>
+            {
+                Sketch.Answer(f =>
+                {
+                    Sketch.Get<global::RalroVio.Controls.SelectBox>(f, "cmbProtocol").SelectedItem = SelriVo.IO.Drivers.Protocols.Protocols.SELRIVO_OVERIP;
+                    Sketch.Get<TextBox>(f, "txtAddress").Text = "256";
+                    Sketch.Get<TextBox>(f, "txtN").Text = "2";
+                    Sketch.Click(Sketch.Get<Control>(f, "btnRead"));
+                    shown = Sketch.Get<TextBox>(f, "txtRead").Text;
+                    f.Close();
+                });
+                Sketch.Click("m_mnuSupervisionMonitor_Click");
+            });
+            Assert.Contains("000100:  018    0x12     13330", shown);
+        }
     }
 }
