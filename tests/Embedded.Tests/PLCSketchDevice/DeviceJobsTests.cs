@@ -361,5 +361,35 @@ namespace Embedded.Tests.PLCSketchDevice
             });
             Assert.Contains("000100:  018    0x12     13330", shown);
         }
+
+        // Operator panel download (the panel editor's Download): the wizard waits until the panel
+        // answers; Next compiles its menu and writes configuration and nodes into the panel's EEPROM,
+        // each write read back.
+        [Fact]
+        public void DownloadTheOperatorPanel()
+        {
+            var panel = new OperatorPanel { LinkToProject = true };
+            m_device.Nodes.Add(panel.Code);
+            Form wizard = null;
+            Sketch.Run(() =>
+            {
+                project.Panels.Add(panel);
+                project.UpdatePanelTrees();
+                wizard = new global::PLCSketch.UI.UIDownloadDisplayWizard(panel);
+                wizard.Show();
+            });
+            Func<string, bool> shown = name => Sketch.Run(() => Sketch.Get<Control>(wizard, name).Visible && Sketch.Get<Control>(wizard, name).Enabled);
+            try
+            {
+                for (int i = 0; i < 100 && !shown("btnNext"); i++) Thread.Sleep(100);
+                Sketch.Run(() => Sketch.Click(Sketch.Get<Control>(wizard, "btnNext")));
+                for (int i = 0; i < 300 && !shown("panSuccess") && !shown("panError"); i++) Thread.Sleep(100);
+                Assert.True(shown("panSuccess"));
+            }
+            finally
+            {
+                Sketch.Run(() => { wizard.Close(); project.Panels.Remove(panel); });
+            }
+        }
     }
 }
