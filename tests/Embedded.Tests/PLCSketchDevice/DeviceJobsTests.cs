@@ -32,8 +32,6 @@ namespace Embedded.Tests.PLCSketchDevice
             m_device.ListenTcp(m_port);
             Sketch.Run(() =>
             {
-                if (log == null) log = new TextBox();
-                window = App.OutputWindow;
                 if (project == null)
                 {
                     Sketch.Answer(f => { Sketch.Get<TextBox>(f, "txtName").Text = "Device"; Sketch.Get<TextBox>(f, "txtFolder").Text = Sketch.Root; Sketch.Ok(f); });
@@ -43,12 +41,10 @@ namespace Embedded.Tests.PLCSketchDevice
                     project = Sketch.Form.Project;
                     plc = project.PLCs[0];
                     Sketch.Form.CurrentPLC = plc;
-                    App.OutputWindow = log;
                     Sketch.Click("m_mnuPLCCompile_Click");
                 }
                 if (Sketch.Form.Project != project) Sketch.Form.Project = project;
                 Sketch.Form.CurrentPLC = plc;
-                App.OutputWindow = log;
                 ToTheDevice();
             });
         }
@@ -62,12 +58,8 @@ namespace Embedded.Tests.PLCSketchDevice
             App.OutputWindow.Text = "";
         }
 
-        public void Dispose() { m_device.Stop(); if (window != log) App.OutputWindow = window; }
+        public void Dispose() { m_device.Stop(); }
 
-        // The jobs log into a text box of their own: Mono's TextBox, scrolling in the main window
-        // under Xvfb once the log outgrows it, waits on X (XIfEvent) for good.
-        static TextBox log;
-        TextBox window;
 
         static string Output { get { return App.OutputWindow.Text; } }
 
@@ -325,6 +317,79 @@ namespace Embedded.Tests.PLCSketchDevice
                 Sketch.Click("m_mnuPLCGetLog_Click");
             });
             Assert.Equal(new[] { "Stop del Runtime", "Reboot del DDC" }, shown);
+        }
+
+        // Forcing in debug: an output set to 1 goes to manual (its bit in the switch area) with its
+        // bit set in the DO area; a DAC set to manual sets its bit in the AO switch area.
+        [Fact]
+        public void ForceOutputs()
+        {
+            PLC io = Other<PLC_IO22MIX010V>("StandAlonePLC");
+            Sketch.Run(() =>
+            {
+                Sketch.Click("m_mnuPLCDebugActivate_Click");
+                Sketch.Field<ListView>(Sketch.Form, "lswDOs").Items[0].Selected = true;
+                Sketch.Field<ListView>(Sketch.Form, "lswDACs").Items[0].Selected = true;
+                Sketch.Click("m_mnuDOSetOne_Click");
+                Sketch.Click("m_mnuDACSetManual_Click");
+            });
+            Thread.Sleep(2000);
+            Sketch.Run(() => Sketch.Click("m_mnuDebugDeactivate_Click"));
+            Assert.Equal(1, Memory(io.DOSWAREA_ADDRESS, 1)[0]);
+            Assert.Equal(1, Memory(io.DOBAREA_ADDRESS, 1)[0]);
+            Assert.Equal(1, Memory(io.AOSWAREA_ADDRESS, 1)[0]);
+        }
+
+        // Raw memory monitor: protocol, address and count typed in, Read lists the controller's bytes.
+        [Fact]
+        public void RawMemoryMonitor()
+        {
+            Sketch.Run(() => { App.Channel.Open(App.ConnectionType); App.Channel.WriteRam(plc.Code, 256, new byte[] { 0x12, 0x34 }); App.Channel.Close(); });
+            string shown = null;
+            Sketch.Run(() =>
+            {
+                Sketch.Answer(f =>
+                {
+                    Sketch.Get<global::RalroVio.Controls.SelectBox>(f, "cmbProtocol").SelectedItem = SelriVo.IO.Drivers.Protocols.Protocols.SELRIVO_OVERIP;
+                    Sketch.Get<TextBox>(f, "txtAddress").Text = "256";
+                    Sketch.Get<TextBox>(f, "txtN").Text = "2";
+                    Sketch.Click(Sketch.Get<Control>(f, "btnRead"));
+                    shown = Sketch.Get<TextBox>(f, "txtRead").Text;
+                    f.Close();
+                });
+                Sketch.Click("m_mnuSupervisionMonitor_Click");
+            });
+            Assert.Contains("000100:  018    0x12     13330", shown);
+        }
+
+        // Operator panel download (the panel editor's Download): the wizard waits until the panel
+        // answers; Next compiles its menu and writes configuration and nodes into the panel's EEPROM,
+        // each write read back.
+        [Fact]
+        public void DownloadTheOperatorPanel()
+        {
+            var panel = new OperatorPanel { LinkToProject = true };
+            m_device.Nodes.Add(panel.Code);
+            Form wizard = null;
+            Sketch.Run(() =>
+            {
+                project.Panels.Add(panel);
+                project.UpdatePanelTrees();
+                wizard = new global::PLCSketch.UI.UIDownloadDisplayWizard(panel);
+                wizard.Show();
+            });
+            Func<string, bool> shown = name => Sketch.Run(() => Sketch.Get<Control>(wizard, name).Visible && Sketch.Get<Control>(wizard, name).Enabled);
+            try
+            {
+                for (int i = 0; i < 100 && !shown("btnNext"); i++) Thread.Sleep(100);
+                Sketch.Run(() => Sketch.Click(Sketch.Get<Control>(wizard, "btnNext")));
+                for (int i = 0; i < 300 && !shown("panSuccess") && !shown("panError"); i++) Thread.Sleep(100);
+                Assert.True(shown("panSuccess"));
+            }
+            finally
+            {
+                Sketch.Run(() => { wizard.Close(); project.Panels.Remove(panel); });
+            }
         }
     }
 }
