@@ -1,4 +1,8 @@
 using System;
+using System.Collections;
+using System.Collections.Generic;
+using System.Diagnostics;
+using System.Threading;
 using System.IO;
 using System.Linq;
 using System.Windows.Forms;
@@ -21,11 +25,11 @@ namespace Embedded.Tests.PLCSketchDevice
         static Project project;
         static PLC plc;
         readonly Device m_device = new Device("ABCD");
+        readonly int m_port = Protocols.ChannelTests.FreePort();
 
         public DeviceJobsTests()
         {
-            int port = Protocols.ChannelTests.FreePort();
-            m_device.ListenTcp(port);
+            m_device.ListenTcp(m_port);
             Sketch.Run(() =>
             {
                 if (project == null)
@@ -37,22 +41,25 @@ namespace Embedded.Tests.PLCSketchDevice
                     project = Sketch.Form.Project;
                     plc = project.PLCs[0];
                     Sketch.Form.CurrentPLC = plc;
-                    // The compiler's long log goes to a window of its own: Mono's TextBox, scrolling
-                    // it under Xvfb, waits on X (XIfEvent) for good.
-                    TextBox output = App.OutputWindow;
-                    App.OutputWindow = new TextBox();
-                    try { Sketch.Click("m_mnuPLCCompile_Click"); } finally { App.OutputWindow = output; }
+                    Sketch.Click("m_mnuPLCCompile_Click");
                 }
                 if (Sketch.Form.Project != project) Sketch.Form.Project = project;
                 Sketch.Form.CurrentPLC = plc;
-                App.TcpIpChannelSettings.Address = "127.0.0.1";
-                App.TcpIpChannelSettings.Port = port;
-                App.ConnectionType = global::PLCSketch.Channel.ConnectionTypes.TCPIPConnection;
-                App.OutputWindow.Text = "";
+                ToTheDevice();
             });
         }
 
+        // The project's TCP channel setting points at the stand-in.
+        void ToTheDevice()
+        {
+            App.TcpIpChannelSettings.Address = "127.0.0.1";
+            App.TcpIpChannelSettings.Port = m_port;
+            App.ConnectionType = global::PLCSketch.Channel.ConnectionTypes.TCPIPConnection;
+            App.OutputWindow.Text = "";
+        }
+
         public void Dispose() { m_device.Stop(); }
+
 
         static string Output { get { return App.OutputWindow.Text; } }
 
@@ -91,6 +98,298 @@ namespace Embedded.Tests.PLCSketchDevice
             byte[] config = Hex(plc.ConfigurationHEXFilePath, out int caddress), field = Hex(plc.FieldHEXFilePath, out int faddress);
             Assert.Equal(config, Memory(caddress, config.Length));
             Assert.Equal(field, Memory(faddress, field.Length));
+        }
+
+        // The same download over the serial channel: its port setting points at one end of a socat pty
+        // pair, a controller of its own serves the other end.
+        [Fact]
+        public void DownloadOverSerial()
+        {
+            string dir = Path.Combine(Sketch.Root, "pty");
+            Directory.CreateDirectory(dir);
+            Process socat = Process.Start(new ProcessStartInfo("socat", $"pty,raw,echo=0,link={dir}/a pty,raw,echo=0,link={dir}/b") { UseShellExecute = false });
+            var serial = new Device("ABCD");
+            string port = App.SerialChannelSettings.PortName;
+            try
+            {
+                for (int i = 0; i < 50 && !(File.Exists(dir + "/a") && File.Exists(dir + "/b")); i++) Thread.Sleep(100);
+                serial.OpenSerial(dir + "/b");
+                Sketch.Run(() => { App.SerialChannelSettings.PortName = dir + "/a"; App.ConnectionType = global::PLCSketch.Channel.ConnectionTypes.SerialConnection; });
+                Sketch.Run(() => Sketch.Click("m_mnuPLCDownload_Click"));
+                Assert.True(Output.Contains("CPU (01H): Succeeded"), Output);
+                byte[] config = Hex(plc.ConfigurationHEXFilePath, out int caddress);
+                Assert.Equal(config, Memory(caddress, config.Length));
+            }
+            finally
+            {
+                Sketch.Run(() => App.SerialChannelSettings.PortName = port);
+                serial.Stop();
+                socat.Kill();
+                socat.WaitForExit();
+            }
+        }
+
+        [Fact]
+        public void DownloadToAllPLCs()
+        {
+            Sketch.Run(() => Sketch.Click("m_mnuUpload_Click"));
+            Assert.True(Output.Contains("CPU (01H): Succeeded"), Output);
+            byte[] config = Hex(plc.ConfigurationHEXFilePath, out int caddress);
+            Assert.Equal(config, Memory(caddress, config.Length));
+        }
+
+        // The check compares each HEX record with the controller's memory: right after a download
+        // it agrees, after one byte of the configuration changes it does not.
+        [Fact]
+        public void VerifyTheDownloadAgainstTheHex()
+        {
+            Sketch.Run(() => Sketch.Click("m_mnuPLCDownload_Click"));
+            Sketch.Run(() => Sketch.Click("m_mnuPLCCheckDownload_Click"));
+            Assert.True(Output.Contains("Check download cfg buffer OK") && Output.Contains("Check download field buffer OK"), Output);
+            byte[] config = Hex(plc.ConfigurationHEXFilePath, out int caddress);
+            Sketch.Run(() =>
+            {
+                App.Channel.Open(App.ConnectionType);
+                App.Channel.WriteFlash(plc.Code, caddress, new[] { (byte)~config[0] });
+                App.Channel.Close();
+                Sketch.Click("m_mnuPLCCheckDownload_Click");
+            });
+            Assert.True(Output.Contains("Check download cfg buffer KO") && Output.Contains("Check download field buffer OK"), Output);
+        }
+
+        [Fact]
+        public void RunAndStopPrograms()
+        {
+            Func<bool> running = () => Sketch.Run(() => { App.Channel.Open(App.ConnectionType); try { return plc.GetRunState(); } finally { App.Channel.Close(); } });
+            Sketch.Run(() => Sketch.Click("m_mnuPLCRun_Click"));
+            Assert.True(Output.Contains("Run OK"), Output);
+            Assert.True(running());
+            Sketch.Run(() => Sketch.Click("m_mnuPLCStop_Click"));
+            Assert.True(Output.Contains("Stop OK"), Output);
+            Assert.False(running());
+        }
+
+        // Reset, reset alarms, reset diagnostics: the alarm and diagnostic areas are cleared.
+        [Fact]
+        public void ResetResetAlarmsResetDiagnostics()
+        {
+            int alarms = plc.ALARMSAREA_ADDRESS, diagnostic = plc.DIAGNOSTIC_ADDRESS;
+            Sketch.Run(() =>
+            {
+                App.Channel.Open(App.ConnectionType);
+                App.Channel.WriteRam(plc.Code, alarms, new byte[] { 0xFF });
+                App.Channel.WriteRam(plc.Code, diagnostic, new byte[] { 0xFF, 0xFF, 0xFF });
+                App.Channel.Close();
+            });
+            Sketch.Run(() => Sketch.Click("m_mnuPLCReset_Click"));
+            Assert.True(Output.Contains("Reset DDC OK"), Output);
+            Sketch.Run(() => Sketch.Click("m_mnuPLCResetAlarms_Click"));
+            Assert.True(Output.Contains("Reset alarms OK"), Output);
+            Assert.Equal(new byte[1], Memory(alarms, 1));
+            Sketch.Run(() => Sketch.Click("m_mnuPLCResetDiagnostic_Click"));
+            Assert.True(Output.Contains("Reset diagnostic OK"), Output);
+            Assert.Equal(new byte[3], Memory(diagnostic, 3));
+        }
+
+        [Fact]
+        public void SetTheClock()
+        {
+            Sketch.Run(() => Sketch.Click("m_mnuPLCSetClock_Click"));
+            Assert.True(Output.Contains("Set clock OK"), Output);
+            DateTime clock = Sketch.Run(() => { App.Channel.Open(App.ConnectionType); try { return plc.GetClock(); } finally { App.Channel.Close(); } });
+            Assert.InRange((DateTime.Now - clock).TotalMinutes, -1, 2);
+        }
+
+        // Debug on the current PLC: the polling thread reads it and marks it as answering.
+        [Fact]
+        public void LiveDebug()
+        {
+            Sketch.Run(() => { Sketch.Click("m_mnuPLCDebugActivate_Click"); plc.Debugging = false; });
+            bool answering = false;
+            for (int i = 0; i < 100 && !(answering = plc.Debugging); i++) Thread.Sleep(100);
+            Sketch.Run(() => Sketch.Click("m_mnuDebugDeactivate_Click"));
+            Assert.True(answering);
+        }
+
+        // Farm settings stay behind the advanced login: a wrong password writes nothing, the
+        // controller's credentials write the calibration block at FARM_BLOCK.
+        [Fact]
+        public void DownloadFarmSettingsBehindTheAdvancedLogin()
+        {
+            Hashtable symbols;
+            new Compiler().ReadLinkerFile(plc, out symbols);
+            int farm = Convert.ToInt32((string)symbols["FARM_BLOCK"], 16);
+            Action<string> login = password => Sketch.Answer(f =>
+            {
+                Sketch.Get<TextBox>(f, "txtUserName").Text = plc.AdvancedUsername;
+                Sketch.Get<TextBox>(f, "txtPassword").Text = password;
+                Sketch.Ok(f);
+            });
+            Sketch.Run(() => { login(plc.AdvancedPassword + "x"); Sketch.Click("m_mnuPLCDownloadFarmSettings_Click"); });
+            Assert.NotEqual(plc.FarmBuffer.Skip(1022), Memory(farm + 1022, 2));
+            Sketch.Run(() => { login(plc.AdvancedPassword); Sketch.Click("m_mnuPLCDownloadFarmSettings_Click"); });
+            Assert.Equal(plc.FarmBuffer.Skip(1022), Memory(farm + 1022, 2));
+            Assert.Equal(plc.FarmBuffer.Take(64), Memory(farm, 64));
+        }
+
+        // Bus code change: the controller answers on code 1, the project now gives it 5: the scan
+        // finds it and writes 5 into its configuration block.
+        [Fact]
+        public void ChangeTheBusCode()
+        {
+            Hashtable symbols;
+            new Compiler().ReadLinkerFile(plc, out symbols);
+            int block = Convert.ToInt32((string)symbols["CONFIGURATION_BLOCK"], 16);
+            Sketch.Run(() => { plc.Code = 5; try { Sketch.Click("m_mnuPLCModifyCode_Click"); } finally { plc.Code = 1; } });
+            Assert.True(Output.Contains(", 1"), Output);
+            Assert.Equal(5, Memory(block, 1)[0]);
+        }
+
+        static readonly Dictionary<string, Tuple<Project, PLC>> others = new Dictionary<string, Tuple<Project, PLC>>();
+
+        // A controller of the given model in a project of its own (code 1), as downloaded once
+        // (it answers on its last written code).
+        T Other<T>(string family) where T : PLC
+        {
+            string model = typeof(T).Name;
+            return Sketch.Run(() =>
+            {
+                if (!others.ContainsKey(model))
+                {
+                    Sketch.Answer(f => { Sketch.Get<TextBox>(f, "txtName").Text = model; Sketch.Get<TextBox>(f, "txtFolder").Text = Sketch.Root; Sketch.Ok(f); });
+                    Sketch.Click("m_mnuNewProject_Click");
+                    Sketch.Answer(f =>
+                    {
+                        Sketch.Get<ComboBox>(f, "cmbFamily").SelectedItem = family;
+                        Sketch.Get<ComboBox>(f, "cmbType").SelectedItem = model;
+                        Sketch.Get<TextBox>(f, "txtName").Text = model;
+                        Sketch.Ok(f);
+                    });
+                    Sketch.Click("m_mnuAddPLC_Click");
+                    others[model] = Tuple.Create(Sketch.Form.Project, Sketch.Form.Project.PLCs[0]);
+                    others[model].Item2.LastWrittenCode = others[model].Item2.Code;
+                }
+                if (Sketch.Form.Project != others[model].Item1) Sketch.Form.Project = others[model].Item1;
+                Sketch.Form.CurrentPLC = others[model].Item2;
+                ToTheDevice();
+                return (T)others[model].Item2;
+            });
+        }
+
+        // Reboot sets the DDC's hard-reset bit; stopping the runtime (behind the advanced login) its stop bit.
+        [Fact]
+        public void RebootAndStopTheRuntime()
+        {
+            DDCWce d = Other<DDCWce>("DDCWce");
+            Sketch.Run(() => Sketch.Click("m_mnuPLCReboot_Click"));
+            Assert.Equal(1 << d.PROGRAM_RESETHARD_BIT, Memory(d.PROGRAM_START_ADDRESS, 1)[0]);
+            Sketch.Run(() =>
+            {
+                Sketch.Answer(f =>
+                {
+                    Sketch.Get<TextBox>(f, "txtUserName").Text = d.AdvancedUsername;
+                    Sketch.Get<TextBox>(f, "txtPassword").Text = d.AdvancedPassword;
+                    Sketch.Ok(f);
+                });
+                Sketch.Click("m_mnuPLCStopRuntime_Click");
+            });
+            Assert.Equal(1 << d.PROGRAM_RESETHARD_BIT | 1 << d.PROGRAM_STOPRUNTIME_BIT, Memory(d.PROGRAM_START_ADDRESS, 1)[0]);
+        }
+
+        // The DDC log dialog lists the controller's log records (24 bytes each from offset 2), newest first.
+        [Fact]
+        public void ReadTheDdcLog()
+        {
+            DDCWce d = Other<DDCWce>("DDCWce");
+            byte[] log = new byte[2 + 2 * 24];
+            for (int r = 0; r < 2; r++)
+            {
+                int i = 2 + r * 24;
+                log[i] = (byte)(6 + r);
+                BitConverter.GetBytes((ushort)2024).CopyTo(log, i + 8);
+                log[i + 10] = 5; log[i + 14] = 1; log[i + 16] = (byte)(10 + r);
+            }
+            Sketch.Run(() => { App.Channel.Open(App.ConnectionType); App.Channel.WriteRam(d.Code, d.ADDRESS_LOG, log); App.Channel.Close(); });
+            string[] shown = null;
+            Sketch.Run(() =>
+            {
+                Sketch.Answer(f => { shown = Sketch.Get<ListView>(f, "lswEvents").Items.Cast<ListViewItem>().Select(li => li.SubItems[1].Text).ToArray(); f.Close(); });
+                Sketch.Click("m_mnuPLCGetLog_Click");
+            });
+            Assert.Equal(new[] { "Stop del Runtime", "Reboot del DDC" }, shown);
+        }
+
+        // Forcing in debug: an output set to 1 goes to manual (its bit in the switch area) with its
+        // bit set in the DO area; a DAC set to manual sets its bit in the AO switch area.
+        [Fact]
+        public void ForceOutputs()
+        {
+            PLC io = Other<PLC_IO22MIX010V>("StandAlonePLC");
+            Sketch.Run(() =>
+            {
+                Sketch.Click("m_mnuPLCDebugActivate_Click");
+                Sketch.Field<ListView>(Sketch.Form, "lswDOs").Items[0].Selected = true;
+                Sketch.Field<ListView>(Sketch.Form, "lswDACs").Items[0].Selected = true;
+                Sketch.Click("m_mnuDOSetOne_Click");
+                Sketch.Click("m_mnuDACSetManual_Click");
+            });
+            Thread.Sleep(2000);
+            Sketch.Run(() => Sketch.Click("m_mnuDebugDeactivate_Click"));
+            Assert.Equal(1, Memory(io.DOSWAREA_ADDRESS, 1)[0]);
+            Assert.Equal(1, Memory(io.DOBAREA_ADDRESS, 1)[0]);
+            Assert.Equal(1, Memory(io.AOSWAREA_ADDRESS, 1)[0]);
+        }
+
+        // Raw memory monitor: protocol, address and count typed in, Read lists the controller's bytes.
+        [Fact]
+        public void RawMemoryMonitor()
+        {
+            Sketch.Run(() => { App.Channel.Open(App.ConnectionType); App.Channel.WriteRam(plc.Code, 256, new byte[] { 0x12, 0x34 }); App.Channel.Close(); });
+            string shown = null;
+            Sketch.Run(() =>
+            {
+                Sketch.Answer(f =>
+                {
+                    Sketch.Get<global::RalroVio.Controls.SelectBox>(f, "cmbProtocol").SelectedItem = SelriVo.IO.Drivers.Protocols.Protocols.SELRIVO_OVERIP;
+                    Sketch.Get<TextBox>(f, "txtAddress").Text = "256";
+                    Sketch.Get<TextBox>(f, "txtN").Text = "2";
+                    Sketch.Click(Sketch.Get<Control>(f, "btnRead"));
+                    shown = Sketch.Get<TextBox>(f, "txtRead").Text;
+                    f.Close();
+                });
+                Sketch.Click("m_mnuSupervisionMonitor_Click");
+            });
+            Assert.Contains("000100:  018    0x12     13330", shown);
+        }
+
+        // Operator panel download (the panel editor's Download): the wizard waits until the panel
+        // answers; Next compiles its menu and writes configuration and nodes into the panel's EEPROM,
+        // each write read back.
+        [Fact]
+        public void DownloadTheOperatorPanel()
+        {
+            var panel = new OperatorPanel { LinkToProject = true };
+            m_device.Nodes.Add(panel.Code);
+            Form wizard = null;
+            Sketch.Run(() =>
+            {
+                project.Panels.Add(panel);
+                project.UpdatePanelTrees();
+                wizard = new global::PLCSketch.UI.UIDownloadDisplayWizard(panel);
+                wizard.Show();
+            });
+            Func<string, bool> shown = name => Sketch.Run(() => Sketch.Get<Control>(wizard, name).Visible && Sketch.Get<Control>(wizard, name).Enabled);
+            try
+            {
+                for (int i = 0; i < 100 && !shown("btnNext"); i++) Thread.Sleep(100);
+                Sketch.Run(() => Sketch.Click(Sketch.Get<Control>(wizard, "btnNext")));
+                for (int i = 0; i < 300 && !shown("panSuccess") && !shown("panError"); i++) Thread.Sleep(100);
+                Assert.True(shown("panSuccess"));
+            }
+            finally
+            {
+                Sketch.Run(() => { wizard.Close(); project.Panels.Remove(panel); });
+            }
         }
     }
 }
