@@ -1,5 +1,7 @@
 using System;
 using System.Collections;
+using System.Collections.Generic;
+using System.Drawing;
 using System.IO;
 using System.Linq;
 using System.Reflection;
@@ -7,6 +9,7 @@ using System.Windows.Forms;
 using global::PLCSketch;
 using global::PLCSketch.UI;
 using RalroVio.Controls;
+using Embedded.Tests.PLCSketchProject;
 using Xunit;
 
 namespace Embedded.Tests.PLCSketchBlocks
@@ -73,7 +76,7 @@ namespace Embedded.Tests.PLCSketchBlocks
             throw new MissingFieldException(name);
         }
 
-        static void Set(ParameterGrid grid, string name, string value)
+        internal static void Set(ParameterGrid grid, string name, string value)
         {
             grid.Rows.Cast<DataGridViewRow>().First(r => (string)r.Cells[0].Value == name).Cells[1].Value = value;
         }
@@ -81,25 +84,6 @@ namespace Embedded.Tests.PLCSketchBlocks
         static void Invoke(object o, string method, params object[] args)
         {
             o.GetType().GetMethod(method, Any).Invoke(o, args);
-        }
-
-        [Fact]
-        public void ComposerSetsABoardsPropertiesInItsDialog()
-        {
-            PLC plc = NewPLC();
-            using (var composer = new UIPLCComposer(plc))
-            {
-                composer.Show();
-                var graph = (GraphPlc)FindField(composer, "graphPLC");
-                var com = new ML_COMBoard(plc);
-                graph.AddBoard(com, null);
-                var modbus = new ModbusBoard(plc);
-                graph.AddBoard(modbus, com);
-                Answer<UIModbusBoard>(f => ((DataGridView)FindField(f, "grid")).Rows.Add((byte)3, 100, 4, ModbusBoard.MapType.AI, false));
-                Invoke(composer, "graphPLC_DoubleClickOnSlot", new GraphPlc.ClickOnSlotArgs(modbus, com));
-                Assert.Equal(new byte[] { 1, 3, 99, 0, 4, 0, 0 }, modbus.ConfigurationBuffer1.Take(7).ToArray());
-                Assert.Equal(4, modbus.ADCs.Count);
-            }
         }
 
         static void DoubleClick(Form composer, Board board, Board parent)
@@ -224,6 +208,144 @@ namespace Embedded.Tests.PLCSketchBlocks
                 Edit<UIFixedAddress>(ui, fixedAddress, f => ((Control)FindField(f, "txtName")).Text = "00012AH:3");
                 Assert.Equal(new object[] { 0x12A, (byte)3, "VI.00012a" }, new object[] { fixedAddress.YPin.AbsoluteAddress, fixedAddress.YPin.Bit, fixedAddress.YPin.Address });
             }
+        }
+    }
+
+    // The jobs from the main window: a project with a PLC and a program whose sheet is open, worked
+    // with the PLC menu, the mouse and the sheet's menu as a user works them. (Blocks dragged from the
+    // library tree are pasted as clones, which the serializer makes from the entry assembly's
+    // classes: PLCSketch.exe in the program, xunit's here; so the blocks are put on the sheet.)
+    [Collection("Sketch")]
+    public class MainWindowJobsTests
+    {
+        static readonly BindingFlags Any = BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Instance;
+        static FBD sheet;
+
+        static FBD Sheet()
+        {
+            if (sheet != null) return sheet;
+            // The user library is read as MainForm.LoadLibrary reads it: the serializer finds the
+            // blocks' classes through the domain's type resolution here.
+            AppDomain.CurrentDomain.TypeResolve += (o, e) => typeof(PLC).Assembly;
+            // The splash ends its fade by closing itself; under the runner its thread's message loop
+            // can stay and take the X events that the main window waits for when a tree scrolls.
+            Form splash = Sketch.Run(() => Sketch.Field<Form>(Sketch.Form, "Splash"));
+            var thread = Sketch.Field<System.Threading.Thread>(splash, "m_thread");
+            if (thread.IsAlive) splash.BeginInvoke((MethodInvoker)Application.ExitThread);
+            Assert.True(thread.Join(20000));
+            Sketch.Run(() =>
+            {
+                Sketch.Answer(f => { Sketch.Get<TextBox>(f, "txtName").Text = "Blocks"; Sketch.Get<TextBox>(f, "txtFolder").Text = Sketch.Root; Sketch.Ok(f); });
+                Sketch.Click("m_mnuNewProject_Click");
+                Sketch.Answer(f => { Sketch.Get<ComboBox>(f, "cmbFamily").SelectedItem = "PLC"; Sketch.Get<TextBox>(f, "txtName").Text = "CPU"; Sketch.Ok(f); });
+                Sketch.Click("m_mnuAddPLC_Click");
+                Sketch.Select(n => n is PLCNode);
+                Sketch.Answer(Sketch.Ok);
+                Sketch.Click("m_mnuPLCAddProgram_Click");
+                sheet = (FBD)Sketch.Field<TabControl>(Sketch.Form.ActiveMdiChild, "tabs").TabPages[0].Controls[0];
+            });
+            return sheet;
+        }
+
+        static T Put<T>(T block, int x, int y) where T : Block
+        {
+            Sketch.Field<Diagram>(sheet, "m_diagram").AddBlock(block);
+            block.Location = new Point(x, y);
+            return block;
+        }
+
+        // The mouse at a point of the diagram: the sheet's client point (FBD.OnMouseMove's inverse).
+        static void Mouse(string what, Point p)
+        {
+            Rectangle inside = Sketch.Field<Rectangle>(sheet, "m_insideRectangle");
+            float zoom = Sketch.Field<float>(sheet, "m_zoom");
+            int x = (int)Math.Ceiling(p.X * zoom) + Sketch.Field<int>(sheet, "MARGIN_LEFT") + (int)(inside.Left * zoom) + sheet.AutoScrollPosition.X;
+            int y = (int)Math.Ceiling(p.Y * zoom) + Sketch.Field<int>(sheet, "MARGIN_TOP") + (int)(inside.Top * zoom) + sheet.AutoScrollPosition.Y;
+            typeof(Control).GetMethod("On" + what, Any).Invoke(sheet, new object[] { new MouseEventArgs(MouseButtons.Left, 1, x, y, 0) });
+        }
+
+        // A click on a pin: the first point of the sheet's grid that falls on it.
+        static void Click(Pin pin)
+        {
+            Rectangle r = pin.Rectangle;
+            r.Inflate(2, 2);
+            Point p = Enumerable.Range(r.Top, r.Height).SelectMany(y => Enumerable.Range(r.Left, r.Width).Select(x => new Point(x, y))).First(q => q.X % 9 == 0 && q.Y % 9 == 0);
+            Mouse("MouseMove", p);
+            Mouse("MouseDown", p);
+            Mouse("MouseUp", p);
+        }
+
+        [Fact]
+        public void ConnectsAVariableToABlockInput()
+        {
+            Sheet();
+            Connection c = Sketch.Run(() =>
+            {
+                TimerBlock timer = Put(TimerBlock.CreateForLibrary(TimerBlock.TimerTypes.Type01), 180, 90);
+                VariableBlock run = Put(new VariableBlock("Run", new ArrayList { new Pin("Y", Pin.Types.Bool, true, 0, 999, Pin.PinType.Input) }), 36, 90);
+                // The program toolbar's Connect button, then a click on each pin.
+                var bar = Sketch.Field<ToolBar>(Sketch.Form, "tlbProgram");
+                Sketch.Form.GetType().GetMethod("tlbProgram_ButtonClick", Any).Invoke(Sketch.Form, new object[] { bar, new ToolBarButtonClickEventArgs(Sketch.Field<ToolBarButton>(Sketch.Form, "tlbConnect")) });
+                Click((Pin)run.Pins[0]);
+                Click(timer.Pins.Cast<Pin>().First(p => !p.Output && p.Type == Pin.Types.Bool));
+                return Sketch.Field<Diagram>(sheet, "m_diagram").Connections.Cast<Connection>().Single();
+            });
+            Assert.Equal("Run", c.FindStartPin.Parent.Name);
+            Assert.IsType<TimerBlock>(c.EndPin.Parent);
+            Assert.True(c.EndPin.Connected);
+        }
+
+        [Fact]
+        public void ComposesTheBoardsFromThePLCMenu()
+        {
+            Sheet();
+            ModbusBoard modbus = Sketch.Run(() =>
+            {
+                Sketch.Select(n => n is PLCNode);
+                PLC plc = Sketch.Form.CurrentPLC;
+                var board = new ModbusBoard(plc);
+                // PLC > Composer: a COM board and a Modbus board on it, whose slot is double-clicked
+                // (its dialog takes one message), then OK.
+                Sketch.Answer(f =>
+                {
+                    var graph = Sketch.Get<GraphPlc>(f, "graphPLC");
+                    var com = new ML_COMBoard(plc);
+                    graph.AddBoard(com, null);
+                    graph.AddBoard(board, com);
+                    f.GetType().GetMethod("graphPLC_DoubleClickOnSlot", Any).Invoke(f, new object[] { new GraphPlc.ClickOnSlotArgs(board, com) });
+                    Sketch.Ok(f);
+                }, f =>
+                {
+                    Sketch.Get<DataGridView>(f, "grid").Rows.Add((byte)3, 100, 4, ModbusBoard.MapType.AI, false);
+                    Sketch.Ok(f);
+                });
+                Sketch.Click("m_mnuPLCComposer_Click");
+                return board;
+            });
+            Assert.Equal(new byte[] { 1, 3, 99, 0, 4, 0, 0 }, modbus.ConfigurationBuffer1.Take(7).ToArray());
+            Assert.Equal(4, modbus.ADCs.Count);
+        }
+
+        [Fact]
+        public void ExportsASelectionToTheUserLibrary()
+        {
+            Sheet();
+            string name = "s21-" + Guid.NewGuid().ToString("N").Substring(0, 6);
+            string file = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Personal), "SelriVo", "Modulo Sketch 7", "Libreria", "Moduli Utente", name + ".lib");
+            try
+            {
+                TreeNode user = Sketch.Run(() =>
+                {
+                    sheet.AddToSelected(Put(TimerBlock.CreateForLibrary(TimerBlock.TimerTypes.Type02), 360, 270));
+                    // The sheet's menu: Save selection; the file dialog takes the module's file.
+                    Sketch.Answer(f => Sketch.Open(f, file));
+                    sheet.GetType().GetMethod("m_mnuSave_Click", Any).Invoke(sheet, new object[] { null, EventArgs.Empty });
+                    return Sketch.Field<TreeNode>(Sketch.Form, "m_usernode");
+                });
+                Assert.IsType<TimerBlock>(Diagram.Load(file).Blocks.Cast<Block>().Single());
+                Assert.Contains(name, user.Nodes.Cast<TreeNode>().Select(n => n.Text));
+            }
+            finally { File.Delete(file); }
         }
     }
 }
