@@ -129,6 +129,7 @@ namespace PLCSketch
 			HMIs = new ArrayList();
 			ProjectEUs = new List<EU>();
 			DataLogger = new TrendsNamespace();
+			Historians = new HistorianConfiguration();
             AreasConfiguration = new AreasConfiguration();
 			Panels = new List<OperatorPanel>();
 			// This runs while WPFProject is still null, so only Changed is reset.
