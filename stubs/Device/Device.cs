@@ -9,6 +9,7 @@
 //                   [--id TEXT] [--nodes 1,2] [--crcfault NODE]
 // RAM starts with the ID text at address 0 (the plants' ID request reads it). Nodes not listed are
 // not answered; the --crcfault node is answered with a wrong CRC. Modbus tables hold 10000 items.
+// A reset command (bit 1 of the command byte) restarts it: see Restart.
 using System;
 using System.Collections.Generic;
 using System.IO.Ports;
@@ -267,6 +268,16 @@ namespace Stubs.Device
 
         static byte[] Error(byte fc, byte code) { return new byte[] { (byte)(fc | 0x80), code }; }
 
+        // A controller's reset command is bit 1 of its command byte; once restarted it clears the bit
+        // and counts the restart in the first backup diagnostic byte (what the program reads back).
+        const long CommandAddress = 195580, RestartsAddress = 720896;
+
+        void Restart()
+        {
+            m_ram[CommandAddress] &= unchecked((byte)~2);
+            m_ram[RestartsAddress] = (byte)(Get(m_ram, RestartsAddress, 1, 0)[0] + 1);
+        }
+
         /// <summary>The reply PDU (function and what follows) to the request PDU at f[o].</summary>
         byte[] Answer(byte[] f, int o, int n)
         {
@@ -311,6 +322,7 @@ namespace Stubs.Device
                     long ba = Addr(f, o + 1, 3);
                     byte old = Get(m_ram, ba, 1, 0)[0], mask = (byte)(1 << (f[o + 4] & 7));
                     m_ram[ba] = (byte)(f[o + 5] != 0 ? old | mask : old & ~mask);
+                    if (ba == CommandAddress && (m_ram[ba] & 2) != 0) Restart();
                     return Data(fc, new byte[0]);
                 case 0x68: return Data(fc, Get(m_eeprom, Addr(f, o + 1, 4), f[o + 5], 0xFF));
                 case 0x69: Set(m_eeprom, Addr(f, o + 1, 4), f, o + 6, f[o + 5]); return Data(fc, new byte[0]);

@@ -233,15 +233,16 @@ namespace Embedded.Tests.PLCSketchDevice
         }
 
         // Bus code change: the controller answers on code 1, the project now gives it 5: the scan
-        // finds it and writes 5 into its configuration block.
+        // finds it, writes 5 into its configuration block and resets it; it comes back on 5.
         [Fact]
         public void ChangeTheBusCode()
         {
+            m_device.Nodes.Add(5);
             Hashtable symbols;
             new Compiler().ReadLinkerFile(plc, out symbols);
             int block = Convert.ToInt32((string)symbols["CONFIGURATION_BLOCK"], 16);
-            Sketch.Run(() => { plc.Code = 5; try { Sketch.Click("m_mnuPLCModifyCode_Click"); } finally { plc.Code = 1; } });
-            Assert.True(Output.Contains(", 1"), Output);
+            Sketch.Run(() => { plc.Code = 5; try { Sketch.Click("m_mnuPLCModifyCode_Click"); } finally { plc.Code = plc.LastWrittenCode = 1; } });
+            Assert.True(Output.Contains(", 1") && Output.Contains("Change code OK"), Output);
             Assert.Equal(5, Memory(block, 1)[0]);
         }
 
