@@ -246,6 +246,34 @@ namespace Embedded.Tests.PLCSketchDevice
             Assert.Equal(5, Memory(block, 1)[0]);
         }
 
+        // In debug, a block's setpoint dialog shows what the controller holds (read into the block)
+        // and writes what was set in it back to the block's setpoint address.
+        [Fact]
+        public void SetpointDialogReadsAndWritesTheBlocksSetpoints()
+        {
+            var prg = new FBDProgram { Name = "SP" };
+            var pid = PIDBlock.CreateForLibrary();
+            short read = 0, set = 0;
+            Sketch.Run(() =>
+            {
+                plc.AddProgram(prg);
+                prg.Diagrams.Add(new global::RalroVio.Controls.Diagram(prg));
+                ((global::RalroVio.Controls.Diagram)prg.Diagrams[0]).AddBlock(pid);
+                App.Channel.Open(App.ConnectionType);
+                try
+                {
+                    App.Channel.WriteRam(plc.Code, pid.SetpointAddress, BitConverter.GetBytes((short)500));
+                    Sketch.Answer(f => { read = pid.Sp; Sketch.Get<Control>(f, "txtXp").Text = "20"; Sketch.Ok(f); set = pid.Sp; });
+                    using (var ui = new UIFBDProgram(prg))
+                        typeof(UIFBDProgram).GetMethod("ShowWindowSPBlock", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).Invoke(ui, new object[] { pid });
+                }
+                finally { App.Channel.Close(); plc.RemoveProgram(prg); }
+            });
+            Assert.Equal(500, read);
+            Assert.NotEqual(500, set);
+            Assert.Equal(BitConverter.GetBytes(set), Memory(pid.SetpointAddress, 2));
+        }
+
         static readonly Dictionary<string, Tuple<Project, PLC>> others = new Dictionary<string, Tuple<Project, PLC>>();
 
         // A controller of the given model in a project of its own (code 1), as downloaded once
