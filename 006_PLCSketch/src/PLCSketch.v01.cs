@@ -545,10 +545,11 @@ namespace PLCSketch
             CreateDirectory();
             try
             {
-                FileStream fileStream = new FileStream(ConfigurationFilePath, FileMode.OpenOrCreate, FileAccess.ReadWrite);
-                BinarySerializer serializer = new BinarySerializer();
-                serializer.Serialize(fileStream, this);
-                fileStream.Close();
+                using (FileStream fileStream = new FileStream(ConfigurationFilePath, FileMode.OpenOrCreate, FileAccess.ReadWrite))
+                {
+                    BinarySerializer serializer = new BinarySerializer();
+                    serializer.Serialize(fileStream, this);
+                }
             }
             catch (System.Exception e)
             {

@@ -12,12 +12,14 @@ namespace Embedded.Tests.PLCSketchProject
     [Collection("Sketch")]
     public class ProjectJobsTests
     {
-        static int count;
+        static Project project;
 
         // File > New project: the dialog takes a name and a folder; the project is shown and saved.
-        static Project NewProject(string name = null)
+        // The jobs share the one project made (a second switch of project under Xvfb is not steady).
+        static Project NewProject()
         {
-            name = name ?? "Impianto" + ++count;
+            if (project != null) return project;
+            string name = "Impianto";
             Sketch.Answer(f =>
             {
                 Sketch.Get<TextBox>(f, "txtName").Text = name;
@@ -25,7 +27,10 @@ namespace Embedded.Tests.PLCSketchProject
                 Sketch.Ok(f);
             });
             Sketch.Click("m_mnuNewProject_Click");
-            return Sketch.Form.Project;
+            // The explorer repaints whole, not scrolled: Mono's TreeView scrolling waits on X for an
+            // expose event that, under Xvfb, may never come (the job then hangs).
+            Sketch.Explorer.BeginUpdate();
+            return project = Sketch.Form.Project;
         }
 
         // Project > Add PLC with the project node selected: family, model, name (the code the dialog offers).
@@ -35,7 +40,7 @@ namespace Embedded.Tests.PLCSketchProject
             Sketch.Answer(f =>
             {
                 Sketch.Get<ComboBox>(f, "cmbFamily").SelectedItem = family;
-                Sketch.Get<ComboBox>(f, "cmbType").SelectedItem = model;
+                if (model != null) Sketch.Get<ComboBox>(f, "cmbType").SelectedItem = model;
                 Sketch.Get<TextBox>(f, "txtName").Text = name;
                 Sketch.Ok(f);
             });
@@ -51,10 +56,296 @@ namespace Embedded.Tests.PLCSketchProject
         [Fact]
         public void CreateProject()
         {
-            Project p = Sketch.Run(() => NewProject("Impianto"));
+            Project p = Sketch.Run(() => NewProject());
             Assert.Equal("Impianto", p.Name);
             Assert.True(File.Exists(Path.Combine(Sketch.Root, "Impianto", "Impianto.prj")));
             Assert.True(Directory.Exists(Path.Combine(Sketch.Root, "Impianto", "Supervision")));
+        }
+
+        static Control Button(Form f, string text)
+        {
+            return Sketch.Controls(f).First(c => c.Text == text && (c is Button || c is global::RalroVio.Controls.exButton));
+        }
+
+        // Project > Add PLC for each family the dialog offers (its first model): each gets its folder and
+        // configuration file and a node; the first one is the master.
+        [Fact]
+        public void AddPLCOfEachFamily()
+        {
+            Sketch.Run(() =>
+            {
+                NewProject();
+                int count = Sketch.Form.Project.PLCs.Count;
+                foreach (string family in new[] { "DDCCompact", "DDCWce", "PLC", "StandAlonePLC" })
+                {
+                    PLC plc = AddPLC(family, null, "C" + family);
+                    Assert.True(File.Exists(plc.ConfigurationFilePath), family);
+                    Assert.True(plc.GetType().Name == family || plc.GetType().BaseType.Name == family, family);
+                    SelectPLC(plc.Name);
+                }
+                Assert.Equal(count + 4, Sketch.Form.Project.PLCs.Count);
+                Assert.Single(Sketch.Form.Project.PLCs.Cast<PLC>(), p => p.Master);
+            });
+        }
+
+        // Import PLC: a Plc.cfg comes in under a free name and code, its folder copied.
+        [Fact]
+        public void ImportPLC()
+        {
+            Sketch.Run(() =>
+            {
+                string from = NewProject().Path;
+                PLC first = AddPLC("PLC", "PLC", "Caldaia");
+                Sketch.Answer(f => Sketch.Open(f, first.ConfigurationFilePath.Replace('\\', '/')));
+                Sketch.Click("m_mnuImportPLC_Click");
+                PLC plc = Sketch.Form.Project.PLCs.Cast<PLC>().Single(p => p.Name == "Caldaia_1");
+                Assert.NotEqual(first.Code, plc.Code);
+                Assert.True(File.Exists(plc.ConfigurationFilePath));
+                Assert.Contains(Sketch.All(Sketch.Explorer.Nodes), n => n is PLCNode && ((PLCNode)n).Tag == plc);
+            });
+        }
+
+        // Duplicate (a new name and code in the PLC dialog), set the copy as master, delete the first.
+        [Fact]
+        public void DuplicateSetMasterAndDeletePLC()
+        {
+            Sketch.Run(() =>
+            {
+                NewProject();
+                PLC first = AddPLC("PLC", "PLC", "Pompa");
+                SelectPLC("Pompa");
+                Sketch.Form.CurrentPLC = first;
+                Sketch.Answer(f =>
+                {
+                    Sketch.Get<Control>(f, "txtName").Text = "Pompa2";
+                    Sketch.Get<Control>(f, "txtCode").Text = "9";
+                    Sketch.Ok(f);
+                });
+                Sketch.Click("m_mnuPLCDuplicate_Click");
+                PLC copy = Sketch.Form.Project.PLCs.Cast<PLC>().Single(p => p.Name == "Pompa2");
+                Assert.Equal(9, copy.Code);
+                Assert.True(File.Exists(copy.ConfigurationFilePath));
+
+                SelectPLC("Pompa2");
+                Sketch.Form.CurrentPLC = copy;
+                Sketch.Click("m_mnuPLCSetMaster_Click");
+                Assert.True(copy.Master && !first.Master);
+                Assert.Equal(9, Sketch.Form.Project.CompilerSettings.MasterPLCCode);
+
+                SelectPLC("Pompa");
+                Sketch.Form.CurrentPLC = first;
+                Sketch.Click("m_mnuPLCDelete_Click");
+                Assert.Equal(new[] { copy }, Sketch.Form.Project.PLCs.Cast<PLC>());
+                Assert.False(Directory.Exists(first.Path));
+            });
+        }
+
+        // A program added, renamed, excluded, imported back from its file, opened and deleted.
+        [Fact]
+        public void ProgramJobs()
+        {
+            Sketch.Run(() =>
+            {
+                NewProject();
+                PLC plc = AddPLC("PLC", "PLC", "Programmi");
+                PLCNode node = SelectPLC("Programmi");
+                Sketch.Form.CurrentPLC = plc;
+                Sketch.Answer(f => { Sketch.Get<TextBox>(f, "txtName").Text = "Luci"; Sketch.Ok(f); });
+                Sketch.Click("m_mnuPLCAddProgram_Click");
+                Assert.True(File.Exists(Path.Combine(plc.Path, "Luci.prg")));
+                Assert.Contains(Sketch.Form.MdiChildren, c => c is UIFBDProgram && ((UIFBDProgram)c).Program.Name == "Luci");
+
+                Func<string, TreeNode> program = name => Sketch.Select(n => n is ProgramNode && n.Text == name);
+                program("Luci");
+                Sketch.Answer(f => { Sketch.Get<TextBox>(f, "txtName").Text = "Ventole"; Sketch.Ok(f); });
+                Sketch.Click("m_mnuProgramRename_Click");
+                Assert.True(File.Exists(Path.Combine(plc.Path, "Ventole.prg")) && !File.Exists(Path.Combine(plc.Path, "Luci.prg")));
+                Assert.Equal(new[] { "Ventole" }, plc.ProgramsFile.Cast<string>());
+
+                program("Ventole");
+                Sketch.Click("m_mnuProgramExclude_Click");
+                Assert.Empty(plc.ProgramsFile);
+                Assert.True(File.Exists(Path.Combine(plc.Path, "Ventole.prg")));
+
+                Sketch.Explorer.SelectedNode = node.ProgramsNode;
+                Sketch.Answer(f => Sketch.Open(f, Path.Combine(plc.Path, "Ventole.prg")));
+                Sketch.Click("m_mnuPLCImportProgram_Click");
+                Assert.Equal(new[] { "Ventole" }, plc.ProgramsFile.Cast<string>());
+
+                foreach (Form c in Sketch.Form.MdiChildren) ((UIFBDProgram)c).CloseAnyway();
+                program("Ventole");
+                Sketch.Click("trwExplorer_DoubleClick");
+                Assert.Contains(Sketch.Form.MdiChildren, c => c is UIFBDProgram && ((UIFBDProgram)c).Program.Name == "Ventole");
+
+                program("Ventole");
+                Sketch.Click("m_mnuProgramDelete_Click");
+                Assert.Empty(plc.ProgramsFile);
+                Assert.False(File.Exists(Path.Combine(plc.Path, "Ventole.prg")));
+                Assert.Empty(Sketch.Form.MdiChildren.OfType<UIFBDProgram>());
+            });
+        }
+
+        // A variable added in the variables window (PLC, project and program ones), an alarm's text
+        // changed, a structure with a field.
+        [Fact]
+        public void VariablesAlarmsAndStructures()
+        {
+            Sketch.Run(() =>
+            {
+                NewProject();
+                PLC plc = AddPLC("PLC", "PLC", "Variabili");
+                SelectPLC("Variabili");
+                Sketch.Form.CurrentPLC = plc;
+                Action<string> add = name => Sketch.Answer(f =>
+                {
+                    Sketch.Click(Sketch.Get<Control>(f, "btnAdd"));
+                    Sketch.Click(Sketch.Get<Control>(f, "btnClose"));
+                }, f =>
+                {
+                    Sketch.Get<Control>(f, "txtName").Text = name;
+                    Control source = Sketch.Get<Control>(f, "cmbAccess");
+                    if (name == "Comune") source.GetType().GetProperty("SelectedItem").SetValue(source, plc.Code, null);
+                    Sketch.Ok(f);
+                });
+                add("Setpoint");
+                Sketch.Click("m_mnuPLCGlobalVariables_Click");
+                Assert.Contains(plc.Variables.Cast<Variable>(), v => v.Name == "Setpoint" && v.Reference != -1);
+
+                add("Comune");
+                Sketch.Click("m_mnuGlobalVariables_Click");
+                Assert.Contains(Sketch.Form.Project.SharedVariables.Variables.Cast<Variable>(), v => v.Name == "Comune");
+
+                Sketch.Answer(f => { Sketch.Get<TextBox>(f, "txtName").Text = "Luci"; Sketch.Ok(f); });
+                Sketch.Click("m_mnuPLCAddProgram_Click");
+                add("Locale");
+                Sketch.Click("m_mnuPLCLocalProgramVariables_Click");
+                Assert.Contains(((UIFBDProgram)Sketch.Form.ActiveMdiChild).Program.Variables.Cast<Variable>(), v => v.Name == "Locale");
+
+                AlarmVariable alarm = plc.Variables.OfType<AlarmVariable>().First();
+                Sketch.Answer(f =>
+                {
+                    ListView list = Sketch.Get<ListView>(f, "lswVariables");
+                    list.Items.Cast<ListViewItem>().First(i => i.Tag == alarm).Selected = true;
+                    Sketch.Click(Sketch.Get<Control>(f, "btnModify"));
+                    Sketch.Click(Sketch.Get<Control>(f, "btnClose"));
+                }, f => { Sketch.Get<TextBox>(f, "txtRemark").Text = "Pompa in blocco"; Sketch.Ok(f); });
+                Sketch.Click("m_mnuPLCAlarms_Click");
+                Assert.Equal("Pompa in blocco", alarm.Remark);
+
+                Sketch.Answer(f =>
+                {
+                    Sketch.Click(Button(f, "Nuova"));
+                    Sketch.Get<TextBox>(f, "txtName").Text = "Portata";
+                    Sketch.Click(Button(f, "Aggiungi campo"));
+                    Sketch.Click(Button(f, "Chiudi"));
+                }, Sketch.Ok);
+                Sketch.Click("m_mnuStructures_Click");
+                StructType s = Sketch.Form.Project.Structures.Cast<StructType>().Single();
+                Assert.Equal("Portata", s.Atoms.Cast<Atom>().Single().Name);
+            });
+        }
+
+        // Project properties (the client) and areas (one added).
+        [Fact]
+        public void ProjectPropertiesAndAreas()
+        {
+            Sketch.Run(() =>
+            {
+                Project p = NewProject();
+                Sketch.Answer(f => { Sketch.Controls(f).OfType<TextBox>().ElementAt(3).Text = "Ospedale"; Sketch.Ok(f); });
+                Sketch.Click("m_mnuProjectProperties_Click");
+                Assert.Equal("Ospedale", p.Client);
+
+                Sketch.Answer(f => { Sketch.Click(Button(f, "Aggiungi")); Sketch.Ok(f); }, Sketch.Ok);
+                Sketch.Click("m_mnuProjectAreas_Click");
+                Assert.Single(p.AreasConfiguration.Areas);
+            });
+        }
+
+        // Supervision > Add user, then its properties.
+        [Fact]
+        public void Users()
+        {
+            Sketch.Run(() =>
+            {
+                Project p = NewProject();
+                Sketch.Click("m_mnuSupervisionAddUser_Click");
+                Sketch.Answer(f => { Sketch.Controls(f).OfType<TextBox>().ElementAt(1).Text = "mrossi"; Sketch.Ok(f); });
+                Sketch.Click("m_mnuUserProperty_Click");
+                Assert.Equal("mrossi", p.WPFProject.UserConfiguration.Users.Cast<Scada.Server.Security.User>().Last().UserName);
+                Assert.Equal("mrossi", Sketch.Explorer.SelectedNode.ToolTipText);
+            });
+        }
+
+        // Tools > Sensors: a table created with two points, then edited from the sensors list.
+        [Fact]
+        public void SensorTables()
+        {
+            string name = "Sonda" + Guid.NewGuid().ToString("N").Substring(0, 6);
+            Sketch.Run(() =>
+            {
+                Action<Form, string, string> set = (f, field, value) =>
+                    ((DataGridView)f.Controls[0]).Rows.Cast<DataGridViewRow>().Single(r => (string)r.Cells[0].Value == field).Cells[1].Value = value;
+                Sketch.Answer(f =>
+                {
+                    set(f, "Name", name);
+                    DataGridView points = (DataGridView)f.Controls[1];
+                    points.Rows.Add("0", "-50");
+                    points.Rows.Add("10", "150");
+                    Sketch.Press(f, DialogResult.OK);
+                });
+                Sketch.Click("m_mnuToolsEUCreate_Click");
+                App.LoadEUs();
+                EU eu = App.EUs.Cast<EU>().Single(u => u.Name == name);
+                Assert.Equal(2, eu.Points.Count);
+
+                Sketch.Answer(f =>
+                {
+                    Sketch.Get<ListView>(f, "lswSensors").Items.Cast<ListViewItem>().Single(i => i.Text == name).Selected = true;
+                    Sketch.Click(Sketch.Get<Control>(f, "btnModify"));
+                    f.Close();
+                }, f => { set(f, "Name", name + "b"); Sketch.Press(f, DialogResult.OK); });
+                Sketch.Click("m_mnuToolsEULoad_Click");
+                Assert.Contains(App.EUs.Cast<EU>(), u => u.Name == name + "b" && u.Points.Count == 2);
+                Assert.DoesNotContain(App.EUs.Cast<EU>(), u => u.Name == name);
+            });
+        }
+
+        // Tools > Factory: the advanced login refuses a wrong password; the tools stay closed.
+        [Fact]
+        public void FactoryToolsRefuseAWrongLogin()
+        {
+            Sketch.Run(() =>
+            {
+                NewProject();
+                SelectPLC(AddPLC("PLC", "PLC", "Fabbrica").Name);
+                Sketch.Answer(f => { Sketch.Get<Control>(f, "txtUserName").Text = "admin"; Sketch.Get<Control>(f, "txtPassword").Text = "admin"; Sketch.Press(f, DialogResult.OK); });
+                Sketch.Click("m_mnuFactory_Click");
+                Assert.Contains(Sketch.Seen, s => s.StartsWith("Login"));
+                Assert.DoesNotContain(Sketch.Seen, s => s.StartsWith("UIFactoryTools"));
+            });
+        }
+
+        // A touch panel added under the panels node, then its name and address changed.
+        [Fact]
+        public void TouchPanelProperties()
+        {
+            Sketch.Run(() =>
+            {
+                Project p = NewProject();
+                Sketch.Select(n => n is PanelsNode);
+                Sketch.Click("m_mnuPanelAddTouch_Click");
+                Sketch.Answer(f =>
+                {
+                    foreach (DataGridViewRow r in ((DataGridView)f.Controls[0]).Rows)
+                        if ((string)r.Cells[0].Value == "Name") r.Cells[1].Value = "Ingresso";
+                        else if ((string)r.Cells[0].Value == "IP") r.Cells[1].Value = "10.0.0.7";
+                    Sketch.Press(f, DialogResult.OK);
+                });
+                Sketch.Click("m_mnuPanelTouchProperties_Click");
+                Assert.Equal("Ingresso", p.TouchPanels.Panels.Cast<OperatorTouchPanel>().Single().Name);
+                Assert.Equal("Ingresso (10.0.0.7)", Sketch.Explorer.SelectedNode.Text);
+            });
         }
     }
 }
