@@ -27,9 +27,6 @@ namespace Embedded.Tests.PLCSketchProject
                 Sketch.Ok(f);
             });
             Sketch.Click("m_mnuNewProject_Click");
-            // The explorer repaints whole, not scrolled: Mono's TreeView scrolling waits on X for an
-            // expose event that, under Xvfb, may never come (the job then hangs).
-            Sketch.Explorer.BeginUpdate();
             return project = Sketch.Form.Project;
         }
 
