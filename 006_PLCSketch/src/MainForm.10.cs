@@ -233,7 +233,7 @@ namespace PLCSketch
 				FileInfo destfile = new FileInfo(plc.Path+"\\"+name+".prg");
 				// A file already in the PLC folder is registered in place; one from elsewhere is
 				// copied in and never overwrites an existing file.
-				if(path != plc.Path)
+				if(path != plc.Path.Replace('\\', System.IO.Path.DirectorySeparatorChar))
 				{
 					if(!destfile.Exists)
 						file.CopyTo(destfile.FullName);

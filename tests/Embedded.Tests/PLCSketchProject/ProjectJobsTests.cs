@@ -102,6 +102,51 @@ namespace Embedded.Tests.PLCSketchProject
             });
         }
 
+        // A program added, renamed, excluded, imported back from its file, opened and deleted.
+        [Fact]
+        public void ProgramJobs()
+        {
+            Sketch.Run(() =>
+            {
+                NewProject();
+                PLC plc = AddPLC("PLC", "PLC", "Programmi");
+                PLCNode node = SelectPLC("Programmi");
+                Sketch.Form.CurrentPLC = plc;
+                Sketch.Answer(f => { Sketch.Get<TextBox>(f, "txtName").Text = "Luci"; Sketch.Ok(f); });
+                Sketch.Click("m_mnuPLCAddProgram_Click");
+                Assert.True(File.Exists(Path.Combine(plc.Path, "Luci.prg")));
+                Assert.Contains(Sketch.Form.MdiChildren, c => c is UIFBDProgram && ((UIFBDProgram)c).Program.Name == "Luci");
+
+                Func<string, TreeNode> program = name => Sketch.Select(n => n is ProgramNode && n.Text == name && ((ProgramNode)n).Tag.PLC == plc);
+                program("Luci");
+                Sketch.Answer(f => { Sketch.Get<TextBox>(f, "txtName").Text = "Ventole"; Sketch.Ok(f); });
+                Sketch.Click("m_mnuProgramRename_Click");
+                Assert.True(File.Exists(Path.Combine(plc.Path, "Ventole.prg")) && !File.Exists(Path.Combine(plc.Path, "Luci.prg")));
+                Assert.Equal(new[] { "Ventole" }, plc.ProgramsFile.Cast<string>());
+
+                program("Ventole");
+                Sketch.Click("m_mnuProgramExclude_Click");
+                Assert.Empty(plc.ProgramsFile);
+                Assert.True(File.Exists(Path.Combine(plc.Path, "Ventole.prg")));
+
+                Sketch.Explorer.SelectedNode = node.ProgramsNode;
+                Sketch.Answer(f => Sketch.Open(f, Path.Combine(plc.Path, "Ventole.prg").Replace('\\', '/')));
+                Sketch.Click("m_mnuPLCImportProgram_Click");
+                Assert.Equal(new[] { "Ventole" }, plc.ProgramsFile.Cast<string>());
+
+                foreach (Form c in Sketch.Form.MdiChildren) ((UIFBDProgram)c).CloseAnyway();
+                program("Ventole");
+                Sketch.Click("trwExplorer_DoubleClick");
+                Assert.Contains(Sketch.Form.MdiChildren, c => c is UIFBDProgram && ((UIFBDProgram)c).Program.Name == "Ventole");
+
+                program("Ventole");
+                Sketch.Click("m_mnuProgramDelete_Click");
+                Assert.Empty(plc.ProgramsFile);
+                Assert.False(File.Exists(Path.Combine(plc.Path, "Ventole.prg")));
+                Assert.Empty(Sketch.Form.MdiChildren.OfType<UIFBDProgram>());
+            });
+        }
+
         // A variable added in the variables window (PLC, project and program ones), an alarm's text
         // changed, a structure with a field.
         [Fact]
