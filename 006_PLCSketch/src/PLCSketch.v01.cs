@@ -545,11 +545,10 @@ namespace PLCSketch
             CreateDirectory();
             try
             {
-                using (FileStream fileStream = new FileStream(ConfigurationFilePath, FileMode.OpenOrCreate, FileAccess.ReadWrite))
-                {
-                    BinarySerializer serializer = new BinarySerializer();
-                    serializer.Serialize(fileStream, this);
-                }
+                FileStream fileStream = new FileStream(ConfigurationFilePath, FileMode.OpenOrCreate, FileAccess.ReadWrite);
+                BinarySerializer serializer = new BinarySerializer();
+                serializer.Serialize(fileStream, this);
+                fileStream.Close();
             }
             catch (System.Exception e)
             {

@@ -102,6 +102,42 @@ namespace Embedded.Tests.PLCSketchProject
             });
         }
 
+        // Duplicate (a new name and code in the PLC dialog), set the copy as master, delete the first.
+        [Fact]
+        public void DuplicateSetMasterAndDeletePLC()
+        {
+            Sketch.Run(() =>
+            {
+                NewProject();
+                PLC first = AddPLC("PLC", "PLC", "Pompa");
+                SelectPLC("Pompa");
+                Sketch.Form.CurrentPLC = first;
+                int code = Sketch.Form.Project.PLCs.Cast<PLC>().Max(p => p.Code) + 1;
+                Sketch.Answer(f =>
+                {
+                    Sketch.Get<Control>(f, "txtName").Text = "Pompa2";
+                    Sketch.Get<Control>(f, "txtCode").Text = code.ToString();
+                    Sketch.Ok(f);
+                });
+                Sketch.Click("m_mnuPLCDuplicate_Click");
+                PLC copy = Sketch.Form.Project.PLCs.Cast<PLC>().Single(p => p.Name == "Pompa2");
+                Assert.Equal(code, copy.Code);
+                Assert.True(File.Exists(copy.ConfigurationFilePath));
+
+                SelectPLC("Pompa2");
+                Sketch.Form.CurrentPLC = copy;
+                Sketch.Click("m_mnuPLCSetMaster_Click");
+                Assert.True(copy.Master && !first.Master);
+                Assert.Equal(code, Sketch.Form.Project.CompilerSettings.MasterPLCCode);
+
+                SelectPLC("Pompa");
+                Sketch.Form.CurrentPLC = first;
+                Sketch.Click("m_mnuPLCDelete_Click");
+                Assert.DoesNotContain(first, Sketch.Form.Project.PLCs.Cast<PLC>());
+                Assert.False(Directory.Exists(first.Path));
+            });
+        }
+
         // A program added, renamed, excluded, imported back from its file, opened and deleted.
         [Fact]
         public void ProgramJobs()
