@@ -138,6 +138,32 @@ namespace Embedded.Tests.PLCSketchProject
             });
         }
 
+        // Compiler settings (an option checked), a compile, its scheduling results and the
+        // configuration buffer it wrote, shown in MemoryAreas.
+        [Fact]
+        public void CompilerSettingsSchedulingAndMemoryAreas()
+        {
+            Sketch.Run(() =>
+            {
+                NewProject();
+                PLC plc = AddPLC("PLC", "PLC", "Compilato");
+                SelectPLC("Compilato");
+                Sketch.Form.CurrentPLC = plc;
+                Sketch.Answer(f => { Sketch.Controls(f).OfType<CheckBox>().First().Checked = true; Sketch.Ok(f); });
+                Sketch.Click("m_mnuPLCCompilerSettings_Click");
+                Assert.Contains("%PackedFull", plc.CompilerSettings);
+                Sketch.Click("m_mnuPLCCompile_Click");
+                int rows = -1;
+                Sketch.Answer(f => { rows = Sketch.Get<ListView>(f, "lswTasks").Items.Count; f.Close(); });
+                Sketch.Click("m_mnuSchedulingResult_Click");
+                Assert.Equal(plc.Scheduling.Count, rows);
+                string dump = null;
+                Sketch.Answer(f => { dump = Sketch.Controls(f).OfType<TabPage>().Single(p => p.Text == plc.ToString()).Controls[0].Text; f.Close(); });
+                Sketch.Click("m_mnuResultsConfigurationBuffer_Click");
+                Assert.NotEmpty(dump);
+            });
+        }
+
         // A program added, renamed, excluded, imported back from its file, opened and deleted.
         [Fact]
         public void ProgramJobs()
