@@ -391,6 +391,29 @@ namespace Embedded.Tests.PLCSketchDevice
             Assert.Contains("000100:  018    0x12     13330", shown);
         }
 
+        // Trend graph: a new chart window (its load-file dialog cancelled), a word the controller
+        // holds put on it as the program's "add to chart" does; debug on the watches tab samples it.
+        [Fact]
+        public void TrendGraphShowsALiveValue()
+        {
+            Sketch.Run(() => { App.Channel.Open(App.ConnectionType); App.Channel.WriteRam(plc.Code, 256, new byte[] { 0x34, 0x12 }); App.Channel.Close(); });
+            var w = new Watch("T", "", "256", 256, global::RalroVio.Controls.Pin.Types.UNSIGNED_SHORT, true, "", "", "", "0", "ON", "OFF", 2);
+            global::DataLoggers.Track track = Sketch.Run(() =>
+            {
+                Sketch.Answer(f => f.DialogResult = DialogResult.Cancel);
+                Sketch.Click("m_mnuNewGraph_Click");
+                w.Chart = Sketch.Form.MdiChildren.OfType<global::PLCSketch.UI.UIGraph>().Last();
+                typeof(MainForm).GetMethod("AddChartWatch", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).Invoke(Sketch.Form, new object[] { w });
+                Sketch.Field<TabControl>(Sketch.Form, "tab").SelectedTab = Sketch.Field<TabPage>(Sketch.Form, "tabDebug");
+                Sketch.Click("m_mnuPLCDebugActivate_Click");
+                return w.Chart.AddTrack(w, w.Name, w.Format, w.EU, w.Remark);
+            });
+            float last = 0;
+            for (int i = 0; i < 100 && (last = Sketch.Run(() => track.LastYValue())) != 0x1234; i++) Thread.Sleep(100);
+            Sketch.Run(() => { Sketch.Click("m_mnuDebugDeactivate_Click"); Sketch.Field<ArrayList>(Sketch.Form, "ChartWatches").Remove(w); });
+            Assert.Equal(0x1234, last);
+        }
+
         // Operator panel download (the panel editor's Download): the wizard waits until the panel
         // answers; Next compiles its menu and writes configuration and nodes into the panel's EEPROM,
         // each write read back.
