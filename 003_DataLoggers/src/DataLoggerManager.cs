@@ -400,6 +400,7 @@ namespace DataLoggers
                                 k--;
                                 break;
                             case "SBYTE":
+                            case "SIGNED_BYTE":
                                 Rec.Values[j] = (SByte)buffer[i * mDataLogger.RecordLen + k];
                                 k--;
                                 break;
@@ -427,6 +428,7 @@ namespace DataLoggers
                                 k -= 3;
                                 break;
                             case "UINT":
+                            case "UNSIGNED_INT":
                                 Var = new byte[4];
                                 Var[0] = buffer[i * mDataLogger.RecordLen + k - 2];
                                 Var[1] = buffer[i * mDataLogger.RecordLen + k - 1];
@@ -440,6 +442,7 @@ namespace DataLoggers
                                 k -= 4;
                                 break;
                             case "ULONG":
+                            case "UNSIGNED_LONG":
                                 Rec.Values[j] = BitConverter.ToUInt32(buffer, i * mDataLogger.RecordLen + k - 3);
                                 k -= 4;
                                 break;

@@ -589,6 +589,7 @@ namespace DataLoggers
                             RecordLen += 4;
                             break;
                         case "SBYTE":
+                        case "SIGNED_BYTE":
                             RecordLen += 1;
                             break;
                         case "USHORT":
@@ -598,9 +599,11 @@ namespace DataLoggers
                             RecordLen += 2;
                             break;
                         case "UINT":
+                        case "UNSIGNED_INT":
                             RecordLen += 3;
                             break;
                         case "ULONG":
+                        case "UNSIGNED_LONG":
                             RecordLen += 4;
                             break;
                         default:

@@ -38,10 +38,10 @@ namespace RalroVio.Controls
 			formula=MATHEXPRESSION, Binary=TRUEFALSE_NUMBER, BIT=TRUEFALSE_NUMBER, UnsignedArrays=UNSIGNEDINT_NUMBERTABLE,
 			IntegerArrays=SIGNEDINT_NUMBERTABLE,
 			// Parts the setpoint dialogs OR together; each of their combinations lands on one filter above
-			// (Integer|Unsigned is UINTEGER_NUMBER, SignedNumeric|Dot is REAL_NUMBER, NoSpaces|NoCsvChars is MATHEXPRESSION).
-			ALL=NONE, AllowDecimalPoint=NONE, DECIMAL=NONE, DecimalPoint=NONE, DISALLOWED=NONE, Dot=NONE, Integer=NONE,
+			// (Integer|Positive is USHORT_NUMBER, SignedNumeric|Dot is REAL_NUMBER, NoSpaces|NoCsvChars is MATHEXPRESSION).
+			ALL=NONE, AllowDecimalPoint=NONE, DECIMAL=NONE, DecimalPoint=NONE, DISALLOWED=NONE, Dot=NONE, Integer=TELEPHONE_NUMBER,
 			Negative=NONE, NoCsvChars=NONE, UFloating=NONE, Numeric=TELEPHONE_NUMBER, NUMERIC=UINTEGER_NUMBER,
-			Positive=INTEGER_NUMBER, Unsigned=UINTEGER_NUMBER, Sign=INTEGER_NUMBER, AllowSign=REAL_NUMBER,
+			Positive=INTEGER_NUMBER, Unsigned=UINTEGER_NUMBER, Sign=REAL_NUMBER, AllowSign=REAL_NUMBER,
 			Decimal=REAL_NUMBER, Float=REAL_NUMBER, Floating=REAL_NUMBER, IntegerNegative=REAL_NUMBER, Minus=REAL_NUMBER,
 			SignedDecimalPoint=REAL_NUMBER, SignedNumeric=REAL_NUMBER, UnsignedNumeric=REAL_POSITIVENUMBER,
 			NoSpaces=MATHEXPRESSION,

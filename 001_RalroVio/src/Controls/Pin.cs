@@ -609,6 +609,17 @@ namespace RalroVio.Controls
 			return str;
 		}
 
+		/// <summary>
+		/// The first name Types declares for the value (BOOL, SHORT, UNSIGNED_LONG, ...): ToString may
+		/// give any of the other names that share it.
+		/// </summary>
+		public static string TypeName(Types type)
+		{
+			foreach (System.Reflection.FieldInfo f in typeof(Types).GetFields(System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.Static))
+				if ((Types)f.GetValue(null) == type) return f.Name;
+			return type.ToString();
+		}
+
 		public static string GetTextType(Pin pin)
 		{
 			string str;

@@ -861,7 +861,7 @@ namespace PLCSketch.UI
 				// Digits 0 the format is "{0:0.}".
 				desc.Format  = "{0:0." + new String ('0', (int) xx.Digits) + "}";
 				desc.EU      = xx.EU;
-				desc.Type    = xx.Type.ToString();
+				desc.Type    = Pin.TypeName(xx.Type);
 				// Override se selezionato
 				if (m_block.Pointer1)
 				{
@@ -872,7 +872,7 @@ namespace PLCSketch.UI
 					desc.Format  = ((Variable) cmbX1.SelectedItem).Format;
 					desc.Formula = ((Variable) cmbX1.SelectedItem).Formula;
 					desc.EU      = ((Variable) cmbX1.SelectedItem).EU;
-					desc.Type    = ((Variable) cmbX1.SelectedItem).Type.ToString ();
+					desc.Type    = Pin.TypeName(((Variable) cmbX1.SelectedItem).Type);
 				}
 				// Aggiungi
 				selections.Add (desc);
@@ -888,7 +888,7 @@ namespace PLCSketch.UI
 				desc.Formula = xx.Formula;
 				desc.Format  = "{0:0." + new String ('0', (int) xx.Digits) + "}";
 				desc.EU      = xx.EU;
-				desc.Type    = xx.Type.ToString();
+				desc.Type    = Pin.TypeName(xx.Type);
 				// Override se selezionato
 				if (m_block.Pointer2)
 				{
@@ -897,7 +897,7 @@ namespace PLCSketch.UI
 					desc.Format  = ((Variable) cmbX2.SelectedItem).Format;
 					desc.Formula = ((Variable) cmbX2.SelectedItem).Formula;
 					desc.EU      = ((Variable) cmbX2.SelectedItem).EU;
-					desc.Type    = ((Variable) cmbX2.SelectedItem).Type.ToString ();
+					desc.Type    = Pin.TypeName(((Variable) cmbX2.SelectedItem).Type);
 				}
 				// Aggiungi
 				selections.Add (desc);
@@ -913,7 +913,7 @@ namespace PLCSketch.UI
 				desc.Formula = xx.Formula;
 				desc.Format  = "{0:0." + new String ('0', (int) xx.Digits) + "}";
 				desc.EU      = xx.EU;
-				desc.Type    = xx.Type.ToString();
+				desc.Type    = Pin.TypeName(xx.Type);
 				// Override se selezionato
 				if (m_block.Pointer3)
 				{
@@ -922,7 +922,7 @@ namespace PLCSketch.UI
 					desc.Format  = ((Variable) cmbX3.SelectedItem).Format;
 					desc.Formula = ((Variable) cmbX3.SelectedItem).Formula;
 					desc.EU      = ((Variable) cmbX3.SelectedItem).EU;
-					desc.Type    = ((Variable) cmbX3.SelectedItem).Type.ToString ();
+					desc.Type    = Pin.TypeName(((Variable) cmbX3.SelectedItem).Type);
 				}
 				// Aggiungi
 				selections.Add (desc);
@@ -938,7 +938,7 @@ namespace PLCSketch.UI
 				desc.Formula = xx.Formula;
 				desc.Format  = "{0:0." + new String ('0', (int) xx.Digits) + "}";
 				desc.EU      = xx.EU;
-				desc.Type    = xx.Type.ToString();
+				desc.Type    = Pin.TypeName(xx.Type);
 				// Override se selezionato
 				if (m_block.Pointer4)
 				{
@@ -947,7 +947,7 @@ namespace PLCSketch.UI
 					desc.Format  = ((Variable) cmbX4.SelectedItem).Format;
 					desc.Formula = ((Variable) cmbX4.SelectedItem).Formula;
 					desc.EU      = ((Variable) cmbX4.SelectedItem).EU;
-					desc.Type    = ((Variable) cmbX4.SelectedItem).Type.ToString ();
+					desc.Type    = Pin.TypeName(((Variable) cmbX4.SelectedItem).Type);
 				}
 				// Aggiungi
 				selections.Add (desc);
@@ -963,7 +963,7 @@ namespace PLCSketch.UI
 				desc.Formula = xx.Formula;
 				desc.Format  = "{0:0." + new String ('0', (int) xx.Digits) + "}";
 				desc.EU      = xx.EU;
-				desc.Type    = xx.Type.ToString();
+				desc.Type    = Pin.TypeName(xx.Type);
 				// Override se selezionato
 				if (m_block.Pointer5)
 				{
@@ -972,7 +972,7 @@ namespace PLCSketch.UI
 					desc.Format  = ((Variable) cmbX5.SelectedItem).Format;
 					desc.Formula = ((Variable) cmbX5.SelectedItem).Formula;
 					desc.EU      = ((Variable) cmbX5.SelectedItem).EU;
-					desc.Type    = ((Variable) cmbX5.SelectedItem).Type.ToString ();
+					desc.Type    = Pin.TypeName(((Variable) cmbX5.SelectedItem).Type);
 				}
 				// Aggiungi
 				selections.Add (desc);
