@@ -42,20 +42,21 @@ namespace Embedded.Tests.PLCSketchDevice
             diagram.Connections.Add(wire);
         }
 
-        // Data-logger setup: the block's dialog takes X1 through a pointer to an INT; compiled, in debug
+        // Data-logger setup: the block's dialog takes X1 through a pointer to a DWORD; compiled, in debug
         // its settings dialog writes the chosen variable's address into the pointer, and its Graph
         // opens the logger's chart reading the records (type, time, X1) through SerialCom.
         [Fact]
         public void SetsUpTheDataLogger()
         {
             PLC plc = null;
-            var level = new MemoryVariable { Name = "Level", Type = Pin.Types.INT, Address = "VV.3" };
+            var level = new MemoryVariable { Name = "Level", Type = Pin.Types.DWORD, Address = "VV.3" };
             var pointer = new MemoryVariable { Name = "Ptr", Type = Pin.Types.UINT_PTR, Address = "VV.1" };
             var now = new MemoryVariable { Name = "Now", Type = Pin.Types.DATETIME, Address = "VV.10" };
             var clear = new MemoryVariable { Name = "Clear", Type = Pin.Types.BOOL, Address = "VVB.1.0" };
             var records = new MemoryVariable { Name = "Records", Type = Pin.Types.STRUCTURE | Pin.Types.ARRAY, StructureName = "DL_DataLogger?", Address = "VV.20", Len = 10 };
             var logger = DataLoggerBlock.CreateForLibrary();
-            global::DataLoggers.UIDataLogger chart = Sketch.Run(() =>
+            global::DataLoggers.UIDataLogger chart = null;
+            Sketch.Run(() =>
             {
                 Sketch.Answer(f => { Sketch.Get<TextBox>(f, "txtName").Text = "Logger"; Sketch.Get<TextBox>(f, "txtFolder").Text = Sketch.Root; Sketch.Ok(f); });
                 Sketch.Click("m_mnuNewProject_Click");
@@ -78,7 +79,7 @@ namespace Embedded.Tests.PLCSketchDevice
                     Sketch.Get<SelectBox>(f, "cmbInputs").SelectedItem = (ushort)1;
                     // No clock pin; X1 through a pointer.
                     foreach (string c in new[] { "chk1", "chkPtr1" }) Sketch.Click(Sketch.Get<Control>(f, c));
-                    Sketch.Get<SelectBox>(f, "cmbType1").SelectedItem = Pin.Types.INT;
+                    Sketch.Get<SelectBox>(f, "cmbType1").SelectedItem = Pin.Types.DWORD;
                     Sketch.Ok(f);
                 });
                 DoubleClick(sheet, logger);
@@ -91,23 +92,31 @@ namespace Embedded.Tests.PLCSketchDevice
                 App.TcpIpChannelSettings.Address = "127.0.0.1";
                 App.TcpIpChannelSettings.Port = m_port;
                 App.ConnectionType = global::PLCSketch.Channel.ConnectionTypes.TCPIPConnection;
+                // One sample in the logger's records (type, second..year, X1 = 1234), its index past it.
+                App.Channel.Open(App.ConnectionType);
+                App.Channel.WriteRam(plc.Code, logger.AddressY, new byte[] { 0xA0, 9, 8, 7, 6, 5, 24, 0xD2, 0x04, 0, 0 });
+                App.Channel.WriteRam(plc.Code, logger.PrimitiveModule.BackupWorkingBufferAddress + 4, BitConverter.GetBytes(logger.AddressY + 11));
+                App.Channel.Close();
                 Sketch.Click("m_mnuPLCDebugActivate_Click");
                 Sketch.Answer(f => { Sketch.Get<SelectBox>(f, "cmbX1").SelectedItem = level; Sketch.Ok(f); });
                 DoubleClick(sheet, logger);
-                Sketch.Answer(f => Sketch.Click(Sketch.Get<Control>(f, "btnGraph")));
+                Sketch.Answer(f => { Sketch.Click(Sketch.Get<Control>(f, "btnGraph")); chart = Sketch.Form.MdiChildren.OfType<global::DataLoggers.UIDataLogger>().Single(); });
                 DoubleClick(sheet, logger);
-                Sketch.Click("m_mnuDebugDeactivate_Click");
-                return Sketch.Form.MdiChildren.OfType<global::DataLoggers.UIDataLogger>().Single();
             });
+            // The chart lists the sample (its time-span dialog answered with OK); it is closed before debug ends.
+            Func<string[]> row = () => Sketch.Run(() => Sketch.Field<ListView>(chart, "lswData").Items.Cast<ListViewItem>().Take(1).SelectMany(i => i.SubItems.Cast<ListViewItem.ListViewSubItem>()).Select(i => i.Text).ToArray());
+            string[] shown = null;
+            for (int i = 0; i < 100 && (shown = row()).Length == 0; i++) System.Threading.Thread.Sleep(100);
+            Sketch.Run(() => { chart.Close(); Sketch.Click("m_mnuDebugDeactivate_Click"); });
             byte[] held = Sketch.Run(() =>
             {
                 App.Channel.Open(App.ConnectionType);
                 try { byte[] b = new byte[3]; Assert.True(App.Channel.ReadMemory(plc.Code, logger.GetPin("X1").AbsoluteAddress, 3, ref b)); return b; }
                 finally { App.Channel.Close(); }
             });
-            Sketch.Run(() => chart.Close());
             Assert.Equal(BitConverter.GetBytes(level.AbsoluteAddress).Take(3), held);
-            Assert.Equal(new[] { "BYTE", "DATETIME", "INT" }, Sketch.Field<global::DataLoggers.DataLogger>(chart, "dl").Fields);
+            Assert.Equal(new[] { "BYTE", "DATETIME", "UNSIGNED_LONG" }, Sketch.Field<global::DataLoggers.DataLogger>(chart, "dl").Fields);
+            Assert.Contains("1234", shown);
         }
     }
 }
