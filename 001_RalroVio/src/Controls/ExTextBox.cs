@@ -37,7 +37,7 @@ namespace RalroVio.Controls
 			ALPHANUMERIC=ONLYTEXT, Alphanumeric=ONLYTEXT, AlphaNumericsAscii=ONLYTEXT, Code=MATHEXPRESSION,
 			formula=MATHEXPRESSION, Binary=TRUEFALSE_NUMBER, BIT=TRUEFALSE_NUMBER, UnsignedArrays=UNSIGNEDINT_NUMBERTABLE,
 			IntegerArrays=SIGNEDINT_NUMBERTABLE,
-			// Parts the setpoint dialogs OR together; each of their combinations lands on one filter above
+			// Parts the setpoint and data-logger dialogs OR together; each of their combinations lands on one filter above
 			// (Integer|Positive is USHORT_NUMBER, SignedNumeric|Dot is REAL_NUMBER, NoSpaces|NoCsvChars is MATHEXPRESSION).
 			ALL=NONE, AllowDecimalPoint=NONE, DECIMAL=NONE, DecimalPoint=NONE, DISALLOWED=NONE, Dot=NONE, Integer=TELEPHONE_NUMBER,
 			Negative=NONE, NoCsvChars=NONE, UFloating=NONE, Numeric=TELEPHONE_NUMBER, NUMERIC=UINTEGER_NUMBER,
