@@ -6,10 +6,11 @@
 // address space, as the eZ80's flash does: a RAM read where RAM was never written reads it. It listens on TCP and UDP, serves a
 // serial line (one end of a socat pty pair), and can connect in to a reverse-TCP listener.
 //   mono Device.exe [--tcp PORT] [--udp PORT] [--serial PATH] [--connect HOST:PORT]
-//                   [--id TEXT] [--nodes 1,2] [--crcfault NODE]
+//                   [--id TEXT] [--nodes 1,2] [--crcfault NODE] [--board KIND]
 // RAM starts with the ID text at address 0 (the plants' ID request reads it). Nodes not listed are
 // not answered; the --crcfault node is answered with a wrong CRC. Modbus tables hold 10000 items.
-// A reset command (bit 1 of the command byte) restarts it: see Restart.
+// A reset command (bit 1 of the command byte) restarts it: see Restart. --board plugs one expansion
+// board of that kind into its bus: see Bus.
 using System;
 using System.Collections.Generic;
 using System.IO.Ports;
@@ -45,6 +46,7 @@ namespace Stubs.Device
             Device d = new Device(Arg(args, "--id") ?? "ABCD");
             if (Arg(args, "--nodes") != null) d.Nodes = new HashSet<int>(Arg(args, "--nodes").Split(',').Select(int.Parse));
             if (Arg(args, "--crcfault") != null) d.CrcFaultNode = int.Parse(Arg(args, "--crcfault"));
+            if (Arg(args, "--board") != null) d.Plug(int.Parse(Arg(args, "--board")));
             if (Arg(args, "--tcp") != null) d.ListenTcp(int.Parse(Arg(args, "--tcp")));
             if (Arg(args, "--udp") != null) d.ListenUdp(int.Parse(Arg(args, "--udp")));
             if (Arg(args, "--serial") != null) d.OpenSerial(Arg(args, "--serial"));
@@ -317,7 +319,10 @@ namespace Stubs.Device
                     for (int i = 0; i < f[o + 1]; i++) all.AddRange(Mem(Addr(f, o + 2 + 4 * i, 3), f[o + 5 + 4 * i]));
                     return Data(fc, all.ToArray());
                 case 0x65: return Data(fc, Mem(Addr(f, o + 1, 3), f[o + 4]));
-                case 0x66: Set(m_ram, Addr(f, o + 1, 3), f, o + 5, f[o + 4]); return Data(fc, new byte[0]);
+                case 0x66:
+                    Set(m_ram, Addr(f, o + 1, 3), f, o + 5, f[o + 4]);
+                    if (Addr(f, o + 1, 3) <= BusStart && BusStart < Addr(f, o + 1, 3) + f[o + 4]) Bus();
+                    return Data(fc, new byte[0]);
                 case 0x67:
                     long ba = Addr(f, o + 1, 3);
                     byte old = Get(m_ram, ba, 1, 0)[0], mask = (byte)(1 << (f[o + 4] & 7));
@@ -335,6 +340,43 @@ namespace Stubs.Device
                 case 0x6E: Set(m_flash, Addr(f, o + 1, 4), f, o + 6, f[o + 5]); return Data(fc, new byte[0]);
             }
             return Error(fc, 1);
+        }
+
+        // ---- expansion bus ----
+        // The controller relays I2C transfers to its expansion boards (Channel's *SSByCPU): once
+        // bit 3 of 0xFF000B enables it (PrepareDDCCompactForBypass), a start written at 0xFF010F
+        // (0x26 write, 0x22 read) runs the transfer that the block at 0xFF000D describes (address
+        // byte, register, offset, -, length), the data at 0xFF1110; an acknowledged one leaves 0xC2
+        // at 0xFF0011. The one board plugged has a kind (a SmartBoard class's BoardID) and answers
+        // the broadcast address 0 and, once configured, its own: a configuration (register 0x1F:
+        // byte 1 flags the boards listed, then a slot and a kind each) gives it the slot listed for
+        // its kind, taken up at its reset (0xA5 at register 0x13). Registers hold what is written,
+        // register 12 its kind; a read returns the register and offset requested at register 0x0F.
+        const long BusStart = 0xFF010F, BusBlock = 0xFF000D, BusData = 0xFF1110;
+        int m_boardKind = -1, m_boardAddress, m_boardNext;
+        readonly Dictionary<long, byte> m_board = new Dictionary<long, byte>();
+
+        public void Plug(int kind) { m_boardKind = kind; m_board[12 * 256] = (byte)kind; }
+
+        void Bus()
+        {
+            byte[] c = Get(m_ram, BusBlock, 5, 0);
+            int n = c[4];
+            if ((Get(m_ram, 0xFF000B, 1, 0)[0] & 8) == 0 || m_boardKind < 0 || (c[0] >> 1 != 0 && c[0] >> 1 != m_boardAddress)) return;
+            if ((c[0] & 1) == 0)
+            {
+                byte[] d = Get(m_ram, BusData, Math.Max(n, 19), 0);
+                Set(m_board, c[1] * 256 + c[2], d, 0, n);
+                if (c[1] == 0x1F)
+                    for (int k = 0; k < 8; k++) if ((d[1] >> k & 1) != 0 && d[4 + 2 * k] == m_boardKind) { m_boardNext = d[3 + 2 * k]; break; }
+                if (c[1] == 0x13 && d[0] == 0xA5) m_boardAddress = m_boardNext;
+            }
+            else
+            {
+                byte[] q = Get(m_board, 0x0F * 256, 3, 0);
+                Set(m_ram, BusData, Get(m_board, q[0] * 256 + q[2], n, 0), 0, n);
+            }
+            m_ram[0xFF0011] = 0xC2;
         }
 
         class Disposer : IDisposable

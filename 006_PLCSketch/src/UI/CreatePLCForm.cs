@@ -39,7 +39,11 @@ namespace PLCSketch.UI
                 cmbType.Items.Clear();
                 foreach (Type t in typeof(PLC).Assembly.GetTypes())
                     if ((t == family || (family != typeof(PLC) && family.IsAssignableFrom(t))) && !t.IsAbstract && t.GetConstructor(Type.EmptyTypes) != null)
+                    {
                         cmbType.Items.Add(t.Name);
+                        // A model built with its expandable flag (a bus master) is its EX variant.
+                        if (t.GetConstructor(new[] { typeof(bool) }) != null) cmbType.Items.Add(t.Name + " EX");
+                    }
                 cmbType.SelectedItem = family.Name;
                 if (cmbType.SelectedIndex < 0 && cmbType.Items.Count > 0) cmbType.SelectedIndex = 0;
             };
@@ -104,7 +108,9 @@ namespace PLCSketch.UI
                 MessageBox.Show(this, name == "" || NameUsed(name) ? "Nome già usato o vuoto" : "Codice già usato", Text, MessageBoxButtons.OK, MessageBoxIcon.Warning);
                 return;
             }
-            PLC plc = (PLC)Activator.CreateInstance(typeof(PLC).Assembly.GetType("PLCSketch." + cmbType.SelectedItem));
+            string model = (string)cmbType.SelectedItem;
+            Type type = typeof(PLC).Assembly.GetType("PLCSketch." + model.Replace(" EX", ""));
+            PLC plc = (PLC)(model.EndsWith(" EX") ? Activator.CreateInstance(type, new object[] { true }) : Activator.CreateInstance(type));
             plc.Project = m_project;
             plc.Name = name;
             plc.Code = code;
