@@ -271,6 +271,7 @@ namespace Stubs.Device
         // A controller's reset command is bit 1 of its command byte; once restarted it clears the bit
         // and counts the restart in the first backup diagnostic byte (what the program reads back).
         const long CommandAddress = 195580, RestartsAddress = 720896;
+        const long BoardResetAddress = 0xFF0013;
 
         void Restart()
         {
@@ -317,7 +318,11 @@ namespace Stubs.Device
                     for (int i = 0; i < f[o + 1]; i++) all.AddRange(Mem(Addr(f, o + 2 + 4 * i, 3), f[o + 5 + 4 * i]));
                     return Data(fc, all.ToArray());
                 case 0x65: return Data(fc, Mem(Addr(f, o + 1, 3), f[o + 4]));
-                case 0x66: Set(m_ram, Addr(f, o + 1, 3), f, o + 5, f[o + 4]); return Data(fc, new byte[0]);
+                case 0x66:
+                    Set(m_ram, Addr(f, o + 1, 3), f, o + 5, f[o + 4]);
+                    // A compact board restarts on 0xA5 written at its reset register and answers 0x5A there once up.
+                    if (Get(m_ram, BoardResetAddress, 1, 0)[0] == 0xA5) m_ram[BoardResetAddress] = 0x5A;
+                    return Data(fc, new byte[0]);
                 case 0x67:
                     long ba = Addr(f, o + 1, 3);
                     byte old = Get(m_ram, ba, 1, 0)[0], mask = (byte)(1 << (f[o + 4] & 7));

@@ -278,7 +278,7 @@ namespace Embedded.Tests.PLCSketchDevice
 
         // A controller of the given model in a project of its own (code 1), as downloaded once
         // (it answers on its last written code).
-        T Other<T>(string family) where T : PLC
+        internal T Other<T>(string family) where T : PLC
         {
             string model = typeof(T).Name;
             return Sketch.Run(() =>

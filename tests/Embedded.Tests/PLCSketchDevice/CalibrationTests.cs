@@ -1,0 +1,133 @@
+using System;
+using System.Threading;
+using System.Windows.Forms;
+using global::PLCSketch;
+using Xunit;
+using Embedded.Tests.PLCSketchProject;
+
+namespace Embedded.Tests.PLCSketchDevice
+{
+    /// <summary>
+    /// ADC and DAC calibration from the PLC menu (behind the advanced login) on a compact
+    /// controller against the device stand-in: the wizard's steps, then Download; the corrections
+    /// end up in the board's registers (44 for the inputs, 43 for the outputs).
+    /// </summary>
+    [Collection("Sketch")]
+    public class CalibrationTests : IDisposable
+    {
+        readonly DeviceJobsTests m_jobs = new DeviceJobsTests();
+        public void Dispose() { m_jobs.Dispose(); }
+
+        static void Login(PLC p)
+        {
+            Sketch.Answer(f =>
+            {
+                Sketch.Get<TextBox>(f, "txtUserName").Text = p.AdvancedUsername;
+                Sketch.Get<TextBox>(f, "txtPassword").Text = p.AdvancedPassword;
+                Sketch.Ok(f);
+            });
+        }
+
+        // Pumps the dialog's messages until the button is enabled, then presses it; a dialog
+        // whose button stays disabled (a step that failed) is closed.
+        static void Press(Form f, string button)
+        {
+            Control b = Sketch.Get<Control>(f, button);
+            for (int i = 0; i < 600 && !b.Enabled; i++) { Application.DoEvents(); Thread.Sleep(50); }
+            if (!b.Enabled) f.Close();
+            Assert.True(b.Enabled, f.Text + ": " + button);
+            Sketch.Click(b);
+        }
+
+        static byte[] Register(PLC p, int register, int len)
+        {
+            return Sketch.Run(() =>
+            {
+                App.Channel.Open(App.ConnectionType);
+                try
+                {
+                    byte[] b = new byte[len];
+                    Assert.True(App.Channel.ReadRegister(p.Code, register, 0, len, ref b));
+                    return b;
+                }
+                finally { App.Channel.Close(); }
+            });
+        }
+
+        // The first input sees each sample as 1.1 x + 20 of its ideal reading x (what the
+        // stand-in's input area holds); the fit gives gain 1/1.1 and offset -20.
+        [Fact]
+        public void AdcCalibration()
+        {
+            var plc = m_jobs.Other<CPUC_IOMIX010V>("DDCCompact");
+            var board = (SmartBoard)plc.Boards.boardslist[0];
+            var setting = (ADCSetting)plc.Settings.ADCsSettings[0];
+            Sketch.Run(() =>
+            {
+                Login(plc);
+                Sketch.Answer(list =>
+                {
+                    Sketch.Get<ListView>(list, "lswADCs").Items[0].Checked = true;
+                    Sketch.Answer(wizard =>
+                    {
+                        Press(wizard, "btnNext");
+                        foreach (float x in setting.Samples)
+                        {
+                            ushort raw = (ushort)((x * setting.Ca + setting.Cb) * 1.1 + 20);
+                            byte[] area = new byte[board.ADCs.Count * 2];
+                            for (int i = 0; i < board.ADCs.Count; i++) BitConverter.GetBytes(raw).CopyTo(area, 2 * i);
+                            App.Channel.WriteRam(plc.Code, (int)board.ADCAddress, area);
+                            Press(wizard, "btnNext");
+                            Press(wizard, "btnNext");
+                        }
+                        Press(wizard, "btnClose");
+                    });
+                    Press(list, "btnStartTune");
+                    Press(list, "btnWrite");
+                    Press(list, "btnClose");
+                });
+                Sketch.Click("m_mnuPLCADCTune_Click");
+            });
+            Assert.InRange(setting.a, 0.9f, 0.92f);
+            Assert.InRange(setting.b, -21f, -19f);
+            byte[] table = Register(plc, 44, board.AIFarmBuffer.Length);
+            Assert.Equal(setting.abin, BitConverter.ToInt16(table, 1));
+            Assert.Equal(setting.bbin, BitConverter.ToInt16(table, 3));
+        }
+
+        // The outputs are driven to 2 V and 8 V; the meter reads 2.1 V and 7.9 V. The fit
+        // y = 1.0345 x - 0.172 goes into the table as (a - 1) * 65536 and b * 6553.6.
+        [Fact]
+        public void DacCalibration()
+        {
+            var plc = m_jobs.Other<CPUC_IOMIX010V>("DDCCompact");
+            var board = (SmartBoard)plc.Boards.boardslist[0];
+            Sketch.Run(() =>
+            {
+                Login(plc);
+                Sketch.Answer(list =>
+                {
+                    Sketch.Get<ListView>(list, "lswDACs").Items[0].Checked = true;
+                    Sketch.Answer(wizard =>
+                    {
+                        Press(wizard, "btnNext");
+                        foreach (string measured in new[] { "2.1", "7.9" })
+                        {
+                            Press(wizard, "btnNext");
+                            Sketch.Get<Control[]>(wizard, "m_textboxes")[0].Text = measured;
+                            Press(wizard, "btnNext");
+                        }
+                        Press(wizard, "btnClose");
+                    });
+                    Press(list, "btnStartTune");
+                    Press(list, "btnWrite");
+                    Press(list, "btnClose");
+                });
+                Sketch.Click("m_mnuPLCDACTune_Click");
+            });
+            byte[] table = Register(plc, 43, board.AOFarmBuffer.Length);
+            Assert.Equal(2260, BitConverter.ToInt16(table, 1));
+            Assert.Equal(-1130, BitConverter.ToInt16(table, 3));
+        }
+    }
+}
