@@ -271,7 +271,7 @@ namespace Stubs.Device
         // A controller's reset command is bit 1 of its command byte; once restarted it clears the bit
         // and counts the restart in the first backup diagnostic byte (what the program reads back).
         const long CommandAddress = 195580, RestartsAddress = 720896;
-        const long BoardResetAddress = 0xFF0013;
+        const long BoardResetAddress = 0xFF0013, BoardCommandAddress = 0xFFFE00;
 
         void Restart()
         {
@@ -320,8 +320,10 @@ namespace Stubs.Device
                 case 0x65: return Data(fc, Mem(Addr(f, o + 1, 3), f[o + 4]));
                 case 0x66:
                     Set(m_ram, Addr(f, o + 1, 3), f, o + 5, f[o + 4]);
-                    // A compact board restarts on 0xA5 written at its reset register and answers 0x5A there once up.
+                    // A board restarts on its reset command: a compact one (0xA5 at its reset register) answers
+                    // 0x5A there once up, a stand-alone one (0x25 at its command byte) counts the restart.
                     if (Get(m_ram, BoardResetAddress, 1, 0)[0] == 0xA5) m_ram[BoardResetAddress] = 0x5A;
+                    if (Get(m_ram, BoardCommandAddress, 1, 0)[0] == 0x25) { m_ram[BoardCommandAddress] = 0; m_ram[BoardCommandAddress + 0x100] = (byte)(Get(m_ram, BoardCommandAddress + 0x100, 1, 0)[0] + 1); }
                     return Data(fc, new byte[0]);
                 case 0x67:
                     long ba = Addr(f, o + 1, 3);
