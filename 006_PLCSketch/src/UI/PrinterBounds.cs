@@ -4,8 +4,8 @@ using System.Drawing.Printing;
 namespace PLCSketch.UI
 {
     /// <summary>
-    /// The area of the sheet the printer can print on, in the page's own coordinates (the
-    /// graphics origin of a print page is the printable area's corner), turned with the page.
+    /// The sheet inside the page's margins, in the page's own coordinates (the graphics origin of a
+    /// print page is the printable area's corner, so the printer's hard margins are taken off).
     /// </summary>
     public class PrinterBounds
     {
@@ -13,11 +13,8 @@ namespace PLCSketch.UI
 
         public PrinterBounds(PrintPageEventArgs e)
         {
-            RectangleF area = e.PageSettings.PrintableArea;
-            if (e.PageSettings.Landscape)
-                Bounds = new Rectangle(0, 0, (int)area.Height, (int)area.Width);
-            else
-                Bounds = new Rectangle(0, 0, (int)area.Width, (int)area.Height);
+            Bounds = e.MarginBounds;
+            Bounds.Offset(-(int)e.PageSettings.HardMarginX, -(int)e.PageSettings.HardMarginY);
         }
     }
 }

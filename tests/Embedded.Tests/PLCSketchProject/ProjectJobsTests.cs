@@ -16,7 +16,7 @@ namespace Embedded.Tests.PLCSketchProject
 
         // File > New project: the dialog takes a name and a folder; the project is shown and saved.
         // The jobs share the one project made (a second switch of project under Xvfb is not steady).
-        static Project NewProject()
+        internal static Project NewProject()
         {
             if (project != null) return project;
             string name = "Impianto";
@@ -31,7 +31,7 @@ namespace Embedded.Tests.PLCSketchProject
         }
 
         // Project > Add PLC with the project node selected: family, model, name (the code the dialog offers).
-        static PLC AddPLC(string family, string model, string name)
+        internal static PLC AddPLC(string family, string model, string name)
         {
             Sketch.Select(n => n.Parent == null);
             Sketch.Answer(f =>
