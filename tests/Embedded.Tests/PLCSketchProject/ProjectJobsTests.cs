@@ -332,6 +332,9 @@ namespace Embedded.Tests.PLCSketchProject
                 Sketch.Click("m_mnuToolsEULoad_Click");
                 Assert.Contains(App.EUs.Cast<EU>(), u => u.Name == name + "b" && u.Points.Count == 2);
                 Assert.DoesNotContain(App.EUs.Cast<EU>(), u => u.Name == name);
+                // The table is shared by every project: left behind, its range would rule the setpoint dialogs.
+                File.Delete(App.GetDocumentsPath() + "\\" + App.EU_PATH + "\\" + name + "b.sen");
+                App.LoadEUs();
             });
         }
 

@@ -187,7 +187,7 @@ namespace Embedded.Tests.PLCSketchProject
             foreach (DialogResult r in results)
                 foreach (Button b in Controls(f).OfType<Button>())
                     if ((b.DialogResult == r || b.Text.Replace("&", "") == r.ToString()) && b.Visible) { b.PerformClick(); return; }
-            if (f.AcceptButton == null) { f.Close(); return; } // a dialog with no OK (the print preview) is closed
+            if (f is PrintPreviewDialog) { f.Close(); return; } // the print preview has no OK
             ((Button)f.AcceptButton).PerformClick();
         }
 
