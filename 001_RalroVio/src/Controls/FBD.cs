@@ -2773,9 +2773,9 @@ namespace RalroVio.Controls
 			this.m_mnueditRemark.Visible=(m_selectedObjects.Count == 1 && m_selectedObjects[0] is Block && ((Block)m_selectedObjects[0]).Remark!="" && ((Block)m_selectedObjects[0]).ShowRemark && !m_debugmode);
 			this.m_mnusepRemark.Visible=m_mnueditRemark.Visible;
 
-			//Paste:  Check if Clipboard contain data
+			//Paste:  Check if Clipboard contain data (Mono gives no data object for an empty clipboard)
 			IDataObject ClipboardData = Clipboard.GetDataObject();
-			this.m_mnuPaste.Enabled=(ClipboardData.GetDataPresent("Diagram") && !m_debugmode);
+			this.m_mnuPaste.Enabled=(ClipboardData != null && ClipboardData.GetDataPresent("Diagram") && !m_debugmode);
 
 			this.m_mnuHelp.Enabled = (this.m_selectedObjects.Count==1);
 			m_mnuDisconnectBlock.Enabled=(this.m_selectedObjects.Count == 1 && this.m_selectedObjects[0] is Block && !m_debugmode);

@@ -72,6 +72,9 @@ namespace Embedded.Tests.RalroVio
                 // select the destination block with a click and delete it: its wire goes too
                 fbd.Operation = FBD.Operations.Move;
                 fbd.Click(Center(dst.Rectangle));
+                // a right click's menu, with nothing on the clipboard: delete on, paste off
+                typeof(FBD).GetMethod("MenuControl", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(fbd, null);
+                Assert.False(((MenuItem)typeof(FBD).GetField("m_mnuPaste", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(fbd)).Enabled);
                 fbd.Key(Keys.Delete);
                 Assert.Same(src, Assert.Single(fbd.Diagram.Blocks));
                 Assert.Empty(fbd.Diagram.Connections);
