@@ -26,6 +26,18 @@ namespace RalroVio.Controls
 		public Size AutoScrollMargin { get; set; }
 		public Size AutoScrollMinSize { get; set; }
 
+		// 006's designers give action buttons a DialogResult too (Read, Check, Download, Select all,
+		// Up); the handlers that end a dialog set its DialogResult themselves, so a click leaves the
+		// form's DialogResult alone, but for the form's CancelButton.
+		protected override void OnClick(EventArgs e)
+		{
+			DialogResult r = DialogResult;
+			Form f = FindForm();
+			if (f == null || f.CancelButton != this) DialogResult = DialogResult.None;
+			try { base.OnClick(e); }
+			finally { DialogResult = r; }
+		}
+
 		protected override void OnPaint(PaintEventArgs e)
 		{
 			Graphics g = e.Graphics;

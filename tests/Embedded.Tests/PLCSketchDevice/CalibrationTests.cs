@@ -84,6 +84,7 @@ namespace Embedded.Tests.PLCSketchDevice
                     });
                     Press(list, "btnStartTune");
                     Press(list, "btnWrite");
+                    Assert.Equal(DialogResult.None, list.DialogResult); // the list stays open after Write
                     Press(list, "btnClose");
                 });
                 Sketch.Click("m_mnuPLCADCTune_Click");

@@ -263,7 +263,14 @@ namespace Embedded.Tests.PLCSketchDevice
                 try
                 {
                     App.Channel.WriteRam(plc.Code, pid.SetpointAddress, BitConverter.GetBytes((short)500));
-                    Sketch.Answer(f => { read = pid.Sp; Sketch.Get<Control>(f, "txtXp").Text = "20"; Sketch.Ok(f); set = pid.Sp; });
+                    Sketch.Answer(f =>
+                    {
+                        read = pid.Sp;
+                        Sketch.Get<Control>(f, "txtXp").Text = "20";
+                        Sketch.Get<Control>(f, "txtYmax").Text = "100"; // the block's default output range is empty
+                        Sketch.Ok(f);
+                        set = pid.Sp;
+                    });
                     using (var ui = new UIFBDProgram(prg))
                         typeof(UIFBDProgram).GetMethod("ShowWindowSPBlock", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).Invoke(ui, new object[] { pid });
                 }

@@ -198,13 +198,13 @@ namespace Embedded.Tests.PLCSketchProject
             Ok(f);
         }
 
-        // The dialog's OK: its btnOK (a Button or the library's exButton), else its accept button.
+        // The dialog's OK: its btnOK or btnOk (a Button or the library's exButton), else its accept button.
         public static void Ok(Form f)
         {
             Control ok = null;
             for (Type t = f.GetType(); t != null && ok == null; t = t.BaseType)
             {
-                FieldInfo fi = t.GetField("btnOK", BindingFlags.NonPublic | BindingFlags.Instance | BindingFlags.Public);
+                FieldInfo fi = t.GetField("btnOK", BindingFlags.NonPublic | BindingFlags.Instance | BindingFlags.Public | BindingFlags.IgnoreCase);
                 if (fi != null) ok = fi.GetValue(f) as Control;
             }
             if (ok == null && f.AcceptButton != null) ok = (Control)f.AcceptButton;
