@@ -95,6 +95,7 @@ namespace PLCSketch.UI
 				tcp.Port = port;
 				tcp.Client = chkClient.Checked;
 			}
+			this.DialogResult = DialogResult.OK;
 		}
 
 		private T AddRow<T>(string caption, T ctl, int width) where T : Control

@@ -81,6 +81,7 @@ namespace PLCSketch.UI
 			if (command == null || command == "-")
 			{
 				Coordinate = "-";
+				this.DialogResult = DialogResult.OK;
 				return;
 			}
 			if (IsTaskCommand(command) && cmbTask.SelectedItem == null)
@@ -92,6 +93,7 @@ namespace PLCSketch.UI
 			if (IsTaskCommand(command))
 				rest = cmbTask.SelectedItem.ToString() + (rest != "" ? "," + rest : "");
 			Coordinate = rest != "" ? command + "," + rest : command;
+			this.DialogResult = DialogResult.OK;
 		}
 
 		private T AddRow<T>(string caption, T ctl, int top, int width) where T : Control

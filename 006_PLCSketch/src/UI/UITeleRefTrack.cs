@@ -55,6 +55,7 @@ namespace PLCSketch.UI
 			m_line.UMRef = txtUM.Text;
 			m_line.Format = txtFormat.Text;
 			m_line.ReferenceValues = string.Join(";", values);
+			this.DialogResult = DialogResult.OK;
 		}
 
 		private ExTextBox AddField(string caption, int width)

@@ -79,6 +79,7 @@ namespace PLCSketch.UI
 			m_column.IsTrigger = chkTrigger.Checked;
 			m_column.IsDigital = chkDigital.Checked;
 			OnSave(m_column);
+			this.DialogResult = DialogResult.OK;
 		}
 
 		/// <summary>Writes the fields a derived dialog adds; called on OK after the common ones.</summary>

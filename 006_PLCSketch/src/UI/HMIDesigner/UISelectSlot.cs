@@ -34,8 +34,7 @@ namespace PLCSketch.UI.HMIDesigner
 
 		private void btnOK_Click(object sender, EventArgs e)
 		{
-			if (Selected == null)
-				this.DialogResult = DialogResult.None;
+			this.DialogResult = Selected == null ? DialogResult.None : DialogResult.OK;
 		}
 
 		private void InitializeComponent()
