@@ -62,6 +62,7 @@ namespace Embedded.Tests.PLCSketchDevice
             var plc = m_jobs.Other<CPUC_IOMIX010V>("DDCCompact");
             var board = (SmartBoard)plc.Boards.boardslist[0];
             var setting = (ADCSetting)plc.Settings.ADCsSettings[0];
+            DialogResult afterWrite = DialogResult.Abort;
             Sketch.Run(() =>
             {
                 Login(plc);
@@ -84,11 +85,12 @@ namespace Embedded.Tests.PLCSketchDevice
                     });
                     Press(list, "btnStartTune");
                     Press(list, "btnWrite");
-                    Assert.Equal(DialogResult.None, list.DialogResult); // the list stays open after Write
+                    afterWrite = list.DialogResult;
                     Press(list, "btnClose");
                 });
                 Sketch.Click("m_mnuPLCADCTune_Click");
             });
+            Assert.Equal(DialogResult.None, afterWrite); // the list stays open after Write
             Assert.InRange(setting.a, 0.9f, 0.92f);
             Assert.InRange(setting.b, -21f, -19f);
             byte[] table = Register(plc, 44, board.AIFarmBuffer.Length);

@@ -281,6 +281,34 @@ namespace Embedded.Tests.PLCSketchDevice
             Assert.Equal(BitConverter.GetBytes(set), Memory(pid.SetpointAddress, 2));
         }
 
+        // An analog compensator's breakpoints are shown and typed with decimals (°C*100 here);
+        // what is typed is what the block keeps.
+        [Fact]
+        public void CompensatorSetpointsKeepTheirDecimals()
+        {
+            var prg = new FBDProgram { Name = "CMP" };
+            var block = CompensatorBlock.CreateForLibrary();
+            short set = 0;
+            block.XYType = global::RalroVio.Controls.Pin.Types.INTERNAL_ANALOG;
+            block.EURangeX = block.EURangeY = EU.Ranges.TEMPERATURE_A;
+            Sketch.Run(() =>
+            {
+                plc.AddProgram(prg);
+                prg.Diagrams.Add(new global::RalroVio.Controls.Diagram(prg));
+                ((global::RalroVio.Controls.Diagram)prg.Diagrams[0]).AddBlock(block);
+                App.Channel.Open(App.ConnectionType);
+                try
+                {
+                    Sketch.Answer(f => { Sketch.Get<Control>(f, "txtXp1").Text = "20.25"; Sketch.Ok(f); set = block.Xp1; });
+                    using (var ui = new UIFBDProgram(prg))
+                        typeof(UIFBDProgram).GetMethod("ShowWindowSPBlock", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).Invoke(ui, new object[] { block });
+                }
+                finally { App.Channel.Close(); plc.RemoveProgram(prg); }
+            });
+            Assert.Equal(2025, set);
+            Assert.Equal(BitConverter.GetBytes(set), Memory(block.SetpointAddress, 2));
+        }
+
         static readonly Dictionary<string, Tuple<Project, PLC>> others = new Dictionary<string, Tuple<Project, PLC>>();
 
         // A controller of the given model in a project of its own (code 1), as downloaded once

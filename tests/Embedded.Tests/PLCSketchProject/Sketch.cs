@@ -106,8 +106,10 @@ namespace Embedded.Tests.PLCSketchProject
                 Action<Form> answer = box ? Yes : answers.Count > 0 && !again ? answers.Dequeue() : Ok;
                 f.BeginInvoke((MethodInvoker)delegate
                 {
+                    answered[f] = DateTime.MaxValue; // not answered again while its answer runs
                     try { answer(f); }
                     catch (Exception e) { Seen.Add("answer failed: " + e.Message + " in " + string.Join(",", Controls(f).Select(c => c.GetType().Name + " " + c.Name + " " + c.Text))); }
+                    finally { answered[f] = DateTime.Now; }
                 });
             }
         }
