@@ -246,51 +246,11 @@ namespace Embedded.Tests.PLCSketchDevice
             Assert.Equal(5, Memory(block, 1)[0]);
         }
 
-        // In debug, a block's setpoint dialog shows what the controller holds (read into the block)
-        // and writes what was set in it back to the block's setpoint address.
-        [Fact]
-        public void SetpointDialogReadsAndWritesTheBlocksSetpoints()
+        // In debug, the block's setpoint dialog as the sheet opens it (ShowWindowSPBlock), on a program
+        // of its own, with first in the controller at the block's setpoint address; answer fills it in.
+        void EditSetpoints(CodeBlock block, short first, Action<Form> answer)
         {
             var prg = new FBDProgram { Name = "SP" };
-            var pid = PIDBlock.CreateForLibrary();
-            short read = 0, set = 0;
-            Sketch.Run(() =>
-            {
-                plc.AddProgram(prg);
-                prg.Diagrams.Add(new global::RalroVio.Controls.Diagram(prg));
-                ((global::RalroVio.Controls.Diagram)prg.Diagrams[0]).AddBlock(pid);
-                App.Channel.Open(App.ConnectionType);
-                try
-                {
-                    App.Channel.WriteRam(plc.Code, pid.SetpointAddress, BitConverter.GetBytes((short)500));
-                    Sketch.Answer(f =>
-                    {
-                        read = pid.Sp;
-                        Sketch.Get<Control>(f, "txtXp").Text = "20";
-                        Sketch.Get<Control>(f, "txtYmax").Text = "100"; // the block's default output range is empty
-                        Sketch.Ok(f);
-                        set = pid.Sp;
-                    });
-                    using (var ui = new UIFBDProgram(prg))
-                        typeof(UIFBDProgram).GetMethod("ShowWindowSPBlock", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).Invoke(ui, new object[] { pid });
-                }
-                finally { App.Channel.Close(); plc.RemoveProgram(prg); }
-            });
-            Assert.Equal(500, read);
-            Assert.NotEqual(500, set);
-            Assert.Equal(BitConverter.GetBytes(set), Memory(pid.SetpointAddress, 2));
-        }
-
-        // An analog compensator's breakpoints are shown and typed with decimals (°C*100 here);
-        // what is typed is what the block keeps.
-        [Fact]
-        public void CompensatorSetpointsKeepTheirDecimals()
-        {
-            var prg = new FBDProgram { Name = "CMP" };
-            var block = CompensatorBlock.CreateForLibrary();
-            short set = 0;
-            block.XYType = global::RalroVio.Controls.Pin.Types.INTERNAL_ANALOG;
-            block.EURangeX = block.EURangeY = EU.Ranges.TEMPERATURE_A;
             Sketch.Run(() =>
             {
                 plc.AddProgram(prg);
@@ -299,12 +259,45 @@ namespace Embedded.Tests.PLCSketchDevice
                 App.Channel.Open(App.ConnectionType);
                 try
                 {
-                    Sketch.Answer(f => { Sketch.Get<Control>(f, "txtXp1").Text = "20.25"; Sketch.Ok(f); set = block.Xp1; });
+                    App.Channel.WriteRam(plc.Code, block.SetpointAddress, BitConverter.GetBytes(first));
+                    Sketch.Answer(answer);
                     using (var ui = new UIFBDProgram(prg))
                         typeof(UIFBDProgram).GetMethod("ShowWindowSPBlock", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).Invoke(ui, new object[] { block });
                 }
                 finally { App.Channel.Close(); plc.RemoveProgram(prg); }
             });
+        }
+
+        // The dialog shows what the controller holds (read into the block) and writes what was
+        // set in it back to the block's setpoint address.
+        [Fact]
+        public void SetpointDialogReadsAndWritesTheBlocksSetpoints()
+        {
+            var pid = PIDBlock.CreateForLibrary();
+            short read = 0, set = 0;
+            EditSetpoints(pid, 500, f =>
+            {
+                read = pid.Sp;
+                Sketch.Get<Control>(f, "txtXp").Text = "20";
+                Sketch.Get<Control>(f, "txtYmax").Text = "100"; // the block's default output range is empty
+                Sketch.Ok(f);
+                set = pid.Sp;
+            });
+            Assert.Equal(500, read);
+            Assert.NotEqual(500, set);
+            Assert.Equal(BitConverter.GetBytes(set), Memory(pid.SetpointAddress, 2));
+        }
+
+        // An analog compensator's breakpoints are shown and typed with decimals (°C*100 here);
+        // what is typed is what goes to the controller.
+        [Fact]
+        public void CompensatorSetpointsKeepTheirDecimals()
+        {
+            var block = CompensatorBlock.CreateForLibrary();
+            block.XYType = global::RalroVio.Controls.Pin.Types.INTERNAL_ANALOG;
+            block.EURangeX = block.EURangeY = EU.Ranges.TEMPERATURE_A;
+            short set = 0;
+            EditSetpoints(block, 0, f => { Sketch.Get<Control>(f, "txtXp1").Text = "20.25"; Sketch.Ok(f); set = block.Xp1; });
             Assert.Equal(2025, set);
             Assert.Equal(BitConverter.GetBytes(set), Memory(block.SetpointAddress, 2));
         }
