@@ -232,6 +232,24 @@ namespace Embedded.Tests.Server
         }
 
         [Fact]
+        public void VirtualChannelGroupIsSwitchedOffAndOn()
+        {
+            using (Client c = Login())
+            {
+                bool[] results; int group; int[] handles; ItemAttributes[] attributes;
+                var items = new[] { new ItemDescriptor { Path = "CH1:Temperature", ClientHandle = 1 }, new ItemDescriptor { Path = "CH0:Temperature10", ClientHandle = 2 } };
+                c.Service.CreateGroup("", 1, 200, true, items, out results, out group, out handles, out attributes);
+                Assert.Equal(ServiceResult.Success, c.Service.SetGroups(new[] { "" }, new[] { group }, new[] { false }, new[] { 200 }, out results));
+                Assert.Equal(ServiceResult.Success, c.Service.SetGroups(new[] { "" }, new[] { group }, new[] { true }, new[] { 200 }, out results));
+                var write = new[] { new ItemDescriptor { Path = "CH1:Temperature", ServerHandle = handles[0], Value = 23.5 } };
+                OPCNetWriteResult[] written;
+                c.Service.Write("", group, write, out written);
+                DataValue v;
+                do Assert.True(c.DataChanges.TryTake(out v, 20000), m_server.Output); while (!(v.Value is short && (short)v.Value == 235));
+            }
+        }
+
+        [Fact]
         public void ModbusMasterReadsTheChannelThroughTheSlaveGateway()
         {
             m_server.Device.Nodes.Add(1);

@@ -353,7 +353,7 @@ namespace SelriVo.IO.Drivers
         /// </summary>        
         /// <param name="ID">ID of the read operation</param>
         /// <returns>True if the operation ID was found</returns>
-        public bool PlayRead(int ID)
+        public override bool PlayRead(int ID)
         {
             return PlayPauseRead(ID, false);
         }
