@@ -5,6 +5,7 @@ using System;
 using System.Collections.Generic;
 using System.Windows;
 using System.Windows.Controls;
+using System.Windows.Input;
 using System.Windows.Media;
 using SelriVo.Runtime;
 using SelriVo.IO.OPCNet;
@@ -18,9 +19,13 @@ namespace SelriVo.Icons
 
         public delegate void LoginDelegate(bool userlogged);
 
-        public static readonly DependencyProperty DescriptionProperty = DependencyProperty.Register("Description", typeof(string), typeof(IconBase), new PropertyMetadata(""));
-        public static readonly DependencyProperty SecurityReadLevelProperty = DependencyProperty.Register("SecurityReadLevel", typeof(byte), typeof(IconBase), new PropertyMetadata((byte)0));
-        public static readonly DependencyProperty SecurityWriteLevelProperty = DependencyProperty.Register("SecurityWriteLevel", typeof(byte), typeof(IconBase), new PropertyMetadata((byte)0));
+        public static readonly DependencyProperty DescriptionProperty = DependencyProperty.Register("Description", typeof(string), typeof(IconBase), new PropertyMetadata("", OnTooltipChanged));
+        public static readonly DependencyProperty HelpProperty = DependencyProperty.Register("Help", typeof(string), typeof(IconBase), new PropertyMetadata("", OnTooltipChanged));
+        public static readonly DependencyProperty ShowTooltipProperty = DependencyProperty.Register("ShowTooltip", typeof(bool), typeof(IconBase), new PropertyMetadata(true, OnTooltipChanged));
+        public static readonly DependencyProperty SelectableProperty = DependencyProperty.Register("Selectable", typeof(bool), typeof(IconBase), new PropertyMetadata(true));
+        public static readonly DependencyProperty ShowSelectBorderProperty = DependencyProperty.Register("ShowSelectBorder", typeof(bool), typeof(IconBase), new PropertyMetadata(true));
+        public static readonly DependencyProperty SecurityReadLevelProperty = DependencyProperty.Register("SecurityReadLevel", typeof(int), typeof(IconBase), new PropertyMetadata(0));
+        public static readonly DependencyProperty SecurityWriteLevelProperty = DependencyProperty.Register("SecurityWriteLevel", typeof(int), typeof(IconBase), new PropertyMetadata(0));
         public static readonly DependencyProperty ReloginProperty = DependencyProperty.Register("Relogin", typeof(bool), typeof(IconBase), new PropertyMetadata(false));
         public static readonly DependencyProperty RotationAngleProperty = DependencyProperty.Register("RotationAngle", typeof(double), typeof(IconBase), new PropertyMetadata(0.0, OnTransformChanged));
         public static readonly DependencyProperty FlipHProperty = DependencyProperty.Register("FlipH", typeof(bool), typeof(IconBase), new PropertyMetadata(false, OnTransformChanged));
@@ -31,16 +36,38 @@ namespace SelriVo.Icons
             get { return (string)GetValue(DescriptionProperty); }
             set { SetValue(DescriptionProperty, value); }
         }
-        /// <summary>Lowest user level that sees the icon.</summary>
-        public byte SecurityReadLevel
+        /// <summary>Help text for the operator, shown in the tooltip under the description.</summary>
+        public string Help
         {
-            get { return (byte)GetValue(SecurityReadLevelProperty); }
+            get { return (string)GetValue(HelpProperty); }
+            set { SetValue(HelpProperty, value); }
+        }
+        public bool ShowTooltip
+        {
+            get { return (bool)GetValue(ShowTooltipProperty); }
+            set { SetValue(ShowTooltipProperty, value); }
+        }
+        /// <summary>At run time the icon shows the hand cursor under the mouse (and the select border, when ShowSelectBorder).</summary>
+        public bool Selectable
+        {
+            get { return (bool)GetValue(SelectableProperty); }
+            set { SetValue(SelectableProperty, value); }
+        }
+        public bool ShowSelectBorder
+        {
+            get { return (bool)GetValue(ShowSelectBorderProperty); }
+            set { SetValue(ShowSelectBorderProperty, value); }
+        }
+        /// <summary>Lowest user level that sees the icon (the levels 006's editor offers: 0 to 255).</summary>
+        public int SecurityReadLevel
+        {
+            get { return (int)GetValue(SecurityReadLevelProperty); }
             set { SetValue(SecurityReadLevelProperty, value); }
         }
         /// <summary>Lowest user level that may write through the icon.</summary>
-        public byte SecurityWriteLevel
+        public int SecurityWriteLevel
         {
-            get { return (byte)GetValue(SecurityWriteLevelProperty); }
+            get { return (int)GetValue(SecurityWriteLevelProperty); }
             set { SetValue(SecurityWriteLevelProperty, value); }
         }
         /// <summary>Ask the user to log in again before each write.</summary>
@@ -88,6 +115,27 @@ namespace SelriVo.Icons
         {
             RenderTransformOrigin = new Point(0.5, 0.5);
             if (DesignMode) HideDesignBorder(false);
+        }
+
+        static void OnTooltipChanged(DependencyObject d, DependencyPropertyChangedEventArgs e)
+        {
+            IconBase icon = (IconBase)d;
+            string tip = (icon.Description + Environment.NewLine + icon.Help).Trim();
+            icon.ToolTip = icon.ShowTooltip && tip != "" ? tip : null;
+        }
+
+        protected override void OnMouseEnter(MouseEventArgs e)
+        {
+            base.OnMouseEnter(e);
+            if (DesignMode || !Selectable) return;
+            Cursor = Cursors.Hand;
+            if (ShowSelectBorder) HideDesignBorder(false);
+        }
+
+        protected override void OnMouseLeave(MouseEventArgs e)
+        {
+            base.OnMouseLeave(e);
+            if (!DesignMode && Selectable) HideDesignBorder(true);
         }
 
         static void OnTransformChanged(DependencyObject d, DependencyPropertyChangedEventArgs e)
@@ -140,10 +188,10 @@ namespace SelriVo.Icons
         /// Calls back with true when the logged user's level reaches level. A user below it gets
         /// false: the login window of the web client is not part of this build.
         /// </summary>
-        public void UserIsAuthorized(byte level, bool relogin, LoginDelegate callback)
+        public void UserIsAuthorized(int level, bool relogin, LoginDelegate callback)
         {
             bool authorized = RuntimeHelper.UIEngine != null && RuntimeHelper.UIEngine.CurrentUser != null
-                && (byte)RuntimeHelper.UIEngine.CurrentUser.Level >= level;
+                && (int)RuntimeHelper.UIEngine.CurrentUser.Level >= level;
             callback(authorized);
         }
 
