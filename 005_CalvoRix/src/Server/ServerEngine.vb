@@ -746,8 +746,7 @@ Public Class ServerEngine
     Dim OpenSystem As OpenSystemDelegate
     Dim CloseSystem As CloseSystemDelegate
     Dim ConnectionID As Integer = [Event].ConnectionID
-    ' Every event a client sends goes to the event log (the store keeps all but group NONE).
-    AddEventToStore([Event])
+    '
 
     Select Case [Event].Notify
       Case CalvoRix.Common.Network.Event.NotifyType.GENERIC

@@ -9,7 +9,7 @@ Namespace CalvoRix
     ''' <summary>
     ''' The data server as its start runs it (LoadServerConfiguration, Initialize, Listen, InitDevices) on
     ''' loopback, with one serial line (a pseudo-terminal joined by socat to stubs/CalvoRixDevice) driven
-    ''' by IPICIODriver on channel 1. The licence check (HKLM\SOFTWARE\board32, no key here) refuses
+    ''' by IPICIODriver on channel 1, and its window (which stores the events). The licence check (HKLM\SOFTWARE\board32, no key here) refuses
     ''' every client; clients of the mission tests are put in the state acceptance leaves behind it.
     ''' </summary>
     Public Class DataServerFixture
@@ -19,6 +19,7 @@ Namespace CalvoRix
         Public Port As Integer
         Private mDir As String = Path.Combine(Path.GetTempPath(), "calvorix" & Guid.NewGuid().ToString("N"))
         Private mDevice, mSocat As Process
+        Private mWindow As UIServer
 
         Private Shared Function FreePort() As Integer
             Dim l As New TcpListener(IPAddress.Loopback, 0)
@@ -60,6 +61,8 @@ Namespace CalvoRix
             ServerEngine.Initialize()
             ServerEngine.Listen()
             ServerEngine.InitDevices()
+            mWindow = New UIServer
+            mWindow.Show()
             Threading.Thread.Sleep(500)
         End Sub
 
@@ -75,6 +78,7 @@ Namespace CalvoRix
         End Sub
 
         Public Sub Dispose() Implements IDisposable.Dispose
+            mWindow.Close()
             ServerEngine.Close()
             For Each p As Process In New Process() {mSocat, mDevice}
                 If Not p.HasExited Then p.Kill()
@@ -177,6 +181,24 @@ Namespace CalvoRix
                 Application.DoEvents()
                 Threading.Thread.Sleep(20)
             End While
+        End Sub
+
+        <Fact>
+        Public Sub AnEventAClientSendsIsStoredOnce()
+            AddHandler ServerEngine.MessageReceived, AddressOf DataServerFixture.Accept
+            Dim Client As New TestClient(mServer.Port)
+            Client.Connection.SendMessage(New [Event]([Event].EventGroup.LOGIN) With {.Notify = [Event].NotifyType.LOGIN, .Type = [Event].TypeOfEvent.INFO, _
+                .[Date] = Now, .Description = "Login once", .Node = "test", .UserName = "once"}.CreateTCPMessage())
+            Dim Log As New Global.CalvoRix.Common.UserInterfaces.UIEvents
+            Dim Logins As Func(Of Integer) = Function()
+                                                 Log.StoreFile = ServerEngine.ServerConfiguration.DataServerPath & "\" & Global.CalvoRix.Common.Resources.FileResources.FileName(Global.CalvoRix.Common.Resources.FileResources.FileNames.EventsFile)
+                                                 Return CType(Log.Controls.Find("lswEvents", True)(0), ListView).Items.Cast(Of ListViewItem)().Count(Function(i) i.Text = "Login once")
+                                             End Function
+            Pump(Function() Logins() > 0)
+            Threading.Thread.Sleep(500)
+            RemoveHandler ServerEngine.MessageReceived, AddressOf DataServerFixture.Accept
+            Assert.Equal(1, Logins())
+            Log.Dispose()
         End Sub
 
         <Fact>
