@@ -54,6 +54,28 @@ Namespace CalvoRixConfigurator
             Assert.Equal("Temperatura", ClientEngine.OpenSystem.Tags("T0").Description)
         End Sub
 
+        <Fact>
+        Public Sub ATagsAddressComesBackUnchangedThroughModify()
+            ClientEngine.Security = New Access.Security
+            ClientEngine.OpenSystem = New SystemStructure.System With {.Name = "Indirizzi"}
+            Dim List As New UITagsList With {.Tags = ClientEngine.OpenSystem.Tags}
+            List.Show()
+            Answer(Of UITagProperties)(Sub(f)
+                                           Find(Of TextBox)(f, "txtName").Text = "A"
+                                           Find(Of TextBox)(f, "txtFromAddress").Text = "00040"
+                                       End Sub, "btnApply")
+            Field(Of MenuItem)(List, "mnuAddNumericTag").PerformClick()
+            Dim Shown As New List(Of String)
+            For i As Integer = 1 To 2
+                Field(Of ListView)(List, "lswTags").Items.Cast(Of ListViewItem).First(Function(x) x.Text = "A").Selected = True
+                Answer(Of UITagProperties)(Sub(f) Shown.Add(Find(Of TextBox)(f, "txtFromAddress").Text), "btnApply")
+                Field(Of Button)(List, "btnModify").PerformClick()
+            Next
+            List.Close()
+            Assert.Equal(New String() {"00040", "00040"}, Shown)
+            Assert.Equal(&H40, ClientEngine.OpenSystem.Tags("A").Source.FromAddress)
+        End Sub
+
         Private Shared Sub Mouse(ByVal c As Control, ByVal Name As String, ByVal x As Integer, ByVal y As Integer)
             GetType(Control).GetMethod(Name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(c, New Object() {New MouseEventArgs(MouseButtons.Left, 1, x, y, 0)})
         End Sub

@@ -425,7 +425,7 @@ Partial Public Class UITagProperties
         'txtProgramBuffer
         '
         Me.txtProgramBuffer.Digits = 5
-        Me.txtProgramBuffer.Filter = CalvoRix.Lib.CalvoRixNumericLinkBox.AcceptFilter.Base10
+        Me.txtProgramBuffer.Filter = CalvoRix.Lib.CalvoRixNumericLinkBox.AcceptFilter.Hexadecimal
         Me.txtProgramBuffer.HideSelection = False
         Me.txtProgramBuffer.Location = New System.Drawing.Point(128, 64)
         Me.txtProgramBuffer.MaxLength = 5
@@ -442,7 +442,7 @@ Partial Public Class UITagProperties
         'txtOutputAddress
         '
         Me.txtOutputAddress.Digits = 5
-        Me.txtOutputAddress.Filter = CalvoRix.Lib.CalvoRixNumericLinkBox.AcceptFilter.Base10
+        Me.txtOutputAddress.Filter = CalvoRix.Lib.CalvoRixNumericLinkBox.AcceptFilter.Hexadecimal
         Me.txtOutputAddress.HideSelection = False
         Me.txtOutputAddress.Location = New System.Drawing.Point(128, 92)
         Me.txtOutputAddress.MaxLength = 5
@@ -624,7 +624,7 @@ Partial Public Class UITagProperties
         'txtChannel
         '
         Me.txtChannel.Digits = 2
-        Me.txtChannel.Filter = CalvoRix.Lib.CalvoRixNumericLinkBox.AcceptFilter.Base10
+        Me.txtChannel.Filter = CalvoRix.Lib.CalvoRixNumericLinkBox.AcceptFilter.Hexadecimal
         Me.Hlp.SetHelpKeyword(Me.txtChannel, "Indirizzo del Tag")
         Me.Hlp.SetHelpNavigator(Me.txtChannel, System.Windows.Forms.HelpNavigator.KeywordIndex)
         Me.Hlp.SetHelpString(Me.txtChannel, "Canale di comunicazione su cui richiedere il tag. Ad ogni canale corrisponde un " & _
@@ -646,7 +646,7 @@ Partial Public Class UITagProperties
         'txtFromAddress
         '
         Me.txtFromAddress.Digits = 5
-        Me.txtFromAddress.Filter = CalvoRix.Lib.CalvoRixNumericLinkBox.AcceptFilter.Base10
+        Me.txtFromAddress.Filter = CalvoRix.Lib.CalvoRixNumericLinkBox.AcceptFilter.Hexadecimal
         Me.Hlp.SetHelpKeyword(Me.txtFromAddress, "Indirizzo del Tag")
         Me.Hlp.SetHelpNavigator(Me.txtFromAddress, System.Windows.Forms.HelpNavigator.KeywordIndex)
         Me.txtFromAddress.HideSelection = False
@@ -666,7 +666,7 @@ Partial Public Class UITagProperties
         'txtHeader
         '
         Me.txtHeader.Digits = 5
-        Me.txtHeader.Filter = CalvoRix.Lib.CalvoRixNumericLinkBox.AcceptFilter.Base10
+        Me.txtHeader.Filter = CalvoRix.Lib.CalvoRixNumericLinkBox.AcceptFilter.Hexadecimal
         Me.Hlp.SetHelpKeyword(Me.txtHeader, "Indirizzo del Tag")
         Me.Hlp.SetHelpNavigator(Me.txtHeader, System.Windows.Forms.HelpNavigator.KeywordIndex)
         Me.txtHeader.HideSelection = False
@@ -761,7 +761,7 @@ Partial Public Class UITagProperties
         'txtOutput4
         '
         Me.txtOutput4.Digits = 5
-        Me.txtOutput4.Filter = CalvoRix.Lib.CalvoRixNumericLinkBox.AcceptFilter.Base10
+        Me.txtOutput4.Filter = CalvoRix.Lib.CalvoRixNumericLinkBox.AcceptFilter.Hexadecimal
         Me.txtOutput4.HideSelection = False
         Me.txtOutput4.Location = New System.Drawing.Point(292, 92)
         Me.txtOutput4.MaxLength = 5
@@ -779,7 +779,7 @@ Partial Public Class UITagProperties
         'txtOutput3
         '
         Me.txtOutput3.Digits = 5
-        Me.txtOutput3.Filter = CalvoRix.Lib.CalvoRixNumericLinkBox.AcceptFilter.Base10
+        Me.txtOutput3.Filter = CalvoRix.Lib.CalvoRixNumericLinkBox.AcceptFilter.Hexadecimal
         Me.txtOutput3.HideSelection = False
         Me.txtOutput3.Location = New System.Drawing.Point(240, 92)
         Me.txtOutput3.MaxLength = 5
@@ -797,7 +797,7 @@ Partial Public Class UITagProperties
         'txtOutput2
         '
         Me.txtOutput2.Digits = 5
-        Me.txtOutput2.Filter = CalvoRix.Lib.CalvoRixNumericLinkBox.AcceptFilter.Base10
+        Me.txtOutput2.Filter = CalvoRix.Lib.CalvoRixNumericLinkBox.AcceptFilter.Hexadecimal
         Me.txtOutput2.HideSelection = False
         Me.txtOutput2.Location = New System.Drawing.Point(180, 92)
         Me.txtOutput2.MaxLength = 5
@@ -1079,7 +1079,7 @@ Partial Public Class UITagProperties
         'txtPIDAMAddress
         '
         Me.txtPIDAMAddress.Digits = 5
-        Me.txtPIDAMAddress.Filter = CalvoRix.Lib.CalvoRixNumericLinkBox.AcceptFilter.Base10
+        Me.txtPIDAMAddress.Filter = CalvoRix.Lib.CalvoRixNumericLinkBox.AcceptFilter.Hexadecimal
         Me.txtPIDAMAddress.HideSelection = False
         Me.txtPIDAMAddress.Location = New System.Drawing.Point(400, 188)
         Me.txtPIDAMAddress.MaxLength = 5
@@ -1096,7 +1096,7 @@ Partial Public Class UITagProperties
         'txtPIDSetPointAddress
         '
         Me.txtPIDSetPointAddress.Digits = 5
-        Me.txtPIDSetPointAddress.Filter = CalvoRix.Lib.CalvoRixNumericLinkBox.AcceptFilter.Base10
+        Me.txtPIDSetPointAddress.Filter = CalvoRix.Lib.CalvoRixNumericLinkBox.AcceptFilter.Hexadecimal
         Me.txtPIDSetPointAddress.HideSelection = False
         Me.txtPIDSetPointAddress.Location = New System.Drawing.Point(128, 188)
         Me.txtPIDSetPointAddress.MaxLength = 5
@@ -1113,7 +1113,7 @@ Partial Public Class UITagProperties
         'txtPIDWorkBufferAddress
         '
         Me.txtPIDWorkBufferAddress.Digits = 5
-        Me.txtPIDWorkBufferAddress.Filter = CalvoRix.Lib.CalvoRixNumericLinkBox.AcceptFilter.Base10
+        Me.txtPIDWorkBufferAddress.Filter = CalvoRix.Lib.CalvoRixNumericLinkBox.AcceptFilter.Hexadecimal
         Me.txtPIDWorkBufferAddress.HideSelection = False
         Me.txtPIDWorkBufferAddress.Location = New System.Drawing.Point(128, 164)
         Me.txtPIDWorkBufferAddress.MaxLength = 5
@@ -1130,7 +1130,7 @@ Partial Public Class UITagProperties
         'txtPIDDIAddress
         '
         Me.txtPIDDIAddress.Digits = 5
-        Me.txtPIDDIAddress.Filter = CalvoRix.Lib.CalvoRixNumericLinkBox.AcceptFilter.Base10
+        Me.txtPIDDIAddress.Filter = CalvoRix.Lib.CalvoRixNumericLinkBox.AcceptFilter.Hexadecimal
         Me.txtPIDDIAddress.HideSelection = False
         Me.txtPIDDIAddress.Location = New System.Drawing.Point(128, 140)
         Me.txtPIDDIAddress.MaxLength = 5
@@ -1147,7 +1147,7 @@ Partial Public Class UITagProperties
         'txtPIDAMECorrectAddress
         '
         Me.txtPIDAMECorrectAddress.Digits = 5
-        Me.txtPIDAMECorrectAddress.Filter = CalvoRix.Lib.CalvoRixNumericLinkBox.AcceptFilter.Base10
+        Me.txtPIDAMECorrectAddress.Filter = CalvoRix.Lib.CalvoRixNumericLinkBox.AcceptFilter.Hexadecimal
         Me.txtPIDAMECorrectAddress.HideSelection = False
         Me.txtPIDAMECorrectAddress.Location = New System.Drawing.Point(128, 116)
         Me.txtPIDAMECorrectAddress.MaxLength = 5
@@ -1164,7 +1164,7 @@ Partial Public Class UITagProperties
         'txtPIDOutputAddress
         '
         Me.txtPIDOutputAddress.Digits = 5
-        Me.txtPIDOutputAddress.Filter = CalvoRix.Lib.CalvoRixNumericLinkBox.AcceptFilter.Base10
+        Me.txtPIDOutputAddress.Filter = CalvoRix.Lib.CalvoRixNumericLinkBox.AcceptFilter.Hexadecimal
         Me.txtPIDOutputAddress.HideSelection = False
         Me.txtPIDOutputAddress.Location = New System.Drawing.Point(128, 92)
         Me.txtPIDOutputAddress.MaxLength = 5
@@ -1181,7 +1181,7 @@ Partial Public Class UITagProperties
         'txtPIDInputAddress
         '
         Me.txtPIDInputAddress.Digits = 5
-        Me.txtPIDInputAddress.Filter = CalvoRix.Lib.CalvoRixNumericLinkBox.AcceptFilter.Base10
+        Me.txtPIDInputAddress.Filter = CalvoRix.Lib.CalvoRixNumericLinkBox.AcceptFilter.Hexadecimal
         Me.txtPIDInputAddress.HideSelection = False
         Me.txtPIDInputAddress.Location = New System.Drawing.Point(128, 68)
         Me.txtPIDInputAddress.MaxLength = 5
@@ -1304,7 +1304,7 @@ Partial Public Class UITagProperties
         'txtCompensatorSetPointAddress
         '
         Me.txtCompensatorSetPointAddress.Digits = 5
-        Me.txtCompensatorSetPointAddress.Filter = CalvoRix.Lib.CalvoRixNumericLinkBox.AcceptFilter.Base10
+        Me.txtCompensatorSetPointAddress.Filter = CalvoRix.Lib.CalvoRixNumericLinkBox.AcceptFilter.Hexadecimal
         Me.txtCompensatorSetPointAddress.HideSelection = False
         Me.txtCompensatorSetPointAddress.Location = New System.Drawing.Point(128, 116)
         Me.txtCompensatorSetPointAddress.MaxLength = 5
@@ -1321,7 +1321,7 @@ Partial Public Class UITagProperties
         'txtCompensatorOutputAddress
         '
         Me.txtCompensatorOutputAddress.Digits = 5
-        Me.txtCompensatorOutputAddress.Filter = CalvoRix.Lib.CalvoRixNumericLinkBox.AcceptFilter.Base10
+        Me.txtCompensatorOutputAddress.Filter = CalvoRix.Lib.CalvoRixNumericLinkBox.AcceptFilter.Hexadecimal
         Me.txtCompensatorOutputAddress.HideSelection = False
         Me.txtCompensatorOutputAddress.Location = New System.Drawing.Point(128, 92)
         Me.txtCompensatorOutputAddress.MaxLength = 5
@@ -1338,7 +1338,7 @@ Partial Public Class UITagProperties
         'txtCompensatorInputAddress
         '
         Me.txtCompensatorInputAddress.Digits = 5
-        Me.txtCompensatorInputAddress.Filter = CalvoRix.Lib.CalvoRixNumericLinkBox.AcceptFilter.Base10
+        Me.txtCompensatorInputAddress.Filter = CalvoRix.Lib.CalvoRixNumericLinkBox.AcceptFilter.Hexadecimal
         Me.txtCompensatorInputAddress.HideSelection = False
         Me.txtCompensatorInputAddress.Location = New System.Drawing.Point(128, 68)
         Me.txtCompensatorInputAddress.MaxLength = 5
@@ -1640,7 +1640,7 @@ Partial Public Class UITagProperties
         'txtDLData
         '
         Me.txtDLData.Digits = 6
-        Me.txtDLData.Filter = CalvoRix.Lib.CalvoRixNumericLinkBox.AcceptFilter.Base10
+        Me.txtDLData.Filter = CalvoRix.Lib.CalvoRixNumericLinkBox.AcceptFilter.Hexadecimal
         Me.Hlp.SetHelpKeyword(Me.txtDLData, "Indirizzo del Tag")
         Me.Hlp.SetHelpNavigator(Me.txtDLData, System.Windows.Forms.HelpNavigator.KeywordIndex)
         Me.txtDLData.HideSelection = False
@@ -1684,7 +1684,7 @@ Partial Public Class UITagProperties
         'txtDLChannel
         '
         Me.txtDLChannel.Digits = 2
-        Me.txtDLChannel.Filter = CalvoRix.Lib.CalvoRixNumericLinkBox.AcceptFilter.Base10
+        Me.txtDLChannel.Filter = CalvoRix.Lib.CalvoRixNumericLinkBox.AcceptFilter.Hexadecimal
         Me.Hlp.SetHelpKeyword(Me.txtDLChannel, "Indirizzo del Tag")
         Me.Hlp.SetHelpNavigator(Me.txtDLChannel, System.Windows.Forms.HelpNavigator.KeywordIndex)
         Me.Hlp.SetHelpString(Me.txtDLChannel, "Canale di comunicazione su cui richiedere il tag. Ad ogni canale corrisponde un " & _
@@ -1706,7 +1706,7 @@ Partial Public Class UITagProperties
         'txtDLHeader
         '
         Me.txtDLHeader.Digits = 5
-        Me.txtDLHeader.Filter = CalvoRix.Lib.CalvoRixNumericLinkBox.AcceptFilter.Base10
+        Me.txtDLHeader.Filter = CalvoRix.Lib.CalvoRixNumericLinkBox.AcceptFilter.Hexadecimal
         Me.Hlp.SetHelpKeyword(Me.txtDLHeader, "Indirizzo del Tag")
         Me.Hlp.SetHelpNavigator(Me.txtDLHeader, System.Windows.Forms.HelpNavigator.KeywordIndex)
         Me.txtDLHeader.HideSelection = False
@@ -1726,7 +1726,7 @@ Partial Public Class UITagProperties
         'txtDLWKBBuffer
         '
         Me.txtDLWKBBuffer.Digits = 6
-        Me.txtDLWKBBuffer.Filter = CalvoRix.Lib.CalvoRixNumericLinkBox.AcceptFilter.Base10
+        Me.txtDLWKBBuffer.Filter = CalvoRix.Lib.CalvoRixNumericLinkBox.AcceptFilter.Hexadecimal
         Me.Hlp.SetHelpKeyword(Me.txtDLWKBBuffer, "Indirizzo del Tag")
         Me.Hlp.SetHelpNavigator(Me.txtDLWKBBuffer, System.Windows.Forms.HelpNavigator.KeywordIndex)
         Me.txtDLWKBBuffer.HideSelection = False
@@ -1815,7 +1815,7 @@ Partial Public Class UITagProperties
         'txtTrackPointer
         '
         Me.txtTrackPointer.Digits = 6
-        Me.txtTrackPointer.Filter = CalvoRix.Lib.CalvoRixNumericLinkBox.AcceptFilter.Base10
+        Me.txtTrackPointer.Filter = CalvoRix.Lib.CalvoRixNumericLinkBox.AcceptFilter.Hexadecimal
         Me.Hlp.SetHelpKeyword(Me.txtTrackPointer, "Indirizzo del Tag")
         Me.Hlp.SetHelpNavigator(Me.txtTrackPointer, System.Windows.Forms.HelpNavigator.KeywordIndex)
         Me.txtTrackPointer.HideSelection = False
@@ -2003,7 +2003,7 @@ Partial Public Class UITagProperties
         'txtDLReset
         '
         Me.txtDLReset.Digits = 6
-        Me.txtDLReset.Filter = CalvoRix.Lib.CalvoRixNumericLinkBox.AcceptFilter.Base10
+        Me.txtDLReset.Filter = CalvoRix.Lib.CalvoRixNumericLinkBox.AcceptFilter.Hexadecimal
         Me.Hlp.SetHelpKeyword(Me.txtDLReset, "Indirizzo del Tag")
         Me.Hlp.SetHelpNavigator(Me.txtDLReset, System.Windows.Forms.HelpNavigator.KeywordIndex)
         Me.txtDLReset.HideSelection = False
