@@ -1351,13 +1351,13 @@ Label_01:
             Dim mytext As String
             Dim myStreamReader As New StreamReader(FileStream)
             Dim content As String = ""
-            ' Only the part of the file before the "<Pages>" line is read, and the root is closed
+            ' Only the part of the file before the "<Pages>" (or, with no page, "<Pages />") line is read, and the root is closed
             ' by hand. DeserializeRoot therefore gets the system header without pages. Lines are
             ' trimmed and joined with no separator.
             mytext = myStreamReader.ReadLine.Trim
             ' In a file with no "<Pages>" line, ReadLine returns Nothing at the end and Trim
             ' throws, which ends as SystemCorruptsException.
-            While mytext <> "<Pages>"
+            While mytext <> "<Pages>" AndAlso mytext <> "<Pages />"
                 content = content & mytext
                 mytext = myStreamReader.ReadLine.Trim
             End While

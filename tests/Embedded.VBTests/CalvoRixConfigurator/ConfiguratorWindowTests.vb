@@ -16,6 +16,7 @@ Namespace CalvoRixConfigurator
         Private Shared Function NewWindow(ByVal Plant As SystemStructure.System) As Global.CalvoRixConfigurator.UIConfigurator
             ClientEngine.ClientConfiguration = New ClientConfiguration With {.DataServerPath = Path.Combine(Path.GetTempPath(), "calvorix" & Guid.NewGuid().ToString("N"))}
             ClientEngine.Security = New Access.Security
+            ClientEngine.Initialize(ClientEngine.TypeOfClientEngine.Configurator)
             Dim Window As New Global.CalvoRixConfigurator.UIConfigurator
             Window.Show()
             ClientEngine.OpenSystem = Plant
@@ -60,6 +61,21 @@ Namespace CalvoRixConfigurator
             Window.Close()
             Assert.Equal("T1", Plant.Pages("Vuota").Icons.Cast(Of SystemStructure.Icon).Single().Name)
             Assert.IsType(Of SystemStructure.NumericTag)(Plant.Tags("Temperatura"))
+        End Sub
+
+        <Fact>
+        Public Sub ASystemSavedWithNoPageIsListedByOpen()
+            Dim Window As Global.CalvoRixConfigurator.UIConfigurator = NewWindow(Nothing)
+            ClientEngine.Security.Logins.Add(New Access.Login With {.UserName = "tecnico", .Password = "t", .Level = Access.Security.LevelOfSecurity.Level2})
+            ClientEngine.Security.Login("tecnico", "t")
+            DesignTests.Answer(Of Form)(Sub(f) DesignTests.Descendants(f).OfType(Of TextBox)().First().Text = "Vuoto")
+            Menu(Window, "&Sistema", "&Nuovo...").PerformClick()
+            Menu(Window, "&Sistema", "&Chiudi").PerformClick()
+            Dim Listed As String() = Nothing
+            DesignTests.Answer(Of UIOpenSystem)(Sub(f) Listed = DesignTests.Field(Of ListView)(f, "lsw").Items.Cast(Of ListViewItem).Select(Function(x) x.Text).ToArray(), "btnCancel")
+            Menu(Window, "&Sistema", "&Apri...").PerformClick()
+            Window.Close()
+            Assert.Equal({"Vuoto"}, Listed)
         End Sub
 
         <Fact>
