@@ -79,6 +79,35 @@ Namespace CalvoRixConfigurator
         End Sub
 
         <Fact>
+        Public Sub OnTheShippedFilesTheDeveloperLogsInAndPlacesEachPaletteIconOnANewPage()
+            Dim Shipped As String = Path.Combine(Path.GetDirectoryName(GetType(ConfiguratorWindowTests).Assembly.Location), "..", "Data Server")
+            Dim Window As Global.CalvoRixConfigurator.UIConfigurator = NewWindow(Nothing)
+            For Each f As String In Directory.GetFiles(Shipped, "*", SearchOption.AllDirectories)
+                Dim Copy As String = ClientEngine.ClientConfiguration.DataServerPath & f.Substring(Shipped.Length)
+                Directory.CreateDirectory(Path.GetDirectoryName(Copy))
+                File.Copy(f, Copy)
+            Next
+            ClientEngine.LoadSecurity()
+            DesignTests.Answer(Of UILogin)(Sub(f)
+                                               DesignTests.Find(Of TextBox)(f, "txtUserName").Text = "admin"
+                                               DesignTests.Find(Of TextBox)(f, "txtPassword").Text = "admin"
+                                               DesignTests.Answer(Of UILogins)(Sub(l) Return, "btnCancel")
+                                           End Sub, "btnOk")
+            Menu(Window, "S&trumenti", "&Login...").PerformClick()
+            DesignTests.Answer(Of Form)(Sub(f) DesignTests.Descendants(f).OfType(Of TextBox)().First().Text = "Impianto")
+            Menu(Window, "&Sistema", "&Nuovo...").PerformClick()
+            Menu(Window, "&Pagine", "&Nuova").PerformClick()
+            Menu(Window, "&Pagine", "&Apri", "(1)Nuova Pagina").PerformClick()
+            Dim Page As UIDesignTimePage = CType(Window.ActiveMdiChild, UIDesignTimePage)
+            For Each Item As ListViewItem In DesignTests.Field(Of ListView)(Window, "lswTemplates").Items
+                Dim Drop As New DragEventArgs(New DataObject(Global.CalvoRixConfigurator.UIConfigurator.TemplateIconToDrop(Item)), 0, 0, 0, DragDropEffects.Copy, DragDropEffects.Copy)
+                Page.GetType().GetMethod("mPicture_DragDrop", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Page, New Object() {Nothing, Drop})
+            Next
+            Window.Close()
+            Assert.Equal(11, ClientEngine.OpenSystem.Pages("(1)Nuova Pagina").Icons.Cast(Of SystemStructure.Icon).Select(Function(i) i.GetType()).Distinct().Count())
+        End Sub
+
+        <Fact>
         Public Sub ConfigurationDialogChangesTheClientConfiguration()
             Dim Window As Global.CalvoRixConfigurator.UIConfigurator = NewWindow(New SystemStructure.System With {.Name = "Impianto"})
             ' Through the dialog itself: the menu also saves the file beside the running program.
