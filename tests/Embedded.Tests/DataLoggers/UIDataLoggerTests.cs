@@ -69,12 +69,15 @@ namespace Embedded.Tests.DataLoggers
         [Fact]
         public void SavesTheGraphAndLoadsItBackOntoTheChart()
         {
-            string file = Path.Combine(Path.GetTempPath(), "dataloggers-test.grp");
-            File.Delete(file);
+            // The file dialogs open on a folder of the test's own (ChartPath): Mono's dialog deadlocks closing
+            // while it makes thumbnails of the pictures in the folder it lists.
+            string dir = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "dataloggers-" + Guid.NewGuid().ToString("N"))).FullName;
+            string file = Path.Combine(dir, "test.grp");
             using (var w = new Window(new SimulatorCom(), minutes: 60))
             {
                 w.Until(() => w.Chart.Tracks.Count == 4 && w.Track(0).Samples() == 121);
                 Track saved = w.Track(0);
+                w.Form.ChartPath = dir;
                 w.FileName = file;
 
                 w.Click("tlbSave");

@@ -24,6 +24,7 @@ namespace Embedded.Tests.PLCSketchStart
 
         public UpdateServer()
         {
+            Directory.CreateDirectory(App.GetDocumentsConfigPath());   // a fresh install has none yet
             ModuloSketchAppSettings.Save(App.GetDocumentsConfigPath() + "\\Settings.xml", new ModuloSketchAppSettings { LastUpdateCheck = DateTime.Now.AddDays(-2) });
             listener.Start();
             WebRequest.DefaultWebProxy = new WebProxy("http://127.0.0.1:" + ((IPEndPoint)listener.LocalEndpoint).Port);
@@ -92,6 +93,7 @@ namespace Embedded.Tests.PLCSketchStart
                 Sketch.Click("m_mnuSaveProject_Click");
                 Sketch.Click("m_mnuCloseProject_Click");
                 bool closed = Sketch.Form.Project == null && !ExplorerShown;
+                App.LastOpenPath = Sketch.Root;   // the dialog's folder: else the machine's last one (Config.cfg, Mono's mwf_config)
                 Sketch.Answer(f => Sketch.Open(f, prj));
                 Sketch.Click("m_mnuOpenProject_Click");
                 string opened = Sketch.Form.Project.FileName;

@@ -272,6 +272,9 @@ namespace Embedded.Tests.PLCSketchSupervision
             using (var answer = new Answerer(dlg) { FileName = file })
             {
                 answer.Fill["UIExternalHMIWizard"] = f => { Get<NumericUpDown>(f, "udCodeL").Value = 3; Get<NumericUpDown>(f, "udCodeH").Value = 4; };
+                // The HMI file dialogs open on the runner's Devices folder, which doesn't exist: Mono opens them where its last
+                // file dialog closed, and deadlocks closing one that lists pictures. A dialog closed on the project's folder first.
+                using (var own = new SaveFileDialog { InitialDirectory = project.Path }) own.ShowDialog();
                 dlg.Show();
                 var trw = Get<TreeView>(dlg, "trw");
                 Select(trw, n => n.Tag is HMINodeGroup && ((HMINode)n.Tag).Name == "Inverter");
