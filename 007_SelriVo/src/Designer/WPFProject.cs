@@ -531,6 +531,8 @@ namespace SelriVo.Designer
                     this.m_vsproject.Save(this.m_projectpath.FullName + "\\Scada45.csproj");
                     File.Copy(execpath + "\\SelriVo.Icons.dll", ddll.FullName + "\\SelriVo.Icons.dll", true);
                     File.Copy(execpath + "\\SelriVo.Runtime.dll", ddll.FullName + "\\SelriVo.Runtime.dll", true);
+                    File.Copy(execpath + "\\SelriVo Server.exe", ddll.FullName + "\\SelriVo Server.exe", true);
+                    File.Copy(execpath + "\\LorleLor.dll", ddll.FullName + "\\LorleLor.dll", true);
                     File.Copy(execpath + "\\WPFToolkit.dll", ddll.FullName + "\\WPFToolkit.dll", true);
                     if(slddll.Exists)
                     {
@@ -783,8 +785,9 @@ namespace SelriVo.Designer
 
                 try
                 {
-                    File.Copy(execpath + "\\SelriVo.IO.dll", dest + "\\SelriVo.IO.dll", true);
-                    File.Copy(dest + "\\SelriVo.IO.dll", m_projectpath.FullName + "\\Exe\\SelriVo.IO.dll", true);
+                    File.Copy(execpath + "\\SelriVo Server.exe", dest + "\\SelriVo Server.exe", true);
+                    File.Copy(dest + "\\SelriVo Server.exe", m_projectpath.FullName + "\\Exe\\SelriVo Server.exe", true);
+                    File.Copy(execpath + "\\LorleLor.dll", dest + "\\LorleLor.dll", true);
                 }
                 catch { } 
                 try
@@ -1061,11 +1064,12 @@ namespace SelriVo.Designer
                 catch { }
                 try
                 {
-                    File.Copy(execpath + "\\SelriVo.IO.dll", ddllpath + "\\SelriVo.IO.dll", true);
+                    File.Copy(execpath + "\\SelriVo Server.exe", ddllpath + "\\SelriVo Server.exe", true);
+                    File.Copy(execpath + "\\LorleLor.dll", ddllpath + "\\LorleLor.dll", true);
                 }
                 catch
                 {
-                    EditorHelper.AddMessage(String.Format(DesignerIconResources.MESSAGE_CANNOTCOPYFILE, "SelriVo.IO.dll"));
+                    EditorHelper.AddMessage(String.Format(DesignerIconResources.MESSAGE_CANNOTCOPYFILE, "SelriVo Server.exe"));
                 }
                 try
                 {
