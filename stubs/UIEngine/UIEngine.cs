@@ -3,7 +3,9 @@
 // PollingDuplex) and stays out of the build; this class holds the members of it that the built
 // files call (OPCGroup, ItemEntity, the icons and dialogs), taken from UIEngine.cs, with the server's
 // duplex bindings in place of PollingDuplexHttpBinding and the plant's synoptics read from an
-// assembly already loaded instead of a downloaded XAP.
+// assembly already loaded instead of a downloaded XAP. Run starts the desktop exe (SelriVo.exe, the
+// App 007 generates) as UIEngine.Run started the web client, with the steps of its logon and
+// desktop pages (Silverlight or missing) in the engine: see the Desktop region.
 using System;
 using System.Collections.Generic;
 using System.Collections.ObjectModel;
@@ -12,8 +14,11 @@ using System.ServiceModel;
 using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Data;
+using System.Windows.Input;
 using System.Windows.Media;
+using SelriVo.Runtime.Controls;
 using SelriVo.Runtime.ScadaServices;
+using SelriVo.Serialization;
 
 namespace SelriVo.Runtime
 {
@@ -55,6 +60,30 @@ namespace SelriVo.Runtime
                 LicenseLimit = licenselimit;
             }
 
+        }
+        public delegate void BrowsePlantCompletedDelegate(object sender, BrowsePlantCompletedEventArgs e);
+        public event BrowsePlantCompletedDelegate BrowsePlantCompleted;
+        public class BrowsePlantCompletedEventArgs : EventArgs
+        {
+            public readonly bool Success;
+            public BrowsePlantCompletedEventArgs(bool success)
+            {
+                Success = success;
+            }
+        }
+        public delegate void OpenPlantCompletedDelegate(object sender, OpenPlantCompletedEventArgs e);
+        public event OpenPlantCompletedDelegate OpenPlantCompleted;
+        public class OpenPlantCompletedEventArgs : EventArgs
+        {
+            public readonly bool Success;
+            public readonly bool LicenseLimits;
+            public readonly string PlantName;
+            public OpenPlantCompletedEventArgs(bool success, bool licenselimits, string plantname)
+            {
+                Success = success;
+                LicenseLimits = licenselimits;
+                PlantName = plantname;
+            }
         }
         public delegate void OpenSynopticCompletedDelegate(object sender, OpenSynopticCompletedEventArgs e);
         public event OpenSynopticCompletedDelegate OpenSynopticCompleted;
@@ -286,9 +315,16 @@ namespace SelriVo.Runtime
             {
                 if (t.FullName.Contains(ns) && t.BaseType.FullName == "SelriVo.Icons.SynopticCanvas")
                 {
-                    Synoptic Synoptic = new Synoptic(t.Name);
-                    Synoptic.SynopticType = t;
-                    m_currentPlant.Synoptics.Add(Synoptic);
+                    try
+                    {
+                        Synoptic Synoptic = new Synoptic(t.Name);
+                        Synoptic.SynopticType = t;
+                        Synoptic.UserInterface = assembly.CreateInstance(t.FullName) as Canvas;
+                        m_currentPlant.Synoptics.Add(Synoptic);
+                    }
+                    catch
+                    {
+                    }
                 }
             }
             m_currentPlant.Synoptics.Sort();
@@ -938,5 +974,231 @@ namespace SelriVo.Runtime
                 return m_UniqueIDRequest++;
             }
         }
+
+        List<Plant> m_plants = new List<Plant>();
+
+        public List<Plant> BrowsedPlants
+        {
+            get
+            {
+                return m_plants;
+            }
+        }
+
+        public bool BrowsePlants()
+        {
+            if (Connected)
+            {
+                m_plants.Clear();
+                m_ServiceProxy.BrowsePlantsCompleted += new EventHandler<BrowsePlantsCompletedEventArgs>(EndBrowsePlants);
+                m_ServiceProxy.BrowsePlantsAsync();
+                return true;
+            }
+            else
+                return false;
+        }
+
+        void EndBrowsePlants(object sender, BrowsePlantsCompletedEventArgs e)
+        {
+            m_ServiceProxy.BrowsePlantsCompleted -= new EventHandler<BrowsePlantsCompletedEventArgs>(EndBrowsePlants);
+            if (e.Error == null)
+            {
+                if (e.Result == ServiceResult.Success)
+                {
+                    m_plants.Clear();
+                    foreach (PlantDescriptor descriptor in e.plantsList)
+                        m_plants.Add(new Plant(descriptor));
+                    if (BrowsePlantCompleted != null) BrowsePlantCompleted(this, new BrowsePlantCompletedEventArgs(true));
+                }
+                else
+                {
+                    if (BrowsePlantCompleted != null) BrowsePlantCompleted(this, new BrowsePlantCompletedEventArgs(false));
+                }
+            }
+            else
+            {
+                m_connected = false;
+                if (ServiceDisconnected != null) ServiceDisconnected(this, new ServiceDisconnectedEventArgs());
+            }
+        }
+
+        /// <summary>
+        /// Opens a browsed plant on the server (UIEngine.cs OpenPlant/EndOpenPlant); its synoptics are the
+        /// types of the application's own assembly, so no package is downloaded.
+        /// </summary>
+        public bool OpenPlant(string plantname)
+        {
+            if (Connected)
+            {
+                foreach (Plant plant in m_plants)
+                {
+                    if (plant.ApplicationName == plantname)
+                    {
+                        m_currentPlant = null;
+                        m_ServiceProxy.OpenPlantCompleted += new EventHandler<ScadaServices.OpenPlantCompletedEventArgs>(EndOpenPlant);
+                        m_ServiceProxy.OpenPlantAsync(plant.ApplicationName, false, plant);
+                        return true;
+                    }
+                }
+            }
+            return false;
+        }
+
+        void EndOpenPlant(object sender, ScadaServices.OpenPlantCompletedEventArgs e)
+        {
+            m_ServiceProxy.OpenPlantCompleted -= new EventHandler<ScadaServices.OpenPlantCompletedEventArgs>(EndOpenPlant);
+            if (e.Error == null)
+            {
+                Plant plant = (Plant)e.UserState;
+                plant.Configuration = e.plantconfiguration;
+                if (e.Result == ServiceResult.Success)
+                {
+                    OpenPlant(plant, Application.Current.GetType().Assembly);
+                    if (OpenPlantCompleted != null) OpenPlantCompleted(this, new OpenPlantCompletedEventArgs(true, false, plant.ApplicationName));
+                }
+                else
+                {
+                    if (OpenPlantCompleted != null) OpenPlantCompleted(this, new OpenPlantCompletedEventArgs(false, e.Result == ServiceResult.LicenseLimit, plant.ApplicationName));
+                }
+            }
+            else
+            {
+                m_connected = false;
+                if (ServiceDisconnected != null) ServiceDisconnected(this, new ServiceDisconnectedEventArgs());
+            }
+        }
+
+        #region Desktop
+
+        public string InitialUserName = "";
+        public string InitialPassword = "";
+        Synoptic m_shownSynoptic;
+
+        /// <summary>
+        /// UIEngine.Run of the web client for the desktop exe: the application's main window holds the
+        /// pages in a Viewbox (the web page's RootVisual); the engine connects to the server the project
+        /// names (opc.xml, which the designer writes beside the exe: the host of SelriVoServerIP, at the
+        /// client's default service address), logs in with the project's account, as the logon page logs
+        /// in with InitialUserName and InitialPassword, opens the plant whose pages the exe holds and
+        /// shows its first synoptic.
+        /// </summary>
+        public static UIEngine Run(Application app)
+        {
+            UIEngine engine = new UIEngine();
+            Viewbox container = new Viewbox();
+
+            // The desktop's menu (UIDesktop, which no file holds) on the synoptic shown: the alarms report,
+            // the alarm configuration, the licence.
+            ContextMenu menu = new ContextMenu();
+            menu.Items.Add(engine.NewMenuItem(Strings.CAPTION_ALARMSREPORT, delegate { engine.ShowAlarmsReport(); }));
+            menu.Items.Add(engine.NewMenuItem(Strings.CAPTION_ALARMCONFIGURATION, delegate { engine.ShowDialog(new AlarmsCfgDialog()); }));
+            menu.Items.Add(engine.NewMenuItem(Strings.CAPTION_LICENSE, delegate { engine.ShowDialog(new LicenseDialog()); }));
+
+            UIWindow window = new UIWindow();
+            window.Title = "SelriVo";
+            window.Content = container;
+            container.ContextMenu = menu;
+            app.MainWindow = window;
+            window.Show();
+
+            OPCConfiguration project = OPCConfiguration.Load(AppDomain.CurrentDomain.BaseDirectory + "opc.xml");
+            engine.InitialUserName = project.SelriVoServerUsername;
+            engine.InitialPassword = project.SelriVoServerPassword;
+            engine.ServiceConnected += engine.Desktop_ServiceConnected;
+            engine.UserLogged += engine.Desktop_UserLogged;
+            engine.BrowsePlantCompleted += engine.Desktop_BrowsePlantCompleted;
+            engine.OpenPlantCompleted += engine.Desktop_OpenPlantCompleted;
+            engine.OpenSynopticCompleted += engine.Desktop_OpenSynopticCompleted;
+            UriBuilder address = new UriBuilder(new Scada.Server.Configurations.StartUpConfiguration().ServiceAddress);
+            address.Host = project.SelriVoServerIP.Split(':')[0];
+            engine.Open(address.Uri.ToString());
+            return engine;
+        }
+
+        void Desktop_ServiceConnected(object sender, ServiceConnectedEventArgs e)
+        {
+            if (e.Connected) Login(InitialUserName, InitialPassword, UserSecurityCategories.Guest);
+            else ShowError(Strings.ERROR_SERVICECONNECTEDFAILED);
+        }
+
+        void Desktop_UserLogged(object sender, UserLoggedEventArgs e)
+        {
+            if (e.Logged) BrowsePlants();
+            else ShowError(e.LicenseLimit ? Strings.ERROR_LICENSELIMIT_LICENSEEXPIRED : Strings.ERROR_UNKNOWUSER);
+        }
+
+        void Desktop_BrowsePlantCompleted(object sender, BrowsePlantCompletedEventArgs e)
+        {
+            // The exe's pages are in namespace SelriVo.<ApplicationName> (OpenPlant looks for them there).
+            string application = Application.Current.GetType().Namespace.Substring("SelriVo.".Length);
+            if (!e.Success) ShowError(Strings.ERROR_PLANTSUNVAILABLE);
+            else if (!OpenPlant(application)) ShowError(string.Format(Strings.ERROR_PLANTUNVAILABLE, application));
+        }
+
+        void Desktop_OpenPlantCompleted(object sender, OpenPlantCompletedEventArgs e)
+        {
+            if (!e.Success) ShowError(string.Format(e.LicenseLimits ? Strings.ERROR_LICENSELIMIT_MAXCLIENTSREACHED : Strings.ERROR_PLANTUNVAILABLE, e.PlantName));
+            else if (CurrentPlant.Synoptics.Count > 0) OpenSynoptic(CurrentPlant.Synoptics[0].Name);
+        }
+
+        /// <summary>
+        /// Shows an opened synoptic in place of the one shown (whose group is removed); its Command
+        /// icons run their ExeCommand.
+        /// </summary>
+        void Desktop_OpenSynopticCompleted(object sender, OpenSynopticCompletedEventArgs e)
+        {
+            if (!e.Success) return;
+            if (m_shownSynoptic != null && m_shownSynoptic != e.Synoptic) CloseSynoptic(m_shownSynoptic.Name);
+            m_shownSynoptic = e.Synoptic;
+            ((Viewbox)Application.Current.MainWindow.Content).Child = e.Synoptic.UserInterface;
+            foreach (UIElement child in e.Synoptic.UserInterface.Children)
+                if (child.GetType().FullName == "SelriVo.Icons.Command")
+                    child.MouseLeftButtonUp += Command_MouseLeftButtonUp;
+        }
+
+        /// <summary>The commands of a Command icon that have their window in this build.</summary>
+        void Command_MouseLeftButtonUp(object sender, MouseButtonEventArgs e)
+        {
+            Type type = sender.GetType();
+            switch ((string)type.GetProperty("ExeCommand").GetValue(sender, null))
+            {
+                case "OPEN_SYNOPTIC": OpenSynoptic((string)type.GetProperty("Parameters1").GetValue(sender, null)); break;
+                case "OPEN_ALARMS": ShowAlarmsReport(); break;
+                case "OPEN_SETTINGS": ShowDialog(new AlarmsCfgDialog()); break;
+                case "EXIT_APP": Application.Current.Shutdown(); break;
+            }
+        }
+
+        void ShowAlarmsReport()
+        {
+            UIAlarmsReport report = new UIAlarmsReport();
+            UIWindow window = new UIWindow();
+            window.Title = Strings.CAPTION_ALARMSREPORT;
+            window.Content = report;
+            window.Owner = Application.Current.MainWindow;
+            window.Closed += delegate { report.WindowClosed(); };
+            window.Show();
+        }
+
+        void ShowDialog(Window dialog)
+        {
+            dialog.Owner = Application.Current.MainWindow;
+            dialog.ShowDialog();
+        }
+
+        MenuItem NewMenuItem(string header, RoutedEventHandler click)
+        {
+            MenuItem item = new MenuItem();
+            item.Header = header;
+            item.Click += click;
+            return item;
+        }
+
+        void ShowError(string message)
+        {
+            Controls.MessageBox.Show(message, "SelriVo", Controls.MessageBox.MessageBoxButtons.OK, Controls.MessageBox.MessageBoxIcons.Error);
+        }
+
+        #endregion
     }
 }
