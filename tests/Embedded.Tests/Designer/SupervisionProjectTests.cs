@@ -1,0 +1,99 @@
+using System;
+using System.IO;
+using System.Linq;
+using System.Reflection;
+using System.Reflection.Emit;
+using System.Text.RegularExpressions;
+using System.Xml.Linq;
+using SelriVo.Designer;
+using Xunit;
+
+namespace Embedded.Tests.Designer
+{
+    // Create and save a supervision project in a domain whose entry program stands in the designer's folder
+    // (WPFProject copies the runtime's assemblies from the entry program's folder: PLCSketch.exe's).
+    public class ProjectJob : MarshalByRefObject
+    {
+        WPFProject m_project;
+        public void Create(string csproj) { m_project = WPFProject.CreateProject(csproj); }
+        public void Save() { m_project.Save(); }
+    }
+
+    public class SupervisionProjectTests
+    {
+        // The designer's folder: PLCSketch.exe's, as the build leaves it.
+        static readonly string Designer = Path.Combine(Path.GetDirectoryName(typeof(WPFProject).Assembly.Location), "../../../../../006_PLCSketch/src/bin/Release/net48");
+
+        static string NewFolder()
+        {
+            string folder = Path.Combine(Path.GetTempPath(), "supervision-" + Guid.NewGuid().ToString("N"));
+            Directory.CreateDirectory(folder);
+            return folder;
+        }
+
+        // Job 1: the exe a new project builds (Exe\SelriVo.exe) starts the client engine at start-up,
+        // as the web client's App did (UIEngine.Run).
+        [Fact]
+        public void NewProjectsAppRunsTheClientEngine()
+        {
+            string folder = NewFolder();
+            WPFProject.CreateProject(Path.Combine(folder, "Scada45.csproj"));
+
+            Assert.Equal("Application_Startup", (string)XElement.Load(Path.Combine(folder, "App.xaml")).Attribute("Startup"));
+            Assert.Matches(@"void Application_Startup\(object sender, StartupEventArgs e\)\s*\{\s*UIEngine\.Run\(this\);\s*\}", File.ReadAllText(Path.Combine(folder, "App.xaml.cs")));
+            Assert.Contains(typeof(SelriVo.Runtime.UIEngine).GetMethods(), m => m.Name == "Run" && m.IsStatic);
+        }
+
+        // Jobs 1 and 3: a created project, and again a saved one, holds in dll\ each assembly its references
+        // name and the assemblies of this build those need.
+        [Fact]
+        public void CreatedAndSavedProjectHoldsTheAssembliesItsReferencesNeed()
+        {
+            string install = NewFolder();
+            foreach (string file in Directory.GetFiles(Designer))
+                File.Copy(file, Path.Combine(install, Path.GetFileName(file)));
+            AssemblyBuilder entry = AppDomain.CurrentDomain.DefineDynamicAssembly(new AssemblyName("Entry"), AssemblyBuilderAccess.Save, install);
+            TypeBuilder type = entry.DefineDynamicModule("Entry", "Entry.exe").DefineType("Entry");
+            MethodBuilder main = type.DefineMethod("Main", MethodAttributes.Public | MethodAttributes.Static, typeof(void), Type.EmptyTypes);
+            main.GetILGenerator().Emit(OpCodes.Ret);
+            type.CreateType();
+            entry.SetEntryPoint(main);
+            entry.Save("Entry.exe");
+
+            string csproj = Path.Combine(NewFolder(), "Supervision", "Scada45.csproj");
+            Directory.CreateDirectory(Path.GetDirectoryName(csproj));
+            AppDomain domain = AppDomain.CreateDomain("designer", null, new AppDomainSetup { ApplicationBase = install });
+            try
+            {
+                domain.ExecuteAssembly(Path.Combine(install, "Entry.exe"));
+                ProjectJob job = (ProjectJob)domain.CreateInstanceFromAndUnwrap(typeof(ProjectJob).Assembly.Location, typeof(ProjectJob).FullName);
+                job.Create(csproj);
+                CheckAssemblies(csproj);
+                foreach (string file in Directory.GetFiles(Path.Combine(Path.GetDirectoryName(csproj), "dll")))
+                    File.Delete(file);
+                job.Save();
+                CheckAssemblies(csproj);
+            }
+            finally
+            {
+                AppDomain.Unload(domain);
+            }
+        }
+
+        // Each HintPath's file, and each assembly it references that this build makes (one beside PLCSketch.exe).
+        static void CheckAssemblies(string csproj)
+        {
+            string folder = Path.GetDirectoryName(csproj);
+            string[] hints = Regex.Matches(File.ReadAllText(csproj), "<HintPath>(.*?)</HintPath>").Cast<Match>().Select(m => m.Groups[1].Value.Replace('\\', '/')).ToArray();
+            Assert.NotEmpty(hints);
+            foreach (string hint in hints)
+            {
+                Assert.True(File.Exists(Path.Combine(folder, hint)), hint);
+                foreach (AssemblyName needed in Assembly.ReflectionOnlyLoadFrom(Path.Combine(folder, hint)).GetReferencedAssemblies())
+                    foreach (string extension in new[] { ".dll", ".exe" })
+                        if (File.Exists(Path.Combine(Designer, needed.Name + extension)))
+                            Assert.True(File.Exists(Path.Combine(folder, "dll", needed.Name + extension)), hint + " needs " + needed.Name);
+            }
+        }
+    }
+}
