@@ -1110,7 +1110,8 @@ namespace SelriVo.Runtime
             engine.OpenPlantCompleted += engine.Desktop_OpenPlantCompleted;
             engine.OpenSynopticCompleted += engine.Desktop_OpenSynopticCompleted;
             UriBuilder address = new UriBuilder(new Scada.Server.Configurations.StartUpConfiguration().ServiceAddress);
-            address.Host = project.SelriVoServerIP.Split(':')[0];
+            // As the designer's upload (UIExportWeb): no address is this machine.
+            address.Host = string.IsNullOrEmpty(project.SelriVoServerIP) ? "localhost" : project.SelriVoServerIP.Split(':')[0];
             engine.Open(address.Uri.ToString());
             return engine;
         }
