@@ -77,6 +77,7 @@ namespace Embedded.Tests.Designer
             finally
             {
                 AppDomain.Unload(domain);
+                Directory.Delete(install, true);
             }
         }
 
