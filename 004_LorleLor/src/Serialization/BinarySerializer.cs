@@ -534,27 +534,6 @@ namespace LorleLor.Serialization
 					oOutVal=BitConverter.ToUInt64(btBuffer, 0);
 					break;
 				case TypeCode.Object:
-					try
-					{
-						Byte[] btCheckNullBuffer;
-						if(m_FileStream.Position+8<=m_FileStream.Length)
-						{
-							btCheckNullBuffer=new byte[8];
-							m_FileStream.Read(btCheckNullBuffer, 0, 8);
-							if(BitConverter.ToUInt64(btCheckNullBuffer, 0)==NULLDATA)
-							{
-								return null;							
-							}
-							else
-							{
-								m_FileStream.Position-=8;
-							}
-						}					
-					}
-					catch
-					{
-						return null;
-					}
 					if(type.FullName=="System.Collections.ArrayList")
 					{
 						oOutVal=ReadArrayList(m_FileStream);
@@ -664,7 +643,7 @@ namespace LorleLor.Serialization
 					}
 					else
 					{
-						Object myMember=Deserialize(myField.FieldType);						
+						Object myMember=ReadNull() ? null : Deserialize(myField.FieldType);						
 						myField.SetValue(data, myMember);												
 					}
 				}
@@ -677,7 +656,7 @@ namespace LorleLor.Serialization
 					}								
 					else
 					{						
-						myProperty.SetValue(data, Deserialize(myProperty.PropertyType), null);						
+						myProperty.SetValue(data, ReadNull() ? null : Deserialize(myProperty.PropertyType), null);						
 					}							
 				}
 			}
@@ -685,6 +664,22 @@ namespace LorleLor.Serialization
 		#endregion
 
 		#region Funzioni privati
+
+		///<summary>
+		///Legge il marcatore che SerializeMembers scrive per un membro nullo (stringa o oggetto);
+		///la radice e gli elementi di un ArrayList non sono mai nulli e non lo portano.
+		///</summary>
+		private bool ReadNull()
+		{
+			if(m_FileStream.Position+8>m_FileStream.Length)
+				return false;
+			Byte[] btCheckNullBuffer=new byte[8];
+			m_FileStream.Read(btCheckNullBuffer, 0, 8);
+			if(BitConverter.ToUInt64(btCheckNullBuffer, 0)==NULLDATA)
+				return true;
+			m_FileStream.Position-=8;
+			return false;
+		}
 		
 		private static bool IsBinSerializableType(Type type)
 		{

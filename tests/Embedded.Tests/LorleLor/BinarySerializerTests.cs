@@ -20,6 +20,15 @@ namespace Embedded.Tests.LorleLor
         [BinSerializable(2)] public ArrayList Last;
     }
 
+    public class Remark
+    {
+        [BinSerializable(0)] public string First;
+        [BinSerializable(1)] public int Id;
+        [BinSerializable(2)] public string Note;
+        [BinSerializable(3)] public string Tag;
+        [BinSerializable(4)] public int Count;
+    }
+
     public class BinarySerializerTests
     {
         [Fact]
@@ -51,6 +60,22 @@ namespace Embedded.Tests.LorleLor
 
             Assert.Null(back.Items);
             Assert.Null(back.Last);
+        }
+
+        [Fact]
+        public void NullStringsComeBackNullAndTheMembersAfterThemReadRight()
+        {
+            var stream = new MemoryStream();
+            new BinarySerializer().Serialize(stream, new Remark { Id = 7, Tag = "x", Count = 9 });
+            stream.Position = 0;
+
+            var back = (Remark)new BinarySerializer().Deserialize(stream);
+
+            Assert.Null(back.First);
+            Assert.Equal(7, back.Id);
+            Assert.Null(back.Note);
+            Assert.Equal("x", back.Tag);
+            Assert.Equal(9, back.Count);
         }
     }
 }
