@@ -56,6 +56,7 @@ namespace RalroVio.Controls
 		/// </summary>
 		DummyControl m_dummyControl;
 		Timer m_tmr;
+		Form m_popup;
 
 		public SelectBox() 
 		{
@@ -377,6 +378,7 @@ namespace RalroVio.Controls
 				// Must run before Location is restored, since m_originalLocation is in parent
 				// coordinates.
 				this.m_parent.Controls.Add(this);
+				m_popup.Dispose();
 				m_selectingItem = null;
 				Height = m_normalHeight;
 				this.Location = new Point(m_originalLocation.X, m_originalLocation.Y);
@@ -415,12 +417,11 @@ namespace RalroVio.Controls
 			m_dummyControl.Visible = true;
 			m_dummyControl.Location = this.Location;
 			m_originalLocation = Location;
-			// The list is moved onto its form, above the other controls, so it can open past the
-			// parent's edges; the parent-relative point is converted to form coordinates first.
-			Control top = (Control)FindForm() ?? m_parent;
-			this.Location = top.PointToClient(m_parent.PointToScreen(m_originalLocation));
-			top.Controls.Add(this);
-			BringToFront();
+			// The list opens in a borderless top-level window of its own, owned by its form, at its
+			// screen position and sized for its rows, so it shows whole over the form's edges.
+			m_popup = new Form { FormBorderStyle = FormBorderStyle.None, ShowInTaskbar = false, StartPosition = FormStartPosition.Manual, Owner = FindForm(), Location = m_parent.PointToScreen(m_originalLocation) };
+			m_popup.Controls.Add(this);
+			this.Location = Point.Empty;
 			Calc();
 			Height = m_expandedHeight - 1;
 			scr.Top = m_textRectangle.Bottom + 2;
@@ -428,6 +429,8 @@ namespace RalroVio.Controls
 			scr.Height = m_expandedHeight - m_textRectangle.Height - 4;
 			// The scroll bar shows only when there are more entries than MaxItems.
 			scr.Visible = (scr.Maximum > 0);
+			m_popup.ClientSize = Size;
+			m_popup.Show();
 			m_parent.Controls.Add(m_dummyControl);
 			m_dummyControl.Focus();
 			this.ResumeLayout();

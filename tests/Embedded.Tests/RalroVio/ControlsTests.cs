@@ -61,33 +61,38 @@ namespace Embedded.Tests.RalroVio
         }
 
         [Fact]
-        public void SelectBoxOpensOverItsFormAndPicksAnItem()
+        public void SelectBoxOpensWholeOverItsFormAndPicksTheLastEntryOfALongList()
         {
-            using (var form = new Form { Size = new Size(400, 300) })
+            using (var form = new Form { StartPosition = FormStartPosition.Manual, Location = new Point(50, 50), ClientSize = new Size(300, 60) })
             {
-                var panel = new Panel { Location = new Point(20, 20), Size = new Size(200, 40) };
+                var panel = new Panel { Location = new Point(20, 10), Size = new Size(200, 40) };
                 var box = new Clicking { Location = new Point(10, 5), Size = new Size(150, 20) };
                 panel.Controls.Add(box);
                 form.Controls.Add(panel);
                 form.Show();
-                box.AddItem(10, "ten");
-                box.AddItem(20, "twenty");
-                box.AddItem(30, "thirty");
+                for (int n = 0; n < 12; n++)
+                    box.AddItem(n, "item " + n);
                 int changes = 0;
                 box.SelectIndexChanged += (s, e) => changes++;
+                Point closed = box.PointToScreen(Point.Empty);
 
-                box.Click(5, 5);                       // opens the list on the form, over the panel's edge
-                Assert.Same(form, box.Parent);
-                Assert.Equal(new Point(30, 25), box.Location);
-                Assert.True(box.Height > panel.Height);
+                box.Click(5, 5);                       // opens 8 rows, far past the form's bottom edge
+                Form list = box.FindForm();
+                Assert.Equal(closed, list.PointToScreen(box.Location));
+                var bar = (ScrollBar)box.Controls[0];
+                bar.Value = bar.Maximum;               // the last page
+                box.Refresh();
+                Point last = new Point(5, box.Height - 6);
+                Assert.True(list.Bounds.Contains(box.PointToScreen(last)), "the last row is cut off");
+                Assert.Equal(box.Size, list.ClientSize);
 
-                int row = box.Height * 5 / 6;          // the last row of the open list
-                box.Click(5, row);
-                Assert.Equal(2, box.SelectedIndex);
-                Assert.Equal(30, box.SelectedItem);
+                box.Click(last.X, last.Y);
+                Assert.Equal(11, box.SelectedIndex);
+                Assert.Equal(11, box.SelectedItem);
                 Assert.Equal(1, changes);
                 Assert.Same(panel, box.Parent);        // closed back in place
                 Assert.Equal(new Point(10, 5), box.Location);
+                Assert.True(list.IsDisposed);
             }
         }
 
