@@ -704,9 +704,12 @@ namespace PLCSketch
             m_mnuBuild = new GraphicMenuItem("Build", null, SystemInformation.MenuFont);
             m_mnuPLCModbusMappingsep = new GraphicMenuItem("-", null, SystemInformation.MenuFont);
             m_mnuPLCSetMasterSep = new GraphicMenuItem("-", null, SystemInformation.MenuFont);
-            m_mnuSupervisionAdd10TouchSynoptic = new GraphicMenuItem("Add 10 Touch Synoptic", null, SystemInformation.MenuFont);
-            m_mnuSupervisionAddTouchSynoptic = new GraphicMenuItem("Add Touch Synoptic", null, SystemInformation.MenuFont);
-            m_mnuSupervisionAddWidgetSynoptic = new GraphicMenuItem("Add Widget Synoptic", null, SystemInformation.MenuFont);
+            m_mnuSupervisionAdd10TouchSynoptic = new GraphicMenuItem(PLCSketch.Resources.ResStrings.MENU_SUPERVISION_ADDTOUCH10SYNOPTIC, null, SystemInformation.MenuFont);
+            m_mnuSupervisionAdd10TouchSynoptic.Click += new EventHandler(m_mnuSupervisionAddSynoptic_Click);
+            m_mnuSupervisionAddTouchSynoptic = new GraphicMenuItem(PLCSketch.Resources.ResStrings.MENU_SUPERVISION_ADDTOUCHSYNOPTIC, null, SystemInformation.MenuFont);
+            m_mnuSupervisionAddTouchSynoptic.Click += new EventHandler(m_mnuSupervisionAddSynoptic_Click);
+            m_mnuSupervisionAddWidgetSynoptic = new GraphicMenuItem(PLCSketch.Resources.ResStrings.MENU_SUPERVISION_ADDWIDGETSYNOPTIC, null, SystemInformation.MenuFont);
+            m_mnuSupervisionAddWidgetSynoptic.Click += new EventHandler(m_mnuSupervisionAddSynoptic_Click);
         }
     }
 }

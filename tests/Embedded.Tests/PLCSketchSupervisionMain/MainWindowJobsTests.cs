@@ -221,5 +221,31 @@ namespace Embedded.Tests.PLCSketchSupervisionMain
 
             });
         }
+
+        // Synoptics' menu (the explorer's): Add touch, touch 10 and widget synoptic each add a synoptic of their kind.
+        [Fact]
+        public void TouchAndWidgetSynopticsAreAdded()
+        {
+            Sketch.Run(() =>
+            {
+                var wpf = Project().WPFProject;
+                Sketch.Select(n => n is SynopticsNode);
+                var menu = Sketch.Field<ContextMenu>(Sketch.Form, "m_mnuSupervisionExplorer").MenuItems;
+                var added = new System.Collections.Generic.List<SelriVo.Designer.WPFSynoptic>();
+                for (int i = 2; i <= 4; i++)
+                {
+                    int count = wpf.Synoptics.Count;
+                    menu[i].PerformClick();
+                    Assert.Equal(count + 1, wpf.Synoptics.Count);
+                    added.Add(wpf.Synoptics.Last());
+                    Assert.Same(added.Last(), Sketch.Explorer.SelectedNode.Tag);
+                }
+                var xaml = added.Select(syn => File.ReadAllText(Path.Combine(wpf.ProjectPath, syn.Name + ".xaml"))).ToList();
+                Assert.Contains("Width=\"800\" Height=\"480\"", xaml[0]);
+                Assert.Contains("Width=\"1024\" Height=\"600\"", xaml[1]);
+                Assert.Contains("Device=\"Widget\"", xaml[2]);
+                foreach (var syn in added) { Sketch.Select(n => n.Tag == syn); Sketch.Click("m_mnuSupervisionRemoveSynoptic_Click"); }
+            });
+        }
     }
 }
