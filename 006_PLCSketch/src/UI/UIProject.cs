@@ -19,8 +19,12 @@ namespace PLCSketch.UI
         private TextBox[] m_texts;
         private NumericUpDown numMajor, numMinor;
         private ListBox lstAreas;
+        private SelriVo.Serialization.OPCConfiguration m_opc;
+        private TextBox[] m_teleTexts;
+        private CheckBox chkAlarmPolling, chkWindowsPhone;
 
         private static readonly string[] Captions = { "Costruttore", "Indirizzo", "", "Cliente", "Indirizzo", "", "Impianto", "Progettista" };
+        private static readonly string[] TeleCaptions = { "Nome impianto", "Descrizione", "Server", "Utente", "Password", "ID impianto", "Telefono" };
 
         public UIProject(Project project, FirstWindow firstwindow)
         {
@@ -85,11 +89,26 @@ namespace PLCSketch.UI
                 }
             });
 
+            // The plant settings the upload to SelriVo Server and the server read (Exe\opc.xml); the
+            // telephone is the project's, copied into them when the project is saved.
             TabPage tele = new TabPage("Supervisione");
-            PropertyGrid grid = new PropertyGrid();
-            grid.Dock = DockStyle.Fill;
-            grid.SelectedObject = project.WPFProject;
-            tele.Controls.Add(grid);
+            m_opc = project.WPFProject == null ? new SelriVo.Serialization.OPCConfiguration() : project.WPFProject.OPCConfiguration;
+            string[] teleValues = { m_opc.PlantName, m_opc.PlantDescription, m_opc.SelriVoServerIP, m_opc.SelriVoServerUsername,
+                m_opc.SelriVoServerPassword, m_opc.PlantID, project.TelephoneNumber };
+            m_teleTexts = new TextBox[teleValues.Length];
+            for (int i = 0; i < teleValues.Length; i++)
+            {
+                m_teleTexts[i] = new TextBox();
+                m_teleTexts[i].Text = teleValues[i];
+                AddRow(tele, TeleCaptions[i], m_teleTexts[i], 12 + i * 28);
+            }
+            m_teleTexts[4].PasswordChar = '*';
+            chkAlarmPolling = new CheckBox();
+            chkAlarmPolling.Checked = m_opc.AlarmPolling;
+            AddRow(tele, "Polling allarmi", chkAlarmPolling, 12 + teleValues.Length * 28);
+            chkWindowsPhone = new CheckBox();
+            chkWindowsPhone.Checked = m_opc.DownloadWindowsPhone;
+            AddRow(tele, "Windows Phone", chkWindowsPhone, 40 + teleValues.Length * 28);
 
             tabs.TabPages.AddRange(new TabPage[] { general, areas, tele });
             tabs.SelectedIndex = (int)firstwindow;
@@ -146,6 +165,15 @@ namespace PLCSketch.UI
             m_project.Designer = m_texts[7].Text;
             m_project.MajorVersion = (uint)numMajor.Value;
             m_project.MinorVersion = (uint)numMinor.Value;
+            m_opc.PlantName = m_teleTexts[0].Text;
+            m_opc.PlantDescription = m_teleTexts[1].Text;
+            m_opc.SelriVoServerIP = m_teleTexts[2].Text;
+            m_opc.SelriVoServerUsername = m_teleTexts[3].Text;
+            m_opc.SelriVoServerPassword = m_teleTexts[4].Text;
+            m_opc.PlantID = m_teleTexts[5].Text;
+            m_project.TelephoneNumber = m_opc.TelephoneNumber = m_teleTexts[6].Text;
+            m_opc.AlarmPolling = chkAlarmPolling.Checked;
+            m_opc.DownloadWindowsPhone = chkWindowsPhone.Checked;
             m_project.Changed = true;
             DialogResult = DialogResult.OK;
         }

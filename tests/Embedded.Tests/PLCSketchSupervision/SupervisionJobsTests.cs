@@ -348,7 +348,8 @@ namespace Embedded.Tests.PLCSketchSupervision
         }
 
         // File > Supervision > upload: UIExportWeb logs in, picks the slot, uploads plant, OPC namespace of the tele HMI,
-        // users and trends, reloads the plant, logs out and has the agent restart the HMI service.
+        // users and trends, reloads the plant, logs out and has the agent restart the HMI service. Where and as whom it
+        // uploads, and the plant's name and description, are set on Supervision > Properties (UIProject's TELE page).
         [Fact]
         public void SupervisionProjectIsUploadedToTheServer()
         {
@@ -356,14 +357,49 @@ namespace Embedded.Tests.PLCSketchSupervision
             SupervisionJobsTests.WithSupervision(project);
             HMI tele = (HMI)project.HMIs[0];
             project.GenerateHMIbyPLC(ref tele);
+            using (var page = new UIProject(project, UIProject.FirstWindow.TELE))
+            {
+                page.Show();
+                var boxes = page.Controls.OfType<TabControl>().Single().SelectedTab.Controls.OfType<TextBox>().ToList();
+                string[] values = { "Plant", "Uploaded plant", new Uri(m_server.Configuration.ConfigurationEndPoint).Authority, "admin", "admin" };
+                for (int i = 0; i < values.Length; i++) boxes[i].Text = values[i];
+                ((Button)page.AcceptButton).PerformClick();
+                Assert.Equal(DialogResult.OK, page.DialogResult);
+            }
+            project.WPFProject.UserConfiguration.Users.Add(new Scada.Server.Security.User("Operator", "operator", "operator1", Scada.Server.Security.User.SecurityCategories.Supervisor));
+            Upload();
+            Assert.Contains("<Name>Plant</Name>", File.ReadAllText(m_server.DataPath + "/Plants.xml"));
+            Assert.Contains("<Description>Uploaded plant</Description>", File.ReadAllText(m_server.DataPath + "/Plants.xml"));
+            // The tele HMI's points, on the slot's channel, addressed to the controller's code.
+            var items = SelriVo.IO.OPCNet.Namespace.OPCNetNamespace.Load(m_server.DataPath + "/Namespace.xml").Items;
+            Assert.NotEmpty(items);
+            Assert.All(items, i => { Assert.StartsWith("CH1:", i.ItemID); Assert.Equal(10, i.Node); });
+            Assert.Contains("operator", File.ReadAllText(m_server.DataPath + "/Users.xml"));
+        }
+
+        // Supervision > scripts: a new project's script (the editor's entry code), saved with the project (File > Save)
+        // and uploaded, becomes the plant's script on the server, which compiles it when it reloads the plant.
+        [Fact]
+        public void NewProjectScriptIsUploadedAndCompiles()
+        {
+            Project project = SupervisionJobsTests.NewProject();
+            SupervisionJobsTests.WithSupervision(project);
+            project.Script = "";
+            new global::PLCSketch.ScriptEditor.UIScriptEditor().Dispose();
+            Project.Save(project);
             var opc = project.WPFProject.OPCConfiguration;
             opc.SelriVoServerIP = new Uri(m_server.Configuration.ConfigurationEndPoint).Authority;
-            opc.SelriVoServerUsername = "admin";
-            opc.SelriVoServerPassword = "admin";
-            opc.PlantName = "Plant";
-            opc.PlantDescription = "Uploaded plant";
-            project.WPFProject.UserConfiguration.Users.Add(new Scada.Server.Security.User("Operator", "operator", "operator1", Scada.Server.Security.User.SecurityCategories.Supervisor));
+            opc.SelriVoServerUsername = opc.SelriVoServerPassword = "admin";
+            int before = m_server.Output.Length;
+            Upload();
+            Assert.Equal(project.Script, File.ReadAllText(m_server.DataPath + "/Script.cs"));
+            Func<string> log = () => m_server.Output.Substring(before);
+            for (DateTime end = DateTime.Now.AddSeconds(30); DateTime.Now < end && !log().Contains("Script compiled successfully Demo") && !log().Contains("Cannot compile script");) Thread.Sleep(100);
+            Assert.DoesNotContain("Cannot compile script", log());
+        }
 
+        void Upload()
+        {
             using (var dlg = new UIExportWeb())
             using (var answer = new SupervisionJobsTests.Answerer(dlg))
             {
@@ -376,12 +412,6 @@ namespace Embedded.Tests.PLCSketchSupervision
                 Assert.True(last() == Res("STRING_EXPORTWEB_SUCCESS"), string.Join("\n", list.Items.Cast<ListViewItem>().Select(i => i.Text)));
                 Assert.Contains(list.Items.Cast<ListViewItem>(), i => i.Text == Res("STRING_EXPORTWEB_RESTARTSERVERSUCCEDED"));
             }
-            Assert.Contains("<Name>Plant</Name>", File.ReadAllText(m_server.DataPath + "/Plants.xml"));
-            // The tele HMI's points, on the slot's channel, addressed to the controller's code.
-            var items = SelriVo.IO.OPCNet.Namespace.OPCNetNamespace.Load(m_server.DataPath + "/Namespace.xml").Items;
-            Assert.NotEmpty(items);
-            Assert.All(items, i => { Assert.StartsWith("CH1:", i.ItemID); Assert.Equal(10, i.Node); });
-            Assert.Contains("operator", File.ReadAllText(m_server.DataPath + "/Users.xml"));
         }
     }
 }

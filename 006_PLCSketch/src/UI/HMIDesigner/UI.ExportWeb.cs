@@ -540,7 +540,7 @@ namespace PLCSketch.UI.HMIDesigner
         
         bool DownloadScripts()
         {
-            FileInfo fi = new FileInfo(new DirectoryInfo(App.CurrentProject.Path).FullName + "\\Script.cs");
+            FileInfo fi = new FileInfo(new DirectoryInfo(App.CurrentProject.Path).FullName + "\\script.cs");
 
             if (!fi.Exists || fi.Length == 0)
             {
