@@ -104,7 +104,7 @@ namespace PLCSketch
 		public PLC CurrentPLC;
 		public TrendsNamespace DataLogger;
 		public HistorianConfiguration Historians;
-		public string Script;
+		public string Script = "";
 		public PLCs PLCs;
 
 		[BinSerializable(56)]

@@ -384,7 +384,6 @@ namespace Embedded.Tests.PLCSketchSupervision
         {
             Project project = SupervisionJobsTests.NewProject();
             SupervisionJobsTests.WithSupervision(project);
-            project.Script = "";
             new global::PLCSketch.ScriptEditor.UIScriptEditor().Dispose();
             Project.Save(project);
             var opc = project.WPFProject.OPCConfiguration;
