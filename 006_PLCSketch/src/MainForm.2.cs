@@ -352,9 +352,11 @@ namespace PLCSketch
 
                 // Aggiungo le schede diagnostiche
 
-                tab.Controls.Clear();
-                tab.Controls.Add(tabOutput);
-                tab.Controls.Add (tabActivities );
+                // Output and Activities stay, shown, while the other pages go: Mono's tab control, emptied,
+                // still reached for its page 0 (to paint it, or when the focus left the last page).
+                tab.SelectedIndex = 0;
+                foreach (TabPage page in new TabPage[] { tabDebug, tabBlockProperties, tabDiagnostic, tabAlarms, tabLogs, tabDownload })
+                    tab.Controls.Remove(page);
                 if (m_debugMode)
                 {
                     tab.Controls.Add(tabDebug);

@@ -30,41 +30,45 @@ namespace PLCSketch
                 // In debug mode the project cannot be edited, so no explorer menu is offered.
                 if (DebugMode)
                     return;
+                // The tests read the node clicked on: under Mono a menu runs the picked command before Show
+                // returns, and a command that moves the selection (Add Program, Modify, Duplicate) opened the
+                // next node's menu too.
+                TreeNode node = trwExplorer.SelectedNode;
                 // These tests are not exclusive; every test that matches shows its menu.
-                if (trwExplorer.SelectedNode is ProjectNode)
+                if (node is ProjectNode)
                 {
                     m_mnuExplorerProject.Show(trwExplorer, new Point(e.X, e.Y));
                 }
-                if (trwExplorer.SelectedNode is PLCNode)
+                if (node is PLCNode)
                 {
                     m_mnuPLCExplorer.Show(trwExplorer, new Point(e.X, e.Y));
                 }
-                if (trwExplorer.SelectedNode is SynopticNode || trwExplorer.SelectedNode is SynopticsNode)
+                if (node is SynopticNode || node is SynopticsNode)
                 {
                     m_mnuSupervisionAddSynoptic.Enabled = true;
                     m_mnuSupervisionRemoveSynoptic.Enabled = trwExplorer.SelectedNode != null && trwExplorer.SelectedNode is SynopticNode;
                     m_mnuSupervisionExplorer.Show(trwExplorer, new Point(e.X, e.Y));
                 }
-                if (trwExplorer.SelectedNode is DashboardNode || trwExplorer.SelectedNode is DashboardsNode)
+                if (node is DashboardNode || node is DashboardsNode)
                 {
                     m_mnuSupervisionAddDashboard.Enabled = true;
                     m_mnuSupervisionRemoveDashboard.Enabled = trwExplorer.SelectedNode != null && trwExplorer.SelectedNode is DashboardNode;
                     m_mnuDashboardExplorer.Show(trwExplorer, new Point(e.X, e.Y));
                 }
                 // A synoptic area reuses the synoptic menu with adding and removing disabled.
-                if (trwExplorer.SelectedNode is SynopticAreaNode)
+                if (node is SynopticAreaNode)
                 {
                     m_mnuSupervisionAddSynoptic.Enabled = false;
                     m_mnuSupervisionRemoveSynoptic.Enabled = false;
                     m_mnuSupervisionExplorer.Show(trwExplorer, new Point(e.X, e.Y));
                 }
-                if (trwExplorer.SelectedNode is UsersNode || trwExplorer.SelectedNode is UserNode)
+                if (node is UsersNode || node is UserNode)
                 {
                     m_mnuUserProperty.Enabled = trwExplorer.SelectedNode != null && trwExplorer.SelectedNode is UserNode;
                     m_mnuSupervisionRemoveUser.Enabled = trwExplorer.SelectedNode != null && trwExplorer.SelectedNode is UserNode;
                     m_mnuUsersExplorer.Show(trwExplorer, new Point(e.X, e.Y));
                 }
-                if (trwExplorer.SelectedNode is AlarmsNode || trwExplorer.SelectedNode is AlarmNode)
+                if (node is AlarmsNode || node is AlarmNode)
                 {
                     m_mnuAlarmProperty.Enabled = trwExplorer.SelectedNode != null && trwExplorer.SelectedNode is AlarmNode;
                     m_mnuSupervisionRemoveAlarm.Enabled = trwExplorer.SelectedNode != null && trwExplorer.SelectedNode is AlarmNode;
@@ -72,27 +76,27 @@ namespace PLCSketch
                 }
                 // && binds tighter than ||, so the historian exclusion applies only to TrendNode.
                 // A TrendsNode always shows the menu.
-                if ((trwExplorer.SelectedNode is TrendsNode) ||
-                    (trwExplorer.SelectedNode is TrendNode) && !(trwExplorer.SelectedNode.Tag is  SelriVo.DataLogger.HistorianDB))
+                if ((node is TrendsNode) ||
+                    (node is TrendNode) && !(node.Tag is  SelriVo.DataLogger.HistorianDB))
                 {
                     m_mnuSupervisionTrendProperty.Enabled = trwExplorer.SelectedNode != null && trwExplorer.SelectedNode is TrendNode;
                     m_mnuSupervisionRemoveTrend.Enabled = trwExplorer.SelectedNode != null && trwExplorer.SelectedNode is TrendNode;
                     mnu_TrendsExplorer.Show(trwExplorer, new Point(e.X, e.Y));
                 }
 
-                if (trwExplorer.SelectedNode is HistoriansNode || trwExplorer.SelectedNode is HistorianNode)
+                if (node is HistoriansNode || node is HistorianNode)
                 {
                     m_mnuSupervisionHistorianProperty.Enabled = trwExplorer.SelectedNode != null && trwExplorer.SelectedNode is HistorianNode;
                     m_mnuSupervisionRemoveHistorian.Enabled = trwExplorer.SelectedNode != null && trwExplorer.SelectedNode is HistorianNode;
                     mnu_Historians.Show(trwExplorer, new Point(e.X, e.Y));
                 }
 
-                if (trwExplorer.SelectedNode is ProgramsNode)
+                if (node is ProgramsNode)
                 {
                     Point p = new Point(e.X, e.Y);
                     m_mnuPLCPrograms.Show(trwExplorer, p);
                 }
-                if (trwExplorer.SelectedNode is HMIsNode || trwExplorer.SelectedNode is HMITreeNode)
+                if (node is HMIsNode || node is HMITreeNode)
                 {
                     m_mnuHMIPaste.Enabled = m_copyhmi != null;
                     // The HMI at index 0 can never be copied or deleted.
@@ -104,7 +108,7 @@ namespace PLCSketch
                 }
                 // A PanelsNode also matches the next test, so both the panel menu and the
                 // touch-panel menu are shown for it.
-                if (trwExplorer.SelectedNode is PanelsNode || trwExplorer.SelectedNode is PanelTreeNode)
+                if (node is PanelsNode || node is PanelTreeNode)
                 {
                     m_mnuPanelPaste.Enabled = m_copypanel != null;
                     m_mnuPanelCopy.Enabled = trwExplorer.SelectedNode is PanelTreeNode;
@@ -113,7 +117,7 @@ namespace PLCSketch
                     Point p = new Point(e.X, e.Y);
                     m_mnuPanelExplorer.Show(trwExplorer, p);
                 }
-                if (trwExplorer.SelectedNode is PanelsNode || trwExplorer.SelectedNode is PanelTouchTreeNode)
+                if (node is PanelsNode || node is PanelTouchTreeNode)
                 {
                     m_mnuPanelTouchDelete.Enabled = trwExplorer.SelectedNode is PanelTouchTreeNode;
                     m_mnuPanelTouchProperties.Enabled = trwExplorer.SelectedNode is PanelTouchTreeNode;
@@ -121,7 +125,7 @@ namespace PLCSketch
                     m_mnuPanelTouchExplorer.Show(trwExplorer, p);
                 }
 
-                if (trwExplorer.SelectedNode is ProgramNode)
+                if (node is ProgramNode)
                 {
                     Point p = new Point(e.X, e.Y);
                     m_mnuProgram.Show(trwExplorer, p);
@@ -507,6 +511,7 @@ namespace PLCSketch
                 if (plccount >= 2)
                     m_mnuGlobalVariables.Enabled = true;
             }
+            UpdateMaximizedMenu();
         }
         
         private void trwExplorer_DoubleClick(object sender, EventArgs e)

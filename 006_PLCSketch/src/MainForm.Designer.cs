@@ -282,9 +282,10 @@ namespace PLCSketch
                 lv.Columns.Add("", 200);
                 lv.Columns.Add("", 300);
             }
-            // The I/O lists show name, state, value, manual/automatic and remark (debug edits the value and manual cells).
+            // The I/O lists show name, state, value, manual/automatic and remark (debug edits the value and manual cells,
+            // found at the columns' own places: the four, side by side, show them unscrolled).
             foreach (ListView lv in new ListView[] { lswADCs, lswDACs, lswDIs, lswDOs })
-                for (int i = 0; i < 5; i++) lv.Columns.Add("", i == 0 ? 150 : 100);
+                for (int i = 0; i < 5; i++) lv.Columns.Add("", new int[] { 50, 40, 40, 30, 100 }[i]);
             tab.Controls.AddRange(new Control[] { tabOutput, tabActivities });
             tab.Dock = DockStyle.Fill;
             panBottom.Controls.Add(tab);
@@ -295,6 +296,12 @@ namespace PLCSketch
             plcGraphDebug.Dock = DockStyle.Fill;
             foreach (Control c in new Control[] { lswADCs, lswDACs, lswDIs, lswDOs, lswWatches, lswPropertyWatches, txtBoardName, txtBoardIO })
                 panDebug.Controls.Add(c);
+            // The ADC, DAC, DI and DO lists side by side; a right click on an output opens its forcing menu (MainForm.20).
+            lswADCs.Dock = DockStyle.Fill;
+            lswDACs.Dock = lswDIs.Dock = lswDOs.Dock = DockStyle.Right;
+            panDebug.Resize += delegate { lswDACs.Width = lswDIs.Width = lswDOs.Width = panDebug.Width / 4; };
+            lswDOs.ContextMenu = mnuDOs;
+            lswDACs.ContextMenu = mnuDACs;
             panDebug.Dock = DockStyle.Fill;
             toolsBottomContainer.Panel2.Controls.Add(panDebug);
             toolsBoards.Dock = DockStyle.Top;
@@ -380,6 +387,23 @@ namespace PLCSketch
             panDashboardDesigner.Controls.Add(widgetHost);
             dashboard.LoadLibrary();
             toolbox.LoadLibrary();
+        }
+
+        // Under Mono a maximized sheet bars the window with a copy of this menu (the sheet's icon first),
+        // made when the sheet is first maximized: what ControlMenu showed, hid or enabled later stayed out
+        // of it, this menu painted itself over the copy when a top item came or went, and the clicks went
+        // to the copy. The copy takes this menu's items and state again (a top item that comes or goes
+        // repaints it).
+        private void UpdateMaximizedMenu()
+        {
+            MainMenu bar = typeof(Form).GetProperty("ActiveMenu", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic)?.GetValue(this, null) as MainMenu;
+            if (bar == null || bar == mnuMain) return;
+            for (int i = 0, first = bar.MenuItems.Count - mnuMain.MenuItems.Count; i < mnuMain.MenuItems.Count; i++)
+            {
+                bar.MenuItems[first + i].Visible = mnuMain.MenuItems[i].Visible;
+                bar.MenuItems[first + i].MenuItems.Clear();
+                bar.MenuItems[first + i].MergeMenu(mnuMain.MenuItems[i]);
+            }
         }
 
         private void CreateMainMenu()

@@ -134,6 +134,7 @@ namespace PLCSketch
                 INHX32 inhx = null;
 
                 App.OutputWindow.Text = "";
+                App.Abort = false;
                 App.SetAction(App.Resources.GetString("ACTION_VERVERIFY"));
                 App.AddOutputString(String.Format(App.Resources.GetString("STRING_CHECKDOWNLOAD_START"), DateTime.Now.ToLongTimeString()));
 

@@ -35,6 +35,7 @@ namespace PLCSketch
         /// <summary>Downloads the parts chosen in UploadConfigurationForm to each chosen controller.</summary>
         public void Download(PLCs plcs)
         {
+            App.Abort = false;
             App.Channel.Open(App.ConnectionType);
             try
             {

@@ -471,5 +471,75 @@ namespace Embedded.Tests.PLCSketchDevice
                 Sketch.Run(() => { wizard.Close(); project.Panels.Remove(panel); });
             }
         }
+
+        // Esc on the main window (to drop a half-drawn wire) leaves the next download to run.
+        [Fact]
+        public void DownloadAfterEsc()
+        {
+            Sketch.Run(() =>
+            {
+                typeof(Control).GetMethod("OnKeyDown", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).Invoke(Sketch.Form, new object[] { new KeyEventArgs(Keys.Escape) });
+                Sketch.Click("m_mnuPLCDownload_Click");
+            });
+            Assert.True(Output.Contains("CPU (01H): Succeeded"), Output);
+            byte[] config = Hex(plc.ConfigurationHEXFilePath, out int caddress);
+            Assert.Equal(config, Memory(caddress, config.Length));
+        }
+
+        // Debug on the current PLC (the caret in the Output text) puts its pages in the bottom panel
+        // beside Output and Activities; off again, Download takes their place.
+        [Fact]
+        public void DebugPagesInTheBottomPanel()
+        {
+            Func<string> pages = () => string.Join(",", Sketch.Field<TabControl>(Sketch.Form, "tab").TabPages.Cast<TabPage>().Select(p => p.Text));
+            string on = Sketch.Run(() => { Sketch.Form.ActiveControl = App.OutputWindow; Sketch.Click("m_mnuPLCDebugActivate_Click"); return pages(); });
+            string off = Sketch.Run(() => { Sketch.Click("m_mnuDebugDeactivate_Click"); return pages(); });
+            Assert.Equal("Output,Activities,Debug,Block Properties,Diagnostic,Alarms,Logs", on);
+            Assert.Equal("Output,Activities,Download", off);
+        }
+
+        // With a program sheet open (maximized, as sheets open), the menu bar follows debug: the PLC
+        // menu leaves it and Debug offers Deactivate.
+        [Fact]
+        public void MenuBarOfAMaximizedSheetFollowsDebug()
+        {
+            var prg = new FBDProgram { Name = "Sheet" };
+            string bar = Sketch.Run(() =>
+            {
+                plc.AddProgram(prg);
+                prg.Diagrams.Add(new global::RalroVio.Controls.Diagram(prg));
+                typeof(MainForm).GetMethod("ShowProgram", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).Invoke(Sketch.Form, new object[] { prg });
+                Sketch.Click("m_mnuPLCDebugActivate_Click");
+                var menu = (MainMenu)typeof(Form).GetProperty("ActiveMenu", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).GetValue(Sketch.Form, null);
+                var items = menu.MenuItems.Cast<MenuItem>().Where(m => m.Visible && m.Text != "");
+                string shown = string.Join(",", items.Select(m => m.Text)) + ";" + string.Join(",", items.First(m => m.Text == "Debug").MenuItems.Cast<MenuItem>().Where(m => m.Enabled).Select(m => m.Text));
+                Sketch.Click("m_mnuDebugDeactivate_Click");
+                foreach (Form f in Sketch.Form.MdiChildren) f.Close();
+                plc.RemoveProgram(prg);
+                return shown;
+            });
+            Assert.Equal("File,Debug,Help,Window;Debug Deactivate", bar);
+        }
+
+        // In debug the DO list stands beside the others; DO.3 picked in it and set to one from its
+        // right-click menu goes to manual with its bit set.
+        [Fact]
+        public void ForceADoFromItsListMenu()
+        {
+            PLC io = Other<PLC_IO44>("StandAlonePLC");
+            bool apart = Sketch.Run(() =>
+            {
+                Sketch.Click("m_mnuPLCDebugActivate_Click");
+                ListView dos = Sketch.Field<ListView>(Sketch.Form, "lswDOs");
+                dos.Items[2].Selected = true;
+                dos.ContextMenu.MenuItems.Cast<MenuItem>().First(m => m.Text == App.Resources.GetString("MENU_IOS_SETONE")).PerformClick();
+                return dos.Width > 0 && !dos.Bounds.IntersectsWith(Sketch.Field<ListView>(Sketch.Form, "lswADCs").Bounds);
+            });
+            Thread.Sleep(2000);
+            Sketch.Run(() => Sketch.Click("m_mnuDebugDeactivate_Click"));
+            Assert.True(apart);
+            Assert.Equal(4, Memory(io.DOSWAREA_ADDRESS, 1)[0]);
+            Assert.Equal(4, Memory(io.DOBAREA_ADDRESS, 1)[0]);
+        }
     }
 }
