@@ -108,6 +108,26 @@ Namespace CalvoRixConfigurator
         End Sub
 
         <Fact>
+        Public Sub IconsKeepTheirSavedSizeAndPlaceThroughReopenSelectAndSave()
+            Dim Plant As New SystemStructure.System With {.Name = "Impianto"}
+            Dim Home As New SystemStructure.Page With {.Name = "Home"}
+            Home.Icons.Add(New SystemStructure.ClockIcon With {.Name = "K1", .Font = New Font("Arial", 10), .Location = New Point(117, 40), .Size = New Size(100, 30), .SourceTags = New Specialized.StringCollection})
+            Plant.Pages.Add(Home)
+            Dim Window As Global.CalvoRixConfigurator.UIConfigurator = NewWindow(Plant)
+            For Round As Integer = 1 To 2
+                Menu(Window, "&Pagine", "&Apri", "Home").PerformClick()
+                Dim Page As UIDesignTimePage = CType(Window.ActiveMdiChild, UIDesignTimePage)
+                Page.GetType().GetMethod("MouseLeftOnIcon", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Page, New Object() {Page.Page.Icons("K1")})
+                Page.Close()
+                Menu(Window, "&Sistema", "&Salva").PerformClick()
+                ClientEngine.LoadSystem("Impianto")
+            Next
+            Window.Close()
+            Dim Icon As SystemStructure.Icon = ClientEngine.OpenSystem.Pages("Home").Icons("K1")
+            Assert.Equal(New Rectangle(117, 40, 100, 30), New Rectangle(Icon.Location, Icon.Size))
+        End Sub
+
+        <Fact>
         Public Sub ConfigurationDialogChangesTheClientConfiguration()
             Dim Window As Global.CalvoRixConfigurator.UIConfigurator = NewWindow(New SystemStructure.System With {.Name = "Impianto"})
             ' Through the dialog itself: the menu also saves the file beside the running program.

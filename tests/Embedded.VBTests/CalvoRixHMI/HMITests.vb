@@ -10,7 +10,8 @@ Namespace CalvoRixHMI
     ''' The HMI run-time as StartHMI runs it (client configuration, Initialize(HMI), LoadSecurity,
     ''' ConnectToServer, the host window) against the data server of the data-server tests, with a system
     ''' "Prova" opened at start: page Home with icons on tags T1 (two bytes at 16 on channel 1), D1 (bit 3 at
-    ''' 20) and the PID P1 (parameters at 64); page Second; page OPC with tags of the OPC server stand-in.
+    ''' 20) and the PID P1 (parameters at 64); page Second; page Misure with one icon; page OPC with tags of
+    ''' the OPC server stand-in.
     ''' The licence check (no key here) drops every client it reaches: LetIn lists the client as acceptance
     ''' would and keeps its request from that check (the server then answers it as refused).
     ''' </summary>
@@ -66,6 +67,9 @@ Namespace CalvoRixHMI
             Home.Icons.Add(New CompensatorIcon With {.Name = "C1", .Format = "{0:#0}", .OutFormat = "{0:#0}", .SourceTags = New Specialized.StringCollection From {"C1"}, .Font = New Font("Arial", 8)})
             Sys.Pages.Add(Home)
             Sys.Pages.Add(New Page With {.Name = "Second"})
+            Dim Sizes As New Page With {.Name = "Misure"}
+            Sizes.Icons.Add(New DigitalIcon With {.Name = "D2", .SourceTags = New Specialized.StringCollection, .Font = New Font("Arial", 8), .Location = New Point(117, 40), .Size = New Size(100, 30)})
+            Sys.Pages.Add(Sizes)
             Dim OPCPage As New Page With {.Name = "OPC"}
             For Each n As String In New String() {"O1", "O2", "O3"}
                 Dim t As Tag = If(n = "O2", CType(New DigitalTag, Tag), New NumericTag)
@@ -158,6 +162,16 @@ Namespace CalvoRixHMI
             Assert.Equal("operatore", ClientEngine.CurrentLoginUserName())
             F.Host.Menu.MenuItems(0).MenuItems(2).PerformClick()
             Assert.Null(ClientEngine.Security.CurrentLogin)
+        End Sub
+
+        ''' <summary>The page as the host's OpenPage makes and shows it, on its own: the fixture's host window is never shown, nor are its pages.</summary>
+        <Fact>
+        Public Sub ThePageShowsItsIconsAtTheirSavedSizeAndPlace()
+            Dim Page As UIRunTimePage = ClientEngine.GetRunTimeUIPage("Misure")
+            Page.Show()
+            Dim Shown As Rectangle = Page.Page.Icons("D2").UI.Bounds
+            Page.Close()
+            Assert.Equal(New Rectangle(117, 40, 100, 30), Shown)
         End Sub
 
         <Fact>

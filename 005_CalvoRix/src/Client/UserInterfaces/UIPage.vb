@@ -22,6 +22,9 @@ Public Class UIPage
             ' The fallback bitmap in the Catch block takes this size.
             mPicture.Size = Me.ClientSize
             Me.Text = mPage.Name
+            ' The icons added below stand in pixels of the page's picture: the form's font autoscale
+            ' (AutoScaleBaseSize, applied when it is shown) must not scale them to the font found.
+            Me.AutoScaleMode = AutoScaleMode.None
 
             ' If the picture fails to load for any reason, the page shows a blank bitmap with the
             ' message and the path drawn at (5,5). The Finally block always adds the icons, so the
