@@ -92,6 +92,15 @@ namespace LorleLor.Serialization
 					ThisAssembly=Assembly.Load("RalroVio");
 					ClassType=ThisAssembly.GetType(ClassName);
 				}
+				//La classe di un'altra libreria già caricata (es. GraphFile di DataLoggers letto da PLCSketch)
+				foreach(Assembly LoadedAssembly in AppDomain.CurrentDomain.GetAssemblies())
+				{
+					if(ClassType==null && LoadedAssembly.GetType(ClassName)!=null)
+					{
+						ThisAssembly=LoadedAssembly;
+						ClassType=ThisAssembly.GetType(ClassName);
+					}
+				}
 			}
 			m_assembly=ThisAssembly;
 			Object oOutData=Deserialize(ClassType);

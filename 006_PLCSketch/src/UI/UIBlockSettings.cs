@@ -7,16 +7,18 @@ namespace PLCSketch.UI
 
     /// <summary>
     /// A block's own settings one a row (the public fields its class adds, of text, number, switch
-    /// or list type), taken back on OK.
+    /// or list type, then the properties named by the subclass), taken back on OK.
     /// </summary>
     public class UIBlockSettings : Form
     {
         private object m_block;
+        private string[] m_names;
         private DataGridView grid = new DataGridView();
 
-        public UIBlockSettings(CodeBlock block)
+        public UIBlockSettings(CodeBlock block, params string[] names)
         {
             m_block = block;
+            m_names = names;
             grid.SetBounds(0, 0, 420, 340);
             grid.Anchor = AnchorStyles.Top | AnchorStyles.Bottom | AnchorStyles.Left | AnchorStyles.Right;
             grid.AllowUserToAddRows = grid.AllowUserToDeleteRows = false;
@@ -28,6 +30,8 @@ namespace PLCSketch.UI
             grid.Columns[1].AutoSizeMode = DataGridViewAutoSizeColumnMode.Fill;
             foreach (FieldInfo f in Fields())
                 grid.Rows.Add(f.Name, Convert.ToString(f.GetValue(block)));
+            foreach (string name in m_names)
+                grid.Rows.Add(name, Convert.ToString(block.GetType().GetProperty(name).GetValue(block, null)));
             Button ok = new Button();
             ok.Text = "OK";
             ok.Anchor = AnchorStyles.Bottom | AnchorStyles.Right;
@@ -67,6 +71,11 @@ namespace PLCSketch.UI
                     string text = Convert.ToString(grid.Rows[row++].Cells[1].Value) ?? "";
                     f.SetValue(m_block, f.FieldType.IsEnum ? Enum.Parse(f.FieldType, text, true) : Convert.ChangeType(text, f.FieldType));
                 }
+                foreach (string name in m_names)
+                {
+                    PropertyInfo p = m_block.GetType().GetProperty(name);
+                    p.SetValue(m_block, Convert.ChangeType(Convert.ToString(grid.Rows[row++].Cells[1].Value) ?? "", p.PropertyType), null);
+                }
             }
             catch (Exception ex)
             {
@@ -83,7 +92,7 @@ namespace PLCSketch.UI
     /// </summary>
     public class UISPROnOff : UIBlockSettings
     {
-        public UISPROnOff(ROnOffBlock block) : base(block) { }
+        public UISPROnOff(ROnOffBlock block) : base(block, "Sp", "Bp", "Y1Man", "Y2Man", "Y3Man", "Y4Man", "Auto") { }
     }
 
     /// <summary>The tuning settings of a PID block (written from its caller, UIFBDProgram's PID menu).</summary>

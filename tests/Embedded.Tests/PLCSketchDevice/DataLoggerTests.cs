@@ -22,19 +22,19 @@ namespace Embedded.Tests.PLCSketchDevice
         public void Dispose() { m_device.Stop(); }
 
         // A double click on a block of the program's sheet.
-        static void DoubleClick(UIFBDProgram sheet, Block block)
+        internal static void DoubleClick(UIFBDProgram sheet, Block block)
         {
             typeof(UIFBDProgram).GetMethod("newfbd_ClickOnBlock", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(sheet, new object[] { new FBD.ClickOnBlockArgs(block) });
         }
 
-        static VariableBlock Put(Diagram diagram, Variable v, bool output)
+        internal static VariableBlock Put(Diagram diagram, Variable v, bool output)
         {
             var b = new VariableBlock(v.Name, new System.Collections.ArrayList { new Pin("Y", v.Type, output, 0, 999, Pin.PinType.Input) { Formula = v.Formula } }) { VariableID = v.ID, Local = false };
             diagram.AddBlock(b);
             return b;
         }
 
-        static void Wire(Diagram diagram, object from, object to)
+        internal static void Wire(Diagram diagram, object from, object to)
         {
             var wire = new Connection();
             wire.AddStartPointFromPin(0, 0, from as Pin ?? (Pin)((Block)from).Pins[0]);
