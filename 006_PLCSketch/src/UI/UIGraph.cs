@@ -1231,6 +1231,7 @@ namespace PLCSketch.UI
                 chart.Tracks.Clear();
                 lswData.Items.Clear();
                 lswData.Columns.Clear();
+                lswData.Columns.Add("Tempo", 100, HorizontalAlignment.Left);
                 lswTracks.Items.Clear();
 
 				BinarySerializer s = new BinarySerializer();                

@@ -89,7 +89,7 @@ namespace Embedded.Tests.PLCSketchDevice
 
         // Supervision > New Graph (its load dialog cancelled): two values put on it as debug's
         // "add to chart" does, three samples of each; its Save button writes the file, and a second
-        // New Graph loads it: both tracks with their points.
+        // New Graph loads it: both tracks with their points, and its data list.
         [Fact]
         public void GraphSavedFromNewGraphLoadsBack()
         {
@@ -119,6 +119,13 @@ namespace Embedded.Tests.PLCSketchDevice
             Assert.Equal(new[] { "T1", "T2" }, tracks.Select(t => t.Name));
             Assert.Equal(new float[] { 10, 11, 12 }, tracks[0].Points.Cast<System.Drawing.PointF>().Select(p => p.Y));
             Assert.Equal(new float[] { 20, 19, 18 }, tracks[1].Points.Cast<System.Drawing.PointF>().Select(p => p.Y));
+            // The data list keeps its time column: each row's values stand under their tracks.
+            string[] list = Sketch.Run(() =>
+            {
+                var data = Sketch.Field<ListView>(loaded, "lswData");
+                return data.Columns.Cast<ColumnHeader>().Select(c => c.Text).Concat(data.Items[data.Items.Count - 1].SubItems.Cast<ListViewItem.ListViewSubItem>().Skip(1).Select(i => i.Text)).ToArray();
+            });
+            Assert.Equal(new[] { "Tempo", "T1", "T2", "12", "18" }, list);
             Sketch.Run(() => { foreach (Form f in Sketch.Form.MdiChildren) f.Close(); App.LastGraphPath = last; });
         }
     }
