@@ -347,6 +347,16 @@ namespace RalroVio.Controls
                                               new Point(0, BLOCK_SIZE),
                                               new Point(0, BLOCK_SIZE / 3) });
                         break;
+                    // As many rows and columns as its pins take (Pins are set before the shape, also when read).
+                    case BlockShapes.RECTANGLE:
+                        Rows = Columns = 1;
+                        foreach (Pin pin in Pins)
+                        {
+                            Rows = Math.Max(Rows, pin.Row + 1);
+                            if (pin.Column != 999) Columns = Math.Max(Columns, pin.Column + 1);
+                        }
+                        CreateBlockPath();
+                        break;
                     // Unknown shapes fall back to a single 1x1 cell.
                     default:
                         Rows = 1;

@@ -85,13 +85,17 @@ namespace RalroVio.Controls
 
             Variable = 2000,
 
+            // The blocks naming RECTANGLE or Rectangle stand their pins on 2x3 to 5x5 boxes (a compensator's
+            // enable on row 3): Block sizes it by the rows and columns its pins take.
+            RECTANGLE = 35, Rectangle = RECTANGLE,
+
             // The names the block library gives its boxes: each stands for the box whose rows and columns
             // its pins take (inputs in column 0, outputs in the last column).
             MOUTH_SQUARE=Box_1x3, CreateStructureBlock=Box_1x6, Populator=Box_1x6, SetPositionFunctionBlock=Box_1x6,
-            SHAPE_1x6=Box_1x6, ArrowSimple=Box_2x3, DIAMOND=Box_2x3, DoubleInputGate=Box_2x3, Hexagon=Box_2x3,
-            Left=Box_2x3, PROMOTIONBLOCK=Box_2x3, RECT=Box_2x3, RECTANGLE=Box_2x3, Shape1=Box_2x3, Shape_9=Box_2x3,
-            SQUARE=Box_2x3, DiamondShape=Box_3x3, ELLIPSE=Box_3x3, Gate=Box_3x3, NoConnector=Box_3x3,
-            Rectangle=Box_3x3, RECTANGLE3T=Box_3x3, SHAPE_1x3=Box_3x3, Square=Box_3x3, OBLONG=Box_3x4, Plus=Box_3x4,
+            SHAPE_1x6=Box_1x6, ArrowSimple=Box_2x3, DoubleInputGate=Box_2x3, Hexagon=Box_2x3,
+            Left=Box_2x3, PROMOTIONBLOCK=Box_2x3, RECT=Box_2x3, Shape1=Box_2x3, Shape_9=Box_2x3,
+            SQUARE=Box_2x3, DIAMOND=Box_3x3, DiamondShape=Box_3x3, ELLIPSE=Box_3x3, Gate=Box_3x3, NoConnector=Box_3x3,
+            RECTANGLE3T=Box_3x3, SHAPE_1x3=Box_3x3, Square=Box_3x3, OBLONG=Box_3x4, Plus=Box_3x4,
             TwoInFourOut=Box_3x4, Vertical_Bar=Box_3x4, TripleInputGate=Box_4x3, Arrow=Box_4x4, BLOCK_ONOFF=Box_4x4,
             BlockDoubleProfile=Box_4x4, CB_CENTERNEGEDGE=Box_4x4, COMPENSATOR=Box_4x4, DeltaLines2=Box_4x4,
             Hole=Box_4x4, Linear_on_top=Box_4x4, MOVECLOCKED_C=Box_4x4, POnOff=Box_4x4, RECTANGLE_1X2=Box_4x4,

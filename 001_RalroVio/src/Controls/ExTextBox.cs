@@ -15,7 +15,9 @@ namespace RalroVio.Controls
 	{
 		public enum Filters {NONE=0,VARIABLE_NAME,FILE_NAME,TELEPHONE_NUMBER,HEX_NUMBER,UINTEGER_NUMBER,INTEGER_NUMBER,USHORT_NUMBER,SHORT_NUMBER,SBYTE_NUMBER,BYTE_NUMBER,REAL_NUMBER,DOUBLE_NUMBER,DOUBLE_POSITIVENUMBER,REAL_POSITIVENUMBER,REAL_NUMBERTABLE,ONLYTEXT,MATHEXPRESSION,BINARY_NUMBER,TRUEFALSE_NUMBER,UNSIGNEDINT_NUMBERTABLE,SIGNEDINT_NUMBERTABLE,	//Vanno aggiunti al fondo
 			// The names 006's dialogs give these same filters (signedinteger and unsignedinteger: the panel variable
-			// editor reads their Value as double and ushort; Digital: the debug I/O editors take ON/OFF and A/M).
+			// editor reads their Value as double and ushort; Digital: the debug I/O editors take ON/OFF and A/M;
+			// INTEGERS, Int16, NumberUnsigned and UnsignedIntegers: the message block, scenario, exchange variable
+			// and firmware version dialogs cast their Value to int, int, ushort and byte; Numbers: the float ramp).
 			All=NONE, ALLANSIWITHCRLF=NONE, AllExcept=NONE, Allname=NONE, AlphaNumericPlusSpace=NONE, AlphaSpace=NONE,
 			ANSI=NONE, Any=NONE, ASCII=NONE, CodeString=NONE, DEFAULT=NONE, NoFilter=NONE, None=NONE, none=NONE, Normal=NONE,
 			Nothing=NONE, plain=NONE, SplitChar=NONE, Text=NONE, textstring=NONE, Unfiltered=NONE,
@@ -23,14 +25,14 @@ namespace RalroVio.Controls
 			ONLY_NAME=VARIABLE_NAME, VariableName=VARIABLE_NAME, Standardpath=FILE_NAME, ByteHex=HEX_NUMBER, Hex=HEX_NUMBER,
 			HEX=HEX_NUMBER, hexa=HEX_NUMBER, Hexadecimal=HEX_NUMBER, HexNumeric=HEX_NUMBER, UnsignedHexadecimal=HEX_NUMBER,
 			BYTE=UINTEGER_NUMBER, Char_1234567890=UINTEGER_NUMBER, decimalOnly=UINTEGER_NUMBER, Digit=UINTEGER_NUMBER,
-			HZ=UINTEGER_NUMBER, INTEGERS=UINTEGER_NUMBER, NUM_INT=UINTEGER_NUMBER,
-			Number=UINTEGER_NUMBER, NUMBER=UINTEGER_NUMBER, Numbers=UINTEGER_NUMBER, NumberUnsigned=UINTEGER_NUMBER,
+			HZ=UINTEGER_NUMBER, INTEGERS=INTEGER_NUMBER, NUM_INT=UINTEGER_NUMBER,
+			Number=UINTEGER_NUMBER, NUMBER=UINTEGER_NUMBER, Numbers=REAL_NUMBER, NumberUnsigned=USHORT_NUMBER,
 			NumericInteger10000=USHORT_NUMBER, NumericInteger255=BYTE_NUMBER, NumericInteger4095=UINTEGER_NUMBER,
 			PositiveDecimal=UINTEGER_NUMBER, PositiveInteger=USHORT_NUMBER, PositiveIntegers=UINTEGER_NUMBER,
 			UINT=UINTEGER_NUMBER, UNSIGNED_INTEGER=UINTEGER_NUMBER, UnsignedDword=UINTEGER_NUMBER,
-			UnsignedInteger=UINTEGER_NUMBER, unsignedinteger=USHORT_NUMBER, UnsignedIntegers=UINTEGER_NUMBER,
+			UnsignedInteger=UINTEGER_NUMBER, unsignedinteger=USHORT_NUMBER, UnsignedIntegers=BYTE_NUMBER,
 			Dword=INTEGER_NUMBER, SBYTE=INTEGER_NUMBER, signedinteger=DOUBLE_NUMBER, UnsignedWord=USHORT_NUMBER,
-			USHORT=USHORT_NUMBER, UShort=USHORT_NUMBER, Ushort=USHORT_NUMBER, Int16=SHORT_NUMBER, Integers=SHORT_NUMBER,
+			USHORT=USHORT_NUMBER, UShort=USHORT_NUMBER, Ushort=USHORT_NUMBER, Int16=INTEGER_NUMBER, Integers=SHORT_NUMBER,
 			Word=SHORT_NUMBER, Bit=BYTE_NUMBER, Digital=ONLYTEXT, Percent=BYTE_NUMBER, ANALOG_CUT_DIGIT=REAL_NUMBER,
 			DateTime=REAL_NUMBER, float_num=REAL_NUMBER, REAL=REAL_NUMBER, Double=DOUBLE_NUMBER, DOUBLEREAL=DOUBLE_NUMBER,
 			DoublePositive=DOUBLE_POSITIVENUMBER, DOUBLEPOSITIVEREAL=DOUBLE_POSITIVENUMBER, Alpha=ONLYTEXT,
@@ -38,10 +40,12 @@ namespace RalroVio.Controls
 			formula=MATHEXPRESSION, Binary=TRUEFALSE_NUMBER, BIT=TRUEFALSE_NUMBER, UnsignedArrays=UNSIGNEDINT_NUMBERTABLE,
 			IntegerArrays=SIGNEDINT_NUMBERTABLE,
 			// Parts the setpoint and data-logger dialogs OR together; each of their combinations lands on one filter above
-			// (Integer|Positive is USHORT_NUMBER, SignedNumeric|Dot is REAL_NUMBER, NoSpaces|NoCsvChars is MATHEXPRESSION).
+			// (Integer|Positive is USHORT_NUMBER, SignedNumeric|Dot and the compensator's Integer|Unsigned (its points show
+			// decimals) REAL_NUMBER, NoSpaces|NoCsvChars MATHEXPRESSION). NUMERIC keeps the text as shown: the PID dialog's
+			// Windup shows "100.00", the timer and cycle time integers, each read through Convert.
 			ALL=NONE, AllowDecimalPoint=NONE, DECIMAL=NONE, DecimalPoint=NONE, DISALLOWED=NONE, Dot=NONE, Integer=TELEPHONE_NUMBER,
-			Negative=NONE, NoCsvChars=NONE, UFloating=NONE, Numeric=TELEPHONE_NUMBER, NUMERIC=UINTEGER_NUMBER,
-			Positive=INTEGER_NUMBER, Unsigned=UINTEGER_NUMBER, Sign=REAL_NUMBER, AllowSign=REAL_NUMBER,
+			Negative=NONE, NoCsvChars=NONE, UFloating=NONE, Numeric=TELEPHONE_NUMBER, NUMERIC=NONE,
+			Positive=INTEGER_NUMBER, Unsigned=REAL_NUMBER, Sign=REAL_NUMBER, AllowSign=REAL_NUMBER,
 			Decimal=REAL_NUMBER, Float=REAL_NUMBER, Floating=REAL_NUMBER, IntegerNegative=REAL_NUMBER, Minus=REAL_NUMBER,
 			SignedDecimalPoint=REAL_NUMBER, SignedNumeric=REAL_NUMBER, UnsignedNumeric=REAL_POSITIVENUMBER, NATURAL=REAL_POSITIVENUMBER,
 			NoSpaces=MATHEXPRESSION,

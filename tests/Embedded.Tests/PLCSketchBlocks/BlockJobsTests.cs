@@ -216,7 +216,7 @@ namespace Embedded.Tests.PLCSketchBlocks
     // library tree are pasted as clones, which the serializer makes from the entry assembly's
     // classes: PLCSketch.exe in the program, xunit's here; so the blocks are put on the sheet.)
     [Collection("Sketch")]
-    public class MainWindowJobsTests
+    public partial class MainWindowJobsTests
     {
         static readonly BindingFlags Any = BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Instance;
         static FBD sheet;

@@ -20,7 +20,7 @@ namespace Embedded.Tests.PLCSketchDevice
     /// stand-in on loopback.
     /// </summary>
     [Collection("Sketch")]
-    public class DeviceJobsTests : IDisposable
+    public partial class DeviceJobsTests : IDisposable
     {
         static Project project;
         static PLC plc;
