@@ -167,7 +167,7 @@ Public Class ServerEngine
         Client = New Network.Client
         Client.Connection = Connection
         Client.CurrentUserName = "Intruder"
-        Client.DNS = Connection.Socket.Client.RemoteEndPoint.ToString
+        Client.DNS = Connection.HostName
         Client.DateOfConnection = Date.Now
         Client.Refused = True
         RaiseEvent ClientDisconnected(Client)

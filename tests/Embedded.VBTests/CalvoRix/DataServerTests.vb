@@ -291,5 +291,27 @@ Namespace CalvoRix
                 Window.Close()
             End Try
         End Sub
+
+        ' A client that sends what the server can't read and hangs up: the server answers it, takes it
+        ' as a refused client by its address, and goes on serving.
+        <Fact>
+        Public Sub AClientThatHangsUpIsTakenAsRefusedByItsAddress()
+            Dim Gone As Network.Client = Nothing
+            Dim Handler As ServerEngine.ClientDisconnectedEventHandler = Sub(c) Gone = c
+            AddHandler ServerEngine.ClientDisconnected, Handler
+            Try
+                Dim Address As String
+                Using Stranger As New TcpClient("127.0.0.1", mServer.Port)
+                    Address = Stranger.Client.LocalEndPoint.ToString
+                    Stranger.GetStream.Write(New Byte() {255, 255, 255, 255}, 0, 4)
+                End Using
+                Pump(Function() Gone IsNot Nothing)
+                Assert.True(Gone.Refused)
+                Assert.Equal(Address, Gone.DNS)
+                Assert.False(New TestClient(mServer.Port).Send(Of TCPConnectionResponse)(New TCPConnectionRequest(TCPMessage.TypeOfClients.CLIENT, "wrong")).ConnectionAccepted)
+            Finally
+                RemoveHandler ServerEngine.ClientDisconnected, Handler
+            End Try
+        End Sub
     End Class
 End Namespace

@@ -10,6 +10,8 @@ Public Class ClientConnection
         Me.mTCPSocket = TcpSocket
         Me.mTCPSocket.NoDelay = False
         Me.IsClientConnection = True
+        ' The peer's address while it is connected (Mono asks the system for it, which forgets it once the peer is gone).
+        Me.HostName = TcpSocket.Client.RemoteEndPoint.ToString
         mTCPSocket.ReceiveBufferSize = 5001
         mTCPSocket.SendBufferSize = 5001
         mTCPSocket.ReceiveTimeout = 10
