@@ -535,7 +535,7 @@ namespace PLCSketch.UI
 
         private void Fill()
         {
-            txtSN.Filter = ExTextBox.Filters.Integers;
+            txtSN.Filter = ExTextBox.Filters.UINTEGER_NUMBER;
             txtSN.MaxLength = 5;
             txtSN.Text = m_board.SerialNumber.ToString().PadLeft(5, '0');
             // General
@@ -3050,7 +3050,7 @@ namespace PLCSketch.UI
                 byte ver = (byte)txtCoreVer.Value;
                 byte subver = (byte)txtCoreSubVer.Value;
                 byte targetver = (byte)txtTargetVer.Value;
-                ushort crc = (byte)txtCRC.Value;
+                ushort crc = (ushort)(int)txtCRC.Value;
                 if (WriteFirmwareConfiguration(bridge, crc, ver, subver, targetver))
                 {
                     MessageBox.Show(Resources.ResStrings.MESSAGE_WRITESUCCESSFULLY_FIRMWAREVER, Resources.ResStrings.CAPTION_EXPBOARDS, MessageBoxButtons.OK, MessageBoxIcon.Information);

@@ -377,7 +377,7 @@ namespace PLCSketch.UI
 
 			// This replaces the Filters.None set in InitializeComponent, so it has to run after
 			// it.
-			txtModbusTCPPort.Filter=ExTextBox.Filters.Numeric;
+			txtModbusTCPPort.Filter=ExTextBox.Filters.USHORT_NUMBER;
 			txtModbusTCPPort.Text=plc.ModbusTCPTCPPort.ToString();
 
 			// All model-specific controls start hidden, and each model check below shows only its
@@ -881,7 +881,7 @@ namespace PLCSketch.UI
             // txtDNSS3
             // 
             this.txtDNSS3.BorderColor = System.Drawing.Color.Empty;
-            this.txtDNSS3.Filter = RalroVio.Controls.ExTextBox.Filters.Hex;
+            this.txtDNSS3.Filter = RalroVio.Controls.ExTextBox.Filters.BYTE_NUMBER;
             resources.ApplyResources(this.txtDNSS3, "txtDNSS3");
             this.txtDNSS3.Name = "txtDNSS3";
             this.txtDNSS3.Value = ((byte)(0));
@@ -894,7 +894,7 @@ namespace PLCSketch.UI
             // txtDNSS2
             // 
             this.txtDNSS2.BorderColor = System.Drawing.Color.Empty;
-            this.txtDNSS2.Filter = RalroVio.Controls.ExTextBox.Filters.Hex;
+            this.txtDNSS2.Filter = RalroVio.Controls.ExTextBox.Filters.BYTE_NUMBER;
             resources.ApplyResources(this.txtDNSS2, "txtDNSS2");
             this.txtDNSS2.Name = "txtDNSS2";
             this.txtDNSS2.Value = ((byte)(0));
@@ -907,7 +907,7 @@ namespace PLCSketch.UI
             // txtDNSS1
             // 
             this.txtDNSS1.BorderColor = System.Drawing.Color.Empty;
-            this.txtDNSS1.Filter = RalroVio.Controls.ExTextBox.Filters.Hex;
+            this.txtDNSS1.Filter = RalroVio.Controls.ExTextBox.Filters.BYTE_NUMBER;
             resources.ApplyResources(this.txtDNSS1, "txtDNSS1");
             this.txtDNSS1.Name = "txtDNSS1";
             this.txtDNSS1.Value = ((byte)(0));
@@ -920,7 +920,7 @@ namespace PLCSketch.UI
             // txtDNSS0
             // 
             this.txtDNSS0.BorderColor = System.Drawing.Color.Empty;
-            this.txtDNSS0.Filter = RalroVio.Controls.ExTextBox.Filters.Hex;
+            this.txtDNSS0.Filter = RalroVio.Controls.ExTextBox.Filters.BYTE_NUMBER;
             resources.ApplyResources(this.txtDNSS0, "txtDNSS0");
             this.txtDNSS0.Name = "txtDNSS0";
             this.txtDNSS0.Value = ((byte)(0));
@@ -933,7 +933,7 @@ namespace PLCSketch.UI
             // txtDNSP3
             // 
             this.txtDNSP3.BorderColor = System.Drawing.Color.Empty;
-            this.txtDNSP3.Filter = RalroVio.Controls.ExTextBox.Filters.Hex;
+            this.txtDNSP3.Filter = RalroVio.Controls.ExTextBox.Filters.BYTE_NUMBER;
             resources.ApplyResources(this.txtDNSP3, "txtDNSP3");
             this.txtDNSP3.Name = "txtDNSP3";
             this.txtDNSP3.Value = ((byte)(0));
@@ -946,7 +946,7 @@ namespace PLCSketch.UI
             // txtDNSP2
             // 
             this.txtDNSP2.BorderColor = System.Drawing.Color.Empty;
-            this.txtDNSP2.Filter = RalroVio.Controls.ExTextBox.Filters.Hex;
+            this.txtDNSP2.Filter = RalroVio.Controls.ExTextBox.Filters.BYTE_NUMBER;
             resources.ApplyResources(this.txtDNSP2, "txtDNSP2");
             this.txtDNSP2.Name = "txtDNSP2";
             this.txtDNSP2.Value = ((byte)(0));
@@ -959,7 +959,7 @@ namespace PLCSketch.UI
             // txtDNSP1
             // 
             this.txtDNSP1.BorderColor = System.Drawing.Color.Empty;
-            this.txtDNSP1.Filter = RalroVio.Controls.ExTextBox.Filters.Hex;
+            this.txtDNSP1.Filter = RalroVio.Controls.ExTextBox.Filters.BYTE_NUMBER;
             resources.ApplyResources(this.txtDNSP1, "txtDNSP1");
             this.txtDNSP1.Name = "txtDNSP1";
             this.txtDNSP1.Value = ((byte)(0));
@@ -972,7 +972,7 @@ namespace PLCSketch.UI
             // txtDNSP0
             // 
             this.txtDNSP0.BorderColor = System.Drawing.Color.Empty;
-            this.txtDNSP0.Filter = RalroVio.Controls.ExTextBox.Filters.Hex;
+            this.txtDNSP0.Filter = RalroVio.Controls.ExTextBox.Filters.BYTE_NUMBER;
             resources.ApplyResources(this.txtDNSP0, "txtDNSP0");
             this.txtDNSP0.Name = "txtDNSP0";
             this.txtDNSP0.Value = ((byte)(0));
@@ -985,7 +985,7 @@ namespace PLCSketch.UI
             // txtGW3
             // 
             this.txtGW3.BorderColor = System.Drawing.Color.Empty;
-            this.txtGW3.Filter = RalroVio.Controls.ExTextBox.Filters.Hex;
+            this.txtGW3.Filter = RalroVio.Controls.ExTextBox.Filters.BYTE_NUMBER;
             resources.ApplyResources(this.txtGW3, "txtGW3");
             this.txtGW3.Name = "txtGW3";
             this.txtGW3.Value = ((byte)(0));
@@ -998,7 +998,7 @@ namespace PLCSketch.UI
             // txtGW2
             // 
             this.txtGW2.BorderColor = System.Drawing.Color.Empty;
-            this.txtGW2.Filter = RalroVio.Controls.ExTextBox.Filters.Hex;
+            this.txtGW2.Filter = RalroVio.Controls.ExTextBox.Filters.BYTE_NUMBER;
             resources.ApplyResources(this.txtGW2, "txtGW2");
             this.txtGW2.Name = "txtGW2";
             this.txtGW2.Value = ((byte)(0));
@@ -1011,7 +1011,7 @@ namespace PLCSketch.UI
             // txtGW1
             // 
             this.txtGW1.BorderColor = System.Drawing.Color.Empty;
-            this.txtGW1.Filter = RalroVio.Controls.ExTextBox.Filters.Hex;
+            this.txtGW1.Filter = RalroVio.Controls.ExTextBox.Filters.BYTE_NUMBER;
             resources.ApplyResources(this.txtGW1, "txtGW1");
             this.txtGW1.Name = "txtGW1";
             this.txtGW1.Value = ((byte)(0));
@@ -1024,7 +1024,7 @@ namespace PLCSketch.UI
             // txtGW0
             // 
             this.txtGW0.BorderColor = System.Drawing.Color.Empty;
-            this.txtGW0.Filter = RalroVio.Controls.ExTextBox.Filters.Hex;
+            this.txtGW0.Filter = RalroVio.Controls.ExTextBox.Filters.BYTE_NUMBER;
             resources.ApplyResources(this.txtGW0, "txtGW0");
             this.txtGW0.Name = "txtGW0";
             this.txtGW0.Value = ((byte)(0));
@@ -1037,7 +1037,7 @@ namespace PLCSketch.UI
             // txtMask3
             // 
             this.txtMask3.BorderColor = System.Drawing.Color.Empty;
-            this.txtMask3.Filter = RalroVio.Controls.ExTextBox.Filters.Hex;
+            this.txtMask3.Filter = RalroVio.Controls.ExTextBox.Filters.BYTE_NUMBER;
             resources.ApplyResources(this.txtMask3, "txtMask3");
             this.txtMask3.Name = "txtMask3";
             this.txtMask3.Value = ((byte)(0));
@@ -1050,7 +1050,7 @@ namespace PLCSketch.UI
             // txtMask2
             // 
             this.txtMask2.BorderColor = System.Drawing.Color.Empty;
-            this.txtMask2.Filter = RalroVio.Controls.ExTextBox.Filters.Hex;
+            this.txtMask2.Filter = RalroVio.Controls.ExTextBox.Filters.BYTE_NUMBER;
             resources.ApplyResources(this.txtMask2, "txtMask2");
             this.txtMask2.Name = "txtMask2";
             this.txtMask2.Value = ((byte)(0));
@@ -1063,7 +1063,7 @@ namespace PLCSketch.UI
             // txtMask1
             // 
             this.txtMask1.BorderColor = System.Drawing.Color.Empty;
-            this.txtMask1.Filter = RalroVio.Controls.ExTextBox.Filters.Hex;
+            this.txtMask1.Filter = RalroVio.Controls.ExTextBox.Filters.BYTE_NUMBER;
             resources.ApplyResources(this.txtMask1, "txtMask1");
             this.txtMask1.Name = "txtMask1";
             this.txtMask1.Value = ((byte)(0));
@@ -1076,7 +1076,7 @@ namespace PLCSketch.UI
             // txtMask0
             // 
             this.txtMask0.BorderColor = System.Drawing.Color.Empty;
-            this.txtMask0.Filter = RalroVio.Controls.ExTextBox.Filters.Hex;
+            this.txtMask0.Filter = RalroVio.Controls.ExTextBox.Filters.BYTE_NUMBER;
             resources.ApplyResources(this.txtMask0, "txtMask0");
             this.txtMask0.Name = "txtMask0";
             this.txtMask0.Value = ((byte)(0));
@@ -1089,7 +1089,7 @@ namespace PLCSketch.UI
             // txtIP3
             // 
             this.txtIP3.BorderColor = System.Drawing.Color.Empty;
-            this.txtIP3.Filter = RalroVio.Controls.ExTextBox.Filters.Hex;
+            this.txtIP3.Filter = RalroVio.Controls.ExTextBox.Filters.BYTE_NUMBER;
             resources.ApplyResources(this.txtIP3, "txtIP3");
             this.txtIP3.Name = "txtIP3";
             this.txtIP3.Value = ((byte)(0));
@@ -1102,7 +1102,7 @@ namespace PLCSketch.UI
             // txtIP2
             // 
             this.txtIP2.BorderColor = System.Drawing.Color.Empty;
-            this.txtIP2.Filter = RalroVio.Controls.ExTextBox.Filters.Hex;
+            this.txtIP2.Filter = RalroVio.Controls.ExTextBox.Filters.BYTE_NUMBER;
             resources.ApplyResources(this.txtIP2, "txtIP2");
             this.txtIP2.Name = "txtIP2";
             this.txtIP2.Value = ((byte)(0));
@@ -1115,7 +1115,7 @@ namespace PLCSketch.UI
             // txtIP1
             // 
             this.txtIP1.BorderColor = System.Drawing.Color.Empty;
-            this.txtIP1.Filter = RalroVio.Controls.ExTextBox.Filters.Hex;
+            this.txtIP1.Filter = RalroVio.Controls.ExTextBox.Filters.BYTE_NUMBER;
             resources.ApplyResources(this.txtIP1, "txtIP1");
             this.txtIP1.Name = "txtIP1";
             this.txtIP1.Value = ((byte)(0));
@@ -1128,7 +1128,7 @@ namespace PLCSketch.UI
             // txtIP0
             // 
             this.txtIP0.BorderColor = System.Drawing.Color.Empty;
-            this.txtIP0.Filter = RalroVio.Controls.ExTextBox.Filters.Hex;
+            this.txtIP0.Filter = RalroVio.Controls.ExTextBox.Filters.BYTE_NUMBER;
             resources.ApplyResources(this.txtIP0, "txtIP0");
             this.txtIP0.Name = "txtIP0";
             this.txtIP0.Value = ((byte)(0));

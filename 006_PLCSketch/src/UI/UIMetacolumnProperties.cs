@@ -17,10 +17,9 @@ namespace PLCSketch.UI
             InitializeComponent();
 
             // InitializeComponent sets both formula filters to None, so this override must come
-            // after it. It limits the two formula boxes to numeric input plus the split character.
+            // after it. It limits the two formula boxes to expressions of the read value, e.g. "Me/100".
             txtVFormula.Filter =
-                txtFFormula.Filter = ExTextBox.Filters.Double
-                    | ExTextBox.Filters.SplitChar;
+                txtFFormula.Filter = ExTextBox.Filters.MATHEXPRESSION;
 
             m_mc = mc;
             m_task = tasks;

@@ -18,7 +18,7 @@ namespace Embedded.Tests.PLCSketchDevice
         readonly DeviceJobsTests m_jobs = new DeviceJobsTests();
         public void Dispose() { m_jobs.Dispose(); }
 
-        static void Login(PLC p)
+        internal static void Login(PLC p)
         {
             Sketch.Answer(f =>
             {
