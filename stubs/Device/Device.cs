@@ -241,6 +241,8 @@ namespace Stubs.Device
         static int U16(byte[] f, int o) { return f[o] << 8 | f[o + 1]; }
         static long Addr(byte[] f, int o, int n) { long a = 0; for (int i = 0; i < n; i++) a = a << 8 | f[o + i]; return a; }
 
+        static long Mapped(long a) { return (a & 0x80000000) != 0 ? a & 0x8000FFFF : a; }
+
         static byte[] Get(Dictionary<long, byte> m, long a, int n, byte empty)
         {
             byte[] r = new byte[n];
@@ -334,8 +336,10 @@ namespace Stubs.Device
                     m_ram[ba] = (byte)(f[o + 5] != 0 ? old | mask : old & ~mask);
                     if (ba == CommandAddress && (m_ram[ba] & 2) != 0) Restart();
                     return Data(fc, new byte[0]);
-                case 0x68: return Data(fc, Get(m_eeprom, Addr(f, o + 1, 4), f[o + 5], 0xFF));
-                case 0x69: Set(m_eeprom, Addr(f, o + 1, 4), f, o + 6, f[o + 5]); return Data(fc, new byte[0]);
+                // A board's mapped EEPROM (the address flagged in its top byte) is 64 KB: the board takes the low 16
+                // bits (006 writes its configuration at 0x8000xxxx and reads it at 0x80FFxxxx).
+                case 0x68: return Data(fc, Get(m_eeprom, Mapped(Addr(f, o + 1, 4)), f[o + 5], 0xFF));
+                case 0x69: Set(m_eeprom, Mapped(Addr(f, o + 1, 4)), f, o + 6, f[o + 5]); return Data(fc, new byte[0]);
                 case 0x6A:
                     for (long i = Addr(f, o + 1, 4) * 1024; i < (Addr(f, o + 1, 4) + f[o + 5]) * 1024; i++) m_eeprom.Remove(i);
                     return Data(fc, new byte[0]);

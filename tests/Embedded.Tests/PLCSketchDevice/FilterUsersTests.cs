@@ -9,12 +9,14 @@ namespace Embedded.Tests.PLCSketchDevice
     public partial class DeviceJobsTests
     {
         // A stand-alone controller's advanced properties, Firmware: the version typed, Write (the CRC
-        // box, a hex filter's int, was cast to byte: the write threw); the board's EEPROM at 0x7F00
-        // holds the version.
+        // box, a hex filter's int, was cast to byte: the write threw), the boxes emptied, Read: the
+        // board's version comes back from where it was written (0x7F00 of its EEPROM).
         [Fact]
-        public void StandAloneFirmwareVersionIsWritten()
+        public void StandAloneFirmwareVersionIsWrittenAndReadBack()
         {
             var plc = Other<PLC_A202010V>("StandAlonePLC");
+            string[] shown = null;
+            string[] boxes = { "txtCoreVer", "txtCoreSubVer", "txtTargetVer" };
             Sketch.Run(() => FilterUsersTests.Advanced(plc, f =>
             {
                 FilterUsersTests.Page(f, "tab", "tabFirmware");
@@ -23,19 +25,11 @@ namespace Embedded.Tests.PLCSketchDevice
                 FilterUsersTests.Type(f, "txtTargetVer", "7");
                 FilterUsersTests.Type(f, "txtCRC", "1A2B");
                 Sketch.Click(Sketch.Get<System.Windows.Forms.Control>(f, "btnWriteFirmwareVersion"));
+                foreach (string box in boxes) Sketch.Get<System.Windows.Forms.Control>(f, box).Text = "";
+                Sketch.Click(Sketch.Get<System.Windows.Forms.Control>(f, "btnReadFirmware"));
+                shown = boxes.Select(b => Sketch.Get<System.Windows.Forms.Control>(f, b).Text).ToArray();
             }));
-            byte[] eeprom = Sketch.Run(() =>
-            {
-                App.Channel.Open(App.ConnectionType);
-                try
-                {
-                    byte[] b = new byte[5];
-                    Assert.True(App.Channel.ReadBoardMappedEEPROM(plc.Code, 0x7F00, 5, ref b));
-                    return b;
-                }
-                finally { App.Channel.Close(); }
-            });
-            Assert.Equal(new byte[] { 2, 5, 7 }, eeprom.Take(3).ToArray());
+            Assert.Equal(new[] { "2", "5", "7" }, shown);
         }
     }
 }
