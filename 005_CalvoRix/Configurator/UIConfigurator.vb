@@ -50,6 +50,9 @@ Public Class UIConfigurator
     End Sub
 
     Private Sub onChangeSystem(ByRef ClosedSystem As CalvoRix.Client.SystemStructure.System, ByRef OpenSystem As CalvoRix.Client.SystemStructure.System)
+        For Each Page As Form In MdiChildren
+            Page.Close()
+        Next
         mnuPages.MenuItems.Clear()
         If OpenSystem IsNot Nothing Then ClientEngine.FillPagesMenù(mnuPages, AddressOf OpenPage)
         FillTemplates()
@@ -142,6 +145,7 @@ Public Class UIConfigurator
 
     Private Sub OpenPage(ByVal sender As Object, ByVal e As EventArgs)
         Dim Page As UIDesignTimePage = ClientEngine.GetDesignTimeUIPage(CType(sender, MenuItem).Text)
+        AddHandler Page.Closed, Sub() ClientEngine.CloseUIPage(Page.Page.Name)
         Page.MdiParent = Me
         Page.Show()
     End Sub

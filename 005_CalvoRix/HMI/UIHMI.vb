@@ -51,6 +51,9 @@ Public Class UIHMI
     End Sub
 
     Private Sub ShowSystem(ByVal Name As String)
+        For Each Page As Form In MdiChildren
+            If TypeOf Page Is UIRunTimePage Then Page.Close()
+        Next
         ClientEngine.LoadSystem(Name)
         mnuPages.MenuItems.Clear()
         ClientEngine.FillPagesMenù(mnuPages, Sub(s, a) OpenPage(CType(s, MenuItem).Text))
@@ -64,6 +67,7 @@ Public Class UIHMI
     Public Sub OpenPage(ByVal Name As String) Implements IRunnableForm.OpenPage
         Dim Page As UIRunTimePage = ClientEngine.GetRunTimeUIPage(Name)
         If Page Is Nothing Then Exit Sub
+        AddHandler Page.Closed, Sub() ClientEngine.CloseUIPage(Page.Page.Name)
         AddHandler Page.ChartRequest, AddressOf onChartRequest
         Page.MdiParent = Me
         Page.Show()

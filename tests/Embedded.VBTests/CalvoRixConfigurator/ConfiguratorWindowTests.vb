@@ -128,6 +128,22 @@ Namespace CalvoRixConfigurator
         End Sub
 
         <Fact>
+        Public Sub AClosedPageOpensAgainAndClosingTheSystemClosesItsPages()
+            Dim Plant As New SystemStructure.System With {.Name = "Impianto"}
+            Plant.Pages.Add(New SystemStructure.Page With {.Name = "Home"})
+            Dim Window As Global.CalvoRixConfigurator.UIConfigurator = NewWindow(Plant)
+            Menu(Window, "&Sistema", "&Salva").PerformClick()
+            Menu(Window, "&Pagine", "&Apri", "Home").PerformClick()
+            Window.ActiveMdiChild.Close()
+            Menu(Window, "&Pagine", "&Apri", "Home").PerformClick()
+            Assert.Single(Window.MdiChildren)
+            Menu(Window, "&Sistema", "&Chiudi").PerformClick()
+            Dim Left As Integer = Window.MdiChildren.Length
+            Window.Close()
+            Assert.Equal(0, Left)
+        End Sub
+
+        <Fact>
         Public Sub ConfigurationDialogChangesTheClientConfiguration()
             Dim Window As Global.CalvoRixConfigurator.UIConfigurator = NewWindow(New SystemStructure.System With {.Name = "Impianto"})
             ' Through the dialog itself: the menu also saves the file beside the running program.

@@ -11,7 +11,7 @@ Namespace CalvoRixHMI
     ''' ConnectToServer, the host window) against the data server of the data-server tests, with a system
     ''' "Prova" opened at start: page Home with icons on tags T1 (two bytes at 16 on channel 1), D1 (bit 3 at
     ''' 20) and the PID P1 (parameters at 64); page Second; page Misure with one icon; page OPC with tags of
-    ''' the OPC server stand-in.
+    ''' the OPC server stand-in; page Caldaia with an icon on T2 (two bytes at 24), a tag no other page shows.
     ''' The licence check (no key here) drops every client it reaches: LetIn lists the client as acceptance
     ''' would and keeps its request from that check (the server then answers it as refused).
     ''' </summary>
@@ -84,6 +84,11 @@ Namespace CalvoRixHMI
                 OPCPage.Icons.Add(i)
             Next
             Sys.Pages.Add(OPCPage)
+            Dim T2 As New NumericTag With {.Name = "T2", .Source = New Global.CalvoRix.Common.Network.Source With {.Channel = 1, .FromAddress = 24, .ToAddress = 25}}
+            Sys.Tags.Add(T2)
+            Dim Boiler As New Page With {.Name = "Caldaia"}
+            Boiler.Icons.Add(New AnalogIcon With {.Name = "A2", .SourceTags = New Specialized.StringCollection From {"T2"}, .Font = New Font("Arial", 8)})
+            Sys.Pages.Add(Boiler)
             ClientEngine.SaveSystem(Sys)
 
             ClientEngine.Initialize(ClientEngine.TypeOfClientEngine.HMI)
@@ -178,6 +183,32 @@ Namespace CalvoRixHMI
         Public Sub ThePageScriptOpensAPageThroughSysCode()
             ClientEngine.SysCodeEngine.Execute("OPENPAGE(Second)")
             Assert.Contains(F.Host.MdiChildren, Function(w) TypeOf w Is UIRunTimePage AndAlso CType(w, UIRunTimePage).Page.Name = "Second")
+        End Sub
+
+        ''' <summary>A closed page window stops the polling of the tags only it shows (T2 no longer follows the device); the page opens again.</summary>
+        <Fact>
+        Public Sub AClosedPageIsNoLongerPolledAndOpensAgain()
+            Dim T2 As NumericTag = ClientEngine.OpenSystem.Tags("T2")
+            F.Host.OpenPage("Caldaia")
+            ClientEngine.SendWriteBufferMission(T2, New Byte() {5, 0}, Nothing, Nothing)
+            Assert.True(HMIFixture.WaitFor(Function() T2.Value = 5))
+            ' The fixture's host is never shown, so its pages have no window until asked: this one gets its window, as a page on screen has.
+            Dim Page As Form = F.Host.MdiChildren.Single(Function(w) w.Text = "Caldaia")
+            Dim Handle As IntPtr = Page.Handle
+            Page.Close()
+            ClientEngine.SendWriteBufferMission(T2, New Byte() {9, 0}, Nothing, Nothing)
+            Assert.False(HMIFixture.WaitFor(Function() T2.Value = 9, 3))
+            F.Host.OpenPage("Caldaia")
+            Assert.True(HMIFixture.WaitFor(Function() T2.Value = 9))
+            Assert.Single(F.Host.MdiChildren, Function(w) w.Text = "Caldaia")
+        End Sub
+
+        <Fact>
+        Public Sub OpeningASystemClosesThePagesOfTheOneOpenBefore()
+            Dim Before As SystemStructure.System = ClientEngine.OpenSystem
+            F.Host.OpenSystem("Prova")
+            Assert.True(HMIFixture.WaitFor(Function() ClientEngine.OpenSystem IsNot Before))
+            Assert.Equal({ClientEngine.OpenSystem.Pages("Home")}, F.Host.MdiChildren.OfType(Of UIRunTimePage).Select(Function(w) w.Page))
         End Sub
 
         <Fact>
