@@ -144,6 +144,10 @@ Public Class UIConfigurator
     End Sub
 
     Private Sub OpenPage(ByVal sender As Object, ByVal e As EventArgs)
+        ' A page already open comes to the front: the system opens a page once.
+        For Each Open As Form In MdiChildren
+            If TypeOf Open Is UIDesignTimePage AndAlso String.Compare(CType(Open, UIDesignTimePage).Page.Name, CType(sender, MenuItem).Text, True) = 0 Then Open.Activate() : Exit Sub
+        Next
         Dim Page As UIDesignTimePage = ClientEngine.GetDesignTimeUIPage(CType(sender, MenuItem).Text)
         AddHandler Page.Closed, Sub() ClientEngine.CloseUIPage(Page.Page.Name)
         Page.MdiParent = Me

@@ -65,6 +65,10 @@ Public Class UIHMI
     End Sub
 
     Public Sub OpenPage(ByVal Name As String) Implements IRunnableForm.OpenPage
+        ' A page already open comes to the front: the system opens a page once.
+        For Each Open As Form In MdiChildren
+            If TypeOf Open Is UIRunTimePage AndAlso String.Compare(CType(Open, UIRunTimePage).Page.Name, Name, True) = 0 Then Open.Activate() : Exit Sub
+        Next
         Dim Page As UIRunTimePage = ClientEngine.GetRunTimeUIPage(Name)
         If Page Is Nothing Then Exit Sub
         AddHandler Page.Closed, Sub() ClientEngine.CloseUIPage(Page.Page.Name)

@@ -136,6 +136,7 @@ Namespace CalvoRixConfigurator
             Menu(Window, "&Pagine", "&Apri", "Home").PerformClick()
             Window.ActiveMdiChild.Close()
             Menu(Window, "&Pagine", "&Apri", "Home").PerformClick()
+            Menu(Window, "&Pagine", "&Apri", "Home").PerformClick()
             Assert.Single(Window.MdiChildren)
             Menu(Window, "&Sistema", "&Chiudi").PerformClick()
             Dim Left As Integer = Window.MdiChildren.Length

@@ -185,7 +185,7 @@ Namespace CalvoRixHMI
             Assert.Contains(F.Host.MdiChildren, Function(w) TypeOf w Is UIRunTimePage AndAlso CType(w, UIRunTimePage).Page.Name = "Second")
         End Sub
 
-        ''' <summary>A closed page window stops the polling of the tags only it shows (T2 no longer follows the device); the page opens again.</summary>
+        ''' <summary>A closed page window stops the polling of the tags only it shows (T2 no longer follows the device); the page opens again, and asked once more stays one window.</summary>
         <Fact>
         Public Sub AClosedPageIsNoLongerPolledAndOpensAgain()
             Dim T2 As NumericTag = ClientEngine.OpenSystem.Tags("T2")
@@ -200,6 +200,7 @@ Namespace CalvoRixHMI
             Assert.False(HMIFixture.WaitFor(Function() T2.Value = 9, 3))
             F.Host.OpenPage("Caldaia")
             Assert.True(HMIFixture.WaitFor(Function() T2.Value = 9))
+            F.Host.OpenPage("Caldaia")
             Assert.Single(F.Host.MdiChildren, Function(w) w.Text = "Caldaia")
         End Sub
 
