@@ -88,9 +88,9 @@ namespace PLCSketch
 
              td = new Diagram();
              name = "Now";
-             // A DWORD pin on the same base address as Seconds, with its own image index (43)
-             // instead of the byte icon (5).
-             td.AddBlock(FixedAddressBlock.CreateLibrary(Pin.Types.DWORD, name, "Now", 721236, 0, true));
+             // The clock's six bytes from Seconds' address (second..year) as one DateTime, the time
+             // stamp a data logger's T takes, with its own image index (43) instead of the byte icon (5).
+             td.AddBlock(FixedAddressBlock.CreateLibrary(Pin.Types.DATETIME, name, "Now", 721236, 0, true));
              td.ImageIndex = 43;
              filelist.Add(name);
              td.Save(tempdir.FullName + @"\" + name + ".lib");            

@@ -139,19 +139,19 @@ namespace PLCSketch.UI
                     // Add a list structure type
                     foreach (StructType structure in m_project.Structures)
                     {
-                        // Each structure gets two item keys: the Integer type code ORed with a
+                        // Each structure gets two item keys: the Structure type code ORed with a
                         // per-structure offset, and for its array form IntegerArray plus the 0x100
                         // flag. btnOK_Click masks the key to its low byte to get the Pin type and
                         // tests 0x100 to tell the array form apart.
-                        cmbTypes.AddItem(( id | (int)Pin.Types.Integer)  , structure.Name);
+                        cmbTypes.AddItem(( id | (int)Pin.Types.Structure)  , structure.Name);
                         cmbTypes.AddItem( (id2 | 0x100 | (int)Pin.Types.IntegerArray)   , structure.Name + " Array");
 
-                        // A low nibble equal to Integer marks a structure variable; the entry
+                        // A low nibble equal to Structure marks a structure variable; the entry
                         // whose name matches becomes the key to preselect.
-                        if (((int)variable.Type & 0x0f) == (int)RalroVio.Controls.Pin.Types.Integer)
+                        if (((int)variable.Type & 0x0f) == (int)RalroVio.Controls.Pin.Types.Structure)
                         {
                             if (structure.Name == variable.StructureName)
-                                typeId = (id | (int)Pin.Types.Integer);
+                                typeId = (id | (int)Pin.Types.Structure);
                         }
                         if (variable.Type == Pin.Types.IntegerArray)
                         {
@@ -197,7 +197,7 @@ namespace PLCSketch.UI
                 cmbMemory.SelectedItem = m_variable.MemoryType;
                 // Structure items use the composite keys found in the loop above; every other type
                 // uses its own Pin value as key.
-                if (m_variable.Type != Pin.Types.Integer && m_variable.Type != Pin.Types.IntegerArray)
+                if (m_variable.Type != Pin.Types.Structure && m_variable.Type != Pin.Types.IntegerArray)
                     typeId = (int)m_variable.Type;
                 txtLen.Value = m_variable.Len;
 
@@ -221,7 +221,7 @@ namespace PLCSketch.UI
                     cmbAccess.SelectedItem = cmbAccess.SelectedIndex = 0;
                 cmbAccess.SelectedItem = ((SharedMemoryVariable)m_variable).Source;
 
-                if (m_variable.Type != Pin.Types.Integer && m_variable.Type != Pin.Types.IntegerArray)
+                if (m_variable.Type != Pin.Types.Structure && m_variable.Type != Pin.Types.IntegerArray)
                     typeId = (int)m_variable.Type;
 
                 // Shared variables have no memory kind, length or default value to edit.
@@ -556,7 +556,7 @@ namespace PLCSketch.UI
             // structure items.
             m_variable.Type = (RalroVio.Controls.Pin.Types)((int)((int)cmbTypes.SelectedItem) & 0xFF);
             
-            if ((((int)m_variable.Type & 0x0f) == (int)RalroVio.Controls.Pin.Types.Integer))
+            if ((((int)m_variable.Type & 0x0f) == (int)RalroVio.Controls.Pin.Types.Structure))
             {
                 string TypeName = string.Empty;
 
@@ -691,7 +691,7 @@ namespace PLCSketch.UI
             // Set length
             if ((((int)(RalroVio.Controls.Pin.Types)cmbTypes.SelectedItem) & 0xF0) == 0)
             {
-                if ((((int)(RalroVio.Controls.Pin.Types)cmbTypes.SelectedItem) & 0x0f) == ((int)RalroVio.Controls.Pin.Types.Integer))
+                if ((((int)(RalroVio.Controls.Pin.Types)cmbTypes.SelectedItem) & 0x0f) == ((int)RalroVio.Controls.Pin.Types.Structure))
                 {
                     // Structure
                     txtLen.Value = m_project.GetStructure(cmbTypes.SelectedText).Len();

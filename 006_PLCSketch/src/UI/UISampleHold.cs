@@ -19,7 +19,7 @@ namespace PLCSketch.UI
             m_block = block;
             // Six types are offered for X and Y, Real32 and CommState included.
             cmbType.AddItem(Pin.Types.Bool, Pin.GetTextType(Pin.Types.Bool));
-            cmbType.AddItem(Pin.Types.Time, Pin.GetTextType(Pin.Types.Time));
+            cmbType.AddItem(Pin.Types.INT, Pin.GetTextType(Pin.Types.INT));
             cmbType.AddItem(Pin.Types.Int16, Pin.GetTextType(Pin.Types.Int16));
             cmbType.AddItem(Pin.Types.Int32, Pin.GetTextType(Pin.Types.Int32));
             cmbType.AddItem(Pin.Types.Real32, Pin.GetTextType(Pin.Types.Real32));

@@ -19,7 +19,7 @@ namespace PLCSketch.UI
             m_block = block;
             // Only these four types are offered for X and Y.
             cmbType.AddItem(Pin.Types.Bool, Pin.GetTextType(Pin.Types.Bool));
-            cmbType.AddItem(Pin.Types.Time, Pin.GetTextType(Pin.Types.Time));
+            cmbType.AddItem(Pin.Types.INT, Pin.GetTextType(Pin.Types.INT));
             cmbType.AddItem(Pin.Types.Int16, Pin.GetTextType(Pin.Types.Int16));
             cmbType.AddItem(Pin.Types.Int32, Pin.GetTextType(Pin.Types.Int32));
             

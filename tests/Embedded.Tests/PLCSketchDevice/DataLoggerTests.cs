@@ -29,7 +29,7 @@ namespace Embedded.Tests.PLCSketchDevice
 
         static VariableBlock Put(Diagram diagram, Variable v, bool output)
         {
-            var b = new VariableBlock(v.Name, new System.Collections.ArrayList { new Pin("Y", v.Type, output, 0, 999, Pin.PinType.Input) { Formula = v.Formula } }) { VariableID = v.ID, Local = false };
+            var b = new VariableBlock(v.Name, new System.Collections.ArrayList { new Pin("Y", v.Type, output, 0, 999, Pin.PinType.Input) { Formula = v.Formula, Address = v.Address, Len = v.Len, Allocated = true } }) { VariableID = v.ID, Local = false };
             diagram.AddBlock(b);
             return b;
         }
