@@ -286,6 +286,10 @@ namespace PLCSketch
             // found at the columns' own places: the four, side by side, show them unscrolled).
             foreach (ListView lv in new ListView[] { lswADCs, lswDACs, lswDIs, lswDOs })
                 for (int i = 0; i < 5; i++) lv.Columns.Add("", new int[] { 50, 40, 40, 30, 100 }[i]);
+            // The watch lists show name, remark, type, address, value, hex and EU (MainForm.12); debug edits the
+            // value and hex cells, found at the columns' own places (MainForm.16).
+            foreach (ListView lv in new ListView[] { lswWatches, lswPropertyWatches })
+                for (int i = 0; i < 7; i++) lv.Columns.Add(new string[] { "Name", "Remark", "Type", "Address", "Value", "Hex", "EU" }[i], new int[] { 50, 25, 25, 50, 45, 60, 40 }[i]);
             tab.Controls.AddRange(new Control[] { tabOutput, tabActivities });
             tab.Dock = DockStyle.Fill;
             panBottom.Controls.Add(tab);
@@ -293,8 +297,35 @@ namespace PLCSketch
             panBottom.Height = 180;
             splBottom.Dock = DockStyle.Bottom;
             toolsBottomContainer.Panel1.Controls.Add(plcGraphDebug);
-            plcGraphDebug.Dock = DockStyle.Fill;
-            foreach (Control c in new Control[] { lswADCs, lswDACs, lswDIs, lswDOs, lswWatches, lswPropertyWatches, txtBoardName, txtBoardIO })
+            plcGraphDebug.Dock = DockStyle.Left;
+            plcGraphDebug.Width = 140;
+            // Beside the controller's picture (its CPU and four slots at scale 0.42, MainForm.9) the watches, read while
+            // this page shows (MainForm.20); under both the board picked in the picture (MainForm.21). The block's
+            // properties are watched on the Block Properties page, read while it shows.
+            foreach (Control c in new Control[] { txtBoardName, txtBoardIO, lswWatches })
+                toolsBottomContainer.Panel1.Controls.Add(c);
+            txtBoardName.Dock = txtBoardIO.Dock = DockStyle.Bottom;
+            txtBoardName.ReadOnly = txtBoardIO.ReadOnly = true;
+            lswWatches.Dock = DockStyle.Fill;
+            lswWatches.BringToFront();
+            // Under Mono a list's own item area covers a control shown in it: the editors MainForm's constructor puts
+            // in the lists, shown over a cell by a click (MainForm.16/17), are put back on top of it as they show.
+            EventHandler onTop = null;
+            onTop = delegate(object s, EventArgs e)
+            {
+                Control c = (Control)s;
+                ListView lv = c.Parent as ListView;
+                if (!c.Visible || lv == null || !lv.IsHandleCreated) return;
+                c.VisibleChanged -= onTop;
+                lv.Controls.Remove(c);
+                lv.Controls.Add(c);
+                c.VisibleChanged += onTop;
+            };
+            foreach (ListView lv in new ListView[] { lswDACs, lswDOs, lswWatches, lswPropertyWatches })
+                lv.ControlAdded += delegate(object s, ControlEventArgs e) { e.Control.VisibleChanged -= onTop; e.Control.VisibleChanged += onTop; };
+            lswPropertyWatches.Dock = DockStyle.Fill;
+            tabBlockProperties.Controls.Add(lswPropertyWatches);
+            foreach (Control c in new Control[] { lswADCs, lswDACs, lswDIs, lswDOs })
                 panDebug.Controls.Add(c);
             // The ADC, DAC, DI and DO lists side by side; a right click on an output opens its forcing menu (MainForm.20).
             lswADCs.Dock = DockStyle.Fill;
