@@ -57,8 +57,11 @@ namespace PLCSketch.UI
                 Type type = TypeOf(m);
                 if (own(m.DeclaringType) && (type == typeof(string) || type.IsPrimitive || type.IsEnum))
                 {
+                    string text;
+                    // A property this object can't give is none of its settings (a Move's Enable: it has no E pin).
+                    try { text = Convert.ToString(m is FieldInfo ? ((FieldInfo)m).GetValue(target) : p.GetValue(target, null)); }
+                    catch (TargetInvocationException) { continue; }
                     m_members.Add(m);
-                    string text = Convert.ToString(m is FieldInfo ? ((FieldInfo)m).GetValue(target) : p.GetValue(target, null));
                     Rows[Rows.Add(m.Name, text)].Cells[1].Tag = text;
                 }
             }

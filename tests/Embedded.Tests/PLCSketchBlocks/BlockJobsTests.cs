@@ -200,6 +200,10 @@ namespace Embedded.Tests.PLCSketchBlocks
                 Assert.Equal(1500, timer.Setpoint);
                 Assert.NotEqual(0, timer.PrimitiveModule.ConfigurationBuffer[8] & (1 << 3));
 
+                var move = MoveBlock.CreateForLibrary();
+                Edit<UIPromoter>(ui, move, f => Set(f.Controls.OfType<ParameterGrid>().Single(), "Type", "MOVE_16u_16u"));
+                Assert.Equal(Pin.Types.WORD_16U, move.GetPin("X").Type);
+
                 var variable = new VariableBlock("Bool?", new ArrayList { new Pin("Y", Pin.Types.Bool, true, 0, 999, Pin.PinType.Input) });
                 Edit<UIVariable>(ui, variable, f => ((SelectBox)FindField(f, "cmbVariables")).SelectedItem = run);
                 Assert.Equal(new object[] { "Run", run.ID, false, "VM.000010" }, new object[] { variable.Name, variable.VariableID, variable.Local, ((Pin)variable.Pins[0]).Address });
