@@ -70,23 +70,23 @@ namespace PLCSketch
 							case Pin.Types.SBYTE:
 								scontent=System.BitConverter.GetBytes((System.Int16)System.Convert.ToSByte(this.txtPropertyWatchModifier.Value));
 								break;
-							case Pin.Types.INT:
+							case Pin.Types.SHORT:
 								scontent=System.BitConverter.GetBytes(System.Convert.ToInt16(this.txtPropertyWatchModifier.Value));
 								break;
-							case Pin.Types.UINT:
+							case Pin.Types.UNSIGNED_SHORT:
 								scontent=System.BitConverter.GetBytes(System.Convert.ToUInt16(this.txtPropertyWatchModifier.Value));
 								break;
-							case Pin.Types.DINT:
+							case Pin.Types.INT:
 								scontent=System.BitConverter.GetBytes(System.Convert.ToInt32(this.txtPropertyWatchModifier.Value));
 								break;
-							case Pin.Types.UDINT:
+							case Pin.Types.UNSIGNED_INT:
 								scontent=System.BitConverter.GetBytes(System.Convert.ToUInt32(this.txtPropertyWatchModifier.Value));
 								break;
-							case Pin.Types.FUINT:
-								// FUINT is converted as Int32 here, while FUDINT uses UInt32.
+							case Pin.Types.LONG:
+								// LONG is converted as Int32 here, while UNSIGNED_LONG uses UInt32.
 								scontent=System.BitConverter.GetBytes(System.Convert.ToInt32(this.txtPropertyWatchModifier.Value));
 								break;
-							case Pin.Types.FUDINT:
+							case Pin.Types.UNSIGNED_LONG:
 								scontent=System.BitConverter.GetBytes(System.Convert.ToUInt32(this.txtPropertyWatchModifier.Value));
 								break;
 							case Pin.Types.REAL:
@@ -165,29 +165,29 @@ namespace PLCSketch
 							txtPropertyWatchModifier.Filter=ExTextBox.Filters.SBYTE;
 							txtPropertyWatchModifier.MaxLength=4;
 							break;
-						case Pin.Types.INT:
+						case Pin.Types.SHORT:
 							// Signed types reuse the SBYTE filter and unsigned ones the BYTE
 							// filter; only MaxLength changes with the type's size.
 							txtPropertyWatchModifier.Filter=ExTextBox.Filters.SBYTE;
 							txtPropertyWatchModifier.MaxLength=6;
 							break;
-						case Pin.Types.UINT:
+						case Pin.Types.UNSIGNED_SHORT:
 							txtPropertyWatchModifier.Filter=ExTextBox.Filters.BYTE;
 							txtPropertyWatchModifier.MaxLength=5;
 							break;
-						case Pin.Types.DINT:
+						case Pin.Types.INT:
 							txtPropertyWatchModifier.Filter=ExTextBox.Filters.SBYTE;
 							txtPropertyWatchModifier.MaxLength=8;
 							break;
-						case Pin.Types.UDINT:
+						case Pin.Types.UNSIGNED_INT:
 							txtPropertyWatchModifier.Filter=ExTextBox.Filters.BYTE;
 							txtPropertyWatchModifier.MaxLength=7;
 							break;
-						case Pin.Types.FUINT:
+						case Pin.Types.LONG:
 							txtPropertyWatchModifier.Filter=ExTextBox.Filters.SBYTE;
 							txtPropertyWatchModifier.MaxLength=11;
 							break;
-						case Pin.Types.FUDINT:
+						case Pin.Types.UNSIGNED_LONG:
 							txtPropertyWatchModifier.Filter=ExTextBox.Filters.BYTE;
 							txtPropertyWatchModifier.MaxLength=10;
 							break;
@@ -246,22 +246,22 @@ namespace PLCSketch
 							case Pin.Types.SBYTE:
 								scontent=System.BitConverter.GetBytes((System.Int16)System.Convert.ToSByte(this.txtWatchModifier.Value));
 								break;
-							case Pin.Types.INT:
+							case Pin.Types.SHORT:
 								scontent=System.BitConverter.GetBytes(System.Convert.ToInt16(this.txtWatchModifier.Value));
 								break;
-							case Pin.Types.UINT:
+							case Pin.Types.UNSIGNED_SHORT:
 								scontent=System.BitConverter.GetBytes(System.Convert.ToUInt16(this.txtWatchModifier.Value));
 								break;
-							case Pin.Types.DINT:
+							case Pin.Types.INT:
 								scontent=System.BitConverter.GetBytes(System.Convert.ToInt32(this.txtWatchModifier.Value));
 								break;
-							case Pin.Types.UDINT:
+							case Pin.Types.UNSIGNED_INT:
 								scontent=System.BitConverter.GetBytes(System.Convert.ToUInt32(this.txtWatchModifier.Value));
 								break;
-							case Pin.Types.FUINT:
+							case Pin.Types.LONG:
 								scontent=System.BitConverter.GetBytes(System.Convert.ToInt32(this.txtWatchModifier.Value));
 								break;
-							case Pin.Types.FUDINT:
+							case Pin.Types.UNSIGNED_LONG:
 								scontent=System.BitConverter.GetBytes(System.Convert.ToUInt32(this.txtWatchModifier.Value));
 								break;
 							case Pin.Types.REAL:
@@ -405,7 +405,7 @@ namespace PLCSketch
 								txtWatchModifier.MaxLength=2;
 							}
 							break;
-						case Pin.Types.INT:
+						case Pin.Types.SHORT:
 							if(WatchModifierType==ModifierType.DECIMAL)
 							{
 								txtWatchModifier.Filter=ExTextBox.Filters.SBYTE;
@@ -417,7 +417,7 @@ namespace PLCSketch
 								txtWatchModifier.MaxLength=4;
 							}	
 							break;
-						case Pin.Types.UINT:
+						case Pin.Types.UNSIGNED_SHORT:
 							if(WatchModifierType==ModifierType.DECIMAL)
 							{
 								txtWatchModifier.Filter=ExTextBox.Filters.BYTE;
@@ -429,7 +429,7 @@ namespace PLCSketch
 								txtWatchModifier.MaxLength=4;
 							}	
 							break;
-						case Pin.Types.DINT:
+						case Pin.Types.INT:
 							if(WatchModifierType==ModifierType.DECIMAL)
 							{
 								txtWatchModifier.Filter=ExTextBox.Filters.SBYTE;
@@ -441,7 +441,7 @@ namespace PLCSketch
 								txtWatchModifier.MaxLength=6;
 							}
 							break;
-						case Pin.Types.UDINT:
+						case Pin.Types.UNSIGNED_INT:
 							if(WatchModifierType==ModifierType.DECIMAL)
 							{
 								txtWatchModifier.Filter=ExTextBox.Filters.BYTE;
@@ -453,7 +453,7 @@ namespace PLCSketch
 								txtWatchModifier.MaxLength=6;
 							}
 							break;
-						case Pin.Types.FUINT:
+						case Pin.Types.LONG:
 							if(WatchModifierType==ModifierType.DECIMAL)
 							{
 								txtWatchModifier.Filter=ExTextBox.Filters.SBYTE;
@@ -465,7 +465,7 @@ namespace PLCSketch
 								txtWatchModifier.MaxLength=8;
 							}
 							break;
-						case Pin.Types.FUDINT:
+						case Pin.Types.UNSIGNED_LONG:
 							if(WatchModifierType==ModifierType.DECIMAL)
 							{
 								txtWatchModifier.Filter=ExTextBox.Filters.BYTE;

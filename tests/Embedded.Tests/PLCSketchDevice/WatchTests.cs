@@ -38,26 +38,22 @@ namespace Embedded.Tests.PLCSketchDevice
             }
         }
 
-        // A byte variable of a new project's program (wired to a Move), compiled, downloaded to the stand-in
-        // (which holds 42 in it) and run; in debug the variable's right-click Add watch puts it in the Debug
-        // page's watch list, in sight, with 42. A click on its value cell shows the editor over the cell; 77
-        // and Enter go to the controller and to the list.
-        [Fact]
-        public void AWatchShowsAndWritesItsVariable()
+        // A new project's program (named name) with each watched variable wired through a Move of its type to
+        // its copy, compiled, downloaded to the stand-in (which holds held from the first one's address on) and
+        // run; in debug each variable's right-click Add watch puts it in the Debug page's watch list.
+        VariableBlock[] Watch(string name, byte[] held, PromoterBlock.Types[] moves, MemoryVariable[] watched, MemoryVariable[] copies)
         {
-            var level = new MemoryVariable { Name = "Level", Type = Pin.Types.BYTE, Address = "VV.1" };
-            var copy = new MemoryVariable { Name = "Copy", Type = Pin.Types.BYTE, Address = "VV.2" };
+            var blocks = new VariableBlock[watched.Length];
             PLC plc = null;
             UIFBDProgram sheet = null;
-            VariableBlock watched = null;
             Sketch.Run(() =>
             {
-                Sketch.Answer(f => { Sketch.Get<TextBox>(f, "txtName").Text = "Watch"; Sketch.Get<TextBox>(f, "txtFolder").Text = Sketch.Root; Sketch.Ok(f); });
+                Sketch.Answer(f => { Sketch.Get<TextBox>(f, "txtName").Text = name; Sketch.Get<TextBox>(f, "txtFolder").Text = Sketch.Root; Sketch.Ok(f); });
                 Sketch.Click("m_mnuNewProject_Click");
                 Sketch.Answer(f => { Sketch.Get<TextBox>(f, "txtName").Text = "CPU"; Sketch.Ok(f); });
                 Sketch.Click("m_mnuAddPLC_Click");
                 plc = Sketch.Form.Project.PLCs[0];
-                foreach (Variable v in new[] { level, copy })
+                foreach (Variable v in watched.Concat(copies))
                 {
                     v.ID = plc.GetNewVariableID();
                     plc.Variables.Add(v);
@@ -67,17 +63,21 @@ namespace Embedded.Tests.PLCSketchDevice
                 Sketch.Click("m_mnuPLCAddProgram_Click");
                 sheet = (UIFBDProgram)Sketch.Form.ActiveMdiChild;
                 var diagram = Sketch.Field<Diagram>(Sketch.Field<TabControl>(sheet, "tabs").TabPages[0].Controls[0], "m_diagram");
-                var move = MoveBlock.CreateForLibrary();
-                diagram.AddBlock(move);
-                DataLoggerTests.Wire(diagram, watched = DataLoggerTests.Put(diagram, level, true), move.GetPin("X"));
-                DataLoggerTests.Wire(diagram, move.GetPin("Y"), DataLoggerTests.Put(diagram, copy, false));
+                for (int i = 0; i < watched.Length; i++)
+                {
+                    var move = MoveBlock.CreateForLibrary();
+                    move.Type = moves[i];
+                    diagram.AddBlock(move);
+                    DataLoggerTests.Wire(diagram, blocks[i] = DataLoggerTests.Put(diagram, watched[i], true), move.GetPin("X"));
+                    DataLoggerTests.Wire(diagram, move.GetPin("Y"), DataLoggerTests.Put(diagram, copies[i], false));
+                }
                 Sketch.Click("m_mnuPLCCompile_Click");
                 App.TcpIpChannelSettings.Address = "127.0.0.1";
                 App.TcpIpChannelSettings.Port = m_port;
                 App.ConnectionType = global::PLCSketch.Channel.ConnectionTypes.TCPIPConnection;
                 Sketch.Click("m_mnuPLCDownload_Click");
                 App.Channel.Open(App.ConnectionType);
-                App.Channel.WriteRam(plc.Code, ((Pin)watched.Pins[0]).AbsoluteAddress, new byte[] { 42 });
+                App.Channel.WriteRam(plc.Code, ((Pin)blocks[0].Pins[0]).AbsoluteAddress, held);
                 App.Channel.Close();
                 Sketch.Click("m_mnuPLCRun_Click");
                 Sketch.Click("m_mnuPLCDebugActivate_Click");
@@ -85,10 +85,38 @@ namespace Embedded.Tests.PLCSketchDevice
             for (int i = 0; i < 100 && !plc.Debugging; i++) Thread.Sleep(100);
             Sketch.Run(() =>
             {
-                var menus = new ArrayList();
-                typeof(UIFBDProgram).GetMethod("fbd_BeforeMenuShow", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(sheet, new object[] { null, new FBD.BeforeMenuShowArgs(watched, menus, null) });
-                menus.Cast<MenuItem>().First(m => m.Text == App.Resources.GetString("MENU_BLOCK_ADDWATCH")).PerformClick();
+                foreach (VariableBlock block in blocks)
+                {
+                    var menus = new ArrayList();
+                    typeof(UIFBDProgram).GetMethod("fbd_BeforeMenuShow", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(sheet, new object[] { null, new FBD.BeforeMenuShowArgs(block, menus, null) });
+                    menus.Cast<MenuItem>().First(m => m.Text == App.Resources.GetString("MENU_BLOCK_ADDWATCH")).PerformClick();
+                }
             });
+            return blocks;
+        }
+
+        // Debug ended, the controller's length bytes from the block's variable on.
+        static byte[] Held(VariableBlock block, int length)
+        {
+            Sketch.Run(() => Sketch.Click("m_mnuDebugDeactivate_Click"));
+            return Sketch.Run(() =>
+            {
+                App.Channel.Open(App.ConnectionType);
+                try { byte[] b = new byte[length]; Assert.True(App.Channel.ReadMemory(Sketch.Form.Project.PLCs[0].Code, ((Pin)block.Pins[0]).AbsoluteAddress, length, ref b)); return b; }
+                finally { App.Channel.Close(); }
+            });
+        }
+
+        // A byte variable of a new project's program (wired to a Move), compiled, downloaded to the stand-in
+        // (which holds 42 in it) and run; in debug the variable's right-click Add watch puts it in the Debug
+        // page's watch list, in sight, with 42. A click on its value cell shows the editor over the cell; 77
+        // and Enter go to the controller and to the list.
+        [Fact]
+        public void AWatchShowsAndWritesItsVariable()
+        {
+            var level = new MemoryVariable { Name = "Level", Type = Pin.Types.BYTE, Address = "VV.1" };
+            var copy = new MemoryVariable { Name = "Copy", Type = Pin.Types.BYTE, Address = "VV.2" };
+            VariableBlock watched = Watch("Watch", new byte[] { 42 }, new[] { PromoterBlock.Types.MOVE_8u_8u }, new[] { level }, new[] { copy })[0];
             ListView watches = Sketch.Field<ListView>(Sketch.Form, "lswWatches");
             var editor = Sketch.Field<ExTextBox>(Sketch.Form, "txtWatchModifier");
             Func<string> value = () => Sketch.Run(() => watches.Items.Count > 0 ? watches.Items[0].SubItems[4].Text : "");
@@ -115,19 +143,50 @@ namespace Embedded.Tests.PLCSketchDevice
                 return r;
             });
             string after = value();
-            Sketch.Run(() => Sketch.Click("m_mnuDebugDeactivate_Click"));
-            byte[] held = Sketch.Run(() =>
-            {
-                App.Channel.Open(App.ConnectionType);
-                try { byte[] b = new byte[1]; Assert.True(App.Channel.ReadMemory(plc.Code, ((Pin)watched.Pins[0]).AbsoluteAddress, 1, ref b)); return b; }
-                finally { App.Channel.Close(); }
-            });
+            byte[] held = Held(watched, 1);
             Assert.Equal("42", shown);
             Assert.True(inSight);
             Assert.True(cell.Contains(edit) && new Rectangle(Point.Empty, watches.ClientSize).Contains(edit), edit + " " + cell);
             Assert.True(seen);
             Assert.Equal("77", after);
             Assert.Equal(new byte[] { 77 }, held);
+        }
+
+        // A Short (16 bit) and an Integer (24 bit) variable side by side, typed as the variable dialog types
+        // them, are watched in debug, the stand-in holding 0x55 in their five bytes and the one after. Typed into the editor the list
+        // opens over a cell, -2 in the Short's value and FEEE90 in the Integer's hex reach the controller as
+        // 2 and 3 bytes, low byte first, the next byte untouched; the list reads them back as 0xFFFE and -70000.
+        [Fact]
+        public void ShortAndIntegerWatchesWriteTheirBytes()
+        {
+            var small = new MemoryVariable { Name = "Small", Type = Pin.Types.Integer16, Address = "VV.1" };
+            var large = new MemoryVariable { Name = "Large", Type = Pin.Types.Signed24, Address = "VV.3" };
+            var copies = new[] { new MemoryVariable { Name = "SmallCopy", Type = Pin.Types.Integer16, Address = "VV.10" }, new MemoryVariable { Name = "LargeCopy", Type = Pin.Types.Signed24, Address = "VV.12" } };
+            VariableBlock[] watched = Watch("WatchTypes", Enumerable.Repeat((byte)0x55, 6).ToArray(), new[] { PromoterBlock.Types.MOVE_16s_16s, PromoterBlock.Types.MOVE_24s_24s }, new[] { small, large }, copies);
+            ListView watches = Sketch.Field<ListView>(Sketch.Form, "lswWatches");
+            var editor = Sketch.Field<ExTextBox>(Sketch.Form, "txtWatchModifier");
+            Func<int, int, string> cell = (row, column) => Sketch.Run(() => watches.Items.Count > row ? watches.Items[row].SubItems[column].Text : "");
+            for (int i = 0; i < 100 && cell(1, 5) != "0x555555"; i++) Thread.Sleep(100);
+            // A click on the row's cell in the column, the editor's text selected, the keys typed (WM_CHAR to
+            // the editor, so its MaxLength holds as for a user's keys) and Enter.
+            Action<int, int, string> type = (row, column, keys) => Sketch.Run(() =>
+            {
+                Rectangle r = watches.Items[row].GetBounds(ItemBoundsPortion.Entire);
+                int x = Enumerable.Range(0, column).Sum(c => watches.Columns[c].Width) + watches.Columns[column].Width / 2;
+                Cursor.Position = watches.PointToScreen(new Point(r.X + x, r.Y + r.Height / 2));
+                watches.SelectedItems.Clear();
+                watches.Items[row].Selected = true;
+                Sketch.Click(watches);
+                editor.SelectAll();
+                foreach (char k in keys + "\r")
+                    typeof(ExTextBox).GetMethod("WndProc", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(editor, new object[] { System.Windows.Forms.Message.Create(editor.Handle, 0x0102, (IntPtr)k, IntPtr.Zero) });
+            });
+            type(0, 4, "-2");
+            type(1, 5, "FEEE90");
+            for (int i = 0; i < 100 && (cell(0, 5) != "0xFFFE" || cell(1, 4) != "-70000"); i++) Thread.Sleep(100);
+            string[] shown = { cell(0, 4), cell(0, 5), cell(1, 4), cell(1, 5) };
+            Assert.Equal(new byte[] { 0xFE, 0xFF, 0x90, 0xEE, 0xFE, 0x55 }, Held(watched[0], 6));
+            Assert.Equal(new[] { "-2", "0xFFFE", "-70000", "0xFEEE90" }, shown);
         }
     }
 }
