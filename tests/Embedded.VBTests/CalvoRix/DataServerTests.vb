@@ -308,7 +308,9 @@ Namespace CalvoRix
                 Pump(Function() Gone IsNot Nothing)
                 Assert.True(Gone.Refused)
                 Assert.Equal(Address, Gone.DNS)
-                Assert.False(New TestClient(mServer.Port).Send(Of TCPConnectionResponse)(New TCPConnectionRequest(TCPMessage.TypeOfClients.CLIENT, "wrong")).ConnectionAccepted)
+                Dim Answered As New TestClient(mServer.Port)
+                Assert.False(Answered.Send(Of TCPConnectionResponse)(New TCPConnectionRequest(TCPMessage.TypeOfClients.CLIENT, "wrong")).ConnectionAccepted)
+                Answered.Connection.Stop()
             Finally
                 RemoveHandler ServerEngine.ClientDisconnected, Handler
             End Try
