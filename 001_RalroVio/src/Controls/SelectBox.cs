@@ -418,18 +418,19 @@ namespace RalroVio.Controls
 			m_dummyControl.Location = this.Location;
 			m_originalLocation = Location;
 			// The list opens in a borderless top-level window of its own, owned by its form, at its
-			// screen position and sized for its rows, so it shows whole over the form's edges.
-			m_popup = new Form { FormBorderStyle = FormBorderStyle.None, ShowInTaskbar = false, StartPosition = FormStartPosition.Manual, Owner = FindForm(), Location = m_parent.PointToScreen(m_originalLocation) };
+			// screen position and sized for its rows, so it shows whole over the form's edges; the
+			// window has that size (in the control's font) before the control goes in, so the
+			// control's anchors don't move or shrink it there.
+			Calc();
+			m_popup = new Form { FormBorderStyle = FormBorderStyle.None, ShowInTaskbar = false, StartPosition = FormStartPosition.Manual, Owner = FindForm(), Location = m_parent.PointToScreen(m_originalLocation), Font = Font, ClientSize = new Size(Width, m_expandedHeight - 1) };
 			m_popup.Controls.Add(this);
 			this.Location = Point.Empty;
-			Calc();
 			Height = m_expandedHeight - 1;
 			scr.Top = m_textRectangle.Bottom + 2;
 			scr.Left = m_textRectangle.Right + 2;
 			scr.Height = m_expandedHeight - m_textRectangle.Height - 4;
 			// The scroll bar shows only when there are more entries than MaxItems.
 			scr.Visible = (scr.Maximum > 0);
-			m_popup.ClientSize = Size;
 			m_popup.Show();
 			m_parent.Controls.Add(m_dummyControl);
 			m_dummyControl.Focus();

@@ -29,8 +29,8 @@ namespace PLCSketch.UI
 				cmbVariables.SelectedItem = block.GetVariable(program);
 			cmbVariables.SetBounds(txtName.Left, panBottom.Top - 32, txtName.Width, 24);
 			cmbVariables.Anchor = AnchorStyles.Left | AnchorStyles.Right | AnchorStyles.Bottom;
-			Height += 32;
 			Controls.Add(cmbVariables);
+			Height += 32;
 			txtName.ReadOnly = true;
 			btnOK.Click += new EventHandler(btnOK_Click);
 		}

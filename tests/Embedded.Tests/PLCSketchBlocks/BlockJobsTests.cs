@@ -213,6 +213,32 @@ namespace Embedded.Tests.PLCSketchBlocks
                 Assert.Equal(new object[] { 0x12A, (byte)3, "VI.00012a" }, new object[] { fixedAddress.YPin.AbsoluteAddress, fixedAddress.YPin.Bit, fixedAddress.YPin.Address });
             }
         }
+
+        [Fact]
+        public void VariableDialogListOpensWholeAndItsBoxStaysInPlace()
+        {
+            PLC plc = NewPLC();
+            FBDProgram prg = NewProgram(plc);
+            var variable = new VariableBlock("Bool?", new ArrayList { new Pin("Y", Pin.Types.Bool, true, 0, 999, Pin.PinType.Input) });
+            using (var ui = new UIFBDProgram(prg))
+                Edit<UIVariable>(ui, variable, f =>
+                {
+                    var box = (SelectBox)FindField(f, "cmbVariables");
+                    Rectangle closed = box.Bounds;
+                    Assert.True(closed.Top >= ((Control)FindField(f, "chkShowRemark")).Bottom, "the box is under the Show remark row");
+                    var down = typeof(Control).GetMethod("OnMouseDown", Any);
+                    down.Invoke(box, new object[] { new MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0) });
+                    Form list = box.FindForm();
+                    Assert.Equal(new Rectangle(Point.Empty, list.ClientSize), box.Bounds);   // all eight rows show
+                    Point last = new Point(5, box.Height - 6);
+                    typeof(Control).GetMethod("OnMouseMove", Any).Invoke(box, new object[] { new MouseEventArgs(MouseButtons.None, 0, last.X, last.Y, 0) });
+                    down.Invoke(box, new object[] { new MouseEventArgs(MouseButtons.Left, 1, last.X, last.Y, 0) });
+                    Assert.Equal("G:EV.0.6", box.SelectedText);   // the PLC's own Bool variables
+                    Assert.Same(f, box.Parent);
+                    Assert.Equal(new object[] { closed.Location, closed.Width }, new object[] { box.Location, box.Width });   // closed to its own height
+                });
+            Assert.Equal("EV.0.6", variable.Name);
+        }
     }
 
     // The jobs from the main window: a project with a PLC and a program whose sheet is open, worked
