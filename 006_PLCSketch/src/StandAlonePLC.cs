@@ -67,5 +67,10 @@ namespace PLCSketch
             }
             return true;
         }
+
+        internal override string GetCompatibleSource()
+        {
+            return "standalone";
+        }
     }
 }

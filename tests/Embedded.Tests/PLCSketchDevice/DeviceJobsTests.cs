@@ -9,6 +9,7 @@ using System.Windows.Forms;
 using global::PLCSketch;
 using LorleLor.Serialization;
 using Stubs.Device;
+using RalroVio.Controls;
 using Xunit;
 using Embedded.Tests.PLCSketchProject;
 
@@ -395,6 +396,50 @@ namespace Embedded.Tests.PLCSketchDevice
             Assert.Equal(1, Memory(io.DOSWAREA_ADDRESS, 1)[0]);
             Assert.Equal(1, Memory(io.DOBAREA_ADDRESS, 1)[0]);
             Assert.Equal(1, Memory(io.AOSWAREA_ADDRESS, 1)[0]);
+        }
+
+        // A block of the StandAlone library as its file holds it (Library.CreateStandAlone) dropped
+        // on the sheet at x, with the copy source the library tree gives the drag.
+        static void Drop(FBD fbd, Block block, int x)
+        {
+            var lib = new LibBlockDiagram();
+            lib.AddBlock(block);
+            FBD.m_compatiblecopysource = Sketch.Field<string>(Sketch.Form, "m_compatiblecopysource");
+            var data = new DataObject();
+            data.SetData(lib);
+            System.Drawing.Point at = fbd.PointToScreen(new System.Drawing.Point(x, 100));
+            foreach (string m in new[] { "OnDragOver", "OnDragDrop" })
+                typeof(Control).GetMethod(m, System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance)
+                    .Invoke(fbd, new object[] { new DragEventArgs(data, 0, at.X, at.Y, DragDropEffects.Copy, DragDropEffects.Copy) });
+        }
+
+        // A stand-alone PLC's sheet takes the blocks of its own (StandAlone) library: a Not dropped
+        // there and wired from DI.1 compiles.
+        [Fact]
+        public void StandAloneSheetTakesItsLibraryBlocks()
+        {
+            PLC io = Other<PLC_IO22MIX010V>("StandAlonePLC");
+            string[] errors = Sketch.Run(() =>
+            {
+                Sketch.Select(n => n is PLCNode && ((PLCNode)n).Tag == io);
+                Sketch.Answer(f => { Sketch.Get<TextBox>(f, "txtName").Text = "Porte"; Sketch.Ok(f); });
+                Sketch.Click("m_mnuPLCAddProgram_Click");
+                var sheet = (UIFBDProgram)Sketch.Form.ActiveMdiChild;
+                try
+                {
+                    FBD fbd = PinTypeNamesTests.Sheet(sheet);
+                    Drop(fbd, NotBitBlockStandAlone.CreateForLibrary(), 360);
+                    var not = Assert.IsType<NotBitBlockStandAlone>(Assert.Single(fbd.Diagram.Blocks));
+                    // (A second drop's undo copy of the sheet can't be read back under the test runner.)
+                    Block di = PinTypeNamesTests.Put(fbd.Diagram, io.GetVariableByName("DI.1"), true, 0, 90);
+                    PinTypeNamesTests.Wire(fbd, (Pin)di.Pins[0], not.GetPin("A"));
+                    Sketch.Click("m_mnuPLCCompile_Click");
+                    // (Under the test runner the versions stamp can't parse Application.ProductVersion, xunit's "2.9.3+…".)
+                    return App.Errors.Cast<Error>().Select(e => e.Description).Where(e => !e.Contains("CONFIGURATIONBUFFERVERSIONS")).ToArray();
+                }
+                finally { sheet.CloseAnyway(); io.RemoveProgram(sheet.Program); }
+            });
+            Assert.Empty(errors);
         }
 
         // Raw memory monitor: protocol, address and count typed in, Read lists the controller's bytes.

@@ -47,7 +47,7 @@ namespace Embedded.Tests.PLCSketchDevice
             typeof(UIFBDProgram).GetMethod("newfbd_ClickOnBlock", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(sheet, new object[] { new FBD.ClickOnBlockArgs(block) });
         }
 
-        static FBD Sheet(UIFBDProgram sheet) { return (FBD)Sketch.Field<TabControl>(sheet, "tabs").TabPages[0].Controls[0]; }
+        internal static FBD Sheet(UIFBDProgram sheet) { return (FBD)Sketch.Field<TabControl>(sheet, "tabs").TabPages[0].Controls[0]; }
 
         // PLC > Global Variables, Add: the variable dialog given a name, the type item of that key
         // (as a click on it picks it) or, for an array, of that text and its length; a dialog left
@@ -102,7 +102,7 @@ namespace Embedded.Tests.PLCSketchDevice
         }
 
         // A variable block of v's type bound to v, what the drop wizard leaves on the sheet.
-        static VariableBlock Put(Diagram diagram, Variable v, bool output, int x, int y)
+        internal static VariableBlock Put(Diagram diagram, Variable v, bool output, int x, int y)
         {
             var pin = new Pin("Y", v.Type, output, 0, output ? 999 : 0, Pin.PinType.Input) { StructureName = v.StructureName, Address = v.Address, Len = v.Len, Allocated = true };
             var b = new VariableBlock(v.Name, new System.Collections.ArrayList { pin }) { VariableID = v.ID, Local = false, Location = new Point(x, y) };
@@ -121,7 +121,7 @@ namespace Embedded.Tests.PLCSketchDevice
                 typeof(FBD).GetMethod(m, BindingFlags.NonPublic | BindingFlags.Instance).Invoke(fbd, new object[] { at });
         }
 
-        static void Wire(FBD fbd, Pin from, Pin to)
+        internal static void Wire(FBD fbd, Pin from, Pin to)
         {
             fbd.Operation = FBD.Operations.Connect;
             Click(fbd, from);
