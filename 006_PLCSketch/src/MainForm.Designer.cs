@@ -424,16 +424,22 @@ namespace PLCSketch
         // made when the sheet is first maximized: what ControlMenu showed, hid or enabled later stayed out
         // of it, this menu painted itself over the copy when a top item came or went, and the clicks went
         // to the copy. The copy takes this menu's items and state again (a top item that comes or goes
-        // repaints it).
+        // repaints it). Window's list of open sheets, which Mono keeps beside the items and fills when
+        // the menu is painted, is off in both menus while the items are copied (else this menu's list
+        // came along too): on again, each list is made anew from the sheets open (it had kept the sheets
+        // cleared here out of the list, and threw when one of them closed).
         private void UpdateMaximizedMenu()
         {
             MainMenu bar = typeof(Form).GetProperty("ActiveMenu", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic)?.GetValue(this, null) as MainMenu;
             if (bar == null || bar == mnuMain) return;
             for (int i = 0, first = bar.MenuItems.Count - mnuMain.MenuItems.Count; i < mnuMain.MenuItems.Count; i++)
             {
+                bool list = mnuMain.MenuItems[i].MdiList;
                 bar.MenuItems[first + i].Visible = mnuMain.MenuItems[i].Visible;
+                bar.MenuItems[first + i].MdiList = mnuMain.MenuItems[i].MdiList = false;
                 bar.MenuItems[first + i].MenuItems.Clear();
                 bar.MenuItems[first + i].MergeMenu(mnuMain.MenuItems[i]);
+                bar.MenuItems[first + i].MdiList = mnuMain.MenuItems[i].MdiList = list;
             }
         }
 

@@ -120,9 +120,10 @@ namespace RalroVio.Controls
 			DrawItemState state=e.State;
 			CalcText();
 			// Items on a main menu bar get a plain control-colour background with centred text and
-			// no icon column.
+			// no icon column; a hidden one (Mono asks it too, with no room) draws nothing.
 			if(Parent!=null && Parent is MainMenu)
 			{
+				if(e.Bounds.Width==0) return;
 				using(SolidBrush sb=new SolidBrush(SystemColors.Control))
 				{
 					e.Graphics.FillRectangle(sb,e.Bounds);
@@ -315,7 +316,8 @@ namespace RalroVio.Controls
 					SizeF sz=e.Graphics.MeasureString
 								 (Text,m_font,1000,sf);
 					e.ItemHeight=((int)sz.Height)+5;
-					e.ItemWidth=(int)sz.Width;
+					// 8 pixels apart, as the bar's own captions (Mono adds no room to a drawn item).
+					e.ItemWidth=(int)sz.Width+8;
 					sf.Dispose();
 					return;
 				}
