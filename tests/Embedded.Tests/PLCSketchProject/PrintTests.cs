@@ -20,7 +20,7 @@ namespace Embedded.Tests.PLCSketchProject
         [Fact]
         public void PrintProjectDocumentation()
         {
-            string pdfs = Path.Combine(Environment.GetEnvironmentVariable("HOME"), "PDF");
+            string pdfs = Environment.GetEnvironmentVariable("PDF_FOLDER") ?? Path.Combine(Environment.GetEnvironmentVariable("HOME"), "PDF");
             DateTime start = DateTime.Now.AddSeconds(-1);
             int pages = 0, expected = 0;
             Sketch.Run(() =>

@@ -83,7 +83,7 @@ Namespace CalvoRixConfigurator
         <Fact>
         Public Sub IconIsMovedResizedOnTheGridAndBoundToATagThroughItsProperties()
             ClientEngine.Security = New Access.Security
-            ClientEngine.ClientConfiguration = New ClientConfiguration With {.DataServerPath = Path.GetTempPath()}
+            ClientEngine.ClientConfiguration = New ClientConfiguration With {.DataServerPath = Path.Combine(Path.GetTempPath(), "calvorix" & Guid.NewGuid().ToString("N"))}
             ClientEngine.OpenSystem = New SystemStructure.System With {.Name = "Icone"}
             ClientEngine.OpenSystem.Tags.Add(New SystemStructure.NumericTag With {.Name = "Livello", .Description = "Livello vasca"})
             Dim Home As New SystemStructure.Page With {.Name = "Home"}

@@ -268,7 +268,7 @@ Namespace CalvoRixHMI
             Dim Win As Form = Application.OpenForms.Cast(Of Form).Single(Function(w) TypeOf w Is UIRunTimeAnalogIconProperties)
             Click(Win, "btnGraph")
             Dim Chart As Form = F.Host.MdiChildren.OfType(Of Global.CalvoRix.Common.UserInterfaces.UIChart).Single()
-            Dim Pdfs As String = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), "PDF"), Start As Date = Now.AddSeconds(-1)
+            Dim Pdfs As String = If(Environment.GetEnvironmentVariable("PDF_FOLDER"), IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), "PDF")), Start As Date = Now.AddSeconds(-1)
             Dim Answer As New Timer With {.Interval = 200}
             AddHandler Answer.Tick, Sub()
                                         Dim Dialog As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(w) w.GetType().Name = "DialogForm" AndAlso w.Text = "Print")
