@@ -165,6 +165,9 @@ namespace PLCSketch
             Messages.Clear();
             Warnings.Clear();
             Errors.Clear();
+            // The selection goes first: under Mono a text emptied under its selection (Ctrl+A in Output) keeps it, and
+            // the next scroll or loss of focus reaches for its lines (NullReferenceException).
+            OutputWindow.SelectionLength = 0;
             OutputWindow.Text = "";
             Activities.Items.Clear();
         }

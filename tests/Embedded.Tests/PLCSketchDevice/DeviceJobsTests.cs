@@ -498,6 +498,27 @@ namespace Embedded.Tests.PLCSketchDevice
             Assert.Equal("Output,Activities,Download", off);
         }
 
+        // Compiled, a click in Output (mouse down and up in its text) and Ctrl+A select its text; Debug Activate
+        // empties it and takes the focus from it to the Debug page: the window stays, in debug.
+        [Fact]
+        public void DebugActivateWithTheOutputSelected()
+        {
+            bool on = Sketch.Run(() =>
+            {
+                Sketch.Click("m_mnuPLCCompile_Click");
+                Sketch.Form.Activate();
+                App.OutputWindow.Focus();
+                foreach (int down in new[] { 1, 0 })
+                    typeof(TextBox).GetMethod("WndProc", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).Invoke(App.OutputWindow, new object[] { System.Windows.Forms.Message.Create(App.OutputWindow.Handle, 0x202 - down, (IntPtr)down, (IntPtr)((20 << 16) | 20)) });
+                App.OutputWindow.SelectAll();
+                Sketch.Click("m_mnuDebugActivate_Click");
+                Application.DoEvents();
+                return Sketch.Form.DebugMode;
+            });
+            Sketch.Run(() => Sketch.Click("m_mnuDebugDeactivate_Click"));
+            Assert.True(on);
+        }
+
         // With a program sheet open (maximized, as sheets open), the menu bar follows debug: the PLC
         // menu leaves it and Debug offers Deactivate.
         [Fact]
