@@ -492,6 +492,7 @@ namespace PLCSketch
             m_mnuLastProject4 = new GraphicMenuItem("", null, SystemInformation.MenuFont);
             m_mnuLastProject4.Click += new EventHandler(m_mnuLastProjects_Click);
             menuFile.MenuItems.Add(m_mnuLastProject4);
+            CheckLastProjects();   // the recent projects of the last session, before a project opens
             m_mnuExit = new GraphicMenuItem("Exit", null, SystemInformation.MenuFont);
             m_mnuExit.Click += new EventHandler(m_mnuExit_Click);
             menuFile.MenuItems.Add(m_mnuExit);

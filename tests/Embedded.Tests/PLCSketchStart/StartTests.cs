@@ -73,12 +73,13 @@ namespace Embedded.Tests.PLCSketchStart
         }
 
         // App.Main reaches the main window; without a project (the runner's argument is no project
-        // file) it offers File, Tools and Help and hides the explorer.
+        // file) it offers File, Tools and Help and hides the explorer; File lists no empty recent project.
         [Fact]
         public void MainWindowComesUp()
         {
             string[] menus = Sketch.Run(() => { Sketch.Click("m_mnuCloseProject_Click"); return Menus(); });
             Assert.Equal(new[] { "File", "Tools", "Help" }, menus);
+            Assert.DoesNotContain("", Sketch.Run(() => Sketch.Form.Menu.MenuItems[0].MenuItems.Cast<MenuItem>().Where(m => m.Visible).Select(m => m.Text).ToArray()));
             Assert.True(Sketch.Run(() => Sketch.Form.Visible && Sketch.Form.IsMdiContainer && !ExplorerShown));
         }
 
