@@ -18,5 +18,16 @@ Namespace CalvoRix
             Assert.Empty(Failed)
             Assert.True(Built > 20, Built & " forms")
         End Sub
+
+        ''' <summary>The event log window on a data server folder with no events yet (a fresh install) opens with an empty list.</summary>
+        <Fact>
+        Public Sub EventLogOpensOnAFolderWithNoEventsYet()
+            Dim Dir As String = Path.Combine(Path.GetTempPath(), "calvorix" & Guid.NewGuid().ToString("N"))
+            Directory.CreateDirectory(Dir)
+            Using Log As New Global.CalvoRix.Common.UserInterfaces.UIEvents
+                Log.StoreFile = Dir & "\" & Global.CalvoRix.Common.Resources.FileResources.FileName(Global.CalvoRix.Common.Resources.FileResources.FileNames.EventsFile)
+                Assert.Empty(CType(Log.Controls.Find("lswEvents", True)(0), ListView).Items)
+            End Using
+        End Sub
     End Class
 End Namespace

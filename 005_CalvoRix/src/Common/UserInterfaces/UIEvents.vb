@@ -116,6 +116,7 @@ Public Class UIEvents
 
         ' Reading first means a failed read leaves the previous list on screen.
         oEvents = mEventsStore.Read(mFilter, mFileName)
+        If oEvents Is Nothing Then Exit Sub
 
         lswEvents.Items.Clear()
         lswEvents.Refresh()
