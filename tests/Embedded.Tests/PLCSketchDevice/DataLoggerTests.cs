@@ -11,16 +11,20 @@ using Embedded.Tests.PLCSketchProject;
 
 namespace Embedded.Tests.PLCSketchDevice
 {
-    [Collection("Sketch")]
-    public class DataLoggerTests : IDisposable
+    // The device stand-in on a TCP port of its own, for the program's Com Settings, while a test runs.
+    public abstract class DeviceOnTcp : IDisposable
     {
-        readonly Device m_device = new Device("ABCD");
-        readonly int m_port = Protocols.ChannelTests.FreePort();
+        protected readonly Device m_device = new Device("ABCD");
+        protected readonly int m_port = Protocols.ChannelTests.FreePort();
 
-        public DataLoggerTests() { m_device.ListenTcp(m_port); }
+        protected DeviceOnTcp() { m_device.ListenTcp(m_port); }
 
         public void Dispose() { m_device.Stop(); }
+    }
 
+    [Collection("Sketch")]
+    public class DataLoggerTests : DeviceOnTcp
+    {
         // A double click on a block of the program's sheet.
         internal static void DoubleClick(UIFBDProgram sheet, Block block)
         {

@@ -14,15 +14,8 @@ namespace Embedded.Tests.PLCSketchDevice
 {
     // Jobs that rest on the Pin.Types names of 006's variable dialog and data logger.
     [Collection("Sketch")]
-    public class PinTypeNamesTests : IDisposable
+    public class PinTypeNamesTests : DeviceOnTcp
     {
-        readonly Device m_device = new Device("ABCD");
-        readonly int m_port = Protocols.ChannelTests.FreePort();
-
-        public PinTypeNamesTests() { m_device.ListenTcp(m_port); }
-
-        public void Dispose() { m_device.Stop(); }
-
         static PLC NewPLC(string project)
         {
             Sketch.Answer(f => { Sketch.Get<TextBox>(f, "txtName").Text = project; Sketch.Get<TextBox>(f, "txtFolder").Text = Sketch.Root; Sketch.Ok(f); });

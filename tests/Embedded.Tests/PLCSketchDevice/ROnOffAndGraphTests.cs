@@ -13,15 +13,8 @@ using Embedded.Tests.PLCSketchProject;
 namespace Embedded.Tests.PLCSketchDevice
 {
     [Collection("Sketch")]
-    public class ROnOffAndGraphTests : IDisposable
+    public class ROnOffAndGraphTests : DeviceOnTcp
     {
-        readonly Device m_device = new Device("ABCD");
-        readonly int m_port = Protocols.ChannelTests.FreePort();
-
-        public ROnOffAndGraphTests() { m_device.ListenTcp(m_port); }
-
-        public void Dispose() { m_device.Stop(); }
-
         // An R On-Off block on a new project's program (X, E and Inv wired to variables), compiled and
         // downloaded to the stand-in; the controller then holds Sp 1850, Bp 50, Y1 manual, not auto. In
         // debug a double click on the block opens its setpoint dialog: it shows those, and Sp set to

@@ -15,15 +15,8 @@ using Embedded.Tests.PLCSketchProject;
 namespace Embedded.Tests.PLCSketchDevice
 {
     [Collection("Sketch")]
-    public class WatchTests : IDisposable
+    public class WatchTests : DeviceOnTcp
     {
-        readonly Device m_device = new Device("ABCD");
-        readonly int m_port = Protocols.ChannelTests.FreePort();
-
-        public WatchTests() { m_device.ListenTcp(m_port); }
-
-        public void Dispose() { m_device.Stop(); }
-
         // The pixels of the screen in r that have colour c.
         static int Pixels(Rectangle r, Color c)
         {
