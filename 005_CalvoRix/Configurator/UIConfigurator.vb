@@ -22,7 +22,7 @@ Public Class UIConfigurator
             New MenuItem("&Sistema", New MenuItem() {
                 New MenuItem("&Nuovo...", AddressOf NewSystem),
                 New MenuItem("&Apri...", Sub() ClientEngine.LoadSystem(Me)),
-                New MenuItem("&Salva", Sub() If ClientEngine.OpenSystem IsNot Nothing Then ClientEngine.SaveSystem()),
+                New MenuItem("&Salva", AddressOf SaveSystem),
                 New MenuItem("&Chiudi", Sub() ClientEngine.CloseSystem(Me)),
                 New MenuItem("&Esci", Sub() Close())}),
             New MenuItem("&Pagine", New MenuItem() {mnuPages,
@@ -152,6 +152,15 @@ Public Class UIConfigurator
         AddHandler Page.Closed, Sub() ClientEngine.CloseUIPage(Page.Page.Name)
         Page.MdiParent = Me
         Page.Show()
+    End Sub
+
+    ''' <summary>The open system as its pages show it: a selected icon's move is taken first.</summary>
+    Private Sub SaveSystem(ByVal sender As Object, ByVal e As EventArgs)
+        If ClientEngine.OpenSystem Is Nothing Then Exit Sub
+        For Each Page As UIDesignTimePage In MdiChildren.OfType(Of UIDesignTimePage)()
+            Page.UpdateSelectedIcon()
+        Next
+        ClientEngine.SaveSystem()
     End Sub
 
     ''' <summary>A new, empty system under a name not yet used, saved at once and opened for design.</summary>

@@ -293,7 +293,7 @@ Namespace CalvoRix
         End Sub
 
         ' A client that sends what the server can't read and hangs up: the server answers it, takes it
-        ' as a refused client by its address, and goes on serving.
+        ' as a refused client by its address, and goes on serving, also after clients that reset as they connect.
         <Fact>
         Public Sub AClientThatHangsUpIsTakenAsRefusedByItsAddress()
             Dim Gone As Network.Client = Nothing
@@ -308,6 +308,11 @@ Namespace CalvoRix
                 Pump(Function() Gone IsNot Nothing)
                 Assert.True(Gone.Refused)
                 Assert.Equal(Address, Gone.DNS)
+                For i As Integer = 1 To 20
+                    Using Dropped As New Socket(AddressFamily.InterNetwork, SocketType.Stream, ProtocolType.Tcp) With {.LingerState = New LingerOption(True, 0)}
+                        Dropped.Connect(IPAddress.Loopback, mServer.Port)
+                    End Using
+                Next
                 Dim Answered As New TestClient(mServer.Port)
                 Assert.False(Answered.Send(Of TCPConnectionResponse)(New TCPConnectionRequest(TCPMessage.TypeOfClients.CLIENT, "wrong")).ConnectionAccepted)
                 Answered.Connection.Stop()

@@ -122,9 +122,17 @@ Namespace CalvoRixConfigurator
                 Menu(Window, "&Sistema", "&Salva").PerformClick()
                 ClientEngine.LoadSystem("Impianto")
             Next
-            Window.Close()
             Dim Icon As SystemStructure.Icon = ClientEngine.OpenSystem.Pages("Home").Icons("K1")
             Assert.Equal(New Rectangle(117, 40, 100, 30), New Rectangle(Icon.Location, Icon.Size))
+            ' Moved as a drag leaves it and saved while still selected.
+            Menu(Window, "&Pagine", "&Apri", "Home").PerformClick()
+            Dim Open As UIDesignTimePage = CType(Window.ActiveMdiChild, UIDesignTimePage)
+            Open.GetType().GetMethod("MouseLeftOnIcon", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Open, New Object() {Open.Page.Icons("K1")})
+            Open.Page.Icons("K1").UI.Location += New Size(20, 10)
+            Menu(Window, "&Sistema", "&Salva").PerformClick()
+            ClientEngine.LoadSystem("Impianto")
+            Window.Close()
+            Assert.Equal(New Point(137, 50), ClientEngine.OpenSystem.Pages("Home").Icons("K1").Location)
         End Sub
 
         <Fact>

@@ -127,6 +127,11 @@ Public Class UIDesignTimePage
         mnuAdapt.Checked = IIf(Icon.SizeMode = PictureBoxSizeMode.StretchImage, True, False)
     End Sub
 
+    ''' <summary>The selected icon's on-screen edits are written back to its model, as closing the page does.</summary>
+    Public Sub UpdateSelectedIcon()
+        UpdateIcon(Me.mSelectedIcon)
+    End Sub
+
     Private Sub UpdateIcon(ByVal Icon As Icon)
         If Icon Is Nothing Then Exit Sub
         Icon.Location = Icon.UI.RealLocation

@@ -101,7 +101,8 @@ Namespace Common.Network
                     End SyncLock
                 End If
             Catch E As Exception
-                SendText("CalvoRix.NET Unauthorized User")
+                ' A peer that reset can't be answered (GetStream throws once the socket is no longer connected).
+                If mTCPSocket IsNot Nothing AndAlso mTCPSocket.Connected Then SendText("CalvoRix.NET Unauthorized User")
                 Connected = False
                 RaiseEvent Disconnected(Me)
                 If mTCPSocket IsNot Nothing Then mTCPSocket.Close()

@@ -10,8 +10,12 @@ Public Class ClientConnection
         Me.mTCPSocket = TcpSocket
         Me.mTCPSocket.NoDelay = False
         Me.IsClientConnection = True
-        ' The peer's address while it is connected (Mono asks the system for it, which forgets it once the peer is gone).
-        Me.HostName = TcpSocket.Client.RemoteEndPoint.ToString
+        ' The peer's address while it is connected (Mono asks the system for it, which forgets it once the peer is gone:
+        ' a client that resets as it connects leaves none).
+        Try
+            Me.HostName = TcpSocket.Client.RemoteEndPoint.ToString
+        Catch ex As SocketException
+        End Try
         mTCPSocket.ReceiveBufferSize = 5001
         mTCPSocket.SendBufferSize = 5001
         mTCPSocket.ReceiveTimeout = 10
