@@ -818,6 +818,7 @@ namespace PLCSketch.UI
 					Track track = (Track)chart.Tracks[i];
 				
 					track.AddData(x, y[i]);					
+					track.UpdateStatistic(x, y[i]);
 				}
 					
 				ListViewItem.ListViewSubItem[] items = new ListViewItem.ListViewSubItem[lswData.Columns.Count];

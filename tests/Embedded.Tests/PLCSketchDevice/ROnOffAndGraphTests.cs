@@ -81,13 +81,17 @@ namespace Embedded.Tests.PLCSketchDevice
         }
 
         // Supervision > New Graph (its load dialog cancelled): two values put on it as debug's
-        // "add to chart" does, three samples of each; its Save button writes the file, and a second
-        // New Graph loads it: both tracks with their points, and its data list.
+        // "add to chart" does, three samples of each, one second apart; its Save button writes the
+        // file, and a second New Graph loads it: both tracks with their points, and its data list.
+        // The track list shows each track's Avg (time-weighted: the first point has no weight),
+        // Min, Max and Dev, on the live graph and on the loaded one.
         [Fact]
         public void GraphSavedFromNewGraphLoadsBack()
         {
             string dir = Directory.CreateDirectory(Path.Combine(Sketch.Root, "graphs")).FullName;
             string file = Path.Combine(dir, "trend.grp"), last = App.LastGraphPath;
+            Func<UIGraph, string[]> stats = g => Sketch.Field<ListView>(g, "lswTracks").Items.Cast<ListViewItem>().SelectMany(r => r.SubItems.Cast<ListViewItem.ListViewSubItem>().Skip(1).Take(4).Select(s => s.Text.Trim())).ToArray();
+            string[] live = null;
             UIGraph loaded = Sketch.Run(() =>
             {
                 App.LastGraphPath = dir;
@@ -95,13 +99,14 @@ namespace Embedded.Tests.PLCSketchDevice
                 Sketch.Click("m_mnuNewGraph_Click");
                 UIGraph graph = Sketch.Form.MdiChildren.OfType<UIGraph>().Last();
                 foreach (string name in new[] { "T1", "T2" })
-                    graph.AddTrack(new Watch(name, "", "256", 256, Pin.Types.UNSIGNED_SHORT, true, "", "", "", "0", "ON", "OFF", 2), name, "0", "", "");
+                    graph.AddTrack(new Watch(name, "", "256", 256, Pin.Types.UNSIGNED_SHORT, true, "", "", "", "0", "ON", "OFF", 2), name, "{0:0.00}", "", "");
                 DateTime t = DateTime.Now;
                 for (int i = 0; i < 3; i++)
                 {
                     graph.AddSingleData("T1", t.AddSeconds(i), 10 + i);
                     graph.AddSingleData("T2", t.AddSeconds(i), 20 - i);
                 }
+                live = stats(graph);
                 Sketch.Answer(f => Sketch.Open(f, file));
                 typeof(UIGraph).GetMethod("tlb_ButtonClick", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).Invoke(graph, new object[] { null, new ToolBarButtonClickEventArgs(Sketch.Field<ToolBarButton>(graph, "tlbSave")) });
                 Sketch.Answer(f => Sketch.Open(f, file));
@@ -119,6 +124,9 @@ namespace Embedded.Tests.PLCSketchDevice
                 return data.Columns.Cast<ColumnHeader>().Select(c => c.Text).Concat(data.Items[data.Items.Count - 1].SubItems.Cast<ListViewItem.ListViewSubItem>().Skip(1).Select(i => i.Text)).ToArray();
             });
             Assert.Equal(new[] { "Tempo", "T1", "T2", "12", "18" }, list);
+            string[] expected = { "11.50", "10.00", "12.00", "0.50", "18.50", "18.00", "20.00", "0.50" };
+            Assert.Equal(expected, live);
+            Assert.Equal(expected, Sketch.Run(() => stats(loaded)));
             Sketch.Run(() => { foreach (Form f in Sketch.Form.MdiChildren) f.Close(); App.LastGraphPath = last; });
         }
     }
