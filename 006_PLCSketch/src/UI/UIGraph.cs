@@ -679,6 +679,7 @@ namespace PLCSketch.UI
 			track.Remark = remark;
 			track.Color = m_trackColors[chart.Tracks.Count];
 			track.Tag = lswData.Columns.Count - 1;
+			m_watches.Add(watch);
 
 			if (watch.Type == RalroVio.Controls.Pin.Types.BIT) // bit
 				track.DigitalMode = true;

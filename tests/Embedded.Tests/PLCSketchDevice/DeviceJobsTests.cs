@@ -466,6 +466,7 @@ namespace Embedded.Tests.PLCSketchDevice
 
         // Trend graph: a new chart window (its load-file dialog cancelled), a word the controller
         // holds put on it as the program's "add to chart" does; debug on the watches tab samples it.
+        // Debug Deactivate closes the graph, which takes its watch off the debug poll.
         [Fact]
         public void TrendGraphShowsALiveValue()
         {
@@ -483,8 +484,9 @@ namespace Embedded.Tests.PLCSketchDevice
             });
             float last = 0;
             for (int i = 0; i < 100 && (last = Sketch.Run(() => track.LastYValue())) != 0x1234; i++) Thread.Sleep(100);
-            Sketch.Run(() => { Sketch.Click("m_mnuDebugDeactivate_Click"); Sketch.Field<ArrayList>(Sketch.Form, "ChartWatches").Remove(w); });
+            bool polled = Sketch.Run(() => { Sketch.Click("m_mnuDebugDeactivate_Click"); return Sketch.Field<ArrayList>(Sketch.Form, "ChartWatches").Contains(w); });
             Assert.Equal(0x1234, last);
+            Assert.False(polled);
         }
 
         // Operator panel download (the panel editor's Download): the wizard waits until the panel
