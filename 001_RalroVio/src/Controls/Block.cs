@@ -536,7 +536,7 @@ namespace RalroVio.Controls
 
             foreach (Pin p in Pins)
             {
-                if (p.Connected && !moved.Contains(p.Connection))
+                if (p.Connected && p.Connection != null && !moved.Contains(p.Connection))
                 {
                     p.Connection.Move(dx, dy);
                     moved.Add(p.Connection);
