@@ -330,6 +330,8 @@ namespace RalroVio.Controls
 			set
 			{
 				m_Array = value;
+				m_ActualStartAddress = m_StartAddress;
+				scrVertical.Value = 0;
 				Calculate();
 				Invalidate();
 			} 
@@ -457,12 +459,15 @@ namespace RalroVio.Controls
 				scrVertical.SmallChange = 1;
 				scrVertical.LargeChange = 1;
 				scrVertical.Minimum=0;
-				scrVertical.Maximum=m_Array.Length/m_Columns - m_Rows;
+				scrVertical.Maximum=(m_Array.Length + m_Columns - 1)/m_Columns - m_Rows;
+				m_ActualStartAddress = m_StartAddress + scrVertical.Value * m_Columns;
 
 			}
 			else
 			{
 				scrVertical.Visible = false;
+				scrVertical.Value = 0;
+				m_ActualStartAddress = m_StartAddress;
 			}
 
 			// A new layout moves every cell, so any open editor and selection are dropped rather
@@ -477,6 +482,7 @@ namespace RalroVio.Controls
 		protected override void OnResize(EventArgs e)
 		{
 			base.OnResize(e);
+			CommitEdit();
 			Calculate();
 		}
 
@@ -582,6 +588,11 @@ namespace RalroVio.Controls
 					for (int c=0;c<m_Columns;c++)
 					{
 
+						if (j >= m_Array.Length)
+						{
+							break;
+						}
+
 						gfx.DrawString(
 							Convert.ToString(m_Array[j],(int)m_Base).ToUpper().PadLeft(m_paddingdatachars,'0'),
 							m_Font,
@@ -627,6 +638,8 @@ namespace RalroVio.Controls
 			
 			Invalidate();
 
+			CommitEdit();
+
 			// The editor's position belongs to the old page, so it is hidden and the selection
 			// cleared.
 			txtModifiers.Visible = false;
@@ -641,7 +654,7 @@ namespace RalroVio.Controls
 		{
 			if (!m_ReadOnly)
 			{
-				if (m_DataRectangle.Contains(e.X, e.Y))
+				if (m_DataRectangle.Contains(e.X, e.Y) && (m_Array != null))
 				{
 					
 					int i;
@@ -697,8 +710,22 @@ namespace RalroVio.Controls
 
 		private void Buffer_Leave(object sender, System.EventArgs e)
 		{
+			CommitEdit();
 			txtModifiers.Visible = false;
 			m_SelectedIndex = -1;
+		}
+
+		private void CommitEdit()
+		{
+			if ((m_SelectedIndex != -1) && (m_Array != null))
+			{
+				int tmpnewval = Convert.ToInt32(txtModifiers.Text, (int) m_Base);
+
+				if ((tmpnewval>=0)&&(tmpnewval<=255))
+				{
+					m_Array[m_SelectedIndex] = (byte) tmpnewval;
+				}
+			}
 		}
 
 		private void txtModifiers_KeyDown(object sender, System.Windows.Forms.KeyEventArgs e)

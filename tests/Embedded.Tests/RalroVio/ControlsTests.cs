@@ -1,6 +1,7 @@
 using System;
 using System.Collections;
 using System.Drawing;
+using System.Reflection;
 using System.Windows.Forms;
 using RalroVio.Controls;
 using Xunit;
@@ -93,6 +94,39 @@ namespace Embedded.Tests.RalroVio
                 Assert.Same(panel, box.Parent);        // closed back in place
                 Assert.Equal(new Point(10, 5), box.Location);
                 Assert.True(list.IsDisposed);
+            }
+        }
+
+        class Editing : global::RalroVio.Controls.Buffer
+        {
+            public void ClickFirstByte()
+            {
+                var r = (Rectangle)typeof(global::RalroVio.Controls.Buffer).GetField("m_DataRectangle", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(this);
+                OnMouseDown(new MouseEventArgs(MouseButtons.Left, 1, r.Left + 2, r.Top + 2, 0));
+            }
+            public void LeaveIt() { OnLeave(EventArgs.Empty); }
+            public void PaintNow() { using (var g = CreateGraphics()) OnPaint(new PaintEventArgs(g, ClientRectangle)); }
+        }
+
+        [Fact]
+        public void BufferKeepsATypedByteWhenLeftAndPaintsAnEmptyArray()
+        {
+            using (var form = new Form())
+            {
+                var buf = new Editing { Size = new Size(300, 200) };
+                form.Controls.Add(buf);
+                form.Show();
+                var data = new byte[40];
+                buf.Array = data;
+                buf.ClickFirstByte();
+                var editor = (TextBox)buf.Controls[0];
+                Assert.True(editor.Visible);
+                editor.Text = "AB";                    // both hex digits typed over "00"
+                buf.LeaveIt();
+                Assert.Equal(0xAB, data[0]);
+
+                buf.Array = new byte[0];
+                buf.PaintNow();
             }
         }
 
