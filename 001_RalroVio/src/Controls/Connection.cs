@@ -391,13 +391,13 @@ namespace RalroVio.Controls
 						distance = old_distance;
 					}
 
-					// The range test assumes each segment runs toward larger coordinates, so a
-					// segment drawn right-to-left or upward never matches here.
-					if(StartConnection.Wire[i].X <= FirstPoint.X &&
-						FirstPoint.X <= StartConnection.Wire[i + 1].X &&
+					// The range test orders the ends of each segment, so a segment matches
+					// whichever way it was drawn.
+					if(Math.Min(StartConnection.Wire[i].X, StartConnection.Wire[i + 1].X) <= FirstPoint.X &&
+						FirstPoint.X <= Math.Max(StartConnection.Wire[i].X, StartConnection.Wire[i + 1].X) &&
 						StartConnection.Wire[i].Y == FirstPoint.Y ||
-						StartConnection.Wire[i].Y <= FirstPoint.Y &&
-						FirstPoint.Y <= StartConnection.Wire[i + 1].Y &&
+						Math.Min(StartConnection.Wire[i].Y, StartConnection.Wire[i + 1].Y) <= FirstPoint.Y &&
+						FirstPoint.Y <= Math.Max(StartConnection.Wire[i].Y, StartConnection.Wire[i + 1].Y) &&
 						StartConnection.Wire[i].X == FirstPoint.X)
 					{
 						p_ok = true;
@@ -679,15 +679,15 @@ namespace RalroVio.Controls
 			ID = diagram.GetNewConnectionID();
 			System.Array.Reverse(Wire);
 			connection.AddConnection(this);
-			if (!StartFromPin)
-			{
-				StartConnectionID = StartConnection.ID;
-			}
 			Pin pin1 = StartPin;
 			StartPin = EndPin;
 			EndPin = pin1;
 			bool temp = StartFromPin;
 			this.EndToPin = temp;
+			if (!StartFromPin)
+			{
+				StartConnectionID = StartConnection.ID;
+			}
 			this.Orthogonalize();
 			this.Optimize();
 
