@@ -157,9 +157,9 @@ namespace RalroVio.Controls
 				{
 					((NumericLinkText)m_textboxes[0]).Text = " ";
 					((NumericLinkText)m_textboxes[0]).Enabled = true;
-					// Starts one past MAXCOLUMNS, so cell 24 stays hidden after leaving one-row
-					// mode.
-					for (int pos=MAXCOLUMNS+1; pos < (MAXCOLUMNS * MAXROWS) ; pos++)
+					// Starts at MAXCOLUMNS, so every cell of the second row is shown again after
+					// leaving one-row mode.
+					for (int pos=MAXCOLUMNS; pos < (MAXCOLUMNS * MAXROWS) ; pos++)
 					{
 						((NumericLinkText)m_textboxes[pos]).Visible = true;
 					}
