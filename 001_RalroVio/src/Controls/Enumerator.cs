@@ -74,12 +74,13 @@ namespace RalroVio.Controls
 			{
 				return m_selectedindex;
 			}
-			// Only an upper bound is checked, so a negative value is stored. SelectedItem and
+			// Any negative value is stored as -1. SelectedItem and
 			// OnPaint then treat it as no selection.
 			set
 			{
 				if (m_items.Count == 0) return;
 				if (value >= m_items.Count) return;
+				if (value < 0) value = -1;
 				m_selectedindex = value;
 			}
 		}
