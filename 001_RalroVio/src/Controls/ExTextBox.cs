@@ -59,6 +59,7 @@ namespace RalroVio.Controls
 		public event EscPressDelegate EscPress;
 
 		private Color m_BorderColor;
+		private bool m_KeyDownRaised;
 		#region Dichiarazioni API
 		[DllImport("user32.dll", EntryPoint="SendMessageA")]
 		private static extern int SendMessage(IntPtr hwnd, int wMsg, IntPtr wParam, object lParam);
@@ -488,7 +489,19 @@ namespace RalroVio.Controls
 		{
 			KeyEventArgs eKey = new KeyEventArgs(keyData);
 			base.OnKeyDown(eKey);
-			return(eKey.Handled || base.ProcessCmdKey(ref msg, keyData));
+			bool bProcessed = eKey.Handled || base.ProcessCmdKey(ref msg, keyData);
+			m_KeyDownRaised = !bProcessed;
+			return bProcessed;
+		}
+
+		protected override void OnKeyDown(KeyEventArgs e)
+		{
+			if(m_KeyDownRaised)
+			{
+				m_KeyDownRaised = false;
+				return;
+			}
+			base.OnKeyDown(e);
 		}
 
 		private void ExTextBox_KeyPress(object sender, KeyPressEventArgs e) 
