@@ -1943,7 +1943,8 @@ namespace RalroVio.Controls
 				}
 				if(e.KeyCode == Keys.X && e.Control)
 				{
-					this.m_mnuPaste.PerformClick();
+					this.m_mnuCopy.PerformClick();
+					DeleteSelection();
 					return;
 				}
 			}
@@ -2313,9 +2314,9 @@ namespace RalroVio.Controls
 						{
 							m_selectedConnection.SetSelected(m_selectedConnectionLine,false);
 							CalculateSelectionRectangle();
-							if(m_selectedConnection.ExistLineSelected())
+							if(!m_selectedConnection.ExistLineSelected())
 							{
-								RemoveToSelected(b);
+								RemoveToSelected(m_selectedConnection);
 							}
 						}
 					}
@@ -3263,7 +3264,7 @@ namespace RalroVio.Controls
 		
 		private void m_mnuHelp_Click(object sender, EventArgs e)
 		{
-			if(HelpOnBlock!= null && m_selectedObjects.Count==1)
+			if(HelpOnBlock!= null && m_selectedObjects.Count==1 && m_selectedObjects[0] is Block)
 			{
 				this.HelpOnBlock(new ClickOnBlockArgs((Block)m_selectedObjects[0]));
 			}
