@@ -376,6 +376,8 @@ namespace RalroVio.Controls
 								try
 								{
 									groupDescription = rm.GetString(resource+ "_GROUP");
+									if (groupDescription == null)
+										groupDescription = "";
 								}
 								catch
 								{
@@ -652,7 +654,7 @@ namespace RalroVio.Controls
 					btnApply.Enabled = false;
 					foreach(FieldDescriptor field2 in m_fieldDescriptors)
 					{
-						if (!field2.Value.Equals(field2.OriginalValue))
+						if (!Object.Equals(field2.Value, field2.OriginalValue))
 						{
 							btnCancel.Enabled = true;
 							btnApply.Enabled = true;
