@@ -138,10 +138,10 @@ namespace RalroVio.Controls
 						e.Graphics.DrawString(m_shortcut,
 							m_font,sb,e.Bounds,fm);
 				}
-				// The bar item is highlighted only when the state equals one of these two exact
-				// combinations, so any other flag set alongside prevents the highlight.
-				if(e.State==(DrawItemState.Selected|DrawItemState.NoAccelerator)||
-					e.State==(DrawItemState.HotLight|DrawItemState.NoAccelerator))
+				// The bar item is highlighted when the state includes Selected or HotLight,
+				// whatever other flags are set alongside.
+				if((e.State&DrawItemState.Selected)!=0||
+					(e.State&DrawItemState.HotLight)!=0)
 				{
 					using(SolidBrush SelectBrush=new SolidBrush
 							  (Color.FromArgb(100,100,180,200)))
