@@ -18,6 +18,7 @@ namespace RalroVio.Controls
         private long mMaxValue;
         private AcceptFilter mFilter;
         private int mDigits;
+        private int mKeyPos;
 
         public NumericLinkText LeftControl;
         public NumericLinkText RigthControl;
@@ -61,16 +62,20 @@ namespace RalroVio.Controls
         }
 
         /// <summary>
-        /// Only Base10 text is parsed; for every other filter, and for empty text, the value is 0.
-        /// int.Parse throws on text that is not a decimal number or does not fit an int, even
-        /// though the result is a long.
+        /// Base10, Hexadecimal and Binary text is parsed in its own base; for the letter filters,
+        /// and for empty text, the value is 0. Parsing throws on text that is not a number in
+        /// that base or does not fit a long.
         /// </summary>
         private long GetValue(string txt)
         {
             if (txt != "")
             {
                 if (Filter == AcceptFilter.Base10)
-                    return int.Parse(txt);
+                    return long.Parse(txt);
+                else if (Filter == AcceptFilter.Hexadecimal)
+                    return Convert.ToInt64(txt, 16);
+                else if (Filter == AcceptFilter.Binary)
+                    return Convert.ToInt64(txt, 2);
             }
             else
                 return 0;
@@ -101,7 +106,7 @@ namespace RalroVio.Controls
             }
         }
         /// <summary>
-        /// Range test on the parsed text. Because non-Base10 text parses as 0, for those filters
+        /// Range test on the parsed text. Because letter-filter text parses as 0, for those filters
         /// this only passes when 0 lies between MinValue and MaxValue.
         /// </summary>
         public bool CheckValue(string txt)
@@ -134,6 +139,7 @@ namespace RalroVio.Controls
 
             StringBuilder strB = new StringBuilder(Text);
             var pos = this.SelectionStart;
+            mKeyPos = pos;
             var act = false;
             e.Handled = true;
 
@@ -178,11 +184,12 @@ namespace RalroVio.Controls
                         act = true;
                     break;
             }
-            // The typed character replaces the one under the caret. This assumes the text already
-            // holds Digits characters, for example from the Value setter; an index at or past the
-            // text length throws.
+            // The typed character replaces the one under the caret; with the caret at the end of
+            // shorter text, the text is extended by one character first.
             if (act)
             {
+                if (this.SelectionStart >= strB.Length)
+                    strB.Length = this.SelectionStart + 1;
                 // KeyValue is the virtual key code, so this only maps to the right character for
                 // letters and digits. Shift picks the case.
                 if (e.Shift)
@@ -327,9 +334,11 @@ namespace RalroVio.Controls
             // to KeyDown.
             if (Filter == AcceptFilter.DisplayLetter && e.KeyChar > ' ' && e.KeyChar <= 127)
             {
-                char[] charS = Text.ToCharArray();
-                charS[SelectionStart] = e.KeyChar;
+                char[] charS = Text.PadRight(mKeyPos + 1).ToCharArray();
+                charS[mKeyPos] = e.KeyChar;
+                var sel = SelectionStart;
                 Text = new  string (charS);
+                SelectionStart = sel;
             }
             e.Handled = true;
         }
