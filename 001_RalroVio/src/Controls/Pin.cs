@@ -155,7 +155,7 @@ namespace RalroVio.Controls
 				m_index++; 
 				if (m_index == 0) 
 					return true;
-				else if (m_index >= m_pin.Connection.Connections.Count) 
+				else if (m_index > m_pin.Connection.Connections.Count) 
 					return false; 
 				else 
 					return true; 
@@ -344,7 +344,7 @@ namespace RalroVio.Controls
 		/// </summary>
 		static public int GetByteLen(Types type, int arraylen, Block block, string structurename) 
 		{
-			if ((type & Types.STRUCTURE) == Types.STRUCTURE)
+			if ((type & Types.STRUCTURE) == Types.STRUCTURE && (type & Types.ARRAY) == 0)
 				return block.GetStructureLen(structurename);
 
 			if (type == (Pin.Types.ARRAY | Pin.Types.STRUCTURE))
