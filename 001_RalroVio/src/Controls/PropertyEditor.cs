@@ -610,7 +610,7 @@ namespace RalroVio.Controls
                 if (sender is ExTextBox)
                 {
                     item = FindItem(m.Name);
-                    if (!item.oldValue.Equals(((ExTextBox)sender).Value))
+                    if (!object.Equals(item.oldValue, ((ExTextBox)sender).Value))
                     {
                         if (m is FieldInfo)
                             ((FieldInfo)m).SetValue(m_object, ((ExTextBox)sender).Value);
