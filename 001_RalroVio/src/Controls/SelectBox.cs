@@ -553,7 +553,11 @@ namespace RalroVio.Controls
 					}
 					else
 					{
-						SelectedIndex = m_selectingIndex;
+						m_selecting = true;
+						if (m_selectingIndex != -1)
+						{
+							SelectedIndex = m_selectingIndex;
+						}
 						Collapse(true);
 					}
 				}
@@ -613,10 +617,13 @@ namespace RalroVio.Controls
 						Expand();
 						// If the selected row is within the first page it is highlighted by a
 						// simulated mouse move; otherwise the list scrolls to its last page.
-						// Requires a selection, as index -1 would throw.
+						// With no selection nothing is highlighted.
 						if (m_selectedIndex < this.MaxItems)
 						{
-							this.OnMouseMove(new MouseEventArgs(MouseButtons.None, 0, ((item)m_items[m_selectedIndex]).Rectangle.Left + 2, ((item)m_items[m_selectedIndex]).Rectangle.Top + 2, 0));
+							if (m_selectedIndex != -1)
+							{
+								this.OnMouseMove(new MouseEventArgs(MouseButtons.None, 0, ((item)m_items[m_selectedIndex]).Rectangle.Left + 2, ((item)m_items[m_selectedIndex]).Rectangle.Top + 2, 0));
+							}
 						}
 						else
 						{
@@ -767,9 +774,13 @@ namespace RalroVio.Controls
 				{
 					if (m_items.Count > 0)
 					{
-						// Page Up/Down move by MaxItems, clamped to the first or last entry,
-						// without changing the scroll position.
+						// Page Up/Down move by MaxItems, clamped to the first or last entry;
+						// Page Up scrolls back when the target is above the visible rows.
 						int newIndex = Math.Max(m_selectingIndex - m_maxItems, 0);
+						if (newIndex < scr.Value)
+						{
+							scr.Value = newIndex;
+						}
 						if (m_items.Count > 0)
 						{
 							this.OnMouseMove(new MouseEventArgs(MouseButtons.None, 0, ((item)(m_items[newIndex])).Rectangle.Left + 1, ((item)(m_items[newIndex])).Rectangle.Top + 1, 0));

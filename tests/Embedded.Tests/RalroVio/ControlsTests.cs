@@ -59,6 +59,7 @@ namespace Embedded.Tests.RalroVio
                 OnMouseMove(new MouseEventArgs(MouseButtons.None, 0, x, y, 0));
                 OnMouseDown(new MouseEventArgs(MouseButtons.Left, 1, x, y, 0));
             }
+            public void Key(Keys k) { OnKeyDown(new KeyEventArgs(k)); }
         }
 
         [Fact]
@@ -94,6 +95,29 @@ namespace Embedded.Tests.RalroVio
                 Assert.Same(panel, box.Parent);        // closed back in place
                 Assert.Equal(new Point(10, 5), box.Location);
                 Assert.True(list.IsDisposed);
+            }
+        }
+
+        [Fact]
+        public void SelectBoxWithNoSelectionOpensOnSpaceAndClosesOnASecondClick()
+        {
+            using (var form = new Form())
+            {
+                var panel = new Panel { Size = new Size(200, 40) };
+                var box = new Clicking { Location = new Point(10, 5), Size = new Size(150, 20) };
+                panel.Controls.Add(box);
+                form.Controls.Add(panel);
+                form.Show();
+                box.AddItem(1, "one");
+                box.AddItem(2, "two");
+                box.SelectedIndex = -1;
+
+                box.Key(Keys.Space);
+                Assert.NotSame(panel, box.Parent);     // open in its own window
+                box.Click(5, 5);                       // the header again, no row hovered
+                Assert.Same(panel, box.Parent);
+                Assert.Equal(new Point(10, 5), box.Location);
+                Assert.Equal(-1, box.SelectedIndex);
             }
         }
 
