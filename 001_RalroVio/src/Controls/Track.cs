@@ -142,9 +142,9 @@ namespace RalroVio.Controls
 		public void UpdateStatistic()
 		{
 			if (Samples() == 0) return;
-			// Min and Max skip the first point because the loop starts at index 1.
-			Min = float.MaxValue;
-			Max = float.MinValue;
+			// Min and Max start from the first point because the loop starts at index 1.
+			Min = ((PointF)Points[0]).Y;
+			Max = ((PointF)Points[0]).Y;
 			float s=0;
 			float s2=0;
 
@@ -169,7 +169,13 @@ namespace RalroVio.Controls
 			// Average is time-weighted: each sample's Y is weighted by the time since the previous
 			// sample, and the first sample gets no weight. Example: points (0,5),(2,10),(3,4) give
 			// s = 10*2 + 4*1 = 24 and, with limits 0..3, Avg = 24/3 = 8. When LimitMaxX equals
-			// LimitMinX this divides by zero.
+			// LimitMinX, Avg is the first point's Y and Dev is 0.
+			if (dx <= 0)
+			{
+				Avg = ((PointF)Points[0]).Y;
+				Dev = 0;
+				return;
+			}
 			Avg = s / dx;
 			// Variance is E[y²] minus Avg²; float rounding can make it slightly negative, so
 			// negatives give Dev 0.
