@@ -739,7 +739,7 @@ namespace RalroVio.Controls
             txtDay[4].Value = 15;
             txtMonth[4].Value = 8;
 
-            txtDay[5].Value = 2;
+            txtDay[5].Value = 1;
             txtMonth[5].Value = 11;
 
             // Immacolata
