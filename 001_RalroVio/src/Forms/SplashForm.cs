@@ -83,7 +83,7 @@ namespace RalroVio.Forms
         public void ShowForm()
         {
 			Opacity = 0.0;
-            m_opacityincdec = OPACITY_VELOCITY;
+            Interlocked.CompareExchange(ref m_opacityincdec, OPACITY_VELOCITY, 0.0);
             // Each 50 ms tick changes opacity by 0.1, so a full fade takes about ten ticks,
             // roughly half a second.
             this.tmrTick.Interval = OPACITY_TIME;
