@@ -165,7 +165,10 @@ namespace SelriVo.LocalAgent
                     CheckMessageText();
                 }
             }
-            catch { }
+            catch (Exception ex)
+            {
+                MessageBox.Show(ex.Message, APP_NAME);
+            }
         }
         private static void m_stopRuntime_Click(object sender, EventArgs e)
         {
@@ -175,10 +178,9 @@ namespace SelriVo.LocalAgent
                 {
                     if (m_seprocess != null && !m_seprocess.HasExited)
                     {
-                        // CloseMainWindow only asks the program to close; Close releases this
-                        // handle without waiting, so the process may still be running after it is
-                        // set to null.
-                        m_seprocess.CloseMainWindow();
+                        // ProcessStop waits for the program to exit, killing it if it does not
+                        // close; Close then releases this handle.
+                        ProcessStop();
                         m_seprocess.Close();
                         m_seprocess = null;
                         LastRestart = DateTime.MinValue;
@@ -241,18 +243,19 @@ namespace SelriVo.LocalAgent
                             try
                             {
                                 //killo il runtime
-                                m_seprocess.CloseMainWindow();
+                                ProcessStop();
                                 m_seprocess.Close();
                                 m_seprocess = null;
                                 //attendo 5 sec
                                 System.Threading.Thread.Sleep(5000);
                                 //starto il runtime
                                 ProcessStart();
-                                // Runs after the lock is released; m_seprocess is read at invoke
-                                // time and may have changed by then.
+                                // Runs after the lock is released, so the start time is read
+                                // here while m_seprocess is still the started process.
+                                DateTime startTime = m_seprocess.StartTime;
                                 DummyControl.BeginInvoke(new Action(() =>
                                     {
-                                        LastRestart = m_seprocess.StartTime;
+                                        LastRestart = startTime;
                                         NextRestart = CalcNextRestart(m_configuration.Reboot);
                                         CheckMessageText();
                                     }));
@@ -284,7 +287,22 @@ namespace SelriVo.LocalAgent
         {
             m_seprocess = new System.Diagnostics.Process();
             m_seprocess.StartInfo.FileName = Application.StartupPath + @"\SelriVo.exe";
-            m_seprocess.Start();
+            try
+            {
+                m_seprocess.Start();
+            }
+            catch
+            {
+                m_seprocess = null;
+                throw;
+            }
+        }
+        //chiudo il runtime e attendo la sua uscita
+        private static void ProcessStop()
+        {
+            if (!m_seprocess.CloseMainWindow() || !m_seprocess.WaitForExit(5000))
+                m_seprocess.Kill();
+            m_seprocess.WaitForExit();
         }
         /// <summary>
         /// Parses Reboot, case-insensitive on the keyword. "EVERYMINUTES 30" at 10:00 gives 10:30.
