@@ -996,6 +996,7 @@ namespace DataLoggers
             m_tracks.Add(newtrack);
             newtrack.m_chart = this;
             newtrack.Axis = 0;
+            SelectTrack = m_selectTrack;
         }
 
         public void AddSpecialTrack(SpecialTrack newtrack)
@@ -1009,6 +1010,7 @@ namespace DataLoggers
             m_tracks.Add(newtrack);
             newtrack.m_chart = this;
             newtrack.Axis = 1;
+            SelectTrack = m_selectTrack;
         }
 
         public void RefreshChart()
@@ -1197,7 +1199,10 @@ namespace DataLoggers
                     }
                     else
                     {
-                        m_Y2legendTitleRectangle = new Rectangle(0, 0, 0, 0);
+                        m_Y2legendTitleRectangle = new Rectangle(m_borderRectangle.Right,
+                                                                m_titleRectangle.Bottom,
+                                                                0,
+                                                                (m_borderRectangle.Height - m_titleRectangle.Height));
                     }
                     m_Y2legendRectangle = new Rectangle(m_Y2legendTitleRectangle.Left - Yrwidth,
 														m_Y2legendTitleRectangle.Top,
@@ -1978,7 +1983,7 @@ namespace DataLoggers
                         CurrentX = (float)(1 / xscale) * (e.X - m_chartRectangle.Left) + m_XminValue;
                 }
             }
-            else if (e.Button == MouseButtons.Right && m_zoomMode)
+            else if (e.Button == MouseButtons.Right && m_zoomMode && m_backupXMinValue < m_backupXMaxValue)
             {
                 m_zooming = false;
                 // A right click in zoom mode restores the ranges saved at the last zoom start. Y
