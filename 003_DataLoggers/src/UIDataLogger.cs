@@ -334,6 +334,7 @@ namespace DataLoggers
 				}
 				catch
 				{
+					MessageBox.Show(this, "Impossibile salvare il grafico.", "Data Logger", MessageBoxButtons.OK, MessageBoxIcon.Error);
 				}
 				finally
 				{
@@ -1006,10 +1007,11 @@ namespace DataLoggers
             }
             else
             {
+                m_actualpoint = e.Point1;
                 tlsCurrentValue.Text = e.Point1.X.ToString();
             }
 
-            tlsCurrentValue.Text += String.Format(chart.SelectTrack.Format + " " + chart.SelectTrack.EU, e.Point1.Y);
+            tlsCurrentValue.Text += String.Format((chart.SelectTrack.Format == "" ? "{0}" : chart.SelectTrack.Format) + " " + chart.SelectTrack.EU, e.Point1.Y);
             ShowDifferences();
         }
 		
@@ -1029,10 +1031,11 @@ namespace DataLoggers
 			}
 			else
 			{
+                m_screenpoint = e.Point1;
                 tlsCoordinates1.Text = e.Point1.X.ToString();
 			}
 
-			tlsCoordinates1.Text += String.Format(chart.SelectTrack.Format + " " + chart.SelectTrack.EU, e.Point1.Y);
+			tlsCoordinates1.Text += String.Format((chart.SelectTrack.Format == "" ? "{0}" : chart.SelectTrack.Format) + " " + chart.SelectTrack.EU, e.Point1.Y);
             ShowDifferences();
 		}
 		
@@ -1064,7 +1067,7 @@ namespace DataLoggers
             }
 
             // The Y difference is signed: the pointer value minus the selected point's value.
-            tlsDifferences.Text += String.Format(chart.SelectTrack.Format + " " + chart.SelectTrack.EU, m_screenpoint.Y - m_actualpoint.Y);
+            tlsDifferences.Text += String.Format((chart.SelectTrack.Format == "" ? "{0}" : chart.SelectTrack.Format) + " " + chart.SelectTrack.EU, m_screenpoint.Y - m_actualpoint.Y);
 		}
 
         /// <summary>
