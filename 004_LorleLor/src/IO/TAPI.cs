@@ -375,7 +375,7 @@ namespace LorleLor.IO
 
                // Offset 20 is the VARSTRING dwStringOffset, so the dialog receives a pointer to
                // the configuration data itself, not to the header.
-               if (lineConfigDialogEdit(unchecked((uint)deviceID), IntPtr.Zero, null, (IntPtr)((int)pConf + Marshal.ReadInt32(pConf, 20)), (uint)Marshal.ReadInt32(pConf, LINEMEDIAMODE_DATAMODEM), pNewConf)==0)
+               if (lineConfigDialogEdit(unchecked((uint)deviceID), IntPtr.Zero, null, (IntPtr)((long)pConf + Marshal.ReadInt32(pConf, 20)), (uint)Marshal.ReadInt32(pConf, LINEMEDIAMODE_DATAMODEM), pNewConf)==0)
                {   
                   for (int i=0; i<CONFIG_BUFFER_LEN; i++)
                   {
@@ -463,7 +463,7 @@ namespace LorleLor.IO
             }
             // The name lies at dwLineNameOffset from the start of the structure. CharSet.Auto
             // selects the wide entry point, so it is read as UTF-16.
-            string InfoString=Marshal.PtrToStringUni((IntPtr)((int)pinfo + Marshal.ReadInt32(pinfo, 36)));
+            string InfoString=Marshal.PtrToStringUni((IntPtr)((long)pinfo + Marshal.ReadInt32(pinfo, 36)));
 
             Marshal.FreeHGlobal(pinfo);
             if (matchClass)
