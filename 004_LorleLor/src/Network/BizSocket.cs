@@ -76,11 +76,10 @@ namespace LorleLor.Network
         {
             StopAllClients();
             m_stopServer = true;
+            m_socketListenerServer.Stop();
             // The listener thread gets 2500 ms to finish before being aborted.
             m_listenthread.Join(2500);
             if (m_listenthread.IsAlive) m_listenthread.Abort();
-
-            m_socketListenerServer.Stop();
         }
 
         private void StopAllClients()
@@ -237,6 +236,8 @@ namespace LorleLor.Network
             // would find it null.
             m_stream = m_client.GetStream();            
             m_todelete = false;
+            try
+            {
             while ((m_stopClient == false))
             {
                 try
@@ -276,7 +277,11 @@ namespace LorleLor.Network
 
                 }
             }
-            m_stream.Close();
+            }
+            finally
+            {
+                m_stream.Close();
+            }
             // Set only after the stream is closed, so CancelUnusedClients removes only clients
             // whose session has ended.
             m_todelete = true;

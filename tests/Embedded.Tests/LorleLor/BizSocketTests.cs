@@ -26,6 +26,16 @@ namespace Embedded.Tests.LorleLor
                     stream.Write(new byte[] { 41 }, 0, 1);
                     Assert.Equal(42, stream.ReadByte());
                 }
+                // A server that stops listens again when it is started anew.
+                server.Stop();
+                server.StartListen();
+                using (var client = new TcpClient("127.0.0.1", port))
+                {
+                    var stream = client.GetStream();
+                    stream.ReadTimeout = 5000;
+                    stream.Write(new byte[] { 1 }, 0, 1);
+                    Assert.Equal(2, stream.ReadByte());
+                }
             }
             finally
             {
