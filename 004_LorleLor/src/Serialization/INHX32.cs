@@ -134,6 +134,15 @@ namespace LorleLor.Serialization
 
             for (int i = 0; i < lines; i++)
             {
+                // When the length is an exact multiple of 64 the extra last line would be empty,
+                // so it is skipped, and no extended address record is written for it.
+                if (i == (lines - 1) && modulo == 0) continue;
+
+                if (m_lastpage != (filepointer & 0x00FF0000))
+                {
+                    m_changepage = false;
+                }
+
                 //Scrivo l'indirizzo superiore quando alla prima riga o quando supero i 16 bit lowerword
                 if (!m_changepage && filepointer > 0xffff)
                 {
@@ -153,9 +162,6 @@ namespace LorleLor.Serialization
                 //Se ultima riga indico la varibile modul0 altrimenti 64
                 if (i == (lines - 1))
                 {
-                    // When the length is an exact multiple of 64 the extra last line would be
-                    // empty, so it is skipped.
-                    if (modulo == 0) continue;
                     line += (modulo.ToString("X2"));
                 }
                 else
@@ -163,7 +169,7 @@ namespace LorleLor.Serialization
 
                 // Only the low 16 bits go in the record; the upper part travels in the type 04
                 // record.
-                line += (lineaddress.ToString("X4"));
+                line += ((filepointer & 0x0000FFFF).ToString("X4"));
                 line += ("00");
 
                 //Copio i byte nella linea escludendo se ultima linea i bytes eccedenti
@@ -305,7 +311,7 @@ namespace LorleLor.Serialization
             // with the upper address.
             while (!EndOfFile())
             {
-                GetBuffer(out address, out buffer);
+                if (!GetBuffer(out address, out buffer)) break;
                 if (address < min) min = address;
                 if ((address + buffer.Length - 1) > max) max = address + buffer.Length - 1;
             }
@@ -417,11 +423,11 @@ namespace LorleLor.Serialization
         {
             if (m_lines == null) return true;
 
-            // True only when the cursor sits on the last line and it is exactly the end-of-file
-            // record without line ending.
+            // True only when the cursor sits on the last line and it is the end-of-file record,
+            // with or without a line ending.
             if (m_lineindex == (m_lines.Length - 1))
             {
-                if (m_lines[m_lineindex] == "00000001FF")
+                if (m_lines[m_lineindex].TrimEnd() == "00000001FF")
                     return true;
                 else
                     return false;
