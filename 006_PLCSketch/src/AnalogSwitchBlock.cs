@@ -76,9 +76,16 @@ namespace PLCSketch
 				// width, so the plain, u and s variants send the same byte; the sign only changes
 				// the pin types.
 				PrimitiveModule.ConfigurationBuffer[8] = (byte)((int)ExtendedType & 0xFF) ;
-				// The plain variants without u or s match no case in these three switches, so pin
-				// types, the B pin layout, the image and TimeToRun keep their previous values.
-				switch (ExtendedType)
+				// The plain variants without u or s are mapped to the matching u or s variant, which
+				// keeps the sign of the current pin types.
+				Types         _t_ = ExtendedType;
+				if (((int)_t_ & 0xFF00) == 0)
+				{
+					Pin.Types _a_ = GetPin("A").Type;
+					bool      _u_ = _a_ == Pin.Types.UNSIGNED_8 || _a_ == Pin.Types.UNSIGNED_16 || _a_ == Pin.Types.UNSIGNED_24 || _a_ == Pin.Types.UNSIGNED_32;
+					_t_ = (Types)((int)_t_ | ((((int)_t_ & 1) == 0) ? 0x1000 : 0x2000) | (_u_ ? 0x0100 : 0x0200));
+				}
+				switch (_t_)
 				{
 					case Types.SW_AB_C_8u:
 					case Types.SW_A_BC_8u:
@@ -137,7 +144,7 @@ namespace PLCSketch
 						break;
 				}
 
-				switch (ExtendedType)
+				switch (_t_)
 				{
 					case Types.SW_AB_C_8u:
 					case Types.SW_AB_C_16u:
@@ -176,7 +183,7 @@ namespace PLCSketch
 						break;
 				}
 
-				switch (ExtendedType)
+				switch (_t_)
 				{
 					case Types.SW_AB_C_8u:
 					case Types.SW_AB_C_8s:
