@@ -430,7 +430,7 @@ namespace PLCSketch
             System.IO.FileStream fileStream = null;
             try
             {
-                fileStream = new System.IO.FileStream(GetDocumentsConfigPath() + "\\" + APPLICATION_INFOFILE, System.IO.FileMode.OpenOrCreate, System.IO.FileAccess.ReadWrite);
+                fileStream = new System.IO.FileStream(GetDocumentsConfigPath() + "\\" + APPLICATION_INFOFILE, System.IO.FileMode.Create, System.IO.FileAccess.ReadWrite);
                 LorleLor.Serialization.BinarySerializer formatter = new BinarySerializer();
                 formatter.Serialize(fileStream, m_appConfigurationFile);
                 fileStream.Close();
