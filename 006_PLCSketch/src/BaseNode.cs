@@ -430,7 +430,7 @@ namespace PLCSketch
             ConfigurationBuffer = new byte[18];
             NodeType = 0;
             Remark = "";
-            Name = "";
+            Name = name;
             String = "New";
             Export = true;
         }
