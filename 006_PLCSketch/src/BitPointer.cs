@@ -28,10 +28,10 @@ namespace PLCSketch
             if(obj is BitPointer) {
                 int ov = ((BitPointer)obj).Value;
                 int ob = ((BitPointer)obj).Bit;
-                if(Value > ov && Bit > ob) {
+                if(Value > ov || (Value == ov && Bit > ob)) {
                     return 1;
                 }
-                else if(Value < ov && Bit < ob) {
+                else if(Value < ov || (Value == ov && Bit < ob)) {
                     return -1;
                 }
                 return 0;
