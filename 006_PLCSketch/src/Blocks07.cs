@@ -74,7 +74,7 @@ namespace PLCSketch
                     case Types.SPLIT_32s_16u16u:
                         GetPin("L").Type = Pin.Types.UINT16;
                         GetPin("H").Type = Pin.Types.UINT16;
-                        GetPin("x").Type = Pin.Types.INT32;
+                        GetPin("X").Type = Pin.Types.INT32;
                         break;
 
                     case Types.SPLIT_32s_16s16s:
@@ -712,9 +712,9 @@ namespace PLCSketch
             digitalNode.CanonicalType = Pin.Types.DIGITAL;
             digitalNode.ZeroText = "-";
             digitalNode.OneText = "RESET";
-            // The panel reset points into the setpoints buffer at offset 28, bit 1. The Reset
+            // The panel reset points into the working buffer at offset 28, bit 1. The Reset
             // property further down uses offset 28, bit 1 of the work buffer area.
-            digitalNode.Address = PrimitiveModule.SetpointsBufferAddress + 28;
+            digitalNode.Address = PrimitiveModule.WorkingBufferAddress + 28;
             digitalNode.Bit = 1;
             digitalNode.SamplingTime = 5000;
             FillBlockDigitalNodeXaml(digitalNode, type, this);
