@@ -213,7 +213,8 @@ namespace PLCSketch
             ADCExtended tadc = new ADCExtended();
             ADCs.Add(tadc);
             tadc.CompatibleHardwareType = compatiblehardware;
-            tadc.FillVariableByEU(PLC);
+            if (PLC != null)
+                tadc.FillVariableByEU(PLC);
             return tadc;
             
         }
