@@ -1165,13 +1165,14 @@ namespace PLCSketch
                 {
 					retval = App.Channel.ReadBoardMappedEEPROM(LocalRemoteSlot, (UInt32)(address | 0x00FF0000), len, ref buffer);
                 }
-                // The channel is closed only on the normal path; an exception jumps to the catch
-                // and returns false.
+                // The channel is closed on the normal path here; an exception jumps to the catch,
+                // which closes it and returns false.
                 App.Channel.Close();
                 return retval;
             }
             catch
             {
+                App.Channel.Close();
                 return false;
             }
         }
@@ -1388,9 +1389,9 @@ namespace PLCSketch
                     {
                         byte[] newbuffer = new byte[len];
                         Array.Copy(buffer, newbuffer, len);
-						// Here the address is passed as given, without the 0x00FF0000 marker added
-						// by the useproxy overload.
-						App.Channel.WriteBoardMappedEEPROM(this.LocalRemoteSlot, (UInt32)address, buffer);
+						// Here the address gets the same 0x00FF0000 marker added by the useproxy
+						// overload.
+						App.Channel.WriteBoardMappedEEPROM(this.LocalRemoteSlot, (UInt32)(address | 0x00FF0000), buffer);
                         retval = true;
                     }
                     catch
