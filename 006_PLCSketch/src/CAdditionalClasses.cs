@@ -715,9 +715,9 @@ namespace PLCSketch
         }
         public virtual void Save(string filename)
         {
-            // OpenOrCreate does not truncate. When the new data is shorter than the existing file,
-            // the old trailing bytes stay after the serialized program.
-            FileStream stream = new FileStream(filename, FileMode.OpenOrCreate, FileAccess.Write);
+            // Create truncates an existing file, so no old trailing bytes stay after the
+            // serialized program.
+            FileStream stream = new FileStream(filename, FileMode.Create, FileAccess.Write);
             BinarySerializer bizSerializer = new BinarySerializer();
             bizSerializer.Serialize(stream, this);
             stream.Close();
