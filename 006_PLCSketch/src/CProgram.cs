@@ -51,7 +51,7 @@ namespace PLCSketch
         /// </summary>
         public override void Save(string filename)
         {
-            FileStream fs = new FileStream(filename,FileMode.OpenOrCreate,FileAccess.Write);
+            FileStream fs = new FileStream(filename,FileMode.Create,FileAccess.Write);
             BinarySerializer ser = new BinarySerializer();
             ser.Serialize(fs,this);
             fs.Close();
@@ -63,10 +63,17 @@ namespace PLCSketch
         public static CProgram Load(string filename)
         {
             // No post-load fixup is needed because a C program holds only its code text.
-            FileStream fs = new FileStream(filename,FileMode.OpenOrCreate,FileAccess.ReadWrite);
-            BinarySerializer ser = new BinarySerializer();
-            CProgram p = (CProgram)ser.Deserialize(fs);
-            fs.Close();
+            FileStream fs = new FileStream(filename,FileMode.Open,FileAccess.Read);
+            CProgram p;
+            try
+            {
+                BinarySerializer ser = new BinarySerializer();
+                p = (CProgram)ser.Deserialize(fs);
+            }
+            finally
+            {
+                fs.Close();
+            }
             return p;
         }  
 
@@ -79,9 +86,16 @@ namespace PLCSketch
             // encoding as the current program. Unlike the FBD version, any exception here reaches
             // the caller.
             FileStream fs = new FileStream(FileName,FileMode.OpenOrCreate,FileAccess.ReadWrite);
-            BinarySerializer ser = new BinarySerializer();
-            CProgram p = (CProgram)ser.Deserialize(fs);
-            fs.Close();
+            CProgram p;
+            try
+            {
+                BinarySerializer ser = new BinarySerializer();
+                p = (CProgram)ser.Deserialize(fs);
+            }
+            finally
+            {
+                fs.Close();
+            }
             
             MemoryStream mspOld = new MemoryStream();
             MemoryStream mspNew = new MemoryStream();
