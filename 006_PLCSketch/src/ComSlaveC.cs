@@ -146,8 +146,8 @@ namespace PLCSketch
 			{
 				if (PrimitiveModule.ConfigurationBuffer.Length > 26)
 				{
-					// WdtT2 uses bytes 23-24 in the extended layout.
-					int o = 23; byte[] b = System.BitConverter.GetBytes(value); PrimitiveModule.ConfigurationBuffer[o] = b[0]; PrimitiveModule.ConfigurationBuffer[o + 1] = b[1];
+					// WdtT2 uses bytes 28-29 in the extended layout.
+					int o = 28; byte[] b = System.BitConverter.GetBytes(value); PrimitiveModule.ConfigurationBuffer[o] = b[0]; PrimitiveModule.ConfigurationBuffer[o + 1] = b[1];
 				}
 				WdtT2Save = value;
 			}

@@ -303,6 +303,17 @@ namespace Embedded.Tests.PLCSketchModel
             Assert.Equal(2, bit);
         }
 
+        // A serial slave with the watchdog keeps WdtT2 in bytes 28-29, clear of the bit mask at 24.
+        [Fact]
+        public void SlaveWatchdogTimeKeepsTheBitNumber()
+        {
+            ComSlaveC slave = ComSlaveC.CreateForLibrary();
+            slave.BitNumber = 5;
+            slave.WdtT2 = 100;
+            Assert.Equal(5, slave.BitNumber);
+            Assert.Equal(100, BitConverter.ToUInt16(slave.PrimitiveModule.ConfigurationBuffer, 28));
+        }
+
         // Adding a PLC writes its family's default Linker.lin and reads the memory map from it.
         [Fact]
         public void NewPLCGetsTheDefaultLinkerFileAndItsMemoryMap()
