@@ -1620,6 +1620,8 @@ namespace PLCSketch
             newanalognode.Address = this.PrimitiveModule.SetpointsBufferAddress + 14;
             newanalognode.SamplingTime = sampling_time;
 
+            CodeBlock.FillBlockAnalogNodeXaml(newanalognode, type, this);
+
             nodegroup.AddNode(newanalognode);
             #endregion
 
