@@ -943,6 +943,7 @@ namespace PLCSketch
             newanalognode.Address = PrimitiveModule.SetpointsBufferAddress + 14;
             newanalognode.SamplingTime = samplingtime;
 
+            FillBlockAnalogNodeXaml(newanalognode, type, this);
             newgroup.AddNode(newanalognode);
 
 
