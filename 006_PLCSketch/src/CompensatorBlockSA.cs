@@ -564,6 +564,7 @@ namespace PLCSketch
 				FillEUY(newanalognode);
 				newanalognode.Address =PrimitiveModule.SetpointsBufferAddress + 14;
 				newanalognode.SamplingTime = lthreshold;
+				CodeBlock.FillBlockAnalogNodeXaml(newanalognode, type, this);
 				hmicontainer.AddNode(newanalognode);
 			}
 			{
