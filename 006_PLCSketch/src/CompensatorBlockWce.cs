@@ -1127,6 +1127,7 @@ namespace PLCSketch
 			FillEUY(n);
 			n.Address = PrimitiveModule.SetpointsBufferAddress + 20;
 			n.SamplingTime = samplingTime;
+			FillBlockAnalogNodeXaml(n, type, this);
 			ng.AddNode(n);
 			// x5
 			p = GetPin("X");
