@@ -1136,6 +1136,7 @@ namespace PLCSketch
                 controlla = false;
                 foreach (SharedMemoryVariable var in this.m_project.SharedVariables.Variables)
                 {
+                    controlla = false;
                     foreach (PLC plc in this.m_project.PLCs)
                     {
                         if (var.Source == plc.Code)
@@ -2619,7 +2620,7 @@ namespace PLCSketch
 
                         if (b.SubDiagram != null)
                         {
-                            this.ScheduleFBDBlocks(plc, diagram, ISCs, ref nextISCtoinsert, ref primitivemodules);
+                            this.ScheduleFBDBlocks(plc, b.SubDiagram, ISCs, ref nextISCtoinsert, ref primitivemodules);
                         }
                     }
                 }
@@ -3661,7 +3662,7 @@ namespace PLCSketch
                             }
                             else
                             {
-                                remainder = v.Address.Substring(arealen + 1, v.Address.Length - v.Address.IndexOf(".", arealen + 1) - 1);
+                                remainder = v.Address.Substring(arealen + 1, v.Address.IndexOf(".", arealen + 1) - arealen - 1);
                                 v.AbsoluteAddress = areaoffsetb[t] + System.Convert.ToInt32(remainder);
                                 v.Bit = System.Convert.ToByte(v.Address.Substring(v.Address.Length - 1, 1));
                             }
@@ -3745,9 +3746,10 @@ namespace PLCSketch
                                 // 1000 gives 2, 1500 gives 1, and any other value gives 0.
                                 for (int i = 0; i < Math.Min(board.ADCs.Count, 8); i++)
                                 {
-                                    if (padc.AverageTime(plc) == 500) { buffer[sampleindex] |= 0x03; }
-                                    else if (padc.AverageTime(plc) == 1000) { buffer[sampleindex] |= 0x02; }
-                                    else if (padc.AverageTime(plc) == 1500) { buffer[sampleindex] |= 0x01; }
+                                    ADC adci = board.ADCs[i] as ADC;
+                                    if (adci.AverageTime(plc) == 500) { buffer[sampleindex] |= (byte)shift; }
+                                    else if (adci.AverageTime(plc) == 1000) { buffer[sampleindex] |= (byte)(shift & 0xAA); }
+                                    else if (adci.AverageTime(plc) == 1500) { buffer[sampleindex] |= (byte)(shift & 0x55); }
                                     else { buffer[sampleindex] |= 0x00; }
 
                                     shift <<= 2;
@@ -4623,7 +4625,7 @@ namespace PLCSketch
                         
                         if (b.SubDiagram != null)
                         {
-                            this.ScheduleFBDBlocks(plc, diagram, ISCs, ref nextISCtoinsert, ref primitivemodules);
+                            this.ScheduleFBDBlocks(plc, b.SubDiagram, ISCs, ref nextISCtoinsert, ref primitivemodules);
                         }
                     }
                 }
@@ -5464,7 +5466,7 @@ namespace PLCSketch
 
                     if (b.SubDiagram != null)
                     {
-                        this.ScheduleFBDBlocksDDCWce(plc, diagram, ref nextISCtoinsert, ref primitivemodules);
+                        this.ScheduleFBDBlocksDDCWce(plc, b.SubDiagram, ref nextISCtoinsert, ref primitivemodules);
                     }
                 }
             }//foreach
@@ -5723,7 +5725,7 @@ namespace PLCSketch
 
                         if (b.SubDiagram != null)
                         {
-                            this.ScheduleFBDBlocks(plc, diagram, ISCs, ref nextISCtoinsert, ref primitivemodules);
+                            this.ScheduleFBDBlocks(plc, b.SubDiagram, ISCs, ref nextISCtoinsert, ref primitivemodules);
                         }
                     }
                 }

@@ -235,6 +235,15 @@ namespace Embedded.Tests.PLCSketchModel
             Rebuild(new DDCWce(), AddBlockWce.CreateForLibrary(), -1);
         }
 
+        // A block with a sub-diagram has it scheduled after itself (an empty one adds nothing).
+        static void RebuildWithASubDiagram()
+        {
+            TimerBlock timer = TimerBlock.CreateForLibrary(TimerBlock.TimerTypes.Type01);
+            timer.Setpoint = 1234;
+            timer.SubDiagram = new Diagram();
+            Rebuild(new PLC(), timer, 14);
+        }
+
         [Fact]
         public void ModuloProjectCompilesATimerIntoItsHexFiles()
         {
@@ -263,6 +272,12 @@ namespace Embedded.Tests.PLCSketchModel
         public void DDCWceProjectCompilesAnAdderIntoItsHexFiles()
         {
             InOwnDomain(RebuildDDCWce);
+        }
+
+        [Fact]
+        public void BlockWithASubDiagramCompiles()
+        {
+            InOwnDomain(RebuildWithASubDiagram);
         }
 
         // The rules the variable areas rest on: first fit (a freed block or bit is taken again,
