@@ -1311,8 +1311,8 @@ namespace PLCSketch
             p = GetPin("FUP");
             if (p.Hide)
             {
-                // After either branch, p is the AL pin, so FCUp and MaskFCUp are taken from that
-                // pin's address and bit.
+                // In this branch p ends as the AL pin, so FCUp and MaskFCUp are taken from that
+                // pin's address and bit. In the other branch p ends as the FUP pin.
                 p = GetPin("AL");
                 AL = DummyTrueAddress;
                 MaskAL = DummyTrueBit;
@@ -1330,6 +1330,7 @@ namespace PLCSketch
                 MaskAL = p.Bit;
                 // I bit: 0x01 mode, 0x02 second 4 pins
                 PrimitiveModule.ConfigurationBuffer[8] |= 0x02;
+                p = GetPin("FUP");
             }
             FCUp = p.AbsoluteAddress;
             MaskFCUp = p.Bit;
