@@ -388,8 +388,7 @@ namespace PLCSketch.Controls
         protected override void OnMouseDown(MouseEventArgs e)
         {
             // The last mouse-down position is kept so the expand and collapse handlers can see
-            // where the click landed. Expand or collapse triggered from the keyboard also tests
-            // this old position.
+            // where the click landed. Expand or collapse while the left button is up ignores it.
             this.ExpandPoint = e.Location;
             base.OnMouseDown(e);
         }
@@ -400,7 +399,7 @@ namespace PLCSketch.Controls
             // A click more than 14 pixels right of the node's left bound cancels the toggle. For
             // example, with Left = 40, a click at X = 60 cancels it, so double-clicking the label
             // never expands or collapses.
-            if (this.ExpandPoint.X > (e.Node.Bounds.Left + 14))
+            if ((Control.MouseButtons & System.Windows.Forms.MouseButtons.Left) != 0 && this.ExpandPoint.X > (e.Node.Bounds.Left + 14))
             {
                 // cancel the collapse operation
                 e.Cancel = true;
@@ -411,7 +410,7 @@ namespace PLCSketch.Controls
 
         protected override void OnBeforeExpand(TreeViewCancelEventArgs e)
         {
-            if (this.ExpandPoint.X > (e.Node.Bounds.Left + 14))
+            if ((Control.MouseButtons & System.Windows.Forms.MouseButtons.Left) != 0 && this.ExpandPoint.X > (e.Node.Bounds.Left + 14))
             {
                 // cancel the expand operation
                 e.Cancel = true;
