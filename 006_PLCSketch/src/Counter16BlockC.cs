@@ -93,6 +93,7 @@ namespace PLCSketch
             set
             { if (value == CounterTypes.DOWN)
                 {   GetPin("UP").Hide = true;
+                    GetPin("DW").Hide = false;
                     PrimitiveModule.ConfigurationBuffer[0] |= 0x04;
                     ImageResource = "IMG_COUNTER_DOWN";
                     return;
