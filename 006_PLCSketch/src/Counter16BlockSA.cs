@@ -42,6 +42,7 @@ namespace PLCSketch {
 				// exist before it is called.
 				if (value == CounterTypes.DOWN) {
 					GetPin("UP").Hide = true;
+					GetPin("DW").Hide = false; //DN
 					PrimitiveModule.ConfigurationBuffer[8] |= 0x04;
 					ImageResource = "IMG_COUNTER_DOWN";
 				} else {
@@ -221,11 +222,13 @@ namespace PLCSketch {
 			AddressS = pin.AbsoluteAddress;
 			MaskS = pin.Bit;
 			
-			// Writes UP again with the pin address even when the pin is hidden, replacing the
-			// dummy-true values written above.
+			// Writes UP again with the pin address only when the pin is shown, keeping the
+			// dummy-true values written above for a hidden pin.
 			pin = GetPin("UP");
-			AddressUP = pin.AbsoluteAddress;
-			MaskUP = pin.Bit;
+			if (!pin.Hide) {
+				AddressUP = pin.AbsoluteAddress;
+				MaskUP = pin.Bit;
+			}
 
 			pin = GetPin("PR");
 			// A hidden PR pin means the setpoint is internal, so the Setpoint value goes into the
