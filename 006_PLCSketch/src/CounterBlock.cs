@@ -87,11 +87,11 @@ namespace PLCSketch
 				return( CounterTypes.UP );
 			}
 			set{
-				// The DOWN branch returns early, so DW keeps whatever Hide state it had before and
-				// bit 2 stays set.
+				// The DOWN branch returns early, so bit 2 stays set.
 				if( value == CounterTypes.DOWN )
 				{
 					GetPin( "UP" ).Hide = true;
+					GetPin( "DW" ).Hide = false;
 					this.PrimitiveModule.ConfigurationBuffer[ 8 ] |= 0x04;
 					ImageResource = "IMG_COUNTER_DOWN";
 					return;
@@ -301,11 +301,14 @@ namespace PLCSketch
 			this.AddressS = pin.AbsoluteAddress;
 			this.MaskS = pin.Bit;
 
-			// UP is written again from the pin itself, so this overrides the dummy-true value
-			// chosen above when UP is hidden.
+			// UP is written again from the pin itself only when it is visible, so the dummy-true
+			// value chosen above when UP is hidden is kept.
 			pin = GetPin("UP");
-			this.AddressUP = pin.AbsoluteAddress;
-			this.MaskUP = pin.Bit;
+			if(!pin.Hide)
+			{
+				this.AddressUP = pin.AbsoluteAddress;
+				this.MaskUP = pin.Bit;
+			}
 			
 			pin = GetPin("PR");
 			// A hidden PR pin means the setpoint is internal: the Setpoint value itself then goes
