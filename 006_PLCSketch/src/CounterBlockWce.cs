@@ -351,10 +351,13 @@ namespace PLCSketch
 						
 
 			// This writes bytes 24..28 a second time with the UP pin's own address and bit,
-			// replacing the dummy values set above when UP is hidden.
+			// only when UP is visible, so the dummy values set above stay when UP is hidden.
 			p = GetPin("UP");
-			AddressUP=p.AbsoluteAddress;
-			MaskUP=p.Bit;
+			if (!(p.Hide))
+			{
+				AddressUP=p.AbsoluteAddress;
+				MaskUP=p.Bit;
+			}
 			p = GetPin("PR");
 			if (p.Hide)
 			{
