@@ -94,9 +94,9 @@ namespace PLCSketch
                 if (structtype.Atoms.Count > 16)
                 {
                     boolstruct = false;
+                    structtype = null;
                 }
-
-                if (structtype.Atoms.Count == oldlist.Count)
+                else if (structtype.Atoms.Count == oldlist.Count)
                 {
                     for (int I = 0; I < oldlist.Count; I++)
                     {
