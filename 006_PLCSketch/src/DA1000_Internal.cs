@@ -21,7 +21,7 @@ namespace PLCSketch
             Remote = false;
             Internal = false;
             Image = "IMG_PLC_IO44";
-            // The slot mask is set only in this parameterless constructor.
+            // The slot mask is set in both constructors.
             SlotMask = 0x40;
             ReadMessage = true;
             WriteMessage = true;
@@ -37,6 +37,7 @@ namespace PLCSketch
             ReadMessage = true;
             WriteMessage = true;
             Image = "IMG_PLC_IO44";
+            SlotMask = 0x40;
 
             AddDI();
             AddDI();
