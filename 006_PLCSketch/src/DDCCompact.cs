@@ -1287,10 +1287,9 @@ namespace PLCSketch
 							else
 							{
 								curvar.Address = "MTX" + "." + RXPointer.ToString();
-								// The stored address is AbsRX + RXPointer. AbsRX already grows by
-								// 8 per slave and RXPointer already includes CurSlave * 8, so the
-								// slave offset is counted twice.
-								curvar.AbsoluteAddress = AbsRX + RXPointer;
+								// The stored address is XRXAREA_ADDRESS + RXPointer, because
+								// RXPointer already includes the slave offset CurSlave * 8.
+								curvar.AbsoluteAddress = XRXAREA_ADDRESS + RXPointer;
 								RXPointer += curvar.ByteLen;
 							}
 
@@ -1324,9 +1323,9 @@ namespace PLCSketch
 							else
 							{
 								curvar.Address = "MRX" + "." + TXPointer.ToString();
-								// This TX-side address is also computed from AbsRX. AbsTX grows
-								// but is never read.
-								curvar.AbsoluteAddress = AbsRX + TXPointer;
+								// This TX-side address is also computed from XRXAREA_ADDRESS,
+								// because TXPointer already includes the slave offset.
+								curvar.AbsoluteAddress = XRXAREA_ADDRESS + TXPointer;
 								TXPointer += curvar.ByteLen;
 							}
 
@@ -1373,7 +1372,7 @@ namespace PLCSketch
 						else
 						{
 							curvar.Address = "MTX" + "." + RXPointer.ToString();
-							curvar.AbsoluteAddress = AbsRX + RXPointer;
+							curvar.AbsoluteAddress = XRXAREA_ADDRESS + RXPointer;
 							RXPointer += curvar.ByteLen;
 						}
 
@@ -1406,7 +1405,7 @@ namespace PLCSketch
 						else
 						{
 							curvar.Address = "MRX" + "." + TXPointer.ToString();
-							curvar.AbsoluteAddress = AbsRX + TXPointer;
+							curvar.AbsoluteAddress = XRXAREA_ADDRESS + TXPointer;
 							TXPointer += curvar.ByteLen;
 						}
 
@@ -1759,9 +1758,8 @@ namespace PLCSketch
 
 					coilob = new HMIDigitalNode();
 					// Each manual-override coil sits 8 above its auto/manual coil. After every
-					// group of 8, the base jumps by 16 to skip the manual coils of that group. The
-					// check tests i != 0, so the first jump happens after i = 8, and the first
-					// group gets 9 coils.
+					// group of 8, the base moves up by 8 to skip the manual coils of that group, so
+					// each group takes 16 coils. The jump happens after i = 7, 15 and 23.
 					coilob.Address = tret + i + 8;
 					coilob.Code = Code;
 					coilob.Len = 1;
@@ -1770,8 +1768,8 @@ namespace PLCSketch
 					coilob.Name = string.Format("DOM{0}", i + nsched + 1);
 					groupmanual.AddNode(coilob);
 
-					if (i != 0 && ((i % 8) == 0))
-						tret += 16;
+					if (((i + 1) % 8) == 0)
+						tret += 8;
 				}
 				group.AddNode(groupmanual);
 			}
@@ -1854,8 +1852,8 @@ namespace PLCSketch
 						}
 						else if (node is HMIBufferNode)
 						{
-							(node as HMIAnalogNode).Address = modios;
-							(node as HMIAnalogNode).Len = var.ByteLen / 2;
+							(node as HMIBufferNode).Address = modios;
+							(node as HMIBufferNode).Len = var.ByteLen / 2;
 							globalgroup.AddNode(node);
 						}
 						else if (node is HMIDigitalNode)
@@ -2060,8 +2058,8 @@ namespace PLCSketch
 
 					if (modios >= 0)
 					{
-						// Unlike globals, a BOOL with an odd byte length is not exempt here.
-						if (((var.ByteLen % 2) == 0))
+						// As with globals, a BOOL is exempt from the even byte length rule.
+						if (((var.ByteLen % 2) == 0) || (var.Type == Pin.Types.BOOL))
 						{
 							HMINode node = var.GenerateHMINode(this, SchedulingMilliseconds(), HMI.ExportTypes.THIRD_PART, false);
 							if (node is HMIAnalogNode)
@@ -2098,8 +2096,8 @@ namespace PLCSketch
 		{
 			int temp = 0;
 			// The first nsched channels, those of the controller board, use the INT register
-			// range. The rest use MODBUS_REGS_AO + temp. temp is not reset, so the first expansion
-			// channel starts at an offset of nsched, not 0.
+			// range. The rest use MODBUS_REGS_AO + temp - nsched, so the first expansion
+			// channel starts at an offset of 0.
 			int nsched = (Boards.boardslist[0] as SmartBoard).DACs.Count;
 
 			HMIDigitalNode coilob;
@@ -2117,7 +2115,7 @@ namespace PLCSketch
 				if (temp < nsched)
 					node.Address = MODBUS_REGS_INT_AO + temp;
 				else
-					node.Address = MODBUS_REGS_AO + temp;
+					node.Address = MODBUS_REGS_AO + temp - nsched;
 				node.Len = 1;
 				node.EU = var.EU;
 				node.MinValue = var.MinValue;
@@ -2160,7 +2158,7 @@ namespace PLCSketch
 			}
 
 			// This manual-coil layout is the same as in the DO map, with 8 auto coils, their
-			// manual coils 8 above, and a jump of 16 per group. It reuses the DO coil constants.
+			// manual coils 8 above, and 16 coils per group. It reuses the DO coil constants.
 			int tret = MODBUS_COIL_DOAM;
 			for (int i = 0; i < 32; i++)
 			{
@@ -2182,8 +2180,8 @@ namespace PLCSketch
 				coilob.Name = string.Format("AOM{0}", i + nsched + 1);
 				groupmanual.AddNode(coilob);
 
-				if (i != 0 && ((i % 8) == 0))
-					tret += 16;
+				if (((i + 1) % 8) == 0)
+					tret += 8;
 			}
 
 			hmigroup.AddNode(groupmanual);
@@ -2204,7 +2202,7 @@ namespace PLCSketch
 				if (temp < nsched)
 					node.Address = MODBUS_REGS_INT_AI + temp;
 				else
-					node.Address = MODBUS_REGS_AI + temp;
+					node.Address = MODBUS_REGS_AI + temp - nsched;
 				node.Len = 1;
 				node.EU = var.EU;
 				node.MinValue = var.MinValue;
