@@ -173,7 +173,7 @@ namespace PLCSketch
             Remote = false;
             Internal = false;
             Image = "IMG_PLC_IO44_C";
-            // The slot mask is set only in this constructor, not in the one that takes a plc,
+            // The slot mask is set here and in the constructor that takes a plc,
             // which adds the I/O points.
             SlotMask = 0x40;
             ReadMessage = true;
@@ -190,6 +190,7 @@ namespace PLCSketch
             ReadMessage = true;
             WriteMessage = true;
             Image = "IMG_PLC_IO44_C";
+            SlotMask = 0x40;
 
             AddDI();
             AddDI();
