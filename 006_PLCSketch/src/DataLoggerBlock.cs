@@ -27,7 +27,7 @@ namespace PLCSketch
         public override System.Collections.ArrayList GetProperties()
         {
             // Both properties read from the backup working buffer and are read-only: Samples at
-            // address 2 as a DINT, and Index at address 4 as an INT.
+            // address 2 as a DINT, and Index at address 6 as an INT.
             ArrayList arr = new ArrayList();
 
             Property p;
@@ -43,7 +43,7 @@ namespace PLCSketch
             p = new Property();
             p.MemoryArea = Property.MemoryAreas.WORKBACKUPBUFFER_AREA;
             p.Name = "Index";
-            p.Address = 4;
+            p.Address = 6;
             p.Type = RalroVio.Controls.Pin.Types.INT;
             p.ReadOnly = true;
             p.Remark = "Index";
@@ -145,7 +145,7 @@ namespace PLCSketch
             dataNode.Export = true;
             dataNode.Name = "BKWorkbuffer";
             // The 6 bytes start 2 bytes into the backup working buffer. This covers the addresses
-            // 2 and 4 used by the Samples and Index properties.
+            // 2 and 6 used by the Samples and Index properties.
             dataNode.Len = 6;
             dataNode.AccessRights = HMI.AccessRights.READABLE;
             dataNode.Remark = "";
