@@ -190,7 +190,7 @@ namespace PLCSketch
 
                         MaxPossibleLeftShifts = 0; MinPossibleLeftShifts = 0; MaxLeftShifts = 0; MinLeftShifts = 0; 
 
-                        while ((Factor * (double)(Max) * ShiftLeft < 2147483647) && MaxPossibleLeftShifts < 8)
+                        while ((System.Math.Abs(Factor * (double)(Max) * ShiftLeft) < 2147483647) && MaxPossibleLeftShifts < 8)
                         {
                             ShiftLeft = ShiftLeft * 10;
                             MaxPossibleLeftShifts++;
@@ -198,7 +198,7 @@ namespace PLCSketch
                         MaxPossibleLeftShifts--;
                         ShiftLeft = 1;
 
-                        while ((Factor * (double)(Min) * ShiftLeft < 2147483647) && MinPossibleLeftShifts < 8)
+                        while ((System.Math.Abs(Factor * (double)(Min) * ShiftLeft) < 2147483647) && MinPossibleLeftShifts < 8)
                         {
                             ShiftLeft = ShiftLeft * 10;
                             MinPossibleLeftShifts++;
@@ -207,7 +207,7 @@ namespace PLCSketch
 
                         ShiftLeft = 1;
 
-                        while ((Factor * (double)(Max) * ShiftLeft + Offset * ShiftLeft < 2147483647) && MaxLeftShifts < 8)
+                        while ((System.Math.Abs(Factor * (double)(Max) * ShiftLeft + Offset * ShiftLeft) < 2147483647) && MaxLeftShifts < 8)
                         {
                             ShiftLeft = ShiftLeft * 10;
                             MaxLeftShifts++;
@@ -216,7 +216,7 @@ namespace PLCSketch
 
                         ShiftLeft = 1;
 
-                        while ((Factor * (double)(Min) * ShiftLeft + Offset * ShiftLeft < 2147483647) && MinLeftShifts < 8)
+                        while ((System.Math.Abs(Factor * (double)(Min) * ShiftLeft + Offset * ShiftLeft) < 2147483647) && MinLeftShifts < 8)
                         {
                             ShiftLeft = ShiftLeft * 10;
                             MinLeftShifts++;
@@ -451,10 +451,11 @@ namespace PLCSketch
             string first;
             string second;
 
+            string expr = Formula.Trim() == "" ? "Me" : Formula;
             oParser.AddVariable("Me", MinValue);
-            double valMin = oParser.Evaluate(Formula);
+            double valMin = oParser.Evaluate(expr);
             oParser.SetVariableValue("Me", MaxValue);
-            double valMax = oParser.Evaluate(Formula);
+            double valMax = oParser.Evaluate(expr);
 
             first = System.String.Format(Format + this.EU, valMin);
             second = System.String.Format(Format + this.EU, valMax);
@@ -595,12 +596,10 @@ namespace PLCSketch
 
         #region GetBuffer
         /// <summary>
-        /// Zeroes the buffer before returning it, so the caller gets an empty block, not the
-        /// computed one.
+        /// Returns the block computed by the last CalcBuffer call.
         /// </summary>
         public byte[] GetBuffer()
         {
-            System.Array.Clear(m_buffer, 0, m_buffer.Length);
             return m_buffer;
         }
         #endregion
