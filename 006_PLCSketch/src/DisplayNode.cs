@@ -519,6 +519,10 @@ namespace PLCSketch
                     // on the panel.
                     buffer[i] = (byte)0;
                 }
+                else if (s[i] == 0)
+                {
+                    buffer[i] = 0;
+                }
                 else
                 {
                     buffer[i] = (byte)32;
@@ -537,7 +541,7 @@ namespace PLCSketch
             
             // An existing copy followed by its terminator is reused, and this also matches the
             // tail of a longer string. Offsets above 65535 wrap when cast to ushort.
-            int pos = m_string.IndexOf(str + '\0');
+            int pos = m_string.IndexOf(str + '\0', StringComparison.Ordinal);
             if (pos == -1)
             {
                 pos = m_string.Length;

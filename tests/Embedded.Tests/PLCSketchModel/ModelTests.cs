@@ -442,6 +442,20 @@ namespace Embedded.Tests.PLCSketchModel
             Assert.Equal(first.MyAddress + first.NodeLenToWrite, second.MyAddress);
         }
 
+        // The panel string pool: each string once, each ending in its 0, for old and new panels.
+        [Fact]
+        public void PanelStringPoolKeepsItsTerminators()
+        {
+            StringAllocator pool = new StringAllocator();
+            Assert.Equal(0, pool.AddString("Temp"));
+            Assert.Equal(5, pool.AddString("Hum"));
+            Assert.Equal(0, pool.AddString("Temp"));
+            Assert.Equal(9, pool.AddString("Te"));
+            byte[] expected = System.Text.Encoding.ASCII.GetBytes("Temp\0Hum\0Te\0");
+            Assert.Equal(expected, pool.GetBuffer(false));
+            Assert.Equal(expected, pool.GetBuffer(true));
+        }
+
         // The composers list their boards by class name and make the dropped one by reflection:
         // each name must name a board class.
         [Fact]
