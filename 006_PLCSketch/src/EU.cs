@@ -1019,8 +1019,8 @@ namespace PLCSketch
             {
                 //Invertire i punti perchè decrescenti 
                 Array.Reverse(val);
-                Array.Reverse(a);
-                Array.Reverse(b);
+                Array.Reverse(a, 0, a.Length - 1);
+                Array.Reverse(b, 0, b.Length - 1);
             }
 
             

@@ -386,6 +386,22 @@ namespace Embedded.Tests.PLCSketchModel
             finally { AppDomain.CurrentDomain.TypeResolve -= program; }
         }
 
+        // A curve whose raw X falls is turned round whole: each segment keeps its own line.
+        [Fact]
+        public void FallingCurveKeepsEachSegmentsLine()
+        {
+            EU eu = new EU { FormulaX = "Me", FormulaXInv = "Me", FormulaY = "Me", FormulaYInv = "Me", MinXValue = 20, MaxXValue = 100 };
+            eu.AddRange(new double[] { 100, 50, 20 }, new double[] { 0, 10, 40 });
+            double[] val, a, b;
+            ushort min, max;
+            eu.GetTable(out val, out a, out b, out min, out max);
+            Assert.Equal(new double[] { 20, 50, 100 }, val);
+            Assert.Equal(-1, a[0], 6);
+            Assert.Equal(60, b[0], 6);
+            Assert.Equal(-0.2, a[1], 6);
+            Assert.Equal(20, b[1], 6);
+        }
+
         // Project.Save writes the project and each PLC folder; Project.Load reads each Plc.cfg
         // back with PLC.Load (the serializer picks the concrete class) and the programs by name.
         // (Project.Load itself goes on to the WPF supervision project, which Mono can't load.)
