@@ -155,7 +155,7 @@ namespace PLCSketch
         /// </summary>
         public override void Save(string filename)
         {
-            FileStream fs = new FileStream(filename,FileMode.OpenOrCreate,FileAccess.Write);
+            FileStream fs = new FileStream(filename,FileMode.Create,FileAccess.Write);
             BinarySerializer ser = new BinarySerializer();            
             ser.Serialize(fs,this);
             fs.Close();
@@ -166,10 +166,17 @@ namespace PLCSketch
         /// </summary>
         public static FBDProgram Load(string filename)
         {
-            FileStream fs = new FileStream(filename,FileMode.OpenOrCreate,FileAccess.ReadWrite);
-            BinarySerializer ser = new BinarySerializer();
-            FBDProgram p = (FBDProgram)ser.Deserialize(fs);
-            fs.Close();
+            FileStream fs = new FileStream(filename,FileMode.Open,FileAccess.Read);
+            FBDProgram p;
+            try
+            {
+                BinarySerializer ser = new BinarySerializer();
+                p = (FBDProgram)ser.Deserialize(fs);
+            }
+            finally
+            {
+                fs.Close();
+            }
                         
             // Diagrams are reattached to their program and finished after deserialization. Before
             // this step they have no Parent.
@@ -192,9 +199,16 @@ namespace PLCSketch
                 // The saved file is read back and both objects are re-serialized with the same
                 // serializer, so only serialized members are compared byte by byte.
                 FileStream fs = new FileStream(FileName,FileMode.OpenOrCreate,FileAccess.ReadWrite);
-                BinarySerializer ser = new BinarySerializer();
-                FBDProgram p = (FBDProgram)ser.Deserialize(fs);
-                fs.Close();
+                FBDProgram p;
+                try
+                {
+                    BinarySerializer ser = new BinarySerializer();
+                    p = (FBDProgram)ser.Deserialize(fs);
+                }
+                finally
+                {
+                    fs.Close();
+                }
                 
                 MemoryStream mspOld = new MemoryStream();
                 MemoryStream mspNew = new MemoryStream();
@@ -605,7 +619,7 @@ namespace PLCSketch
                                     {
                                         AllocateAllPinsFromPin(p);
                                     }
-                                    else
+                                    else if (p.Connected && p.Connection != null)
                                     {
                                         Pin p_start = p.Connection.FindStartPin;
                                         p_start.Allocated = true;
