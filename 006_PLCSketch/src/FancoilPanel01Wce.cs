@@ -741,7 +741,7 @@ namespace PLCSketch
                 myDigital = new HMIDigitalNode();
                 HMINode.HMIID_SetPLCCode(ref myDigital.HMIID, plc.UniqueID);
                 HMINode.HMIID_SetBlockCode(ref myDigital.HMIID, UniqueID);
-                HMINode.HMIID_SetSubCode(ref myDigital.HMIID, 5);
+                HMINode.HMIID_SetSubCode(ref myDigital.HMIID, 6);
                 myDigital.Export = true;
 				myDigital.Name = "Yei";
             myDigital.Remark = ResStrings.STRING_FANCPANEL_ONOFF;
@@ -764,7 +764,7 @@ namespace PLCSketch
                 myDigital = new HMIDigitalNode();
                 HMINode.HMIID_SetPLCCode(ref myDigital.HMIID, plc.UniqueID);
                 HMINode.HMIID_SetBlockCode(ref myDigital.HMIID, UniqueID);
-                HMINode.HMIID_SetSubCode(ref myDigital.HMIID, 5);
+                HMINode.HMIID_SetSubCode(ref myDigital.HMIID, 7);
 				myDigital.Export = true;
 				myDigital.Name = "Ygood";
             myDigital.Remark = ResStrings.STRING_FANCPANEL_GOOD;
