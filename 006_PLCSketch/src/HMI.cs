@@ -445,7 +445,7 @@ namespace PLCSketch
                             // icon, and their children are still exported. After the composite has
                             // been added to the template, its name and the icon's first source tag
                             // get the suffix "_G".
-                            ExportSysCNET5_Recursive((HMINodeGroup)node, ref path, ref template); newtag.Name += "_G"; newicon.SourceTags[0] += "_G";
+                            ExportSysCNET5_Recursive((HMINodeGroup)node, ref path, ref template); if (newtag != null) newtag.Name += "_G"; if (newicon != null) newicon.SourceTags[0] += "_G";
                         }
                         else
                             if (node.Category == Categories.RONOFF_NODE)
@@ -454,7 +454,7 @@ namespace PLCSketch
                                 ExportSysCNET5_TemplateTagIcon_RONOFF((HMINodeGroup)node, out newtag, out newicon);
                                 if (newtag != null) template.Tags.Add(ref newtag);
                                 if (newicon != null) template.Icons.Add(ref newicon);
-                                ExportSysCNET5_Recursive((HMINodeGroup)node, ref path, ref template); newtag.Name += "_G"; newicon.SourceTags[0] += "_G";
+                                ExportSysCNET5_Recursive((HMINodeGroup)node, ref path, ref template); if (newtag != null) newtag.Name += "_G"; if (newicon != null) newicon.SourceTags[0] += "_G";
                             }
                             else
                                 if (node.Category == Categories.PONOFF_NODE)
@@ -465,7 +465,7 @@ namespace PLCSketch
                                     if (newicon != null) template.Icons.Add(ref newicon);
                                     // The PONOFF group does not recurse, so its children do not
                                     // become separate tags.
-                                    newtag.Name += "_G"; newicon.SourceTags[0] += "_G";
+                                    if (newtag != null) newtag.Name += "_G"; if (newicon != null) newicon.SourceTags[0] += "_G";
                                 }
                                 else
                                 {
