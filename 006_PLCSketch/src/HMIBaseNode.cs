@@ -267,10 +267,10 @@ namespace PLCSketch
 			LorleLor.Math.DoubleParser te = new LorleLor.Math.DoubleParser();
 
 			te.AddVariable("Me", this.MinValue);
-			// Evaluating Formula with an empty string is not guarded here, unlike MinFormulaValue.
-			double minvalue = te.Evaluate(this.Formula);
+			// MinFormulaValue and MaxFormulaValue return the raw limits when Formula is empty.
+			double minvalue = this.MinFormulaValue;
 			te.SetVariableValue("Me", this.MaxValue);
-			double maxvalue = te.Evaluate(this.Formula);
+			double maxvalue = this.MaxFormulaValue;
 			/// confronto la lunghezza con > valutando tutte le cifre a sx della virgola e numero dei decimali
 			string minstr = string.Format(Format+EU, minvalue);
 			string maxstr = string.Format(Format+EU, maxvalue);
