@@ -198,7 +198,7 @@ namespace PLCSketch
 			{
 				//Creo il file master txt con l'ordine delle variabili create.
                 
-				sw=new StreamWriter(subdirectory.FullName+@"\"+@"sort.txt");
+				sw=new StreamWriter(currentdirectory.Parent.FullName+@"\Time\"+@"sort.txt");
 				// Each line of sort.txt holds one library name in insertion order, and only names
 				// passed to files.Add appear. Files saved without that call are still present in
 				// the folder but are not listed here.
@@ -221,7 +221,7 @@ namespace PLCSketch
 				}
 			}
 
-			// The sort list for Master has already been written at this point, so the collection
+			// The sort list for Time has already been written at this point, so the collection
 			// is reset before the slot and slave files start adding their own names.
 			files.Clear();
 
