@@ -586,7 +586,7 @@ namespace PLCSketch
             // signed 16-bit value.
             eu.FormulaXInv = "Me*6553.5";            eu.FormulaY = "Me/327.67";
             eu.FormulaYInv = "Me*327.67";
-            eu.Name = "Voltmetro 0-10V";
+            eu.Name = "Voltmetro 0-10V (0 100%)";
             eu.AddRange(new double[] { 0, 10 }, new double[] { 0, 100 });
 
             eu.UnitX = "V";
@@ -607,7 +607,7 @@ namespace PLCSketch
             // Y is passed through unscaled. 0-10 V maps straight onto -32767 to 32767, so 5 V
             // reads as 0.
             eu.FormulaXInv = "Me*6553.5";            eu.FormulaY = "Me";
-            eu.FormulaYInv = "Me";            eu.Name = "Voltmetro 0-10V";
+            eu.FormulaYInv = "Me";            eu.Name = "Voltmetro 0-10V (-32767 32767)";
             eu.AddRange(new double[] { 0, 10 }, new double[] { -32767, 32767 });
 
             eu.UnitX = "V";
