@@ -218,8 +218,8 @@ namespace PLCSketch
         }
 
 		/// <summary>
-		/// The negation bits 2..4 are only ever set here, never cleared, so a pin that loses its
-		/// negation keeps its bit until byte 0 is rewritten.
+		/// The negation bits 2..4 are cleared and then set again here from the current pin shapes,
+		/// so a pin that loses its negation also loses its bit.
 		/// </summary>
 		public override void AnalyzePinAndFillCfgBuffer()
 		{
@@ -229,6 +229,7 @@ namespace PLCSketch
 				TimeToRun=100+PackedBlocks.Count*80;
 			}
 
+			PrimitiveModule.ConfigurationBuffer[0] &= 0xE3;
 			Pin pina=GetPin("A");
             AddressA = pina.AbsoluteAddress;
             MaskA = pina.Bit;
