@@ -117,7 +117,7 @@ namespace PLCSketch
 			// In the write frame this byte is 1, while the read frame leaves it at 0.
 			buf[c + 9] = 1;
 			buf[c + 10] = 0;
-			FillUpdateWMode(ref buf, 0);
+			FillUpdateWMode(ref buf, c);
 			messages = messages + 1;
 			return buf;
 			}
@@ -223,7 +223,7 @@ namespace PLCSketch
 			buf[c + 8] = 0;
 			buf[c + 9] = 1;
 			buf[c + 10] = 0;
-			FillUpdateWMode(ref buf, 0);
+			FillUpdateWMode(ref buf, c);
 			messages = messages + 1;
 			return buf;
 			}
