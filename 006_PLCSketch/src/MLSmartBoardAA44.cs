@@ -67,7 +67,7 @@ namespace PLCSketch
         public override byte[] GetDDCXI2CBuffers(ref int messages, ref IOPointerWce address)
         {
             int indexMsg = 0;
-            // The buffer has room for sixteen 16-byte messages, but only the first slot is
+            // The buffer has room for sixteen 16-byte messages, but only the first two slots are
             // written.
             byte[] returnbuffer = new byte[16 * 16];
 
@@ -108,6 +108,7 @@ namespace PLCSketch
             // are in place.
             FillPriorityMode(ref returnbuffer, indexMsg);
             messages++;
+            indexMsg += 16;
 
             //////////            
             //--- AI MESS ---
