@@ -28,11 +28,11 @@ namespace PLCSketch
             BoardID = 6;
             Image = "IMG_PLC_AA44";
 
-            // Channels 0 and 2 are created as INPUT_0_65535, but all four channels are later
+            // All four channels are created as INPUT_010V, and all four channels are later
             // marked INPUT_010V compatible.
-            AddADC(ADCSetting.ADCChannelType.INPUT_0_65535);
             AddADC(ADCSetting.ADCChannelType.INPUT_010V);
-            AddADC(ADCSetting.ADCChannelType.INPUT_0_65535);
+            AddADC(ADCSetting.ADCChannelType.INPUT_010V);
+            AddADC(ADCSetting.ADCChannelType.INPUT_010V);
             AddADC(ADCSetting.ADCChannelType.INPUT_010V);
             // The AddADC calls come first, so the four inputs take indexes 0 to 3 before the
             // outputs are added.
