@@ -456,6 +456,7 @@ namespace PLCSketch
 
 			if ((m_currentplc is DDCCompact) && 
 				((DDCCompact)m_currentplc).IsSlaveAsCPU && 
+				(((DDCCompact)m_currentplc).Boards.boardslist[0] is SmartBoard) &&
 				(((DDCCompact)m_currentplc).Boards.boardslist[0] as SmartBoard).IsGeneric)
 				isDDC19R1_4x = true;
 
@@ -513,11 +514,16 @@ namespace PLCSketch
 						try
 						{
 							Monitor.Enter(this.m_UpdateSyncro, ref writelock);	
-							// Unlike play, errors here are not caught, so an exception skips
-							// UpdateTreeIcons and the exit of DebugSemaphore.
+							// Unlike play, errors here are passed on, so an exception skips
+							// UpdateTreeIcons.
 							m_currentplc.StopPrograms();
 							System.Threading.Thread.Sleep(500);
 							GetPLCState(m_currentplc);
+						}
+						catch
+						{
+							Monitor.Exit(DebugSemaphore);
+							throw;
 						}
 						finally
 						{
