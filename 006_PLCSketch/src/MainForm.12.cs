@@ -242,9 +242,11 @@ namespace PLCSketch
             }
             catch (LorleLor.IO.IOException e)
             {
-                // This handler releases DebugSemaphore, so GetPLCState must only be called while
-                // the caller holds it; on success the lock is left held for the caller to release.
-                Monitor.Exit(DebugSemaphore);
+                // This handler releases DebugSemaphore while reporting, if the caller holds it, and
+                // takes it back before returning; the lock is left held for the caller to release.
+                bool held = Monitor.IsEntered(DebugSemaphore);
+                if (held)
+                    Monitor.Exit(DebugSemaphore);
 
                 // The error codes are matched by exact value; any code not listed falls to the
                 // generic communication error message below.
@@ -272,6 +274,9 @@ namespace PLCSketch
                         String.Format(App.Resources.GetString("DEBUG_ERROR_PLCCOMERROR"), plc.Name, plc.Code),
                         String.Format(App.Resources.GetString("DEBUG_CONTEXT_PLC"), plc.Name, plc.Code)));
                 }
+
+                if (held)
+                    Monitor.Enter(DebugSemaphore);
             }
         }
 
