@@ -434,7 +434,8 @@ namespace PLCSketch
                     {
                         if (plc is StandAlonePLC)
                         {
-                            debugger.AddUpdateData(cocode, plc.DIAGNOSTIC_ADDRESS, 2);
+                            debugger.AddUpdateData(cocode, 0x8000E0, 7);
+                            debugger.AddUpdateData(cocode, plc.DIAGNOSTIC_ADDRESS, 3);
                         }
                         else if (plc is DDCWce)
                         {
@@ -569,6 +570,8 @@ namespace PLCSketch
                     System.Threading.Thread.Sleep(20);
                     bool result = false;
                     Monitor.Enter(DebugSemaphore);
+                    try
+                    {
                     // Results are applied only if the controller polled in this pass is still the
                     // selected one. Otherwise the buffers belong to a different controller.
                     if ((m_currentplc != null) && (activecode == m_currentplc.Code))
@@ -628,7 +631,9 @@ namespace PLCSketch
                                             {
                                                 // With no formula, the engineering value is the raw
                                                 // value parsed back from its text.
-                                                listelem.eudblValue = Double.Parse(listelem.Value);
+                                                double parsedValue;
+                                                if (Double.TryParse(listelem.Value, out parsedValue))
+                                                    listelem.eudblValue = parsedValue;
                                                 listelem.euValue = listelem.Value;
                                             }
                                         }
@@ -1493,7 +1498,7 @@ namespace PLCSketch
 
                             // Backup diagnostics are added with a "(BK)" prefix after the current
                             // ones, so both sets appear in one list.
-                            buffer = debugger.GetData(cocode, plc.BKDIAGNOSTICSTART_ADDRESS, 8, out result);
+                            buffer = debugger.GetData(cocode, plc.BKDIAGNOSTICSTART_ADDRESS, 6, out result);
                             if (result)
                             {
                                 plc.DiagnosticCorrectUpdate = result;
@@ -2013,7 +2018,11 @@ namespace PLCSketch
                     {
                         System.Threading.Thread.Sleep(10);
                     }
+                    }
+                    finally
+                    {
                     Monitor.Exit(DebugSemaphore);
+                    }
                 }
                 // The UI refresh is posted to the form's thread without waiting, and runs even
                 // when no read was done.
