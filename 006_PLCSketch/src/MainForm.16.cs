@@ -39,17 +39,16 @@ namespace PLCSketch
 				{
 					try
 					{
-						// A failed bit write is swallowed, and the cell and watch below still take
-						// the typed text, so the list can show a value the controller never
-						// received.
+						// A failed bit write is swallowed, and the cell and watch take the typed
+						// text only once the write has succeeded.
 						App.Channel.SRBitMemory(plc.Code,watch.AbsoluteAddress,watch.Bit,(txtPropertyWatchModifier.Text=="1")?true:false); 
+						lswPropertyWatches.SelectedItems[0].SubItems[4].Text=txtPropertyWatchModifier.Text;
+						watch.Value=txtPropertyWatchModifier.Text;
+						watch.Modifyng=true;
 					}
 					catch
 					{
 					}
-					lswPropertyWatches.SelectedItems[0].SubItems[4].Text=txtPropertyWatchModifier.Text;
-					watch.Value=txtPropertyWatchModifier.Text;
-					watch.Modifyng=true;
 				}
 				else
 				{
@@ -192,7 +191,7 @@ namespace PLCSketch
 							txtPropertyWatchModifier.MaxLength=10;
 							break;
 						case Pin.Types.REAL:
-							txtPropertyWatchModifier.Filter=ExTextBox.Filters.SBYTE;
+							txtPropertyWatchModifier.Filter=ExTextBox.Filters.REAL;
 							txtPropertyWatchModifier.MaxLength=10;
 							break;
 					}					
@@ -221,16 +220,16 @@ namespace PLCSketch
 				{
 					try
 					{
-						// As in the property list, a failed bit write is ignored and the cell is
-						// still updated.
+						// As in the property list, the cell is updated only once the bit write
+						// has succeeded.
 						App.Channel.SRBitMemory(plc.Code,watch.AbsoluteAddress,watch.Bit,(txtWatchModifier.Text=="1")?true:false); 
+						lswWatches.SelectedItems[0].SubItems[4].Text=txtWatchModifier.Text;
+						watch.Value=txtWatchModifier.Text;
+						watch.Modifyng=true;
 					}
 					catch
 					{
 					}
-					lswWatches.SelectedItems[0].SubItems[4].Text=txtWatchModifier.Text;
-					watch.Value=txtWatchModifier.Text;
-					watch.Modifyng=true;
 				}
 				else
 				{
@@ -265,7 +264,10 @@ namespace PLCSketch
 								scontent=System.BitConverter.GetBytes(System.Convert.ToUInt32(this.txtWatchModifier.Value));
 								break;
 							case Pin.Types.REAL:
-								scontent=System.BitConverter.GetBytes((float.Parse(this.txtWatchModifier.Text,System.Globalization.CultureInfo.InvariantCulture)));
+								if(this.WatchModifierType==ModifierType.HEX)
+									scontent=System.BitConverter.GetBytes(System.Convert.ToUInt32(this.txtWatchModifier.Text,16));
+								else
+									scontent=System.BitConverter.GetBytes((float.Parse(this.txtWatchModifier.Text,System.Globalization.CultureInfo.InvariantCulture)));
 								break;
 							case Pin.Types.DT:
 								// DT and TOD are written as unsigned 32-bit values, and only this
