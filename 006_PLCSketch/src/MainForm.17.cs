@@ -685,8 +685,9 @@ namespace PLCSketch
 			}
 			
 			PLC plc = this.GetCurrentPLC();
-			if (plc != null)
-				plc.Master = true;
+			if (plc == null)
+				return;
+			plc.Master = true;
 			
 			this.Project.CompilerSettings.MasterPLCCode = plc.Code;
 			
