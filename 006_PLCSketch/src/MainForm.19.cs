@@ -20,7 +20,7 @@ namespace PLCSketch
                 HMI H = null;
 
                 // Selecting the HMI list node creates a new third-party HMI; selecting an existing
-                // HMI node reuses it. Any other selection leaves H null and the next line throws.
+                // HMI node reuses it. Any other selection leaves H null and nothing is created.
                 if ((trwExplorer.SelectedNode is HMIsNode))
                 {
                     H = CreateThirdPartHMI();
@@ -29,6 +29,8 @@ namespace PLCSketch
                 {
                     H = (trwExplorer.SelectedNode as HMITreeNode).Tag as HMI;
                 }
+                if (H == null)
+                    return;
 
                 // The whole HMI root is switched to Modbus TCP, which also affects points already
                 // present in a reused HMI.
@@ -244,9 +246,8 @@ namespace PLCSketch
 
                         DI = new HMIDigitalNode();
                         DI.AccessRights = HMI.AccessRights.READABLE;
-                        // This point takes the loop index as Code, while every other point in the
-                        // block uses 1.
-                        DI.Code = i;
+                        // Like every other point in the block, this point uses 1 as Code.
+                        DI.Code = 1;
                         DI.SamplingTime = 5000;
                         DI.Name = "Fault";
                         DI.Remark = "Guasto sensore o valvola";
