@@ -537,7 +537,14 @@ namespace PLCSketch
 			{
 				XmlSerializer test = new XmlSerializer (typeof(UpdateConfig));
 				MemoryStream strl = new MemoryStream (new UTF8Encoding().GetBytes(e.Result));
-				UpdateConfig updconf = test.Deserialize(strl) as UpdateConfig;
+				UpdateConfig updconf = null;
+				try
+				{
+					updconf = test.Deserialize(strl) as UpdateConfig;
+				}
+				catch (InvalidOperationException)
+				{
+				}
 				strl.Close();
 				if (updconf != null)
 				{
