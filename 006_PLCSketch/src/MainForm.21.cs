@@ -238,6 +238,14 @@ namespace PLCSketch
         btnDiagnosticCPU.Enabled = false;
         tlbSepDebug.Visible = true;
       }
+      else if(!e.CPUSelected)
+      {
+        m_debugselectedboard = null;
+        btnResetSlot.Visible = false;
+        btnDiagnosticSlave.Visible = false;
+        btnDiagnosticCPU.Enabled = true;
+        tlbSepDebug.Visible = false;
+      }
       // Selecting the CPU resets the view as if empty space had been clicked.
       if(e.CPUSelected)
       {
