@@ -120,14 +120,14 @@ namespace PLCSketch
                 int ii = -1;
                 int index = 0;
 
-                List<SelriVo.Designer.WPFSynoptic> syns = App.CurrentProject.WPFProject.Synoptics;
+                List<SelriVo.Designer.WPFSynoptic> syns = new List<SelriVo.Designer.WPFSynoptic>(App.CurrentProject.WPFProject.Synoptics);
                 syns.Reverse();
                 
                 foreach (var item in syns)
                 {
                     if (item.Area == synopticSelected.Area)
                     {
-                        ii = syns.Count - index;
+                        ii = syns.Count - index - 1;
                         break;
                     }
                     index++;
