@@ -183,7 +183,7 @@ namespace PLCSketch
                     // Libraries and diagnostic tabs are rebuilt only when the controller family
                     // changes. A stand-alone PLC has no Logs tab, so the tab is taken out here and
                     // put back in the branch below.
-                    if (oldplc is StandAlonePLC == false && m_currentplc is StandAlonePLC)
+                    if (m_currentplc is StandAlonePLC)
                     {
                         if (tab.Controls.Contains(tabLogs))
                             tab.Controls.Remove(tabLogs);
@@ -202,8 +202,11 @@ namespace PLCSketch
                         // Only the first matching family change runs. When a DDCCompact or DDCWce
                         // is entered from another family, only its library is loaded, and the Logs
                         // tab and diagnostic setup below are skipped.
-                        if (oldplc is DDCCompact == false && m_currentplc is DDCCompact)
-                            LoadLibraryDDCCompact();
+                        if (m_currentplc is DDCCompact)
+                        {
+                            if (oldplc is DDCCompact == false)
+                                LoadLibraryDDCCompact();
+                        }
                         else if (oldplc is DDCWce == false && m_currentplc is DDCWce)
                             LoadLibraryDDCWce();
                         else
