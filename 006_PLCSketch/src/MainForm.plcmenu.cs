@@ -815,13 +815,15 @@ namespace PLCSketch
                     if(isopen)
                         System.Threading.Monitor.Enter(DebugSemaphore);
 
-                    // If this call throws while the lock is held, the matching Exit below is
-                    // skipped.
-                    plc.SetClock(uisetclock.DateTime);
-
-                    // Unlock
-                    if(isopen)
-                        System.Threading.Monitor.Exit(DebugSemaphore);
+                    try {
+                        // The matching Exit below runs even if this call throws.
+                        plc.SetClock(uisetclock.DateTime);
+                    }
+                    finally {
+                        // Unlock
+                        if(isopen)
+                            System.Threading.Monitor.Exit(DebugSemaphore);
+                    }
 
                     App.AddOutputString(string.Format(
                         App.Resources.GetString("STRING_SETCLOCK_OK"),
