@@ -638,6 +638,7 @@ namespace PLCSketch
 					}
 
 					board.AdjustIO(nadc, ndac, ndi, ndo, null);
+					return System.Windows.Forms.DialogResult.OK;
 
 				}
 			}
