@@ -52,12 +52,13 @@ namespace PLCSketch
 			{
 				int nadc, ndac, ndi, ndo;
 
-				// Counts are zero during the limit checks, so those checks only compare current
-				// totals with the maxima; the board's counts are read afterwards.
-				nadc = 0;
-				ndac = 0;
-				ndi = 0;
-				ndo = 0;
+				// The change of the board's counts (its devices' counts less the channels it
+				// already has) is added to the current totals during the limit checks; the counts
+				// are read again afterwards.
+				nadc = comboard.GetSubADCn() - comboard.ADCs.Count;
+				ndac = comboard.GetSubDACn() - comboard.DACs.Count;
+				ndi = comboard.GetSubDIn() - comboard.DIs.Count;
+				ndo = comboard.GetSubDOn() - comboard.DOs.Count;
 
 				SmartBoardCOM comboard2 = comboard;
 
