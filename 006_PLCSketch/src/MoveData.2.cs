@@ -641,7 +641,7 @@ namespace PLCSketch
 
 			newInstance.PrimitiveModule.ConfigurationBuffer=new byte[18];
 			// The block is encoded as a clocked move, so the firmware treats it exactly like
-			// MOVECLOCKED with a table length of 1.
+			// MOVECLOCKED with a table of one element.
 			newInstance.MoveDataType=MoveDataTypes.MOVECLOCKED;
 			newInstance.BlockShape=Drawable.BlockShapes.CB_CENTERNEGEDGE;
 
@@ -649,7 +649,7 @@ namespace PLCSketch
 		}
 
 		/// <summary>
-		/// This does not check pin sizes. The length is fixed at 1, and the word-size flag comes
+		/// This does not check pin sizes. The length is X's byte length, and the word-size flag comes
 		/// from X's type alone.
 		/// </summary>
 		public override void AnalyzePinAndFillCfgBuffer() 
@@ -715,9 +715,9 @@ namespace PLCSketch
 
 			X=GetPin("X");
 			Y=GetPin("Y");
-			// This is one element, not one byte, since Word is 2 bytes. The firmware is expected
-			// to scale the length using bit 0 of byte 0.
-			TableLen=1; 
+			// One element is copied, stored as its byte length like the other kinds, since Word
+			// is 2 bytes.
+			TableLen=(byte)X.ByteLen; 
 			AddressX = X.AbsoluteAddress;AddressY=Y.AbsoluteAddress;
 		}
 	} // class
