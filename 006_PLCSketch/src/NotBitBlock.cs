@@ -80,8 +80,8 @@ namespace PLCSketch
 		public override void		AnalyzePinAndFillCfgBuffer ()
 		{		
 			// Forces the AND code (low bits 01) since this block never calls the gate setter from
-			// its own analysis; negation flags left from earlier runs are not cleared here.
-			PrimitiveModule.ConfigurationBuffer [8] |= 0x01;
+			// its own analysis; the output negation flag is cleared so the Y pin check below decides it.
+			PrimitiveModule.ConfigurationBuffer [8] = (byte) ((PrimitiveModule.ConfigurationBuffer [8] & 0xFC & ~(1 << 4)) | 0x01);
 
 			Pin p = GetPin ("A");
 			AddressA = p.AbsoluteAddress;
