@@ -67,10 +67,12 @@ namespace PLCSketch
             AddressY = pin.AbsoluteAddress;
             MaskY = pin.Bit;
 
-            // With any other shape the 0x10 flag is not cleared, so a flag set earlier stays in
+            // With any other shape the 0x10 flag is cleared, so a flag set earlier does not stay in
             // byte 8.
             if (pin.Shape == Pin.PinType.LowBitHigh)
                 PrimitiveModule.ConfigurationBuffer[8] = (Byte)(PrimitiveModule.ConfigurationBuffer[8] | 0x10);
+            else
+                PrimitiveModule.ConfigurationBuffer[8] = (Byte)(PrimitiveModule.ConfigurationBuffer[8] & 0xEF);
         }  
 
         #endregion
