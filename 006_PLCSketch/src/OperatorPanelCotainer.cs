@@ -41,8 +41,7 @@ namespace PLCSketch
         }
 
         /// <summary>
-        /// OpenOrCreate means a missing file is created empty before it is read, so deserializing a
-        /// new file goes through the catch and is rethrown.
+        /// Open requires the file to exist, so a missing file goes through the catch and is rethrown.
         /// </summary>
         internal static List<OperatorPanel> Load(string panelsFile)
         {
@@ -50,7 +49,7 @@ namespace PLCSketch
             FileStream fs = null;
             try
             {
-                fs = new FileStream(panelsFile, FileMode.OpenOrCreate, FileAccess.ReadWrite);
+                fs = new FileStream(panelsFile, FileMode.Open, FileAccess.Read);
                 OperatorPanelCotainer container = (OperatorPanelCotainer)new BinarySerializer().Deserialize(fs);
                 // Each panel must rebuild both its editing tree and its download tree before use.
                 foreach (OperatorPanel panel in container.Panels)
@@ -76,7 +75,7 @@ namespace PLCSketch
         }
 
         /// <summary>
-        /// Save swallows every error, so callers cannot tell a failed write from a successful one.
+        /// Save rethrows any error, so callers can tell a failed write from a successful one.
         /// </summary>
         internal static void Save(string filename, List<OperatorPanel> panels)
         {
@@ -89,9 +88,8 @@ namespace PLCSketch
 
             try
             {
-                // OpenOrCreate does not truncate, so writing content shorter than the old file
-                // leaves stale bytes at its end.
-                fs = new FileStream(filename, FileMode.OpenOrCreate, FileAccess.ReadWrite);
+                // Create truncates an existing file, so no stale bytes remain after shorter content.
+                fs = new FileStream(filename, FileMode.Create, FileAccess.ReadWrite);
 
                 BinarySerializer serializer = new BinarySerializer();
                 serializer.Serialize(fs, container);
@@ -99,7 +97,7 @@ namespace PLCSketch
             }
             catch
             {
-                return;
+                throw;
             }
             finally
             {
