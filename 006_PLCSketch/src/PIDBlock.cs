@@ -599,8 +599,8 @@ namespace PLCSketch
 			p.MaxValue=32767;
 
 			// Derivative ticks are DerivateLoop+1 loops long. With a 10 ms loop and DerivateLoop
-			// 4, this gives 10/(5*1000) = 0.002 s per unit.
-			float sp = this.PIDLoopMilliseconds() / ((this.DerivateLoop + 1) * 1000f);
+			// 4, this gives 10*5/1000 = 0.05 s per unit.
+			float sp = this.PIDLoopMilliseconds() * (this.DerivateLoop + 1) / 1000f;
 
 			p.InvFormula="Me/" + sp.ToString();
 			p.InvFormula = p.InvFormula.Replace(",", ".");
