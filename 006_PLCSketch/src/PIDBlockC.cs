@@ -79,13 +79,16 @@ namespace PLCSketch
 			{
 				Pin pin;
                 pin = GetPin("Y");
-				// Whatever value is passed, the setter forces Y to a UINT pin scaled as a
+				// Y takes the requested type; a UINT pin is scaled as a
 				// percentage: raw 0..65535 maps to 0..100.0 with one digit (32767 reads as 50.0).
-				pin.Type = Pin.Types.UINT;
-				pin.Formula = "Me/655.35";
-				pin.MinValue = 0;
-				pin.MaxValue = 65535;
-				pin.Digits = 1;
+				pin.Type = value;
+				if (value == Pin.Types.UINT)
+				{
+					pin.Formula = "Me/655.35";
+					pin.MinValue = 0;
+					pin.MaxValue = 65535;
+					pin.Digits = 1;
+				}
 			}
 		}
 		public bool EY
