@@ -140,9 +140,8 @@ namespace PLCSketch
 			}
 		}
 		/// <summary>
-		/// Raw byte 22 of the configuration buffer. The Td formulas in GetProperties divide the
-		/// loop time by (DerivateLoop + 1), so the full byte range 0..255 is allowed and a value of
-		/// 0 does not cause a division by zero.
+		/// Raw byte 22 of the configuration buffer. The Td formulas in GetProperties multiply the
+		/// loop time by (DerivateLoop + 1), so the full byte range 0..255 is allowed.
 		/// </summary>
 		public byte DerivateLoop
 		{ 
@@ -730,10 +729,10 @@ namespace PLCSketch
 			property.MinValue = 0; 
 			property.MaxValue = 32767; 
 			// The derivative runs every (DerivateLoop + 1) PID steps. For example, with a 500 ms
-			// loop and DerivateLoop = 1, the factor is 500/2000 = 0.25.
-			property.InvFormula = "Me/" + ((float)(this.PIDLoopMilliseconds()) / (float)((this.DerivateLoop + 1)* 1000)).ToString();
+			// loop and DerivateLoop = 1, the factor is 500*2/1000 = 1.
+			property.InvFormula = "Me/" + ((float)(this.PIDLoopMilliseconds()) * (this.DerivateLoop + 1) / 1000f).ToString();
 			property.InvFormula = property.InvFormula.Replace(",", ".");
-			property.Formula = "Me*" + ((float)(this.PIDLoopMilliseconds()) / (float)((this.DerivateLoop + 1)* 1000)).ToString();
+			property.Formula = "Me*" + ((float)(this.PIDLoopMilliseconds()) * (this.DerivateLoop + 1) / 1000f).ToString();
 			property.Formula = property.Formula.Replace(",", ".");;
 			property.Digits = 1; 
 			property.Deadband = 0;
@@ -1338,7 +1337,7 @@ namespace PLCSketch
 			bn.Export = true;
 			bn.Name = "Setpoints";
 			// The whole setpoint block is exchanged as raw bytes and polled every 10 s.
-			bn.Len = 17;
+			bn.Len = 19;
 			bn.AccessRights = HMI.AccessRights.READ_WRITE;
 			bn.Remark = "";
 			bn.SamplingTime = 10000;

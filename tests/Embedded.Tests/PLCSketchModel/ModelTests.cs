@@ -426,6 +426,46 @@ namespace Embedded.Tests.PLCSketchModel
             Assert.IsType<TimerBlock>(((Diagram)prg.Diagrams[0]).Blocks[0]);
         }
 
+        // A ROM constant's default is written whole into the constant area: the four bytes of an
+        // Int32 and the eight of an Int64, also past 32 bits.
+        [Fact]
+        public void RomConstantsAreWrittenWhole()
+        {
+            byte[] rom = new byte[12];
+            for (int i = 0; i < rom.Length; i++) rom[i] = 0xff;
+            PLC plc = new PLC();
+            plc.AllocateConstValue(new MemoryVariable { Name = "I", Type = Pin.Types.Int32, MemoryType = Variable.MemoryTypes.ROM, Address = "CV.0", DefaultValue = "1" }, ref rom);
+            plc.AllocateConstValue(new MemoryVariable { Name = "L", Type = Pin.Types.Int64, MemoryType = Variable.MemoryTypes.ROM, Address = "CV.4", DefaultValue = "4294967296" }, ref rom);
+            Assert.Equal(new byte[] { 1, 0, 0, 0, 0, 0, 0, 0, 1, 0, 0, 0 }, rom);
+        }
+
+        // A PID's Td counts derivative ticks of DerivateLoop+1 loops, as its setpoint dialogs
+        // convert it: the Td formula's factor is the Ti one's (one loop) times DerivateLoop+1.
+        [Fact]
+        public void PIDTdIsScaledByTheDerivativeTicks()
+        {
+            PLC plc = new PLC();
+            DDCWce wce = new DDCWce();
+            NewProject(plc, wce);
+            PIDBlock pid = PIDBlock.CreateForLibrary();
+            PIDBlockWce pidWce = PIDBlockWce.CreateForLibrary();
+            AddProgram(plc, "Main", pid);
+            AddProgram(wce, "Main", pidWce);
+            pid.DerivateLoop = 4;
+            pidWce.DerivateLoop = 4;
+            foreach (CodeBlock block in new CodeBlock[] { pid, pidWce })
+            {
+                double ti = 0, td = 0;
+                foreach (global::PLCSketch.Property p in block.GetProperties())
+                {
+                    if (p.Name == "Ti") ti = double.Parse(p.Formula.Substring(3), System.Globalization.CultureInfo.InvariantCulture);
+                    if (p.Name == "Td") td = double.Parse(p.Formula.Substring(3), System.Globalization.CultureInfo.InvariantCulture);
+                }
+                Assert.True(ti > 0, block.GetType().Name);
+                Assert.Equal(ti * 5, td, 4);
+            }
+        }
+
         [Fact]
         public void HMITreeOfAPLCHoldsItsNodes()
         {
