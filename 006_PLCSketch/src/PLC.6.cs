@@ -653,8 +653,8 @@ namespace PLCSketch
 				node.Variables.Add (var);
 				BaseNode.Panel_SetPLCCode (ref node.ID, UniqueID);
 				BaseNode.Panel_SetBlockCode (ref node.ID, 8389760 + index);
-				// In this method index is raised twice per DAC. Setpoints get 8389760 + 0, 2, 4
-				// and so on, and switches get 8390016 + 1, 3, 5 and so on.
+				// In this method index is raised once per DAC. Setpoints get 8389760 + 0, 1, 2
+				// and so on, and switches get 8390016 + 1, 2, 3 and so on.
 				index++;
 				string subname = dac.Name.Substring (3, dac.Name.Length - 3);
 				Variable variable = GetVariableByName ("AOM." + subname);
@@ -685,7 +685,6 @@ namespace PLCSketch
 					node2.Variables.Add (var);
 					BaseNode.Panel_SetPLCCode (ref node2.ID, UniqueID);
 					BaseNode.Panel_SetBlockCode (ref node2.ID, 8390016 + index);
-					index++;
 					variable = GetVariableByName ("SWAO." + subname);
 					var.Code = Code;
 					var.Address = variable.AbsoluteAddress;
@@ -701,6 +700,7 @@ namespace PLCSketch
 					node2.Remark = dac.Remark;
 					node2.String = "A/M " + dac.Name;
 					node2.AccessLevel = 1;
+					node2.Export = node2.Remark != "";
 
 					// The value field starts where its standard text ends within 24 characters.
 					// For example a 6-character text gives a start of 18.
@@ -760,7 +760,7 @@ namespace PLCSketch
 					var.ZeroText = variable.ZeroText;
 					var.AccessRights = HMI.AccessRights.WRITEABLE;
 					var.Type = variable.Type;
-					node.Name = doo.Name.Replace (".", "_");
+					node.Name = "AM_" + doo.Name.Replace (".", "_");
 					group.AddNode (node);
 					node.Remark = doo.Remark;
 					node.String = "A/M " + doo.Name;
@@ -795,11 +795,11 @@ namespace PLCSketch
 								// Program variables are sampled at ten times the program's
 								// scheduling period; for example a 100 ms program gives 1000.
 								HMINode hmination = variable.GenerateHMINode (this, prog.SchedulingMilliseconds () * 10, exporttype, page);
-								if (exporttype == HMI.ExportTypes.DISPLAY)
+								if (hmination != null && exporttype == HMI.ExportTypes.DISPLAY)
 								{
 									hmination.Export = hmination.Remark != "";
 								}
-								else
+								else if (hmination != null)
 								    hmination.Export = true;
 								if (hmination != null)
 								{
@@ -836,7 +836,7 @@ namespace PLCSketch
 							else
 							{
 								VariablesNode node = variable.GenerateDisplayNode (this);
-								node.Export = node.Remark != "";
+								if (node != null) node.Export = node.Remark != "";
 								
 								if (node != null)
 								{
@@ -899,10 +899,13 @@ namespace PLCSketch
 			if (variablecom != null)
 			{
 				HMINode hmination = variablecom.GenerateHMINode (this, 1000, exporttype, page);
-				hmination.Name = "COM";
-				hmination.Remark = "Problemi di Comunicazione";
-				hmination.Xaml = "";
-                hmigroup.AddNode(hmination);
+				if (hmination != null)
+				{
+					hmination.Name = "COM";
+					hmination.Remark = "Problemi di Comunicazione";
+					hmination.Xaml = "";
+					hmigroup.AddNode(hmination);
+				}
             }
         }
 
