@@ -197,9 +197,9 @@ namespace PLCSketch
 				ProgramsFile.Add (program.Name);
 				ProgramsFileTypes.Add (program.Type);
 			}
-			catch
+			catch(Exception ex)
 			{
-				;
+				App.AddError(new Error(ex.Message));
 			}
 		}
 		public byte[] FarmBuffer
@@ -594,6 +594,7 @@ namespace PLCSketch
 						retbuffer[index]=buffer[0];
 						retbuffer[index+1]=buffer[1];
 						retbuffer[index+2]=buffer[2];
+						retbuffer[index+3]=buffer[3];
 					
 					}
 					if(v.Type==Pin.Types.UInt32)
@@ -607,32 +608,41 @@ namespace PLCSketch
 						retbuffer[index]=buffer[0];
 						retbuffer[index+1]=buffer[1];
 						retbuffer[index+2]=buffer[2];
+						retbuffer[index+3]=buffer[3];
 					}
 					if(v.Type==Pin.Types.Int64)
 					{
 						byte[] buffer;
 						if(v.DefaultValue==null || v.DefaultValue=="")
-							buffer=new byte[4];
+							buffer=new byte[8];
 						else
-							buffer=BitConverter.GetBytes(int.Parse(v.DefaultValue));
+							buffer=BitConverter.GetBytes(long.Parse(v.DefaultValue));
 					
 						retbuffer[index]=buffer[0];
 						retbuffer[index+1]=buffer[1];
 						retbuffer[index+2]=buffer[2];
 						retbuffer[index+3]=buffer[3];
+						retbuffer[index+4]=buffer[4];
+						retbuffer[index+5]=buffer[5];
+						retbuffer[index+6]=buffer[6];
+						retbuffer[index+7]=buffer[7];
 
 					}
 					if(v.Type==Pin.Types.UInt64)
 					{
 						byte[] buffer;
 						if(v.DefaultValue==null || v.DefaultValue=="")
-							buffer=new byte[4];
+							buffer=new byte[8];
 						else
-							buffer=BitConverter.GetBytes(uint.Parse(v.DefaultValue));
+							buffer=BitConverter.GetBytes(ulong.Parse(v.DefaultValue));
 						retbuffer[index]=buffer[0];
 						retbuffer[index+1]=buffer[1];
 						retbuffer[index+2]=buffer[2];
 						retbuffer[index+3]=buffer[3];
+						retbuffer[index+4]=buffer[4];
+						retbuffer[index+5]=buffer[5];
+						retbuffer[index+6]=buffer[6];
+						retbuffer[index+7]=buffer[7];
 					}
 					if(v.Type==Pin.Types.Float)
 					{
