@@ -140,8 +140,13 @@ namespace PLCSketch
                         }
                         if (boardbyte != null)
                         {
-                            // This copy assumes boardbyte fits in the remaining space. A board
-                            // that overruns the 62-message buffer would make Array.Copy throw.
+                            // A board whose bytes would overrun the 62-message buffer is reported
+                            // and not copied.
+                            if (fitstmessage * (int)64 + boardbyte.Length > buffer.Length)
+                            {
+                                App.AddError(new Error(App.Resources.GetString("REBUILD_ERROR_I2C_MAXMESSAGES")));
+                                return buffer;
+                            }
                             Array.Copy(boardbyte, 0, buffer, fitstmessage * (int)64, boardbyte.Length);
                         }
                     }
@@ -346,6 +351,11 @@ namespace PLCSketch
                         }
                         if (boardbyte != null)
                         {
+                            if (fitstmessage * (int)64 + boardbyte.Length > buffer.Length)
+                            {
+                                App.AddError(new Error(App.Resources.GetString("REBUILD_ERROR_I2C_MAXMESSAGES")));
+                                return buffer;
+                            }
                             Array.Copy(boardbyte, 0, buffer, fitstmessage * (int)64, boardbyte.Length);
                         }
                     }
@@ -358,8 +368,8 @@ namespace PLCSketch
         #region Serial 
         /// <summary>
         /// Only ModbusDeviceCompact boards contribute. Each one's messages are placed at the
-        /// message index where it starts, times 32 bytes. This method has no cap check against
-        /// IOSERIAL_MAXMESSAGES.
+        /// message index where it starts, times 32 bytes. A board whose messages would pass
+        /// IOSERIAL_MAXMESSAGES is reported and not copied.
         /// </summary>
         public byte[] CreateSerialBuffer(out int messages, ref IOPointerWce ioaddress)
         {
@@ -380,6 +390,11 @@ namespace PLCSketch
                         boardbyte = b.GetDDCXSerialBuffers(((ModbusDeviceCompact)b).ComPort, ref messages, ref ioaddress);
                         if (boardbyte != null)
                         {
+                            if (fitstmessage * (int)IOSERIAL_MESSAGE_LEN + boardbyte.Length > buffer.Length)
+                            {
+                                App.AddError(new Error("Serial messages exceed the maximum of " + IOSERIAL_MAXMESSAGES.ToString()));
+                                return buffer;
+                            }
                             Array.Copy(boardbyte, 0, buffer, fitstmessage * (int)IOSERIAL_MESSAGE_LEN, boardbyte.Length);
                         }
                     }
