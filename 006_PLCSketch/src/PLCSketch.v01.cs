@@ -527,6 +527,7 @@ namespace PLCSketch
                     }
                     catch
                     {
+                        i++;
                         continue;
                     }
                 }
@@ -545,7 +546,7 @@ namespace PLCSketch
             CreateDirectory();
             try
             {
-                FileStream fileStream = new FileStream(ConfigurationFilePath, FileMode.OpenOrCreate, FileAccess.ReadWrite);
+                FileStream fileStream = new FileStream(ConfigurationFilePath, FileMode.Create, FileAccess.ReadWrite);
                 BinarySerializer serializer = new BinarySerializer();
                 serializer.Serialize(fileStream, this);
                 fileStream.Close();
@@ -628,6 +629,7 @@ namespace PLCSketch
                     }
                     catch
                     {
+                        i++;
                         continue;
                     }
                 }
