@@ -455,7 +455,7 @@ namespace PLCSketch
             BaseNode.Panel_SetPLCCode(ref vars.ID, plc.UniqueID);
             BaseNode.Panel_SetBlockCode(ref vars.ID, UniqueID);
             pinname = "Y";
-            BaseNode.Panel_SetSubCode(ref group.ID, (byte)PONOFF_SUBIDS.CODE_Y);
+            BaseNode.Panel_SetSubCode(ref vars.ID, (byte)PONOFF_SUBIDS.CODE_Y);
             vars.Remark=App.Resources.GetString("STRING_BLOCK_PONOFF_Y");
             vars.Name=pinname;
             vars.String="Stato";
@@ -1543,8 +1543,8 @@ namespace PLCSketch
                 // for Sunday.
                 node.Address = SetpointAddress + 224; //224: Offset di attivazione
                 node.Bit = 0;
-                node.ZeroText = "ON";
-                node.OneText = "OFF";
+                node.ZeroText = "OFF";
+                node.OneText = "ON";
                 node.SamplingTime=10000;
                 group.AddNode(node);
                 node = new HMIDigitalNode();
@@ -1561,8 +1561,8 @@ namespace PLCSketch
                 node.CanonicalType = RalroVio.Controls.Pin.Types.BOOLEAN;
                 node.Address = SetpointAddress + 224; //224: Offset di attivazione
                 node.Bit = 1;
-                node.ZeroText = "ON";
-                node.OneText = "OFF";
+                node.ZeroText = "OFF";
+                node.OneText = "ON";
                 node.SamplingTime=10000;
                 group.AddNode(node);
                 node = new HMIDigitalNode();
@@ -1579,8 +1579,8 @@ namespace PLCSketch
                 node.CanonicalType = RalroVio.Controls.Pin.Types.BOOLEAN;
                 node.Address = SetpointAddress + 224; //224: Offset di attivazione
                 node.Bit = 2;
-                node.ZeroText = "ON";
-                node.OneText = "OFF";
+                node.ZeroText = "OFF";
+                node.OneText = "ON";
                 node.SamplingTime=10000;
                 group.AddNode(node);
                 node = new HMIDigitalNode();
@@ -1597,8 +1597,8 @@ namespace PLCSketch
                 node.CanonicalType = RalroVio.Controls.Pin.Types.BOOLEAN;
                 node.Address = SetpointAddress + 224; //224: Offset di attivazione
                 node.Bit = 3;
-                node.ZeroText = "ON";
-                node.OneText = "OFF";
+                node.ZeroText = "OFF";
+                node.OneText = "ON";
                 node.SamplingTime=10000;
                 group.AddNode(node);
                 node = new HMIDigitalNode();
@@ -1615,8 +1615,8 @@ namespace PLCSketch
                 node.CanonicalType = RalroVio.Controls.Pin.Types.BOOLEAN;
                 node.Address = SetpointAddress + 224; //224: Offset di attivazione
                 node.Bit = 4;
-                node.ZeroText = "ON";
-                node.OneText = "OFF";
+                node.ZeroText = "OFF";
+                node.OneText = "ON";
                 node.SamplingTime=10000;
                 group.AddNode(node);
                 node = new HMIDigitalNode();
@@ -1633,8 +1633,8 @@ namespace PLCSketch
                 node.CanonicalType = RalroVio.Controls.Pin.Types.BOOLEAN;
                 node.Address = SetpointAddress + 224; //224: Offset di attivazione
                 node.Bit = 5;
-                node.ZeroText = "ON";
-                node.OneText = "OFF";
+                node.ZeroText = "OFF";
+                node.OneText = "ON";
                 node.SamplingTime=10000;
                 group.AddNode(node);
                 node = new HMIDigitalNode();
@@ -1651,8 +1651,8 @@ namespace PLCSketch
                 node.CanonicalType = RalroVio.Controls.Pin.Types.BOOLEAN;
                 node.Address = SetpointAddress + 224; //224: Offset di attivazione
                 node.Bit = 6;
-                node.ZeroText = "ON";
-                node.OneText = "OFF";
+                node.ZeroText = "OFF";
+                node.OneText = "ON";
                 node.SamplingTime=10000;
                 group.AddNode(node);
                 node = new HMIDigitalNode();
@@ -1666,7 +1666,7 @@ namespace PLCSketch
                 bufnode.Remark=App.Resources.GetString("STRING_BLOCK_PONOFF_FESTIVITY");
                 bufnode.SamplingTime=10000;
                 bufnode.Code = plc.Code;
-                bufnode.Type = pin.Type;
+                bufnode.Type = RalroVio.Controls.Pin.Types.BUFFER;
                 bufnode.CanonicalType = RalroVio.Controls.Pin.Types.BUFFER;
                 bufnode.Address = SetpointAddress + 225;
                 // 24 dates of 2 bytes each, matching offsets 225 to 272.
@@ -1682,7 +1682,7 @@ namespace PLCSketch
                 bufnode.Remark=App.Resources.GetString("STRING_BLOCK_PONOFF_HOLIDAY");
                 bufnode.SamplingTime=10000;
                 bufnode.Code = plc.Code;
-                bufnode.Type = pin.Type;
+                bufnode.Type = RalroVio.Controls.Pin.Types.BUFFER;
                 bufnode.CanonicalType = RalroVio.Controls.Pin.Types.BUFFER;
                 bufnode.Address = SetpointAddress + 273;
                 // 5 periods of 4 bytes each, matching offsets 273 to 292.
