@@ -319,8 +319,8 @@ namespace PLCSketch
 			set
 			{
 				// Showing or hiding pins here assumes Y and Y1..Y{MaxBands} already exist. The
-				// buffers are not rebuilt here, so the configuration size changes only on the next
-				// RebuildBuffers.
+				// buffers are rebuilt here as well, so the configuration size follows the new
+				// mode.
 				if (value==true) { //multiuscita
 					PrimitiveModule.ConfigurationBuffer [0] |= 0x40;
 					PrimitiveModule.ConfigurationBuffer [0] |= 0x20;
@@ -337,6 +337,7 @@ namespace PLCSketch
 					}
 				}
 				Reshape ();
+				RebuildBuffers ();
 			}
 		}
 
@@ -623,7 +624,7 @@ namespace PLCSketch
 						BaseNode.Panel_SetPLCCode (ref node.ID, plc.UniqueID);
 						BaseNode.Panel_SetBlockCode (ref node.ID, UniqueID + (int)BlockBaseID.PONOFF_DAY);
 						// The cast to byte keeps only the low 8 bits of this subcode.
-						BaseNode.Panel_SetSubCode (ref node.ID, (byte)(j * TotalBands + i * 8 + j));
+						BaseNode.Panel_SetSubCode (ref node.ID, (byte)(i * TotalBands + j));
 						variable1.CyclicMode = true;
 						variable2.CyclicMode = true;
 						variable3.CyclicMode = true;
@@ -926,8 +927,8 @@ namespace PLCSketch
 				}
 				#endregion
 				#region Gruppi Giorni
-				// The 8 band groups for each day are addressed with a fixed stride of 8 bands, so
-				// the offset is j*32 + i*4 regardless of TotalBands. Subcodes are i + j*8, which
+				// The 8 band groups for each day are addressed with a stride of TotalBands bands,
+				// so the offset is j*TotalBands*4 + i*4. Subcodes are i + j*8, which
 				// gives 0..55.
 				for(int j=0;j<7;j++) {
 					for (int i=0; i < 8; i++) {
@@ -971,9 +972,9 @@ namespace PLCSketch
 						analog.InvFormula = "";
 						analog.Digits = 0;
 						analog.Deadband = 0;
-						// With this fixed stride, day 2 (j = 1), band 1 (i = 0) resolves to offset
-						// 32 + 0 + 1 = 33 for its start hour.
-						analog.Address = PrimitiveModule.SetpointsBufferAddress + j*8*4+i*4+1;
+						// With 3 bands, day 2 (j = 1), band 1 (i = 0) resolves to offset
+						// 12 + 0 + 1 = 13 for its start hour.
+						analog.Address = PrimitiveModule.SetpointsBufferAddress + j*TotalBands*4+i*4+1;
 						analog.SamplingTime=samplingTIme;
 						bandnode.AddNode (analog);
 						analog = new HMIAnalogNode ();
@@ -997,7 +998,7 @@ namespace PLCSketch
 						analog.Digits = 0;
 						analog.Deadband = 0;
 						analog.SamplingTime=samplingTIme;
-						analog.Address =  PrimitiveModule.SetpointsBufferAddress+j*8*4+i*4;
+						analog.Address =  PrimitiveModule.SetpointsBufferAddress+j*TotalBands*4+i*4;
 						analog.SamplingTime=samplingTIme;
 						bandnode.AddNode (analog);
 						analog = new HMIAnalogNode ();
@@ -1020,7 +1021,7 @@ namespace PLCSketch
 						analog.InvFormula = "";
 						analog.Digits = 0;
 						analog.Deadband = 0;
-						analog.Address =  PrimitiveModule.SetpointsBufferAddress+ j*8*4+i*4+3;
+						analog.Address =  PrimitiveModule.SetpointsBufferAddress+ j*TotalBands*4+i*4+3;
 						analog.SamplingTime=samplingTIme;
 						bandnode.AddNode (analog);
 						analog = new HMIAnalogNode ();
@@ -1043,7 +1044,7 @@ namespace PLCSketch
 						analog.InvFormula = "";
 						analog.Digits = 0;
 						analog.Deadband = 0;
-						analog.Address =  PrimitiveModule.SetpointsBufferAddress + j*8*4 +i*4+2;
+						analog.Address =  PrimitiveModule.SetpointsBufferAddress + j*TotalBands*4 +i*4+2;
 						analog.SamplingTime=samplingTIme;
 						analog.SamplingTime=samplingTIme;
 						bandnode.AddNode (analog);
@@ -1097,9 +1098,9 @@ namespace PLCSketch
 					analog.InvFormula = "";
 					analog.Digits = 0;
 					analog.Deadband = 0;
-					// Festivities begin 2 bytes after the weekly band table. Here the stride per
-					// pair is i*2*2 with i already even, so consecutive groups are 8 bytes apart.
-					analog.Address = PrimitiveModule.SetpointsBufferAddress + 4*TotalBands*7+2+i*2*2;
+					// Festivities begin 2 bytes after the weekly band table. Each date is 2 bytes,
+					// so date i sits at i*2 and consecutive groups are 4 bytes apart.
+					analog.Address = PrimitiveModule.SetpointsBufferAddress + 4*TotalBands*7+2+i*2;
 					analog.SamplingTime=samplingTIme;
 					bandnode.AddNode (analog);
 
@@ -1124,7 +1125,7 @@ namespace PLCSketch
 					analog.Digits = 0;
 					analog.Deadband = 0;
 					analog.SamplingTime=samplingTIme;
-					analog.Address = PrimitiveModule.SetpointsBufferAddress + 4*TotalBands*7+2+i*2*2+1;
+					analog.Address = PrimitiveModule.SetpointsBufferAddress + 4*TotalBands*7+2+i*2+1;
 					analog.SamplingTime=samplingTIme;
 					bandnode.AddNode (analog);
 					analog = new HMIAnalogNode ();
@@ -1147,7 +1148,7 @@ namespace PLCSketch
 					analog.InvFormula = "";
 					analog.Digits = 0;
 					analog.Deadband = 0;
-					analog.Address = PrimitiveModule.SetpointsBufferAddress + 4*TotalBands*7+2+i*2*2+2;
+					analog.Address = PrimitiveModule.SetpointsBufferAddress + 4*TotalBands*7+2+i*2+2;
 					analog.SamplingTime=samplingTIme;
 					bandnode.AddNode (analog);
 					analog = new HMIAnalogNode ();
@@ -1171,7 +1172,7 @@ namespace PLCSketch
 					analog.Digits = 0;
 					analog.Deadband = 0;
 					analog.SamplingTime=samplingTIme;
-					analog.Address = PrimitiveModule.SetpointsBufferAddress + 4*TotalBands*7+2+i*2*2+3;
+					analog.Address = PrimitiveModule.SetpointsBufferAddress + 4*TotalBands*7+2+i*2+3;
 					analog.SamplingTime=samplingTIme;
 					bandnode.AddNode (analog);
 				}
@@ -1471,8 +1472,7 @@ namespace PLCSketch
 				festnode.Remark = App.Resources.GetString ("STRING_BLOCK_PONOFF_FESTIVITY");
 				festnode.SamplingTime = 10000;
 				festnode.Code = plc.Code;
-				// festnode takes its Type from the last output pin handled above.
-				festnode.Type = pin.Type;
+				festnode.Type = Pin.Types.BUFFER | Pin.Types.BYTE;
 				festnode.CanonicalType = Pin.Types.BUFFER | Pin.Types.BYTE;
 				if(!Daily) {
 					// In weekly mode festivities start after the 7-day table and the 2-byte gap.
@@ -1496,7 +1496,7 @@ namespace PLCSketch
 				holinode.Remark = App.Resources.GetString ("STRING_BLOCK_PONOFF_HOLIDAY");
 				holinode.SamplingTime = 10000;
 				holinode.Code = plc.Code;
-				holinode.Type = pin.Type;
+				holinode.Type = Pin.Types.BUFFER | Pin.Types.BYTE;
 				holinode.CanonicalType = Pin.Types.BUFFER | Pin.Types.BYTE;
 				if(Daily) {
 					holinode.Address=SetpointAddress+TotalFestivities*2+4*TotalBands;
@@ -1542,7 +1542,8 @@ namespace PLCSketch
 			int position = 0;
 			byte [] buf=block.PrimitiveModule.DefaultSetpointBuffer;
 			// This offset is the end of a full 7-day band table; for example, 2 bands give 56. The
-			// day-state byte is written here, and festivities are written from here + 2.
+			// day-state byte is written here, and in weekly mode festivities are written from
+			// here + 2; in daily mode they follow the band records.
 			int posfestivita =block.TotalBands*4*7;
 
 			System.Array.Clear(buf, 0, buf.Length);
@@ -1572,7 +1573,12 @@ namespace PLCSketch
 					buf[pos+3]=p.StopTime[i,j].Hours;
 				}
 			}
-			position=posfestivita+2;
+			if(block.Daily) {
+				position=block.TotalBands*4;
+			}
+			else {
+				position=posfestivita+2;
+			}
 
 			// The program arrays must hold at least TotalFestivities and TotalHolidays entries.
 			// The default OnOffProgram has 24 dates and 5 holiday periods.

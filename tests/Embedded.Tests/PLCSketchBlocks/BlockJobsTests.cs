@@ -239,6 +239,20 @@ namespace Embedded.Tests.PLCSketchBlocks
                 });
             Assert.Equal("EV.0.6", variable.Name);
         }
+
+        // A daily on/off program (compact controller) with a festivity: written into the block, it
+        // reads back the same.
+        [Fact]
+        public void DailyOnOffProgramKeepsItsFestivity()
+        {
+            var block = POnOffBlockC.CreateForLibrary(2, 8, true);
+            block.TotalFestivities = 1;
+            var program = POnOffBlockC.Parse(block);
+            program.SpecialDate[0] = new Date(12, 25);
+            POnOffBlockC.Parse(block, program);
+            Date back = POnOffBlockC.Parse(block).SpecialDate[0];
+            Assert.Equal(new[] { 25, 12 }, new[] { back.Day, back.Month });
+        }
     }
 
     // The jobs from the main window: a project with a PLC and a program whose sheet is open, worked
