@@ -547,9 +547,9 @@ namespace PLCSketch
 
 						BaseNode.Panel_SetPLCCode(ref vgCompare.ID, plc.UniqueID);
 						BaseNode.Panel_SetBlockCode(ref vgCompare.ID, this.UniqueID + 16384);
-						// The sub code is (byte)(i*TotalBands + k*8 + i). For TotalBands 4, day 6,
-						// band 3 that is 12 + 48 + 3 = 63, and larger values wrap at 256.
-						BaseNode.Panel_SetSubCode(ref vgCompare.ID, (byte)(i*TotalBands + k*8 + i) );
+						// The sub code is (byte)(k*TotalBands + i). For TotalBands 4, day 6,
+						// band 3 that is 24 + 3 = 27.
+						BaseNode.Panel_SetSubCode(ref vgCompare.ID, (byte)(k*TotalBands + i) );
 
 						variable.CyclicMode = true;
                         variable2.CyclicMode = true;
@@ -901,9 +901,9 @@ namespace PLCSketch
 						vara.InvFormula = "";
 						vara.Digits = 0;
 						vara.Deadband = 0;
-						// Addresses here step by a fixed 8 bands per day (i*8*4), not by
-						// TotalBands.
-						vara.Address = this.PrimitiveModule.SetpointsBufferAddress + (i*8*4) + (j*4)+1;
+						// Addresses here step by one day of bands per day (i*TotalBands*4),
+						// matching the layout Parse writes.
+						vara.Address = this.PrimitiveModule.SetpointsBufferAddress + (i*TotalBands*4) + (j*4)+1;
 						vara.SamplingTime = samplingTime;
 						tmpGroup.AddNode(vara);
 					
@@ -928,7 +928,7 @@ namespace PLCSketch
 						vara.Digits = 0;
 						vara.Deadband = 0;
 						vara.SamplingTime = samplingTime;
-						vara.Address = this.PrimitiveModule.SetpointsBufferAddress + (i*8*4) + (j*4);
+						vara.Address = this.PrimitiveModule.SetpointsBufferAddress + (i*TotalBands*4) + (j*4);
 						vara.SamplingTime = samplingTime;
 						tmpGroup.AddNode(vara);
 
@@ -952,7 +952,7 @@ namespace PLCSketch
 						vara.InvFormula = "";
 						vara.Digits = 0;
 						vara.Deadband = 0;
-						vara.Address = this.PrimitiveModule.SetpointsBufferAddress + (i*8*4) + (j*4)+3;
+						vara.Address = this.PrimitiveModule.SetpointsBufferAddress + (i*TotalBands*4) + (j*4)+3;
 						vara.SamplingTime = samplingTime;
 						tmpGroup.AddNode(vara);
 						
@@ -976,7 +976,7 @@ namespace PLCSketch
 						vara.InvFormula = "";
 						vara.Digits = 0;
 						vara.Deadband = 0;
-						vara.Address = this.PrimitiveModule.SetpointsBufferAddress + (i*8*4) + (j*4)+2;
+						vara.Address = this.PrimitiveModule.SetpointsBufferAddress + (i*TotalBands*4) + (j*4)+2;
 						vara.SamplingTime = samplingTime;
 						vara.SamplingTime = samplingTime;
 						tmpGroup.AddNode(vara);
@@ -1028,7 +1028,7 @@ namespace PLCSketch
 					vara.Deadband = 0;
 					// The festival area starts one byte after the week of bands, past the
 					// day-state byte.
-					vara.Address = this.PrimitiveModule.SetpointsBufferAddress + (4*this.TotalBands*7+1) + i*4;
+					vara.Address = this.PrimitiveModule.SetpointsBufferAddress + (4*this.TotalBands*7+1) + i*2;
 					vara.SamplingTime = samplingTime;
 					tmpGroup2.AddNode(vara);
 
@@ -1053,7 +1053,7 @@ namespace PLCSketch
 					vara.Digits = 0;
 					vara.Deadband = 0;
 					vara.SamplingTime = samplingTime;
-					vara.Address = this.PrimitiveModule.SetpointsBufferAddress + (4*this.TotalBands*7+1) + i*4+1;
+					vara.Address = this.PrimitiveModule.SetpointsBufferAddress + (4*this.TotalBands*7+1) + i*2+1;
 					vara.SamplingTime = samplingTime;
 					tmpGroup2.AddNode(vara);
 
@@ -1077,7 +1077,7 @@ namespace PLCSketch
 					vara.InvFormula = "";
 					vara.Digits = 0;
 					vara.Deadband = 0;
-					vara.Address = this.PrimitiveModule.SetpointsBufferAddress + (4*this.TotalBands*7+1) + i*4+2;
+					vara.Address = this.PrimitiveModule.SetpointsBufferAddress + (4*this.TotalBands*7+1) + i*2+2;
 					vara.SamplingTime = samplingTime;
 					tmpGroup2.AddNode(vara);
 
@@ -1102,7 +1102,7 @@ namespace PLCSketch
 					vara.Digits = 0;
 					vara.Deadband = 0;
 					vara.SamplingTime = samplingTime;
-					vara.Address = this.PrimitiveModule.SetpointsBufferAddress + (4*this.TotalBands*7+1) + i*4+3;
+					vara.Address = this.PrimitiveModule.SetpointsBufferAddress + (4*this.TotalBands*7+1) + i*2+3;
 					vara.SamplingTime = samplingTime;
 					tmpGroup2.AddNode(vara);
 				}
@@ -1390,11 +1390,10 @@ namespace PLCSketch
 				var1.Remark = App.Resources.GetString("STRING_BLOCK_PONOFF_FESTIVITY");
 				var1.SamplingTime = 10000;
 				var1.Code = plc.Code;
-				// p is always assigned before this point, because both output branches set it.
-				var1.Type = p.Type;
+				var1.Type = RalroVio.Controls.Pin.Types.TBUFFER;
 				var1.CanonicalType = RalroVio.Controls.Pin.Types.TBUFFER;
 				if (!this.Daily) var1.Address = this.SetpointAddress + 4*this.TotalBands*7+1; // here the Tint address (Month/Day) begins
-				else			 var1.Address = this.SetpointAddress + 4*this.TotalBands; // here the Tint address (Month/Day) begins
+				else			 var1.Address = this.SetpointAddress + 4*this.TotalBands*7+1; // here the Tint address (Month/Day) begins
 				var1.Len = this.TotalFestivities*2;
 				group.AddNode(var1);
 			}
@@ -1411,9 +1410,9 @@ namespace PLCSketch
 				var2.Remark = App.Resources.GetString("STRING_BLOCK_PONOFF_HOLIDAY");
 				var2.SamplingTime = 10000;
 				var2.Code = plc.Code;
-				var2.Type = p.Type;
+				var2.Type = RalroVio.Controls.Pin.Types.TBUFFER;
 				var2.CanonicalType = RalroVio.Controls.Pin.Types.TBUFFER;
-				if (Daily) var2.Address = this.SetpointAddress +this.TotalFestivities*2+ 4*this.TotalBands;// here the Tint address (Month/Day) begins
+				if (Daily) var2.Address = this.SetpointAddress +this.TotalFestivities*2+ 4*this.TotalBands*7+1;// here the Tint address (Month/Day) begins
 				else	   var2.Address = this.SetpointAddress + this.TotalFestivities*2 + 4*this.TotalBands*7+1;// here the Tint address (Month/Day) begins
 				var2.Len = this.TotalHolidays*4;
 				group.AddNode(var2);
@@ -1531,10 +1530,10 @@ namespace PLCSketch
 				}
 			}
 
-			// This reader places festivals at TotalBands*4 in daily mode, while the writer above
-			// always uses TotalBands*4*7 + 1. The two agree only in weekly mode.
+			// This reader places festivals at TotalBands*4*7 + 1 in both modes, the same offset
+			// the writer above uses.
 			int offSet = 9;
-			if (block.Daily) offSet = block.TotalBands*4;
+			if (block.Daily) offSet = block.TotalBands*4*7+1;
 			else offSet = block.TotalBands*4*7+1;
 
 			for (int i=0; i<block.TotalFestivities; i++)
