@@ -674,7 +674,7 @@ namespace PLCSketch
                         vnode.Remark = App.Resources.GetString("STRING_BLOCK_PONOFF_FASCIA");
                         BaseNode.Panel_SetPLCCode(ref vnode.ID, plc.UniqueID);
                         BaseNode.Panel_SetBlockCode(ref vnode.ID, this.UniqueID + (int)BaseNode.BlockSubCode.PONOFF_SETPOINTS);
-                        BaseNode.Panel_SetSubCode(ref vnode.ID, (byte)(b * TotalBands + i * 8 + b));
+                        BaseNode.Panel_SetSubCode(ref vnode.ID, (byte)(i * TotalBands + b));
                         start_hh.CyclicMode = true;
                         start_mm.CyclicMode = true;
                         stop_hh.CyclicMode = true;
@@ -698,7 +698,7 @@ namespace PLCSketch
                         start_hh.BinaryFormat = true;
                         start_hh.Base = 10;
                         start_hh.Digits = 0;
-                        start_hh.Address = PrimitiveModule.SetpointsBufferAddress + (i * TotalBands * 4) + (b * 4) + 1;
+                        start_hh.Address = PrimitiveModule.SetpointsBufferAddress + (i * 8 * 4) + (b * 4) + 1;
 
                         start_mm.Code = plc.Code;
                         start_mm.EUCode = 0;
@@ -710,7 +710,7 @@ namespace PLCSketch
                         start_mm.BinaryFormat = true;
                         start_mm.Base = 10;
                         start_mm.Digits = 0;
-                        start_mm.Address = PrimitiveModule.SetpointsBufferAddress + (i * TotalBands * 4) + (b * 4);
+                        start_mm.Address = PrimitiveModule.SetpointsBufferAddress + (i * 8 * 4) + (b * 4);
 
                         stop_hh.Code = plc.Code;
                         stop_hh.EUCode = 1;
@@ -722,7 +722,7 @@ namespace PLCSketch
                         stop_hh.BinaryFormat = true;
                         stop_hh.Base = 10;
                         stop_hh.Digits = 0;
-                        stop_hh.Address = PrimitiveModule.SetpointsBufferAddress + (i * TotalBands * 4) + (b * 4) + 3;
+                        stop_hh.Address = PrimitiveModule.SetpointsBufferAddress + (i * 8 * 4) + (b * 4) + 3;
 
                         stop_mm.Code = plc.Code;
                         stop_mm.EUCode = 0;
@@ -734,7 +734,7 @@ namespace PLCSketch
                         stop_mm.BinaryFormat = true;
                         stop_mm.Base = 10;
                         stop_mm.Digits = 0;
-                        stop_mm.Address = PrimitiveModule.SetpointsBufferAddress + (i * TotalBands * 4) + (b * 4) + 2;
+                        stop_mm.Address = PrimitiveModule.SetpointsBufferAddress + (i * 8 * 4) + (b * 4) + 2;
 
                         groupdaily.AddNode(vnode);
                     }
@@ -760,7 +760,7 @@ namespace PLCSketch
                     // Points at the day-mask byte after 7 days of bands, with the day selected by
                     // Bit. The ZeroText/OneText pair is the reverse of the other states because
                     // the label asks whether to disable the day.
-                    pvar.Address = SetpointAddress + 4 * TotalBands * 7;
+                    pvar.Address = SetpointAddress + 224;
                     pvar.ZeroText = "SI";
                     pvar.OneText = "NO";
 
@@ -1164,7 +1164,7 @@ namespace PLCSketch
                     anode.Digits = 0;
                     anode.Deadband = 0;
                     // Festivity dates start at setpoint offset 226.
-                    anode.Address = PrimitiveModule.SetpointsBufferAddress + 226 + (i * 4);
+                    anode.Address = PrimitiveModule.SetpointsBufferAddress + 226 + (i * 2);
                     anode.SamplingTime = mstime;
                     groupdaily.AddNode(anode);
 
@@ -1188,7 +1188,7 @@ namespace PLCSketch
                     anode.InvFormula = "";
                     anode.Digits = 0;
                     anode.Deadband = 0;
-                    anode.Address = PrimitiveModule.SetpointsBufferAddress + 226 + (i * 4) + 1;
+                    anode.Address = PrimitiveModule.SetpointsBufferAddress + 226 + (i * 2) + 1;
                     anode.SamplingTime = mstime;
                     groupdaily.AddNode(anode);
 
@@ -1212,7 +1212,7 @@ namespace PLCSketch
                     anode.InvFormula = "";
                     anode.Digits = 0;
                     anode.Deadband = 0;
-                    anode.Address = PrimitiveModule.SetpointsBufferAddress + 226 + (i * 4) + 2;
+                    anode.Address = PrimitiveModule.SetpointsBufferAddress + 226 + (i * 2) + 2;
                     anode.SamplingTime = mstime;
                     groupdaily.AddNode(anode);
 
@@ -1236,7 +1236,7 @@ namespace PLCSketch
                     anode.InvFormula = "";
                     anode.Digits = 0;
                     anode.Deadband = 0;
-                    anode.Address = PrimitiveModule.SetpointsBufferAddress + 226 + (i * 4) + 3;
+                    anode.Address = PrimitiveModule.SetpointsBufferAddress + 226 + (i * 2) + 3;
                     anode.SamplingTime = mstime;
                     groupdaily.AddNode(anode);
                 }
@@ -1487,9 +1487,9 @@ namespace PLCSketch
                 HMINode.HMIID_SetSubCode(ref hbnode.HMIID, (int)PONOFF_SUBIDS.CODE_ALL);
                 hbnode.Export = true;
                 hbnode.Name = "Program";
-                // A weekly program is 4 bytes per band times 7 days. For example, 3 bands give 84
-                // bytes.
-                hbnode.Len = 4 * TotalBands * 7;
+                // A weekly program is 7 days of 32 bytes (8 bands of 4 bytes), so 224 bytes
+                // whatever the bands count.
+                hbnode.Len = 4 * 8 * 7;
                 hbnode.AccessRights = HMI.AccessRights.READABLE | HMI.AccessRights.WRITEABLE;
                 hbnode.Remark = "";
                 hbnode.SamplingTime = 10000;
@@ -1531,9 +1531,7 @@ namespace PLCSketch
                 hbnode.Remark = App.Resources.GetString("STRING_BLOCK_PONOFF_FESTIVITY");
                 hbnode.SamplingTime = 10000;
                 hbnode.Code = plc.Code;
-                // xpin is the last output pin fetched above, so the type follows Y or the last Y
-                // band pin.
-                hbnode.Type = xpin.Type;
+                hbnode.Type = Pin.Types.BITSTRING;
                 hbnode.CanonicalType = Pin.Types.BITSTRING;
                 hbnode.Address = SetpointAddress + 224 + 2;
                 // Each festivity is 2 bytes (day, month) starting at offset 226.
@@ -1553,7 +1551,7 @@ namespace PLCSketch
                 hbnode.Remark = App.Resources.GetString("STRING_BLOCK_PONOFF_HOLIDAY");
                 hbnode.SamplingTime = 10000;
                 hbnode.Code = plc.Code;
-                hbnode.Type = xpin.Type;
+                hbnode.Type = Pin.Types.BITSTRING;
                 hbnode.CanonicalType = Pin.Types.BITSTRING;
                 hbnode.Address = SetpointAddress + 256;
                 // Each holiday is 4 bytes starting at offset 256.
