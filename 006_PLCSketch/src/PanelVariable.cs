@@ -123,7 +123,7 @@ namespace PLCSketch
 			EnumStrings = "";
 			EnumMode = false;
 			OneText = "1";
-			ZeroText = "1";
+			ZeroText = "0";
 			EU = "°C";
 			AccessRights = HMI.AccessRights.READABLE;
 			Type = Pin.Types.WORD;
