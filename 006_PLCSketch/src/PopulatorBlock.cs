@@ -88,10 +88,10 @@ namespace PLCSketch
                 if (newstructtype != null)
                 {
                     st = newstructtype;
-                    // More than 16 atoms always forces a rebuild, in line with the 16 entries the
-                    // configuration buffer can hold.
-                    if (st.Atoms.Count > 16) { stesso = false; }
-                    if (st.Atoms.Count == oldlist.Count)
+                    // More than 16 atoms always forces a rebuild with no structure, in line with the
+                    // 16 entries the configuration buffer can hold.
+                    if (st.Atoms.Count > 16) { stesso = false; st = null; }
+                    else if (st.Atoms.Count == oldlist.Count)
                     {
                         for (int i = 0; i < oldlist.Count; i++)
                         {
