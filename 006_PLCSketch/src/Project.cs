@@ -1320,10 +1320,10 @@ namespace PLCSketch
 				while (ssetup == false)
 				{
 
-					// The PC copy covers one slot in chunks of at most 200. Slot 256 gives 200
-					// then 200, and the loop stops at 400 >= 256. With slot 0 it runs once with
-					// length 0.
-					darearecuperare = Math.Min(200, CompilerSettings.SharedAreaSlotSize);
+					// The PC copy covers one slot in chunks of at most 200, the last one capped to
+					// what is left. Slot 256 gives 200 then 56, and the loop stops at 256 >= 256.
+					// With slot 0 it runs once with length 0.
+					darearecuperare = Math.Min(200, CompilerSettings.SharedAreaSlotSize - recuperati);
 
 					recuperati += darearecuperare; //200
 
