@@ -81,6 +81,11 @@ namespace PLCSketch
       /// That makes 15 bytes in all.
       /// </summary>
       private const int CONFIG_BUFFER=15;
+
+      /// <summary>
+      /// True while FillPinsbyHMI runs on this block, so a linked loop does not enter it again.
+      /// </summary>
+      private bool fillingPins;
       
       /// <summary>
       /// Stored under serialization id 300, so renumbering the enum members changes how saved
@@ -403,6 +408,11 @@ namespace PLCSketch
 
       public override void FillPinsbyHMI()
       {
+         if (fillingPins)
+            return;
+         fillingPins = true;
+         try
+         {
          // PromoBlock and ABSBlock get no type propagation here; their pins keep their own types.
          if ((this is InvertBlock) || (this is ChangeBlock) || (this is MoveBlock))
          {/*Estes blocos copiam do X->Y, entao o X e fonte. Tudo baseado no Y forward*/
@@ -420,6 +430,11 @@ namespace PLCSketch
             }
             //Nao ha backward para esta formula
 
+         }
+         }
+         finally
+         {
+            fillingPins = false;
          }
       }
    }

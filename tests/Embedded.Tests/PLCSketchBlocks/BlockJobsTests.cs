@@ -253,6 +253,28 @@ namespace Embedded.Tests.PLCSketchBlocks
             Date back = POnOffBlockC.Parse(block).SpecialDate[0];
             Assert.Equal(new[] { 25, 12 }, new[] { back.Day, back.Month });
         }
+
+        // Two move blocks wired in a loop, each Y into the other's X: the scaling of one X goes
+        // round the loop to the other's Y, and the filling ends.
+        [Fact]
+        public void MoveBlocksWiredInALoopFillTheirPins()
+        {
+            MoveBlock a = MoveBlock.CreateForLibrary(), b = MoveBlock.CreateForLibrary();
+            a.LinkPins();
+            b.LinkPins();
+            Wire(a.GetPin("Y"), b.GetPin("X"));
+            Wire(b.GetPin("Y"), a.GetPin("X"));
+            a.GetPin("X").EU = "bar";
+            a.FillPinsbyHMI();
+            Assert.Equal("bar", b.GetPin("Y").EU);
+        }
+
+        static void Wire(Pin from, Pin to)
+        {
+            var c = new Connection { StartPin = from, EndPin = to };
+            from.Connection = to.Connection = c;
+            from.Connected = to.Connected = true;
+        }
     }
 
     // The jobs from the main window: a project with a PLC and a program whose sheet is open, worked
