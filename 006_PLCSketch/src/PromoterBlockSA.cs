@@ -11,6 +11,12 @@ namespace PLCSketch
 		/// Nine header bytes (0..8), then X address at 9..10 and Y address at 11..12.
 		/// </summary>
 		const int CONFIG_BUFFER = 13;
+
+		/// <summary>
+		/// True while FillPinsbyHMI runs on this block, so a linked loop does not enter it again.
+		/// </summary>
+		private bool fillingPins;
+
 		public enum Types {
 			MOVE_8_8= 0x0, MOVE_8u_8u = 0x100,MOVE_8s_8s = 0x200,
 			MOVE_16_16 = 0x20, MOVE_16u_16u = 0x120, MOVE_16s_16s = 0x220,
@@ -34,7 +40,11 @@ namespace PLCSketch
 				// Only the low byte of the type code goes to the controller at offset 8. The high
 				// byte only separates variants that share a low byte, e.g. MOVE_8u_8s 0x400 and
 				// MOVE_8_8 0x0 both write 0x00.
-				this.PrimitiveModule.ConfigurationBuffer[8] = (byte) ((int)ExtendedType & 0x00FF);
+				// The 16-bit signed/unsigned moves send the MOVE_16_16 code.
+				int code = (int)ExtendedType;
+				if (ExtendedType == Types.MOVE_16s_16u || ExtendedType == Types.MOVE_16u_16s)
+					code = (int)Types.MOVE_16_16;
+				this.PrimitiveModule.ConfigurationBuffer[8] = (byte) (code & 0x00FF);
 				
 				
 				// Pin types are set here, so pins X and Y must already exist before Type is
@@ -210,6 +220,11 @@ namespace PLCSketch
 		
 		public override void FillPinsbyHMI()
 		{
+			if (fillingPins)
+				return;
+			fillingPins = true;
+			try
+			{
 			// Only copy-like blocks pass pin data from Y to X. The call recurses into blocks
 			// linked to Y, so the same step runs down the chain.
 			if (this is InvertBlockSA || this is ChangeBlockSA || 
@@ -225,6 +240,11 @@ namespace PLCSketch
 					if (u.Parent != this)
 						u.Parent.FillPinsbyHMI();
 				}
+			}
+			}
+			finally
+			{
+				fillingPins = false;
 			}
 		}
 
