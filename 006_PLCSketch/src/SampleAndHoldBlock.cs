@@ -85,7 +85,7 @@ namespace PLCSketch
 			if (p.Hide) 
 			{ 
 				AddressET = CodeBlock.DummyTrueAddress;
-				MaskET = 0;
+				MaskET = CodeBlock.DummyTrueBit;
 				p.AbsoluteAddress = CodeBlock.DummyTrueAddress;
 				p.Bit = CodeBlock.DummyTrueBit;
 			}
