@@ -1294,9 +1294,10 @@ namespace PLCSketch
             this.PrimitiveModule.DefaultSetpointBuffer = values.ToArray();
 
              //ordine di esecuzione
-            this.ExecOrder = Screen1Block.ExecOrders++; //incrementa assieme al PLC
-            // Checks the value stored back from byte 11 after the 3-bit mask has been applied.
-            if (this.ExecOrder > 9)
+            int execOrder = Screen1Block.ExecOrders++; //incrementa assieme al PLC
+            this.ExecOrder = execOrder;
+            // Checks the counter value before the 3-bit mask of byte 11 is applied.
+            if (execOrder > 7)
                 App.AddError(
                     new Error(App.Resources.GetString("REBUILD_ERROR_TOOMANYSCREENS"),
                     string.Format(App.Resources.GetString("REBUILD_CONTEXT_COMPILINGPLC"),
