@@ -234,7 +234,7 @@ namespace PLCSketch
             byte myorder = ScreenX.ExecOrders;
             ScreenX.ExecOrders++;
             ExecOrder = myorder;
-            if (ExecOrder > 9)
+            if (myorder > 7)
             {
                 App.AddError(new Error(App.Resources.GetString("REBUILD_ERROR_TOOMANYSCREENS"), String.Format(App.Resources.GetString("REBUILD_CONTEXT_COMPILINGPLC"), Compiler.CurrentCompilingPLC.Name, Compiler.CurrentCompilingPLC.Code)));
             }
