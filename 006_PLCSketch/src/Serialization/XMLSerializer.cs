@@ -5,6 +5,7 @@ namespace PLCSketch.Serialization
     using System.Collections.Generic;
     using System.Drawing;
     using System.Drawing.Drawing2D;
+    using System.Drawing.Imaging;
     using System.Globalization;
     using System.IO;
     using System.Reflection;
@@ -65,8 +66,8 @@ namespace PLCSketch.Serialization
         }
 
         /// <summary>
-        /// Reads a file written by Serialize. The root element must be named after T, because the
-        /// member loop stops at the closing tag with that name.
+        /// Reads a file written by Serialize. The root element is read as T, and the member loop
+        /// stops at the closing tag of the root element.
         /// </summary>
         public static T Deserialize(string fileName)
         {
@@ -239,7 +240,10 @@ namespace PLCSketch.Serialization
                         if (objectToSerialize is Image)
                         {
                             MemoryStream ms = new MemoryStream();
-                            ((Image)objectToSerialize).Save(ms, ((Image)objectToSerialize).RawFormat);
+                            ImageFormat format = ((Image)objectToSerialize).RawFormat;
+                            // An image made in memory has no encoder for its raw format, so it is saved as PNG.
+                            if (format.Guid == ImageFormat.MemoryBmp.Guid) format = ImageFormat.Png;
+                            ((Image)objectToSerialize).Save(ms, format);
 
                             byte[] rawImage = ms.ToArray();
 
@@ -279,11 +283,11 @@ namespace PLCSketch.Serialization
                             return;
                         }
 
-                        // The check is on the runtime type, so a derived object is written under
-                        // the derived type's name.
+                        // The check is on the runtime type. The element is named after the member,
+                        // or after the runtime type for a root object or list element.
                         if (objectType.GetCustomAttributes(typeof(XMLSerializableClass), true).Length != 0)
                         {
-                            tw.WriteStartElement(objectType.Name);
+                            tw.WriteStartElement(memberInfo.Name);
 
                             // Members are written in the order reflection returns them. The reader
                             // matches them by name, so order does not matter.
@@ -326,14 +330,14 @@ namespace PLCSketch.Serialization
 
         /// <summary>
         /// Creates an instance of typeSchema and fills its XMLSerialize members from the reader. It
-        /// reads until the end tag named after the type. typeSchema needs a public parameterless
+        /// reads until the end tag of the element it starts on. typeSchema needs a public parameterless
         /// constructor. skipXMLName is true when the reader already sits on the start element.
         /// </summary>
         private static void Deserialize(XmlReader tr, out object objectToDeserialize, Type typeSchema, bool skipXMLName)
         {
             objectToDeserialize = Activator.CreateInstance(typeSchema);
             if (!skipXMLName) tr.Read();
-            string xmlNameObjectToDeserialize = typeSchema.Name;
+            string xmlNameObjectToDeserialize = tr.NodeType == XmlNodeType.Element ? tr.Name : typeSchema.Name;
 
             Dictionary<string, MemberInfo> members = new Dictionary<string, MemberInfo>();
             foreach (MemberInfo mi in typeSchema.GetMembers())
@@ -390,8 +394,9 @@ namespace PLCSketch.Serialization
 
                                     string xmlNameMI = tr.Name;
                                     // Reads child elements until the list's own end tag. An empty
-                                    // self-closing list element has no end tag, so this loop would
-                                    // consume the rest of the document.
+                                    // self-closing list element has no end tag, so the loop is
+                                    // skipped for it.
+                                    if (!tr.IsEmptyElement)
                                     while (tr.NodeType != XmlNodeType.EndElement || tr.Name != xmlNameMI)
                                     {
                                         tr.Read();
@@ -431,6 +436,7 @@ namespace PLCSketch.Serialization
 
                                         value = Activator.CreateInstance(objectType);
                                         string xmlNameMI = tr.Name;
+                                        if (!tr.IsEmptyElement)
                                         while (tr.NodeType != XmlNodeType.EndElement || tr.Name != xmlNameMI)
                                         {
                                             tr.Read();
@@ -448,9 +454,10 @@ namespace PLCSketch.Serialization
                             }
                             else
                             {
-                                // Only members declared as object reach the class or handler
-                                // branch. Members of any other class type stay null.
-                                if (objectType.Equals(typeof(object)))
+                                // Members declared as object or as a class marked
+                                // XMLSerializableClass reach the class or handler branch. Members
+                                // of any other class type stay null.
+                                if (objectType.Equals(typeof(object)) || objectType.GetCustomAttributes(typeof(XMLSerializableClass), true).Length != 0)
                                 {
                                     if (objectType.GetCustomAttributes(typeof(XMLSerializableClass), true).Length != 0)
                                     {
@@ -622,9 +629,13 @@ namespace PLCSketch.Serialization
                 MemoryStream ms = new MemoryStream();
                 byte[] rawImage = Convert.FromBase64String(tr.ReadString());
                 ms.Write(rawImage, 0, rawImage.Length);
-                // Image.FromStream needs the stream to stay open for the image's lifetime, but it
-                // is closed right after.
-                objectToDeserialize = Image.FromStream(ms);
+                ms.Position = 0;
+                // Image.FromStream needs the stream to stay open for the image's lifetime, so the
+                // image is copied before the stream is closed.
+                using (Image image = Image.FromStream(ms))
+                {
+                    objectToDeserialize = new Bitmap(image);
+                }
                 ms.Close();
             }
 
