@@ -452,7 +452,8 @@ namespace PLCSketch
 						// parse their offset as decimal.
 						pin.AbsoluteAddress=Convert.ToInt32(offset,16);//Hexadecimal
 	
-						FillAbsoluteAddressByPin(pin.Connection,pin);
+						if(pin.Connection!=null)
+							FillAbsoluteAddressByPin(pin.Connection,pin);
 					}
 					else if(pin.Type!=Pin.Types.BIT)
 					{
@@ -498,7 +499,8 @@ namespace PLCSketch
 									// plus the PLC's slot offset, with no 1-based adjustment.
 									pin.AbsoluteAddress = addressarray[i] + sharedoffset + Convert.ToInt32(offset);
 
-									FillAbsoluteAddressByPin(pin.Connection,pin);
+									if(pin.Connection!=null)
+										FillAbsoluteAddressByPin(pin.Connection,pin);
 									break;
 								}
 								offset=pin.Address.Substring(dim+1);
@@ -550,7 +552,8 @@ namespace PLCSketch
                                     // must be a single digit 0-9.
                                     pin.Bit = Convert.ToByte(pin.Address.Substring(pin.Address.Length - 1, 1));
 
-                                    FillAbsoluteAddressByPin(pin.Connection, pin);
+                                    if (pin.Connection != null)
+                                        FillAbsoluteAddressByPin(pin.Connection, pin);
                                     break;
                                 }
 
@@ -623,7 +626,7 @@ namespace PLCSketch
 						{
 							code=areaarray[i];
 							dim=code.Length;
-							if (pin.Address.Length>dim && pin.Address.Substring(0,dim)==code)
+							if (pin.Address.Length>dim && (pin.Address[dim] == '.') && pin.Address.Substring(0,dim)==code)
 							{
                                 if (plc is DDCCompact)
                                 {
@@ -795,7 +798,7 @@ namespace PLCSketch
                                 // This is the fallback CODE.offset.bit form: the offset is cut out
                                 // using the position of the second dot, and the bit is the last
                                 // character.
-                                offset=pin.Address.Substring(dim+1,pin.Address.Length-pin.Address.IndexOf(".",dim+1) - 1);
+                                offset=pin.Address.Substring(dim+1,pin.Address.IndexOf(".",dim+1) - dim - 1);
 								pin.AbsoluteAddress=addressbitarray[i]+Convert.ToInt32(offset);
 								pin.Bit=Convert.ToByte(pin.Address.Substring(pin.Address.Length-1,1));
 								break;
