@@ -133,8 +133,9 @@ namespace PLCSketch
 			m.BlockShape = Drawable.BlockShapes.RECTANGLE;
 			m.Name="Slicer?";
 			// This must come after the pins are added, because the setter retypes Y. InputType is
-			// never set here, so bits 5..6 stay 0 even though X is BYTE_32.
+			// set here so that bits 5..6 match the BYTE_32 type of X.
 			m.BoolOutput = false;
+			m.InputType = Pin.Types.BYTE_32;
 			m.ImageResource="IMG_PROMO";
 			m.Identifier=128;
 			return m;
