@@ -914,7 +914,7 @@ namespace PLCSketch
                 byte slt = broadcast ? (byte)(0) : (byte)(board.Slot);
                 App.Channel.PrepareDDCCompactForBypass(board.PLC.Code);
                 App.AddOutputString("Slave - Device Buffer 0x"+board.PLC.Code.ToString("X2")+ " " + board.Name + ": " + BitConverter.ToString(board.ConfigDeviceBuffer));
-                App.Channel.WriteRegisterSSByCPU(board.PLC.LastWrittenCode,  slt, 0x1F, 0, board.ConfigDeviceBuffer);
+                App.Channel.WriteRegisterSSByCPU(board.PLC.Code,  slt, 0x1F, 0, board.ConfigDeviceBuffer);
                 App.Channel.WriteRegisterSSByCPU(board.PLC.Code, slt, (uint)(this.REGISTER_RESET), 0, new byte[] { 0xA5 });
 
 
