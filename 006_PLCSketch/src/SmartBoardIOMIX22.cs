@@ -62,9 +62,8 @@ namespace PLCSketch
             FillBuffersSpecialized();
         }
         /// <summary>
-        /// Both message descriptors are built at offset 0 of the same array. The second overwrites
-        /// the first, so only the AO message remains in the returned bytes, even though messages is
-        /// counted twice.
+        /// The two message descriptors are built one after the other in the same array, the DO
+        /// message first and the AO message second, and messages is counted once for each.
         /// </summary>
         public override byte[] GetDDCXI2CBuffers(ref int messages,ref IOPointerWce address)
         {
@@ -92,9 +91,10 @@ namespace PLCSketch
             ret[15 + i] = (address.ReadAndUpdateDOBitCount(ret[14]));
             FillPriorityMode(ref ret, i);
             messages++;
+            i += 16;
 
             ret[i] = 0x00;
-            ret[0] |= 0;
+            ret[i] |= 0;
             ret[1 + i] = 0x00;
             ret[2 + i] = 0x00;
             ret[3 + i] = 0x00;
