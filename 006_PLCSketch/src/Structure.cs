@@ -200,13 +200,13 @@ namespace PLCSketch
 					case 4:
 						return BitConverter.ToUInt16(Default, 0);
 					case 5:
-						return BitConverter.ToInt32(Default, 0);
+						return BitConverter.ToInt32(new byte[] {Default[0], Default[1], Default[2], (byte)((Default[2] & 0x80) != 0 ? 0xFF : 0)}, 0);
 					case 6:
-						return BitConverter.ToInt32(Default, 0);
+						return BitConverter.ToUInt32(new byte[] {Default[0], Default[1], Default[2], 0}, 0);
 					case 7:
 						return BitConverter.ToInt32(Default, 0);
 					case 8:
-						return BitConverter.ToInt32(Default, 0);
+						return BitConverter.ToUInt32(Default, 0);
 					default:
 						return null;
 				}
