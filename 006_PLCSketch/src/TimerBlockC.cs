@@ -382,8 +382,8 @@ namespace PLCSketch
 			node.AccessRights = HMI.AccessRights.READABLE;
 			node.CanonicalType = Pin.Types.NUMERIC;
 			node.Digits = 1;
-			// Elapsed time sits one word past the start of the backup working buffer.
-			node.Address = this.PrimitiveModule.BackupWorkingBufferAddress+1;
+			// Elapsed time sits one word past the start of the working buffer.
+			node.Address = this.PrimitiveModule.WorkingBufferAddress+1;
 			node.SamplingTime = samplingtime;
 			if (type == HMI.ExportTypes.OPC_DATABASETELE)
 				FillBlockAnalogNodeXaml(node, type, this);
