@@ -899,7 +899,7 @@ namespace PLCSketch.UI
 
 						// maxbottom is kept without the scroll offset, so the scroll size does not
 						// change as the user scrolls.
-						maxbottom = DestRectangle.Bottom - autosc.Y;
+						maxbottom = Math.Max(maxbottom, DestRectangle.Bottom - autosc.Y);
 
                         // Devices on the same port line up left to right from that port's cursor.
                         lastRx[((ModbusDeviceCompact)b).ComPort] = DestRectangle.Right;
@@ -918,7 +918,7 @@ namespace PLCSketch.UI
 						((Slot)RemoteSlots[remoteslot]).Board = b;
 						remoteslot++;
 
-						maxbottom = DestRectangle.Bottom - autosc.Y;
+						maxbottom = Math.Max(maxbottom, DestRectangle.Bottom - autosc.Y);
 
 						// Non-Modbus remote boards form one row from the CPU's left edge, each
 						// starting at the right edge of the previous one.
@@ -1011,6 +1011,9 @@ namespace PLCSketch.UI
 			// remote board, so the scroll range follows the number of boards.
 			this.AutoScrollMinSize = new System.Drawing.Size(System.Windows.Forms.SystemInformation.HorizontalScrollBarHeight + (int)GraphPlc.MARGIN_LEFT + (int)currwidth, System.Windows.Forms.SystemInformation.VerticalScrollBarWidth + (int)maxbottom);
             
+			header.Dispose();
+			if (footer != null) footer.Dispose();
+			imgCPU.Dispose();
 			g.Dispose();
 			return bm;            
 		}
@@ -1113,7 +1116,6 @@ namespace PLCSketch.UI
                                     }
                                     if (this.DoubleClickOnSlot != null && e.Clicks == 2) {
                                         this.DoubleClickOnSlot(new ClickOnSlotArgs(s1.Board, s.Board));
-                                        break;
                                     }
 
                                     this.DeselectAll();
