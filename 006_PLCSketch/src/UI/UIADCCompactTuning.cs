@@ -479,7 +479,6 @@ namespace PLCSketch.UI
             // 
             this.tmrPolling.Interval = 500;
             this.tmrPolling.Tick += new System.EventHandler(this.tmrPolling_Tick);
-            this.tmrPolling.Tick += new System.EventHandler(this.tmrPolling_Tick);
             // 
             // UIADCRemoteTuning
             // 
@@ -634,6 +633,7 @@ namespace PLCSketch.UI
                     if (m_sampleindex == 0)
                     {
                         this.State = States.WELCOME;
+                        return;
                     }
             }
             if (this.State == States.SAMPLE_TUNING)
@@ -733,6 +733,10 @@ namespace PLCSketch.UI
             else
             {
                 this.State = States.COMM_ERROR;
+            }
+            if (this.State != States.SAMPLE_TUNING)
+            {
+                return;
             }
             if (m_stable == true)
             {
