@@ -785,7 +785,7 @@ namespace PLCSketch.UI
 					{
 						m_stable = false;
 					}
-					else
+					else if(iAD==0)
 						m_stable = true;
 				}
 			}
