@@ -530,7 +530,7 @@ namespace PLCSketch.UI
            this.Invalidate();
 
             // Se il dato non è stabile riavvia il timer di acquisizione
-            if (this.m_stable == false)
+            if (this.m_stable == false && this.State == States.SAMPLE_TUNING)
             {
                 // Acquisition repeats only while some input is unstable; once all are stable it
                 // stops until SAMPLE_TUNING is entered again.
