@@ -301,7 +301,10 @@ namespace PLCSketch.UI
 				App.TcpIpChannelSettings.ProtocolsParameters=txtProtocolParameters.Text;
 				App.TcpIpChannelSettings.SpeedRatio = 1.0;
 				App.TcpIpChannelSettings.BlackListMode = false;
-				App.TcpIpChannelSettings.ReceiveTimeout = (Int32)cmbTCPTimeout.SelectedValue;
+				if (cmbTCPTimeout.SelectedValue!=null)
+				{
+					App.TcpIpChannelSettings.ReceiveTimeout = (Int32)cmbTCPTimeout.SelectedValue;
+				}
 				App.TcpIpChannelSettings.TimeoutResponses = (Int32)cmbTCPReTry.SelectedValue;
 			}
 			if (App.TcpIpReverseChannelSettings!=null)
@@ -315,7 +318,10 @@ namespace PLCSketch.UI
 				{
 					// Runs only when the reverse link is the active one. It overwrites the TCP/IP
 					// timeout and retry set a few lines above, so it must stay after them.
-					App.TcpIpChannelSettings.ReceiveTimeout = (Int32)cmbTCPReverseTimeout.SelectedValue;
+					if (cmbTCPReverseTimeout.SelectedValue!=null)
+					{
+						App.TcpIpChannelSettings.ReceiveTimeout = (Int32)cmbTCPReverseTimeout.SelectedValue;
+					}
 					App.TcpIpChannelSettings.TimeoutResponses = (Int32)cmbTCPReverseReTry.SelectedValue;
 				}
 			}
