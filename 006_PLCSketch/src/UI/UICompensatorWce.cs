@@ -62,8 +62,9 @@ namespace PLCSketch.UI
             chk1.Enabled = !(pE.Connected);
             chk2.Enabled = !(pEO.Connected);
 
-            // The X type is locked while either the X or the Y pin is connected.
+            // The X and Y types are locked while either the X or the Y pin is connected.
             cmbTypeX.Enabled = !(pX.Connected || pY.Connected);
+            cmbTypeY.Enabled = !(pX.Connected || pY.Connected);
         }
 
         protected override void Dispose(bool disposing)
