@@ -404,6 +404,14 @@ namespace PLCSketch.UI
 
         private void btnOK_Click(object sender, EventArgs e)
         {
+            Double CavallerY = Convert.ToDouble(Convert.ToUInt16(cmbCoarse.SelectedItem));
+            double xx = Convert.ToDouble(Convert.ToUInt16(cmbMinAlign.SelectedItem));
+            if ((CavallerY + xx) > 65535 || (CavallerY - xx) < 0)
+            {
+                MessageBox.Show(String.Format(App.Resources.GetString("MESSAGE_CONFIGURATION_BADVALUES")), App.Resources.GetString("MESSAGE_CAPTION_CONFIGURATION"), MessageBoxButtons.OK, MessageBoxIcon.Hand);
+                DialogResult = DialogResult.None;
+                return;
+            }
             m_block.ShowEnable = chk1.Checked;
             // A single checkbox drives the down, up and AL pin flags together.
             m_block.ShowFCDown = chk2.Checked;
@@ -424,8 +432,8 @@ namespace PLCSketch.UI
             {
                 m_block.DisableOutput = chk4.Checked;
             }
-            Double CavallerY = Convert.ToDouble(m_block.Coarse);
-            double xx = Convert.ToDouble(m_block.FCTollValue);
+            CavallerY = Convert.ToDouble(m_block.Coarse);
+            xx = Convert.ToDouble(m_block.FCTollValue);
             // The alignment tolerance must not push Coarse below 0 or above 65535. For example,
             // Coarse 50 with tolerance 100 is rejected.
             if ((CavallerY + xx) <= 65535 && (CavallerY - xx) >= 0)
