@@ -63,7 +63,7 @@ namespace PLCSketch.UI
             }
             for (int i = 100; i <= 900; i += 100) // 1 => 9 step 1
             {
-                cmbCoarse.AddItem((ushort)i, string.Format("{0:0} sec", i / 1000.0 * m_block.PLCCycle()));
+                cmbCoarse.AddItem((ushort)i, string.Format("{0:0.##} sec", i / 1000.0 * m_block.PLCCycle()));
             }
             for (int i = 1000; i <= 60000; i += 1000) // 1 => 60 step 1
             {
