@@ -141,6 +141,7 @@ namespace PLCSketch.UI
 						catch
 						{
 							State = States.COMM_ERROR;
+							return;
 						}
 							
 						this.Invalidate();
