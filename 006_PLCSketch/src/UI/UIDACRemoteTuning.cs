@@ -159,6 +159,7 @@ namespace PLCSketch.UI
                         catch
                         {
                             State = States.COMM_ERROR;
+                            break;
                         }
                         
                         Invalidate();
@@ -366,6 +367,7 @@ namespace PLCSketch.UI
                         m_protocol.WriteMemory((byte)m_slot, m_tempaddressplc.AOSWAREA_ADDRESS, sw.Length, sw, true);
                         System.Threading.Thread.Sleep(100);
                         SetDAC(0f,m_protocol);
+                        State = States.WELCOME;
                     }
                     else
                         State = States.COMM_ERROR;
