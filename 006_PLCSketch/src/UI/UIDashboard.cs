@@ -109,14 +109,15 @@ namespace PLCSketch.UI
      
         private void EditorHelper_ModifyBinding(object sender, EditorHelper.ModifyBindingEventArgs e)
         {
-            // A binding with no previous item ID leaves the configuration untouched, even if a new
-            // ID is given.
-            if (App.CurrentProject.WPFProject == null || e.OldItemID == "")
+            // A binding with no previous item ID has nothing to remove, but a new ID is still
+            // added.
+            if (App.CurrentProject.WPFProject == null)
                 return;
             
-                // The old item is always removed first. An empty new ID means the binding was
+                // The old item, if any, is removed first. An empty new ID means the binding was
                 // cleared, so removal is all that happens.
-                App.CurrentProject.WPFProject.RemoveOPCItem(e.OldItemID);
+                if (e.OldItemID != "")
+                    App.CurrentProject.WPFProject.RemoveOPCItem(e.OldItemID);
                 if (e.ItemID != "")
                 {
                     OPCItemElement item = new OPCItemElement();
@@ -155,6 +156,8 @@ namespace PLCSketch.UI
         private void DashboardContainer_IconsDropped(object sender, SelriVo.Designer.SynopticEditor.IconsDroppedEventArgs e)
         {
             App.MainForm.Toolbox.m_isdragging = false;
+            if (App.CurrentProject.WPFProject == null)
+                return;
 
             // XamlObjects and SelectedIcons are paired by index, so SelectedIcons needs at least
             // as many entries as XamlObjects.
