@@ -75,19 +75,19 @@ namespace PLCSketch.UI
             {
                 // Assegna il tipo di variabile rispetto al buffer di lettura letto da PLC
 
-                if (tracksdescriptor[0] != null && block.VarCount <= 1)
+                if (tracksdescriptor[0] != null && block.VarCount >= 1)
                     ((Atom) m_struct.Atoms[2]).Type = tracksdescriptor[0].Type;
 
-                if (tracksdescriptor[1] != null && block.VarCount <= 2)
+                if (tracksdescriptor[1] != null && block.VarCount >= 2)
                     ((Atom) m_struct.Atoms[3]).Type = tracksdescriptor[1].Type;
 
-                if (tracksdescriptor[2] != null && block.VarCount <= 3)
+                if (tracksdescriptor[2] != null && block.VarCount >= 3)
                     ((Atom) m_struct.Atoms[4]).Type = tracksdescriptor[2].Type;
 
-                if (tracksdescriptor[3] != null && block.VarCount <= 4)
+                if (tracksdescriptor[3] != null && block.VarCount >= 4)
                     ((Atom) m_struct.Atoms[5]).Type = tracksdescriptor[3].Type;
 
-                if (tracksdescriptor[4] != null && block.VarCount <= 5)
+                if (tracksdescriptor[4] != null && block.VarCount >= 5)
                     ((Atom) m_struct.Atoms[6]).Type = tracksdescriptor[4].Type;
             }
 
@@ -411,6 +411,8 @@ namespace PLCSketch.UI
         public void ReadData2()
         {
             Monitor.Enter(m_semaphore);
+            try
+            {
             StructType st = m_block.CreateCompatibleStruct();
             DoubleParser parser = new DoubleParser();
             ArrayList data = new ArrayList();
@@ -576,7 +578,11 @@ namespace PLCSketch.UI
                 }
             }
 
-            Monitor.Exit(m_semaphore);
+            }
+            finally
+            {
+                Monitor.Exit(m_semaphore);
+            }
         }
 
         #region Codice generato da Progettazione Windows Form
@@ -639,6 +645,8 @@ namespace PLCSketch.UI
                         else lenlastread = m_index;
                         byte[] bufferok = null;
                         Monitor.Enter(this);
+                        try
+                        {
                         if (indexold < lenlastread)
                         {
                             bufferok = new byte[lenlastread - indexold];
@@ -673,7 +681,11 @@ namespace PLCSketch.UI
                             m_olddata.AddRange(m_newdata);
                             m_olddata.Sort();
                         }
-                        Monitor.Exit(this);
+                        }
+                        finally
+                        {
+                            Monitor.Exit(this);
+                        }
                         Thread.Sleep(100);
                     }
                 }
