@@ -471,12 +471,10 @@ namespace PLCSketch.UI
 
 		private void btnDefaultMinMax_Click(object sender, System.EventArgs e)
 		{
-			// The defaults are stored on the variable at once, as well as shown in the boxes. Only
+			// The defaults are shown in the boxes and stored on the variable only on OK. Only
 			// the low byte of the type value indexes the default tables.
-			m_variable.MinValue=RalroVio.Controls.Pin.MinValues[(int)(m_variable.Type)&0xFF];
-			m_variable.MaxValue=RalroVio.Controls.Pin.MaxValues[(int)(m_variable.Type)&0xFF];
-			txtMin.Value=m_variable.MinValue;
-			txtMax.Value=m_variable.MaxValue;
+			txtMin.Value=(double)RalroVio.Controls.Pin.MinValues[(int)(m_variable.Type)&0xFF];
+			txtMax.Value=(double)RalroVio.Controls.Pin.MaxValues[(int)(m_variable.Type)&0xFF];
 		}
 	}
 }
