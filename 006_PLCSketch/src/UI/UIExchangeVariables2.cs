@@ -820,19 +820,31 @@ namespace PLCSketch.UI
         }
 
         /// <summary>
-        /// The editor changes the variable in place, so there is nothing to swap in the collection,
-        /// only a rebuild to refresh its text and addresses.
+        /// The editor changes the variable in place; a copy is kept and swapped back into the
+        /// collection if the area no longer fits, otherwise only a rebuild refreshes text and addresses.
         /// </summary>
         private void btnModifyTX_Click(object sender, EventArgs e)
         {
             XExchangeAdvancedIOVariable v = (XExchangeAdvancedIOVariable)lswTXVariables.SelectedItems[0].Tag;
-            UIModifyExchangeVariable exvar = new UIModifyExchangeVariable(v, m_TXVariables);
+            XExchangeAdvancedIOVariable backup = (XExchangeAdvancedIOVariable)v.Clone();
+            UIModifyExchangeVariable2 exvar = new UIModifyExchangeVariable2(v, m_TXVariables);
             if (exvar.ShowDialog() == DialogResult.OK)
             {
                 // The index is read before FillVariables, because the rebuild clears the
                 // selection. The same row is selected again afterwards, which holds because a
                 // modify keeps the order.
                 int index = lswTXVariables.SelectedIndices[0];
+
+                if (!DDCCompact.CalcExchangeTXAddresses(m_TXVariables, (PLC)m_plc))
+                {
+                    MessageBox.Show(ResStrings.MESSAGE_FILLEDXAREA, App.Resources.GetString("MESSAGE_CAPTION_DELETE"), MessageBoxButtons.OK, MessageBoxIcon.Warning);
+                    m_TXVariables[index] = backup;
+                    if (m_ModifiedVariables.Contains(v))
+                        m_ModifiedVariables[m_ModifiedVariables.IndexOf(v)] = backup;
+                    FillVariables();
+                    lswTXVariables.Items[index].Selected = true;
+                    return;
+                }
 
                 FillVariables();
                 lswTXVariables.Items[index].Selected = true;
@@ -851,10 +863,22 @@ namespace PLCSketch.UI
         private void btnModifyRX_Click(object sender, EventArgs e)
         {
             XExchangeAdvancedIOVariable v = (XExchangeAdvancedIOVariable)lswRXVariables.SelectedItems[0].Tag;
+            XExchangeAdvancedIOVariable backup = (XExchangeAdvancedIOVariable)v.Clone();
             UIModifyExchangeVariable2 exvar = new UIModifyExchangeVariable2(v, m_RXVariables);
             if (exvar.ShowDialog() == DialogResult.OK)
             {
                 int index = lswRXVariables.SelectedIndices[0];
+
+                if (!DDCCompact.CalcExchangeRXAddresses(m_RXVariables, (PLC)m_plc))
+                {
+                    MessageBox.Show(ResStrings.MESSAGE_FILLEDXAREA, App.Resources.GetString("MESSAGE_CAPTION_DELETE"), MessageBoxButtons.OK, MessageBoxIcon.Warning);
+                    m_RXVariables[index] = backup;
+                    if (m_ModifiedVariables.Contains(v))
+                        m_ModifiedVariables[m_ModifiedVariables.IndexOf(v)] = backup;
+                    FillVariables();
+                    lswRXVariables.Items[index].Selected = true;
+                    return;
+                }
 
                 FillVariables();
                 lswRXVariables.Items[index].Selected = true;
