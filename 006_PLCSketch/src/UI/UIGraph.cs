@@ -136,9 +136,10 @@ namespace PLCSketch.UI
             if (chart.SelectTrack == null)
                 return;
 
+            m_actualpoint = e.Point1;
+
             if (chart.ShowDate)
             {
-                m_actualpoint = e.Point1;
 
                 DateTime dt = chart.StartDate.AddMilliseconds(e.Point1.X);
 
@@ -157,9 +158,10 @@ namespace PLCSketch.UI
             if (chart.SelectTrack == null)
                 return;
 
+            m_screenpoint = e.Point1;
+
 			if (chart.ShowDate)
 			{
-                m_screenpoint = e.Point1;
 
 				DateTime dt = chart.StartDate.AddMilliseconds(e.Point1.X);
                             
@@ -1201,8 +1203,9 @@ namespace PLCSketch.UI
                 {
                     s.Serialize(stm, file);
                 }
-                catch
+                catch (Exception ex)
                 {
+                    MessageBox.Show(this, ex.Message, Text, MessageBoxButtons.OK, MessageBoxIcon.Error);
                 }
                 finally
                 {
@@ -1279,7 +1282,7 @@ namespace PLCSketch.UI
 
                             output[i] = 0;
 
-                            if (tracks[i][pos[i]].X == keyx)
+                            if (pos[i] < tracks[i].Length && tracks[i][pos[i]].X == keyx)
                             {
                                 output[i] = tracks[i][pos[i]].Y;
                                 pos[i]++;
@@ -1299,8 +1302,9 @@ namespace PLCSketch.UI
 					chart.ShowXGrid = file.ShowXGrid;
 					chart.ShowYGrid = file.ShowYGrid;                    
 				}
-                catch
+                catch (Exception ex)
                 {
+                    MessageBox.Show(this, ex.Message, Text, MessageBoxButtons.OK, MessageBoxIcon.Error);
                 }
                 finally
                 {

@@ -129,5 +129,35 @@ namespace Embedded.Tests.PLCSketchDevice
             Assert.Equal(expected, Sketch.Run(() => stats(loaded)));
             Sketch.Run(() => { foreach (Form f in Sketch.Form.MdiChildren) f.Close(); App.LastGraphPath = last; });
         }
+
+        // A graph whose second track has fewer points than the first (its sampling stopped early),
+        // saved and loaded back by New Graph: the first track keeps all its points.
+        [Fact]
+        public void GraphWithAShorterTrackLoadsBackWhole()
+        {
+            string dir = Directory.CreateDirectory(Path.Combine(Sketch.Root, "graphs")).FullName;
+            string file = Path.Combine(dir, "short.grp"), last = App.LastGraphPath;
+            UIGraph loaded = Sketch.Run(() =>
+            {
+                App.LastGraphPath = dir;
+                Sketch.Answer(f => f.DialogResult = DialogResult.Cancel);
+                Sketch.Click("m_mnuNewGraph_Click");
+                UIGraph graph = Sketch.Form.MdiChildren.OfType<UIGraph>().Last();
+                var t1 = graph.AddTrack(new Watch("T1", "", "256", 256, Pin.Types.UNSIGNED_SHORT, true, "", "", "", "0", "ON", "OFF", 2), "T1", "{0:0.00}", "", "");
+                var t2 = graph.AddTrack(new Watch("T2", "", "258", 258, Pin.Types.UNSIGNED_SHORT, true, "", "", "", "0", "ON", "OFF", 2), "T2", "{0:0.00}", "", "");
+                t1.AddData(0, 10);
+                t2.AddData(0, 20);
+                t1.AddData(1000, 11);
+                t1.AddData(2000, 12);
+                Sketch.Answer(f => Sketch.Open(f, file));
+                typeof(UIGraph).GetMethod("tlb_ButtonClick", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).Invoke(graph, new object[] { null, new ToolBarButtonClickEventArgs(Sketch.Field<ToolBarButton>(graph, "tlbSave")) });
+                Sketch.Answer(f => Sketch.Open(f, file));
+                Sketch.Click("m_mnuNewGraph_Click");
+                return Sketch.Form.MdiChildren.OfType<UIGraph>().Last();
+            });
+            var tracks = Sketch.Field<global::DataLoggers.Chart>(loaded, "chart").Tracks.Cast<global::DataLoggers.Track>().ToList();
+            Assert.Equal(new float[] { 10, 11, 12 }, tracks[0].Points.Cast<System.Drawing.PointF>().Select(p => p.Y));
+            Sketch.Run(() => { foreach (Form f in Sketch.Form.MdiChildren) f.Close(); App.LastGraphPath = last; });
+        }
     }
 }
