@@ -496,7 +496,7 @@ namespace PLCSketch.UI
 
             // Integer division. 60 s with 5 measures gives 12, but 30 s with 20 measures gives 1,
             // not 1.5.
-            m_dt.SampleTime = m_dt.SampleAvgTime / (int)cmbSampleEvery.SelectedItem;
+            m_dt.SampleTime = Math.Max(1, m_dt.SampleAvgTime / (int)cmbSampleEvery.SelectedItem);
 
             // Both flags are cleared first, so each mode sets only what it enables.
             m_dt.HistorianDBEnabled = m_dt.HistorianFBEnabled = false;
