@@ -65,6 +65,8 @@ namespace PLCSketch.UI
 									&& !m_block.GetPin("C3").Connected && !m_block.GetPin("C4").Connected;
 			}
 
+			chkTime.Enabled = chkActivations.Enabled;
+
 			chk8.Enabled = !m_block.GetPin("E").Connected;
 
 			cmbOutputs.SelectedItem = m_block.Outputs;
