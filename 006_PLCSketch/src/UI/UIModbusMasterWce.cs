@@ -147,7 +147,8 @@ namespace PLCSketch.UI
 			// the handler is subscribed.
 			cmbType_SelectIndexChanged(null, null);
 			cmbType.SelectIndexChanged += new RalroVio.Controls.SelectBox.SelectIndexChangedDelegate(cmbType_SelectIndexChanged);
-			cmbType.SelectedItem = m_block.GetPin("X").Type;
+			if(cmbType.Enabled)
+				cmbType.SelectedItem = m_block.GetPin("X").Type;
 
 			chkWriteOnChange.Checked = m_block.WriteOnChange;
             chkUseEnableAsTrigger.Checked = m_block.UseEnableAsTrigger;

@@ -275,6 +275,33 @@ namespace Embedded.Tests.PLCSketchBlocks
             from.Connection = to.Connection = c;
             from.Connected = to.Connected = true;
         }
+
+        // The Modbus master block's dialog of a Wce controller, confirmed with OK: a read shows its
+        // pin's Float type, and a single coil write (FC 05) shows and keeps its locked Bool type even
+        // if the pin held another one.
+        [Fact]
+        public void ModbusMasterDialogShowsThePinTypeAndLocksCoilWritesToBool()
+        {
+            var wce = new DDCWce();
+            NewPLC(wce);
+            FBDProgram prg = NewProgram(wce);
+            object read = null, coil = null;
+            var reader = ModbusMasterBlockWce.CreateForLibrary();
+            var writer = ModbusMasterBlockWce.CreateForLibrary();
+            writer.FC = 0x05;
+            foreach (var block in new[] { reader, writer })
+            {
+                block.GetPin("X").Type = block.GetPin("Y").Type = Pin.Types.FLOAT;
+                ((Diagram)prg.Diagrams[0]).AddBlock(block);
+                using (var dlg = new UIModbusMasterWce(block, prg))
+                {
+                    object shown = ((SelectBox)FindField(dlg, "cmbType")).SelectedItem;
+                    if (block == reader) read = shown; else coil = shown;
+                    Invoke(dlg, "btnOK_Click", dlg, EventArgs.Empty);
+                }
+            }
+            Assert.Equal(new object[] { Pin.Types.FLOAT, Pin.Types.BOOL, Pin.Types.BOOL }, new[] { read, coil, writer.GetPin("X").Type });
+        }
     }
 
     // The jobs from the main window: a project with a PLC and a program whose sheet is open, worked
