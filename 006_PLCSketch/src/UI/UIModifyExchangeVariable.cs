@@ -365,6 +365,9 @@ namespace PLCSketch.UI
 
 		private void btnCancel_Click(object sender, System.EventArgs e)
 		{
+			m_variable.Type=m_originaltype;
+			m_variable.MinValue=m_originalminvalue;
+			m_variable.MaxValue=m_originalmaxvalue;
 			DialogResult = DialogResult.Cancel;
 		}
 
@@ -383,7 +386,7 @@ namespace PLCSketch.UI
 				btnEU.Visible=true;
 				// Going back to the original type restores the original range. Any other type gets
 				// that type's default range.
-				if(m_originaltype!=(Pin.Types)cmbTypes.SelectedItem)
+				if(m_originaltype!=(Pin.Types)((int)cmbTypes.SelectedItem & 0xff))
 				{
 					m_variable.MinValue = Pin.MinValues[(int)cmbTypes.SelectedItem & 0xff];
 					m_variable.MaxValue = Pin.MaxValues[(int)cmbTypes.SelectedItem & 0xff];
@@ -406,8 +409,8 @@ namespace PLCSketch.UI
 		{
 			// The EU dialog reads the variable, so its type is synced with the current selection
 			// first.
-			if(m_variable.Type!=(Pin.Types)cmbTypes.SelectedItem)
-				m_variable.Type=(Pin.Types)cmbTypes.SelectedItem;
+			if(m_variable.Type!=(Pin.Types)((int)cmbTypes.SelectedItem & 0xff))
+				m_variable.Type=(Pin.Types)((int)cmbTypes.SelectedItem & 0xff);
 			UIEUVariable dlg = new UIEUVariable(m_variable);
 			dlg.ShowDialog(this);
 		}
