@@ -400,6 +400,9 @@ namespace PLCSketch.UI
 
 		private void btnCancel_Click(object sender, System.EventArgs e)
 		{	
+			m_variable.Type		= m_originaltype;
+			m_variable.MinValue	= m_originalminvalue;
+			m_variable.MaxValue	= m_originalmaxvalue;
 			this.DialogResult	= DialogResult.Cancel;
 		}
 
@@ -423,7 +426,7 @@ namespace PLCSketch.UI
 					
 				// Going back to the original type restores its saved range, so switching types and
 				// back keeps the user's EU limits.
-				if(m_originaltype != (Pin.Types)((Pin.Types)cmbTypes.SelectedItem))
+				if(m_originaltype != (Pin.Types)(0xFF & (int)cmbTypes.SelectedItem))
 				{
 					m_variable.MinValue	= Pin.MinValues[0xFF & (int)((Pin.Types)cmbTypes.SelectedItem)];
 					m_variable.MaxValue	= Pin.MaxValues[0xFF & (int)((Pin.Types)cmbTypes.SelectedItem)];
@@ -446,9 +449,9 @@ namespace PLCSketch.UI
 		{
 			// The selection is written to the variable before the EU dialog opens, so that dialog
 			// works on the chosen type.
-			if(m_variable.Type != (Pin.Types)cmbTypes.SelectedItem)
+			if(m_variable.Type != (Pin.Types)(0xFF & (int)cmbTypes.SelectedItem))
 			{
-				m_variable.Type = (Pin.Types)(int)cmbTypes.SelectedItem;
+				m_variable.Type = (Pin.Types)(0xFF & (int)cmbTypes.SelectedItem);
 			}
 			UIEUVariable  uiAV	= new UIEUVariable(m_variable);
 			uiAV.ShowDialog(this);
