@@ -441,7 +441,8 @@ namespace PLCSketch.UI
 						}
 						if (m_plc.Code != b)
 						{
-							m_plc.Project.CompilerSettings.MasterPLCCode = b;
+							if (m_plc.Project.CompilerSettings.MasterPLCCode == m_plc.Code)
+								m_plc.Project.CompilerSettings.MasterPLCCode = b;
 							foreach (SharedMemoryVariable var in m_plc.Project.SharedVariables.Variables)
 							{
 								if (var.Source == m_plc.Code)
