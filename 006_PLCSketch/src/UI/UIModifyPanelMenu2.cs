@@ -1385,7 +1385,9 @@ using PLCSketch.Properties;
                 else
                 {
                   // Drop come nodo esterno
-                  ( (BaseNode)currentnode.Parent.Tag ).InsertNode( node , currentnode.Index );
+                  TreeNodeCollection targetnodes = currentnode.Parent != null ? currentnode.Parent.Nodes : trw.Nodes;
+                  BaseNode targetparent = currentnode.Parent != null ? (BaseNode)currentnode.Parent.Tag : Panel.RootToDownload;
+                  targetparent.InsertNode( node , currentnode.Index );
                   nodes.Add( node );
                   // The model insert uses the target's index from before the removal, and the tree
                   // insert uses the index after it. Both give the same order. Example: siblings
@@ -1396,9 +1398,9 @@ using PLCSketch.Properties;
                     ( (BaseNode)trw.SelectedNode.Tag ).Parent.Remove( (BaseNode)trw.SelectedNode.Tag );
                     trw.SelectedNode.Remove();
                   }
-                  FillTree( currentnode.Parent.Nodes , nodes , currentnode.Index );
+                  FillTree( targetnodes , nodes , currentnode.Index );
                   trw.Refresh();
-                  trw.SelectedNode = currentnode.Parent.Nodes[ currentnode.Index ];
+                  trw.SelectedNode = targetnodes[ currentnode.Index ];
 
                 }
 
@@ -1414,7 +1416,7 @@ using PLCSketch.Properties;
               nodes.Add( node );
               if ( ( e.KeyState & 8 ) != 8 && !DragFromDB )
               {
-                Panel.RootToDownload.Remove( (BaseNode)trw.SelectedNode.Tag );
+                ( (BaseNode)trw.SelectedNode.Tag ).Parent.Remove( (BaseNode)trw.SelectedNode.Tag );
                 trw.SelectedNode.Remove();
               }
               FillTree( trw.Nodes , nodes , currentnode.Index );
@@ -1568,17 +1570,18 @@ using PLCSketch.Properties;
       {
         ClockNode node = new ClockNode();
         node.DisplayViewType = Panel.RootToDownload.DisplayViewType;
-        node.Parent = (BaseNode)Panel.Root;
+        node.Parent = (BaseNode)Panel.RootToDownload;
         node.ID = -1;
         node.Syncronize = false;
         nodes.Add( node );
 
         foreach ( ClockNode newnode in nodes )
         {
-          Panel.Root.AddNode( newnode );
+          Panel.RootToDownload.AddNode( newnode );
         }
 
         Panel.Root.DisplayViewType = BaseNode.DisplayViewTypes.PAGELIST;
+        Panel.RootToDownload.DisplayViewType = BaseNode.DisplayViewTypes.PAGELIST;
         Panel.FirstLevelPage=true;
         // Reassigning SelectedObject makes the grid show the FirstLevelPage change.
         UIProperties.SelectedObject = Panel;
