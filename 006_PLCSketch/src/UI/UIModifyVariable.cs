@@ -597,6 +597,9 @@ namespace PLCSketch.UI
 
         private void btnCancel_Click(object sender, System.EventArgs e)
         {
+            m_variable.Type = m_originaltype;
+            m_variable.MinValue = m_originalminvalue;
+            m_variable.MaxValue = m_originalmaxvalue;
             DialogResult = DialogResult.Cancel;
         }
 
@@ -708,7 +711,7 @@ namespace PLCSketch.UI
                 txtValue.Height = 17;
 
                 //Imposta il valore minimo e massimo della variabile se è stato cambiato il tipo
-                if ( m_originaltype != (RalroVio.Controls.Pin.Types)cmbTypes.SelectedItem )
+                if ( m_originaltype != (RalroVio.Controls.Pin.Types)((int)cmbTypes.SelectedItem & 0xFF) )
                 {
                     m_variable.MinValue = RalroVio.Controls.Pin.MinValues [(int)((int)(RalroVio.Controls.Pin.Types)cmbTypes.SelectedItem & 0xff)];
                     m_variable.MaxValue = RalroVio.Controls.Pin.MaxValues [(int)((int)(RalroVio.Controls.Pin.Types)cmbTypes.SelectedItem & 0xff)];
@@ -755,9 +758,9 @@ namespace PLCSketch.UI
         {
             // The current selection is written into the variable so the EU dialog gets it with the
             // type now chosen; this happens before OK is pressed.
-            if (m_variable.Type != (RalroVio.Controls.Pin.Types)cmbTypes.SelectedItem)
+            if (m_variable.Type != (RalroVio.Controls.Pin.Types)((int)cmbTypes.SelectedItem & 0xFF))
             {
-                m_variable.Type = (RalroVio.Controls.Pin.Types)cmbTypes.SelectedItem;
+                m_variable.Type = (RalroVio.Controls.Pin.Types)((int)cmbTypes.SelectedItem & 0xFF);
             }
 
             UIEUVariable f = new UIEUVariable(m_variable);
