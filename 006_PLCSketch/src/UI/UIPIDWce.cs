@@ -114,7 +114,7 @@ namespace PLCSketch.UI
                 chk4.Enabled = false;
             }
 
-            if (pin.Connected || !epin.Connected)
+            if (chk3.Checked && !pin.Connected && !epin.Connected)
             {
                 chk4.Enabled = true;
             }
@@ -454,6 +454,7 @@ namespace PLCSketch.UI
             if (chk3.Checked)
             {
                 chk4.Checked = true;
+                chk4.Enabled = true;
             }
             if (!chk3.Checked)
             {
