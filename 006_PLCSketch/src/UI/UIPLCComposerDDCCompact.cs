@@ -941,11 +941,14 @@ namespace PLCSketch.UI
                     // With no coupler selected, only local boards are placed on the diagram.
                     if(!board.Remote)
                       graphPLC.AddBoard(board, board2);
+                    else
+                      return;
                   }
                   else
                   {
                     MessageBox.Show(checkmessage, App.Resources.GetString("MESSAGE_CAPTION_PLCCOMPOSER"), 
                                     MessageBoxButtons.OK, MessageBoxIcon.Stop);
+                    return;
                   }
                 }
 
@@ -1000,15 +1003,15 @@ namespace PLCSketch.UI
           Board board = (Board)Activator.CreateInstance(Assembly.GetEntryAssembly().GetType(boardname), new object[]{graphPLC.Plc});      
           PLC plc = graphPLC.Plc;
 
-          // These sums add the new board's channels to the full current total. They do not take
-          // out boardslist[0] or the board being replaced.
-          if(plc.Boards.ADCs.Count + board.ADCs.Count <= plc.MaxAI)
+          // These sums add the new board's channels to the full current total. They take out
+          // the board being replaced, but not boardslist[0].
+          if(plc.Boards.ADCs.Count + board.ADCs.Count - m_selectedboard.ADCs.Count <= plc.MaxAI)
           {
-            if(plc.Boards.DACs.Count + board.DACs.Count <= plc.MaxAO)
+            if(plc.Boards.DACs.Count + board.DACs.Count - m_selectedboard.DACs.Count <= plc.MaxAO)
             {
-              if(plc.Boards.DOs.Count + board.DOs.Count <= plc.MaxDO)
+              if(plc.Boards.DOs.Count + board.DOs.Count - m_selectedboard.DOs.Count <= plc.MaxDO)
               {
-                if(plc.Boards.DIs.Count + board.DIs.Count <= plc.MaxDI)
+                if(plc.Boards.DIs.Count + board.DIs.Count - m_selectedboard.DIs.Count <= plc.MaxDI)
                 {
                   if(IsCompatible(m_selectedboard, board))
                   {
@@ -1025,6 +1028,7 @@ namespace PLCSketch.UI
                     graphPLC.Invalidate();
 
                     UpdateCurrent();
+                    m_selectedboard = null;
                   }
                   else
                   {
