@@ -744,6 +744,8 @@ namespace PLCSketch.UI
                                         // directly on the controller bus.
                                         this.graphPLC.AddBoard(newboard, sel);
                                     }
+                                    else
+                                        return;
                                     // Runs after placement on every path that reaches it.
                                     newboard.CompleteAdd(plc);
                                                                        
@@ -790,14 +792,14 @@ namespace PLCSketch.UI
                 // argument, so the type also needs that constructor.
                 Board newboard = (Board)Activator.CreateInstance(Assembly.GetEntryAssembly().GetType(classname), new object[] { graphPLC.Plc });
                 PLC plc = graphPLC.Plc;
-                if (plc.Boards.ADCs.Count + newboard.ADCs.Count <= plc.MaxAI)
+                if (plc.Boards.ADCs.Count + newboard.ADCs.Count - m_selectedboard.ADCs.Count <= plc.MaxAI)
                 {
-                    if (plc.Boards.DACs.Count + newboard.DACs.Count <= plc.MaxAO)
+                    if (plc.Boards.DACs.Count + newboard.DACs.Count - m_selectedboard.DACs.Count <= plc.MaxAO)
                     {
 
-                        if (plc.Boards.DOs.Count + newboard.DOs.Count <= plc.MaxDO)
+                        if (plc.Boards.DOs.Count + newboard.DOs.Count - m_selectedboard.DOs.Count <= plc.MaxDO)
                         {
-                            if (plc.Boards.DIs.Count + newboard.DIs.Count <= plc.MaxDI)
+                            if (plc.Boards.DIs.Count + newboard.DIs.Count - m_selectedboard.DIs.Count <= plc.MaxDI)
                             {
                                 if (IsCompatible(m_selectedboard, newboard))
                                 {
@@ -812,6 +814,7 @@ namespace PLCSketch.UI
                                     graphPLC.Plc = m_selectedboard.PLC;
                                     graphPLC.Invalidate();
                                     UpdateCurrent();
+                                    m_selectedboard = null;
 
                                 }
                                 else
