@@ -571,7 +571,7 @@ namespace PLCSketch.UI
             be.Name = board.Name;
             be.Description = board.Remark;
             be.GroupType = Board.GroupTypes.ADCs;
-            be.Class = "PLCSketch.BK4AI_RTD";
+            be.Class = "PLCSketch.BK8AI_RTD";
             this.BoardLibrary.Add(be);
             
             
@@ -861,7 +861,7 @@ namespace PLCSketch.UI
 			be.Name = board.Name;
 			be.Description = board.Remark;
 			be.GroupType = Board.GroupTypes.Mix;
-			be.Class = "PLCSketch.MLA2O2XR55K";
+			be.Class = "PLCSketch.MLA2O2R55K";
 			this.BoardLibrary.Add(be);
 			
 			
@@ -900,7 +900,7 @@ namespace PLCSketch.UI
 			be.Name = board.Name;
 			be.Description = board.Remark;
 			be.GroupType = Board.GroupTypes.Mix;
-			be.Class = "PLCSketch.MRA2O2XR55K";
+			be.Class = "PLCSketch.MRA2O2R55K";
 			this.BoardLibrary.Add(be);
 			
 			
@@ -1342,17 +1342,16 @@ namespace PLCSketch.UI
                     Board selectedBoard = (Board)System.Activator.CreateInstance(System.Reflection.Assembly.GetEntryAssembly().GetType(typeName), new object[] { this.graphPLC.Plc });
                     PLC plc = this.graphPLC.Plc;
 
-                    // Limits are checked with the board being replaced still installed, so its
-                    // channels count alongside the new board's. Example: MaxAI 16 with 12 inputs
-                    // installed, the old board's 4 among them: a new 4-input board gives 16 and
-                    // passes.
-                    if (plc.Boards.ADCs.Count + selectedBoard.ADCs.Count <= plc.MaxAI)
+                    // Limits are checked without the board being replaced. Example: MaxAI 16 with
+                    // 16 inputs installed, the old board's 4 among them: a new 4-input board gives
+                    // 16 and passes.
+                    if (plc.Boards.ADCs.Count + selectedBoard.ADCs.Count - m_selectedboard.ADCs.Count <= plc.MaxAI)
                     {
-                        if (plc.Boards.DACs.Count + selectedBoard.DACs.Count <= plc.MaxAO)
+                        if (plc.Boards.DACs.Count + selectedBoard.DACs.Count - m_selectedboard.DACs.Count <= plc.MaxAO)
                         {
-                            if (plc.Boards.DOs.Count + selectedBoard.DOs.Count <= plc.MaxDO)
+                            if (plc.Boards.DOs.Count + selectedBoard.DOs.Count - m_selectedboard.DOs.Count <= plc.MaxDO)
                             {
-                                if (plc.Boards.DIs.Count + selectedBoard.DIs.Count <= plc.MaxDI)
+                                if (plc.Boards.DIs.Count + selectedBoard.DIs.Count - m_selectedboard.DIs.Count <= plc.MaxDI)
                                 {
                                     if (IsCompatible(m_selectedboard, selectedBoard))
                                     {
@@ -1364,7 +1363,7 @@ namespace PLCSketch.UI
                                         m_selectedboard.PLC.Boards.Insert(index, selectedBoard);
                                         // I/O data and slot are taken from the old board.
                                         // m_selectedboard still refers to the removed board
-                                        // afterwards.
+                                        // until the new board takes its place below.
                                         selectedBoard.CopyIOData(m_selectedboard);
                                         selectedBoard.Slot = m_selectedboard.Slot;
                                         // Reassigning Plc and invalidating makes the graph redraw
@@ -1372,6 +1371,7 @@ namespace PLCSketch.UI
                                         this.graphPLC.Plc = m_selectedboard.PLC;
                                         this.graphPLC.Invalidate();
                                         this.UpdateCurrent();
+                                        m_selectedboard = selectedBoard;
                                     }
                                     else
                                     {
