@@ -392,11 +392,12 @@ namespace PLCSketch.UI
 		private void SaveData()
 		{	
 			//Update the Pins
+			m_block.TotalBands=8;
 			if (chkNegateOutput.Checked)
 			{
 				m_block.GetPin("Y").Shape=Pin.PinType.NEGATE_IN;
-				// These loops use the TotalBands value stored before this save; it is set to 8
-				// only further down.
+				// These loops use the TotalBands value of 8 set just above, so every band
+				// output gets the new shape.
 				for (int i=1;i<=m_block.TotalBands;i++)
 					m_block.GetPin("Y"+i.ToString()).Shape=Pin.PinType.NEGATE_IN;
 			}
