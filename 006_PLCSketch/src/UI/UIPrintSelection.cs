@@ -695,10 +695,10 @@ namespace PLCSketch.UI {
 				m_pages=0;
 				// IndexItems returns the index height in page units. Dividing by the usable height
 				// gives the index page count. Example: 60 lines × 20 = 1200 on a 1000-high sheet
-				// gives 1200 / (1000 − 20 − 40) + 1 = 2 pages. One page is already in m_pages, so
-				// only the extra pages are added.
+				// gives 1200 / (1000 − 20 − 40) + 1 = 2 pages. The index pages stored on its node
+				// are already in m_pages, so only the difference is added.
 				int muoia=IndexItems(ref m_pages)/(m_sheet.Height - rect.Height - 40) + 1;
-				m_pages+=muoia - 1;
+				m_pages+=muoia - ((PrintState)trw.Nodes[1].Tag).Pages;
 				((PrintState)trw.Nodes[1].Tag).Pages=muoia;
 			}
 			PrintBottom(e);
@@ -759,7 +759,7 @@ namespace PLCSketch.UI {
 			foreach (TreeNode tn in node.Nodes) {
 				PrintState pss=(PrintState)tn.Tag;
 
-				if (pss.ToPrint   && !ps.IndexPrinted ){
+				if (pss.ToPrint   && !pss.IndexPrinted ){
 					PrintState ppss=(PrintState)tn.Tag;
 
 						x+=30;
@@ -914,9 +914,9 @@ namespace PLCSketch.UI {
 
 			// Row height is 1.4 × the height of "A" in the 8-point table font.
 			ys=(int)(sz.Height * 1.4);
-			// m_iopage steps 0→1→2→3→4→5 across successive PrintPage calls. Every page but the
-			// last returns false, so document_PrintPage calls again for the same I/O node. Only
-			// NoMorePages sets it back to 0.
+			// m_iopage steps 0→1→2→3→4 across successive PrintPage calls. Every page but the
+			// last returns false, so document_PrintPage calls again for the same I/O node. The
+			// events page and NoMorePages set it back to 0.
 			if (m_iopage==0) {
 				m_iopage=1;
 				m_rheader=App.Resources.GetString("STRING_PRINT_ADCs");
@@ -1194,7 +1194,7 @@ namespace PLCSketch.UI {
 				m_page++;
 				return false;
 			} else {
-				m_iopage=5;
+				m_iopage=0;
 				m_rheader=App.Resources.GetString("STRING_PRINT_EVENTS");
 				PrintTop(e);
 
@@ -1315,6 +1315,7 @@ namespace PLCSketch.UI {
 			map.RotateFlip(RotateFlipType.Rotate270FlipNone);
 
 			e.Graphics.DrawImage(map, m_sheet);
+			map.Dispose();
 			((Component)fbd).Dispose();
 
 			m_page++;
