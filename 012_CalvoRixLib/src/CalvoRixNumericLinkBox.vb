@@ -62,7 +62,7 @@ Public Class CalvoRixNumericLinkBox
         If txt <> "" Then
             Select Case Filter
                 Case AcceptFilter.Base10
-                    Return Integer.Parse(txt)
+                    Return Long.Parse(txt)
                 Case AcceptFilter.Binary
                     Return BinaryConverter.BinToDec(txt)
                 Case AcceptFilter.Hexadecimal
@@ -139,6 +139,7 @@ Public Class CalvoRixNumericLinkBox
         If canWrite Then
             ' Chr works here because the key codes for D0–D9 and A–Z equal the character codes of
             ' '0'–'9' and 'A'–'Z'. Letters are therefore written uppercase.
+            If Me.SelectionStart >= mBuffer.Length Then mBuffer.Length = Me.SelectionStart + 1
             mBuffer(Me.SelectionStart) = Chr(e.KeyCode)
             ' A rejected edit leaves the text unchanged.
             If CheckValue(mBuffer.ToString) Then
