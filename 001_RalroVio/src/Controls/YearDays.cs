@@ -651,7 +651,7 @@ namespace RalroVio.Controls
             txtMonth[3].Value = 5;
             txtDay[4].Value = 15;
             txtMonth[4].Value = 8;
-            txtDay[5].Value = 2;
+            txtDay[5].Value = 1;
             txtMonth[5].Value = 11;
             txtDay[6].Value = 8;
             txtMonth[6].Value = 12;
