@@ -637,7 +637,7 @@ namespace RalroVio.Controls
 			txtDay[2].Value = 25; txtMonth[2].Value = 4;
 			txtDay[3].Value = 1; txtMonth[3].Value = 5;
 			txtDay[4].Value = 15; txtMonth[4].Value = 8;
-			txtDay[5].Value = 2; txtMonth[5].Value = 11;
+			txtDay[5].Value = 1; txtMonth[5].Value = 11;
 			txtDay[6].Value = 8; txtMonth[6].Value = 12;
 			txtDay[7].Value = 25; txtMonth[7].Value = 12;
 			txtDay[8].Value = 26; txtMonth[8].Value = 12;
