@@ -689,7 +689,7 @@ Partial Public Class YearDays
         txtDay(4).Value = 15
         txtMonth(4).Value = 8
 
-        txtDay(5).Value = 2
+        txtDay(5).Value = 1
         txtMonth(5).Value = 11
 
         txtDay(6).Value = 8
