@@ -124,9 +124,9 @@ namespace DataLoggers
 		{
 			if (Samples()==0) return;
 			
-			// Start from the opposite extremes so that the first compared Y replaces both.
-			Min = float.MaxValue;
-			Max = float.MinValue;
+			// Start from the first point, which the loop below does not visit.
+			Min = ((PointF)Points[0]).Y;
+			Max = ((PointF)Points[0]).Y;
 			float sum = 0;
 			float sum2 = 0;
 			float X0 = ((PointF)Points[0]).X;
@@ -144,7 +144,9 @@ namespace DataLoggers
 			}
 			// Time-weighted mean: each Y is weighted by the X gap to the previous point, then
 			// divided by the X span. Points (0,5),(1,2),(3,4) give sum 2*1 + 4*2 = 10 and XT 3, so
-			// Avg is about 3.33. The first point's Y only sets X0 and never enters the sum.
+			// Avg is about 3.33. The first point's Y only sets X0 and never enters the sum. A zero X
+			// span, such as a single point, gives the first Y as Avg and Dev 0.
+			if (XT <= 0) { Avg = Y0; Dev = 0; return; }
 			Avg = sum / XT;
 			float StdDev = sum2 / XT - Avg * Avg;
 			// E[Y²] - Avg² can come out slightly negative through float rounding, so it is clamped

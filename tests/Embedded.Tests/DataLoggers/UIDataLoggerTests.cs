@@ -155,5 +155,24 @@ namespace Embedded.Tests.DataLoggers
                 Assert.Equal(20, w.Rows);
             }
         }
+
+        [Fact]
+        public void TrackStatisticsCountTheFirstPointAndASinglePoint()
+        {
+            using (var chart = new Chart())
+            {
+                var t = new Track();
+                chart.AddTrackY1(t);
+                t.AddData(0, 5);
+                t.UpdateStatistic();
+                Assert.Equal(new[] { 5f, 5f, 5f, 0f }, new[] { t.Min, t.Max, t.Avg, t.Dev });
+                t.AddData(1, 2);
+                t.AddData(3, 4);
+                t.UpdateStatistic();
+                Assert.Equal(2, t.Min);
+                Assert.Equal(5, t.Max);
+                Assert.Equal(10f / 3, t.Avg, 4);
+            }
+        }
     }
 }
