@@ -348,11 +348,11 @@ namespace PLCSketch
 			{
 				structtype = newstructtype;
 				// CHECKS to dismiss if can connect
-				if (structtype.Atoms.Count > 16) StructChanged=false;
+				if (structtype.Atoms.Count > 16) { StructChanged=false; structtype=null; }
 
 				// Same count and the same types in order keep the pins and their connections, and
 				// only the names are updated.
-				if (structtype.Atoms.Count == deletedpins.Count)
+				else if (structtype.Atoms.Count == deletedpins.Count)
 				{
 					for (int i=0; i<deletedpins.Count; i++)
 					{
