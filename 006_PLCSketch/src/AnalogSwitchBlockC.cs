@@ -50,8 +50,17 @@ namespace PLCSketch
 
 				Pin.Types? type;
 
+				// A value with a zero high byte is mapped to its u or s variant, keeping the sign of
+				// the current pin types.
+				Types t = ExtendedType;
+				if (((int)t & 0xFF00) == 0)
+				{
+					Pin.Types a = GetPin("A").Type;
+					t = (Types)((int)t | ((((int)t & 1) == 0) ? 0x1000 : 0x2000) | ((a == Pin.Types.EXTENDED || a == Pin.Types.UINTEGER) ? 0x0100 : 0x0200));
+				}
+
 				// Adaptamos el tipo de los conectores de acuerdo con el tipo del bloque
-				switch(ExtendedType)
+				switch(t)
 				{
 					case Types.SW_AB_C_8u:
 					case Types.SW_A_BC_8u:  type = Pin.Types.EXTENDED; break;
@@ -61,8 +70,6 @@ namespace PLCSketch
 					case Types.SW_A_BC_16u: type = Pin.Types.UINTEGER; break;
 					case Types.SW_AB_C_16s:
 					case Types.SW_A_BC_16s: type = Pin.Types.INTEGER;  break;
-					// Values with a zero high byte leave the pin types as they were. No case below
-					// matches them either, so B's layout and the image stay unchanged.
 					default:                type = null;               break;
 				}
 				if (type != null)
@@ -73,7 +80,7 @@ namespace PLCSketch
 				}
 
 				// Adaptamos los conectores a la entrada que corresponda
-				switch(ExtendedType)
+				switch(t)
 				{
 					case Types.SW_AB_C_8u:
 					case Types.SW_AB_C_16u:
