@@ -125,9 +125,15 @@ namespace PLCSketch
                 // writes 3. The upper bits only choose pin types here.
                 PrimitiveModule.ConfigurationBuffer[8] = (byte)((int)ExtendedType & 0xFF);
 
-                // The plain SW_AB_C_8/16 and SW_A_BC_8/16 values match neither switch. They leave
-                // pin types, pin B's placement and the image unchanged.
-                switch (ExtendedType)
+                // The plain SW_AB_C_8/16 and SW_A_BC_8/16 values are mapped to their u or s
+                // variant, keeping the sign of the current pin types.
+                Types t = ExtendedType;
+                if (((int)t & 0xFF00) == 0)
+                {
+                    Pin.Types a = GetPin("A").Type;
+                    t = (Types)((int)t | ((((int)t & 1) == 0) ? 0x1000 : 0x2000) | ((a == Pin.Types.UINTEGER8 || a == Pin.Types.UINTEGER16) ? 0x0100 : 0x0200));
+                }
+                switch (t)
                 {
                     case Types.SW_AB_C_8u:
                     case Types.SW_A_BC_8u:
@@ -167,7 +173,7 @@ namespace PLCSketch
                 }
                 // Pin B moves between a second required input on the left (A/B→C) and a second
                 // optional output on the right (A→B/C).
-                switch(ExtendedType)
+                switch(t)
                 {
                     case Types.SW_AB_C_8u:
                     case Types.SW_AB_C_16u:
