@@ -85,9 +85,9 @@ namespace PLCSketch
             byte myorder = ScreenX.ExecOrders;
             ScreenX.ExecOrders++;
             ExecOrder = myorder;
-            // Reports too many screens once the slot number passes 9; the error is only recorded
-            // and compilation of this block continues.
-            if (ExecOrder > 9)
+            // Reports too many screens once the slot number passes 7, the most that the 3 bits of
+            // ExecOrder hold; the error is only recorded and compilation of this block continues.
+            if (myorder > 7)
             {
                 App.AddError(new Error(App.Resources.GetString("REBUILD_ERROR_TOOMANYSCREENS"), String.Format(App.Resources.GetString("REBUILD_CONTEXT_COMPILINGPLC"), Compiler.CurrentCompilingPLC.Name, Compiler.CurrentCompilingPLC.Code)));
             }
