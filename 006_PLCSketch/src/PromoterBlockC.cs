@@ -18,6 +18,10 @@ namespace PLCSketch
     [FileVersion("CFG_V01")]
     public class PromoterBlockC : CodeBlockc                                  // Clase base para todos los bloques de promoción/borrado y bit a bit, etc.
     {
+        /// <summary>
+        /// True while FillPinsbyHMI runs on this block, so a linked loop does not enter it again.
+        /// </summary>
+        private bool fillingPins;
 
         /// <summary>
         /// The low byte is the operation code sent to the controller; bits 8 and up only tell
@@ -212,6 +216,11 @@ namespace PLCSketch
         /// </summary>
         public override void FillPinsbyHMI()
         {
+            if (fillingPins)
+                return;
+            fillingPins = true;
+            try
+            {
             if (((this is InvertBlockC || this is ChangeBlockC) || this is MoveBlockC))
             {
                 Pin pinZ = GetPin("X");       // Para otros es la Z
@@ -225,6 +234,11 @@ namespace PLCSketch
                     if (pin.Parent != this)
                         pin.Parent.FillPinsbyHMI();
                 }
+            }
+            }
+            finally
+            {
+                fillingPins = false;
             }
         }
     }
