@@ -149,11 +149,11 @@ namespace PLCSketch.UI
 
         void EditorHelper_ModifyBinding(object sender, EditorHelper.ModifyBindingEventArgs e)
         {
-            // Nothing happens when the old ID is empty, so binding a symbol that had no ID is not
-            // registered here.
-            if (App.CurrentProject.WPFProject != null && e.OldItemID!="")
+            // An empty old ID has nothing to remove, but a new ID is still registered.
+            if (App.CurrentProject.WPFProject != null)
             {
-                App.CurrentProject.WPFProject.RemoveOPCItem(e.OldItemID);
+                if (e.OldItemID != "")
+                    App.CurrentProject.WPFProject.RemoveOPCItem(e.OldItemID);
                 // An empty new ID means the symbol was unbound: the old data point is removed and
                 // nothing is added.
                 if (e.ItemID != "")
@@ -189,6 +189,8 @@ namespace PLCSketch.UI
         void SynopticContainer_IconsDropped(object sender, SynopticEditor.IconsDroppedEventArgs e)
         {
             App.MainForm.Toolbox.m_isdragging = false;
+            if (App.CurrentProject.WPFProject == null)
+                return;
             // XamlObjects and SelectedIcons are read by the same index, so SelectedIcons must hold
             // at least as many entries as XamlObjects.
             for (int i=0; i<e.XamlObjects.Count;i++)
