@@ -84,6 +84,7 @@ namespace PLCSketch.UI
             {
                 chkActivations.Enabled = !m_block.GetPin("C1").Connected && !m_block.GetPin("C2").Connected && !m_block.GetPin("C3").Connected && !m_block.GetPin("C4").Connected;
             };
+            chkTime.Enabled = chkActivations.Enabled;
 
             // The enable choice cannot be changed while pin E is connected.
             chk8.Enabled = !m_block.GetPin("E").Connected;
