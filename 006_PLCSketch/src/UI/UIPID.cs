@@ -147,7 +147,7 @@ namespace PLCSketch.UI {
 				this.chk3.Enabled = false;
 				this.chk4.Enabled = false;
 			}
-			if (pin.Connected || !pin2.Connected) {
+			if (chk3.Checked && !pin.Connected && !pin2.Connected) {
 				this.chk4.Enabled = true;
 			}
 			pin = m_block.GetPin("Y");
@@ -845,6 +845,7 @@ namespace PLCSketch.UI {
 		private void chk3_PostClick(object sender, System.EventArgs e) {
 			if (chk3.Checked) {
 				this.chk4.Checked = true;
+				this.chk4.Enabled = true;
 			}
 			if (!chk3.Checked) {
 				this.chk4.Checked = false;
