@@ -1312,14 +1312,14 @@ namespace PLCSketch.UI
                 Board board = (Board)Activator.CreateInstance(t, new object[] { graphPLC.Plc });
                 
                 PLC plc = graphPLC.Plc;
-                if (plc.Boards.ADCs.Count + board.ADCs.Count <= plc.MaxAI)
+                if (plc.Boards.ADCs.Count + board.ADCs.Count - m_selectedboard.ADCs.Count <= plc.MaxAI)
                 {
-                    if (plc.Boards.DACs.Count + board.DACs.Count <= plc.MaxAO)
+                    if (plc.Boards.DACs.Count + board.DACs.Count - m_selectedboard.DACs.Count <= plc.MaxAO)
                     {
 
-                        if (plc.Boards.DOs.Count + board.DOs.Count <= plc.MaxDO)
+                        if (plc.Boards.DOs.Count + board.DOs.Count - m_selectedboard.DOs.Count <= plc.MaxDO)
                         {
-                            if (plc.Boards.DIs.Count + board.DIs.Count <= plc.MaxDI)
+                            if (plc.Boards.DIs.Count + board.DIs.Count - m_selectedboard.DIs.Count <= plc.MaxDI)
                             {
                                 // The limit checks above come first; this test is applied only
                                 // once they pass.
@@ -1342,6 +1342,7 @@ namespace PLCSketch.UI
                                     graphPLC.Plc = m_selectedboard.PLC;
                                     graphPLC.Invalidate();
                                     UpdateCurrent();
+                                    m_selectedboard = board;
                                 }
                                 else
                                     MessageBox.Show(PLCSketch.Resources.ResStrings.MESSAGE_PLCCOMPOSER_BOARDSUNCOMPATIBLE, App.Resources.GetString("MESSAGE_CAPTION_PLCCOMPOSER"), System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Error);
