@@ -824,14 +824,25 @@ namespace PLCSketch.UI
 		private void btnModifyTX_Click(object sender, System.EventArgs e)
 		{
 			XExchangeIOVariable v = (XExchangeIOVariable)lswTXVariables.SelectedItems[0].Tag;
+			XExchangeIOVariable backup = (XExchangeIOVariable)v.Clone();
 			// The edit dialog changes the variable in place, so after OK the row only needs to be
-			// rebuilt, not replaced.
+			// rebuilt, not replaced, unless the area no longer fits and the copy is put back.
 			UIModifyExchangeVariable	ufm = new UIModifyExchangeVariable(v, m_TXVariables);
 			if(ufm.ShowDialog() == DialogResult.OK)
 			{
 				// The index is read before the rebuild, since clearing the view drops the
 				// selection.
 				int index = lswTXVariables.SelectedIndices[0];
+				if(DDCWce.CalcExchangeTXAddresses(m_TXVariables,m_plc) == false)
+				{
+					MessageBox.Show(PLCSketch.Resources.ResStrings.MESSAGE_FILLEDXAREA, App.Resources.GetString("MESSAGE_CAPTION_DELETE"), MessageBoxButtons.OK, MessageBoxIcon.Warning);
+					m_TXVariables[index] = backup;
+					if(m_ModifiedVariables.Contains(v))
+						m_ModifiedVariables[m_ModifiedVariables.IndexOf(v)] = backup;
+					FillVariables();
+					lswTXVariables.Items[index].Selected = true;
+					return;
+				}
 
 				FillVariables();
 				lswTXVariables.Items[index].Selected = true;
@@ -844,10 +855,21 @@ namespace PLCSketch.UI
 		private void btnModifyRX_Click(object sender, System.EventArgs e)
 		{
 			XExchangeIOVariable v = (XExchangeIOVariable)lswRXVariables.SelectedItems[0].Tag;
+			XExchangeIOVariable backup = (XExchangeIOVariable)v.Clone();
 			UIModifyExchangeVariable	ufm = new UIModifyExchangeVariable(v, m_RXVariables);
 			if(ufm.ShowDialog() == DialogResult.OK)
 			{
 				int index = lswRXVariables.SelectedIndices[0];
+				if(DDCWce.CalcExchangeRXAddresses(m_RXVariables,m_plc) == false)
+				{
+					MessageBox.Show(PLCSketch.Resources.ResStrings.MESSAGE_FILLEDXAREA, App.Resources.GetString("MESSAGE_CAPTION_DELETE"), MessageBoxButtons.OK, MessageBoxIcon.Warning);
+					m_RXVariables[index] = backup;
+					if(m_ModifiedVariables.Contains(v))
+						m_ModifiedVariables[m_ModifiedVariables.IndexOf(v)] = backup;
+					FillVariables();
+					lswRXVariables.Items[index].Selected = true;
+					return;
+				}
 
 				FillVariables();
 				lswRXVariables.Items[index].Selected = true;
