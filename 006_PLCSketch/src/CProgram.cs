@@ -63,16 +63,11 @@ namespace PLCSketch
         public static CProgram Load(string filename)
         {
             // No post-load fixup is needed because a C program holds only its code text.
-            FileStream fs = new FileStream(filename,FileMode.Open,FileAccess.Read);
             CProgram p;
-            try
+            using (FileStream fs = new FileStream(filename,FileMode.Open,FileAccess.Read))
             {
                 BinarySerializer ser = new BinarySerializer();
                 p = (CProgram)ser.Deserialize(fs);
-            }
-            finally
-            {
-                fs.Close();
             }
             return p;
         }  
@@ -85,16 +80,11 @@ namespace PLCSketch
             // The stored file is deserialized and re-serialized, so the comparison uses the same
             // encoding as the current program. Unlike the FBD version, any exception here reaches
             // the caller.
-            FileStream fs = new FileStream(FileName,FileMode.OpenOrCreate,FileAccess.ReadWrite);
             CProgram p;
-            try
+            using (FileStream fs = new FileStream(FileName,FileMode.OpenOrCreate,FileAccess.ReadWrite))
             {
                 BinarySerializer ser = new BinarySerializer();
                 p = (CProgram)ser.Deserialize(fs);
-            }
-            finally
-            {
-                fs.Close();
             }
             
             MemoryStream mspOld = new MemoryStream();

@@ -166,16 +166,11 @@ namespace PLCSketch
         /// </summary>
         public static FBDProgram Load(string filename)
         {
-            FileStream fs = new FileStream(filename,FileMode.Open,FileAccess.Read);
             FBDProgram p;
-            try
+            using (FileStream fs = new FileStream(filename,FileMode.Open,FileAccess.Read))
             {
                 BinarySerializer ser = new BinarySerializer();
                 p = (FBDProgram)ser.Deserialize(fs);
-            }
-            finally
-            {
-                fs.Close();
             }
                         
             // Diagrams are reattached to their program and finished after deserialization. Before
@@ -198,16 +193,11 @@ namespace PLCSketch
             {
                 // The saved file is read back and both objects are re-serialized with the same
                 // serializer, so only serialized members are compared byte by byte.
-                FileStream fs = new FileStream(FileName,FileMode.OpenOrCreate,FileAccess.ReadWrite);
                 FBDProgram p;
-                try
+                using (FileStream fs = new FileStream(FileName,FileMode.OpenOrCreate,FileAccess.ReadWrite))
                 {
                     BinarySerializer ser = new BinarySerializer();
                     p = (FBDProgram)ser.Deserialize(fs);
-                }
-                finally
-                {
-                    fs.Close();
                 }
                 
                 MemoryStream mspOld = new MemoryStream();

@@ -107,11 +107,7 @@ namespace Embedded.Tests.PLCSketchDevice
                     graph.AddSingleData("T2", t.AddSeconds(i), 20 - i);
                 }
                 live = stats(graph);
-                Sketch.Answer(f => Sketch.Open(f, file));
-                typeof(UIGraph).GetMethod("tlb_ButtonClick", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).Invoke(graph, new object[] { null, new ToolBarButtonClickEventArgs(Sketch.Field<ToolBarButton>(graph, "tlbSave")) });
-                Sketch.Answer(f => Sketch.Open(f, file));
-                Sketch.Click("m_mnuNewGraph_Click");
-                return Sketch.Form.MdiChildren.OfType<UIGraph>().Last();
+                return SaveAndLoad(graph, file);
             });
             var tracks = Sketch.Field<global::DataLoggers.Chart>(loaded, "chart").Tracks.Cast<global::DataLoggers.Track>().ToList();
             Assert.Equal(new[] { "T1", "T2" }, tracks.Select(t => t.Name));
@@ -149,15 +145,21 @@ namespace Embedded.Tests.PLCSketchDevice
                 t2.AddData(0, 20);
                 t1.AddData(1000, 11);
                 t1.AddData(2000, 12);
-                Sketch.Answer(f => Sketch.Open(f, file));
-                typeof(UIGraph).GetMethod("tlb_ButtonClick", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).Invoke(graph, new object[] { null, new ToolBarButtonClickEventArgs(Sketch.Field<ToolBarButton>(graph, "tlbSave")) });
-                Sketch.Answer(f => Sketch.Open(f, file));
-                Sketch.Click("m_mnuNewGraph_Click");
-                return Sketch.Form.MdiChildren.OfType<UIGraph>().Last();
+                return SaveAndLoad(graph, file);
             });
             var tracks = Sketch.Field<global::DataLoggers.Chart>(loaded, "chart").Tracks.Cast<global::DataLoggers.Track>().ToList();
             Assert.Equal(new float[] { 10, 11, 12 }, tracks[0].Points.Cast<System.Drawing.PointF>().Select(p => p.Y));
             Sketch.Run(() => { foreach (Form f in Sketch.Form.MdiChildren) f.Close(); App.LastGraphPath = last; });
+        }
+
+        // The graph is saved with its toolbar's Save and loaded back through New Graph.
+        static UIGraph SaveAndLoad(UIGraph graph, string file)
+        {
+            Sketch.Answer(f => Sketch.Open(f, file));
+            typeof(UIGraph).GetMethod("tlb_ButtonClick", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).Invoke(graph, new object[] { null, new ToolBarButtonClickEventArgs(Sketch.Field<ToolBarButton>(graph, "tlbSave")) });
+            Sketch.Answer(f => Sketch.Open(f, file));
+            Sketch.Click("m_mnuNewGraph_Click");
+            return Sketch.Form.MdiChildren.OfType<UIGraph>().Last();
         }
     }
 }
