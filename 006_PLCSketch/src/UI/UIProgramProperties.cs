@@ -412,8 +412,11 @@ namespace PLCSketch.UI
 			// The name box is read-only, so this returns the name the dialog was opened with.
 			NewName = txtName.Text;
 			m_program.Remark = txtRemark.Text;
-			m_program.RunVariableID =(int)cmbExecution.SelectedItem;
-			m_program.CycleTime = Convert.ToInt32(txtCycleTime.Value);
+			if(cmbExecution.SelectedItem != null)
+				m_program.RunVariableID =(int)cmbExecution.SelectedItem;
+			string cycleTime = Convert.ToString(txtCycleTime.Value);
+			if(cycleTime != null && cycleTime.Trim().Length > 0)
+				m_program.CycleTime = Convert.ToInt32(cycleTime);
 			m_program.ExecutionMode = (Program.ExecutionModes) cmbExecutionModes.SelectedItem;
 			m_program.CompilerReorder = (int) cmbOrderType.SelectedItem;
 			if(m_program is FBDProgram)
