@@ -138,9 +138,9 @@ namespace PLCSketch.UI
 				chk4.Enabled = false;
 			}
 
-			// This runs last and overrides the disables above, so chk4 stays disabled only when Ec
-			// is connected and Xc is not.
-			if (pin.Connected || !pin2.Connected)
+			// This runs last and re-enables chk4 only when Xc is connected and Ec is not, since
+			// Xc then stays shown.
+			if (pin.Connected && !pin2.Connected)
 				chk4.Enabled = true;
 
 			pin  = m_block.GetPin("Y1");
