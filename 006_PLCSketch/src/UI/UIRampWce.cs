@@ -333,23 +333,35 @@ namespace PLCSketch.UI
 				// passes.
 				if (fMax > fMin && uiTime >=0 && fInc >=0)
 				{
-					m_block.Type = (RampBlockWce.Types)cmbType.SelectedItem;
-					switch(m_block.Type)
+					RampBlockWce.Types type = (RampBlockWce.Types)cmbType.SelectedItem;
+					switch(type)
 					{
 						case RampBlockWce.Types.RAMP_16s:
-							m_block.MinValue16s = Convert.ToInt16(txtMin.Text);
-							m_block.MaxValue16s = Convert.ToInt16(txtMax.Text);
-							m_block.IncValue16s = Convert.ToInt16(txtInc.Text);
+							short sMin = Convert.ToInt16(txtMin.Text);
+							short sMax = Convert.ToInt16(txtMax.Text);
+							short sInc = Convert.ToInt16(txtInc.Text);
+							m_block.Type = type;
+							m_block.MinValue16s = sMin;
+							m_block.MaxValue16s = sMax;
+							m_block.IncValue16s = sInc;
 							break;
 						case RampBlockWce.Types.RAMP_16u:
-							m_block.MinValue16u = Convert.ToUInt16(txtMin.Text);
-							m_block.MaxValue16u = Convert.ToUInt16(txtMax.Text);
-							m_block.IncValue16u = Convert.ToUInt16(txtInc.Text);
+							ushort uMin = Convert.ToUInt16(txtMin.Text);
+							ushort uMax = Convert.ToUInt16(txtMax.Text);
+							ushort uInc = Convert.ToUInt16(txtInc.Text);
+							m_block.Type = type;
+							m_block.MinValue16u = uMin;
+							m_block.MaxValue16u = uMax;
+							m_block.IncValue16u = uInc;
 							break;
 						case RampBlockWce.Types.RAMP_F:
-							m_block.MinValueFloat = Convert.ToSingle(txtMin.Text, NumberFormatInfo.InvariantInfo);
-							m_block.MaxValueFloat = Convert.ToSingle(txtMax.Text, NumberFormatInfo.InvariantInfo);
-							m_block.IncValueFloat = Convert.ToSingle(txtInc.Text, NumberFormatInfo.InvariantInfo);
+							m_block.Type = type;
+							m_block.MinValueFloat = fMin;
+							m_block.MaxValueFloat = fMax;
+							m_block.IncValueFloat = fInc;
+							break;
+						default:
+							m_block.Type = type;
 							break;
 					}
 					m_block.RampTime = uiTime;
