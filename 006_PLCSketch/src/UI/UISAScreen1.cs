@@ -302,6 +302,8 @@ namespace PLCSketch.UI
             chkUseIconS1.Checked = block.ShowIconS1;
             chkUseIconS2.Checked = block.ShowIconS2;
 
+            chkModifyState1.Checked = block.ModifyS1;
+            chkModifyState2.Checked = block.ModifyS2;
 
             // V2Min and V2Max are edited as text and converted back on OK.
             txtMinV2.Value = (object)block.V2Min;
@@ -1505,6 +1507,16 @@ namespace PLCSketch.UI
 
 		private void btnOK_Click(object sender, EventArgs e)
         {
+            short v2Min, v2Max;
+            if (!short.TryParse(Convert.ToString(txtMinV2.Value), out v2Min) ||
+                !short.TryParse(Convert.ToString(txtMaxV2.Value), out v2Max))
+            {
+                // The base handler has already set OK; None keeps the dialog open for a correction.
+                MessageBox.Show(App.Resources.GetString("MESSAGE_CONFIGURATION_BADVALUES"), App.Resources.GetString("MESSAGE_CAPTION_CODEBLOCK"), MessageBoxButtons.OK, MessageBoxIcon.Error);
+                this.DialogResult = DialogResult.None;
+                return;
+            }
+
             m_block.UseV1 = chkUseV1.Checked;
             m_block.UseV2 = chkUseV2.Checked;
             m_block.UseV3 = chkUseV3.Checked;
@@ -1578,10 +1590,10 @@ namespace PLCSketch.UI
             m_block.ShowIconS2 = chkUseIconS2.Checked;
 
 
-            // Convert.ToInt16 throws for text that is not a number or lies outside -32768 to
-            // 32767, for example "40000".
-            m_block.V2Min =  Convert.ToInt16(txtMinV2.Value);
-            m_block.V2Max = Convert.ToInt16(txtMaxV2.Value);
+            // Text that is not a number or lies outside -32768 to 32767, for example "40000",
+            // is rejected at the start, before any field is written.
+            m_block.V2Min = v2Min;
+            m_block.V2Max = v2Max;
 
         }
 
