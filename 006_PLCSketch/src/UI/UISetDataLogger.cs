@@ -790,6 +790,12 @@ namespace PLCSketch.UI
 				System.Threading.Monitor.Exit (App.MainForm.DebugSemaphore);
 				MessageBox.Show (App.Resources.GetString ("MESSAGE_WRITETRACKSFAILED"), App.Resources.GetString ("MESSAGE_CAPTION_GRAPH"), MessageBoxButtons.OK, MessageBoxIcon.Error);
 			}
+			catch (NullReferenceException)
+			{
+				System.Threading.Monitor.Exit (App.MainForm.DebugSemaphore);
+				Cursor = Cursors.Arrow;
+				throw;
+			}
 			Cursor = Cursors.Arrow;
 		}
 
