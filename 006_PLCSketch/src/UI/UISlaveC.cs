@@ -124,7 +124,7 @@ namespace PLCSketch.UI
                 // third 0x200F (8207). The low nibble 0xF marks an entry as a structure, and the
                 // upper bits keep the values distinct.
                 cmbType.AddItem(idx | 0x000F, st.Name);
-                if (m_block.GetPin("Y").Type == Pin.Types.Struct)
+                if (m_block.GetPin("Y").Type == Pin.Types.Struct && m_block.GetPin("Y").StructureName == st.Name)
                     index = idx | 0x000F;
                 idx += 4096;
             }
