@@ -104,8 +104,8 @@ namespace PLCSketch.UI
                         }
                         else
                         {
-                            // A stored value outside both offset ranges leaves the register type
-                            // unselected and resets the address to 1.
+                            // A stored value outside both offset ranges resets the address to 1;
+                            // the register type stays on the first entry, which AddItem selected.
                             txtAddress.Text = "1";
                         }
                     }
@@ -175,16 +175,23 @@ namespace PLCSketch.UI
         {
             string protocol = (string)cmbProtocol.SelectedItem;
             int r = 0;
+            int addr = 0;
+
+            if (protocol.Contains("MODBUS") && !int.TryParse(txtAddress.Text, out addr))
+            {
+                MessageBox.Show("Indirizzo non valido");
+                return;
+            }
 
             // r is used only for Modbus. For example, holding register 10 becomes 400010.
             if (protocol.Contains("MODBUS") && (string)cmbRegisterType.SelectedItem == "HR")
             {
-                r = 400000 + int.Parse(txtAddress.Text);
+                r = 400000 + addr;
             }
 
             if (protocol.Contains("MODBUS") && (string)cmbRegisterType.SelectedItem == "IR")
             {
-                r = 300000 + int.Parse(txtAddress.Text);
+                r = 300000 + addr;
             }
 
             Task.Description = txtDescription.Text;
