@@ -146,11 +146,11 @@ namespace PLCSketch.UI {
 			}
 			for(int n = 1; n < 59; n+= 1)
 			{
-				cmbSampleTime.AddItem(n*1000*60*n, n.ToString()+" min");
+				cmbSampleTime.AddItem(n*1000*60, n.ToString()+" min");
 			}
 			for(int n = 1; n < 10; n+= 1)
 			{
-				cmbSampleTime.AddItem(n*1000*60*n*60, n.ToString()+" h");
+				cmbSampleTime.AddItem(n*1000*60*60, n.ToString()+" h");
 			}
 			cmbSampleTime.SelectedItem = m_trend.SampleTime;
 
