@@ -131,12 +131,12 @@ namespace PLCSketch.UI
 
 			for (int i=1;i<59;i+=1)
 			{
-				cmbSampleTime.AddItem(i*60*1000*i,i.ToString()+" min");
+				cmbSampleTime.AddItem(i*60*1000,i.ToString()+" min");
 			}
 
 			for (int i=1;i<10;i+=1)
 			{
-				cmbSampleTime.AddItem(i*60*1000*60*i,i.ToString()+" h");
+				cmbSampleTime.AddItem(i*60*1000*60,i.ToString()+" h");
 			}
       cmbSampleTime.SelectedItem=m_trend.SampleTime;
       //--------------------------------------------
