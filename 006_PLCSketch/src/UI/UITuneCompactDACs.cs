@@ -361,13 +361,16 @@ namespace PLCSketch.UI
                 // seven-byte trailer follows at 1 + 4n; with 10 DACs it fills bytes 41 to 47. The
                 // buffer must hold at least 1 + 4n + 7 bytes.
                 int offset = 1;
-                // Each checked row i gets the first four bytes of BinTable at offset 1 + 4i.
+                int src = 0;
+                // Each checked row i gets its own four bytes of BinTable, taken in DACsList order,
+                // at offset 1 + 4i.
                 // Unchecked rows keep their slot.
                 for (int i = 0; i < m_board.DACs.Count; i++)
                 {
                     if (lswDACs.Items[i].Checked)
                     {
-                        Array.Copy(tune.BinTable, 0, m_board.AOFarmBuffer, offset, 4);
+                        Array.Copy(tune.BinTable, src, m_board.AOFarmBuffer, offset, 4);
+                        src = src + 4;
                     }
                     offset = offset + 4;
                 }
