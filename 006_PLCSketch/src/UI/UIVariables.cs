@@ -645,6 +645,7 @@ namespace PLCSketch.UI
                     }
                     if (tplc != null)
                     {
+                        plc = tplc;
                         tplc.Allocate(v);
                         if (v.Reference != -1)
                             AddVariable(v, -1);
