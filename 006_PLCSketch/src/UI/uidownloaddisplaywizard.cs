@@ -99,8 +99,8 @@ namespace PLCSketch.UI
         void backgroundDownload_RunWorkerCompleted(object sender, System.ComponentModel.RunWorkerCompletedEventArgs e)
         {
             // m_errormode is set only by ErrorStepHandle and cleared on entering ConfigMode or
-            // Download, so it alone picks the error or success panel.
-            if (m_errormode)
+            // Download; it picks the error panel, as does an exception thrown by the worker.
+            if (m_errormode || e.Error != null)
             {
                 Step = Steps.ErrorMode;
             }
@@ -230,7 +230,8 @@ namespace PLCSketch.UI
             {
                 try
                 {
-                    btnNext.Enabled = false;
+                    // btnNext stays disabled from ConfigMode until a ping succeeds; this worker
+                    // touches controls only through Invoke.
                     App.Channel.Open(App.ConnectionType);
                     bool ping = App.Channel.Ping(m_panel.Code);
                     if (ping)
@@ -253,12 +254,13 @@ namespace PLCSketch.UI
                         lblPressOK.Visible = false;
                     }));
                 }
-                catch
+                catch (Exception ex)
                 {
                     this.Invoke((MethodInvoker)(() =>
                     {
-                        Step = Steps.ErrorMode;
+                        ErrorStepHandle(ex.Message);
                     }));
+                    break;
                 }
                 finally
                 {
