@@ -68,7 +68,7 @@ namespace PLCSketch.UI
 
             // Nine digits always fit a UInt32: 999,999,999 is below 4,294,967,295.
             txtTimeout.MaxLength = 9;
-            txtTimeout.Filter = RalroVio.Controls.ExTextBox.Filters.ALL | RalroVio.Controls.ExTextBox.Filters.NUMERIC;
+            txtTimeout.Filter = RalroVio.Controls.ExTextBox.Filters.NUMERIC;
             txtTimeout.Enabled = m_block.SPinternal;
             txtTimeout.Value = m_block.Setpoint;
      
@@ -335,8 +335,10 @@ namespace PLCSketch.UI
             m_block.GetPin("RESET").Hide = !chk5.Checked;
 
             m_block.TimerType = (TimerBlockWce.TimerTypes)cmbOperation.SelectedItem;
-            // Throws if the text is not a number.
-            m_block.Setpoint = Convert.ToUInt32(txtTimeout.Value);
+            // Keeps the current setpoint if the text is not a number.
+            uint setpoint;
+            if (UInt32.TryParse(Convert.ToString(txtTimeout.Value), out setpoint))
+                m_block.Setpoint = setpoint;
         }
 
         #endregion
