@@ -103,7 +103,7 @@ namespace PLCSketch
 			btnOK.ButtonStartColor = Color.FromArgb(0, 0, 192);
 			btnOK.Caption = "Ok";
 			btnOK.Cursor = Cursors.Hand;
-			btnOK.DialogResult = DialogResult.OK;
+			btnOK.DialogResult = DialogResult.None;
 			btnOK.ForeColor = Color.White;
 			btnOK.Image = Properties.Resources.check2;
 			btnOK.Name = "btnOK";
