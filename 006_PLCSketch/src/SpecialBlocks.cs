@@ -769,8 +769,8 @@ namespace PLCSketch
             Pin yp = GetPin("Y");
             yp.Type = p.Type;
             MemoryArea = p.MemoryArea;
-            // The parent is later found by this name, so renaming the parent block breaks the
-            // link.
+            // The parent is later found by this name, which the block dialog's OK updates when
+            // the parent block is renamed.
             ParentIDCodeBlock = parentblock.Name;
             PropertyAddress = p.Address;
             PropertyBit = p.Bit;

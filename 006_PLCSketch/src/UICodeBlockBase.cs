@@ -193,7 +193,7 @@ namespace PLCSketch
             this.btnOK.ButtonStartColor = System.Drawing.Color.FromArgb(((int)(((byte)(0)))), ((int)(((byte)(0)))), ((int)(((byte)(192)))));
             this.btnOK.Caption = "Ok";
             this.btnOK.Cursor = System.Windows.Forms.Cursors.Hand;
-            this.btnOK.DialogResult = System.Windows.Forms.DialogResult.OK;
+            this.btnOK.DialogResult = System.Windows.Forms.DialogResult.None;
             this.btnOK.ForeColor = System.Drawing.Color.White;
             this.btnOK.Image = global::PLCSketch.Properties.Resources.check2;
             this.btnOK.Name = "btnOK";
@@ -272,6 +272,7 @@ namespace PLCSketch
 				}
 
 				if (!e1) {
+					string oldName = this.bn.Name;
 					this.bn.Name = txtName.Text;
 					this.bn.Remark = txtRemark.Text;
 					this.bn.ShowRemark = this.chkShowRemark.Checked;
@@ -280,8 +281,9 @@ namespace PLCSketch
 							foreach (Block b in d.Blocks) {
 								// Renamed as "<block name>:<PropertyName>", e.g. "Pump1" and
 								// "Speed" give "Pump1:Speed".
-								if (b is PropertyAddressBlock &&  ((PropertyAddressBlock)b).ParentIDCodeBlock == this.bn.Name) {
+								if (b is PropertyAddressBlock &&  ((PropertyAddressBlock)b).ParentIDCodeBlock == oldName) {
 									((PropertyAddressBlock)b).Name = this.bn.Name + ":" + ((PropertyAddressBlock)b).PropertyName;
+									((PropertyAddressBlock)b).ParentIDCodeBlock = this.bn.Name;
 								}
 							}
 						}
@@ -293,6 +295,8 @@ namespace PLCSketch
                     // Nothing is saved and the dialog stays open so the name can be changed.
                     MessageBox.Show(App.Resources.GetString("MESSAGE_CODEBLOCK_ALREADYEXISTS"), App.Resources.GetString("MESSAGE_CAPTION_CODEBLOCK"), MessageBoxButtons.OK, MessageBoxIcon.Error);
 				}
+			} else {
+				this.DialogResult = DialogResult.OK;
 			}
 		}
 
