@@ -82,6 +82,8 @@ namespace PLCSketch
 				{
 					((FBD)t.Controls[0]).DebugMode = value;
 				}
+				if(m_editSubDiagram)
+					((FBD)Controls[1]).DebugMode = value;
 			}
 		}
 
@@ -131,7 +133,8 @@ namespace PLCSketch
 				}
 				if(value == FBD.Operations.Move)
 				{
-					((FBD)tabs.TabPages[tabs.SelectedIndex].Controls[0]).Operation = FBD.Operations.Move;
+					if(!m_editSubDiagram)
+						((FBD)tabs.TabPages[tabs.SelectedIndex].Controls[0]).Operation = FBD.Operations.Move;
 					((MainForm)MdiParent).tlbMove.Pushed = true;
 					((MainForm)MdiParent).tlbConnect.Pushed = false;
 					Cursor = Cursors.Arrow;
@@ -346,6 +349,7 @@ namespace PLCSketch
 			//
 			m_editSubDiagram=true;
 			m_diagram = diagram;
+			m_program = program;
 
 			m_subdiagramforms = new System.Collections.ArrayList();
 
@@ -1000,13 +1004,13 @@ namespace PLCSketch
 					}
 
 				}
-				// Restores the defaults saved before the read, so the values read from the
-				// controller do not stay as the block's defaults. This runs only after OK and only
-				// when the lengths still match.
-				if(savesetpointbuffer!=null && savesetpointbuffer.Length==((CodeBlock)block).PrimitiveModule.DefaultSetpointBuffer.Length)
-				{
-					Array.Copy(savesetpointbuffer,((CodeBlock)block).PrimitiveModule.DefaultSetpointBuffer,savesetpointbuffer.Length);
-				}
+			}
+			// Restores the defaults saved before the read, so the values read from the
+			// controller do not stay as the block's defaults. This runs whatever the dialog
+			// result and only when the lengths still match.
+			if(savesetpointbuffer!=null && savesetpointbuffer.Length==((CodeBlock)block).PrimitiveModule.DefaultSetpointBuffer.Length)
+			{
+				Array.Copy(savesetpointbuffer,((CodeBlock)block).PrimitiveModule.DefaultSetpointBuffer,savesetpointbuffer.Length);
 			}
 		}
 
