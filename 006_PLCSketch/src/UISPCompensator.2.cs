@@ -288,9 +288,9 @@ namespace PLCSketch {
 			// Number units come from the two instances built in the constructor.
 			if (analog) {
 				foreach (EU tEU in App.EUs) {
-					if (euXr == tEU.Range)
+					if (eux == null && euXr == tEU.Range)
 						eux = tEU;
-					if (euYr == tEU.Range)
+					if (euy == null && euYr == tEU.Range)
 						euy = tEU;
 				}
 			} else {
@@ -773,9 +773,9 @@ namespace PLCSketch {
 			// type of pin "X".
 			if (m_block.XYType == Pin.Types.INTERNAL_ANALOG) {
 				foreach (EU tEU in App.EUs) {
-					if (tEU.Range == euXr)
+					if (m_euX == null && tEU.Range == euXr)
 						m_euX = tEU;
-					if (tEU.Range == euYr)
+					if (m_euY == null && tEU.Range == euYr)
 						m_euY = tEU;
 					// Stops at the first unit for each range. In the constructor, a later unit
 					// with the same range would win.
