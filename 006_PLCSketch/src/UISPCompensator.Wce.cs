@@ -120,6 +120,7 @@ namespace PLCSketch {
 				m_euNumber = new EU();
 				m_euNumber.Range = EU.Ranges.VNUMBER;
 				m_euNumber.ID = 10002;
+				m_euNumber.FormulaY = "Me";
 				m_euNumber.FormulaYInv = "Me";
 				m_euNumber.Name = "";
 				m_euNumber.UnitX = "V";
@@ -194,6 +195,7 @@ namespace PLCSketch {
 				m_euPercentual.FormulaY = "Me/655.35";
 				m_euPercentual.FormulaYInv = "Me*655.35";
 				m_euPercentual.Name = "";
+				m_euPercentual.UnitY = "%";
 				cmbEUY.AddItem(m_euPercentual.Range, m_euPercentual.GetRangeDescription());
 
 				try	{
@@ -883,15 +885,14 @@ namespace PLCSketch {
 			}
 
 			if (dinx) {
-				// No break: with several EUs on one range the last one is used, while
-				// cmbEU_SelectIndexChanged stops at the first.
-				foreach (EU eu in App.EUs) if (rngX == eu.Range) euX = eu;
+				// Stops at the first EU with the selected range, as cmbEU_SelectIndexChanged does.
+				foreach (EU eu in App.EUs) if (rngX == eu.Range) { euX = eu; break; }
 			} else {
 				if (rngX == m_euNumber.Range) euX = m_euNumber;
 				if (rngX == m_euPercentual.Range) euX = m_euPercentual;
 			}
 			if (diny) {
-				foreach (EU eu in App.EUs) if (rngY == eu.Range) euY = eu;
+				foreach (EU eu in App.EUs) if (rngY == eu.Range) { euY = eu; break; }
 			} else {
 				if (rngY == m_euNumber.Range) euY = m_euNumber;
 				if (rngY == m_euPercentual.Range) euY = m_euPercentual;
