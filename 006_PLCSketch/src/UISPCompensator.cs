@@ -119,8 +119,11 @@ namespace PLCSketch {
         m_euNumber = new EU();
         m_euNumber.Range = EU.Ranges.VNUMBER;
         m_euNumber.ID = 10002;
+        m_euNumber.FormulaY = "Me";
         m_euNumber.FormulaYInv = "Me";
         m_euNumber.Name = "";
+        m_euNumber.UnitY = "";
+        m_euNumber.FormatY = "{0:0.00}";
         m_euNumber.UnitX = "V";
         m_euNumber.FormatX = "{0:0.000}";
         m_euNumber.MinXValue = 0;
@@ -192,6 +195,8 @@ namespace PLCSketch {
         m_euPercentual.FormulaY = "Me/655.35";
         m_euPercentual.FormulaYInv = "Me*655.35";
         m_euPercentual.Name = "";
+        m_euPercentual.UnitY = "%";
+        m_euPercentual.FormatY = "{0:0.00}";
         cmbEUY.AddItem(m_euPercentual.Range, m_euPercentual.GetRangeDescription());
 
         try	{
@@ -790,15 +795,15 @@ namespace PLCSketch {
       }
 
       if (dinx) {
-        // No break: with several EUs on one range the last one is used, while
-        // cmbEU_SelectIndexChanged stops at the first.
-        foreach (EU eu in App.EUs) if (rngX == eu.Range) euX = eu;
+        // With several EUs on one range the first one is used, as in
+        // cmbEU_SelectIndexChanged.
+        foreach (EU eu in App.EUs) if (euX == null && rngX == eu.Range) euX = eu;
       } else {
         if (rngX == m_euNumber.Range) euX = m_euNumber;
         if (rngX == m_euPercentual.Range) euX = m_euPercentual;
       }
       if (diny) {
-        foreach (EU eu in App.EUs) if (rngY == eu.Range) euY = eu;
+        foreach (EU eu in App.EUs) if (euY == null && rngY == eu.Range) euY = eu;
       } else {
         if (rngY == m_euNumber.Range) euY = m_euNumber;
         if (rngY == m_euPercentual.Range) euY = m_euPercentual;
@@ -816,7 +821,7 @@ namespace PLCSketch {
       dp.AddVariable("Me", 0);
 
       str = "Xp1";
-      dp.SetVariableValue("Me", Convert.ToDouble(txtXp1.Value));
+      if (!SetMe(dp, txtXp1)) return;
       v = dp.Evaluate(euX.FormulaYInv);
       if (v < dMin || v > dMax) {
         // Converts the raw bounds back to engineering units for the message. For example, 0..65535
@@ -848,7 +853,7 @@ namespace PLCSketch {
       }
 
       str = "Yp1";
-      dp.SetVariableValue("Me", Convert.ToDouble(txtYp1.Value));
+      if (!SetMe(dp, txtYp1)) return;
       v = dp.Evaluate(euY.FormulaYInv);
       if (v < dMinPI || v > dMaxPI) {
         // The Y bounds are shown through euY.FormulaY. dMin and dMax are reused for the text, and
@@ -875,7 +880,7 @@ namespace PLCSketch {
       }
 
       str = "Xp2";
-      dp.SetVariableValue("Me", Convert.ToDouble(txtXp2.Value));
+      if (!SetMe(dp, txtXp2)) return;
       v = dp.Evaluate(euX.FormulaYInv);
       if (v < dMin || v > dMax) {
         dp.SetVariableValue("Me", dMin);
@@ -900,7 +905,7 @@ namespace PLCSketch {
       }
 
       str = "Yp2";
-      dp.SetVariableValue("Me", Convert.ToDouble(txtYp2.Value));
+      if (!SetMe(dp, txtYp2)) return;
       v = dp.Evaluate(euY.FormulaYInv);
       if (v < dMinPI || v > dMaxPI) {
         dp.SetVariableValue("Me", dMinPI);
@@ -925,7 +930,7 @@ namespace PLCSketch {
       }
 
       str = "Xp3";
-      dp.SetVariableValue("Me", Convert.ToDouble(txtXp3.Value));
+      if (!SetMe(dp, txtXp3)) return;
       v = dp.Evaluate(euX.FormulaYInv);
       if (v < dMin || v > dMax) {
         dp.SetVariableValue("Me", dMin);
@@ -950,7 +955,7 @@ namespace PLCSketch {
       }
 
       str = "Yp3";
-      dp.SetVariableValue("Me", Convert.ToDouble(txtYp3.Value));
+      if (!SetMe(dp, txtYp3)) return;
       v = dp.Evaluate(euY.FormulaYInv);
       if (v < dMinPI || v > dMaxPI) {
         dp.SetVariableValue("Me", dMinPI);
@@ -975,7 +980,7 @@ namespace PLCSketch {
       }
 
       str = "Xp4";
-      dp.SetVariableValue("Me", Convert.ToDouble(txtXp4.Value));
+      if (!SetMe(dp, txtXp4)) return;
       v = dp.Evaluate(euX.FormulaYInv);
       if (v < dMin || v > dMax) {
         dp.SetVariableValue("Me", dMin);
@@ -1000,7 +1005,7 @@ namespace PLCSketch {
       }
 
       str = "Yp4";
-      dp.SetVariableValue("Me", Convert.ToDouble(txtYp4.Value));
+      if (!SetMe(dp, txtYp4)) return;
       v = dp.Evaluate(euY.FormulaYInv);
       if (v < dMinPI || v > dMaxPI) {
         dp.SetVariableValue("Me", dMinPI);
@@ -1025,7 +1030,7 @@ namespace PLCSketch {
       }
 
       str = "Xp5";
-      dp.SetVariableValue("Me", Convert.ToDouble(txtXp5.Value));
+      if (!SetMe(dp, txtXp5)) return;
       v = dp.Evaluate(euX.FormulaYInv);
       if (v < dMin || v > dMax) {
         dp.SetVariableValue("Me", dMin);
@@ -1050,7 +1055,7 @@ namespace PLCSketch {
       }
 
       str = "Yp5";
-      dp.SetVariableValue("Me", Convert.ToDouble(txtYp5.Value));
+      if (!SetMe(dp, txtYp5)) return;
       v = dp.Evaluate(euY.FormulaYInv);
       if (v < dMinPI || v > dMaxPI) {
         dp.SetVariableValue("Me", dMinPI);
@@ -1075,7 +1080,7 @@ namespace PLCSketch {
       }
 
       str = "Xp6";
-      dp.SetVariableValue("Me", Convert.ToDouble(txtXp6.Value));
+      if (!SetMe(dp, txtXp6)) return;
       v = dp.Evaluate(euX.FormulaYInv);
       if (v < dMin || v > dMax) {
         dp.SetVariableValue("Me", dMin);
@@ -1100,7 +1105,7 @@ namespace PLCSketch {
       }
 
       str = "Yp6";
-      dp.SetVariableValue("Me", Convert.ToDouble(txtYp6.Value));
+      if (!SetMe(dp, txtYp6)) return;
       v = dp.Evaluate(euY.FormulaYInv);
       if (v < dMinPI || v > dMaxPI) {
         dp.SetVariableValue("Me", dMinPI);
@@ -1125,7 +1130,7 @@ namespace PLCSketch {
       }
 
       str = "Xp7";
-      dp.SetVariableValue("Me", Convert.ToDouble(txtXp7.Value));
+      if (!SetMe(dp, txtXp7)) return;
       v = dp.Evaluate(euX.FormulaYInv);
       if (v < dMin || v > dMax) {
         dp.SetVariableValue("Me", dMin);
@@ -1150,7 +1155,7 @@ namespace PLCSketch {
       }
 
       str = "Yp7";
-      dp.SetVariableValue("Me", Convert.ToDouble(txtYp7.Value));
+      if (!SetMe(dp, txtYp7)) return;
       v = dp.Evaluate(euY.FormulaYInv);
       if (v < dMinPI || v > dMaxPI) {
         dp.SetVariableValue("Me", dMinPI);
@@ -1180,6 +1185,20 @@ namespace PLCSketch {
 
     private void btnCancel_Click(object sender, System.EventArgs e) {
       DialogResult = DialogResult.Cancel;
+    }
+
+    /// <summary>
+    /// Sets "Me" from the field. Text that is not a number focuses the field and returns false.
+    /// </summary>
+    private bool SetMe(DoubleParser dp, RalroVio.Controls.ExTextBox txt) {
+      double d = 0;
+      string s = Convert.ToString(txt.Value);
+      if (s != null && !double.TryParse(s, out d)) {
+        txt.Focus();
+        return false;
+      }
+      dp.SetVariableValue("Me", d);
+      return true;
     }
 
     /// <summary>
