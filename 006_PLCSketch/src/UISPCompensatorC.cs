@@ -597,10 +597,10 @@ namespace PLCSketch
 
 				foreach (EU eu in App.EUs)
 				{
-					if (rx == eu.Range)
+					if (rx == eu.Range && euX == null)
 						euX = eu;
 
-					if (ry == eu.Range)
+					if (ry == eu.Range && euY == null)
 						euY = eu;
 				}
 			}
@@ -952,9 +952,9 @@ namespace PLCSketch
 			{
 				foreach (EU eu in App.EUs)
 				{
-					if (eu.Range == rx) m_euX = eu;
+					if (m_euX == null && eu.Range == rx) m_euX = eu;
 
-					if (eu.Range == ry) m_euY = eu;
+					if (m_euY == null && eu.Range == ry) m_euY = eu;
 
 					// Stops scanning once both axes have a unit.
 					if (m_euX != null && m_euY != null) break;
