@@ -559,10 +559,10 @@ namespace PLCSketch
 			{
 				foreach(EU eu in App.EUs)
 				{
-					if(rangeX==eu.Range)
+					if(euX==null && rangeX==eu.Range)
 						euX=eu;
 	
-					if(rangeY==eu.Range)
+					if(euY==null && rangeY==eu.Range)
 						euY=eu;
 				}
 			}
@@ -914,10 +914,10 @@ namespace PLCSketch
 				// Floating point compensator
 				foreach(EU eu in App.EUs)
 				{
-					if(rangeX==eu.Range)
+					if(m_euX==null && rangeX==eu.Range)
 						m_euX=eu;
 	
-					if(rangeY==eu.Range)
+					if(m_euY==null && rangeY==eu.Range)
 						m_euY=eu;
 
 					// Stops at the first EU in App.EUs that matches each axis.
