@@ -79,7 +79,7 @@ namespace PLCSketch
 			cmbEU.Clear();
 			foreach(EU unit in App.EUs)
 			{
-				if (unit.Range==m_block.EURange) m_eu=unit;
+				if (unit.Range==m_block.EURange && m_eu==null) m_eu=unit;
 				if (!existing.Contains(unit.Range))
 				{
 					cmbEU.AddItem(unit.Range,unit.GetRangeDescription());
