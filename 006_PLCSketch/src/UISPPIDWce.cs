@@ -70,9 +70,9 @@ namespace PLCSketch
 			cmbEU.Clear();
 			foreach ( EU eu in App.EUs )
 			{
-				// There is no break here, so m_eu ends as the last EU in App.EUs whose range
+				// There is no break here, but m_eu keeps the first EU in App.EUs whose range
 				// matches the block.
-				if ( eu.Range == m_block.EURange )
+				if ( eu.Range == m_block.EURange && m_eu == null )
 					m_eu = eu;
 
 				if( !lstRanges.Contains( eu.Range ) )
