@@ -370,8 +370,6 @@ namespace PLCSketch
             if (eu == null)
                 return;
 
-			m_block.Auto = chkAuto.Checked;
-			m_block.EURange = eur;
 			DoubleParser parser = new DoubleParser();
 			parser.AddVariable("Me", 0.0);
 			string field;
@@ -383,10 +381,11 @@ namespace PLCSketch
 			parser.SetVariableValue("Me", Convert.ToDouble(txtXp.Value));
 
 			double value = parser.Evaluate(eu.FormulaYInv);
+			Int16 sp;
 			// The range check is done on the raw value, so Convert.ToInt16 cannot overflow. It
 			// rounds to nearest, with ties to even.
 			if (value >= min && value <= max)
-				m_block.Sp = Convert.ToInt16(value);
+				sp = Convert.ToInt16(value);
 			else
 			{
 				// Error
@@ -426,6 +425,9 @@ namespace PLCSketch
 				return;
 			}
 
+			m_block.Auto = chkAuto.Checked;
+			m_block.EURange = eur;
+			m_block.Sp = sp;
 			m_block.Y1Man = chkY1Man.Checked;
 			m_block.Y2Man = chkY2Man.Checked;
 			m_block.Y3Man = chkY3Man.Checked;
