@@ -38,7 +38,7 @@ namespace PLCSketch {
 			
             cmbEU.Clear();
 			foreach (EU eu in App.EUs) {
-				if (eu.Range == m_block.EURange)
+				if (m_eu == null && eu.Range == m_block.EURange)
 					m_eu = eu;
 
                 // Each range is added to the combo only once, even when several EUs share it.
@@ -365,10 +365,8 @@ namespace PLCSketch {
 			DoubleParser parser = new DoubleParser();
 			parser.AddVariable("Me", 0);
 
-			m_block.Auto = chkAuto.Checked;
-			m_block.EURange = erange;
-
 			double val;
+			short sp = 0;
 			string yname = "Xp";
 			// Raw limits fit Int16, so Convert.ToInt16 below cannot overflow and rounds to the
 			// nearest integer.
@@ -379,7 +377,7 @@ namespace PLCSketch {
 			parser.SetVariableValue("Me", Convert.ToDouble(txtXp.Value));
 			val = parser.Evaluate(eu.FormulaYInv);
 			if (val >= minValue && val <= maxValue) {
-				m_block.Sp = Convert.ToInt16(val);
+				sp = Convert.ToInt16(val);
 			} else {
 				// The error shows the raw limits converted back to the selected unit. For enthalpy
 				// that is -327.67 to 327.67 kJ/kg.
@@ -400,6 +398,9 @@ namespace PLCSketch {
 			parser.SetVariableValue("Me", Convert.ToDouble(txtBp.Value));
 			val = parser.Evaluate(eu.FormulaYInv);
 			if (val >= minValue && val <= maxValue) {
+				m_block.Auto = chkAuto.Checked;
+				m_block.EURange = erange;
+				m_block.Sp = sp;
                 m_block.Bp = Convert.ToInt16(val);
 			} else {
 				parser.SetVariableValue("Me", minValue);
