@@ -232,6 +232,8 @@ namespace PLCSketch
 			{
 				String stname = "";
 				DataType = ((Pin.Types)cmbType.SelectedItem);
+				if (((int)DataType & 0x0f) == (int)Pin.Types.Structure)
+					DataType = Pin.Types.Structure;
 				if (DataType == Pin.Types.Structure)
 				{
 					stname = cmbType.SelectedText;
@@ -572,6 +574,7 @@ namespace PLCSketch
 			{
 				E = chkE.Checked;
 				FC = (byte)cmbFC.SelectedItem;
+				TOCall = (byte)(int)cmbTloop.SelectedItem;
 				if (txtRegister.Filter == ExTextBox.Filters.Hexadecimal)
 				{
 					SlaveAddress = Convert.ToInt32(txtRegister.Text, 16);
@@ -582,6 +585,8 @@ namespace PLCSketch
 				}
 				Code = (byte)txtSlaveCode.Value;
 				DataType = (Pin.Types)cmbType.SelectedItem;
+				if (((int)DataType & 0x0f) == (int)Pin.Types.Structure)
+					DataType = Pin.Types.Structure;
 				String stname = "";
 				if (DataType == Pin.Types.Structure)
 				{
@@ -594,14 +599,14 @@ namespace PLCSketch
 				}
 				else if ((Pin.Types)cmbType.SelectedItem == Pin.Types.ArrayInt16)
 				{
-					// Bytes is a byte, so counts above 127 wrap, e.g. 130 × 2 = 260 is stored as
-					// 4. Counts above 255 throw in Byte.Parse.
-					Bytes = (byte)(Byte.Parse(txtLen.Text) * (Int16)2);
+					// Bytes is a byte, so counts above 127 overflow and throw, e.g. 130 × 2 = 260.
+					// Counts above 255 throw in Byte.Parse.
+					Bytes = checked((byte)(Byte.Parse(txtLen.Text) * (Int16)2));
 					ArrayLen = (byte)(Bytes / 2);
 				}
 				else if ((Pin.Types)cmbType.SelectedItem == Pin.Types.ArrayUns16)
 				{
-					Bytes = (byte)(Byte.Parse(txtLen.Text) * (Int16)2);
+					Bytes = checked((byte)(Byte.Parse(txtLen.Text) * (Int16)2));
 					ArrayLen = (byte)(Bytes / 2);
 				}
 				else
