@@ -688,8 +688,13 @@ namespace PLCSketch
                 HMINodeGroup n = new HMINodeGroup(this.Name);
 
                 // The layout comes from the current project's structure of that name; if none is
-                // found, node stays null.
+                // found, no node is returned.
                 StructType s = App.CurrentProject.GetStructure(this.StructureName);
+
+                if (s == null)
+                {
+                    return null;
+                }
 
                 if (s != null)
                 {
