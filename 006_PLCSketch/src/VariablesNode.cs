@@ -166,7 +166,7 @@ namespace PLCSketch
 						if(panel.SyncroRanges)
 						{
 							myvar.MinValue = var.MinValue;
-							myvar.MinValue = var.MinValue;
+							myvar.MaxValue = var.MaxValue;
 							myvar.ZeroText = var.ZeroText;
 							myvar.OneText = var.OneText;
 						}
