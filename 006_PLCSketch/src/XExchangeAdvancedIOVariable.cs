@@ -47,8 +47,8 @@ namespace PLCSketch
         public int SlaveNumber;
 
         /// <summary>
-        /// Like the base class, this serializes first and then clears Protected on the source, not
-        /// on the copy.
+        /// This serializes first and then clears Protected on the copy, not
+        /// on the source.
         /// </summary>
         public override object Clone()
         {
@@ -57,10 +57,10 @@ namespace PLCSketch
             ls_Bin.Serialize(ls_Stream, this);
             ls_Stream.Position = 0;
 
-            // Il protected resetta
-            this.Protected = false;
-
             XExchangeAdvancedIOVariable lo_Variable = (XExchangeAdvancedIOVariable)ls_Bin.Deserialize(ls_Stream);
+
+            // Il protected resetta
+            lo_Variable.Protected = false;
 
             return lo_Variable;
         }
