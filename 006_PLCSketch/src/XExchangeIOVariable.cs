@@ -29,10 +29,10 @@ namespace PLCSketch
             ls_Bin.Serialize(ls_Stream, this);
             ls_Stream.Position = 0;
 
-            // Il protected resetta
-            this.Protected = false;
-
             XExchangeIOVariable lo_Variable = (XExchangeIOVariable)ls_Bin.Deserialize(ls_Stream);
+
+            // Il protected resetta
+            lo_Variable.Protected = false;
 
             return lo_Variable;
         }
