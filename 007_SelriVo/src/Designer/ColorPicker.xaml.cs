@@ -268,6 +268,7 @@ namespace SelriVo.Designer {
             if (sender == fav5) {
                 SelectedColor = FavColors[4];
             }
+            m_alpha = SelectedColor.A;
             AlignColor(SelectedColor);
             // This is set after AlignColor, because AlignColor resets ChoiceFav to false.
             ChoiceFav = true;
