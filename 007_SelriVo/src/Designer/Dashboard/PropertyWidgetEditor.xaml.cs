@@ -110,7 +110,7 @@ namespace SelriVo.Designer.Dashboard
                     else if (m_source is UIWidgetBase)
                         txtTitle.Text = DesignerIconResources.STRING_PROPERTIES + " - " + (m_source as UIWidgetBase).Configuration.Name + ((m_source as UIWidgetBase).Configuration.Title == "" ? "" : " (" + (m_source as UIWidgetBase).Configuration.Title + ")");
                     else
-                        txtTitle.Text = DesignerIconResources.STRING_PROPERTIES + " - " + (m_source as UIWidgetBase).Configuration.Name; 
+                        txtTitle.Text = DesignerIconResources.STRING_PROPERTIES + " - " + m_source.Name; 
 
                 }
                 
