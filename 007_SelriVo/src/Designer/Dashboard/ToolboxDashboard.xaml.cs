@@ -102,8 +102,7 @@ namespace SelriVo.Designer.Dashboard
             try
             {
                 // The m_isdragging flag stops a second drag from starting while one is in
-                // progress. It is only reset on left button up, which the IconBase overload's list
-                // boxes never hook.
+                // progress. It is reset when the drag operation returns and on left button up.
                 if (!m_isdragging && e.LeftButton == MouseButtonState.Pressed)
                 {
                     if (!(sender is DependencyObject)) return;
@@ -113,6 +112,7 @@ namespace SelriVo.Designer.Dashboard
                     // selected yet, the payload is null.
                     DataObject dragged = new DataObject("widgetsFormat", (sender as ListBox).SelectedItem);
                     DragDrop.DoDragDrop(sender as DependencyObject, dragged, DragDropEffects.Copy);
+                    m_isdragging = false;
                 }
 
             }
