@@ -32,15 +32,14 @@ namespace SelriVo.Designer.Dashboard
         }
 
         /// <summary>
-        /// Overwrites the Title of the supplied descriptor, so a title loaded from XML is replaced
-        /// whenever this constructor is used.
+        /// Leaves the Title of the supplied descriptor as it is, so a title loaded from XML, even an
+        /// empty one, is kept.
         /// </summary>
         public UIWidgetSynoptic(WidgetSynopticDescriptor src)
         {
             MinColSpan = 2;
             MinRowSpan = 2;
             Configuration = src;
-            Configuration.Title = "Prova di un titolo";
 
             this.DataContext = this;
             InitializeComponent();

@@ -20,7 +20,8 @@ namespace SelriVo.Designer.Dashboard
         {
             Colspan = 4;
             Rowspan = 3;
-            // "ABC" is replaced by UIWidgetSynoptic's constructors, which overwrite Title.
+            // "ABC" stays as the title of a new widget; only UIWidgetSynoptic's parameterless
+            // constructor, which makes its own descriptor, overwrites Title.
             Title = "ABC";
             m_synopticname = "";
         }
