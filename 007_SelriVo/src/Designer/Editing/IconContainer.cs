@@ -450,9 +450,10 @@ namespace SelriVo.Designer.Editing
                 // An index past the current child count cannot be inserted, so the element is
                 // appended instead.
                 if (m_zorders[i] <= m_designercanvas.Children.Count)
-                    m_designercanvas.Children.Insert(m_zorders[i++], element);
+                    m_designercanvas.Children.Insert(m_zorders[i], element);
                 else
                     m_designercanvas.Children.Insert(m_designercanvas.Children.Count, element);
+                i++;
                 Canvas.SetLeft(element, Canvas.GetLeft(this) + m_offsetx[k]);
                 Canvas.SetTop(element, Canvas.GetTop(this) + m_offsety[k]);
                 k++;
