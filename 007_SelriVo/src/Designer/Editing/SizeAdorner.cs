@@ -55,7 +55,7 @@ namespace SelriVo.Designer.Editing
             
             // Scale 0 is skipped to avoid dividing by zero. At scale 4, strokes and labels get
             // 0.25 to keep their on-screen size.
-            if(scale != 0d && scale != 1d){
+            if(scale != 0d){
                 ((VisualTreeHelper.GetChild(VisualTreeHelper.GetChild(chrome, 0), 0) as Path)).StrokeThickness = 1d / scale;
                 ((VisualTreeHelper.GetChild(VisualTreeHelper.GetChild(chrome, 0), 2) as Path)).StrokeThickness = 1d / scale;
 
