@@ -511,10 +511,10 @@ namespace SelriVo.Designer {
             AddUndo();
 
             //calcola il delta per ripristinare le posizioni originali delle icone
-            double maxx = double.MinValue;
-            double minx = double.MaxValue;
-            double maxy = double.MinValue;
-            double miny = double.MaxValue;
+            double maxx = 0;
+            double minx = 0;
+            double maxy = 0;
+            double miny = 0;
             this.gridContainer.Cursor = System.Windows.Input.Cursors.Wait;
             if (m_copyobjects.Count > 1) {
                 double[] x = new double[m_copyobjects.Count];
@@ -564,14 +564,14 @@ namespace SelriVo.Designer {
                     string xml = xaml.GetXaml();
                     el = AddControl(xml, false, mpos, out xamlobject);
                     icons.Add(el);
-                    xamls.Add(xaml);
+                    xamls.Add(xamlobject);
                 }
                 pasteelements.Add(el);
                 double l1 = (double)el.GetValue(Canvas.LeftProperty);
                 double t1 = (double)el.GetValue(Canvas.TopProperty);
                 // Objects that land outside the canvas are pulled back inside by the group's
-                // extent. With a single object, minx stays at double.MaxValue, so these
-                // expressions hold only for a group.
+                // extent. With a single object, the extent is zero, so it is placed at the
+                // nearest edge.
                 if (l1 < 0)
                     l1 = -minx;
                 if (t1 < 0)
@@ -1338,9 +1338,9 @@ namespace SelriVo.Designer {
             if (((elements.Count == 1) && (elements[0] is System.Windows.Shapes.Path)) && (m_pathstreching == false)) {
                 ClearSelection();
                 ClearPathMarkers();
-                m_pathstreching = true;
                 System.Windows.Media.StreamGeometry geom = (elements[0] as System.Windows.Shapes.Path).Data as System.Windows.Media.StreamGeometry;
                 if (geom != null) {
+                    m_pathstreching = true;
                     m_pathediting = (elements[0] as System.Windows.Shapes.Path);
                     m_pathediting.Cursor = Cursors.SizeAll;
                     m_pathediting.MouseLeftButtonDown += new System.Windows.Input.MouseButtonEventHandler(this.m_pathediting_MouseLeftButtonDown);
