@@ -87,6 +87,7 @@ namespace SelriVo.Designer
             {
                 // Refreshes the buttons before the screen is rebuilt, so the tooltip shows the new
                 // binding even if FillSynoptic throws.
+                m_deletebutton = true;
                 CheckEditButtons();
                 try
                 {
