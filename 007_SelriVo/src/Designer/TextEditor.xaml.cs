@@ -213,15 +213,15 @@ namespace SelriVo.Designer
                 else if (Filter == Filters.INTEGER_POSITIVEGREATER1_FILTER)
                 {
                     uint valore3;
-                    // The text is parsed a second time below, but it already passed TryParse so
-                    // that parse succeeds.
+                    // The value pushed below is the one TryParse produced, so the text is not
+                    // parsed a second time.
                     if (!(UInt32.TryParse(this.txtValue.Text,NumberStyles.Any, NumberFormatInfo.InvariantInfo, out valore3)) || valore3 < 1)
                     {
                         txtValue.Text = m_originaltext;
                         return;
                     }
                     if (m_PropertyEditor != null)
-                            m_PropertyEditor.PerformPropertyChanged(m_owner, m_propertyname, UInt32.Parse(this.txtValue.Text));
+                            m_PropertyEditor.PerformPropertyChanged(m_owner, m_propertyname, valore3);
                 }
                 else if (Filter == Filters.SINTEGER_POSITIVEGREATER1_FILTER)
                 {
