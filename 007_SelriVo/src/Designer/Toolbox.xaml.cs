@@ -23,7 +23,7 @@ namespace SelriVo.Designer {
  
         private Point m_startDragPoint;
         /// <summary>
-        /// True from the start of a drag until the left button is released over a category list.
+        /// True from the start of a drag until the drag ends or the left button is released over a category list.
         /// </summary>
         public bool m_isdragging;
 
@@ -551,9 +551,9 @@ namespace SelriVo.Designer {
             // failed drag leaves the toolbox usable. m_isdragging may stay set until the next
             // button-up.
             try {
-                // A drag starts only once per press: the flag stays set until the left button is
-                // released over the list, so further mouse moves during the same press don't start
-                // a second DoDragDrop.
+                // A drag starts only once per press: the flag stays set until the drag ends or the
+                // left button is released over the list, so further mouse moves during the same
+                // press don't start a second DoDragDrop.
                 if (!m_isdragging &&
                     e.LeftButton == System.Windows.Input.MouseButtonState.Pressed) {
                     if (sender is DependencyObject) {
@@ -577,6 +577,7 @@ namespace SelriVo.Designer {
                         // so everything the open screen needs cleared must happen before this
                         // call, not after it.
                         DragDrop.DoDragDrop(sender as DependencyObject, data, DragDropEffects.Copy);
+                        m_isdragging = false;
                     }
                 }
             } catch {
@@ -624,9 +625,11 @@ namespace SelriVo.Designer {
                 stkControls.Children.Add(expander);
             }
 
-            // The item is created empty: no image, no component and no Xaml are stored, only the
-            // display name below when the attribute is present.
-            ToolBoxItem item = new ToolBoxItem();            
+            // The item stores the component and a Xaml element of its type, which declares the
+            // type's own namespace; no image is stored, and the display name is set below when the
+            // attribute is present.
+            Type type = component.GetType();
+            ToolBoxItem item = new ToolBoxItem("", "<ext:" + type.Name + " xmlns:ext=\"clr-namespace:" + type.Namespace + ";assembly=" + type.Assembly.GetName().Name + "\" />", null, component);            
             (categoryFound.Expander.Content as ListBox).Items.Add(item);
 
             // The attribute's DisplayName is a resource key, not the visible text. It is looked up
