@@ -360,10 +360,10 @@ namespace SelriVo.Designer
                 case XamlCreator.ObjType.TEXT_VALVES:
                     return "<sei:TextDisplay Width=\"60\" Height=\"20\" TextBorderRadius=\"3\" TextBorderBrush=\"#FFCCCCCC\" TextBorderThickness=\"1\" TextBackground=\"#A5FCFCBC\" Description=\"" + description + "\">\r\n  <sei:TextDisplay.Text>\r\n     <ser:SENumericBinding ItemID=\"{0}\" UM=\"{1}\" Format=\"{2}\" MinValue=\"{3}\" MaxValue=\"{4}\" RequestedDataType=\"System.Double\"/>\r\n  </sei:TextDisplay.Text>\r\n</sei:TextDisplay>";
                 case XamlCreator.ObjType.TEXT_MODIFYVARIABLES:
-                    // This comes out read-only, while the plain GetXaml snippet for the same type
-                    // sets IsReadOnly="False". The two methods do not give the same editability
+                    // This is editable, like the plain GetXaml snippet for the same type, which
+                    // also sets IsReadOnly="False". The two methods give the same editability
                     // for this type.
-                    return "<sei:TextDisplay Width=\"50\" Height=\"20\" IsReadOnly=\"True\"  TextBorderRadius=\"3\" TextBorderBrush=\"#FFCCCCCC\" TextBorderThickness=\"1\" TextBackground=\"#A5E4EBF9\" Description=\"" + description + "\">\r\n  <sei:TextDisplay.Text>\r\n     <ser:SENumericBinding ItemID=\"{0}\"  UM=\"{1}\" Format=\"{2}\" MinValue=\"{3}\" MaxValue=\"{4}\"  RequestedDataType=\"System.Double\"/>\r\n  </sei:TextDisplay.Text>\r\n</sei:TextDisplay>";
+                    return "<sei:TextDisplay Width=\"50\" Height=\"20\" IsReadOnly=\"False\"  TextBorderRadius=\"3\" TextBorderBrush=\"#FFCCCCCC\" TextBorderThickness=\"1\" TextBackground=\"#A5E4EBF9\" Description=\"" + description + "\">\r\n  <sei:TextDisplay.Text>\r\n     <ser:SENumericBinding ItemID=\"{0}\"  UM=\"{1}\" Format=\"{2}\" MinValue=\"{3}\" MaxValue=\"{4}\"  RequestedDataType=\"System.Double\"/>\r\n  </sei:TextDisplay.Text>\r\n</sei:TextDisplay>";
                 case XamlCreator.ObjType.TEXT_VARIABLES:
                     return "<sei:TextDisplay Width=\"50\" Height=\"20\" TextBorderRadius=\"3\" TextBorderBrush=\"#FFCCCCCC\" TextBorderThickness=\"1\" TextBackground=\"#A5E4EBF9\" Description=\"" + description + "\">\r\n  <sei:TextDisplay.Text>\r\n     <ser:SENumericBinding ItemID=\"{0}\" UM=\"{1}\" Format=\"{2}\" MinValue=\"{3}\" MaxValue=\"{4}\" RequestedDataType=\"System.Double\"/>\r\n  </sei:TextDisplay.Text>\r\n</sei:TextDisplay>";
                 case XamlCreator.ObjType.SELECTOR:
