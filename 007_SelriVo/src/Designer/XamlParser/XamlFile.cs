@@ -63,12 +63,14 @@ namespace SelriVo.Designer.XamlParser
             try
             {
                 StringReader stringreader = new StringReader(xamlcode);
-	            m_xmldocument = new XmlDocument();
-	            m_xmldocument.XmlResolver = null;
-	            m_xmldocument.Load(stringreader);
-	            // On failure the old tree may already be replaced by an empty document, since
-	            // m_xmldocument is reassigned before Load.
-	            m_root = XamlObject.Parse(m_xmldocument.FirstChild);
+	            XmlDocument xmldocument = new XmlDocument();
+	            xmldocument.XmlResolver = null;
+	            xmldocument.Load(stringreader);
+	            // On failure the old document and tree are kept, since both are assigned only
+	            // after a successful load and parse.
+	            XamlObject root = XamlObject.Parse(xmldocument.FirstChild);
+	            m_xmldocument = xmldocument;
+	            m_root = root;
                 stringreader.Close();
             }
             catch {
