@@ -120,7 +120,7 @@ namespace SelriVo.Designer.XamlParser {
                 // Every occurrence of the inner markup text is cut out, e.g. <A X="1"><B/></A>
                 // gives <A X="1"></A>.
                 if(m_xmlnode != null)
-                    return m_xmlnode.OuterXml.Replace(m_xmlnode.InnerXml, "");
+                    return m_xmlnode.InnerXml.Length == 0 ? m_xmlnode.OuterXml : m_xmlnode.OuterXml.Replace(m_xmlnode.InnerXml, "");
 
                 return "";
             }
@@ -205,7 +205,7 @@ namespace SelriVo.Designer.XamlParser {
 
             // Only the first child's first child is checked for ItemID. When it has one, every
             // child is treated as a property element whose first child carries ItemID.
-            if (m_xmlnode != null && m_xmlnode.ChildNodes.Count > 0 && m_xmlnode.ChildNodes[0].ChildNodes[0].Attributes["ItemID"] != null) {
+            if (m_xmlnode != null && m_xmlnode.ChildNodes.Count > 0 && m_xmlnode.ChildNodes[0].ChildNodes.Count > 0 && m_xmlnode.ChildNodes[0].ChildNodes[0].Attributes != null && m_xmlnode.ChildNodes[0].ChildNodes[0].Attributes["ItemID"] != null) {
 
                 foreach (XmlNode child in m_xmlnode.ChildNodes) {
 
@@ -510,7 +510,7 @@ namespace SelriVo.Designer.XamlParser {
                 } else {
                     XamlObject found = child.GetNode(element);
                     if (found != null) {
-                        ObjToRemove.Add(found);
+                        child.RemoveNode(element);
                         break;
                     }
                 }
