@@ -13,8 +13,8 @@ using System.Linq;
 namespace SelriVo.Serialization
 {
     /// <summary>
-    /// Reflection-based XML engine: an element per tagged member, named after the member, with
-    /// nested tagged classes written under their type name.
+    /// Reflection-based XML engine: an element per tagged member, named after the member; a root
+    /// object or list item is named after its type.
     /// </summary>
     public static class XMLSerializer<T> where T : class
     {
@@ -253,10 +253,10 @@ namespace SelriVo.Serialization
                     }
                     else if (objectToSerialize is Image)
                     {
-                        // Image bytes are saved in the image's own raw format and stored as base64
-                        // text.
+                        // Image bytes are saved in the image's own raw format (PNG for an image made
+                        // in memory, whose raw format has no encoder) and stored as base64 text.
                         MemoryStream stream = new MemoryStream();
-                        ((Image)objectToSerialize).Save(stream, ((Image)objectToSerialize).RawFormat);
+                        ((Image)objectToSerialize).Save(stream, ((Image)objectToSerialize).RawFormat.Equals(System.Drawing.Imaging.ImageFormat.MemoryBmp) ? System.Drawing.Imaging.ImageFormat.Png : ((Image)objectToSerialize).RawFormat);
                         byte[] bytes = stream.ToArray();
                         tw.WriteStartElement(memberInfo.Name);
                         tw.WriteString(Convert.ToBase64String(bytes));
@@ -291,8 +291,8 @@ namespace SelriVo.Serialization
                     {
                         if (objectType.GetCustomAttributes(typeof(XMLSerializableClass), true).Length != 0)  // Objetos Serializables
                         {
-                            // Nested objects are wrapped in their type name, not the member name.
-                            tw.WriteStartElement(objectType.Name);
+                            // Nested objects are wrapped in the member name, which the reader looks up.
+                            tw.WriteStartElement(memberInfo.Name);
                             foreach (MemberInfo objMemberInfo in objectType.GetMembers())
                             {
                                 if (objMemberInfo.MemberType == MemberTypes.Property || objMemberInfo.MemberType == MemberTypes.Field)
@@ -352,7 +352,8 @@ namespace SelriVo.Serialization
             // name would end the loop early.
             while ((tr.NodeType != XmlNodeType.EndElement) || (tr.Name != typeName))
             {
-                tr.Read();
+                if (!tr.Read())
+                    break;
                 if ((tr.NodeType == XmlNodeType.Element) && (allowedMembersToDeserialize.ContainsKey(tr.Name)))
                 {
                     MemberInfo objMemberInfo = allowedMembersToDeserialize[tr.Name];
@@ -386,7 +387,8 @@ namespace SelriVo.Serialization
                                     // The list's own element name marks where item reading stops.
                                     string endElement = tr.Name;
                                     String lastelement = "";
-                                    while ((tr.NodeType != XmlNodeType.EndElement) || (tr.Name != endElement))
+                                    bool emptyList = tr.IsEmptyElement;
+                                    while (!emptyList && ((tr.NodeType != XmlNodeType.EndElement) || (tr.Name != endElement)))
                                     {
                                         tr.Read();
                                         if (tr.NodeType == XmlNodeType.Element)
@@ -417,7 +419,8 @@ namespace SelriVo.Serialization
                                         XMLStringList attributereference = (XMLStringList)attributes[0];
                                         deserializedValue = Activator.CreateInstance(fieldType);
                                         string endElement = tr.Name;
-                                        while ((tr.NodeType != XmlNodeType.EndElement) || (tr.Name != endElement))
+                                        bool emptyList = tr.IsEmptyElement;
+                                        while (!emptyList && ((tr.NodeType != XmlNodeType.EndElement) || (tr.Name != endElement)))
                                         {
                                             tr.Read();
                                             if (tr.NodeType == XmlNodeType.Element && attributereference.ElementName == tr.Name)
@@ -429,9 +432,9 @@ namespace SelriVo.Serialization
                                         throw new ApplicationException("Please insert XMLArrayElement or XMLStringList to define array");
                                 }
                             }
-                            else if (fieldType.Equals(typeof(Object)))
+                            else if (fieldType.Equals(typeof(Object)) || fieldType.GetCustomAttributes(typeof(XMLSerializableClass), true).Length != 0)
                             {
-                                // Only reached for members declared as object.
+                                // Reached for tagged classes and for members declared as object.
                                 if (fieldType.GetCustomAttributes(typeof(XMLSerializableClass), true).Length != 0)
                                     Deserialize(tr.ReadSubtree(), out deserializedValue, fieldType, false);
                                 else if (DeserializeUnknownObject != null)
@@ -567,9 +570,12 @@ namespace SelriVo.Serialization
                 string v = tr.ReadString();
                 byte[] bytes = Convert.FromBase64String(v);
 
-                // The stream is written but not rewound before the image is read from it.
+                // The stream is written and rewound before the image is read from it, and the
+                // image is copied so the stream can be closed.
                 stream.Write(bytes, 0, bytes.Length);
-                deserializedValue = Image.FromStream(stream);
+                stream.Position = 0;
+                using (Image image = Image.FromStream(stream))
+                    deserializedValue = new Bitmap(image);
                 stream.Close();
             }
             return deserializedValue;
