@@ -188,6 +188,8 @@ namespace SelriVo.Historian
             // If lock prev thread
             if (System.Threading.Monitor.TryEnter(m_locker))
             {
+                try
+                {
                 // -----------
                 switch (m_state)
                 {
@@ -346,8 +348,12 @@ namespace SelriVo.Historian
                         DisconnectFromService();
                         break;
                 }
-                // Exit from lock
-                System.Threading.Monitor.Exit(m_locker);
+                }
+                finally
+                {
+                    // Exit from lock
+                    System.Threading.Monitor.Exit(m_locker);
+                }
             }
         }
         /*#######################################################################################
@@ -560,7 +566,7 @@ namespace SelriVo.Historian
             // Store all cached samples
             while (m_cache.Count > 0)
             {
-                SampleCache acsample = m_cache.Dequeue();
+                SampleCache acsample = m_cache.Peek();
 
                 try
                 {
@@ -569,6 +575,7 @@ namespace SelriVo.Historian
 						m_insertcommand.Parameters["@V" + (i + 1).ToString()].Value = acsample.V[i];
                 
                     m_insertcommand.ExecuteNonQuery();
+                    m_cache.Dequeue();
 
                     // Count table total entries
                     m_totalrecords++;
@@ -579,6 +586,10 @@ namespace SelriVo.Historian
                 }
                 catch(Exception)
                 {
+                    // Kept for the next store only when the connection was lost; a sample the
+                    // open database refuses is dropped, else it would block the queue for good.
+                    if (m_connection.State == ConnectionState.Open)
+                        m_cache.Dequeue();
                     return false;
                 }
             }
@@ -663,7 +674,8 @@ namespace SelriVo.Historian
                 System.Diagnostics.Process ps = new System.Diagnostics.Process();
                 ps.StartInfo.WindowStyle = System.Diagnostics.ProcessWindowStyle.Hidden;
                 ps.StartInfo.FileName = "sqlcmd";
-                ps.StartInfo.Arguments = "-S \"" + server + "\" -E -Q \"BACKUP DATABASE " + database + " TO DISK='" + disk + "'\"";
+                string auth = m_configuration.DBIntegratedSecurity ? "-E" : "-U \"" + (m_configuration.DBUsername ?? "").Replace("\"", "") + "\" -P \"" + (m_configuration.DBPassword ?? "").Replace("\"", "") + "\"";
+                ps.StartInfo.Arguments = "-S \"" + server + "\" " + auth + " -Q \"BACKUP DATABASE " + database + " TO DISK='" + disk + "'\"";
                 // Esegue proceso
                 if (ps.Start() == true)
                     HistorianLibrary.AddEvent("Backup DB effettuato su file " + m_configuration.DBBackupPath + "\\" + filename, System.Diagnostics.EventLogEntryType.Information);
