@@ -161,6 +161,8 @@ namespace SelriVo.Historian {
             catch (FileNotFoundException)
             {
                 result = CreateTestConfiguration();
+                foreach (HistorianDataTable t in result.HistorianDataTables)
+                    t.InitColumns();
                 // The sample is written to disk, so the next start loads it instead of recreating
                 // it.
                 Save(filename, result);
