@@ -402,6 +402,15 @@ namespace SelriVo.Historian
                     c.LastValueGood = 0;
                 }
             }
+            else if (c != null && (c.command == "READTASK" || c.command == "READTASKBIT"))
+            {
+                // CalcQuality already stored the device's quality; a bad read still clears it.
+                if (!bqualityvalid)
+                {
+                    m_values[m_coordinates.Length - 1] = 0;
+                }
+                m_integritytotal = 0;
+            }
             else if (m_integritysamples > 0)
             {
                 m_values[m_coordinates.Length - 1] = m_integritytotal / m_integritysamples;
