@@ -48,7 +48,8 @@ namespace SelriVo.Icons
             SelriVo.Runtime.RuntimeHelper.UIEngine.DownloadTrendCompleted -= new UIEngine.DownloadTrendCompletedDelegate(UIEngine_DownloadTrendCompleted);
             SelriVo.Runtime.RuntimeHelper.UIEngine.DownloadTrendCompleted -= new UIEngine.DownloadTrendCompletedDelegate(UIEngine_PlayDownloadTrendCompleted);
             SelriVo.Runtime.RuntimeHelper.UIEngine.QueryTrendCompleted -= new UIEngine.QueryTrendCompletedDelegate(UIEngine_QueryTrendCompleted);
-            
+            SelriVo.Runtime.RuntimeHelper.UIEngine.QueryTrendCompleted -= new UIEngine.QueryTrendCompletedDelegate(UIEngine_PlayQueryTrendCompleted);
+            if (m_updatetimer != null) m_updatetimer.Stop();
         }
 
         public override void OnApplyTemplate()
@@ -485,9 +486,12 @@ namespace SelriVo.Icons
                     // day, month, and then the year as byte 7 times 100 plus byte 6. The first
                     // record is read here only to seed the chart start when none is set yet. i
                     // stays 0, so the loop below reads this record again.
-                    DateTime srvtime = new DateTime(((int)e.Data[i + 7] * 100) + (int)e.Data[i + 6], (int)e.Data[i + 5],
-                        (int)e.Data[i + 4], (int)e.Data[i + 3], (int)e.Data[i + 2], (int)e.Data[i + 1], (int)e.Data[i + 0]);
-                    if (chart.StartDateTime == DateTime.MinValue) chart.StartDateTime = srvtime;
+                    if (numrec > 0)
+                    {
+                        DateTime srvtime = new DateTime(((int)e.Data[i + 7] * 100) + (int)e.Data[i + 6], (int)e.Data[i + 5],
+                            (int)e.Data[i + 4], (int)e.Data[i + 3], (int)e.Data[i + 2], (int)e.Data[i + 1], (int)e.Data[i + 0]);
+                        if (chart.StartDateTime == DateTime.MinValue) chart.StartDateTime = srvtime;
+                    }
                 }
                 // A missing or empty chunk hides the progress bar.
                 if (e.Data == null || numrec == 0)
@@ -573,7 +577,7 @@ namespace SelriVo.Icons
         private void m_updatetimer_Tick(object sender, EventArgs e)
         {
             // The timer stays stopped for the whole incremental round trip and restarts only after
-            // its last chunk, so at most one update is in flight.
+            // its last chunk or a failed reply, so at most one update is in flight.
             m_updatetimer.Stop();
             SelriVo.Runtime.RuntimeHelper.UIEngine.QueryTrendCompleted += new UIEngine.QueryTrendCompletedDelegate(UIEngine_PlayQueryTrendCompleted);
             QueryTrendDescriptor qt = new QueryTrendDescriptor();
@@ -596,6 +600,8 @@ namespace SelriVo.Icons
                 SelriVo.Runtime.RuntimeHelper.UIEngine.DownloadTrendCompleted += new UIEngine.DownloadTrendCompletedDelegate(UIEngine_PlayDownloadTrendCompleted);
                 SelriVo.Runtime.RuntimeHelper.UIEngine.BeginDownloadTrend(m_clientrequestid, CurrentTrend.RequestID);
             }
+            else
+                m_updatetimer.Start();
         }
 
         private void UIEngine_PlayDownloadTrendCompleted(object sender, SelriVo.Runtime.UIEngine.DownloadTrendCompletedEventArgs e)
@@ -615,9 +621,12 @@ namespace SelriVo.Icons
                     progress.UpdateLayout();
                     int i = 0;
 
-                    DateTime firsttime = new DateTime(((int)e.Data[i + 7] * 100) + (int)e.Data[i + 6], (int)e.Data[i + 5],
-                        (int)e.Data[i + 4], (int)e.Data[i + 3], (int)e.Data[i + 2], (int)e.Data[i + 1], (int)e.Data[i + 0]);
-                    if (chart.StartDateTime == DateTime.MinValue) chart.StartDateTime = firsttime;
+                    if (numrec > 0)
+                    {
+                        DateTime firsttime = new DateTime(((int)e.Data[i + 7] * 100) + (int)e.Data[i + 6], (int)e.Data[i + 5],
+                            (int)e.Data[i + 4], (int)e.Data[i + 3], (int)e.Data[i + 2], (int)e.Data[i + 1], (int)e.Data[i + 0]);
+                        if (chart.StartDateTime == DateTime.MinValue) chart.StartDateTime = firsttime;
+                    }
 
                     // The count is taken before appending, so each new table row index is the
                     // existing point count plus the record's position in this chunk.
@@ -665,7 +674,7 @@ namespace SelriVo.Icons
                         chart.Update(true);
                     }
                     SelriVo.Runtime.RuntimeHelper.UIEngine.DownloadTrendCompleted += new UIEngine.DownloadTrendCompletedDelegate(UIEngine_PlayDownloadTrendCompleted);
-                    SelriVo.Runtime.RuntimeHelper.UIEngine.BeginDownloadTrend(m_clientrequestid, m_ID);
+                    SelriVo.Runtime.RuntimeHelper.UIEngine.BeginDownloadTrend(m_clientrequestid, CurrentTrend.RequestID);
                 }
                 else
                 {
@@ -682,6 +691,8 @@ namespace SelriVo.Icons
                     m_updatetimer.Start();
                 }
             }
+            else
+                m_updatetimer.Start();
         }
         #endregion
     }
