@@ -741,9 +741,9 @@ namespace SelriVo.Icons.Dialogs
 						{
 							m_xp[i] = (double)m_itemXp[i].Value;
 
-							// Shown as whole numbers in invariant format, matching the invariant
+							// Shown at full precision in invariant format, matching the invariant
 							// parse in BeginWrite.
-							m_txtXp[i].Text = string.Format(NumberFormatInfo.InvariantInfo, "{0:0}", m_itemXp[i].Value);
+							m_txtXp[i].Text = string.Format(NumberFormatInfo.InvariantInfo, "{0:R}", m_itemXp[i].Value);
 							m_txtXp[i].Background = new SolidColorBrush(Colors.White);
 						}
 						else
@@ -753,7 +753,7 @@ namespace SelriVo.Icons.Dialogs
 						{
 							m_yp[i] = (double)m_itemYp[i].Value;
 
-							m_txtYp[i].Text = string.Format(NumberFormatInfo.InvariantInfo, "{0:0}", m_itemYp[i].Value);
+							m_txtYp[i].Text = string.Format(NumberFormatInfo.InvariantInfo, "{0:R}", m_itemYp[i].Value);
 							m_txtYp[i].Background = new SolidColorBrush(Colors.White);
 						}
 						else
