@@ -661,7 +661,7 @@ namespace SelriVo.Icons.Dialogs
             if( be != null )
             {
                 // Only a SEBinding carries an ItemID; the prefix before '[' identifies the loop.
-                SEBinding SEBind = (SEBinding)be.ParentBinding;
+                SEBinding SEBind = be.ParentBinding as SEBinding;
 
                 if( SEBind != null )
                 {
@@ -915,9 +915,9 @@ namespace SelriVo.Icons.Dialogs
             // Reused by every parse below; each TryParse overwrites it.
             double newvalue = 0;
 
-            // Stays 0 unless Ymin itself is written in this pass, so Ymax is then only checked
-            // against 0.
-            double newXmin = 0;
+            // Holds the current Ymin unless Ymin itself is written in this pass, so Ymax is always
+            // checked against the Ymin that will apply.
+            double newXmin = m_ymin;
 
             if( m_icon.UseSetpoint )
             {
@@ -1034,8 +1034,7 @@ namespace SelriVo.Icons.Dialogs
                 {
                     if( newvalue >= 0 && newvalue <= 100 )
                     {
-                        // Ymax must be strictly greater than the new Ymin when both are written
-                        // together.
+                        // Ymax must be strictly greater than the Ymin that will apply.
                         if( newvalue > newXmin )
                         {
                             items.Add( m_itemYmax );
