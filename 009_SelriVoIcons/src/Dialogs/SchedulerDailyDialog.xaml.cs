@@ -193,7 +193,7 @@ namespace SelriVo.Icons.Dialogs
 
 		private void BeginUpdate()
 		{
-            SEBinding bi = (SEBinding)m_icon.GetBindingExpression(Scheduler.IsOnProperty).ParentBinding;
+            SEBinding bi = m_icon.GetBindingExpression(Scheduler.IsOnProperty).ParentBinding as SEBinding;
             // The timer tag is taken from the icon's IsOn binding. Everything before the first '['
             // is used as the group prefix, and the program array is read from "<prefix>[Program]".
             // If the item ID has no '[', no group is created and the progress panel keeps running.
@@ -223,7 +223,7 @@ namespace SelriVo.Icons.Dialogs
 		{
 			// While the user is editing, incoming updates are ignored so they do not overwrite
 			// unsaved input.
-			if (m_modifymode)  
+			if (m_modifymode || m_itemProgram == null)  
 			{
 				return;
 			}
@@ -429,11 +429,10 @@ namespace SelriVo.Icons.Dialogs
 			for (int i=0 ; i<8 ; i++)
 			{
 				fascia = Strings.BAND + " " + (i+1).ToString();
-				// Int32.Parse throws if a box is empty or not numeric. No check is made here
-				// first.
-				hrastart  = Int32.Parse(m_textboxes[0+(i*4)].Text);
-				mintstart = Int32.Parse(m_textboxes[1+(i*4)].Text);
-				if (hrastart > 23  || mintstart > 59)
+				// A box that is empty or not numeric is reported as a time out of limits.
+				bool startParsed = Int32.TryParse(m_textboxes[0+(i*4)].Text, out hrastart);
+				startParsed &= Int32.TryParse(m_textboxes[1+(i*4)].Text, out mintstart);
+				if (!startParsed || hrastart > 23  || mintstart > 59)
 				{
 					m_errors.Add(new DialogError(string.Format(Strings.ERROR_TIMEOUTOFLIMITS ,hrastart,mintstart) , fascia,m_textboxes[0+(i*4)]));
 				}
@@ -450,9 +449,9 @@ namespace SelriVo.Icons.Dialogs
 						}
 					}
 				}
-				hrastop   = Int32.Parse(m_textboxes[2+(i*4)].Text);
-				mintstop  = Int32.Parse(m_textboxes[3+(i*4)].Text);
-				if (hrastop > 23  || mintstop > 59)
+				bool stopParsed = Int32.TryParse(m_textboxes[2+(i*4)].Text, out hrastop);
+				stopParsed &= Int32.TryParse(m_textboxes[3+(i*4)].Text, out mintstop);
+				if (!stopParsed || hrastop > 23  || mintstop > 59)
 				{
 					m_errors.Add(new DialogError(string.Format(Strings.ERROR_TIMEOUTOFLIMITS ,hrastop , mintstop) , fascia,m_textboxes[0+(i*4)]));
 				}
