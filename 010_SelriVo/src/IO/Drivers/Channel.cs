@@ -473,10 +473,11 @@ namespace SelriVo.IO.Drivers
                                         action.Addresses[i1] + action.Lens[i1] <= itemcrt.Addresses[i2] + itemcrt.Lens[i2])
                                     {
                                         symlen = Protocol.ProtocolDataLen(action.Protocol, action.Addresses[i1]);
-                                        buff = new byte[totallen * symlen];
+                                        if (buff == null)
+                                            buff = new byte[totallen * symlen];
                                         int skipbytes = (action.Addresses[i1] - crt.Addresses[i2]) * symlen + startindex;
                                         for (int i3 = 0; i3 < action.Lens[i1] * symlen; i3++)
-                                            buff[i3] = data[skipbytes + i3];
+                                            buff[totallen2 + i3] = data[skipbytes + i3];
                                         totallen2 += (action.Lens[i1] * symlen);
                                     }
                                     startindex = startindex + (crt.Lens[i2] * symlen);//altro blocco dello stesso TAG
