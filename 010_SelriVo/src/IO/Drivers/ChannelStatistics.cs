@@ -209,6 +209,9 @@ namespace SelriVo.IO.Drivers
         {
             ChannelStatistics newstatistics = new ChannelStatistics();
 
+            newstatistics.ChannelName = this.ChannelName;
+            newstatistics.Connected = this.Connected;
+
             newstatistics.TotalDataSent = this.TotalDataSent;
             newstatistics.TotalDataReceived = this.TotalDataReceived;
             newstatistics.TotalRequests = this.TotalRequests;
