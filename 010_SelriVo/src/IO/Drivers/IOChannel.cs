@@ -267,8 +267,11 @@ namespace SelriVo.IO.Drivers
             if (ReadAsyncCompleted!=null)
             {
                 // Asynchronous raise on a thread-pool thread, so the engine does not block on
-                // subscriber code. BeginInvoke throws if more than one handler is attached.
-                ReadAsyncCompleted.BeginInvoke(this, new ReadAsyncCompletedEventArgs(action.ID, action.Protocol, action.Node, action.Addresses, action.Lens, data, error),null,null);
+                // subscriber code. BeginInvoke takes a single handler, so each attached handler
+                // is begun on its own.
+                ReadAsyncCompletedEventArgs args = new ReadAsyncCompletedEventArgs(action.ID, action.Protocol, action.Node, action.Addresses, action.Lens, data, error);
+                foreach (ReadAsyncCompletedDelegate handler in ReadAsyncCompleted.GetInvocationList())
+                    handler.BeginInvoke(this, args, null, null);
             }
         }
 
@@ -286,7 +289,9 @@ namespace SelriVo.IO.Drivers
         {
             if (ConnectAsyncCompleted != null)
             {
-                ConnectAsyncCompleted.BeginInvoke(this, new ConnectAsyncCompletedEventArgs(connected, error),null,null);
+                ConnectAsyncCompletedEventArgs args = new ConnectAsyncCompletedEventArgs(connected, error);
+                foreach (ConnectAsyncCompletedDelegate handler in ConnectAsyncCompleted.GetInvocationList())
+                    handler.BeginInvoke(this, args, null, null);
             }
         }
 
@@ -305,7 +310,9 @@ namespace SelriVo.IO.Drivers
             if (WriteAsyncCompleted != null)
             {
                 // The data argument is not placed in the write event args.
-                WriteAsyncCompleted.BeginInvoke(this, new WriteAsyncCompletedEventArgs(action.ID, action.Protocol, action.Node, action.Addresses, action.Lens, error), null, null);
+                WriteAsyncCompletedEventArgs args = new WriteAsyncCompletedEventArgs(action.ID, action.Protocol, action.Node, action.Addresses, action.Lens, error);
+                foreach (WriteAsyncCompletedDelegate handler in WriteAsyncCompleted.GetInvocationList())
+                    handler.BeginInvoke(this, args, null, null);
             }
         }
 
@@ -1258,9 +1265,11 @@ namespace SelriVo.IO.Drivers
                     if (!m_channelFaultNotified)
                     {
                         m_channelFaultNotified = true;
-                        // Raised asynchronously through BeginInvoke, which requires a
-                        // single-subscriber delegate on this runtime.
-                        ChannelFault.BeginInvoke(this, new ChannelFaultEventArgs(m_channel.FaultError),null,null);
+                        // Raised asynchronously through BeginInvoke, once for each attached
+                        // handler, since BeginInvoke takes a single handler.
+                        ChannelFaultEventArgs args = new ChannelFaultEventArgs(m_channel.FaultError);
+                        foreach (ChannelFaultDelegate handler in ChannelFault.GetInvocationList())
+                            handler.BeginInvoke(this, args, null, null);
                         return (true);
                     }
                 }
