@@ -249,6 +249,7 @@ namespace SelriVo.IO.Drivers
 			ListenPort = listenport;
 			RecognizeAnyPlant = false;
 			IDMatchRequests = new List<string>();
+			IDMatchRequests.Add(IDmatchrequest);
 		}
 	}
 
@@ -431,7 +432,7 @@ namespace SelriVo.IO.Drivers
 			BlackListTryAgain = 20000;
 			BlackListResponses = 2;
 			SpeedRatio = 1;
-			ReadTimeout = 4000;
+			ReceiveTimeout = 4000;
 			TimeoutResponses = 1;
 
 			//Write name of channel
@@ -467,7 +468,7 @@ namespace SelriVo.IO.Drivers
 			BlackListTryAgain = 20000;
 			BlackListResponses = 2;
 			SpeedRatio = 1;
-			ReadTimeout = 4000;
+			ReceiveTimeout = 4000;
 			TimeoutResponses = 1;
 
 			//Write Parameters
