@@ -164,11 +164,19 @@ namespace SelriVo.IO.Drivers
                         //Check if not Client Found a TCP Channel to associate with then Send this TCPSocket
                         if (!done)
                         {
-                            //Inform to engine trace a connection Failed
-                            IOEngine.PerformConnectionIDFailed(worksocket);
+                            try
+                            {
+                                //Inform to engine trace a connection Failed
+                                IOEngine.PerformConnectionIDFailed(worksocket);
 
-                            //Cerrar solicitud de comunicaciones
-                            worksocket.Disconnect(false);
+                                //Cerrar solicitud de comunicaciones
+                                worksocket.Disconnect(false);
+                            }
+                            finally
+                            {
+                                //Release accepted socket
+                                worksocket.Close();
+                            }
                         }
                     }
                     else
@@ -186,7 +194,18 @@ namespace SelriVo.IO.Drivers
             }
             catch
             {
-                
+                //Keep listening new connections unless closing
+                if (m_closing == false)
+                {
+                    try
+                    {
+                        m_listener.Listen();
+                    }
+                    catch
+                    {
+                        //Listener not available
+                    }
+                }
             }
            
         }
