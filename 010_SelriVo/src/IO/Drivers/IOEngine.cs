@@ -348,9 +348,9 @@ namespace SelriVo.IO.Drivers
                         channel.Nodesblacklist.Remove(action.Node);
 
                     // attach to buffer to existing buffer
-                    if ((channel.ReceivedBytes < channel.ReceivedBuffer.Length) && (channel.ReceivedBytes + nb < channel.ReceivedBuffer.Length))
+                    if ((channel.ReceivedBytes < channel.ReceivedBuffer.Length) && (channel.ReceivedBytes + nb <= channel.ReceivedBuffer.Length))
                     {
-                        // A chunk is appended only if it fits entirely with room left over. For
+                        // A chunk is appended only if it fits entirely. For
                         // example, with a 256-byte buffer holding 250 bytes, a 10-byte chunk is
                         // not copied, yet ReceivedBytes still becomes 260.
                         Array.Copy(channel.ReceivingBuffer, 0, channel.ReceivedBuffer, channel.ReceivedBytes, nb);
@@ -878,7 +878,10 @@ namespace SelriVo.IO.Drivers
                                         }
 
                                         // action processed place at the back of the queue
-                                        channel.ActionQueue.Enqueue(channel.ActionQueue.Dequeue());
+                                        if (isHiPriority)
+                                            channel.HiPriorityActionQueue.Enqueue(channel.HiPriorityActionQueue.Dequeue());
+                                        else
+                                            channel.ActionQueue.Enqueue(channel.ActionQueue.Dequeue());
                                     }
                                 }
 
