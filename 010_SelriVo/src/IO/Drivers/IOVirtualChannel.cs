@@ -96,6 +96,7 @@ namespace SelriVo.IO.Drivers
                 m_actionsqueue.Clear();
                 m_hipriorityactionsqueue.Clear();
                 m_connected = true;
+                m_endthread = false;
                 // The thread runs ChannelThreadPolling until m_endthread is set; Disconnect joins
                 // it before the queues are cleared.
                 m_channelThread = new Thread(new ThreadStart(ChannelThreadPolling));
@@ -116,11 +117,17 @@ namespace SelriVo.IO.Drivers
         /// <returns>True if device has been connected</returns>
         public override bool Connect()
         {
-            // Connect does not start the polling thread, so actions queued after a synchronous
-            // connect are not served by this method.
+            // Connect starts the polling thread as ConnectAsync does, so actions queued after a
+            // synchronous connect are served.
             if (m_persistentmemory)
             {
                 LoadPersistent();
+            }
+            if (!m_connected)
+            {
+                m_endthread = false;
+                m_channelThread = new Thread(new ThreadStart(ChannelThreadPolling));
+                m_channelThread.Start();
             }
             m_connected = true;
             return true;
@@ -391,9 +398,7 @@ namespace SelriVo.IO.Drivers
 
         private void ChannelThreadPolling()
         {
-            // Reset here because Disconnect sets it true and a later ConnectAsync starts a new
-            // thread.
-            m_endthread = false;
+            // m_endthread is reset by the connect methods before this thread is started.
             while (!m_endthread)
             {
                 lock (this)
