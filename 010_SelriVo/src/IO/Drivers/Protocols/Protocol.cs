@@ -113,10 +113,10 @@ namespace SelriVo.IO.Drivers.Protocols
                 for (int i = 0; i < sa.Length; ++i)
                 {
                     // An entry must be longer than the protocol name and start with it. The
-                    // comparison is on prefix only.
+                    // name must be followed directly by a comma.
                     if (sa[i].Length > protstr.Length)
                     {
-                        if (sa[i].Substring(0, protstr.Length) == protstr)
+                        if ((sa[i].Substring(0, protstr.Length) == protstr) && (sa[i][protstr.Length] == ','))
                         {
                             strarr = sa[i].Split(new char[] { ',' });
                             // Reading strarr[1] assumes the entry has at least one comma. Without
@@ -774,8 +774,7 @@ namespace SelriVo.IO.Drivers.Protocols
         /// <param name="error">Errore da riportare nella risposta</param>
         internal static ProtocolSlaveResponse CreateProtocolSlaveResponse(ProtocolSlaveRequest request, ProtocolMessage.MessageErrors error)
         {
-            // Returns null when the protocol has no branch here. This covers EZ80_MODBUS, which
-            // has a branch only in MatchProtocolMessage and not here.
+            // Returns null when the protocol has no branch here.
             ProtocolSlaveResponse response = null;
             if ((response == null) && (request.Protocol == Protocols.MODBUS_RTU))
             {
@@ -785,7 +784,7 @@ namespace SelriVo.IO.Drivers.Protocols
             {
                 response = ModbusTCPProtocol.CreateSlaveResponse(request, error);
             }
-            if ((response == null) && (request.Protocol == Protocols.EZ80_MODBUS_PLUS))
+            if ((response == null) && ((request.Protocol == Protocols.EZ80_MODBUS) || (request.Protocol == Protocols.EZ80_MODBUS_PLUS)))
             {
                 response = eZ80Protocol.CreateSlaveResponse(request, error);
             }
