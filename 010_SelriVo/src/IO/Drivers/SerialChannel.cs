@@ -356,7 +356,7 @@ namespace SelriVo.IO.Drivers
                 string modemconf = m_modemSettings;
                 // ATE0 turns echo off, so later replies hold only the modem's answer and can be
                 // compared with "OK".
-                if (ReadModemResponseTo("ATE0") == "OK")
+                if (ReadModemResponseTo("ATE0").EndsWith("OK"))
                 {
                     // An empty settings string skips the init command; otherwise it must also
                     // answer OK.
@@ -366,17 +366,20 @@ namespace SelriVo.IO.Drivers
 						m_port.WriteLine("ATD" + m_number + Environment.NewLine);
    					    m_waitingdialconnection = true;
 					    string cmd = "";
-						// Waits until the reply text contains CONNECT, NO CARRIER or BUSY, or
-						// until DisconnectionThread clears the flag. Text accumulates in cmd
+					    DateTime dialend = DateTime.Now.AddSeconds(60);
+						// Waits until the reply text contains CONNECT, NO CARRIER, BUSY, NO DIALTONE, NO ANSWER or ERROR,
+						// until 60 s pass without one, or until DisconnectionThread clears the flag. Text accumulates in cmd
 						// because a reply can arrive in pieces.
 						while (m_waitingdialconnection)
 						{
 							try 
 							{
 								cmd += m_port.ReadExisting().Trim(new char[] { '\n', '\r' });                                
-								if (cmd.ToUpper().Contains("CONNECT")) { m_waitingdialconnection = false; }
+								if (cmd.ToUpper().Contains("CONNECT")) { m_waitingdialconnection = false; m_connected = true; }
 								else if (cmd.ToUpper().Contains("NO CARRIER")) { m_waitingdialconnection = false; FaultError = ChannelFaults.CHANNEL_MODEM_NOCARRIER; }
 								else if (cmd.ToUpper().Contains("BUSY")) { m_waitingdialconnection = false; FaultError = ChannelFaults.CHANNEL_MODEM_BUSY; }
+								else if (cmd.ToUpper().Contains("NO DIALTONE") || cmd.ToUpper().Contains("NO ANSWER") || cmd.ToUpper().Contains("ERROR")) { m_waitingdialconnection = false; FaultError = ChannelFaults.CHANNEL_MODEM_NOCARRIER; }
+								else if (DateTime.Now > dialend) { m_waitingdialconnection = false; FaultError = ChannelFaults.CHANNEL_MODEM_NOCARRIER; }
 							}
 							catch (System.TimeoutException) { }
 						}
@@ -387,7 +390,7 @@ namespace SelriVo.IO.Drivers
                 else
                     FaultError = ChannelFaults.CHANNEL_MODEM_NOT_AVAILABLE;
             }
-            catch (System.IO.IOException)
+            catch (Exception)
             {                
 				FaultError = ChannelFaults.CHANNEL_NOT_AVAILABLE;
 			}
@@ -410,15 +413,16 @@ namespace SelriVo.IO.Drivers
         }
 
         /// <summary>
-        /// Declared with new, so this method is called only through a ModemChannel reference;
-        /// SerialChannel.BeginDisconnect still binds to the base method.
+        /// Overrides the base method, so SerialChannel.BeginDisconnect runs this method for a
+        /// modem channel.
         /// </summary>
-        protected new virtual void DisconnectionThread(object state)
+        protected override void DisconnectionThread(object state)
         {
             try
             {
                 // Clearing the flag ends a dial wait that is still running in ConnectionThread.
                 m_waitingdialconnection = false;
+                m_connected = false;
                 FaultError = ChannelFaults.NONE;
                 m_port.Close();
             }
@@ -426,11 +430,6 @@ namespace SelriVo.IO.Drivers
             {               
                 FaultError = ChannelFaults.CHANNEL_NOT_AVAILABLE;                
             }
-            finally
-            {                
-                // Runs the connect callback with null; it throws if no connect callback was set.
-                m_connectcallback(null);
-            }            
         }
 
         #endregion Connection Methods
