@@ -128,7 +128,7 @@ namespace SelriVo.IO.Drivers
             {
                 // Read and Write each take the lock but not together, so a concurrent write to the
                 // same byte between them can be lost.
-                byte data = (byte) (Read(address, 1)[0] | (1<<bit));
+                byte data = (byte) (ReadByte(address) | (1<<bit));
                 return Write(address, data);
             }
 
@@ -139,7 +139,7 @@ namespace SelriVo.IO.Drivers
         {
             if (bit >= 0 && bit < 8)
             {
-                byte data = (byte)(Read(address, 1)[0] & ~(1 << bit));
+                byte data = (byte)(ReadByte(address) & ~(1 << bit));
                 return Write(address, data);
             }
 
