@@ -127,10 +127,10 @@ namespace SelriVo.IO.OPCNet {
                 // Only a lowercase "0x" prefix selects base 16; "0X" falls through to decimal and
                 // fails there.
                 if (sa.Length > 2 && sa[0] == '0' && sa[1] == 'x') {
-                    // The untrimmed Address is passed to Convert here, not the trimmed copy.
-                    inresult.Add(Convert.ToInt32(item.Address, 16));
+                    // The trimmed copy of Address is passed to Convert here.
+                    inresult.Add(Convert.ToInt32(sa, 16));
                 } else {
-                    inresult.Add(Convert.ToInt32(item.Address, 10));
+                    inresult.Add(Convert.ToInt32(sa, 10));
                 }
             }
             // Returns one entry per buffer, in the same order as GetLens, so index i of both
