@@ -266,7 +266,7 @@ namespace SelriVo.IO.OPCNet
 
         public void AddItems(OPCNetItem[] items)
         {
-            lock (this)
+            lock (Server.groupslocker)
             {
                 // An empty array returns before any handles are taken or the cache is touched.
                 if (items.Length == 0)
