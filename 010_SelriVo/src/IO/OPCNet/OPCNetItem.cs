@@ -411,7 +411,7 @@ namespace SelriVo.IO.OPCNet
             if (Cache != null)
             {
                 Cache.References--;
-                if (Cache.ActiveReferences > 0)
+                if (m_active && Cache.ActiveReferences > 0)
                     Cache.ActiveReferences--;
                 if (Cache.OptimizedItems.Contains(this))
                     Cache.OptimizedItems.Remove(this);
@@ -581,7 +581,7 @@ namespace SelriVo.IO.OPCNet
                             if (el.Format == "")
                                 v = val.ToString(NumberFormatInfo.InvariantInfo) + " " + el.UM;
                             else
-                                v = val.ToString(el.Format + " " + el.UM, NumberFormatInfo.InvariantInfo);
+                                v = string.Format(NumberFormatInfo.InvariantInfo, el.Format + " " + el.UM, val);
                         }
                         else if (val < esu_min)
                         {
@@ -1055,10 +1055,12 @@ namespace SelriVo.IO.OPCNet
                             return null;
 
                         // Flag bit 1 swaps bytes inside each 16-bit word, mirroring ReverseBytes
-                        // on read. The loop steps by 2 and reads i+1, so it assumes an even
-                        // length.
+                        // on read; a 3-byte value is reversed whole, as the read reverses it.
                         if (((element.ProtocolFlags & 1) == 1) && (retvalue.Length >= 2))
                         {
+                            if (retvalue.Length == 3)
+                                Array.Reverse(retvalue);
+                            else
                             for (int i = 0; i < retvalue.Length; i += 2)
                             {
                                 byte oldbyte = retvalue[i];
@@ -1082,7 +1084,10 @@ namespace SelriVo.IO.OPCNet
                                 retvalue[i + 3] = oldbyte2;
                             }
                         }
-                        Array.Copy(retvalue, retvalue, el.Len * bpd);
+                        // A value shorter than the element, such as a byte in a 2-byte register,
+                        // is padded with zeros to the element's length.
+                        if (retvalue.Length < el.Len * bpd)
+                            Array.Resize(ref retvalue, el.Len * bpd);
                         result = OPCNetWriteResult.Success;
                         return retvalue;
                     }
@@ -1107,7 +1112,7 @@ namespace SelriVo.IO.OPCNet
                         }
                         else
                         {
-                            Array.Copy(v, v, el.Len);
+                            Array.Copy(v, v, v.Length);
                             result = OPCNetWriteResult.Success;
                             return v;
                         }
@@ -1123,6 +1128,8 @@ namespace SelriVo.IO.OPCNet
                                 int vvv = (int)v[i];
                                 if ((vvv >= 0) && (vvv <= 0xff))
                                     vv[i] = (byte)(vvv);
+                                else
+                                    return null;
                             }
 
                             if (vv.Length > el.Len)
@@ -1132,7 +1139,7 @@ namespace SelriVo.IO.OPCNet
                             }
                             else
                             {
-                                Array.Copy(vv, vv, el.Len);
+                                Array.Copy(vv, vv, vv.Length);
                                 result = OPCNetWriteResult.Success;
                                 return vv;
                             }
