@@ -229,7 +229,7 @@ namespace SelriVo.IO.OPCNet
                         }
                         catch (Exception exc)
                         {
-                            m_listenertimer = new Timer(new TimerCallback(ListenerReconnectTimer), idmatchrequests, 25000, 25000);
+                            m_listenertimer = new Timer(new TimerCallback(ListenerReconnectTimer), idmatchrequests, 25000, System.Threading.Timeout.Infinite);
                             
                             if (ListenerFault != null)
                             {
@@ -248,8 +248,7 @@ namespace SelriVo.IO.OPCNet
         private Timer m_listenertimer;
         /// <summary>
         /// A retry callback for the listener. Each failure schedules a new timer, and a success
-        /// clears the reference. The timer's 25 s period also allows a repeat call on the same
-        /// instance.
+        /// clears the reference. Each timer fires only once, 25 s after it is created.
         /// </summary>
         private void ListenerReconnectTimer(object state)
         {
@@ -267,7 +266,7 @@ namespace SelriVo.IO.OPCNet
                 }
                 catch (Exception exc)
                 {
-                    m_listenertimer = new Timer(new TimerCallback(ListenerReconnectTimer), state, 25000, 25000);
+                    m_listenertimer = new Timer(new TimerCallback(ListenerReconnectTimer), state, 25000, System.Threading.Timeout.Infinite);
                     if (ListenerFault != null)
                     {
                         ListenerFault(this, new ListenerFaultEventArgs(exc.Message, m_channelsconfiguration.Listener));
@@ -387,12 +386,12 @@ namespace SelriVo.IO.OPCNet
                     // Carica una istanza della namespace nella posizione richiesta
                     newnamespace = OPCNetNamespace.Load(filename);
 
-                    // An existing key is replaced by the newly loaded namespace, even when the
-                    // load returned null.
+                    // An existing key is removed, and replaced only when the load returned a
+                    // namespace.
                     if (m_namespaces.ContainsKey(key))
                     {
                         m_namespaces.Remove(key);
-                        m_namespaces.Add(key, newnamespace);
+                        if (newnamespace != null) m_namespaces.Add(key, newnamespace);
                         return true;
                     }
 
@@ -936,7 +935,6 @@ namespace SelriVo.IO.OPCNet
 
         void channel_ChannelFault(object sender, IOChannel.ChannelFaultEventArgs e)
         {
-            if (ChannelFault != null)
             {
                 foreach (string channelname in m_channels.Keys)
                 {
@@ -947,7 +945,7 @@ namespace SelriVo.IO.OPCNet
                             if ((sender as IOChannel).Name == chcfg.Name)
                             {
                                 SetCacheToBadState(chcfg.Name);
-                                ChannelFault(this, new ChannelFaultEventArgs(e.ChannelFault, chcfg));
+                                if (ChannelFault != null) ChannelFault(this, new ChannelFaultEventArgs(e.ChannelFault, chcfg));
 
                                 break;
                             }
@@ -1530,6 +1528,7 @@ namespace SelriVo.IO.OPCNet
                 }
                 // Entries with no merged items keep their current rate. The stored rate is clamped
                 // to the MAX_ITEMUPDATERATE floor.
+                gcd = Math.Max(gcd, MAX_ITEMUPDATERATE);
                 if (cacheitem.OptimizedItems.Count > 0 && cacheitem.UpdateRate != gcd)
                 {
                     cacheitem.UpdateRate = Math.Max(gcd, MAX_ITEMUPDATERATE);
@@ -1829,6 +1828,8 @@ namespace SelriVo.IO.OPCNet
             int i = 0;
 
             OPCNetReadAsyncAction asyncaction = new OPCNetReadAsyncAction(group, transactionID, elements, requesteddatatypes);
+            lock (m_asyncactions)
+            {
 
             foreach (OPCNetElement element in elements)
             {
@@ -1865,6 +1866,7 @@ namespace SelriVo.IO.OPCNet
                 {
                     m_asyncactions.Add(asyncaction);
                 }
+            }
             }
 
         }
@@ -1920,6 +1922,8 @@ namespace SelriVo.IO.OPCNet
                                 else
                                 {
                                     results[i] = writeresult;
+                                    asyncaction.Results[i] = writeresult;
+                                    asyncaction.Performed[i] = true;
                                 }
                             }
                             else        //scrittura digital address
@@ -1935,6 +1939,8 @@ namespace SelriVo.IO.OPCNet
                                 else
                                 {
                                     results[i] = OPCNetWriteResult.Failed;
+                                    asyncaction.Results[i] = OPCNetWriteResult.Failed;
+                                    asyncaction.Performed[i] = true;
                                 }
                             }
                         }
