@@ -116,6 +116,7 @@ namespace OpcRcw.Da
             out float pPercentDeadband, out int pLCID, out int phClientGroup, out int phServerGroup);
         void SetState(IntPtr pRequestedUpdateRate, out int pRevisedUpdateRate, IntPtr pActive, IntPtr pTimeBias,
             IntPtr pPercentDeadband, IntPtr pLCID, IntPtr phClientGroup);
+        void SetName([MarshalAs(UnmanagedType.LPWStr)] string szName);
     }
 
     [ComImport, Guid("39C13A54-011E-11D0-9675-0020AFD8ADB3"), InterfaceType(ComInterfaceType.InterfaceIsIUnknown)]

@@ -113,7 +113,7 @@ namespace SelriVo.OPC.DA
             IntPtr pTimeBias = Marshal.AllocCoTaskMem(4);
             IntPtr pdwPercentDeadband = Marshal.AllocCoTaskMem(4);
             Marshal.WriteInt32(pTimeBias, this.m_TimeBias);
-            Marshal.WriteInt32(pdwPercentDeadband, Convert.ToInt32(this.m_PercentDeadband));
+            Marshal.WriteInt32(pdwPercentDeadband, BitConverter.ToInt32(BitConverter.GetBytes(this.m_PercentDeadband), 0));
             try
             {
                 // The server may revise the requested update rate and writes the revised value
@@ -138,14 +138,14 @@ namespace SelriVo.OPC.DA
                 throw new OPCException(LorleLor.OPC.Exceptions.HRESULT.E_NOINTERFACE, "Interface IOPCGroupStateMgt not supported");
             }
             // Every group interface is cast from the one object AddGroup returned. The hard casts
-            // throw InvalidCastException when the server lacks that interface. Sampling management
-            // uses 'as', so it stays null on servers without it, and SetItemSamplingRate checks
-            // for that.
+            // throw InvalidCastException when the server lacks that interface. Sync IO 2, item
+            // deadband and sampling management use 'as', so they stay null on servers without
+            // them; their callers check for null, or for a DA 3.00 server in the deadband case.
             this.m_IOPCItemMgt = (IOPCItemMgt)obj2;
             this.m_IOPCGroupStateMgt = (IOPCGroupStateMgt)obj2;
             this.m_IOPCSyncIO = (IOPCSyncIO)obj2;
-            this.m_IOPCSyncIO2 = (IOPCSyncIO2)obj2;
-            this.m_IOPCItemDeadbandMgt = (IOPCItemDeadbandMgt)obj2;
+            this.m_IOPCSyncIO2 = obj2 as IOPCSyncIO2;
+            this.m_IOPCItemDeadbandMgt = obj2 as IOPCItemDeadbandMgt;
             this.m_IOPCItemSamplingMgt = obj2 as IOPCItemSamplingMgt;
             this.m_IOPCAsyncIO2 = (IOPCAsyncIO2)obj2;
             this.m_ConnectionPointContainer = (IConnectionPointContainer)this.m_IOPCGroupStateMgt;
@@ -264,7 +264,7 @@ namespace SelriVo.OPC.DA
                         Marshal.WriteInt32(pTimeBias, this.m_TimeBias);
                         Marshal.WriteInt32(pLCID, (int)this.m_LCID);
                         Marshal.WriteInt32(phClientGroup, this.m_hClient);
-                        Marshal.WriteInt32(pdwPercentDeadband, Convert.ToInt32(this.m_PercentDeadband));
+                        Marshal.WriteInt32(pdwPercentDeadband, BitConverter.ToInt32(BitConverter.GetBytes(this.m_PercentDeadband), 0));
                         // If SetState throws, the exception leaves this method before the buffers
                         // below are freed.
                         this.m_IOPCGroupStateMgt.SetState(pRequestedUpdateRate, out this.m_UpdateRate, pActive, pTimeBias, pdwPercentDeadband, pLCID, phClientGroup);
@@ -512,7 +512,7 @@ namespace SelriVo.OPC.DA
                                     // back to back, so entry i starts at the block address plus i
                                     // times the struct size. With a 24-byte struct, entry 2 starts
                                     // 48 bytes in.
-                                    OPCITEMSTATE opcitemstate = (OPCITEMSTATE)Marshal.PtrToStructure((IntPtr)((int)zero + (Marshal.SizeOf(typeof(OPCITEMSTATE)) * i)), typeof(OPCITEMSTATE));
+                                    OPCITEMSTATE opcitemstate = (OPCITEMSTATE)Marshal.PtrToStructure((IntPtr)((long)zero + (Marshal.SizeOf(typeof(OPCITEMSTATE)) * i)), typeof(OPCITEMSTATE));
                                     // The result is matched to a cached item by the client handle
                                     // the server echoes, not by its position. If no cached item
                                     // has that handle, the slot's success is replaced with
@@ -576,7 +576,7 @@ namespace SelriVo.OPC.DA
                                 errors[j] = (LorleLor.OPC.Exceptions.HRESULT)Marshal.ReadInt32(ppErrors, j * 4);
                                 if (errors[j] == 0)
                                 {
-                                    OPCITEMSTATE opcitemstate = (OPCITEMSTATE)Marshal.PtrToStructure((IntPtr)((int)zero + (Marshal.SizeOf(typeof(OPCITEMSTATE)) * j)), typeof(OPCITEMSTATE));
+                                    OPCITEMSTATE opcitemstate = (OPCITEMSTATE)Marshal.PtrToStructure((IntPtr)((long)zero + (Marshal.SizeOf(typeof(OPCITEMSTATE)) * j)), typeof(OPCITEMSTATE));
                                     // This overload fills results by position, so items[j]
                                     // receives state entry j.
                                     items[j].internalFill(opcitemstate.vDataValue, opcitemstate.wQuality, OPCUtility.ConvertFromFileTime(opcitemstate.ftTimeStamp));
@@ -1036,7 +1036,7 @@ namespace SelriVo.OPC.DA
                                     // floats. Each slot is read as an Int32 and its bits are
                                     // reinterpreted as a float, not converted as a number, so
                                     // 0x3F800000 yields 1.0f rather than 1065353216.
-                                    byte[] bytes = BitConverter.GetBytes(Marshal.ReadInt32((IntPtr)((int)ppPercentDeadband + (i * 4))));
+                                    byte[] bytes = BitConverter.GetBytes(Marshal.ReadInt32((IntPtr)((long)ppPercentDeadband + (i * 4))));
                                     percentdeadbands[i] = BitConverter.ToSingle(bytes, 0);
                                     if (byServerHandle != null)
                                     {
@@ -1214,10 +1214,27 @@ namespace SelriVo.OPC.DA
                 this.GetState();
                 return this.m_Name;
             }
-            // The name is cached first, then the whole state is sent to the server.
+            // The name is cached first and sent to the server, then the whole state is sent.
             set
             {
                 this.m_Name = value;
+                if (this.m_OPCServer != null)
+                {
+                    lock (this.m_OPCServer.locker)
+                    {
+                        if (this.m_IOPCGroupStateMgt != null)
+                        {
+                            try
+                            {
+                                this.m_IOPCGroupStateMgt.SetName(value);
+                            }
+                            catch (COMException exception)
+                            {
+                                throw new OPCException(exception.ErrorCode, this.m_OPCServer.Translate(exception.ErrorCode));
+                            }
+                        }
+                    }
+                }
                 this.SetState();
             }
         }
