@@ -270,7 +270,7 @@ namespace SelriVo.OPC.DA
 					float [] percentdeadbands = new float[1];
 					HRESULT [] pErrors = new HRESULT[1];
 					serverhandles[0] = m_hServer;
-					m_OPCGroup.SetItemPercentDeadband(serverhandles,percentdeadbands,ref pErrors);
+					m_OPCGroup.GetItemPercentDeadband(serverhandles,ref percentdeadbands,ref pErrors);
 					return percentdeadbands[0];
 				}
 				else 
