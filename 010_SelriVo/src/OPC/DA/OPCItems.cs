@@ -83,7 +83,7 @@ namespace SelriVo.OPC.DA
 						// pResults points to consecutive OPCITEMRESULT structures, so entry j
 						// starts SizeOf(OPCITEMRESULT)*j bytes in; with size S, entry 2 is at
 						// pResults + 2S.
-						results[j] = (OpcRcw.Da.OPCITEMRESULT)Marshal.PtrToStructure((IntPtr)((int)pResults+Marshal.SizeOf(typeof(OpcRcw.Da.OPCITEMRESULT))*j),typeof(OpcRcw.Da.OPCITEMRESULT));
+						results[j] = (OpcRcw.Da.OPCITEMRESULT)Marshal.PtrToStructure(new IntPtr(pResults.ToInt64()+(long)Marshal.SizeOf(typeof(OpcRcw.Da.OPCITEMRESULT))*j),typeof(OpcRcw.Da.OPCITEMRESULT));
 						if (Errors[j] == HRESULT.S_OK)
 						{ 
 							items[j].m_hServer = results[j].hServer;
@@ -202,7 +202,7 @@ namespace SelriVo.OPC.DA
 					for (int j = 0; j < items.Length; j++)
 					{ 
 						Errors[j] = (HRESULT)Marshal.ReadInt32(pErrors,4*j);
-						results[j] = (OpcRcw.Da.OPCITEMRESULT)Marshal.PtrToStructure((IntPtr)((int)pResults+Marshal.SizeOf(typeof(OpcRcw.Da.OPCITEMRESULT))*j),typeof(OpcRcw.Da.OPCITEMRESULT));
+						results[j] = (OpcRcw.Da.OPCITEMRESULT)Marshal.PtrToStructure(new IntPtr(pResults.ToInt64()+(long)Marshal.SizeOf(typeof(OpcRcw.Da.OPCITEMRESULT))*j),typeof(OpcRcw.Da.OPCITEMRESULT));
 						if (Errors[j] == HRESULT.S_OK)
 						{ 
 							items[j].m_hServer = results[j].hServer;
