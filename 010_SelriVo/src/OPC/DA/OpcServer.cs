@@ -828,10 +828,9 @@ namespace SelriVo.OPC.DA
                                 // property 2 is at byte offset 8.
                                 properties[i].ID = Marshal.ReadInt32(propertyIDs, (i*4));
 
-                                // The descriptions are an array of string pointers read as 4-byte
-                                // values through an int cast, so this layout holds only in a
-                                // 32-bit process.
-                                cursor = (IntPtr) Marshal.ReadInt32(((IntPtr) (((int) propertyDescriptions) + (i*4))));
+                                // The descriptions are an array of string pointers, each the size
+                                // of a native pointer.
+                                cursor = Marshal.ReadIntPtr(propertyDescriptions, i * IntPtr.Size);
 
                                 // The description strings themselves are not freed; only the
                                 // pointer arrays are freed in the finally block.
@@ -900,19 +899,19 @@ namespace SelriVo.OPC.DA
 
                             for (int i = 0; i < count; i++)
                             {
-                                // Per-property HRESULTs are 4-byte values read through an int cast
-                                // of the pointer, so this layout holds only in a 32-bit process.
-                                properties[i].Error = (HRESULT)Marshal.ReadInt32((IntPtr)(((int)firstError) + (i * 4)));
+                                // Per-property HRESULTs are 4-byte values.
+                                properties[i].Error = (HRESULT)Marshal.ReadInt32(firstError, i * 4);
 								if (properties[i].Error == HRESULT.S_OK) {
 									try {
-										// Each VARIANT takes 16 bytes; for example entry 2 starts
-										// at byte offset 32. A property with an error keeps its
+										// Each VARIANT takes 16 bytes in a 32-bit process and 24 in
+										// a 64-bit one; for example entry 2 starts at byte offset 32
+										// in a 32-bit process. A property with an error keeps its
 										// previous Value.
-										properties[i].Value = Marshal.GetObjectForNativeVariant((IntPtr)(((int)firstValue) + (i * 16)));
+										properties[i].Value = Marshal.GetObjectForNativeVariant(new IntPtr(firstValue.ToInt64() + (i * (8 + 2 * IntPtr.Size))));
 										// Cleared only after it is copied into a managed object,
 										// so any memory the VARIANT owns is released; VARIANTs of
 										// failed properties are not cleared.
-										OPCUtility.VariantClear((IntPtr)(((int)firstValue) + (i * 16)));
+										OPCUtility.VariantClear(new IntPtr(firstValue.ToInt64() + (i * (8 + 2 * IntPtr.Size))));
 									}
 									catch {
 										// Thrown from inside the outer try, so the COMException
