@@ -323,8 +323,8 @@ namespace Scada.Server.Alarms
                 }
                 else if ((Condition.ToUpper().Contains("VALUEGT") && Condition.Substring(0, 7) == "VALUEGT") || (Condition.ToUpper().Contains("VALUEST") && Condition.Substring(0, 7) == "VALUEST"))
                 {
-                    // The unboxing cast throws unless Value holds a double.
-                    double scanvalue = (double)Value;
+                    // The value is converted to double, so integer and float items are accepted.
+                    double scanvalue = Convert.ToDouble(Value);
                     double refvalue = 0;
 
                     int cb = Condition.IndexOf("(");
