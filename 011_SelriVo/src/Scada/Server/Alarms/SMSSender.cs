@@ -213,15 +213,26 @@ namespace Scada.Server.Alarms
         /// </summary>
         public static bool SendByEmail(SMSMessage message)
         {
+            if (message.Number.Length < 3)
+            {
+                return false;
+            }
             MailMessage eventMessage = null;
             eventMessage = new System.Net.Mail.MailMessage();
             MailAddress toAddress = new MailAddress(SMSEmailService);
             MailAddress fromAddress = new MailAddress(message.FromEmail);
             eventMessage.Priority = System.Net.Mail.MailPriority.High;
             eventMessage.SubjectEncoding = System.Text.Encoding.ASCII;
-            // The number is split after its first three characters to build the subject, so it
-            // must have at least three characters.
-            eventMessage.Subject = "+39-" + message.Number.Substring(0, 3) + "-" + message.Number.Substring(3);
+            // A number with its own international prefix is used as it is; any other number is
+            // split after its first three characters to build the subject.
+            if (message.Number[0] == '+' || message.Number.StartsWith("00", StringComparison.Ordinal))
+            {
+                eventMessage.Subject = message.Number;
+            }
+            else
+            {
+                eventMessage.Subject = "+39-" + message.Number.Substring(0, 3) + "-" + message.Number.Substring(3);
+            }
             eventMessage.To.Add(toAddress);
             eventMessage.To.Add("sms.copy@mail.example");
             eventMessage.Sender = new MailAddress(message.FromEmail);
