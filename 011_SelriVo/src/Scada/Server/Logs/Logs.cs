@@ -297,6 +297,7 @@ namespace Scada.Server.Logs
 
           }catch
           {
+            EventsDataset.Tables[EventsTableName].Rows.Remove(dr);
           
           }
         }
@@ -545,6 +546,10 @@ namespace Scada.Server.Logs
           cmd.Parameters.AddWithValue("@User", user ?? "");
         }
         ndata =(int)cmd.ExecuteScalar();
+        // On the last page the query also returns rows of the previous page; keep only the remaining ones.
+        int surplus = index + maxelements - ndata;
+        if (surplus > 0)
+          events.RemoveRange(0, Math.Min(surplus, events.Count));
       }
       return events;
     }
@@ -604,6 +609,10 @@ namespace Scada.Server.Logs
         cmd.CommandText = connCount;
         cmd.Parameters.AddWithValue("@PlantID", plantname ?? "");
         ndata = (int)cmd.ExecuteScalar();
+        // On the last page the query also returns rows of the previous page; keep only the remaining ones.
+        int surplus = index + maxelements - ndata;
+        if (surplus > 0)
+          alarms.RemoveRange(0, Math.Min(surplus, alarms.Count));
 
       }
       return alarms;
