@@ -503,6 +503,11 @@ namespace Scada.Server
                                 results[n] = AddUserResult.BadUserName;
                             }
 
+                            if (m_session.User.Category <= u.Level && m_session.User.Category != User.SecurityCategories.Admin)
+                            {
+                                results[n] = AddUserResult.Failed;
+                            }
+
                             foreach (User us in Server.AccessPolicy.Users)
                             {
                                 if (us.ID == 0 && us.UserName.ToUpper() == u.UserName.ToUpper())
@@ -516,6 +521,13 @@ namespace Scada.Server
                                 }
                             }
 
+                        }
+                        foreach (User us in Server.AccessPolicy.Users)
+                        {
+                            if (u.ID != 0 && us.ID == u.ID && m_session.User.Category <= us.Category && m_session.User.Category != User.SecurityCategories.Admin)
+                            {
+                                results[n] = AddUserResult.Failed;
+                            }
                         }
                         n++;
                     }
@@ -620,7 +632,17 @@ namespace Scada.Server
                                     user.CanExpired = true;
 
                                     user.Plants.Clear();
-                                    user.Plants.Add(m_session.Plant.ApplicationName);
+                                    if (m_session.Plant != null)
+                                    {
+                                        user.Plants.Add(m_session.Plant.ApplicationName);
+                                    }
+                                    else
+                                    {
+                                        foreach (string p in m_session.User.Plants)
+                                        {
+                                            user.Plants.Add(p);
+                                        }
+                                    }
 
                                     user.ForceExpired = true;
                                     Server.AccessPolicy.Users.Add(user);
@@ -1741,7 +1763,7 @@ namespace Scada.Server
 
                             if (alarm != null && alarm.Acquired)
                             {
-                                return ServiceResult.Success;
+                                continue;
                             }
 
                             alarm.Acquire(m_session.User.Name, m_session.Plant.ApplicationName, m_session.Plant.Name, "");
@@ -1794,7 +1816,8 @@ namespace Scada.Server
 
                             if (alarm != null && alarm.Acquired)
                             {
-                                return ServiceResult.Success;
+                                ind++;
+                                continue;
                             }
 
                             alarm.Acquire(m_session.User.Name, m_session.Plant.ApplicationName, m_session.Plant.Name, notes[ind]);
@@ -3057,6 +3080,14 @@ namespace Scada.Server
                             else if (sts.Query.Aggregation == TrendAggregationType.Average_PerHour)
                             {
                                 ts = Trend.Aggregate(ts, startbandquery, false, false, sts.Trend, 0, Trend.AggregationIntevalType.Hour);
+                            }
+                            else if (sts.Query.Aggregation == TrendAggregationType.Integration_PerHour)
+                            {
+                                ts = Trend.Aggregate(ts, startbandquery, true, false, sts.Trend, 0, Trend.AggregationIntevalType.Hour);
+                            }
+                            else if (sts.Query.Aggregation == TrendAggregationType.IntegrationAverage_PerHour)
+                            {
+                                ts = Trend.Aggregate(ts, startbandquery, true, true, sts.Trend, 0, Trend.AggregationIntevalType.Hour);
                             }
 
                             if (ts.Length != 0)
