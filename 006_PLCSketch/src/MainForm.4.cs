@@ -111,10 +111,11 @@ namespace PLCSketch
         {
             Scada.Server.Security.User u = new Scada.Server.Security.User();
             u.Name = PLCSketch.Resources.ResStrings.STRING_NEWUSER;
-            // A new user gets access to all plants ("*") and both Administrator and User
-            // categories.
+            // A new user gets access to all plants ("*"), both Administrator and User
+            // categories, and the right to administer users.
             u.Plants.Add("*");
             u.Category = Scada.Server.Security.User.SecurityCategories.Administrator | Scada.Server.Security.User.SecurityCategories.User;
+            u.CanCreateUsers = true;
             UserNode un = new UserNode(u);
             m_projectNode.TeleNode.UsersNode.Nodes.Add(un);
             // Assumes a WPF project exists; the tree node and the user list are kept in step.

@@ -21,12 +21,13 @@ namespace Scada.Server.Security
         }
 
         /// <summary>
-        /// Adds the administrator of a new project, who may open every plant.
+        /// Adds the administrator of a new project, who may open every plant and administer users.
         /// </summary>
         public void CreateDefaultUser()
         {
             User admin = new User("Administrator", "admin", "admin", User.SecurityCategories.Admin);
             admin.ID = 1;
+            admin.CanCreateUsers = true;
             admin.Plants.Add("*");
             Users.Add(admin);
         }

@@ -145,9 +145,9 @@ namespace Scada.Server.Security
             LicenseName = "";
             Email = "";
             PhoneNumber = "";
-            // By default a new user can create users and change credentials, is a Guest, and has
+            // By default a new user cannot create users but can change credentials, is a Guest, and has
             // password expiry disabled with a 365 day period.
-            CanCreateUsers = true;
+            CanCreateUsers = false;
             Category = SecurityCategories.Guest;          
             Plants = new List<string>();
             CredentialsStartDate = DateTime.Now;
