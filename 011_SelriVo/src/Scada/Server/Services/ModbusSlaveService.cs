@@ -95,8 +95,8 @@ namespace Scada.Server.Services
                         byte[] data = null;
                         IOChannel.IOChannelComunicationErrors error = IOChannel.IOChannelComunicationErrors.NoErrors;
 
-                        // Exceptions from Read are ignored. In that case data stays null and error
-                        // keeps NoErrors, so the request completes as NoErrors with null data.
+                        // Exceptions from Read are reported to the master as InvalidRequest.
+                        bool readFailed = false;
                         try
                         {
                             // With None, the request's own protocol is used. TCPTORTU reads with
@@ -120,12 +120,18 @@ namespace Scada.Server.Services
                         }
                         catch
                         {
+                            readFailed = true;
+                            data = null;
                         }
                         e.Request.Data = data;
                         ProtocolMessage.MessageErrors errormsg;
                         // InvalidAddress is passed through as is. Every other channel error is
                         // reported to the master as InvalidRequest.
-                        if (error == IOChannel.IOChannelComunicationErrors.NoErrors)
+                        if (readFailed)
+                        {
+                            errormsg = ProtocolMessage.MessageErrors.InvalidRequest;
+                        }
+                        else if (error == IOChannel.IOChannelComunicationErrors.NoErrors)
                         {
                             errormsg = ProtocolMessage.MessageErrors.NoErrors;
                         }
