@@ -818,7 +818,7 @@ namespace SelriVo.DataLogger {
                     val_avg[k] += val;
                   }
                 }
-                for (int k = 0; k < samples[i].Values.Length; k++) {
+                for (int k = 0; k < samples[i].Values.Length && k < trend.Columns.Count; k++) {
                   if (integrate) {
                     if (integralaverage) {
                       agg.Values[k] = val_avg[k] / trend.Columns[k].IntegrationTime;
@@ -857,7 +857,7 @@ namespace SelriVo.DataLogger {
           }
         }
         if (writesample) {
-          for (int k = 0; k < samples[0].Values.Length; k++) {
+          for (int k = 0; k < samples[0].Values.Length && k < trend.Columns.Count; k++) {
             double val = saveTS.Values[k] * dtnext.Subtract(saveTS.TimeStamp).TotalSeconds;
             val_int[k] += val;
             val_avg[k] += val;
