@@ -99,11 +99,12 @@ namespace SelriVo.Framework
                             // gap between the good samples on either side.
                             if (OPCNetItem.QualityIsGood(sample.Qualities[tracknumber]))
                             {
-                                // The first good sample only seeds the trapezoid; it is left out
-                                // of min and max.
+                                // The first good sample seeds the trapezoid and the min and max.
                                 if (firstsample)
                                 {
                                     firstsample = false;
+                                    trendmin = sample.Values[tracknumber];
+                                    trendmax = sample.Values[tracknumber];
                                     startvalue = sample.Values[tracknumber];
                                     start = sample.TimeStamp;
                                     firstsampleTS = sample.TimeStamp;
