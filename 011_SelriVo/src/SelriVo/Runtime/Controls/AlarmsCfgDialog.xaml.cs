@@ -65,8 +65,8 @@ namespace SelriVo.Runtime.Controls
 
             if (e.Result)
             {
-                // On failure the lists stay null and the grids empty; OK and Add would then act on
-                // a null m_recipients.
+                // On failure the lists stay null and the grids empty; Add would then act on a null
+                // m_recipients.
                 m_alarms = e.Alarms;
                 m_recipients = e.Recipients;
 
@@ -90,7 +90,7 @@ namespace SelriVo.Runtime.Controls
         
         private void btnOk_Click(object sender, RoutedEventArgs e)
         {
-            if (m_confirming) return;
+            if (m_confirming || m_recipients == null) return;
 
             m_confirming = true;
             this.Cursor = Cursors.Wait;
