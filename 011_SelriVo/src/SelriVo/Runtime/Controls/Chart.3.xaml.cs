@@ -412,12 +412,14 @@ namespace SelriVo.Runtime.Controls
                 cvsChart.ReleaseMouseCapture();
                 m_zooming = false;
                 cvsChart.Children.Remove(m_zoomingrectangle);
-                MinX = ScreenXToPoint(m_startzoomingpoint.X);
-                MaxX = ScreenXToPoint(m_startzoomingpoint.X+m_zoomingrectangle.Width);
+                double zoomleft = Canvas.GetLeft(m_zoomingrectangle);
+                double zoomtop = Canvas.GetTop(m_zoomingrectangle);
+                MinX = ScreenXToPoint(zoomleft);
+                MaxX = ScreenXToPoint(zoomleft+m_zoomingrectangle.Width);
                 // Screen Y increases downward, so the rectangle's bottom edge sets MinY and its
                 // top edge sets MaxY.
-                MinY = ScreenYToPoint(m_startzoomingpoint.Y+m_zoomingrectangle.Height);
-                MaxY = ScreenYToPoint(m_startzoomingpoint.Y);
+                MinY = ScreenYToPoint(zoomtop+m_zoomingrectangle.Height);
+                MaxY = ScreenYToPoint(zoomtop);
                 scrH.SetZoomAndValue(MinX,MaxX-MinX);
                 scrV.SetZoomAndValue(MinY, MaxY - MinY);
                 // The scrollbars are updated before the redraw so they match the new range.
