@@ -158,7 +158,7 @@ namespace SelriVo.Runtime.Controls
             {
                 case XType.Samples: return string.Format("{0:" + LabelFormatX + "}", val);
                 case XType.Timespan:
-                    TimeSpan s = TimeSpan.FromSeconds(val * QuantumTime);
+                    TimeSpan s = TimeSpan.FromMilliseconds(val * QuantumTime);
                     return string.Format("{0}.{1}:{2}:{3}.{4:000}", s.Days, s.Hours, s.Minutes, s.Seconds, s.Milliseconds);
                 case XType.DateTime:
                     DateTime t = StartDateTime.AddMilliseconds(val * QuantumTime);
