@@ -263,7 +263,7 @@ namespace SelriVo.Runtime.Controls
             get { return m_DisableCommands; }
             set
             {
-                m_DisableCommands = !value;
+                m_DisableCommands = value;
             }
         }
         public bool ShowChartCommands
