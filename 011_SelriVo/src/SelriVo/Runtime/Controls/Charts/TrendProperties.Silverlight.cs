@@ -199,6 +199,7 @@ namespace SelriVo.Runtime.Controls.Charts
             this.btnTrackExit.Visibility = Visibility.Visible;
             this.grdTrend.Visibility = Visibility.Collapsed;
             this.grdTrack.Visibility = Visibility.Visible;
+            this.lstVariables.SelectedItem = null;
 
             // An empty ItemID means the track has no variable yet, so no selection is searched
             // for.
@@ -249,6 +250,7 @@ namespace SelriVo.Runtime.Controls.Charts
                 // changed by then.
                 CurrentColumn.ValueFilter = Double.Parse(this.txtTrackValueFilter.Text, System.Globalization.NumberFormatInfo.InvariantInfo);
                 CurrentColumn.IsDigital = this.chkForceDigital.IsChecked ?? false;
+                CurrentColumn.IsTrigger = this.chkTrigger.IsChecked ?? false;
                 SetTrendMode();
                 // This runs only after the parse succeeds, so a track whose filter could not be
                 // read is not flagged as changed.
