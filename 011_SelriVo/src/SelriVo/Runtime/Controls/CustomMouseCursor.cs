@@ -30,10 +30,10 @@ namespace SelriVo.Runtime.Controls
 
         public void MoveTo(Point pt)
         {
-            // These attached properties only take effect if the image's parent is a Canvas, and
+            // These attached properties only take effect if this control's parent is a Canvas, and
             // the point is used as-is with no hotspot offset.
-            m_cursorimage.SetValue(Canvas.LeftProperty, pt.X);
-            m_cursorimage.SetValue(Canvas.TopProperty, pt.Y);
+            this.SetValue(Canvas.LeftProperty, pt.X);
+            this.SetValue(Canvas.TopProperty, pt.Y);
         }
     }
 }
