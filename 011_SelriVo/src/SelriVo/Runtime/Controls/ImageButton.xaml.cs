@@ -81,10 +81,9 @@ namespace SelriVo.Runtime.Controls
         public static void OnImageChanged(DependencyObject d, DependencyPropertyChangedEventArgs e)
         {
             ImageButton imgButton = (ImageButton) d;
-            // The cast throws InvalidCastException when the new value is any ImageSource other
-            // than a BitmapImage, although the property accepts ImageSource; null passes through
+            // Any ImageSource is accepted; null passes through
             // and clears the image.
-            imgButton.imgBackground.Source = (BitmapImage) e.NewValue;
+            imgButton.imgBackground.Source = (ImageSource) e.NewValue;
         }
     }
 }
