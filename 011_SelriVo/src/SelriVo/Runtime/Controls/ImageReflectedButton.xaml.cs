@@ -48,15 +48,16 @@ namespace SelriVo.Runtime.Controls
 
             Style = Resources["buttonStyle"] as Style;
             Loaded += new RoutedEventHandler(ImageReflectedButton_Loaded);
+            SizeChanged += (s, args) => ImageReflectedButton_Loaded(s, args);
         }
 
         void ImageReflectedButton_Loaded(object sender, RoutedEventArgs e)
         {
-            // Runs once on Loaded using Width, so an unset Width (NaN) yields NaN margins and
-            // later size changes are not reflected. Example: Width 90 gives margin (-90, 30, -90,
+            // Runs on Loaded and on every size change using ActualWidth, so the margins follow the
+            // rendered size. Example: width 90 gives margin (-90, 30, -90,
             // 0), letting the caption spread wider than the button and sit a third of the width
             // below.
-            this.textBorder.Margin = new Thickness(-this.Width, this.Width / 3, -this.Width, 0);
+            this.textBorder.Margin = new Thickness(-this.ActualWidth, this.ActualWidth / 3, -this.ActualWidth, 0);
         }
         #endregion
         #region "Event Overrides"
@@ -96,10 +97,10 @@ namespace SelriVo.Runtime.Controls
         public static void OnImageChanged(DependencyObject d, DependencyPropertyChangedEventArgs e)
         {
             ImageReflectedButton imgButton = (ImageReflectedButton)d;
-            // The same source feeds both the image and its mirrored copy; a non-BitmapImage source
-            // throws InvalidCastException on the cast, while null clears both.
-            imgButton.imgBackground.Source = (BitmapImage)e.NewValue;
-            imgButton.imgReflectedBackground.Source = (BitmapImage)e.NewValue;
+            // The same source feeds both the image and its mirrored copy; any ImageSource is
+            // accepted, while null clears both.
+            imgButton.imgBackground.Source = (ImageSource)e.NewValue;
+            imgButton.imgReflectedBackground.Source = (ImageSource)e.NewValue;
         }
         public static void OnTextChanged(DependencyObject d, DependencyPropertyChangedEventArgs e)
         {
