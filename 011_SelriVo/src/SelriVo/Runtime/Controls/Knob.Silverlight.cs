@@ -470,7 +470,11 @@ namespace SelriVo.Runtime.Controls
                     else if ( knob.StepValue == 1.0 ) newValue = Math.Round( newValue, 0 );
                     else if ( knob.StepValue > 1.0 ) newValue = (int)( newValue / knob.StepValue ) * knob.StepValue;
                     if ( !knob.m_avoidrecursive )
+                    {
+                        double desiredTheta = knob._desiredTheta;
                         knob.Value = newValue;
+                        knob._desiredTheta = desiredTheta;
+                    }
 
                     // Raised on every Angle change, including changes that came from Value and
                     // each animation frame, and even when Value was not written back.
@@ -834,8 +838,8 @@ namespace SelriVo.Runtime.Controls
             for ( double i = MinValue; i <= MaxValue; i += SmallStepValue )
             {
                 // With the defaults: 0 maps to -135, 50 maps to 0, and 100 maps to 135.
-                double angle = ( ( ( i - MinValue ) * Math.Abs( ClockwiseMostAngle
-                  - CounterClockwiseMostAngle ) / ( MaxValue - MinValue ) ) - ClockwiseMostAngle );
+                double angle = ( ( ( i - MaxValue ) * Math.Abs( ClockwiseMostAngle
+                  - CounterClockwiseMostAngle ) / ( MaxValue - MinValue ) ) + ClockwiseMostAngle );
 
                 Line g = new Line();
                 g.Stroke = GraduationBrush;
