@@ -132,6 +132,8 @@ namespace SelriVo.Runtime.Controls
          }
             else
             {
+                this.progresspanel.Stop();
+                this.progresspanel.Visibility = Visibility.Collapsed;
                 m_MessageBox.ShowDialog(Strings.ERROR_CANNOTSETMAINTENANCE, Strings.CAPTION_MAINTENANCE, MessageBox.MessageBoxButtons.OK, MessageBox.MessageBoxIcons.Error);
             }
         }
