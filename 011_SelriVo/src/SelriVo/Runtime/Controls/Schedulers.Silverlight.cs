@@ -31,6 +31,7 @@ public partial class Schedulers : UserControl
         private ProgramsGroup[]          m_programgroup;
         private List<object>             m_writevalues;
         private List<OPCItem>            m_writeitems;
+        private List<SchPOnOff>          m_writeprograms;
         private List<SchPOnOff>          m_programs;
         private List<SchPOnOff>          m_copyprograms;
         private int                      m_currentgroup;
@@ -57,6 +58,7 @@ public partial class Schedulers : UserControl
 
             m_writevalues = new List<object>();
             m_writeitems = new List<OPCItem>();
+            m_writeprograms = new List<SchPOnOff>();
 
             btnCopyBand.MouseLeftButtonDown += new System.Windows.Input.MouseButtonEventHandler(btnCopyBand_MouseLeftButtonDown);
             ToolTipService.SetToolTip(btnCopyBand, Strings.STRING_COPYALLPROGRAM);
@@ -500,6 +502,7 @@ public partial class Schedulers : UserControl
             m_programgroup[m_currentgroup].Group.Items.Clear();
             m_writevalues.Clear();
             m_writeitems.Clear();
+            m_writeprograms.Clear();
 
             OPCItem newItem;
             bool bolWrite = false;
@@ -509,6 +512,7 @@ public partial class Schedulers : UserControl
                 if (CurrentBand.BandControl.Changed && CurrentBand.UserWriteLevel <= (byte)RuntimeHelper.UIEngine.CurrentUser.Level)
                 {
                     bolWrite = true;
+                    m_writeprograms.Add(CurrentBand);
                     // prima scrive la fascia, byte invertiti
                     newItem = new OPCItem(CurrentBand.ItemID + "[Program]");
                     newItem.RequestedDataType = OPCNetTypeCode.ByteArray;
@@ -576,6 +580,9 @@ public partial class Schedulers : UserControl
             }
             else
             {
+                progress.Visibility = System.Windows.Visibility.Collapsed;
+                progress.Stop();
+                m_writing = false;
                 MessageBox.Show(Strings.MESSAGE_WRITEFAILED, Strings.CAPTION_WRITE, MessageBox.MessageBoxButtons.OK, MessageBox.MessageBoxIcons.Error);
             }
         }
@@ -597,7 +604,7 @@ public partial class Schedulers : UserControl
                 {
                     if (e.Results[i] != OPCNetWriteResult.Success)
                     {
-                        strString = strString + m_programgroup[m_currentgroup].Programs[i].Title + ":  Scrittura fallita \n";
+                        strString = strString + m_writeprograms[i / 2].Title + ":  Scrittura fallita \n";
                     }
                 }
                 MessageBox.Show(Strings.MESSAGE_WRITEFAILED + Environment.NewLine + Environment.NewLine + strString, Strings.CAPTION_WRITE, MessageBox.MessageBoxButtons.OK, MessageBox.MessageBoxIcons.Error);                
