@@ -258,6 +258,9 @@ namespace SelriVo.Runtime.Controls
         #region Event Handlers
         private void ScrollZoomBar_KeyDown(object sender, KeyEventArgs e)
         {
+            m_oldvalue = Value;
+            m_oldspan = Span;
+
             if (e.Key == Key.Left)
             {
                 Value = Value - this.SmallChangeValue;
@@ -269,6 +272,8 @@ namespace SelriVo.Runtime.Controls
                 Value = Value + this.SmallChangeValue;
                 RecalcCursor();
             }
+
+            this.CheckEvents();
         }
 
         private void ThumbCursorCanvas_MouseLeftButtonDown(object sender, MouseButtonEventArgs e)
