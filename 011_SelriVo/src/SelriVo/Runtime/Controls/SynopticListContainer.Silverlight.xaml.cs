@@ -401,7 +401,7 @@ namespace SelriVo.Runtime.Controls
             if (m_layouts.Count == 0) return;
             // m_layouts holds one entry per filtered screen in load order, so index m_elements - 1
             // is the last button placed.
-            double groupwidth = (double)m_layouts[m_elements - 1].GroupCanvas.GetValue(Canvas.LeftProperty);
+            double groupwidth = m_layouts[m_elements - 1].GroupCanvasX;
             // If the last button already fits, scrolling is reset to the start and both arrows are
             // hidden.
             if (m_layouts[m_elements - 1].x + groupwidth + m_layouts[m_elements - 1].Width > ButtonClientWidth)
