@@ -20,11 +20,11 @@ namespace SelriVo.Runtime.Controls
         /// </summary>
         private bool m_disposing;
         /// <summary>
-        /// Allows one reset request at a time; cleared only in UIEngine_ResetAlarmsCompleted.
+        /// Allows one reset request at a time; cleared in UIEngine_ResetAlarmsCompleted, or at once when nothing is sent.
         /// </summary>
         private bool m_resetting;
         /// <summary>
-        /// Allows one acquire request at a time; cleared only in UIEngine_AcquireAlarmsCompleted.
+        /// Allows one acquire request at a time; cleared in UIEngine_AcquireAlarmsCompleted, or at once when nothing is sent.
         /// </summary>
         private bool m_acquiring;
 
@@ -178,6 +178,8 @@ namespace SelriVo.Runtime.Controls
                 RuntimeHelper.UIEngine.ResetAlarmsCompleted += new UIEngine.ResetAlarmsCompletedDelegate(UIEngine_ResetAlarmsCompleted);
                 RuntimeHelper.UIEngine.ResetAlarms(toreset);
             }
+            else
+                m_resetting = false;
         }
 
         private void btnAcquire_Click(object sender, RoutedEventArgs e)
@@ -208,14 +210,17 @@ namespace SelriVo.Runtime.Controls
                 RuntimeHelper.UIEngine.AcquireAlarmsCompleted += new UIEngine.AcquireAlarmsCompletedDelegate(UIEngine_AcquireAlarmsCompleted);
                 RuntimeHelper.UIEngine.AcquireAlarms(toacquire);
             }
+            else
+                m_acquiring = false;
         }
 
         void UIEngine_ResetAlarmsCompleted(object sender, UIEngine.ResetAlarmsCompletedEventArgs e)
         {
             RuntimeHelper.UIEngine.ResetAlarmsCompleted -= new UIEngine.ResetAlarmsCompletedDelegate(UIEngine_ResetAlarmsCompleted);
 
-            // Only one alarm is ever sent, so the first result is that alarm's outcome.
-            if (e.Results[0])
+            // Only one alarm is ever sent, so the first result is that alarm's outcome; a failed
+            // call brings no results.
+            if (e.Results != null && e.Results[0])
             {
                 MessageBox.Show(Strings.MESSAGE_RESETALARM_SUCCEDED, Strings.CAPTION_ALARM, MessageBox.MessageBoxButtons.OK, MessageBox.MessageBoxIcons.Info);
             }
