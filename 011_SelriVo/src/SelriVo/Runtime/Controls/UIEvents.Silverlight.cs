@@ -168,7 +168,7 @@ namespace SelriVo.Runtime.Controls
 
         /// <summary>
         /// A failed read leaves both the grid and m_eventlist as they were. A successful read
-        /// replaces the grid contents and does not reapply the selected category filter.
+        /// replaces the grid contents and reapplies the selected category filter.
         /// </summary>
         void UIEngine_EventsLogReadCompleted(object sender, UIEngine.EventsLogReadCompletedEventArgs e)
         {
@@ -176,6 +176,7 @@ namespace SelriVo.Runtime.Controls
             {
                 m_eventlist = e.Events;
                 grid.ItemsSource = e.Events;
+                cmbCategoryFilter_SelectionChanged(cmbCategoryFilter, null);
             }
         }
     }
