@@ -322,6 +322,7 @@ namespace SelriVo.Runtime.Controls
             else
             {
                 StopProgress();
+                RuntimeHelper.UIEngine.BrowsePlantCompleted += new UIEngine.BrowsePlantCompletedDelegate(UIEngine_BrowsePlantCompleted);
                 SetMessage(Strings.ERROR_PLANTSUNVAILABLE);
                 txtUserName.Focus();
             }
