@@ -66,6 +66,7 @@ namespace SelriVo.Runtime.Controls
             s.Name = this.Name;
             s.LineTickness = this.LineTickness;
             s.LineColor = this.LineColor;
+            s.SeriesColor = this.SeriesColor;
             s.FormatY = this.FormatY;
             s.UMY = this.UMY;
             s.Description = this.Description;
