@@ -31,7 +31,7 @@ namespace SelriVo.Runtime
                 // Normalised position between the two reference values. For example, value1 0,
                 // value2 100 and input 25 give 0.25. With red channels 0 and 200, that gives red
                 // 50.
-                double val = ((double)value - m_value1) / Math.Abs(m_value2 - m_value1);
+                double val = ((double)value - m_value1) / (m_value2 - m_value1);
                 byte a1 = m_color1.A;
                 byte r1 = m_color1.R;
                 byte g1 = m_color1.G;
