@@ -295,7 +295,7 @@ namespace SelriVo.Runtime.ScadaServices
                     else
                         if (tpy == typeof(sbyte))
                         {
-                            ret = new byte[] { Convert.ToByte(((sbyte)biz)) };
+                            ret = new byte[] { unchecked((byte)((sbyte)biz)) };
                         }
                         else
                             if (tpy == typeof(short))
@@ -820,7 +820,7 @@ namespace SelriVo.Runtime.ScadaServices
                     {
                         // The cast of m_oldvalue relies on the null check above, which has already
                         // returned when it is null.
-                        return (DateTime)Value != (DateTime)m_oldvalue;
+                        return changed || (DateTime)Value != (DateTime)m_oldvalue;
                     }
 
                     break;
@@ -830,14 +830,15 @@ namespace SelriVo.Runtime.ScadaServices
                     if (Value != null && m_oldvalue != null)
                     {
 
-                        // Only the first v.Length bytes are compared. An old array that is longer
-                        // with the same prefix counts as unchanged, and a shorter one makes the
-                        // indexing throw.
+                        // Arrays of different length count as changed; otherwise the bytes are
+                        // compared one by one.
                         if (RequestDataType == typeof(byte[]))
                         {
                             byte[] v = (byte[])Value;
                             byte[] ov = (byte[])m_oldvalue;
-                            for (int i = 0; i < v.Length; i++)
+                            if (v.Length != ov.Length)
+                                changed = true;
+                            for (int i = 0; !changed && i < v.Length; i++)
                             {
                                 if (v[i] != ov[i])
                                 {
@@ -856,7 +857,7 @@ namespace SelriVo.Runtime.ScadaServices
             }
 
 
-            return changed;
+            return changed || !(m_quality == m_oldquality);
         }
 
         /// <summary>
