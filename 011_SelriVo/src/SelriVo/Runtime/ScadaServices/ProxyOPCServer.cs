@@ -261,6 +261,7 @@ namespace SelriVo.Runtime.ScadaServices
                     countFault = 0;
                     faultsDevices.Clear();
                 }
+                countFault++;
 
                 lock (m_locker)
                 {
@@ -457,7 +458,7 @@ namespace SelriVo.Runtime.ScadaServices
                             foreach (MemoryArea mem in memoryAreas)
                             {
                                 if (readItem.Address >= mem.Address && readItem.EndAddress <= mem.EndAddress &&
-                                    readItem.DDCCode == mem.DDCCode)
+                                    readItem.DDCCode == mem.DDCCode && readItem.Driver == mem.Driver)
                                 {
                                     byte[] buf = new byte[readItem.Len];
 
