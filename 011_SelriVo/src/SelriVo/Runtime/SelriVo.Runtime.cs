@@ -240,11 +240,14 @@ namespace SelriVo.Runtime {
             RuntimeHelper.UIEngine.m_ServiceProxy.CreateGroupCompleted += new System.EventHandler<SelriVo.Runtime.ScadaServices.CreateGroupCompletedEventArgs>(this.m_ServiceProxy_CreateGroupCompleted);
             // The group's own ClientHandle is sent so the server can identify it, and UpdateRate
             // is in the unit the service expects, 1000 by default.
-            RuntimeHelper.UIEngine.m_ServiceProxy.CreateGroupAsync(servername, this.ClientHandle, this.UpdateRate, true, ItemsTosend, null);
+            RuntimeHelper.UIEngine.m_ServiceProxy.CreateGroupAsync(servername, this.ClientHandle, this.UpdateRate, true, ItemsTosend, this);
         }
         
         private void m_ServiceProxy_CreateGroupCompleted(object sender, SelriVo.Runtime.ScadaServices.CreateGroupCompletedEventArgs e) {
-            // The handler is removed before anything else because it was added per call; without
+            if (!object.ReferenceEquals(e.UserState, this)) {
+                return;
+            }
+            // The handler is removed as soon as this group's reply arrives because it was added per call; without
             // this, every later CreateGroupCompleted on the shared proxy would also run this
             // group's handler.
             RuntimeHelper.UIEngine.m_ServiceProxy.CreateGroupCompleted -= new System.EventHandler<SelriVo.Runtime.ScadaServices.CreateGroupCompletedEventArgs>(this.m_ServiceProxy_CreateGroupCompleted);
@@ -389,10 +392,13 @@ namespace SelriVo.Runtime {
             RuntimeHelper.UIEngine.m_ServiceProxy.WriteCompleted += new System.EventHandler<SelriVo.Runtime.ScadaServices.WriteCompletedEventArgs>(this.m_ServiceProxy_WriteCompleted);
             // Each Write attaches its own handler, so overlapping writes from one group fire the
             // handler once per attached copy for every reply.
-            RuntimeHelper.UIEngine.m_ServiceProxy.WriteAsync(this.ServerName, this.ServerHandle, ItemsTosend);
+            RuntimeHelper.UIEngine.m_ServiceProxy.WriteAsync(this.ServerName, this.ServerHandle, ItemsTosend, this);
         }
         
         private void m_ServiceProxy_WriteCompleted(object sender, SelriVo.Runtime.ScadaServices.WriteCompletedEventArgs e) {
+            if (!object.ReferenceEquals(e.UserState, this)) {
+                return;
+            }
             RuntimeHelper.UIEngine.m_ServiceProxy.WriteCompleted -= new System.EventHandler<SelriVo.Runtime.ScadaServices.WriteCompletedEventArgs>(this.m_ServiceProxy_WriteCompleted);
             WriteCompletedEventArgs args = new WriteCompletedEventArgs();
             // Only when both the service result and transport error are clean are per-item results
