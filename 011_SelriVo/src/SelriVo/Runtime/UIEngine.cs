@@ -619,7 +619,7 @@ namespace SelriVo.Runtime
         void CloseSynoptic2_RemoveGroupsCompleted(object sender, RemoveGroupsCompletedEventArgs e)
         {
             m_ServiceProxy.RemoveGroupsCompleted -= new EventHandler<RemoveGroupsCompletedEventArgs>(CloseSynoptic2_RemoveGroupsCompleted);
-            if (e.Error == null && e.UserState != null)
+            if (e.UserState != null)
             {
                 Synoptic synoptic = (Synoptic)e.UserState;
                 synoptic.Open = false;
@@ -949,6 +949,7 @@ namespace SelriVo.Runtime
                                     {
                                         (expression.ParentBinding as SEBinding).ItemCreated = false;
                                         child.Opacity = 0.2d;
+                                        break;
                                     }
                                     else
                                     {
@@ -1293,17 +1294,18 @@ namespace SelriVo.Runtime
 
                 m_browsetrenddelegates.Add(ClientRequestID, handler);
                 m_ServiceProxy.BrowseDataLoggerCompleted += handler;
-                m_ServiceProxy.BrowseDataLoggerAsync(ClientRequestID);
+                m_ServiceProxy.BrowseDataLoggerAsync(ClientRequestID, ClientRequestID);
             }
         }
         void EndBrowseDataLogger(object sender, BrowseDataLoggerCompletedEventArgs e)
         {
             lock (this)
             {
-                if (m_browsetrenddelegates.ContainsKey(e.oclientRequestID))
+                int requestID = (int)e.UserState;
+                if (m_browsetrenddelegates.ContainsKey(requestID))
                 {
-                    m_ServiceProxy.BrowseDataLoggerCompleted -= m_browsetrenddelegates[e.oclientRequestID];
-                    m_browsetrenddelegates.Remove(e.oclientRequestID);
+                    m_ServiceProxy.BrowseDataLoggerCompleted -= m_browsetrenddelegates[requestID];
+                    m_browsetrenddelegates.Remove(requestID);
                 }
 
                 if (e.Error == null && e.Result == ServiceResult.Success)
@@ -1312,7 +1314,7 @@ namespace SelriVo.Runtime
                 }
                 else
                 {
-                    if (BrowseDataLoggerCompleted != null) BrowseDataLoggerCompleted(this, new BrowseDataLogger2CompletedEventArgs(false, null, null, e.oclientRequestID));
+                    if (BrowseDataLoggerCompleted != null) BrowseDataLoggerCompleted(this, new BrowseDataLogger2CompletedEventArgs(false, null, null, requestID));
                 }
             }
         }
@@ -1324,7 +1326,7 @@ namespace SelriVo.Runtime
                EventHandler<QueryTrendCompletedEventArgs> handler = new EventHandler<QueryTrendCompletedEventArgs>(EndQueryTrend);
                m_querytrenddelegates.Add(clientRequestID, handler);
                m_ServiceProxy.QueryTrendCompleted += handler;
-               m_ServiceProxy.QueryTrendAsync(clientRequestID, name, query);
+               m_ServiceProxy.QueryTrendAsync(clientRequestID, name, query, clientRequestID);
            }
         }
 
@@ -1332,10 +1334,11 @@ namespace SelriVo.Runtime
         {
             lock (this)
             {
-                if (m_querytrenddelegates.ContainsKey(e.oclientRequestID))
+                int requestID = (int)e.UserState;
+                if (m_querytrenddelegates.ContainsKey(requestID))
                {
-                   m_ServiceProxy.QueryTrendCompleted -= m_querytrenddelegates[e.oclientRequestID];
-                   m_querytrenddelegates.Remove(e.oclientRequestID);
+                   m_ServiceProxy.QueryTrendCompleted -= m_querytrenddelegates[requestID];
+                   m_querytrenddelegates.Remove(requestID);
                }
                 if (e.Error == null && e.Result == ServiceResult.Success)
                 {
@@ -1343,7 +1346,7 @@ namespace SelriVo.Runtime
                 }
                 else
                 {
-                    if (QueryTrendCompleted != null) QueryTrendCompleted(this, new QueryTrendCompleted2EventArgs(false, 0, e.serverID, e.oclientRequestID));
+                    if (QueryTrendCompleted != null) QueryTrendCompleted(this, new QueryTrendCompleted2EventArgs(false, 0, e.Error == null ? e.serverID : 0, requestID));
                 }
             }
         }
@@ -1405,7 +1408,7 @@ namespace SelriVo.Runtime
                 EventHandler<ScadaServices.DownloadTrendCompletedEventArgs> handler = new EventHandler<ScadaServices.DownloadTrendCompletedEventArgs>(EndBeginDownloadTrend);
                 m_downloadtrenddelegates.Add(clientRequestID, handler);
                 m_ServiceProxy.DownloadTrendCompleted += handler;
-                m_ServiceProxy.DownloadTrendAsync(clientRequestID,serverID);
+                m_ServiceProxy.DownloadTrendAsync(clientRequestID,serverID, clientRequestID);
             }
         }
 
@@ -1413,10 +1416,11 @@ namespace SelriVo.Runtime
         {
             lock (this)
             {
-                if (m_downloadtrenddelegates.ContainsKey(e.oclientRequestID))
+                int requestID = (int)e.UserState;
+                if (m_downloadtrenddelegates.ContainsKey(requestID))
                 {
-                    m_ServiceProxy.DownloadTrendCompleted -= m_downloadtrenddelegates[e.oclientRequestID];
-                    m_downloadtrenddelegates.Remove(e.oclientRequestID);
+                    m_ServiceProxy.DownloadTrendCompleted -= m_downloadtrenddelegates[requestID];
+                    m_downloadtrenddelegates.Remove(requestID);
                 }
 
                 if (e.Error == null && e.Result == ServiceResult.Success)
@@ -1425,7 +1429,7 @@ namespace SelriVo.Runtime
                 }
                 else
                 {
-                    if (DownloadTrendCompleted != null) DownloadTrendCompleted(this, new DownloadTrendCompletedEventArgs(false,e.EndData,null, e.oclientRequestID));
+                    if (DownloadTrendCompleted != null) DownloadTrendCompleted(this, new DownloadTrendCompletedEventArgs(false,e.Error == null && e.EndData,null, requestID));
                 }
             }
         }
@@ -1584,7 +1588,7 @@ namespace SelriVo.Runtime
             }
             else
             {
-                if (AcquireAlarmsCompleted != null) AcquireAlarmsCompleted(this, new AcquireAlarmsCompletedEventArgs(false));
+                if (ResetAlarmsCompleted != null) ResetAlarmsCompleted(this, new ResetAlarmsCompletedEventArgs(null));
             }
         }
 
@@ -1732,6 +1736,12 @@ namespace SelriVo.Runtime
                             if (OpenPlantCompleted != null) OpenPlantCompleted(this, new OpenPlantCompletedEventArgs(false, true, ((Plant)e.UserState).ApplicationName));
                             return;
                         }
+                    }
+
+                    if (m_currentPlant.ApplicationAssembly == null)
+                    {
+                        if (OpenPlantCompleted != null) OpenPlantCompleted(this, new OpenPlantCompletedEventArgs(false, false, ((Plant)e.UserState).ApplicationName));
+                        return;
                     }
 
                     m_currentPlant.Synoptics.Clear();
@@ -2273,11 +2283,18 @@ namespace SelriVo.Runtime
         void m_ServiceProxy_GetServerClockCompleted(object sender, ScadaServices.GetServerClockCompletedEventArgs e)
         {
             m_ServiceProxy.GetServerClockCompleted -= m_ServiceProxy_GetServerClockCompleted;
-            if (e.Result == ServiceResult.Success)
+            if (e.Error == null && e.Result == ServiceResult.Success)
             {
                 if (GetServerClockCompleted != null)
                 {
                     GetServerClockCompleted(this, new GetServerClockCompletedEventArgs(true,e.serverdatetime));
+                }
+            }
+            else
+            {
+                if (GetServerClockCompleted != null)
+                {
+                    GetServerClockCompleted(this, new GetServerClockCompletedEventArgs(false, DateTime.MinValue));
                 }
             }
         }
