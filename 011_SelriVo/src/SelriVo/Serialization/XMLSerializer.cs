@@ -74,8 +74,8 @@ namespace SelriVo.Serialization
                 tw = new XmlTextWriter(fileName, Encoding.UTF8);
                 tw.Formatting = Formatting.Indented;
                 // The runtime type is passed as the MemberInfo, so the root element is named after
-                // the object's own type. Deserialize stops only at an end tag named
-                // typeof(T).Name.
+                // the object's own type. Deserialize stops at the end tag matching the root
+                // element.
                 Serialize(objectToSerialize, objectToSerialize.GetType(), tw);
             }
             catch (Exception ex)
@@ -287,7 +287,7 @@ namespace SelriVo.Serialization
                     if (objectToSerialize is System.Drawing.Image)
                     {
                         MemoryStream ms = new MemoryStream();
-                        ((System.Drawing.Image)objectToSerialize).Save(ms, ((System.Drawing.Image)objectToSerialize).RawFormat);
+                        ((System.Drawing.Image)objectToSerialize).Save(ms, ((System.Drawing.Image)objectToSerialize).RawFormat.Equals(ImageFormat.MemoryBmp) ? ImageFormat.Png : ((System.Drawing.Image)objectToSerialize).RawFormat);
                         byte[] buffer = ms.ToArray();
                         tw.WriteStartElement(memberInfo.Name);
                         tw.WriteString(System.Convert.ToBase64String(buffer));
@@ -322,8 +322,9 @@ namespace SelriVo.Serialization
                     object[] att = typeToSerialize.GetCustomAttributes(typeof(XMLSerializableClass), true);
                     if (att.Length > 0)
                     {   //start of Object serialization
-                        // The element takes the class name, not the member name.
-                        tw.WriteStartElement(typeToSerialize.Name);
+                        // The element takes the member name; at the top level and for list items
+                        // that is the type name.
+                        tw.WriteStartElement(memberInfo.Name);
                         // GetMembers returns public members only. Writing follows its order;
                         // reading matches by name, so order does not matter.
                         foreach (MemberInfo minfo in typeToSerialize.GetMembers())
@@ -401,8 +402,9 @@ namespace SelriVo.Serialization
             // Nested calls with true are already on the element.
             if (!skipXMLName)
                 tr.Read();
-            // Reading stops at the end tag named after the type's short name.
-            string endName = typeSchema.Name;
+            // Reading stops at the end tag matching the element it started on (the type's name if
+            // it did not start on an element, e.g. on an XML declaration).
+            string endName = tr.NodeType == XmlNodeType.Element ? tr.Name : typeSchema.Name;
 
             //fill of XMlSerialize attribuited members
             Dictionary<string, MemberInfo> xmlSerializeAttribuitedMembers = new Dictionary<string, MemberInfo>();
@@ -451,7 +453,8 @@ namespace SelriVo.Serialization
                                     object tmpObject = null;
                                     string rootELement = tr.Name;
                                     string lastElement = "";
-                                    while (tr.NodeType != XmlNodeType.EndElement || (tr.Name != rootELement))
+                                    bool emptyList = tr.IsEmptyElement;
+                                    while (!emptyList && (tr.NodeType != XmlNodeType.EndElement || (tr.Name != rootELement)))
                                     {   //read the entire Array element
                                         tr.Read();
                                         if (tr.NodeType == XmlNodeType.Element)
@@ -488,7 +491,8 @@ namespace SelriVo.Serialization
                                         value = Activator.CreateInstance(fieldType);    //Create the istance of IList derived type
                                         string rootELement = tr.Name;
                                         //read entire Array element
-                                        while (tr.NodeType != XmlNodeType.EndElement || (tr.Name != rootELement))
+                                        bool emptyList = tr.IsEmptyElement;
+                                        while (!emptyList && (tr.NodeType != XmlNodeType.EndElement || (tr.Name != rootELement)))
                                         {   //read the entire Array element
                                             tr.Read();
                                             //checks XMLStringList element name
@@ -500,10 +504,12 @@ namespace SelriVo.Serialization
                                         throw new ApplicationException("Please insert XMLArrayElement or XMLStringList to define array");
                                 }
                             }
-                            else if (fieldType.Equals(typeof(Object)))
+                            else
                             {   //try to find XMlSerializableClass attribute to define a object
                                 object[] att = fieldType.GetCustomAttributes(typeof(XMLSerializableClass), true);
-                                if (att.Length > 0)
+                                if (att.Length > 0 && tr.IsEmptyElement)
+                                    value = Activator.CreateInstance(fieldType);
+                                else if (att.Length > 0)
                                     Deserialize(tr.ReadSubtree(), out value, fieldType, false);
                                 else if (deserializeUnknownObject != null)
                                 {
@@ -691,10 +697,13 @@ namespace SelriVo.Serialization
             else if (fieldType.Equals(typeof(System.Drawing.Image)))
             {
                 MemoryStream ms = new MemoryStream();
-                // The buffer is not rewound after writing.
+                // The buffer is rewound after writing, and the image is copied so the stream can
+                // be closed.
                 byte[] buffer = System.Convert.FromBase64String(tr.ReadString());
                 ms.Write(buffer, 0, buffer.Length);
-                value = Bitmap.FromStream(ms);
+                ms.Position = 0;
+                using (System.Drawing.Image img = Bitmap.FromStream(ms))
+                    value = new Bitmap(img);
                 ms.Close();
             }
             return value;
