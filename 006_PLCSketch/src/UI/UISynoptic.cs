@@ -228,8 +228,9 @@ namespace PLCSketch.UI
         void UISynoptic_FormClosing(object sender, FormClosingEventArgs e)
         {
             // A new delegate for the same target and method counts as equal, so this removes the
-            // handler added in the constructor.
+            // handlers added in the constructor.
             App.MainForm.PropertyEditor.PropertyChanged -= new PropertyEditor.PropertyChangedDelegate(PropertyEditor_PropertyChanged);
+            EditorHelper.ModifyBinding -= new EditorHelper.ModifyBindingDelegate(EditorHelper_ModifyBinding);
         }
 
         void SynopticEditor_IconModified(object sender, SynopticEditor.IconModifiedEventArgs e)
