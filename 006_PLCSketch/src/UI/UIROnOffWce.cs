@@ -112,7 +112,7 @@ namespace PLCSketch.UI {
                 chk3.Enabled = false;
                 chk4.Enabled = false;
             }
-            if (pinXc.Connected || !pinEc.Connected) 
+            if (pinXc.Connected && !pinEc.Connected) 
             {
                 chk4.Enabled = true;
             }
