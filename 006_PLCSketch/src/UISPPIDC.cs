@@ -40,9 +40,9 @@ namespace PLCSketch
             cmbEU.Clear();
             foreach (EU eu in App.EUs)
             {
-                if (eu.Range == m_block.EURange)  m_eu = eu;
-                // The map keeps one combo entry per range. m_eu, however, ends on the last EU in
-                // the list with the block's range.
+                if (eu.Range == m_block.EURange && m_eu == null)  m_eu = eu;
+                // The map keeps one combo entry per range. m_eu keeps the first EU in the list
+                // with the block's range, as OK and the combo handler do.
                 if (!map.Contains(eu.Range))
                 {
                     this.cmbEU.AddItem(eu.Range, eu.GetRangeDescription());

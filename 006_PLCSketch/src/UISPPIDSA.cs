@@ -66,11 +66,11 @@ namespace PLCSketch
 
 			ListDictionary eusadded = new ListDictionary();
 			cmbEU.Clear();
-			// There is no break, so m_eu ends up as the last EU with the block's range. Each range
-			// is listed only once in the combo.
+			// m_eu keeps the first EU with the block's range, as OK does. Each range is listed
+			// only once in the combo.
 			foreach(EU eu in App.EUs)
 			{
-				if(eu.Range == m_block.EURange)
+				if(eu.Range == m_block.EURange && m_eu == null)
 				{
 					m_eu = eu;
 				}
