@@ -69,8 +69,8 @@ namespace PLCSketch
 
             cmbEU.Clear();
             foreach (EU eu in App.EUs) {
-                if (eu.Range == m_block.EURange) {
-                    // No break, so when several EUs share the block's range, the last one wins.
+                if (eu.Range == m_block.EURange && m_eu == null) {
+                    // When several EUs share the block's range, the first one wins, as in OK.
                     m_eu = eu;
                 }
                 if (hash.Contains(eu.Range) == false) {
@@ -405,12 +405,8 @@ namespace PLCSketch
                 return;
             }
 
-            // These are stored before the range checks, so they stay on the block even when a
-            // check below returns early.
-            m_block.Auto = chkAuto.Checked;
-            m_block.EURange = range;
-
             double value;
+            short sp, spinv;
             string info;
             double min;
             double max;
@@ -430,7 +426,7 @@ namespace PLCSketch
             if (value >= min && value <= max) {
                 // Convert.ToInt16 rounds to the nearest integer, with halves going to the even
                 // value. Example: 25.004 kJ/kg gives 2500.4, which is stored as 2500.
-                m_block.Sp = (short)Convert.ToInt16(value);
+                sp = (short)Convert.ToInt16(value);
             }
             else {
                 // The raw limits are converted back with FormulaY so the message shows them in the
@@ -451,7 +447,7 @@ namespace PLCSketch
             parser.SetVariableValue("Me", Convert.ToDouble(txtXpi.Value));
             value = parser.Evaluate(eu.FormulaYInv);
             if (value >= min && value <= max) {
-                m_block.Spinv = (short)Convert.ToInt16(value);
+                spinv = (short)Convert.ToInt16(value);
             }
             else {
                 parser.SetVariableValue("Me", min);
@@ -468,7 +464,10 @@ namespace PLCSketch
             // The lower limit of 20 is raw. For enthalpy the message shows it as 0.2 kJ/kg.
             min = 20;
             max = 32767;
-            parser.SetVariableValue("Me", Convert.ToDouble(txtBp.Value));
+            // txtBp's Integer filter keeps the text, so an empty or bad entry gives NaN, which the
+            // range check refuses.
+            double bp;
+            parser.SetVariableValue("Me", double.TryParse(Convert.ToString(txtBp.Value), out bp) ? bp : double.NaN);
             value = parser.Evaluate(eu.FormulaYInv);
             if (value >= min && value <= max) {
                 m_block.Bp = (short)Convert.ToInt16(value);
@@ -484,6 +483,11 @@ namespace PLCSketch
                 return;
             }
 
+			// Nothing is stored until every check has passed.
+			m_block.Auto = chkAuto.Checked;
+			m_block.EURange = range;
+			m_block.Sp = sp;
+			m_block.Spinv = spinv;
 			// Boxes hidden by the step count still write their checked state.
 			m_block.Y1Man = chkY1Man.Checked;
 			m_block.Y2Man = chkY2Man.Checked;
