@@ -45,7 +45,7 @@ namespace SelriVo.Designer.Editing {
             // still draw one unit wide on screen. Parts are found by position in the chrome
             // template: a Rectangle at 0, a Line at 1, the rotate ellipse at 2 and handles at 3 to
             // 11.
-            if (scale != 0d && scale != 1d) {
+            if (scale != 0d) {
                 ((VisualTreeHelper.GetChild(VisualTreeHelper.GetChild(VisualTreeHelper.GetChild(chrome, 0), 1), 0) as Rectangle)).StrokeThickness = 1d / scale;
                 ((VisualTreeHelper.GetChild(VisualTreeHelper.GetChild(VisualTreeHelper.GetChild(chrome, 0), 1), 1) as Line)).StrokeThickness = 1d / scale;
 
