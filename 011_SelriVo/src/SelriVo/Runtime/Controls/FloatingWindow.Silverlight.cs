@@ -181,14 +181,14 @@ namespace SelriVo.Runtime.Controls
                 if (sender == ResizerBoth1)
                 {
                     m_NSWECursor1.Visibility = Visibility.Visible;
-                    m_NSWECursor1.MoveTo(e.GetPosition(null));
+                    m_NSWECursor1.MoveTo(e.GetPosition(ResizerBoth1));
                 }
                 else m_NSWECursor1.Visibility = Visibility.Collapsed;
 
                 if (sender == ResizerBoth2)
                 {
                     m_NSWECursor2.Visibility = Visibility.Visible;
-                    m_NSWECursor2.MoveTo(e.GetPosition(null));
+                    m_NSWECursor2.MoveTo(e.GetPosition(ResizerBoth2));
                 }
                 else m_NSWECursor2.Visibility = Visibility.Collapsed;
 
@@ -230,7 +230,7 @@ namespace SelriVo.Runtime.Controls
                     {
                         // The custom corner cursor is drawn inside the resizer canvas, so it is
                         // moved along with the pointer by hand.
-                        m_NSWECursor1.MoveTo(new Point(x + 7 + ResizerBoth1.Width, y + 7 + ResizerBoth1.Height));
+                        m_NSWECursor1.MoveTo(e.GetPosition(ResizerBoth1));
                         m_ResizerStartY = y;
                         m_ResizerStartX = x;
                         if (Height + diffy >= MinHeight) Height += diffy;
@@ -241,7 +241,7 @@ namespace SelriVo.Runtime.Controls
 
                     if (sender == ResizerBoth2)
                     {
-                        m_NSWECursor2.MoveTo(new Point(x, y));
+                        m_NSWECursor2.MoveTo(e.GetPosition(ResizerBoth2));
                         SetValue(Canvas.LeftProperty, (double)GetValue(Canvas.LeftProperty) + diffx);
                         m_ResizerStartY = y;
                         m_ResizerStartX = x;
