@@ -222,8 +222,13 @@ namespace SelriVo.Runtime.Controls
 
         private void ScrollZoomBar_KeyDown(object sender, KeyEventArgs e)
         {
+            m_oldvalue = Value;
+            m_oldspan = Span;
+
             if (e.Key == Key.Left) { Value -= SmallChangeValue; RecalcCursor(); }
             if (e.Key == Key.Right) { Value += SmallChangeValue; RecalcCursor(); }
+
+            CheckEvents();
         }
 
         private void ThumbCursorCanvas_MouseLeftButtonDown(object sender, MouseButtonEventArgs e)
