@@ -644,6 +644,7 @@ namespace SelriVo.Runtime
                                     {
                                         (expression.ParentBinding as SEBinding).ItemCreated = false;
                                         child.Opacity = 0.2d;
+                                        break;
                                     }
                                     else
                                     {
@@ -807,7 +808,7 @@ namespace SelriVo.Runtime
 
                 m_browsetrenddelegates.Add(ClientRequestID, handler);
                 m_ServiceProxy.BrowseDataLoggerCompleted += handler;
-                m_ServiceProxy.BrowseDataLoggerAsync(ClientRequestID);
+                m_ServiceProxy.BrowseDataLoggerAsync(ClientRequestID, ClientRequestID);
             }
         }
 
@@ -815,10 +816,11 @@ namespace SelriVo.Runtime
         {
             lock (this)
             {
-                if (m_browsetrenddelegates.ContainsKey(e.oclientRequestID))
+                int requestID = (int)e.UserState;
+                if (m_browsetrenddelegates.ContainsKey(requestID))
                 {
-                    m_ServiceProxy.BrowseDataLoggerCompleted -= m_browsetrenddelegates[e.oclientRequestID];
-                    m_browsetrenddelegates.Remove(e.oclientRequestID);
+                    m_ServiceProxy.BrowseDataLoggerCompleted -= m_browsetrenddelegates[requestID];
+                    m_browsetrenddelegates.Remove(requestID);
                 }
 
                 if (e.Error == null && e.Result == ServiceResult.Success)
@@ -827,7 +829,7 @@ namespace SelriVo.Runtime
                 }
                 else
                 {
-                    if (BrowseDataLoggerCompleted != null) BrowseDataLoggerCompleted(this, new BrowseDataLogger2CompletedEventArgs(false, null, null, e.oclientRequestID));
+                    if (BrowseDataLoggerCompleted != null) BrowseDataLoggerCompleted(this, new BrowseDataLogger2CompletedEventArgs(false, null, null, requestID));
                 }
             }
         }
@@ -839,7 +841,7 @@ namespace SelriVo.Runtime
                EventHandler<QueryTrendCompletedEventArgs> handler = new EventHandler<QueryTrendCompletedEventArgs>(EndQueryTrend);
                m_querytrenddelegates.Add(clientRequestID, handler);
                m_ServiceProxy.QueryTrendCompleted += handler;
-               m_ServiceProxy.QueryTrendAsync(clientRequestID, name, query);
+               m_ServiceProxy.QueryTrendAsync(clientRequestID, name, query, clientRequestID);
            }
         }
 
@@ -847,10 +849,11 @@ namespace SelriVo.Runtime
         {
             lock (this)
             {
-                if (m_querytrenddelegates.ContainsKey(e.oclientRequestID))
+                int requestID = (int)e.UserState;
+                if (m_querytrenddelegates.ContainsKey(requestID))
                {
-                   m_ServiceProxy.QueryTrendCompleted -= m_querytrenddelegates[e.oclientRequestID];
-                   m_querytrenddelegates.Remove(e.oclientRequestID);
+                   m_ServiceProxy.QueryTrendCompleted -= m_querytrenddelegates[requestID];
+                   m_querytrenddelegates.Remove(requestID);
                }
                 if (e.Error == null && e.Result == ServiceResult.Success)
                 {
@@ -858,7 +861,7 @@ namespace SelriVo.Runtime
                 }
                 else
                 {
-                    if (QueryTrendCompleted != null) QueryTrendCompleted(this, new QueryTrendCompleted2EventArgs(false, 0, e.serverID, e.oclientRequestID));
+                    if (QueryTrendCompleted != null) QueryTrendCompleted(this, new QueryTrendCompleted2EventArgs(false, 0, e.Error == null ? e.serverID : 0, requestID));
                 }
             }
         }
@@ -870,7 +873,7 @@ namespace SelriVo.Runtime
                 EventHandler<ScadaServices.DownloadTrendCompletedEventArgs> handler = new EventHandler<ScadaServices.DownloadTrendCompletedEventArgs>(EndBeginDownloadTrend);
                 m_downloadtrenddelegates.Add(clientRequestID, handler);
                 m_ServiceProxy.DownloadTrendCompleted += handler;
-                m_ServiceProxy.DownloadTrendAsync(clientRequestID,serverID);
+                m_ServiceProxy.DownloadTrendAsync(clientRequestID,serverID, clientRequestID);
             }
         }
 
@@ -878,10 +881,11 @@ namespace SelriVo.Runtime
         {
             lock (this)
             {
-                if (m_downloadtrenddelegates.ContainsKey(e.oclientRequestID))
+                int requestID = (int)e.UserState;
+                if (m_downloadtrenddelegates.ContainsKey(requestID))
                 {
-                    m_ServiceProxy.DownloadTrendCompleted -= m_downloadtrenddelegates[e.oclientRequestID];
-                    m_downloadtrenddelegates.Remove(e.oclientRequestID);
+                    m_ServiceProxy.DownloadTrendCompleted -= m_downloadtrenddelegates[requestID];
+                    m_downloadtrenddelegates.Remove(requestID);
                 }
 
                 if (e.Error == null && e.Result == ServiceResult.Success)
@@ -890,7 +894,7 @@ namespace SelriVo.Runtime
                 }
                 else
                 {
-                    if (DownloadTrendCompleted != null) DownloadTrendCompleted(this, new DownloadTrendCompletedEventArgs(false,e.EndData,null, e.oclientRequestID));
+                    if (DownloadTrendCompleted != null) DownloadTrendCompleted(this, new DownloadTrendCompletedEventArgs(false,e.Error == null && e.EndData,null, requestID));
                 }
             }
         }
@@ -938,7 +942,7 @@ namespace SelriVo.Runtime
             }
             else
             {
-                if (AcquireAlarmsCompleted != null) AcquireAlarmsCompleted(this, new AcquireAlarmsCompletedEventArgs(false));
+                if (ResetAlarmsCompleted != null) ResetAlarmsCompleted(this, new ResetAlarmsCompletedEventArgs(null));
             }
         }
 
