@@ -46,5 +46,30 @@ namespace Embedded.Tests.Designer
             Assert.Equal("0", OPCItemElement.GetHMIFormat("{0:N2}"));
             Assert.Equal("0", OPCItemElement.GetHMIFormat(null));
         }
+
+        // A user without plants is written as an empty <Plants /> element; loading comes back with
+        // the empty list and the members written after it.
+        [Fact]
+        public void UserWithoutPlantsIsLoadedBack()
+        {
+            string file = Path.Combine(Path.GetTempPath(), "designer-users-" + Path.GetRandomFileName() + ".xml");
+            UserConfiguration conf = new UserConfiguration();
+            conf.CreateDefaultUser();
+            conf.Users[0].Plants.Clear();
+            conf.Users[0].ClientTimeout = 30;
+            try
+            {
+                UserConfiguration.Save(conf, file);
+                var load = System.Threading.Tasks.Task.Run(() => UserConfiguration.Load(file));
+                Assert.True(load.Wait(20000));
+                User user = Assert.Single(load.Result.Users);
+                Assert.Empty(user.Plants);
+                Assert.Equal(30, user.ClientTimeout);
+            }
+            finally
+            {
+                File.Delete(file);
+            }
+        }
     }
 }
