@@ -48,5 +48,16 @@ namespace Embedded.Tests.Designer
             XElement icon = XElement.Parse("<p xmlns:sei=\"i\" xmlns:ser=\"r\">" + xaml + "</p>").Elements().Single();
             Assert.Contains(icon.Descendants(), e => (string)e.Attribute("ItemID") == "PLC_01H[T1]");
         }
+
+        // 006's setpoint nodes (AnalogicaSetpoint, floateditparameter, EditTextBoxW) are dropped to write
+        // their tag: the bound display takes input, as the unbound one of the same type does.
+        [Fact]
+        public void SetpointDisplayTakesInput()
+        {
+            string xaml = string.Format(XamlCreator.GetParametrizedXaml(XamlCreator.ObjType.EditTextBoxW, "Setpoint"), "PLC_01H[S1]", "C", "0.0", 0, 120);
+
+            XElement icon = XElement.Parse("<p xmlns:sei=\"i\" xmlns:ser=\"r\">" + xaml + "</p>").Elements().Single();
+            Assert.Equal("False", (string)icon.Attribute("IsReadOnly"));
+        }
     }
 }
