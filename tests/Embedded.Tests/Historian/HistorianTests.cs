@@ -185,5 +185,35 @@ namespace Embedded.Tests.Historian
             Assert.All(c.HistorianDataTables[0].ComunicationTask.Tasks, k => Assert.StartsWith(c.Channels[0].Name + ",", k.TaskRead));
             Assert.All(c.HistorianDataTables[0].HistorianMetacolumns, m => Assert.StartsWith("READTASK,", m.VCoordinates));
         }
+
+        /// <summary>One averaging interval of a metacolumn: a read of task 1, then the sample it closes.</summary>
+        static double[] Interval(HistorianMC m, bool valid, params byte[] buffer)
+        {
+            System.Reflection.BindingFlags f = System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance;
+            typeof(HistorianMC).GetMethod("FillColumns", f).Invoke(m, new object[] { 1, valid, buffer });
+            typeof(HistorianMC).GetMethod("CalcColumn", f).Invoke(m, null);
+            SampleCache s = new SampleCache { V = new double[m.GetTotalColumns()] };
+            typeof(HistorianMC).GetMethod("FillSample", f).Invoke(m, new object[] { 0, s });
+            return s.V;
+        }
+
+        [Fact]
+        public void Metacolumn_StoresTheQualityReadFromTheDeviceAndZeroAfterABadRead()
+        {
+            HistorianMC m = new HistorianMCSingleValue { VCoordinates = "READTASK,1,2,UINT16", QCoordinates = "READTASK,1,4,UINT16" };
+            m.Init();
+            Assert.Equal(0, Interval(m, true, 0, 0, 250, 0, 0, 0, 0, 0)[1]);
+            Assert.Equal(100, Interval(m, true, 0, 0, 250, 0, 1, 0, 0, 0)[1]);
+            Assert.Equal(0, Interval(m, false)[1]);
+        }
+
+        [Fact]
+        public void EnergyCounter_KeepsTheLastCounterThroughAnIntervalWithoutGoodReads()
+        {
+            HistorianMC m = new HistorianMCEnergyCounter { VCoordinates = "READTASK,1,2,UINT16" };
+            m.Init();
+            Assert.Equal(250, Interval(m, true, 0, 0, 250, 0, 0, 0, 0, 0)[0]);
+            Assert.Equal(250, Interval(m, false)[0]);
+        }
     }
 }
