@@ -302,6 +302,27 @@ namespace Embedded.Tests.PLCSketchBlocks
             }
             Assert.Equal(new object[] { Pin.Types.FLOAT, Pin.Types.BOOL, Pin.Types.BOOL }, new[] { read, coil, writer.GetPin("X").Type });
         }
+
+        // A block renamed in its dialog takes its property blocks along: their names and their link
+        // to it, by which the compiler finds their addresses.
+        [Fact]
+        public void RenamedBlockTakesItsPropertyBlocksAlong()
+        {
+            PLC plc = NewPLC();
+            FBDProgram prg = NewProgram(plc);
+            var diagram = (Diagram)prg.Diagrams[0];
+            var pid = PIDBlock.CreateForLibrary();
+            diagram.AddBlock(pid);
+            var prop = PropertyAddressBlock.CreateLibrary();
+            prop.Fill((global::PLCSketch.Property)pid.GetProperties()[0], pid);
+            diagram.AddBlock(prop);
+            using (var ui = new UIFBDProgram(prg))
+            {
+                Answer<UIPID>(f => ((Control)FindField(f, "txtName")).Text = "Boiler");
+                Invoke(ui, "ShowWindowCodeBlock", pid);
+            }
+            Assert.Equal(new[] { "Boiler", "Boiler:" + prop.PropertyName }, new[] { prop.ParentIDCodeBlock, prop.Name });
+        }
     }
 
     // The jobs from the main window: a project with a PLC and a program whose sheet is open, worked
