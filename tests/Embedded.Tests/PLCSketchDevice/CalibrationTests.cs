@@ -132,5 +132,43 @@ namespace Embedded.Tests.PLCSketchDevice
             Assert.Equal(2260, BitConverter.ToInt16(table, 1));
             Assert.Equal(-1130, BitConverter.ToInt16(table, 3));
         }
+
+        // Two outputs tuned at once: the first reads 2.1 V and 7.9 V, the second reads true (gain 1,
+        // offset 0); each output's slot in the table gets its own correction.
+        [Fact]
+        public void DacCalibrationOfTwoOutputs()
+        {
+            var plc = m_jobs.Other<CPUC_IOMIX010V>("DDCCompact");
+            var board = (SmartBoard)plc.Boards.boardslist[0];
+            Sketch.Run(() =>
+            {
+                Login(plc);
+                Sketch.Answer(list =>
+                {
+                    Sketch.Get<ListView>(list, "lswDACs").Items[0].Checked = true;
+                    Sketch.Get<ListView>(list, "lswDACs").Items[1].Checked = true;
+                    Sketch.Answer(wizard =>
+                    {
+                        Press(wizard, "btnNext");
+                        foreach (string[] measured in new[] { new[] { "2.1", "2" }, new[] { "7.9", "8" } })
+                        {
+                            Press(wizard, "btnNext");
+                            Sketch.Get<Control[]>(wizard, "m_textboxes")[0].Text = measured[0];
+                            Sketch.Get<Control[]>(wizard, "m_textboxes")[1].Text = measured[1];
+                            Press(wizard, "btnNext");
+                        }
+                        Press(wizard, "btnClose");
+                    });
+                    Press(list, "btnStartTune");
+                    Press(list, "btnWrite");
+                    Press(list, "btnClose");
+                });
+                Sketch.Click("m_mnuPLCDACTune_Click");
+            });
+            byte[] table = Register(plc, 43, board.AOFarmBuffer.Length);
+            Assert.Equal(2260, BitConverter.ToInt16(table, 1));
+            Assert.Equal(0, BitConverter.ToInt16(table, 5));
+            Assert.Equal(0, BitConverter.ToInt16(table, 7));
+        }
     }
 }
