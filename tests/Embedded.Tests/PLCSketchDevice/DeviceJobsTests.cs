@@ -609,5 +609,16 @@ namespace Embedded.Tests.PLCSketchDevice
             Assert.Equal(4, Memory(io.DOSWAREA_ADDRESS, 1)[0]);
             Assert.Equal(4, Memory(io.DOBAREA_ADDRESS, 1)[0]);
         }
+
+        // Cancelled, the setpoint dialog leaves the block's own defaults: what the controller holds
+        // is only shown.
+        [Fact]
+        public void SetpointDialogCancelledKeepsTheBlocksDefaults()
+        {
+            var pid = PIDBlock.CreateForLibrary();
+            short before = pid.Sp, read = 0;
+            EditSetpoints(pid, 500, f => { read = pid.Sp; f.DialogResult = DialogResult.Cancel; });
+            Assert.Equal(new short[] { 500, before }, new[] { read, pid.Sp });
+        }
     }
 }
