@@ -161,5 +161,26 @@ namespace Embedded.Tests.PLCSketchDevice
             Sketch.Click("m_mnuNewGraph_Click");
             return Sketch.Form.MdiChildren.OfType<UIGraph>().Last();
         }
+
+        // An R On-Off differential below its limit is refused; the dialog, then cancelled, leaves
+        // the block as it was, its auto flag and Sp too.
+        [Fact]
+        public void ROnOffSetpointsRefusedLeaveTheBlockAsItWas()
+        {
+            var block = ROnOffBlockSA.CreateForLibrary();
+            object[] before = { block.Auto, block.Sp };
+            Sketch.Run(() =>
+            {
+                using (var f = new UISPROnOffSA(block))
+                {
+                    Sketch.Get<Checker>(f, "chkAuto").Checked = !block.Auto;
+                    Sketch.Get<Control>(f, "txtXp").Text = "12";
+                    Sketch.Get<Control>(f, "txtBp").Text = "0";
+                    // The dialog is not shown, so its OK is clicked as the button would pass it on.
+                    typeof(Control).GetMethod("OnClick", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).Invoke(Sketch.Get<Control>(f, "btnOK"), new object[] { EventArgs.Empty });
+                }
+            });
+            Assert.Equal(before, new object[] { block.Auto, block.Sp });
+        }
     }
 }
