@@ -374,5 +374,35 @@ namespace Embedded.Tests.PLCSketchProject
                 Assert.Equal("Ingresso (10.0.0.7)", Sketch.Explorer.SelectedNode.Text);
             });
         }
+
+        // Global variables > add, the source controller picked in the dialog: that controller's file keeps
+        // the shared variable's allocation.
+        [Fact]
+        public void SharedVariableAllocationIsSavedWithItsController()
+        {
+            Sketch.Run(() =>
+            {
+                NewProject();
+                PLC plc = AddPLC("PLC", "PLC", "Sorgente");
+                SelectPLC("Sorgente");
+                Sketch.Form.CurrentPLC = plc;
+                Sketch.Answer(f =>
+                {
+                    Sketch.Click(Sketch.Get<Control>(f, "btnAdd"));
+                    Sketch.Click(Sketch.Get<Control>(f, "btnClose"));
+                }, f =>
+                {
+                    Sketch.Get<Control>(f, "txtName").Text = "Scambio";
+                    Control source = Sketch.Get<Control>(f, "cmbAccess");
+                    source.GetType().GetProperty("SelectedItem").SetValue(source, plc.Code, null);
+                    Sketch.Ok(f);
+                });
+                Sketch.Click("m_mnuGlobalVariables_Click");
+                PLC saved;
+                PLC.Load(plc.ConfigurationFilePath, out saved);
+                Assert.NotEqual(0, plc.SVArea.UsedSpace());
+                Assert.Equal(plc.SVArea.UsedSpace(), saved.SVArea.UsedSpace());
+            });
+        }
     }
 }
