@@ -332,6 +332,24 @@ namespace Embedded.Tests.PLCSketchSupervision
             Assert.Equal("PLC_0AH", plcgroup.Name);
             Assert.NotEmpty(((HMINodeGroup)plcgroup).Nodes);
         }
+
+        // UITeleTrend's sample time picked as "2 min" is saved as two minutes (in ms).
+        [Fact]
+        public void TeleTrendSavesTheSampleTimeShown()
+        {
+            Project project = NewProject();
+            var trend = new SelriVo.DataLogger.ServerTrend { Name = "Trend1", Description = "Trend" };
+            project.DataLogger.Trends.Add(trend);
+            using (var dlg = new UITeleTrend((SelriVo.DataLogger.Trend)trend.Clone()))
+            {
+                dlg.Show();
+                var box = Get<global::RalroVio.Controls.SelectBox>(dlg, "cmbSampleTime");
+                for (int i = 0; i < box.Count && box.SelectedText != "2 min"; i++) box.SelectedIndex = i;
+                Click(dlg, "btnOK");
+                Assert.Equal(DialogResult.OK, dlg.DialogResult);
+                Assert.Equal(2 * 60 * 1000, dlg.Trend.SampleTime);
+            }
+        }
     }
 }
 
