@@ -163,5 +163,47 @@ namespace Embedded.Tests.Protocols
             }
             ch.Disconnect();
         }
+
+        [Fact]
+        public void VirtualChannel_ConnectCompletedReachesEveryHandler()
+        {
+            IOVirtualChannel ch = m_engine.CreateIOVirtualChannel("SIM", false, "");
+            CountdownEvent done = new CountdownEvent(2);
+            ch.ConnectAsyncCompleted += (s, e) => done.Signal();
+            ch.ConnectAsyncCompleted += (s, e) => done.Signal();
+            try
+            {
+                ch.ConnectAsync();
+                Assert.True(done.Wait(5000));
+            }
+            finally
+            {
+                ch.Disconnect();
+            }
+        }
+
+        [Fact]
+        public void VirtualChannel_ServesReadsAfterASynchronousConnect()
+        {
+            IOVirtualChannel ch = m_engine.CreateIOVirtualChannel("SIM", false, "");
+            VirtualMemory memory = new VirtualMemory(1024);
+            memory.Write(100, new byte[] { 7, 8, 9 });
+            ch.SetVirtualMemory(memory);
+            AutoResetEvent done = new AutoResetEvent(false);
+            byte[] read = null;
+            ch.ReadAsyncCompleted += (s, e) => { read = e.Data; done.Set(); };
+            Assert.True(ch.Connect());
+            try
+            {
+                int id;
+                Assert.True(ch.ReadAsync(P.MODBUS_TCP, 1, 100, 3, out id));
+                Assert.True(done.WaitOne(5000));
+                Assert.Equal(new byte[] { 7, 8, 9 }, read);
+            }
+            finally
+            {
+                ch.Disconnect();
+            }
+        }
     }
 }
