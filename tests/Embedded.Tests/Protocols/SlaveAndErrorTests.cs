@@ -1,10 +1,12 @@
 using System;
 using System.Net.Sockets;
+using System.Reflection;
 using System.Threading;
 using SelriVo.IO.Drivers;
 using SelriVo.IO.Drivers.Protocols;
 using SelriVo.IO.Drivers.Slave;
 using SelriVo.IO.OPCNet;
+using SelriVo.IO.OPCNet.Namespace;
 using Stubs.Device;
 using Xunit;
 using P = SelriVo.IO.Drivers.Protocols.Protocols;
@@ -132,6 +134,17 @@ namespace Embedded.Tests.Protocols
             {
                 device.Stop();
             }
+        }
+
+        [Fact]
+        public void ByteWrittenToAModbusRegisterFillsTheRegister()
+        {
+            OPCNetAnalogElement el = new OPCNetAnalogElement { Protocol = P.MODBUS_TCP, Address = "061A8B", Formula = "", InvFormula = "", Min = 0, Max = 255 };
+            el.NativeDataType = OPCNetTypeCode.Byte;
+            object[] args = { el, (byte)7, OPCNetWriteResult.Failed };
+            byte[] buffer = (byte[])typeof(OPCNetItem).GetMethod("GetItemBuffer", BindingFlags.NonPublic | BindingFlags.Static).Invoke(null, args);
+            Assert.Equal(OPCNetWriteResult.Success, args[2]);
+            Assert.Equal(new byte[] { 7, 0 }, buffer);
         }
     }
 }
