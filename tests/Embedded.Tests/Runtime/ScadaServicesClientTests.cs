@@ -3,8 +3,11 @@ using System.Collections.ObjectModel;
 using System.Linq;
 using System.Net;
 using System.Net.Sockets;
+using System.Reflection;
+using System.Runtime.Serialization;
 using System.ServiceModel;
 using System.Threading;
+using SelriVo.Runtime;
 using SelriVo.Runtime.ScadaServices;
 using Xunit;
 
@@ -33,6 +36,8 @@ namespace Embedded.Tests.Runtime
     public class TagService : ITagService
     {
         public static ItemDescriptor[] Written;
+        // A test may hold the write replies: Arrived is set when a write comes in, which then waits for Release.
+        public static ManualResetEventSlim Arrived = new ManualResetEventSlim(), Release = new ManualResetEventSlim(true);
 
         public ServiceResult CreateGroup(string serverName, int clientHandle, int updateRate, bool active, ItemDescriptor[] items,
             out bool[] results, out int groupServerHandle, out int[] itemsServerHandles, out ItemAttributes[] itemsAttributes)
@@ -55,7 +60,10 @@ namespace Embedded.Tests.Runtime
         public ServiceResult Write(string serverName, int groupServerHandle, ItemDescriptor[] items, out OPCNetWriteResult[] results)
         {
             Written = items;
-            results = new OPCNetWriteResult[] { OPCNetWriteResult.Success, OPCNetWriteResult.BadRights };
+            Arrived.Set();
+            Release.Wait();
+            // One result per item: the first succeeds, the others lack rights.
+            results = items.Select((item, i) => i == 0 ? OPCNetWriteResult.Success : OPCNetWriteResult.BadRights).ToArray();
             return ServiceResult.Success;
         }
     }
@@ -155,6 +163,39 @@ namespace Embedded.Tests.Runtime
             Assert.Equal("PLC_01H[T1]", TagService.Written[1].Path);
             Assert.Equal(true, TagService.Written[0].Value);
             Assert.Equal(42.0, TagService.Written[1].Value);
+        }
+
+        // Two groups writing before the first reply share the engine's proxy; each must get the
+        // results of its own write, one per item it sent.
+        [Fact]
+        public void Two_groups_writing_at_once_each_get_their_own_results()
+        {
+            UIEngine engine = (UIEngine)FormatterServices.GetUninitializedObject(typeof(UIEngine));
+            typeof(UIEngine).GetField("m_ServiceProxy", BindingFlags.Instance | BindingFlags.NonPublic).SetValue(engine, client);
+            RuntimeHelper.UIEngine = engine;
+            // Open, as the engine's proxy is once its session is made.
+            client.Open();
+            OPCGroup one = new OPCGroup(), two = new OPCGroup();
+            OPCItem[] items = { new OPCItem("PLC_01H[T0]"), new OPCItem("PLC_01H[T1]") };
+            int[] counts = new int[2];
+            CountdownEvent done = new CountdownEvent(2);
+            one.WriteCompleted += (s, e) => { counts[0] = e.Results.Count; done.Signal(); };
+            two.WriteCompleted += (s, e) => { counts[1] = e.Results.Count; done.Signal(); };
+
+            // The first reply is held until both groups have written. Mono's proxy hands replies to its
+            // waiting calls in turn, so the second write goes out only once the first is at the server.
+            TagService.Release.Reset();
+            TagService.Arrived.Reset();
+            try
+            {
+                one.Write(items[0], 1.0);
+                Assert.True(TagService.Arrived.Wait(20000));
+                two.Write(items.ToList(), new System.Collections.Generic.List<object> { 1.0, 2.0 });
+            }
+            finally { TagService.Release.Set(); }
+
+            Assert.True(done.Wait(20000));
+            Assert.Equal(new[] { 1, 2 }, counts);
         }
     }
 }
