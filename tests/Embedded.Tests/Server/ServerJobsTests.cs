@@ -397,5 +397,23 @@ namespace Embedded.Tests.Server
                 Assert.Empty(files);
             }
         }
+
+        [Fact]
+        public void HourlyIntegrationGivesOneRecordAnHour()
+        {
+            using (Client c = Login())
+            {
+                var query = new QueryTrendDescriptor { StartDate = DateTime.Now.AddMinutes(-10), EndDate = DateTime.Now.AddMinutes(10) };
+                int records = 0, id = -1, request;
+                Assert.True(Wait(() => c.Service.QueryTrend(1, "Temperatures", query, out records, out id, out request) == ServiceResult.Success && records > 2));
+                query.Aggregation = TrendAggregationType.Integration_PerHour;
+                Assert.Equal(ServiceResult.Success, c.Service.QueryTrend(2, "Temperatures", query, out records, out id, out request));
+                bool end; byte[] data;
+                Assert.Equal(ServiceResult.Success, c.Service.DownloadTrend(3, id, out end, out data, out request));
+                // A record of the one-column trend takes 8 bytes of time and 9 of value and quality;
+                // the 20 minutes queried lie in at most two hours.
+                Assert.InRange(data.Length / 17, 1, 2);
+            }
+        }
     }
 }
