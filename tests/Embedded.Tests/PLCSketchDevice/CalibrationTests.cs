@@ -98,26 +98,25 @@ namespace Embedded.Tests.PLCSketchDevice
             Assert.Equal(setting.bbin, BitConverter.ToInt16(table, 3));
         }
 
-        // The outputs are driven to 2 V and 8 V; the meter reads 2.1 V and 7.9 V. The fit
-        // y = 1.0345 x - 0.172 goes into the table as (a - 1) * 65536 and b * 6553.6.
-        [Fact]
-        public void DacCalibration()
+        // Tools > DAC tune: the first outputs are checked, one per reading of a step, and each
+        // step of the wizard (2 V, then 8 V) types what the meter reads on them; then Write.
+        void TuneDacs(CPUC_IOMIX010V plc, params string[][] steps)
         {
-            var plc = m_jobs.Other<CPUC_IOMIX010V>("DDCCompact");
-            var board = (SmartBoard)plc.Boards.boardslist[0];
             Sketch.Run(() =>
             {
                 Login(plc);
                 Sketch.Answer(list =>
                 {
-                    Sketch.Get<ListView>(list, "lswDACs").Items[0].Checked = true;
+                    for (int i = 0; i < steps[0].Length; i++)
+                        Sketch.Get<ListView>(list, "lswDACs").Items[i].Checked = true;
                     Sketch.Answer(wizard =>
                     {
                         Press(wizard, "btnNext");
-                        foreach (string measured in new[] { "2.1", "7.9" })
+                        foreach (string[] measured in steps)
                         {
                             Press(wizard, "btnNext");
-                            Sketch.Get<Control[]>(wizard, "m_textboxes")[0].Text = measured;
+                            for (int i = 0; i < measured.Length; i++)
+                                Sketch.Get<Control[]>(wizard, "m_textboxes")[i].Text = measured[i];
                             Press(wizard, "btnNext");
                         }
                         Press(wizard, "btnClose");
@@ -128,6 +127,16 @@ namespace Embedded.Tests.PLCSketchDevice
                 });
                 Sketch.Click("m_mnuPLCDACTune_Click");
             });
+        }
+
+        // The outputs are driven to 2 V and 8 V; the meter reads 2.1 V and 7.9 V. The fit
+        // y = 1.0345 x - 0.172 goes into the table as (a - 1) * 65536 and b * 6553.6.
+        [Fact]
+        public void DacCalibration()
+        {
+            var plc = m_jobs.Other<CPUC_IOMIX010V>("DDCCompact");
+            var board = (SmartBoard)plc.Boards.boardslist[0];
+            TuneDacs(plc, new[] { "2.1" }, new[] { "7.9" });
             byte[] table = Register(plc, 43, board.AOFarmBuffer.Length);
             Assert.Equal(2260, BitConverter.ToInt16(table, 1));
             Assert.Equal(-1130, BitConverter.ToInt16(table, 3));
@@ -140,31 +149,7 @@ namespace Embedded.Tests.PLCSketchDevice
         {
             var plc = m_jobs.Other<CPUC_IOMIX010V>("DDCCompact");
             var board = (SmartBoard)plc.Boards.boardslist[0];
-            Sketch.Run(() =>
-            {
-                Login(plc);
-                Sketch.Answer(list =>
-                {
-                    Sketch.Get<ListView>(list, "lswDACs").Items[0].Checked = true;
-                    Sketch.Get<ListView>(list, "lswDACs").Items[1].Checked = true;
-                    Sketch.Answer(wizard =>
-                    {
-                        Press(wizard, "btnNext");
-                        foreach (string[] measured in new[] { new[] { "2.1", "2" }, new[] { "7.9", "8" } })
-                        {
-                            Press(wizard, "btnNext");
-                            Sketch.Get<Control[]>(wizard, "m_textboxes")[0].Text = measured[0];
-                            Sketch.Get<Control[]>(wizard, "m_textboxes")[1].Text = measured[1];
-                            Press(wizard, "btnNext");
-                        }
-                        Press(wizard, "btnClose");
-                    });
-                    Press(list, "btnStartTune");
-                    Press(list, "btnWrite");
-                    Press(list, "btnClose");
-                });
-                Sketch.Click("m_mnuPLCDACTune_Click");
-            });
+            TuneDacs(plc, new[] { "2.1", "2" }, new[] { "7.9", "8" });
             byte[] table = Register(plc, 43, board.AOFarmBuffer.Length);
             Assert.Equal(2260, BitConverter.ToInt16(table, 1));
             Assert.Equal(0, BitConverter.ToInt16(table, 5));
