@@ -71,7 +71,7 @@ namespace SelriVo.Designer
             // changes.
             if (m_propertyname != null)
             {
-                m_PropertyEditor.PerformPropertyChanged(m_owner, m_propertyname, (bool)(chkValue.IsChecked == true));
+                m_PropertyEditor.PerformPropertyChanged(m_owner, m_propertyname, chkValue.IsChecked == true);
             }
         }
 
@@ -79,7 +79,7 @@ namespace SelriVo.Designer
         {
             if (m_propertyname != null)
             {
-                m_PropertyEditor.PerformPropertyChanged(m_owner, m_propertyname, (bool)(chkValue.IsChecked == true));
+                m_PropertyEditor.PerformPropertyChanged(m_owner, m_propertyname, chkValue.IsChecked == true);
             }
         }
 

@@ -180,7 +180,7 @@ namespace SelriVo.Designer {
                     // Byte 2 is taken as red and byte 0 as blue, matching the Bgra32/Bgr32 byte
                     // order. If CopyPixels failed, pix is still all zeros and the pick becomes
                     // black.
-                    m_precolor = Color.FromArgb((byte)255, (byte)pix[2], (byte)pix[1], (byte)pix[0]);
+                    m_precolor = Color.FromArgb(255, pix[2], pix[1], pix[0]);
 
                     FillGradient();
 

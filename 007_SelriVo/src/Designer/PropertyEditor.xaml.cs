@@ -721,11 +721,11 @@ namespace SelriVo.Designer
                 vals = new List<object>();
 
                 names.Add(DesignerIconResources.STRING_SWITCH_MONOSTABLE);
-                vals.Add((int)0);
+                vals.Add(0);
                 names.Add(DesignerIconResources.STRING_SWITCH_BISTABLE);
-                vals.Add((int)1);
+                vals.Add(1);
                 names.Add(DesignerIconResources.STRING_SWITCH_SYNCRO);
-                vals.Add((int)2);
+                vals.Add(2);
 
                 PropertyList.Add(new PropertyComboItem(DesignerIconResources.STRING_PROPERTY_SWITCHMODE, "WriteMode", DesignerIconResources.STRING_CATEGORY_APPEARANCE, typeof(int), names, vals, false, false));
 

@@ -164,10 +164,10 @@ namespace SelriVo.Designer {
             this.FocusVisualStyle = null;
             CursorConverter cc = new CursorConverter();
             System.Windows.Resources.StreamResourceInfo strm = Application.GetResourceStream(new Uri("/SelriVo.Designer;component/Images/AddMarkerCursor.cur", UriKind.Relative));
-            m_AddMarkerCursor = new System.Windows.Input.Cursor((Stream)strm.Stream);
+            m_AddMarkerCursor = new System.Windows.Input.Cursor(strm.Stream);
 
             strm = Application.GetResourceStream(new Uri("/SelriVo.Designer;component/Images/DeleteMarkerCursor.cur", UriKind.Relative));
-            m_DeleteMarkerCursor = new System.Windows.Input.Cursor((Stream)strm.Stream);
+            m_DeleteMarkerCursor = new System.Windows.Input.Cursor(strm.Stream);
             gridContainer.Focusable = true;
             this.Loaded += (object b, RoutedEventArgs c) => {
                 Keyboard.Focus(gridContainer);
@@ -365,7 +365,7 @@ namespace SelriVo.Designer {
                     // otherwise.
                     double snapsize = 1;
                     if (m_containercanvas.Snap)
-                        snapsize = (double)m_containercanvas.SnapX;
+                        snapsize = m_containercanvas.SnapX;
 
                     if (!m_pathstreching) {
                         double oldleft = (double)m_iconContainer.GetValue(Canvas.LeftProperty);
@@ -386,7 +386,7 @@ namespace SelriVo.Designer {
                 if (m_iconContainer != null) {
                     double snapsize = 1;
                     if (m_containercanvas.Snap)
-                        snapsize = (double)m_containercanvas.SnapX;
+                        snapsize = m_containercanvas.SnapX;
 
                     if (!m_pathstreching) {
                         double oldleft = (double)m_iconContainer.GetValue(Canvas.LeftProperty);
@@ -407,7 +407,7 @@ namespace SelriVo.Designer {
                 if (m_iconContainer != null) {
                     double snapsize = 1;
                     if (m_containercanvas.Snap)
-                        snapsize = (double)m_containercanvas.SnapY;
+                        snapsize = m_containercanvas.SnapY;
 
                     if (!m_pathstreching) {
                         double oldtop = (double)m_iconContainer.GetValue(Canvas.TopProperty);
@@ -428,7 +428,7 @@ namespace SelriVo.Designer {
                 if (m_iconContainer != null) {
                     double snapsize = 1;
                     if (m_containercanvas.Snap)
-                        snapsize = (double)m_containercanvas.SnapY;
+                        snapsize = m_containercanvas.SnapY;
 
                     if (!m_pathstreching) {
                         double oldtop = (double)m_iconContainer.GetValue(Canvas.TopProperty);
@@ -534,8 +534,8 @@ namespace SelriVo.Designer {
                 filex = x[0];
                 filey = y[0];
                 for (int i = 0; i < m_copyobjects.Count; i++) {
-                    dx[i] = (double)(x[i] - filex);
-                    dy[i] = (double)(y[i] - filey);
+                    dx[i] = x[i] - filex;
+                    dy[i] = y[i] - filey;
                     if (dx[i] > maxx)
                         maxx = dx[i];
                     if (dx[i] < minx)
@@ -963,12 +963,12 @@ namespace SelriVo.Designer {
         private double Offsetx(int i) {
             if (m_pathstreching)
                 return 0;
-            return (double)m_iconContainer.m_offsetx[i];
+            return m_iconContainer.m_offsetx[i];
         }
         private double Offsety(int i) {
             if (m_pathstreching)
                 return 0;
-            return (double)m_iconContainer.m_offsety[i];
+            return m_iconContainer.m_offsety[i];
         }
         public void ChangeProperty(PropertyEditor.PropertyChangedEventArgs e) {
             if ((e.Owner is SynopticCanvas) && (e.PropertyName == "Group"))
@@ -1390,10 +1390,10 @@ namespace SelriVo.Designer {
                         m_editingdatapath = geom2;
                     }
                     foreach (System.Windows.FrameworkElement el in elements) {
-                        var xamlo = m_file.GetNode((System.Windows.FrameworkElement)el);
+                        var xamlo = m_file.GetNode(el);
                         if (xamlo != null) {
                             if (IconSelected != null)
-                                IconSelected(this, new IconSelectedEventArgs((System.Windows.FrameworkElement)el));
+                                IconSelected(this, new IconSelectedEventArgs(el));
                             m_xamlSelectionObjects.Add(xamlo);
                         }
                     }
@@ -1421,10 +1421,10 @@ namespace SelriVo.Designer {
                 if (m_iconContainer != null)
                     m_iconContainer.ClearSelection();
                 foreach (System.Windows.FrameworkElement el in elements) {
-                    XamlParser.XamlObject xamlo = m_file.GetNode((System.Windows.FrameworkElement)el);
+                    XamlParser.XamlObject xamlo = m_file.GetNode(el);
                     if (xamlo != null) {
                         if (IconSelected != null && (elements.Count == 1))
-                            IconSelected(this, new IconSelectedEventArgs((System.Windows.FrameworkElement)el));
+                            IconSelected(this, new IconSelectedEventArgs(el));
                         m_xamlSelectionObjects.Add(xamlo);
                     }
                 }
@@ -1920,7 +1920,7 @@ namespace SelriVo.Designer {
                 Snap = m_containercanvas.Snap;
                 m_containercanvas.Margin = new System.Windows.Thickness(25);
                 m_iconContainer = new IconContainer(m_containercanvas);
-                gridContainer.Children.Add((UIElement)m_containercanvas);
+                gridContainer.Children.Add(m_containercanvas);
 
                 // This must come after the canvas is added, so each XAML node is tied to its
                 // visual before any selection or GetNode call.

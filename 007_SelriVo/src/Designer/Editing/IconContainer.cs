@@ -236,7 +236,7 @@ namespace SelriVo.Designer.Editing
                 int zi = 0;
                 // A child's index in the designer canvas serves as its z-order; it is stored per
                 // element so ClearSelection can reinsert at the same index.
-                zi = GetZIndex((FrameworkElement)element);
+                zi = GetZIndex(element);
                 m_offsetx[j] = (double)element.GetValue(Canvas.LeftProperty);
                 m_offsety[j] = (double)element.GetValue(Canvas.TopProperty);
                 if (zi >= zindex) zindex = zi;
