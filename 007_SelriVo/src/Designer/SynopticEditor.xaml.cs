@@ -798,9 +798,7 @@ namespace SelriVo.Designer {
             DependencyProperty dp = (DependencyProperty)source.GetType().GetField(propertyname + "Property", BindingFlags.Public | BindingFlags.Static | BindingFlags.FlattenHierarchy).GetValue(null);
             BindingExpression exp = source.GetBindingExpression(dp);
             if (exp != null) {
-                SEBinding bind = null;
-                bind=exp.ParentBinding as SEBinding;
-                return bind;
+                return exp.ParentBinding as SEBinding;
             }
             return null;
         }
