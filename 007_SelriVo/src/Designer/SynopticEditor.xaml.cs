@@ -350,7 +350,7 @@ namespace SelriVo.Designer {
             if ((e.Key == Key.Z) && ((Keyboard.Modifiers & ModifierKeys.Control) == ModifierKeys.Control)) {
                 ClearPathMarkers();
                 ClearSelection();
-                Redo();
+                Undo();
                 gridContainer.Focus();
             }
             if ((e.Key == Key.C) && ((Keyboard.Modifiers & ModifierKeys.Control) == ModifierKeys.Control)) {
@@ -733,7 +733,7 @@ namespace SelriVo.Designer {
         /// This restores the newest snapshot and its OPC configuration, removes it from both lists,
         /// and rebuilds the whole canvas from the restored XAML.
         /// </summary>
-        private void Redo() {
+        private void Undo() {
             if (UndoList.Count >= 1) {
                 var xaml = UndoList[UndoList.Count - 1];
                 EditorHelper.CurrentProject.OPCConfiguration = UndoListOPC[UndoListOPC.Count - 1];
