@@ -1,8 +1,6 @@
 using System;
 using System.Xml.Serialization;
 
-// NativeItemType and Drivers stood here too; they are built once, in SelriVo Server
-// (011 Serialization/Enumerations.cs, which now holds drivers 108 and 109 as well).
 namespace SelriVo.Designer
 {
     public interface IEditor
