@@ -103,12 +103,12 @@ Public Class LibraryChoicer
 
             ' This also removes the designer's tabNoImage page, so only subfolder tabs remain.
             tab.TabPages.Clear()
-            Dim asd As DirectoryInfo() = MyDir.GetDirectories
+            Dim subDirs As DirectoryInfo() = MyDir.GetDirectories
             ' With no subfolders the array is empty, no tab is added and the panel is left
             ' cleared.
-            Dim NameDir(asd.Length - 1) As String
+            Dim NameDir(subDirs.Length - 1) As String
             Dim i As Int32 = 0
-            For Each dir As DirectoryInfo In asd
+            For Each dir As DirectoryInfo In subDirs
                 NameDir(i) = dir.Name
                 i += 1
             Next
