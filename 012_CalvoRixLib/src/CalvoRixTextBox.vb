@@ -128,7 +128,7 @@ Public Class CalvoRixTextBox
         End Select
         ' This runs after every filter, Formula included, so Enter is never typed into the box
         ' and always raises EnterPressed.
-        If CStr(e.KeyChar) = CType(vbCr, String) Then
+        If CStr(e.KeyChar) = vbCr Then
             RaiseEvent EnterPressed(Me)
             e.Handled = True
         End If

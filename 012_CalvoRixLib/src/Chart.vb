@@ -519,7 +519,7 @@ Public Class Chart
     Protected Function PixeltoY(ByVal YPixel As Int32) As Double
         ' Inverse of YtoPixel: with the same numbers, row 300 gives 50. With mdblaY at zero the
         ' double division yields infinity or NaN rather than an exception.
-        Return CDbl((YPixel - mdblbY) / mdblaY)
+        Return (YPixel - mdblbY) / mdblaY
 
     End Function
 

@@ -58,7 +58,7 @@ Public Class LibraryChoicer
                     For Each FI As FileInfo In dir.GetFiles
                         If FI.Extension = ".bmp" Or FI.Extension = ".wmf" Or FI.Extension = ".jpg" _
                          Or FI.Extension = ".gif" Or FI.Extension = ".sym" Then
-                            If CStr(MyPage.Text & "\" & FI.Name).ToUpper = Value.ToUpper Then
+                            If (MyPage.Text & "\" & FI.Name).ToUpper = Value.ToUpper Then
                                 ' Changing the tab raises SelectedIndexChanged, whose handler
                                 ' refills panImages with this page's thumbnails.
                                 tab.SelectedTab = MyPage
