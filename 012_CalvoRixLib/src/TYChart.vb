@@ -300,11 +300,9 @@ Public Class TYChart : Inherits Chart
 
   Public Sub PrintPreview(ByVal owner As System.Windows.Forms.IWin32Window)
     Dim PrintPreviewDialog As New PrintPreviewDialog
-    Dim Result As DialogResult
 
     PrintPreviewDialog.Document = mPrintDocument
-    Result = PrintPreviewDialog.ShowDialog(owner)
-    If Result = Windows.Forms.DialogResult.OK Then
+    If PrintPreviewDialog.ShowDialog(owner) = Windows.Forms.DialogResult.OK Then
       mPrintDocument.Print()
     End If
   End Sub
