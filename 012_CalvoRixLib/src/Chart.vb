@@ -657,7 +657,7 @@ Public Class Chart
                     objReader.Write(objPoint.X.ToLongDateString & " " & objPoint.X.ToLongTimeString)
                     objReader.Write(vbTab)
                     objReader.Write(objPoint.Y)
-                    objReader.Write(Chr(13) & Chr(10))
+                    objReader.Write(vbCrLf)
                 Next
             Catch ObjException As System.IO.IOException
                 LibMessages.ShowMessageDialog(Me, LibMessages.MessageNames.GraphFileAlreadyUsed)
@@ -1033,7 +1033,7 @@ Public Class Chart
             ' the measure and draw methods.
             If ShowShortcut And Shortcut <> Shortcut.None Then
                 Dim regularKeys As Keys = CType(Shortcut, Keys)
-                realText &= Convert.ToChar(9) & _
+                realText &= vbTab & _
                     System.ComponentModel.TypeDescriptor.GetConverter(GetType(Windows.Forms.Keys)).ConvertToString(regularKeys)
             End If
 
