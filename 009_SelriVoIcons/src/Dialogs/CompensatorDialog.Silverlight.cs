@@ -859,9 +859,9 @@ namespace SelriVo.Icons.Dialogs
 					// A point passes this check only if it is (0,0) or its X is at least the
 					// previous X. Both branches report the same error.
 					if ((xpValue == 0) && (ypValue != 0) && (xpValue < lastxpValue))
-						m_parentclass.Errors.Add(new DialogError(string.Format(Strings.ERROR_COMPENSATOR_XPNOTCRESCENTERROR, (i + 1).ToString(), ((int)(i)).ToString()), Strings.ERROR_NUMERICERROR, m_txtXp[i]));
+						m_parentclass.Errors.Add(new DialogError(string.Format(Strings.ERROR_COMPENSATOR_XPNOTCRESCENTERROR, (i + 1).ToString(), i.ToString()), Strings.ERROR_NUMERICERROR, m_txtXp[i]));
 					else if (((xpValue != 0) || (ypValue != 0)) && (xpValue < lastxpValue))
-						m_parentclass.Errors.Add(new DialogError(string.Format(Strings.ERROR_COMPENSATOR_XPNOTCRESCENTERROR, (i + 1).ToString(), ((int)(i)).ToString()), Strings.ERROR_NUMERICERROR, m_txtXp[i]));
+						m_parentclass.Errors.Add(new DialogError(string.Format(Strings.ERROR_COMPENSATOR_XPNOTCRESCENTERROR, (i + 1).ToString(), i.ToString()), Strings.ERROR_NUMERICERROR, m_txtXp[i]));
 				}
 
 				// Gestisce Xp.
@@ -882,7 +882,7 @@ namespace SelriVo.Icons.Dialogs
 								m_parentclass.Errors.Add(new DialogError(string.Format(Strings.ERROR_COMPENSATOR_XPLIMITSERROR, (i + 1).ToString(), m_icon.MinX, m_icon.MaxX), Strings.ERROR_NUMERICERROR, m_txtXp[i]));
 						}
 						else
-							m_parentclass.Errors.Add(new DialogError(string.Format(Strings.ERROR_COMPENSATOR_XPNOTCRESCENTERROR, (i + 1).ToString(), ((int)(i)).ToString()), Strings.ERROR_NUMERICERROR, m_txtXp[i]));
+							m_parentclass.Errors.Add(new DialogError(string.Format(Strings.ERROR_COMPENSATOR_XPNOTCRESCENTERROR, (i + 1).ToString(), i.ToString()), Strings.ERROR_NUMERICERROR, m_txtXp[i]));
 					}
 
 					// Updated for every parsed X, written or not, so each point is compared with
