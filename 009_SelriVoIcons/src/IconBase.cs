@@ -1,4 +1,4 @@
-// Written for this build (no file held it): the base of every synoptic icon. The engine adds the
+// The base of every synoptic icon. The engine adds the
 // ItemEntity of each bound property (AddItemEntity) and ItemEntity reports each change
 // (BindingUpdated); the designer rotates, flips and frames icons; dialogs ask it for write rights.
 using System;

@@ -1,4 +1,4 @@
-// Written for this build (no file held them): the synoptic icons that 006 and 007 name in code
+// The synoptic icons that 006 and 007 name in code
 // (toolbox entries, property editors, tag scans). Each is an IconBase with the properties that
 // 007's XamlCreator snippets and PropertyEditor rows set, each a dependency property of the icon's
 // own type (the engine reads a page's tag bindings from the type's own fields), drawn plainly:

@@ -1,4 +1,4 @@
-// Written for this build (no file held it): the strings the icons and their dialogs read
+// The strings the icons and their dialogs read
 // (Strings.resx beside it), in the form of the runtime's Strings class.
 namespace SelriVo.Icons {
     

@@ -1,4 +1,4 @@
-// Written for this build (no file held it): the root of a synoptic page. The engine reads
+// The root of a synoptic page. The engine reads
 // OPCServerName, Description, IconSource, User and Device by reflection and sorts pages with
 // CompareTo (Order); the designer edits the rest (grid, snap, view mode, group, help).
 using System;

@@ -1,5 +1,5 @@
-// Written for this build: the icon dialogs DialogBase names (to title a dialog by its kind) that
-// no file holds. Nothing else of them is called; AlarmLightDialog is what AlarmLight opens.
+// The icon dialogs DialogBase names (to title a dialog by its kind).
+// Nothing else of them is called; AlarmLightDialog is what AlarmLight opens.
 using System.Windows;
 using System.Windows.Controls;
 

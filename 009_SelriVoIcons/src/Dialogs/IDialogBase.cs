@@ -1,4 +1,4 @@
-// Written for this build (no file held it): what DialogBase asks of the icon dialog it serves.
+// What DialogBase asks of the icon dialog it serves.
 using SelriVo.Runtime;
 
 namespace SelriVo.Icons.Dialogs
