@@ -336,7 +336,7 @@ Public Class TimeBand
             txtStopHours(i).Value = 12
             txtStopMinutes(i).Value = 0
         Next
-        ' Sabato
+        ' Domenica
         If mDays - 1 = 6 Then
             txtStartHours(6).Value = 0
             txtStartMinutes(6).Value = 0
@@ -357,7 +357,7 @@ Public Class TimeBand
             txtStopHours(i).Value = 17
             txtStopMinutes(i).Value = 0
         Next
-        ' Sabato
+        ' Domenica
         If mDays - 1 = 6 Then
             txtStartHours(6).Value = 0
             txtStartMinutes(6).Value = 0
