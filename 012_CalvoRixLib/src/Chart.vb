@@ -22,7 +22,7 @@ Public Class Chart
     Public DefaultMaxY As Double = 100
 
     'per il campionamento
-    Public TotalSamples As Integer = 1000 'ex Max_Sample
+    Public TotalSamples As Integer = 1000
 
     'Quota filtro
     Public YFilter As Double = 0
@@ -136,9 +136,9 @@ Public Class Chart
     'se showStatistic = true it shows average and deviation on the Y track
     Protected mbolShowStatistic As Boolean
 
-    Protected mCurrentTrack As Track 'NEW
+    Protected mCurrentTrack As Track
 
-    Protected mobjCurrentTrackPoint As TrackPoint 'NEW
+    Protected mobjCurrentTrackPoint As TrackPoint
 
 #End Region
 
@@ -306,7 +306,7 @@ Public Class Chart
 
         mnuGraphs.MenuItems.Add(analogMenu)
 
-        marrTracks.Add(Track) 'NEW
+        marrTracks.Add(Track)
         ' The new track becomes current, so its Y span and axis labels replace those of the
         ' previous track.
         SelectTrack(Track) 'seleziona la track che si è appena aggiunto
@@ -315,15 +315,15 @@ Public Class Chart
 
     Public Overridable Sub SelectTrack(ByVal Track As Track)
         mCurrentTrack = Track
-        If mDigital Then 'NEW
+        If mDigital Then
             ' Digital tracks always get a fixed span of -2 to 2 here, ignoring the track's own
             ' defaults.
             SetYSpan(-2, 2)
         Else
             SetYSpan(Track.DefaultMinY, Track.DefaultMaxY)
         End If
-        mXLabel = mCurrentTrack.XLabel 'NEW
-        mYLabel = mCurrentTrack.YLabel 'NEW
+        mXLabel = mCurrentTrack.XLabel
+        mYLabel = mCurrentTrack.YLabel
 
         'aggiornamento scrollbar
         UpdateSamples()
