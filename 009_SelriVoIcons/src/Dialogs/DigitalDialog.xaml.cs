@@ -58,7 +58,7 @@ namespace SelriVo.Icons.Dialogs
 
             // The point comes from the SEBooleanBinding on IsOn. Without one, BeginUpdate creates
             // no group: the progress panel keeps running, and Exit closes at once.
-            BindingExpression exp = ((FrameworkElement)this.m_icon).GetBindingExpression(SwitchImage.IsOnProperty);
+            BindingExpression exp = this.m_icon.GetBindingExpression(SwitchImage.IsOnProperty);
             if (exp != null && exp.ParentBinding is SEBooleanBinding)
                 m_binding = exp.ParentBinding as SEBooleanBinding;
 
