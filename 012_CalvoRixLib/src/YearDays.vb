@@ -395,7 +395,7 @@ Partial Public Class YearDays
                 txtDayLeft = lblDate2.Left
                 txtDayTop = lblDate2.Top + lblDate2.Height - 1
             End If
-            If i < 5 Then
+            If i < SPECIALDAYSPERCOLUMN Then
                 txtDayLeft = lblDate1.Left
                 txtDayTop = lblDate1.Top + lblDate1.Height - 1
             End If
@@ -406,7 +406,7 @@ Partial Public Class YearDays
                 .Size = New Size(lblWidth, lblHeight)
                 ' Rows are 16 px apart so adjacent borders overlap by one pixel. For box 7 the
                 ' column top is 17+17-1=33 and the row is 2, giving 33+2*16=65.
-                .Location = New Point(txtDayLeft, txtDayTop + ((i Mod 5)) * (txtDayHeight - 1))
+                .Location = New Point(txtDayLeft, txtDayTop + ((i Mod SPECIALDAYSPERCOLUMN)) * (txtDayHeight - 1))
                 .BackColor = Color.White
                 Me.Controls.Add(panDate(i))
             End With
