@@ -99,8 +99,7 @@ namespace SelriVo.Runtime
             if ((UserInterface != null) && ((obj as Synoptic).UserInterface != null))
             {
                 var method = UserInterface.GetType().GetMethod("CompareTo");
-                var rt = (int)method.Invoke(UserInterface, new object[] { (obj as Synoptic).UserInterface });
-                return rt;
+                return (int)method.Invoke(UserInterface, new object[] { (obj as Synoptic).UserInterface });
             }
             else
                 return 0;

@@ -377,8 +377,7 @@ namespace SelriVo.Runtime.Controls
 
         private double ScreenDistance(double x1, double y1, double x2, double y2)
         {
-            double distance = System.Math.Sqrt((x1 - x2) * (x1 - x2) + (y1 - y2) * (y1 - y2));
-            return distance;
+            return System.Math.Sqrt((x1 - x2) * (x1 - x2) + (y1 - y2) * (y1 - y2));
         }
 
         private void cvsCursors_MouseMove(object sender, MouseEventArgs e)
