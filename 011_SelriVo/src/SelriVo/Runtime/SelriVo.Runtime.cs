@@ -230,12 +230,12 @@ namespace SelriVo.Runtime {
             this.ServerName = servername;
             foreach (OPCItem itm in this.Items) {
                 itm.ItemCreated = false;
-                SelriVo.Runtime.ScadaServices.ItemDescriptor temptem = new SelriVo.Runtime.ScadaServices.ItemDescriptor();
-                temptem.Path = itm.ItemID;
-                temptem.ClientHandle = itm.ClientHandle;
+                SelriVo.Runtime.ScadaServices.ItemDescriptor itemDescriptor = new SelriVo.Runtime.ScadaServices.ItemDescriptor();
+                itemDescriptor.Path = itm.ItemID;
+                itemDescriptor.ClientHandle = itm.ClientHandle;
                 // The cast relies on the two type code enums having the same numeric values.
-                temptem.RequestedDataType = ((SelriVo.Runtime.ScadaServices.OPCNetTypeCode) (itm.RequestedDataType));
-                ItemsTosend.Add(temptem);
+                itemDescriptor.RequestedDataType = ((SelriVo.Runtime.ScadaServices.OPCNetTypeCode) (itm.RequestedDataType));
+                ItemsTosend.Add(itemDescriptor);
             }
             RuntimeHelper.UIEngine.m_ServiceProxy.CreateGroupCompleted += new System.EventHandler<SelriVo.Runtime.ScadaServices.CreateGroupCompletedEventArgs>(this.m_ServiceProxy_CreateGroupCompleted);
             // The group's own ClientHandle is sent so the server can identify it, and UpdateRate
