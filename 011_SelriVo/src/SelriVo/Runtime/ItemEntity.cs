@@ -222,32 +222,31 @@ namespace SelriVo.Runtime
                 object value = null;
                 foreach (OPCItem item1 in m_items)
                 {
-                    OPCItem l1 = (OPCItem)item1;
                     // For a single item this is its value; for a formula it is only used for the
                     // variable below.
-                    value = l1.Value;
-                    if (l1.Timestamp < timestamp)
-                        timestamp = l1.Timestamp;
-                    if (l1.Quality != Quality.Good)
+                    value = item1.Value;
+                    if (item1.Timestamp < timestamp)
+                        timestamp = item1.Timestamp;
+                    if (item1.Quality != Quality.Good)
                     {
                         // The last non-good item in list order sets the quality, not the worst
                         // one.
-                        quality = l1.Quality;
+                        quality = item1.Quality;
                     }
                     if (IsFormula)
                     {
                         try
                         {
-                            doubleParser.AddVariable(l1.ItemID, Convert.ToDouble(value, System.Globalization.NumberFormatInfo.InvariantInfo));
+                            doubleParser.AddVariable(item1.ItemID, Convert.ToDouble(value, System.Globalization.NumberFormatInfo.InvariantInfo));
                         }
                         catch
                         {
                             // A value that cannot be read as a number enters the formula as 0,
                             // while its quality still flags the problem.
-                            doubleParser.AddVariable(l1.ItemID, 0);
+                            doubleParser.AddVariable(item1.ItemID, 0);
                         }
                     }
-                    l1.Updated = false;
+                    item1.Updated = false;
                 }
                 if (IsFormula)
                 {
