@@ -417,8 +417,8 @@ namespace SelriVo.Runtime.Controls
             int X = (int)(Math.Round(Math.Sqrt(m_Windows.Count)));
             int Y = (int)(Math.Round(m_Windows.Count / (double)X));
             if ((X * Y) < m_Windows.Count) X++;
-            double ww = ((FrameworkElement)((Canvas)m_Windows[0].Parent)).ActualWidth;
-            double hh = ((FrameworkElement)((Canvas)m_Windows[0].Parent)).ActualHeight;
+            double ww = ((Canvas)m_Windows[0].Parent).ActualWidth;
+            double hh = ((Canvas)m_Windows[0].Parent).ActualHeight;
             double marginX = 1;
             double marginY = 1;
             double margin_top = 0;
