@@ -357,7 +357,7 @@ namespace SelriVo.Runtime.Controls
                 if (newlocwidth < MinCursorSizePixels)
                 {
                     DeltaX = col0WidthPixel;
-                    newlocwidth = 20;
+                    newlocwidth = MinCursorSizePixels;
                 }
                 else
                     if (DeltaX < 0)
