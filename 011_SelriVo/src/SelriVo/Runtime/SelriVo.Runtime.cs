@@ -200,7 +200,7 @@ namespace SelriVo.Runtime {
         public static bool IsQualityGood(SelriVo.IO.OPCNet.Quality quality) {
             // Good requires every bit of Good to be present, so a quality can be neither good nor
             // bad when only some of those bits are set.
-            return (((SelriVo.IO.OPCNet.Quality) ((int) ((quality & SelriVo.IO.OPCNet.Quality.Good)))) == SelriVo.IO.OPCNet.Quality.Good);
+            return ((quality & SelriVo.IO.OPCNet.Quality.Good) == SelriVo.IO.OPCNet.Quality.Good);
         }
         
         /// <summary>
