@@ -1,6 +1,6 @@
 // -------------------------------------------------------------------------
 // SelriVo Server contracts - enumerations, data structures and service contracts
-// (server part of SelriVo/Runtime/SelriVo_Iter5_LIB_and_enums.cs)
+// (server part of SelriVo/Runtime/SelriVo_LIB_and_enums.cs)
 // -------------------------------------------------------------------------
 
 using System;
