@@ -1354,13 +1354,13 @@ Namespace Client.Serializer
                             Case XMLTAGS
                                 If Deep Then System.Tags = DeserializeTags(Node.OuterXml)
                             Case XMLNAME
-                                System.Name = CStr(Node.InnerText)
+                                System.Name = Node.InnerText
                             Case XMLBLACKLIST
-                                System.BlackPLCList = CStr(Node.InnerText)
+                                System.BlackPLCList = Node.InnerText
                             Case XMLDESCRIPTION
-                                System.Description = CStr(Node.InnerText)
+                                System.Description = Node.InnerText
                             Case XMLTELEPHONENUMBER
-                                System.TelephoneNumber = CStr(Node.InnerText)
+                                System.TelephoneNumber = Node.InnerText
                                 ' In a shallow load the loop stops at the first TelephoneNumber
                                 ' element, so only elements before it in the file are read. The
                                 ' writer puts Name and Des before it and BlackPLCList, the event
@@ -1368,7 +1368,7 @@ Namespace Client.Serializer
                                 ' System starts with.
                                 If Deep = False Then Exit For
                             Case XMLEVENTLOADSYSTEM
-                                If Deep Then System.EventLoadSystem = CStr(Node.InnerText)
+                                If Deep Then System.EventLoadSystem = Node.InnerText
                             Case XMLSHOWHMISTATUSBAR
                                 ' Unlike the page flags, this value is not trimmed, so " TRUE"
                                 ' with surrounding spaces loads as False.
@@ -1416,11 +1416,11 @@ Namespace Client.Serializer
                                 ' all tags have been read.
                                 Page.Icons = DeserializeIcons(Node.OuterXml)
                             Case XMLNAME
-                                Page.Name = CStr(Node.InnerText)
+                                Page.Name = Node.InnerText
                             Case XMLDESCRIPTION
-                                Page.Description = CStr(Node.InnerText)
+                                Page.Description = Node.InnerText
                             Case XMLBACKGROUNDIMAGE
-                                Page.BackgroundImageURL = CStr(Node.InnerText)
+                                Page.BackgroundImageURL = Node.InnerText
                             Case XMLLOGINLEVEL
                                 ' An empty or non-numeric level throws FormatException, which
                                 ' aborts loading the whole file.
@@ -1428,29 +1428,29 @@ Namespace Client.Serializer
                             Case XMLPAGEADAPTSIZE
                                 ' Only ever sets True; when the element is absent or holds another
                                 ' value, AdaptSize stays as the new Page starts.
-                                If CStr(Node.InnerText).ToUpper.Trim = "TRUE" Then
+                                If Node.InnerText.ToUpper.Trim = "TRUE" Then
                                     Page.AdaptSize = True
                                 End If
                             Case XMLADAPTTOSCREENRESOLUTION
-                                If CStr(Node.InnerText).ToUpper.Trim = "TRUE" Then
+                                If Node.InnerText.ToUpper.Trim = "TRUE" Then
                                     Page.AdaptToScreenResolution = True
                                 Else
                                     Page.AdaptToScreenResolution = False
                                 End If
                             Case XMLPASSWORDREQUIRED
-                                If CStr(Node.InnerText).ToUpper.Trim = "TRUE" Then
+                                If Node.InnerText.ToUpper.Trim = "TRUE" Then
                                     Page.PasswordRequired = True
                                 Else
                                     Page.PasswordRequired = False
                                 End If
                             Case XMLCLOSEWHENOPEN
-                                If CStr(Node.InnerText).ToUpper.Trim = "TRUE" Then
+                                If Node.InnerText.ToUpper.Trim = "TRUE" Then
                                     Page.CloseWhenOpen = True
                                 Else
                                     Page.CloseWhenOpen = False
                                 End If
                             Case XMLRUNTIMEVISIBLE
-                                If CStr(Node.InnerText).ToUpper.Trim = "TRUE" Then
+                                If Node.InnerText.ToUpper.Trim = "TRUE" Then
                                     Page.RunTimeVisible = True
                                 Else
                                     Page.RunTimeVisible = False
@@ -1595,27 +1595,27 @@ Namespace Client.Serializer
                     Case XmlNodeType.Element
                         Select Case node.Name
                             Case XMLNAME
-                                Icon.Name = CType(node.InnerText, String)
+                                Icon.Name = node.InnerText
                             Case XMLDESCRIPTION
-                                Icon.Description = CType(node.InnerText, String)
+                                Icon.Description = node.InnerText
                             Case XMLROTATION
                                 ' The number is cast straight to RotateFlipType as the writer
                                 ' stored it with CInt; non-numeric text throws FormatException.
                                 Icon.Rotation = CType(Integer.Parse(node.InnerText), RotateFlipType)
                             Case XMLTRASPARENTBACKGROUND
-                                If CStr(node.InnerText).ToUpper = "TRUE" Then
+                                If node.InnerText.ToUpper = "TRUE" Then
                                     Icon.TrasparentBackground = True
                                 Else
                                     Icon.TrasparentBackground = False
                                 End If
                             Case XMLICONSELECTABLE
-                                If CStr(node.InnerText).ToUpper = "TRUE" Then
+                                If node.InnerText.ToUpper = "TRUE" Then
                                     Icon.Selectable = True
                                 Else
                                     Icon.Selectable = False
                                 End If
                             Case XMLBORD
-                                If CStr(node.InnerText).ToUpper = "TRUE" Then
+                                If node.InnerText.ToUpper = "TRUE" Then
                                     Icon.Bord = True
                                 Else
                                     Icon.Bord = False
@@ -1623,7 +1623,7 @@ Namespace Client.Serializer
                             Case XMLBACKGROUNDIMAGE
                                 ' Only CR and LF are trimmed, so spaces at either end of a path
                                 ' are kept.
-                                Icon.BackgroundImageURL = CStr(node.InnerText.Trim(Separator))
+                                Icon.BackgroundImageURL = node.InnerText.Trim(Separator)
                             Case XMLSOURCETAGS
                                 Icon.SourceTags = DeserializeSourceTags(node.OuterXml)
                             Case XMLX
@@ -1639,13 +1639,13 @@ Namespace Client.Serializer
                             Case XMLFONTSIZE
                                 FontSize = Single.Parse(node.InnerText)
                             Case XMLFONTNAME
-                                FontText = CStr(node.InnerText)
+                                FontText = node.InnerText
                             Case XMLEVENTLEFTCLICK
-                                Icon.EventLeftClick = CStr(node.InnerText)
+                                Icon.EventLeftClick = node.InnerText
                             Case XMLEVENTRIGTHCLICK
-                                Icon.EventRigthClick = CStr(node.InnerText)
+                                Icon.EventRigthClick = node.InnerText
                             Case XMLGROUP
-                                Icon.Group = CStr(node.InnerText)
+                                Icon.Group = node.InnerText
                             Case XMLSIZEMODE
                                 ' Any text other than XMLSIZEMODESTRETCH gives Normal; an absent
                                 ' element leaves SizeMode untouched.
@@ -1660,19 +1660,19 @@ Namespace Client.Serializer
                                 ' and gives A=0, a fully transparent colour. Each pair is at most
                                 ' FF, so FromArgb always gets 0 to 255; non-hex text throws
                                 ' FormatException.
-                                C = CStr(node.InnerText.PadLeft(8, "0"c))
+                                C = node.InnerText.PadLeft(8, "0"c)
                                 m_AF = Integer.Parse(C.Substring(0, 2), Globalization.NumberStyles.AllowHexSpecifier)
                                 m_RF = Integer.Parse(C.Substring(2, 2), Globalization.NumberStyles.AllowHexSpecifier)
                                 m_GF = Integer.Parse(C.Substring(4, 2), Globalization.NumberStyles.AllowHexSpecifier)
                                 m_BF = Integer.Parse(C.Substring(6, 2), Globalization.NumberStyles.AllowHexSpecifier)
                             Case XMLBACKGROUNDCOLOR
-                                C = CStr(node.InnerText.PadLeft(8, "0"c))
+                                C = node.InnerText.PadLeft(8, "0"c)
                                 m_AB = Integer.Parse(C.Substring(0, 2), Globalization.NumberStyles.AllowHexSpecifier)
                                 m_RB = Integer.Parse(C.Substring(2, 2), Globalization.NumberStyles.AllowHexSpecifier)
                                 m_GB = Integer.Parse(C.Substring(4, 2), Globalization.NumberStyles.AllowHexSpecifier)
                                 m_BB = Integer.Parse(C.Substring(6, 2), Globalization.NumberStyles.AllowHexSpecifier)
                             Case XMLBORDCOLOR
-                                C = CStr(node.InnerText.PadLeft(8, "0"c))
+                                C = node.InnerText.PadLeft(8, "0"c)
                                 m_AD = Integer.Parse(C.Substring(0, 2), Globalization.NumberStyles.AllowHexSpecifier)
                                 m_RD = Integer.Parse(C.Substring(2, 2), Globalization.NumberStyles.AllowHexSpecifier)
                                 m_GD = Integer.Parse(C.Substring(4, 2), Globalization.NumberStyles.AllowHexSpecifier)
@@ -1749,7 +1749,7 @@ Namespace Client.Serializer
                             ' This resolves to the constant declared as XMLTextCOLOR, because
                             ' Visual Basic names ignore case.
                             Case XMLTEXTCOLOR
-                                C = CStr(Node.InnerText.PadLeft(8, "0"c))
+                                C = Node.InnerText.PadLeft(8, "0"c)
                                 A = Integer.Parse(C.Substring(0, 2), Globalization.NumberStyles.AllowHexSpecifier)
                                 R = Integer.Parse(C.Substring(2, 2), Globalization.NumberStyles.AllowHexSpecifier)
                                 G = Integer.Parse(C.Substring(4, 2), Globalization.NumberStyles.AllowHexSpecifier)
@@ -1884,7 +1884,7 @@ Namespace Client.Serializer
                             Case XMLREGONOFFMODIFYAUTOMAN
                                 Icon.ModifyAutoMan = CBool(IIf(Node.InnerText.ToUpper = "TRUE", True, False))
                             Case XMLINVERSELOGIC
-                                If CStr(Node.InnerText).ToUpper.Trim = "TRUE" Then
+                                If Node.InnerText.ToUpper.Trim = "TRUE" Then
                                     Icon.ZeroLogic = True
                                 Else
                                     Icon.ZeroLogic = False
@@ -2000,7 +2000,7 @@ Namespace Client.Serializer
                     Case XmlNodeType.Element
                         Select Case Node.Name
                             Case XMLTEXTVISIBLE
-                                If CStr(Node.InnerText).ToUpper.Trim = "TRUE" Then
+                                If Node.InnerText.ToUpper.Trim = "TRUE" Then
                                     Icon.TextVisible = True
                                 Else
                                     Icon.TextVisible = False
@@ -2025,15 +2025,15 @@ Namespace Client.Serializer
                             Case XMLTRUEIMAGE
                                 ' Only CR and LF are trimmed from image paths, matching the
                                 ' background image handling.
-                                Icon.TrueImage = CStr(Node.InnerText.Trim(Separator))
+                                Icon.TrueImage = Node.InnerText.Trim(Separator)
                             Case XMLFALSEIMAGE
-                                Icon.FalseImage = CStr(Node.InnerText.Trim(Separator))
+                                Icon.FalseImage = Node.InnerText.Trim(Separator)
                             Case XMLTRUETEXT
-                                Icon.TrueText = CStr(Node.InnerText)
+                                Icon.TrueText = Node.InnerText
                             Case XMLFALSETEXT
-                                Icon.FalseText = CStr(Node.InnerText)
+                                Icon.FalseText = Node.InnerText
                             Case XMLINVERSELOGIC
-                                If CStr(Node.InnerText).ToUpper.Trim = "TRUE" Then
+                                If Node.InnerText.ToUpper.Trim = "TRUE" Then
                                     Icon.ZeroLogic = True
                                 Else
                                     Icon.ZeroLogic = False
@@ -2215,13 +2215,13 @@ Namespace Client.Serializer
                                 ' file are dropped.
                                 Signalation.Address = Node.InnerText.Trim
                             Case XMLALARM
-                                If CStr(Node.InnerText).ToUpper.Trim = "TRUE" Then
+                                If Node.InnerText.ToUpper.Trim = "TRUE" Then
                                     Signalation.Alarm = True
                                 Else
                                     Signalation.Alarm = False
                                 End If
                             Case XMLREPORT
-                                If CStr(Node.InnerText).ToUpper.Trim = "TRUE" Then
+                                If Node.InnerText.ToUpper.Trim = "TRUE" Then
                                     Signalation.Report = True
                                 Else
                                     Signalation.Report = False
@@ -2250,63 +2250,63 @@ Namespace Client.Serializer
                     Case XmlNodeType.Element
                         Select Case Node.Name
                             Case XMLNAME
-                                Tag.Name = CType(Node.InnerText, String)
+                                Tag.Name = Node.InnerText
                             Case XMLDESCRIPTION
-                                Tag.Description = CType(Node.InnerText, String)
+                                Tag.Description = Node.InnerText
                             Case XMLSOURCE
                                 ' Source.Parse must accept whatever Source.ToString wrote; a
                                 ' failure here aborts the load.
-                                Tag.Source = Source.Parse(CStr(Node.InnerText))
+                                Tag.Source = Source.Parse(Node.InnerText)
                             Case XMLLOGINLEVEL
                                 Tag.LoginModifyLevel = CType(Integer.Parse(Node.InnerText), LevelOfSecurity)
                             Case XMLUPDATEEVERY
                                 Tag.UpdateEvery = Integer.Parse(Node.InnerText)
                             Case XMLTAGISOPCITEM
-                                If CStr(Node.InnerText).ToUpper.Trim = "TRUE" Then
+                                If Node.InnerText.ToUpper.Trim = "TRUE" Then
                                     Tag.IsOPCItem = True
                                 Else
                                     Tag.IsOPCItem = False
                                 End If
                             Case XMLTAGOPCITEM
-                                Tag.OPCItem = CType(Node.InnerText, String)
+                                Tag.OPCItem = Node.InnerText
                             Case XMLWRITETAG
-                                If CStr(Node.InnerText).ToUpper.Trim = "TRUE" Then
+                                If Node.InnerText.ToUpper.Trim = "TRUE" Then
                                     Tag.WriteTag = True
                                 Else
                                     Tag.WriteTag = False
                                 End If
                             Case XMLPASSWORDREQUIRED
-                                If CStr(Node.InnerText).ToUpper.Trim = "TRUE" Then
+                                If Node.InnerText.ToUpper.Trim = "TRUE" Then
                                     Tag.PasswordRequired = True
                                 Else
                                     Tag.PasswordRequired = False
                                 End If
                             Case XMLALARM
-                                If CStr(Node.InnerText).ToUpper.Trim = "TRUE" Then
+                                If Node.InnerText.ToUpper.Trim = "TRUE" Then
                                     Tag.Allarm = True
                                 Else
                                     Tag.Allarm = False
                                 End If
                             Case XMLSMSNOTIFY
-                                If CStr(Node.InnerText).ToUpper.Trim = "TRUE" Then
+                                If Node.InnerText.ToUpper.Trim = "TRUE" Then
                                     Tag.SMSAllarm = True
                                 Else
                                     Tag.SMSAllarm = False
                                 End If
                             Case XMLEMAILNOTIFY
-                                If CStr(Node.InnerText).ToUpper.Trim = "TRUE" Then
+                                If Node.InnerText.ToUpper.Trim = "TRUE" Then
                                     Tag.EmailAllarm = True
                                 Else
                                     Tag.EmailAllarm = False
                                 End If
                             Case XMLREPORT
-                                If CStr(Node.InnerText).ToUpper.Trim = "TRUE" Then
+                                If Node.InnerText.ToUpper.Trim = "TRUE" Then
                                     Tag.Report = True
                                 Else
                                     Tag.Report = False
                                 End If
                             Case XMLTREND
-                                If CStr(Node.InnerText).ToUpper.Trim = "TRUE" Then
+                                If Node.InnerText.ToUpper.Trim = "TRUE" Then
                                     Tag.Trend = True
                                 Else
                                     Tag.Trend = False
@@ -2350,11 +2350,11 @@ Namespace Client.Serializer
                             Case XMLSIGNED
                                 ' Only ever sets True; an absent or other value leaves the flag as
                                 ' the new tag starts.
-                                If CStr(Node.InnerText).ToUpper.Trim = "TRUE" Then
+                                If Node.InnerText.ToUpper.Trim = "TRUE" Then
                                     Tag.Signed = True
                                 End If
                             Case XMLLH
-                                If CStr(Node.InnerText).ToUpper.Trim = "TRUE" Then
+                                If Node.InnerText.ToUpper.Trim = "TRUE" Then
                                     Tag.LH = True
                                 End If
                         End Select
@@ -2518,15 +2518,15 @@ Namespace Client.Serializer
                             Case XMLINVERSEFORMULA
                                 Tag.InvFormula = New Formula(Node.InnerText)
                             Case XMLSIGNED
-                                If CStr(Node.InnerText).ToUpper.Trim = "TRUE" Then
+                                If Node.InnerText.ToUpper.Trim = "TRUE" Then
                                     Tag.Signed = True
                                 End If
                             Case XMLSPSIDE
-                                If CStr(Node.InnerText).ToUpper.Trim = "TRUE" Then
+                                If Node.InnerText.ToUpper.Trim = "TRUE" Then
                                     Tag.SPSide = True
                                 End If
                             Case XMLY2BYTE
-                                If CStr(Node.InnerText).ToUpper.Trim = "TRUE" Then
+                                If Node.InnerText.ToUpper.Trim = "TRUE" Then
                                     Tag.Y2Byte = True
                                 End If
                             Case XMLTLOOP
@@ -2534,13 +2534,13 @@ Namespace Client.Serializer
                                 ' stores TLoop rounded to a whole number.
                                 Tag.TLoop = Double.Parse(Node.InnerText)
                             Case XMLLH
-                                If CStr(Node.InnerText).ToUpper.Trim = "TRUE" Then
+                                If Node.InnerText.ToUpper.Trim = "TRUE" Then
                                     Tag.LH = True
                                 End If
                             ' Unlike the other flags, Compensation is also set back to False for
                             ' any value other than "TRUE".
                             Case XMLCOMPENSATION
-                                If CStr(Node.InnerText).ToUpper.Trim = "TRUE" Then
+                                If Node.InnerText.ToUpper.Trim = "TRUE" Then
                                     Tag.Compensation = True
                                 Else
                                     Tag.Compensation = False
@@ -2566,55 +2566,55 @@ Namespace Client.Serializer
                     Case XmlNodeType.Element
                         Select Case Node.Name
                             Case "Type1"
-                                Tag.Type1 = CStr(Node.InnerText)
+                                Tag.Type1 = Node.InnerText
                             Case "Type2"
-                                Tag.Type2 = CStr(Node.InnerText)
+                                Tag.Type2 = Node.InnerText
                             Case "Type3"
-                                Tag.Type3 = CStr(Node.InnerText)
+                                Tag.Type3 = Node.InnerText
                             Case "Type4"
-                                Tag.Type4 = CStr(Node.InnerText)
+                                Tag.Type4 = Node.InnerText
                             Case "Type5"
-                                Tag.Type5 = CStr(Node.InnerText)
+                                Tag.Type5 = Node.InnerText
 
                             Case "Formula1"
-                                Tag.Formula1 = CStr(Node.InnerText)
+                                Tag.Formula1 = Node.InnerText
                             Case "Formula2"
-                                Tag.Formula2 = CStr(Node.InnerText)
+                                Tag.Formula2 = Node.InnerText
                             Case "Formula3"
-                                Tag.Formula3 = CStr(Node.InnerText)
+                                Tag.Formula3 = Node.InnerText
                             Case "Formula4"
-                                Tag.Formula4 = CStr(Node.InnerText)
+                                Tag.Formula4 = Node.InnerText
                             Case "Formula5"
-                                Tag.Formula5 = CStr(Node.InnerText)
+                                Tag.Formula5 = Node.InnerText
 
                             ' The five channels repeat the same element set with the suffixes 1 to
                             ' 5.
                             Case "ISPOINTER1"
-                                If CStr(Node.InnerText).ToUpper.Trim = "TRUE" Then
+                                If Node.InnerText.ToUpper.Trim = "TRUE" Then
                                     Tag.IsPointer1 = True
                                 Else
                                     Tag.IsPointer1 = False
                                 End If
                             Case "ISPOINTER2"
-                                If CStr(Node.InnerText).ToUpper.Trim = "TRUE" Then
+                                If Node.InnerText.ToUpper.Trim = "TRUE" Then
                                     Tag.IsPointer2 = True
                                 Else
                                     Tag.IsPointer2 = False
                                 End If
                             Case "ISPOINTER3"
-                                If CStr(Node.InnerText).ToUpper.Trim = "TRUE" Then
+                                If Node.InnerText.ToUpper.Trim = "TRUE" Then
                                     Tag.IsPointer3 = True
                                 Else
                                     Tag.IsPointer3 = False
                                 End If
                             Case "ISPOINTER4"
-                                If CStr(Node.InnerText).ToUpper.Trim = "TRUE" Then
+                                If Node.InnerText.ToUpper.Trim = "TRUE" Then
                                     Tag.IsPointer4 = True
                                 Else
                                     Tag.IsPointer4 = False
                                 End If
                             Case "ISPOINTER5"
-                                If CStr(Node.InnerText).ToUpper.Trim = "TRUE" Then
+                                If Node.InnerText.ToUpper.Trim = "TRUE" Then
                                     Tag.IsPointer5 = True
                                 Else
                                     Tag.IsPointer5 = False
@@ -2622,53 +2622,53 @@ Namespace Client.Serializer
 
 
                             Case "Format1"
-                                Tag.Format1 = CStr(Node.InnerText)
+                                Tag.Format1 = Node.InnerText
                             ' XMLFORMAT2 has the text "Format2", the same as the literal
                             ' SerializeTag writes for logger channel 2; the constant and that
                             ' literal must stay equal.
                             Case XMLFORMAT2
-                                Tag.Format2 = CStr(Node.InnerText)
+                                Tag.Format2 = Node.InnerText
                             Case "Format3"
-                                Tag.Format3 = CStr(Node.InnerText)
+                                Tag.Format3 = Node.InnerText
                             Case "Format4"
-                                Tag.Format4 = CStr(Node.InnerText)
+                                Tag.Format4 = Node.InnerText
                             Case "Format5"
-                                Tag.Format5 = CStr(Node.InnerText)
+                                Tag.Format5 = Node.InnerText
 
                             Case "Name1"
-                                Tag.Name1 = CStr(Node.InnerText)
+                                Tag.Name1 = Node.InnerText
                             Case "Name2"
-                                Tag.Name2 = CStr(Node.InnerText)
+                                Tag.Name2 = Node.InnerText
                             Case "Name3"
-                                Tag.Name3 = CStr(Node.InnerText)
+                                Tag.Name3 = Node.InnerText
                             Case "Name4"
-                                Tag.Name4 = CStr(Node.InnerText)
+                                Tag.Name4 = Node.InnerText
                             Case "Name5"
-                                Tag.Name5 = CStr(Node.InnerText)
+                                Tag.Name5 = Node.InnerText
 
                             Case "Des1"
-                                Tag.Remark1 = CStr(Node.InnerText)
+                                Tag.Remark1 = Node.InnerText
                             Case "Des2"
-                                Tag.Remark2 = CStr(Node.InnerText)
+                                Tag.Remark2 = Node.InnerText
                             Case "Des3"
-                                Tag.Remark3 = CStr(Node.InnerText)
+                                Tag.Remark3 = Node.InnerText
                             Case "Des4"
-                                Tag.Remark4 = CStr(Node.InnerText)
+                                Tag.Remark4 = Node.InnerText
                             Case "Des5"
-                                Tag.Remark5 = CStr(Node.InnerText)
+                                Tag.Remark5 = Node.InnerText
 
                             Case "UM1"
-                                Tag.EU1 = CStr(Node.InnerText)
+                                Tag.EU1 = Node.InnerText
                             ' XMLUM2 has the text "UM2", the same as the literal written for
                             ' logger channel 2 in SerializeTag; keep them equal.
                             Case XMLUM2
-                                Tag.EU2 = CStr(Node.InnerText)
+                                Tag.EU2 = Node.InnerText
                             Case "UM3"
-                                Tag.EU3 = CStr(Node.InnerText)
+                                Tag.EU3 = Node.InnerText
                             Case "UM4"
-                                Tag.EU4 = CStr(Node.InnerText)
+                                Tag.EU4 = Node.InnerText
                             Case "UM5"
-                                Tag.EU5 = CStr(Node.InnerText)
+                                Tag.EU5 = Node.InnerText
 
                             Case XMLTRACKS
                                 ' Tracks, Size and SamplingTime must be whole numbers, or
@@ -2680,7 +2680,7 @@ Namespace Client.Serializer
                                 Tag.SamplingTime = Integer.Parse(Node.InnerText)
 
                             Case XMLISDATETIME
-                                If CStr(Node.InnerText).ToUpper.Trim = "TRUE" Then
+                                If Node.InnerText.ToUpper.Trim = "TRUE" Then
                                     Tag.IsDateTime = True
                                 Else
                                     Tag.IsDateTime = False
@@ -2714,15 +2714,15 @@ Namespace Client.Serializer
                             Case XMLINVERSEFORMULA
                                 Tag.InvFormula = New Formula(Node.InnerText)
                             Case XMLSIGNED
-                                If CStr(Node.InnerText).ToUpper.Trim = "TRUE" Then
+                                If Node.InnerText.ToUpper.Trim = "TRUE" Then
                                     Tag.Signed = True
                                 End If
                             Case XMLLH
-                                If CStr(Node.InnerText).ToUpper.Trim = "TRUE" Then
+                                If Node.InnerText.ToUpper.Trim = "TRUE" Then
                                     Tag.LH = True
                                 End If
                             Case XMLCOMPENSATION
-                                If CStr(Node.InnerText).ToUpper.Trim = "TRUE" Then
+                                If Node.InnerText.ToUpper.Trim = "TRUE" Then
                                     Tag.Compensation = True
                                 Else
                                     Tag.Compensation = False
@@ -2783,7 +2783,7 @@ Namespace Client.Serializer
                     Case XmlNodeType.Element
                         Select Case Node.Name
                             Case XMLSPSIDE
-                                If CStr(Node.InnerText).ToUpper.Trim = "TRUE" Then
+                                If Node.InnerText.ToUpper.Trim = "TRUE" Then
                                     Tag.SPSide = True
                                 End If
                         End Select
@@ -2829,11 +2829,11 @@ Namespace Client.Serializer
                             Case XMLINVERSEFORMULA
                                 Tag.InvFormula = New Formula(Node.InnerText)
                             Case XMLSIGNED
-                                If CStr(Node.InnerText).ToUpper.Trim = "TRUE" Then
+                                If Node.InnerText.ToUpper.Trim = "TRUE" Then
                                     Tag.Signed = True
                                 End If
                             Case XMLLH
-                                If CStr(Node.InnerText).ToUpper.Trim = "TRUE" Then
+                                If Node.InnerText.ToUpper.Trim = "TRUE" Then
                                     Tag.LH = True
                                 End If
                         End Select
