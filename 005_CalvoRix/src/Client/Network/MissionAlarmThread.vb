@@ -117,7 +117,7 @@ Public Class MissionAlarmThread : Inherits CalvoRix.Common.Threading.PollingThre
                 m.InvokeTimeOutCallBack() : mBlockOthersMissions = False : m.ToGarbage = True : m.Invalid = True : m.UpdateData = True : m.TimeOfResponse = Now
             End If
             'Elimino book
-            If CType(m, CalvoRix.Common.Network.ClientMission).ToGarbage Then Garbage.Add(m)
+            If m.ToGarbage Then Garbage.Add(m)
 
         Next
 

@@ -123,7 +123,7 @@ Public Class MissionThread
                 ' The value is in milliseconds. For example, UpdateEvery 1000 and a Header of 200
                 ' trigger a refresh once more than 1400 ms have passed since TimeOfResponse.
                 Dim TimeInSeconds As Double = Now.Subtract(Mission.TimeOfResponse).TotalMilliseconds
-                If TimeInSeconds > (Tag.UpdateEvery + CType(Tag.Source.Header, Long) * 2) Then
+                If TimeInSeconds > (Tag.UpdateEvery + Tag.Source.Header * 2) Then
                     ' Clearing Requested keeps the refresh out of response matching until the
                     ' mission is sent again.
                     Mission.ToUpdate = True

@@ -358,7 +358,7 @@ Namespace Client.SystemStructure
             mySource.FromAddress = ProgramBufferAddress
             ' The address range is inclusive: a 293-byte buffer at A covers A to A+292. The length
             ' comes from the buffer passed in, not from Mode.
-            mySource.ToAddress = CType(ProgramBufferAddress + Buffer.Length - 1, Int64)
+            mySource.ToAddress = ProgramBufferAddress + Buffer.Length - 1
 
             m = New WriteBufferMission(mySource, Buffer, OK, TimeOut)
             m.Tag = Me

@@ -345,7 +345,7 @@ Namespace Client.SystemStructure
         Public Function GetTagValue() As Double
             Dim nt As NumericTag = DirectCast(Me.GetMainTag, NumericTag)
             If IsValidValue() Then
-                GetTagValue = CDbl(nt.Value)
+                GetTagValue = nt.Value
             Else
                 GetTagValue = Double.NaN
             End If

@@ -125,7 +125,7 @@ Namespace Client.SystemStructure
         Public Overridable Function Details() As String
             Dim s As String
             s = "Tag:" & vbTab & Name & " (" & Description & ")" & vbCrLf
-            s &= "Polling:" & vbTab & vbTab & CInt(UpdateEvery) & " ms" & vbCrLf
+            s &= "Polling:" & vbTab & vbTab & UpdateEvery & " ms" & vbCrLf
             If HasSource() Then
                 If IsOPCItem Then
                     s &= "Source OPC:" & vbTab & vbTab & OPCItem & _
@@ -135,7 +135,7 @@ Namespace Client.SystemStructure
                         vbCrLf
                     ' The measured round trip is shown only for device sources; OPC items list
                     ' just the item name.
-                    s &= "Time:" & vbTab & vbTab & CLng(MillisecondsForUpdate) & " ms" & _
+                    s &= "Time:" & vbTab & vbTab & MillisecondsForUpdate & " ms" & _
                         vbCrLf
                 End If
             End If

@@ -167,7 +167,7 @@ Public Class UILogins
         If Me.lswLogins.SelectedItems.Count > 0 Then
             ' The login is looked up in the engine's collection, not in mLogins, to decide which
             ' dialog to open.
-            Login = CType(ClientEngine.Security.Logins.Item(Me.lswLogins.SelectedItems(0).Text), Login)
+            Login = ClientEngine.Security.Logins.Item(Me.lswLogins.SelectedItems(0).Text)
             If Not Login Is Nothing AndAlso Login.Developer Then
                 Login = ClientEngine.ModifyDeveloperLoginProperties(Me, Me.lswLogins.SelectedItems(0).Text)
                 If Login Is Nothing Then Exit Sub
@@ -188,7 +188,7 @@ Public Class UILogins
         Dim resp As DialogResult
         Dim Login As Login
         If Me.lswLogins.SelectedItems.Count > 0 Then
-            Login = CType(ClientEngine.Security.Logins.Item(Me.lswLogins.SelectedItems(0).Text), Login)
+            Login = ClientEngine.Security.Logins.Item(Me.lswLogins.SelectedItems(0).Text)
             If Not Login Is Nothing AndAlso Login.Developer = True Then
                 ' The last remaining developer login cannot be deleted.
                 If ClientEngine.Security.CountDeveloperLogins <= 1 Then

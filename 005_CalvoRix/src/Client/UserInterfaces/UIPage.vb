@@ -86,7 +86,7 @@ Public Class UIPage
         ' Middle and extra buttons do nothing.
         If e.Button = Windows.Forms.MouseButtons.Left Or e.Button = Windows.Forms.MouseButtons.Right Then
             For Each obj As SystemStructure.Icon In mPage.Icons
-                If CType(obj.UI, Object) Is CType(sender, Object) Then
+                If obj.UI Is sender Then
                     If e.Button = Windows.Forms.MouseButtons.Left Then
                         Me.MouseLeftOnIcon(obj)
                     End If
@@ -101,7 +101,7 @@ Public Class UIPage
 
     Private Sub DoubleClickOnIcon(ByVal sender As Object, ByVal e As EventArgs)
         For Each obj As SystemStructure.Icon In mPage.Icons
-            If CType(obj.UI, Object) Is CType(sender, Object) Then
+            If obj.UI Is sender Then
                 Me.DoubleClickOnIcon(obj)
                 Exit For
             End If
@@ -110,7 +110,7 @@ Public Class UIPage
 
     Private Sub MouseMoveOnIcon(ByVal sender As System.Object, ByVal e As MouseEventArgs)
         For Each obj As SystemStructure.Icon In mPage.Icons
-            If CType(obj.UI, Object) Is CType(sender, Object) Then
+            If obj.UI Is sender Then
                 Me.MouseMoveOnIcon(obj)
                 Exit For
             End If

@@ -143,10 +143,10 @@ Partial Public Class UIRunTimeCompensatorIconProperties
         Dim mission As WriteBufferMission
 
         NewAllOK = True
-        NewBasePoint = CDbl(Me.txtBasePoint.Value)
-        NewDeltaDX = CDbl(Me.txtDeltaDX.Value)
-        NewDeltaSX = CDbl(Me.txtDeltaSX.Value)
-        NewA = CDbl(txtA.Value)
+        NewBasePoint = Me.txtBasePoint.Value
+        NewDeltaDX = Me.txtDeltaDX.Value
+        NewDeltaSX = Me.txtDeltaSX.Value
+        NewA = txtA.Value
 
         ' The main tag must be a PICCompensatorTag, or the cast throws.
         PIDTag = CType(Me.IconLinked.GetMainTag, PICCompensatorTag)
@@ -238,23 +238,23 @@ Partial Public Class UIRunTimeCompensatorIconProperties
         ' Once the form is closing, nothing more is marshalled onto it. These callbacks hop to the
         ' UI thread through BeginInvoke.
         If mClosing = True Then Exit Sub
-        Me.BeginInvoke(Me.RunThreadSafeReadParametersOK, CType(New Object(0) {Mission}, Object()))
+        Me.BeginInvoke(Me.RunThreadSafeReadParametersOK, New Object(0) {Mission})
     End Sub
 
     Private Sub ReadParametersTimeOut(ByVal Mission As ClientMission)
         If mClosing = True Then Exit Sub
-        Me.BeginInvoke(Me.RunThreadSafeReadParametersTimeout, CType(New Object(0) {Mission}, Object()))
+        Me.BeginInvoke(Me.RunThreadSafeReadParametersTimeout, New Object(0) {Mission})
     End Sub
 
     Private Sub ReadInputOk(ByVal Mission As ClientMission)
         If mClosing = True Then Exit Sub
-        Me.BeginInvoke(Me.RunThreadSafeReadInputOK, CType(New Object(0) {Mission}, Object()))
+        Me.BeginInvoke(Me.RunThreadSafeReadInputOK, New Object(0) {Mission})
     End Sub
 
 
     Private Sub ReadInputTimeout(ByVal Mission As ClientMission)
         If mClosing = True Then Exit Sub
-        Me.BeginInvoke(Me.RunThreadSafeReadInputTimeout, CType(New Object(0) {Mission}, Object()))
+        Me.BeginInvoke(Me.RunThreadSafeReadInputTimeout, New Object(0) {Mission})
     End Sub
 
     Private Sub ThreadSafeReadParametersTimeout(ByVal Mission As ClientMission)

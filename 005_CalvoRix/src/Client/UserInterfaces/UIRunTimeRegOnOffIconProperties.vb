@@ -691,7 +691,7 @@ Public Class UIRunTimeRegOnOffIconProperties
 
                 Me.Height = lModifyFlag
 
-                lShowCompensation = CType(lRegTag.Compensation, Boolean)
+                lShowCompensation = lRegTag.Compensation
                 txtCompensation.Visible = lShowCompensation
             Else
                 ' Non-PIC tags have one differential box for all steps, no neutral zone column,
@@ -740,7 +740,7 @@ Public Class UIRunTimeRegOnOffIconProperties
                     mSteps = 4
                 End If
                 Me.Height = lModifyFlag
-                lShowCompensation = CType(lRegTag.Compensation, Boolean)
+                lShowCompensation = lRegTag.Compensation
                 txtCompensation.Visible = lShowCompensation
             End If
         End Set

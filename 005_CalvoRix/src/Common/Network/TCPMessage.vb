@@ -24,7 +24,7 @@ Namespace Common.Network
         End Function
 
         Overridable Function Details() As String
-            Details = ID.ToString.PadLeft(5, "0"c) + vbTab + Type + "(" + CType(TypeOfClient, TypeOfClients).ToString + ")"
+            Details = ID.ToString.PadLeft(5, "0"c) + vbTab + Type + "(" + TypeOfClient.ToString + ")"
         End Function
 
         Protected ReadOnly Property IDCounter() As Integer

@@ -10,7 +10,7 @@ Namespace Common.Network
         Public Buffer() As Byte
 
         Public Overrides Function Length() As Integer
-            Return MyBase.Length + CInt(Buffer.Length) + 2 * Source.Length
+            Return MyBase.Length + Buffer.Length + 2 * Source.Length
         End Function
         Public Overrides Function Details() As String
             Dim str As String

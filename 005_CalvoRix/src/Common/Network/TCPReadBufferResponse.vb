@@ -9,7 +9,7 @@ Namespace Common.Network
         Public TimeStamp As DateTime
 
         Public Overrides Function Length() As Integer
-            Return MyBase.Length + 2 * Source.Length + CInt(Buffer.Length) + 40
+            Return MyBase.Length + 2 * Source.Length + Buffer.Length + 40
         End Function
         Public Overrides Function Details() As String
             Dim str As String

@@ -28,7 +28,7 @@ Namespace Common.Network
             MyBase.New(TypeofClient)
         End Sub
         Public Overrides Function Length() As Integer
-            Return MyBase.Length + 2 * Source.Length + 4 + CInt(BufferToSend.Length)
+            Return MyBase.Length + 2 * Source.Length + 4 + BufferToSend.Length
         End Function
 
 #End Region

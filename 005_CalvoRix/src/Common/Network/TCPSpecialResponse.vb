@@ -8,7 +8,7 @@ Namespace Common.Network
         Public BufferReceived() As Byte
 
         Public Overrides Function Length() As Integer
-            Return MyBase.Length + 2 * Source.Length + CInt(BufferReceived.Length)
+            Return MyBase.Length + 2 * Source.Length + BufferReceived.Length
         End Function
 
 #Region "Constructors"

@@ -8,7 +8,7 @@ Namespace Common.Network
         Public Buffer() As Byte
 
         Public Overrides Function Length() As Integer
-            Return MyBase.Length + 2 * Source.Length + CInt(Buffer.Length)
+            Return MyBase.Length + 2 * Source.Length + Buffer.Length
         End Function
 
 #Region "Constructors"
