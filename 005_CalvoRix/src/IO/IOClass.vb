@@ -462,8 +462,6 @@ Public Class Device
                         Case "WriteBitMission"
                             Dim WriteBitMission As Server.Network.WriteBitMission = CType(ServerMission, Server.Network.WriteBitMission)
 
-                            ServerMission = CType(ServerMission, Common.Network.ServerMission)
-
                             BitNumber = WriteBitMission.NumberOfBit
                             Bit = WriteBitMission.BitStatus
                             Request = TypeName(ServerMission)
@@ -481,8 +479,6 @@ Public Class Device
                         Case "WriteBufferMission"
                             Dim WriteBufferMission As Server.Network.WriteBufferMission = CType(ServerMission, Server.Network.WriteBufferMission)
 
-                            ServerMission = CType(ServerMission, Common.Network.ServerMission)
-
                             Request = TypeName(ServerMission)
                             ID = ServerMission.ID
                             ClientID = ServerMission.IDOfClient
@@ -498,7 +494,6 @@ Public Class Device
 
                         Case "SpecialMission"
                             Dim SpecialMission As Server.Network.SpecialMission = CType(ServerMission, Server.Network.SpecialMission)
-                            ServerMission = CType(ServerMission, Common.Network.ServerMission)
 
                             Request = TypeName(ServerMission)
                             ID = ServerMission.ID
@@ -529,7 +524,6 @@ Public Class Device
                         Driver = GetDriver(Common.Network.Source.Parse(ServerMission.Source).Channel)
                         If Not Driver Is Nothing Then
                             Dim ReadBufferMission As Server.Network.ReadBufferMission = CType(ServerMission, Server.Network.ReadBufferMission)
-                            ServerMission = CType(ServerMission, Common.Network.ServerMission)
 
                             Request = TypeName(ServerMission)
                             ID = ServerMission.ID
