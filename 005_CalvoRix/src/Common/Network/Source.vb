@@ -114,9 +114,7 @@ Namespace Common.Network
 
         Function ToString() As String
 
-            Dim s As String
-            s = Machine + "\" + Server + "\" + Item
-            Return s
+            Return Machine + "\" + Server + "\" + Item
 
         End Function
 

@@ -12,9 +12,7 @@ Namespace Common.Network
             Return MyBase.Length + 2 * Source.Length + Buffer.Length + 40
         End Function
         Public Overrides Function Details() As String
-            Dim str As String
-            str = MyBase.Details & vbTab & Me.Source
-            Return str
+            Return MyBase.Details & vbTab & Me.Source
         End Function
 
 #Region "Constructors"

@@ -9,17 +9,12 @@ Public Class Client
     Public Connection As ClientConnection
     Public ReadOnly Property TimeOfConnection() As TimeSpan
         Get
-            Dim TimeDifference As TimeSpan = Now.Subtract(DateOfConnection)
-            Return TimeDifference
+            Return Now.Subtract(DateOfConnection)
         End Get
     End Property
     Public Shared Function ConvertToDate(ByVal t As TimeSpan) As String
-        Dim Return_ As String
-
         Dim hours As Integer = t.Hours + t.Days * 24
-        Return_ = hours.ToString.PadLeft(4, "0"c) + ":" + t.Minutes.ToString.PadLeft(2, "0"c) + ":" + t.Seconds.ToString.PadLeft(2, "0"c)
-
-        Return Return_
+        Return hours.ToString.PadLeft(4, "0"c) + ":" + t.Minutes.ToString.PadLeft(2, "0"c) + ":" + t.Seconds.ToString.PadLeft(2, "0"c)
     End Function
     Private Shared mIDCOunter As Integer
     Public Shared ReadOnly Property GetNewID() As Integer
