@@ -18,10 +18,10 @@ Public Class ModuloIcon
     ''' </summary>
     Public Overrides Function Clone() As Icon
         Dim doc As New Global.System.Xml.XmlDocument
-        Dim png As New ModuloIcon
+        Dim clon As New ModuloIcon
         Dim node As Global.System.Xml.XmlNode = CalvoRix.Client.Serializer.XmlSystemSerializer.SerializeIcon(doc, Me)
-        CalvoRix.Client.Serializer.XmlSystemSerializer.DeserializeModuloIcon(png, node.OuterXml)
-        Return png
+        CalvoRix.Client.Serializer.XmlSystemSerializer.DeserializeModuloIcon(clon, node.OuterXml)
+        Return clon
     End Function
     Public Sub New()
     End Sub
@@ -80,10 +80,10 @@ Public Class CompensatorIcon
     ''' </summary>
     Public Overrides Function Clone() As Icon
         Dim doc As New Global.System.Xml.XmlDocument
-        Dim png As New CompensatorIcon
+        Dim clon As New CompensatorIcon
         Dim node As Global.System.Xml.XmlNode = CalvoRix.Client.Serializer.XmlSystemSerializer.SerializeIcon(doc, Me)
-        CalvoRix.Client.Serializer.XmlSystemSerializer.DeserializeCompensatorIcon(png, node.OuterXml)
-        Return png
+        CalvoRix.Client.Serializer.XmlSystemSerializer.DeserializeCompensatorIcon(clon, node.OuterXml)
+        Return clon
     End Function
 End Class
 Public Class DataLoggerIcon
@@ -94,10 +94,10 @@ Public Class DataLoggerIcon
     ''' </summary>
     Public Overrides Function Clone() As Icon
         Dim doc As New Global.System.Xml.XmlDocument
-        Dim png As New DataLoggerIcon
+        Dim clon As New DataLoggerIcon
         Dim node As Global.System.Xml.XmlNode = CalvoRix.Client.Serializer.XmlSystemSerializer.SerializeIcon(doc, Me)
-        CalvoRix.Client.Serializer.XmlSystemSerializer.DeserializeDataLoggerIcon(png, node.OuterXml)
-        Return png
+        CalvoRix.Client.Serializer.XmlSystemSerializer.DeserializeDataLoggerIcon(clon, node.OuterXml)
+        Return clon
     End Function
 
     ''' <summary>

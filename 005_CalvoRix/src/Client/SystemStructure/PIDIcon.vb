@@ -62,10 +62,10 @@ Public Class PIDIcon
     ''' </summary>
     Public Overrides Function Clone() As Icon
         Dim doc As New Global.System.Xml.XmlDocument
-        Dim png As New PIDIcon
+        Dim clon As New PIDIcon
         Dim node As Global.System.Xml.XmlNode = CalvoRix.Client.Serializer.XmlSystemSerializer.SerializeIcon(doc, Me)
-        CalvoRix.Client.Serializer.XmlSystemSerializer.DeserializePIDIcon(png, node.OuterXml)
-        Return png
+        CalvoRix.Client.Serializer.XmlSystemSerializer.DeserializePIDIcon(clon, node.OuterXml)
+        Return clon
     End Function
 End Class
 End Namespace

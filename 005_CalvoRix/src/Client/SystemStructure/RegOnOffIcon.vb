@@ -64,10 +64,10 @@ Public Class RegOnOffIcon
     ''' </summary>
     Public Overrides Function Clone() As Icon
         Dim doc As New Global.System.Xml.XmlDocument
-        Dim png As New RegOnOffIcon
+        Dim clon As New RegOnOffIcon
         Dim node As Global.System.Xml.XmlNode = CalvoRix.Client.Serializer.XmlSystemSerializer.SerializeIcon(doc, Me)
-        CalvoRix.Client.Serializer.XmlSystemSerializer.DeserializeRegOnOffIcon(png, node.OuterXml)
-        Return png
+        CalvoRix.Client.Serializer.XmlSystemSerializer.DeserializeRegOnOffIcon(clon, node.OuterXml)
+        Return clon
     End Function
 
 End Class
