@@ -15,9 +15,9 @@ Public Class OPCServer
     Friend Server As Object
 
 
-    Public Sub Connect(ByVal a As String, ByVal b As String)
-        Server = CreateObject(a, b)
-        ServerName = a
+    Public Sub Connect(ByVal ProgID As String, ByVal Machine As String)
+        Server = CreateObject(ProgID, Machine)
+        ServerName = ProgID
         OPCGroups = New OPCGroups(Me)
     End Sub
 
