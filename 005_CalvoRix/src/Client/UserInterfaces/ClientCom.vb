@@ -37,12 +37,12 @@ Namespace Client.UserInterfaces
             ' mission's callback.
             mmission = Nothing
             ClientEngine.SendMission(mission)
-            Dim end2 As Boolean = False
+            Dim endread As Boolean = False
             ' Poll every 100 ms under the same lock the callbacks take. Read returns only after
             ' OkCallBack or FailCallBack has run.
-            While end2 = False
+            While endread = False
                 Monitor.Enter(Me)
-                end2 = mendread
+                endread = mendread
                 Monitor.Exit(Me)
                 Threading.Thread.Sleep(100)
             End While
