@@ -107,7 +107,7 @@ namespace RalroVio.Controls
                 if (Path != null) Path.Dispose();
                 Path = new GraphicsPath();
 
-                switch ((BlockShapes)m_blockShape)
+                switch (m_blockShape)
                 {
                     case BlockShapes.Box_1x3:
                         Rows = 1;

@@ -378,13 +378,13 @@ namespace RalroVio.Controls
 
 			if(StartFromPin == false)
 			{
-				double distance = Math.Pow((int)StartConnection.Wire[0].X - FirstPoint.X, 2) + Math.Pow((int)StartConnection.Wire[0].Y-FirstPoint.Y,2);
+				double distance = Math.Pow(StartConnection.Wire[0].X - FirstPoint.X, 2) + Math.Pow(StartConnection.Wire[0].Y-FirstPoint.Y,2);
 				double old_distance = distance;
 				int n = 0;
 				bool p_ok = false;
 				for(int i = 0;i < StartConnection.Wire.Length - 1;i++)
 				{
-					old_distance = Math.Pow((int)StartConnection.Wire[i].X - FirstPoint.X, 2) + Math.Pow((int)StartConnection.Wire[i].Y-FirstPoint.Y,2);
+					old_distance = Math.Pow(StartConnection.Wire[i].X - FirstPoint.X, 2) + Math.Pow(StartConnection.Wire[i].Y-FirstPoint.Y,2);
 					if(old_distance < distance)
 					{
 						n = i;

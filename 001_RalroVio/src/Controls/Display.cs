@@ -45,7 +45,7 @@ namespace RalroVio.Controls
 				ControlAreas();
 				int areanum = Areas.Length;
 				if (value < 0 ||  value >= areanum) return;
-				int nArea = (int)value;
+				int nArea = value;
 				if (!Areas[nArea].Enable) 
 					return;
 
@@ -81,7 +81,7 @@ namespace RalroVio.Controls
 				foreach (Control ctrl in Controls)
 				{
 					if (ctrl is NumericLinkText)
-						ctrl.BackColor = (Color)value;
+						ctrl.BackColor = value;
 				}
 			}
 			get
@@ -98,7 +98,7 @@ namespace RalroVio.Controls
 				foreach (Control ctrl in Controls)
 					{
 					   if (ctrl is NumericLinkText)
-						   ctrl.ForeColor = (Color)value;
+						   ctrl.ForeColor = value;
 					}
 			}
 			get

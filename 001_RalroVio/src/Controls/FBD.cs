@@ -2003,7 +2003,7 @@ namespace RalroVio.Controls
 			if (m_wiringConnection!=null)
 			{
 				m_wiringConnection.Clear();
-				((Diagram)this.Diagram).Connections.Remove(m_wiringConnection);
+				this.Diagram.Connections.Remove(m_wiringConnection);
 
 				if(m_wiringConnection.StartConnection!=null)
 				{

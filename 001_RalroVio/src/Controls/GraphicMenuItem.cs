@@ -284,7 +284,7 @@ namespace RalroVio.Controls
 
 				if(key1>=(int)Keys.F1 && key1<=(int)Keys.F12)
 				{
-					m_shortcut+="F"+((int)(key1-(int)Keys.F1+1)).ToString();
+					m_shortcut+="F"+(key1-(int)Keys.F1+1).ToString();
 				}
 				else
 				{

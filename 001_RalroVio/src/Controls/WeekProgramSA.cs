@@ -608,7 +608,7 @@ namespace RalroVio.Controls
 			this.DayBands.Clear();
             foreach (Band newband in mBands)
             {
-                eb = (Band)newband;
+                eb = newband;
                 dslt = eb.UI.GetStartTime;
                 dslv = eb.UI.GetStopTime;
                 if (Band.IsValidData(dslt, dslv))
