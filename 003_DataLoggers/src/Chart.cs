@@ -219,10 +219,10 @@ namespace DataLoggers
                 Track t = SelectTrack;
                 for (int i = 0; i < t.Points.Count; i++)
                 {
-                    PointF thispoint = (PointF)t[i];
+                    PointF thispoint = t[i];
                     PointF prevpoint = (PointF)Point.Empty;
                     if (i > 0)
-                        prevpoint = (PointF)t[i - 1];
+                        prevpoint = t[i - 1];
                     if (thispoint.X == value)
                     {
                         CurrentIndex = i;
@@ -1927,8 +1927,8 @@ namespace DataLoggers
             // or NaN.
             X = (float)(1 / xscale) * (e.X - m_chartRectangle.Left) + m_XminValue;
             if (Single.IsInfinity(X) || Single.IsNaN(X)) return;
-            Y1 = -(float)(1 / yscale) * (e.Y - m_chartRectangle.Bottom) + (float)m_Y1minValue;
-            Y2 = -(float)(1 / yscale2) * (e.Y - m_chartRectangle.Bottom) + (float)m_Y2minValue;
+            Y1 = -(float)(1 / yscale) * (e.Y - m_chartRectangle.Bottom) + m_Y1minValue;
+            Y2 = -(float)(1 / yscale2) * (e.Y - m_chartRectangle.Bottom) + m_Y2minValue;
             // The event is raised only while the pointer is inside the plot area. It reports X
             // together with the value on each Y axis.
             if (MoveOnChart != null && m_chartRectangle.Contains(e.X, e.Y))
@@ -2027,10 +2027,10 @@ namespace DataLoggers
                 float xmax = (float)(1 / xscale) * (x2 - m_chartRectangle.Left) + m_XminValue;
                 // Screen Y grows downward, so the lower edge of the drag (y2) gives the data
                 // minimum and the upper edge (y1) gives the maximum.
-                float y1min = -(float)(1 / yscale) * (y2 - m_chartRectangle.Bottom) + (float)m_Y1minValue;
-                float y1max = -(float)(1 / yscale) * (y1 - m_chartRectangle.Bottom) + (float)m_Y1minValue;
-                float y2min = -(float)(1 / yscale2) * (y2 - m_chartRectangle.Bottom) + (float)m_Y2minValue;
-                float y2max = -(float)(1 / yscale2) * (y1 - m_chartRectangle.Bottom) + (float)m_Y2minValue;
+                float y1min = -(float)(1 / yscale) * (y2 - m_chartRectangle.Bottom) + m_Y1minValue;
+                float y1max = -(float)(1 / yscale) * (y1 - m_chartRectangle.Bottom) + m_Y1minValue;
+                float y2min = -(float)(1 / yscale2) * (y2 - m_chartRectangle.Bottom) + m_Y2minValue;
+                float y2max = -(float)(1 / yscale2) * (y1 - m_chartRectangle.Bottom) + m_Y2minValue;
                 // A drag that is reversed or has no size leaves that axis unchanged, so only a
                 // drag toward the lower right zooms in.
                 if (xmax > xmin)

@@ -651,7 +651,7 @@ namespace DataLoggers
             try
             {
                 t = new DateTime(
-                    (int)2000 + buffer[index + 5],
+                    2000 + buffer[index + 5],
                     (int)buffer[index + 4],
                     (int)buffer[index + 3],
                     (int)buffer[index + 2],

@@ -183,8 +183,8 @@ namespace DataLoggers
 			
 			m_sum  += y   * (x - x0);
 			m_sum2 += y*y * (x - x0);
-			if (y < Min) Min = (float)y;
-			if (y > Max) Max = (float)y;
+			if (y < Min) Min = y;
+			if (y > Max) Max = y;
 			
 			float XT = LimitMaxX - LimitMinX;
 			// A zero X span, such as every point at the same X, would divide by zero, so Avg and

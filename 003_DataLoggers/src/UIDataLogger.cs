@@ -841,7 +841,7 @@ namespace DataLoggers
              tlsProgress.Value = 0;
              if (lswData.Items.Count > 0)
              {
-                 lswData.Items[((ListView)lswData).Items.Count - 1].EnsureVisible();//mi posiziono sull'ultimo elemento, utile durante il lungo caricamento
+                 lswData.Items[lswData.Items.Count - 1].EnsureVisible();//mi posiziono sull'ultimo elemento, utile durante il lungo caricamento
              }
             
              // mRecords keeps every record whatever the filter, so FillList can rebuild the list
