@@ -456,7 +456,7 @@ namespace LorleLor.IO
                }
                else
                {
-                  size= (int)Marshal.ReadInt32(pinfo, 4);
+                  size= Marshal.ReadInt32(pinfo, 4);
                   Marshal.FreeHGlobal(pinfo);
                   pinfo = IntPtr.Zero;
                }      
