@@ -41,7 +41,7 @@ namespace RalroVio.Controls
 		protected override void WndProc(ref Message m)
 		{
 			base.WndProc(ref m);
-			if (m.Msg == 0x000F && m_borderStyle == BorderStyle.FixedSingle)	// WM_PAINT
+			if (m.Msg == WindowsMessages.WM_PAINT && m_borderStyle == BorderStyle.FixedSingle)
 				using (Graphics g = CreateGraphics())
 				using (Pen p = new Pen(m_borderColor))
 					g.DrawRectangle(p, 0, 0, Width - 1, Height - 1);

@@ -656,8 +656,8 @@ namespace RalroVio.Controls
 				return;
 			}
 			
-			// 0xF is WM_PAINT. The base paints first so the border is drawn on top of it.
-			if(m.Msg==0xf)
+			// On WM_PAINT the base paints first so the border is drawn on top of it.
+			if(m.Msg==WindowsMessages.WM_PAINT)
 			{
 				base.WndProc(ref m);
 				Graphics g=CreateGraphics();

@@ -126,7 +126,7 @@ namespace RalroVio.Controls
 			{
 				// WM_PAINT: the default painting runs first, then the whole client area is painted
 				// over with the flat border, gradient button and selected text.
-				case 0x000F:
+				case WindowsMessages.WM_PAINT:
 				{
 					base.WndProc(ref m);
 					using(SolidBrush sb=new SolidBrush(BackColor))	gc.FillRectangle(sb,ClientRectangle);
@@ -150,13 +150,13 @@ namespace RalroVio.Controls
 				}
 				// WM_NCPAINT: after default handling, messages 0x0014 and 0x0318 are sent with
 				// device contexts, and the result reports the message as handled.
-				case 0x0085:
+				case WindowsMessages.WM_NC_PAINT:
 				{
 					base.WndProc(ref m);
-					SendMessage(Handle,0x0014,HDC,0);
+					SendMessage(Handle,WindowsMessages.WM_ERASEBKGND,HDC,0);
 					Graphics g=CreateGraphics();
 					IntPtr hdc=g.GetHdc();
-					SendMessage(Handle,0x0318,hdc,0);
+					SendMessage(Handle,WindowsMessages.WM_PRINTCLIENT,hdc,0);
 					g.ReleaseHdc(hdc);
 					g.Dispose();
 					m.Result=(IntPtr)1;
