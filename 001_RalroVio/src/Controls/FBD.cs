@@ -2072,7 +2072,7 @@ namespace RalroVio.Controls
 			{
 				// Coordinates are reported in 18-unit cells, twice GRID_STEP, and never below 0.
 				// For example, y=40 gives 2.
-				this.CoordinateChange(new MouseEventArgs(e.Button,e.Clicks,Math.Max(x/18,0),Math.Max(y/18,0),e.Delta));
+				this.CoordinateChange(new MouseEventArgs(e.Button,e.Clicks,Math.Max(x/Drawable.BLOCK_SIZE,0),Math.Max(y/Drawable.BLOCK_SIZE,0),e.Delta));
 			}
 		}
 		protected override void OnMouseDown(MouseEventArgs e)

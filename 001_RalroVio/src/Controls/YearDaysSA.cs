@@ -130,8 +130,7 @@ namespace RalroVio.Controls
                 txtDay[i].Digits=2;
             }
 
-            // 6 equals HOLIDAYS, the length of these arrays.
-            for (i = 0; i < 6; i++)
+            for (i = 0; i < HOLIDAYS; i++)
             {
                 txtStartDay[i] = new NumericLinkText();
                 txtStartMonth[i] = new NumericLinkText();
