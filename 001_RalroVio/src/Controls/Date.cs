@@ -28,8 +28,7 @@ namespace RalroVio.Controls
 			DateTime a1 = new DateTime(2000, a.Month, a.Day, 12, 0, 0, 0);
 			DateTime b1 = new DateTime(2000, b.Month, b.Day, 12, 0, 0, 0);
 
-			int retVal = DateTime.Compare(a1, b1);
-			return retVal;
+			return DateTime.Compare(a1, b1);
 		}
 
 		public TimeSpan Subtract(Date a)
