@@ -521,7 +521,7 @@ namespace RalroVio.Controls
 				case Filters.ONLYTEXT:
 					// 8 is Backspace and 176 is the degree sign. The range '0' to ':' also admits
 					// the colon, and '@' to 'Z' also admits '@'.
-					if(e.KeyChar== 8 ||
+					if(e.KeyChar== AsciiKeys.BACKSPACE ||
 						e.KeyChar >= '0' & e.KeyChar <= ':'	||
 						e.KeyChar >= '@' & e.KeyChar <= 'Z'	||
 						e.KeyChar >= 'a' & e.KeyChar <= 'z'	||
@@ -530,7 +530,7 @@ namespace RalroVio.Controls
 					break;
 
 				case Filters.MATHEXPRESSION:
-					if(e.KeyChar== 8 ||
+					if(e.KeyChar== AsciiKeys.BACKSPACE ||
 						e.KeyChar >= '0' & e.KeyChar <= ':'	||
 						e.KeyChar >= '@' & e.KeyChar <= 'Z'	||
 						e.KeyChar >= 'a' & e.KeyChar <= 'z'	||
@@ -544,7 +544,7 @@ namespace RalroVio.Controls
 					break;
 
 				case Filters.FILE_NAME:
-					if(e.KeyChar== 8 ||
+					if(e.KeyChar== AsciiKeys.BACKSPACE ||
 						e.KeyChar >= '0' & e.KeyChar <= ':'	||
 						e.KeyChar >= '@' & e.KeyChar <= 'Z'	||
 						e.KeyChar >= 'a' & e.KeyChar <= 'z'	||
@@ -553,7 +553,7 @@ namespace RalroVio.Controls
 					break;
 
 				case Filters.VARIABLE_NAME:
-					if(e.KeyChar== 8 ||
+					if(e.KeyChar== AsciiKeys.BACKSPACE ||
 						e.KeyChar >= '0' & e.KeyChar <= ':'	||
 						e.KeyChar >= '@' & e.KeyChar <= 'Z'	||
 						e.KeyChar >= 'a' & e.KeyChar <= 'z'	||
@@ -562,7 +562,7 @@ namespace RalroVio.Controls
 					break;
 
 				case Filters.TELEPHONE_NUMBER:
-					if(e.KeyChar== 8 ||
+					if(e.KeyChar== AsciiKeys.BACKSPACE ||
 						e.KeyChar >= '0' & e.KeyChar <= ':'	||
 						e.KeyChar == ','					||
 						e.KeyChar == '+')
@@ -572,7 +572,7 @@ namespace RalroVio.Controls
 				case Filters.UINTEGER_NUMBER:
 				case Filters.USHORT_NUMBER:
 				case Filters.BYTE_NUMBER:
-					if(e.KeyChar== 8 ||
+					if(e.KeyChar== AsciiKeys.BACKSPACE ||
 						e.KeyChar >= '0' & e.KeyChar <= ':')
 						e.Handled=false;
 					break;
@@ -580,45 +580,45 @@ namespace RalroVio.Controls
 				case Filters.INTEGER_NUMBER:
 				case Filters.SHORT_NUMBER:
 				case Filters.SBYTE_NUMBER:
-					if(e.KeyChar== 8 || e.KeyChar=='-' ||
+					if(e.KeyChar== AsciiKeys.BACKSPACE || e.KeyChar=='-' ||
 						e.KeyChar >= '0' & e.KeyChar <= ':')
 						e.Handled=false;
 					break;
 
 				case Filters.REAL_NUMBER:
 				case Filters.DOUBLE_NUMBER:
-					if(e.KeyChar== 8 || e.KeyChar=='-'|| e.KeyChar=='.' ||
+					if(e.KeyChar== AsciiKeys.BACKSPACE || e.KeyChar=='-'|| e.KeyChar=='.' ||
 						e.KeyChar >= '0' & e.KeyChar <= ':')
 						e.Handled=false;
 					break;
 
 				case Filters.DOUBLE_POSITIVENUMBER:
 				case Filters.REAL_POSITIVENUMBER:
-					if(e.KeyChar== 8 || e.KeyChar=='.' ||
+					if(e.KeyChar== AsciiKeys.BACKSPACE || e.KeyChar=='.' ||
 						e.KeyChar >= '0' & e.KeyChar <= ':')
 						e.Handled=false;
 					break;
 
 				case Filters.SIGNEDINT_NUMBERTABLE:
-					if(e.KeyChar== 8 || e.KeyChar=='-' || e.KeyChar==';' ||
+					if(e.KeyChar== AsciiKeys.BACKSPACE || e.KeyChar=='-' || e.KeyChar==';' ||
 						e.KeyChar >= '0' & e.KeyChar <= ':')
 						e.Handled=false;
 					break;
 
 				case Filters.UNSIGNEDINT_NUMBERTABLE:
-					if(e.KeyChar== 8 || e.KeyChar==';' ||
+					if(e.KeyChar== AsciiKeys.BACKSPACE || e.KeyChar==';' ||
 						e.KeyChar >= '0' & e.KeyChar <= ':')
 						e.Handled=false;
 					break;
 
 				case Filters.REAL_NUMBERTABLE:
-					if(e.KeyChar== 8 || e.KeyChar=='-' || e.KeyChar=='.' || e.KeyChar==';' ||
+					if(e.KeyChar== AsciiKeys.BACKSPACE || e.KeyChar=='-' || e.KeyChar=='.' || e.KeyChar==';' ||
 						e.KeyChar >= '0' & e.KeyChar <= ':')
 						e.Handled=false;
 					break;
 
 				case Filters.HEX_NUMBER:
-					if(e.KeyChar== 8 ||
+					if(e.KeyChar== AsciiKeys.BACKSPACE ||
 						e.KeyChar >= '0' & e.KeyChar <= ':'	||
 						e.KeyChar >= '@' & e.KeyChar <= 'F'	||
 						e.KeyChar >= 'a' & e.KeyChar <= 'f')
@@ -627,7 +627,7 @@ namespace RalroVio.Controls
 
 				case Filters.BINARY_NUMBER:
 				case Filters.TRUEFALSE_NUMBER:
-					if(e.KeyChar== 8 || e.KeyChar >= '0' & e.KeyChar <= '1')
+					if(e.KeyChar== AsciiKeys.BACKSPACE || e.KeyChar >= '0' & e.KeyChar <= '1')
 						e.Handled=false;
 					break;
 			}
@@ -640,7 +640,7 @@ namespace RalroVio.Controls
 				e.Handled=true;
 			}
 			// 27 is the Escape character.
-			if(e.KeyChar== 27 && EscPress != null)
+			if(e.KeyChar== AsciiKeys.ESC && EscPress != null)
 			{
 				EscPress(this,new EventArgs());
 				e.Handled=true;
