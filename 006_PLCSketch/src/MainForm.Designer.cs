@@ -192,7 +192,7 @@ namespace PLCSketch
             tlbDebug.AutoSize = false;
             tlbDebug.Width = 300;
             tlbDebug.ButtonClick += new ToolBarButtonClickEventHandler(tlbDebug_ButtonClick);
-            // The debug bar's reset and diagnostic buttons have handlers of their own (MainForm.21).
+            // The debug bar's reset and diagnostic buttons have handlers of their own (MainForm.GraphDebug).
             tlbDebug.ButtonClick += delegate(object s, ToolBarButtonClickEventArgs e)
             {
                 if (e.Button == tlbReset) btnReset_Click(s, e);
@@ -286,8 +286,8 @@ namespace PLCSketch
             // found at the columns' own places: the four, side by side, show them unscrolled).
             foreach (ListView lv in new ListView[] { lswADCs, lswDACs, lswDIs, lswDOs })
                 for (int i = 0; i < 5; i++) lv.Columns.Add("", new int[] { 50, 40, 40, 30, 100 }[i]);
-            // The watch lists show name, remark, type, address, value, hex and EU (MainForm.12); debug edits the
-            // value and hex cells, found at the columns' own places (MainForm.16).
+            // The watch lists show name, remark, type, address, value, hex and EU (MainForm.DebugLists); debug edits the
+            // value and hex cells, found at the columns' own places (MainForm.WatchEditing).
             foreach (ListView lv in new ListView[] { lswWatches, lswPropertyWatches })
                 for (int i = 0; i < 7; i++) lv.Columns.Add(new string[] { "Name", "Remark", "Type", "Address", "Value", "Hex", "EU" }[i], new int[] { 50, 25, 25, 50, 45, 60, 40 }[i]);
             tab.Controls.AddRange(new Control[] { tabOutput, tabActivities });
@@ -299,8 +299,8 @@ namespace PLCSketch
             toolsBottomContainer.Panel1.Controls.Add(plcGraphDebug);
             plcGraphDebug.Dock = DockStyle.Left;
             plcGraphDebug.Width = 140;
-            // Beside the controller's picture (its CPU and four slots at scale 0.42, MainForm.9) the watches, read while
-            // this page shows (MainForm.20); under both the board picked in the picture (MainForm.21). The block's
+            // Beside the controller's picture (its CPU and four slots at scale 0.42, MainForm.Explorer) the watches, read while
+            // this page shows (MainForm.ForcingAndRefill); under both the board picked in the picture (MainForm.GraphDebug). The block's
             // properties are watched on the Block Properties page, read while it shows.
             foreach (Control c in new Control[] { txtBoardName, txtBoardIO, lswWatches })
                 toolsBottomContainer.Panel1.Controls.Add(c);
@@ -309,7 +309,7 @@ namespace PLCSketch
             lswWatches.Dock = DockStyle.Fill;
             lswWatches.BringToFront();
             // Under Mono a list's own item area covers a control shown in it: the editors MainForm's constructor puts
-            // in the lists, shown over a cell by a click (MainForm.16/17), are put back on top of it as they show.
+            // in the lists, shown over a cell by a click (MainForm.WatchEditing/.OutputEditing), are put back on top of it as they show.
             EventHandler onTop = null;
             onTop = delegate(object s, EventArgs e)
             {
@@ -327,7 +327,7 @@ namespace PLCSketch
             tabBlockProperties.Controls.Add(lswPropertyWatches);
             foreach (Control c in new Control[] { lswADCs, lswDACs, lswDIs, lswDOs })
                 panDebug.Controls.Add(c);
-            // The ADC, DAC, DI and DO lists side by side; a right click on an output opens its forcing menu (MainForm.20).
+            // The ADC, DAC, DI and DO lists side by side; a right click on an output opens its forcing menu (MainForm.ForcingAndRefill).
             lswADCs.Dock = DockStyle.Fill;
             lswDACs.Dock = lswDIs.Dock = lswDOs.Dock = DockStyle.Right;
             panDebug.Resize += delegate { lswDACs.Width = lswDIs.Width = lswDOs.Width = panDebug.Width / 4; };
@@ -352,7 +352,7 @@ namespace PLCSketch
                 panLeft.Controls.Add(p);
             }
             // The explorer on top, then the favourites; the library (or the supervision tree)
-            // fills what the open window's panels leave (MainForm.9 docks it to fill).
+            // fills what the open window's panels leave (MainForm.Explorer docks it to fill).
             panLeft.Controls.Add(trwFavourites);
             panLeft.Controls.Add(new Splitter { Dock = DockStyle.Top });
             panLeft.Controls.Add(trwExplorer);
@@ -752,7 +752,7 @@ namespace PLCSketch
             m_mnuArrangeIcons = new GraphicMenuItem("Arrange Icons", null, SystemInformation.MenuFont);
             m_mnuArrangeIcons.Click += new EventHandler(m_mnuWindows_Click);
             m_mnuWindow.MenuItems.Add(m_mnuArrangeIcons);
-            // The synoptic editor's zoom (MainForm.11 checks the one the active synoptic shows).
+            // The synoptic editor's zoom (MainForm.WindowsAndRunStop checks the one the active synoptic shows).
             GraphicMenuItem menuZoom = new GraphicMenuItem("Zoom", null, SystemInformation.MenuFont);
             m_mnuWindow.MenuItems.Add(menuZoom);
             MenuItem[] zooms = { mnu_SynopticZoom50, mnu_SynopticZoom75, mnu_SynopticZoom100, mnu_SynopticZoom150, mnu_SynopticZoom200 };

@@ -7,7 +7,7 @@ namespace PLCSketch
 {
     // The main window's designer field block (written from the MainForm files that use them), and
     // the constructor App.Main calls with the command line: a project file named there is opened
-    // once the window is up (marg, MainForm.20).
+    // once the window is up (marg, MainForm.ForcingAndRefill).
     public partial class MainForm
     {
         public MainForm(string[] args) : this()

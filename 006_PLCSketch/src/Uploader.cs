@@ -6,8 +6,8 @@ using LorleLor.Serialization;
 namespace PLCSketch
 {
     /// <summary>
-    /// Downloads the compiled HEX images to the controllers (written from its callers: MainForm.10's
-    /// download of one or all controllers after UploadConfigurationForm, MainForm.12's calibration
+    /// Downloads the compiled HEX images to the controllers (written from its callers: MainForm.ProgramsAndDebugBar's
+    /// download of one or all controllers after UploadConfigurationForm, MainForm.DebugLists's calibration
     /// ("farm") block, MainForm.PLC's check that reads the linker symbols). Each image goes to flash
     /// the way MainForm.plcmenu writes a configuration: the controller's OS and scheduler stopped,
     /// the 1024-byte pages under the image erased, the image written, the controller reset. The

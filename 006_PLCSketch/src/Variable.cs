@@ -363,7 +363,7 @@ namespace PLCSketch
 			ROM = 3,
 			SHARED = 4,
 			FIXED = 5,
-			// Compared by the explorer's variable lists (MainForm.5); nothing here gives a variable this type.
+			// Compared by the explorer's variable lists (MainForm.ResourcesAndLibraries); nothing here gives a variable this type.
 			CONTEXT = 6
 		}
 		#endregion

@@ -5,8 +5,8 @@ namespace PLCSketch
     using System.Windows.Forms;
 
     /// <summary>
-    /// Editor window of a C program (written from its callers, MainForm.10 which opens it as an
-    /// MDI child and MainForm.9 which finds it by Program): the program's code, kept in the program
+    /// Editor window of a C program (written from its callers, MainForm.ProgramsAndDebugBar which opens it as an
+    /// MDI child and MainForm.Explorer which finds it by Program): the program's code, kept in the program
     /// as it is typed and saved with it.
     /// </summary>
     public class UICProgram : Form

@@ -85,7 +85,7 @@ namespace Embedded.Tests.PLCSketchModel
             }
         }
 
-        // The HEX file read back as MainForm.11 reads it: address -> byte.
+        // The HEX file read back as MainForm.WindowsAndRunStop reads it: address -> byte.
         static Hashtable ReadHex(string file)
         {
             Hashtable bytes = new Hashtable();
