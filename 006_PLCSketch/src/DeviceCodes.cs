@@ -29,7 +29,7 @@ namespace PLCSketch
     }
 
     /// <summary>
-    /// Memory of a PLC read by its panel's info page (PLC.4): the OS version is the 3 bytes at
+    /// Memory of a PLC read by its panel's info page (PLC.DiagnosticDisplay): the OS version is the 3 bytes at
     /// 0xFFF0 (as MainForm.PLC reads it), the program version the first 4 bytes of the versions
     /// buffer (CONFIGURATIONBUFFERVERSIONS_ADDRESS of PLC.CreateDefaultLinkerFile, 1F200).
     /// The upload command byte has no address in any file: it takes the byte after the versions block.
