@@ -578,7 +578,7 @@ namespace PLCSketch
 			// This block comes from CreateLibrary and not from a VariableBlock built on a pin
 			// list. Only Bool gets an address with a ":0" suffix; the other types get the address
 			// with no suffix.
-			d.AddBlock((Block) FixedCustomAddressBlock.CreateLibrary(Pin.Types.Bool,name,"000000H:0",0,0,true));
+			d.AddBlock(FixedCustomAddressBlock.CreateLibrary(Pin.Types.Bool,name,"000000H:0",0,0,true));
 			d.ImageIndex=4;
 			// Here the name is added to the list before Save; because the catch around the listing
 			// is empty, the order of these two lines does not change what ends up in sort.txt.
@@ -590,7 +590,7 @@ namespace PLCSketch
 			name="Byte";
 			// The pin types passed in this block are used as they stand; the file name is taken
 			// from the literal name and not from the type.
-			d.AddBlock((Block) FixedCustomAddressBlock.CreateLibrary(Pin.Types.BoolConst,name,"000000H",0,0,true));
+			d.AddBlock(FixedCustomAddressBlock.CreateLibrary(Pin.Types.BoolConst,name,"000000H",0,0,true));
 			d.ImageIndex=5;
 			initialize.Add(name);
 			d.Save(sharedfolder.FullName+"\\"+name+".lib");
@@ -598,7 +598,7 @@ namespace PLCSketch
 			// Create fixed sbyte variables
 			d=new Diagram();
 			name="Signed Byte";
-			d.AddBlock((Block) FixedCustomAddressBlock.CreateLibrary(Pin.Types.BoolParam,name,"000000H",0,0,true));
+			d.AddBlock(FixedCustomAddressBlock.CreateLibrary(Pin.Types.BoolParam,name,"000000H",0,0,true));
 			d.ImageIndex=6;
 			initialize.Add(name);
 			d.Save(sharedfolder.FullName+"\\"+name+".lib");
@@ -606,7 +606,7 @@ namespace PLCSketch
 			// Create fixed word variables
 			d=new Diagram();
 			name="Short";
-			d.AddBlock((Block) FixedCustomAddressBlock.CreateLibrary(Pin.Types.Word,name,"000000H",0,0,true));
+			d.AddBlock(FixedCustomAddressBlock.CreateLibrary(Pin.Types.Word,name,"000000H",0,0,true));
 			d.ImageIndex=7;
 			initialize.Add(name);
 			d.Save(sharedfolder.FullName+"\\"+name+".lib");
@@ -614,7 +614,7 @@ namespace PLCSketch
 			// Create fixed uword variables
 			d=new Diagram();
 			name="Unsigned Short";
-			d.AddBlock((Block) FixedCustomAddressBlock.CreateLibrary(Pin.Types.UWord,name,"000000H",0,0,true));
+			d.AddBlock(FixedCustomAddressBlock.CreateLibrary(Pin.Types.UWord,name,"000000H",0,0,true));
 			d.ImageIndex=8;
 			initialize.Add(name);
 			d.Save(sharedfolder.FullName+"\\"+name+".lib");
@@ -622,7 +622,7 @@ namespace PLCSketch
 			// Create fixed int variables
 			d=new Diagram();
 			name="Int";
-			d.AddBlock((Block) FixedCustomAddressBlock.CreateLibrary(Pin.Types.Int,name,"000000H",0,0,true));
+			d.AddBlock(FixedCustomAddressBlock.CreateLibrary(Pin.Types.Int,name,"000000H",0,0,true));
 			d.ImageIndex=9;
 			initialize.Add(name);
 			d.Save(sharedfolder.FullName+"\\"+name+".lib");
@@ -630,7 +630,7 @@ namespace PLCSketch
 			// Create fixed uint variables
 			d=new Diagram();
 			name="Unsigned Int";
-			d.AddBlock((Block) FixedCustomAddressBlock.CreateLibrary(Pin.Types.UInt,name,"000000H",0,0,true));
+			d.AddBlock(FixedCustomAddressBlock.CreateLibrary(Pin.Types.UInt,name,"000000H",0,0,true));
 			d.ImageIndex=10;
 			initialize.Add(name);
 			d.Save(sharedfolder.FullName+"\\"+name+".lib");
@@ -638,7 +638,7 @@ namespace PLCSketch
 			// Create fixed long variables
 			d=new Diagram();
 			name="Long";
-			d.AddBlock((Block) FixedCustomAddressBlock.CreateLibrary(Pin.Types.Long,name,"000000H",0,0,true));
+			d.AddBlock(FixedCustomAddressBlock.CreateLibrary(Pin.Types.Long,name,"000000H",0,0,true));
 			d.ImageIndex=11;
 			initialize.Add(name);
 			d.Save(sharedfolder.FullName+"\\"+name+".lib");
@@ -646,7 +646,7 @@ namespace PLCSketch
 			// Create fixed ulong variables
 			d=new Diagram();
 			name="Unsigned Long";
-			d.AddBlock((Block) FixedCustomAddressBlock.CreateLibrary(Pin.Types.ULong,name,"000000H",0,0,true));
+			d.AddBlock(FixedCustomAddressBlock.CreateLibrary(Pin.Types.ULong,name,"000000H",0,0,true));
 			d.ImageIndex=12;
 			initialize.Add(name);
 			d.Save(sharedfolder.FullName+"\\"+name+".lib");
@@ -654,7 +654,7 @@ namespace PLCSketch
 			// Create fixed float variables
 			d=new Diagram();
 			name="Float";
-			d.AddBlock((Block) FixedCustomAddressBlock.CreateLibrary(Pin.Types.Float,name,"000000H",0,0,true));
+			d.AddBlock(FixedCustomAddressBlock.CreateLibrary(Pin.Types.Float,name,"000000H",0,0,true));
 			d.ImageIndex=13;
 			initialize.Add(name);
 			d.Save(sharedfolder.FullName+"\\"+name+".lib");
