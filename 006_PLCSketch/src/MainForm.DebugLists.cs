@@ -108,7 +108,7 @@ namespace PLCSketch
 
         void lswWatches_KeyDown(object sender, KeyEventArgs e)
         {
-            if (((ListView)lswWatches).SelectedItems.Count > 0 && e.KeyCode == Keys.Delete)
+            if (lswWatches.SelectedItems.Count > 0 && e.KeyCode == Keys.Delete)
             {
                 PLC plc = GetCurrentPLC();
                 if (plc != null)
@@ -116,9 +116,9 @@ namespace PLCSketch
                     // The watch list is shared with the debug polling, so removal from the PLC and
                     // the list view happens under DebugSemaphore.
                     Monitor.Enter(DebugSemaphore);
-                    plc.Watches.Remove(((ListView)lswWatches).SelectedItems[0].Tag);
-                    ((ListView)lswWatches).SelectedItems[0].Remove();
-                    ((Control)txtWatchModifier).Visible = false;
+                    plc.Watches.Remove(lswWatches.SelectedItems[0].Tag);
+                    lswWatches.SelectedItems[0].Remove();
+                    txtWatchModifier.Visible = false;
                     Monitor.Exit(DebugSemaphore);
                 }
             }
@@ -312,12 +312,12 @@ namespace PLCSketch
         internal void FillIOs(PLC plc)
         {
             lswADCs.Items.Clear();
-            ((ListView)lswDACs).Items.Clear();
+            lswDACs.Items.Clear();
             lswDIs.Items.Clear();
             m_ADCs.Clear();
             m_DACs.Clear();
             m_DOs.Clear();
-            ((ListView)lswDOs).Items.Clear();
+            lswDOs.Items.Clear();
             m_DIs.Clear();
 
             foreach (ADC o in plc.Boards.ADCs)
@@ -357,7 +357,7 @@ namespace PLCSketch
                 data[3].Text = "-";
                 data[4].Text = o.Remark;
                 ListViewItem item = new ListViewItem(data, 0);
-                ((ListView)lswDACs).Items.Add(item);
+                lswDACs.Items.Add(item);
                 m_DACs.Add(o);
                 item.Tag = o;
             }
@@ -378,7 +378,7 @@ namespace PLCSketch
                 data[3].Text = "-";
                 data[4].Text = o.Remark;
                 ListViewItem item = new ListViewItem(data, 0);
-                ((ListView)lswDOs).Items.Add(item);
+                lswDOs.Items.Add(item);
                 m_DOs.Add(o);
                 item.Tag = o;
             }
@@ -402,7 +402,7 @@ namespace PLCSketch
 
         internal void FillAlarms(PLC plc)
         {
-            ((ListView)lswAlarms).Items.Clear();
+            lswAlarms.Items.Clear();
 
             int idxalarm = 0;
             plc.DebugAlarm = false;
@@ -443,7 +443,7 @@ namespace PLCSketch
                         item.Tag = var;
                         item.ForeColor = System.Drawing.Color.Black;
                         item.BackColor = SystemColors.Window;
-                        ((ListView)lswAlarms).Items.Add(item);
+                        lswAlarms.Items.Add(item);
                     }
                     // The index advances for every alarm variable, listed or not, to stay aligned
                     // with DebugAlarms.
@@ -454,7 +454,7 @@ namespace PLCSketch
 
         internal void FillPower(PLC plc)
         {
-            ((ListView)lswLogs).Items.Clear();
+            lswLogs.Items.Clear();
             m_powersample = 0;
             // The power log always shows five rows, numbered 0 to 4, filled with a reading
             // placeholder until samples arrive.
@@ -474,14 +474,14 @@ namespace PLCSketch
                 data[4].Text = App.Resources.GetString("STRING_READING");
 
                 ListViewItem item = new ListViewItem(data, 0);
-                ((ListView)lswLogs).Items.Add(item);
+                lswLogs.Items.Add(item);
             }
 
         }
 
         internal void FillWatches(PLC plc)
         {
-            ((ListView)lswWatches).Items.Clear();
+            lswWatches.Items.Clear();
 
             foreach (Watch Var in plc.Watches)
             {
@@ -516,14 +516,14 @@ namespace PLCSketch
                     item.Tag = Var;
                     item.ForeColor = System.Drawing.Color.Gray;
                     item.BackColor = SystemColors.Window;
-                    ((ListView)lswWatches).Items.Add(item);
+                    lswWatches.Items.Add(item);
                 }
             }
         }
 
         internal void FillPropertyWatches()
         {
-            ((ListView)lswPropertyWatches).Items.Clear();
+            lswPropertyWatches.Items.Clear();
 
             foreach (Watch Var in PropertyWatches)
             {
@@ -550,7 +550,7 @@ namespace PLCSketch
                 item.Tag = Var;
                 item.ForeColor = System.Drawing.Color.Gray;
                 item.BackColor = SystemColors.Window;
-                ((ListView)lswPropertyWatches).Items.Add(item);
+                lswPropertyWatches.Items.Add(item);
             }
         }
 

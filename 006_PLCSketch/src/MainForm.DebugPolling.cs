@@ -282,7 +282,7 @@ namespace PLCSketch
                                     {
                                         totalelementlen = pin.Len;
                                         totalelement = pin.Len;
-                                        pin.ElementLenArray = (int)Pin.TypeLen[(int)pin.Type & 0xf];
+                                        pin.ElementLenArray = Pin.TypeLen[(int)pin.Type & 0xf];
                                     }
                                     // An empty, reversed or out-of-range window is reset to the
                                     // first elements, at most 10 (indices 0..9). For an array of 4
@@ -1165,7 +1165,7 @@ namespace PLCSketch
                                 {
                                     string Address;
 
-                                    Address = (doel as DO).Address;
+                                    Address = doel.Address;
                                     // The output number is taken from the address after "DO" and
                                     // one more character. It is 1-based.
                                     string s1 = Address.Substring("DO".Length + 1, Address.Length - "DO".Length - 1);
@@ -1254,7 +1254,7 @@ namespace PLCSketch
 
                                     string Address;
 
-                                    Address = (doel as DI).Address;
+                                    Address = doel.Address;
                                     string s1 = Address.Substring("DI".Length + 1, Address.Length - "DI".Length - 1);
                                     // Input n (1-based) is bit (n−1) % 8 of byte (n−1) / 8. Input
                                     // 10 is bit 1 of byte 1.
@@ -1655,8 +1655,8 @@ namespace PLCSketch
                             {
                                 // Bit 4 of the first byte is cleared in both blocks before
                                 // decoding, so it never produces a message.
-                                buffer2[0] &= (byte)0xEF;
-                                buffer3[0] &= (byte)0xEF;
+                                buffer2[0] &= 0xEF;
+                                buffer3[0] &= 0xEF;
                                 m_diagnostics.Clear();
                                 // After reversing, index 0 holds group 1. Group g bit b maps to
                                 // resource key "DIAGNOSTIC0g_0b", so group 2 bit 5 gives
@@ -1780,7 +1780,7 @@ namespace PLCSketch
                             {
                                 try
                                 {
-                                    m_rundatetime = new DateTime(2000 + buffer4[5], (int)buffer4[4], (int)buffer4[3], (int)buffer4[2], (int)buffer4[1], (int)buffer4[0]);
+                                    m_rundatetime = new DateTime(2000 + buffer4[5], buffer4[4], buffer4[3], buffer4[2], buffer4[1], buffer4[0]);
                                 }
                                 catch
                                 {
@@ -1797,7 +1797,7 @@ namespace PLCSketch
                             {
                                 try
                                 {
-                                    m_stopdatetime = new DateTime(2000 + buffer4[5], (int)buffer4[4], (int)buffer4[3], (int)buffer4[2], (int)buffer4[1], (int)buffer4[0]);
+                                    m_stopdatetime = new DateTime(2000 + buffer4[5], buffer4[4], buffer4[3], buffer4[2], buffer4[1], buffer4[0]);
                                 }
                                 catch
                                 {
@@ -1832,7 +1832,7 @@ namespace PLCSketch
                             {
                                 try
                                 {
-                                    ((PowerEvent)plc.Power[m_powersample]).PowerON = new DateTime(2000 + buffer1[5], (int)buffer1[4], (int)buffer1[3], (int)buffer1[2], (int)buffer1[1], (int)buffer1[0]);
+                                    ((PowerEvent)plc.Power[m_powersample]).PowerON = new DateTime(2000 + buffer1[5], buffer1[4], buffer1[3], buffer1[2], buffer1[1], buffer1[0]);
                                 }
                                 catch
                                 {
@@ -1840,7 +1840,7 @@ namespace PLCSketch
                                 }
                                 try
                                 {
-                                    ((PowerEvent)plc.Power[m_powersample]).PowerDOWN = new DateTime(2000 + buffer1[12], (int)buffer1[11], (int)buffer1[10], (int)buffer1[9], (int)buffer1[8], (int)buffer1[7]);
+                                    ((PowerEvent)plc.Power[m_powersample]).PowerDOWN = new DateTime(2000 + buffer1[12], buffer1[11], buffer1[10], buffer1[9], buffer1[8], buffer1[7]);
                                 }
                                 catch
                                 {
@@ -1911,7 +1911,7 @@ namespace PLCSketch
                                         try
                                         {
                                            
-                                            alel.TimeStamp1 = new DateTime(2000 + buffer[j + 6], (int)buffer[j + 5], (int)buffer[j + 4], (int)buffer[j + 3], (int)buffer[j + 2], (int)buffer[j + 1]);
+                                            alel.TimeStamp1 = new DateTime(2000 + buffer[j + 6], buffer[j + 5], buffer[j + 4], buffer[j + 3], buffer[j + 2], buffer[j + 1]);
                                         }
                                         catch
                                         {
@@ -1919,7 +1919,7 @@ namespace PLCSketch
                                         }
                                         try
                                         {
-                                            alel.TimeStamp2 = new DateTime(2000 + buffer[j + 6+7], (int)buffer[j + 5+7], (int)buffer[j + 4+7], (int)buffer[j + 3+7], (int)buffer[j + 2+7], (int)buffer[j + 1+7]);
+                                            alel.TimeStamp2 = new DateTime(2000 + buffer[j + 6+7], buffer[j + 5+7], buffer[j + 4+7], buffer[j + 3+7], buffer[j + 2+7], buffer[j + 1+7]);
                                         }
                                         catch
                                         {
@@ -1979,7 +1979,7 @@ namespace PLCSketch
                                         int j = 0;
                                         try
                                         {
-                                            alel.TimeStamp1 = new DateTime(2000 + buffer[j + 6], (int)buffer[j + 5], (int)buffer[j + 4], (int)buffer[j + 3], (int)buffer[j + 2], (int)buffer[j + 1]);
+                                            alel.TimeStamp1 = new DateTime(2000 + buffer[j + 6], buffer[j + 5], buffer[j + 4], buffer[j + 3], buffer[j + 2], buffer[j + 1]);
                                         }
                                         catch
                                         {
@@ -1987,7 +1987,7 @@ namespace PLCSketch
                                         }
                                         try
                                         {
-                                            alel.TimeStamp2 = new DateTime(2000 + buffer[j + 6 + 7], (int)buffer[j + 5 + 7], (int)buffer[j + 4 + 7], (int)buffer[j + 3 + 7], (int)buffer[j + 2 + 7], (int)buffer[j + 1 + 7]);
+                                            alel.TimeStamp2 = new DateTime(2000 + buffer[j + 6 + 7], buffer[j + 5 + 7], buffer[j + 4 + 7], buffer[j + 3 + 7], buffer[j + 2 + 7], buffer[j + 1 + 7]);
                                         }
                                         catch
                                         {

@@ -351,7 +351,7 @@ namespace PLCSketch
 							AllEvent al=(AllEvent)m_currentplc.DebugAlarms[n];
 							if (al.ToDebug)
 							{
-								li=(ListViewItem)lswAlarms.Items[i];
+								li=lswAlarms.Items[i];
 								i++;
 
 								if (al.Result)
@@ -385,7 +385,7 @@ namespace PLCSketch
 						{
 							// The row index i is not incremented here. It is reset before the
 							// timestamp pass that follows.
-							li=(ListViewItem)lswAlarms.Items[i];
+							li=lswAlarms.Items[i];
 
 							if (al1.Result)
 							{
@@ -417,7 +417,7 @@ namespace PLCSketch
 							AllEvent al=(AllEvent)m_currentplc.DebugAlarms[n];
 							if (al.ToDebug)
 							{
-								li=(ListViewItem)lswAlarms.Items[i];
+								li=lswAlarms.Items[i];
 								i++;
 
 								// DateTime.MinValue means no event was recorded. Otherwise the
@@ -453,7 +453,7 @@ namespace PLCSketch
 							AllEvent al=(AllEvent)m_currentplc.DebugAlarms[n];
 							if (al.ToDebug)
 							{
-								li=(ListViewItem)lswAlarms.Items[i];
+								li=lswAlarms.Items[i];
 								i++;
 
 								if (al.Result)
@@ -486,7 +486,7 @@ namespace PLCSketch
 							AllEvent al=(AllEvent)m_currentplc.DebugAlarms[n];
 							if (al.ToDebug)
 							{
-								li=(ListViewItem)lswAlarms.Items[i];
+								li=lswAlarms.Items[i];
 								i++;
 
 								if (al.Result)
@@ -519,7 +519,7 @@ namespace PLCSketch
 							AllEvent al=(AllEvent)m_currentplc.DebugAlarms[n];
 							if (al.ToDebug)
 							{
-								li=(ListViewItem)lswAlarms.Items[i];
+								li=lswAlarms.Items[i];
 								i++;
 
 								if (al.TimeStamp1.Equals(DateTime.MinValue))

@@ -699,7 +699,7 @@ namespace PLCSketch
                     panResources.Visible =true;
 
                     this.stbRevision.Text = "Ver. " + m_project.Version();
-                    this.trwExplorer .SelectedNode =(TreeNode )m_projectNode;
+                    this.trwExplorer .SelectedNode =m_projectNode;
                     this.splBottom.Visible =true;
                     this.panBottom.Visible =true;
                     this.stbPLC.Visible =true;

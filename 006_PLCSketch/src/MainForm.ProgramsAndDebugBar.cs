@@ -138,7 +138,7 @@ namespace PLCSketch
 				Monitor.Exit(DebugSemaphore);
 
 				if(node!=null)
-					return (PLC)node.Tag;
+					return node.Tag;
 				else
 					return null;
 
@@ -668,18 +668,18 @@ namespace PLCSketch
 						// The address label shows the offset in two-digit hex, while the absolute
 						// address adds the module's base for that memory area.
 						w.Address = string.Format("WB(+{0:X2}H)",prop.Address);
-						w.AbsoluteAddress = (Int32)prop.Address+cb.PrimitiveModule.WorkingBufferAddress;
+						w.AbsoluteAddress = prop.Address+cb.PrimitiveModule.WorkingBufferAddress;
 					}
 					else if(prop.MemoryArea==Property.MemoryAreas.SETPOINT_AREA)
 					{
 						w.Address = string.Format("SP(+{0:X2}H)",prop.Address);
-						w.AbsoluteAddress = (Int32)prop.Address+cb.PrimitiveModule.SetpointsBufferAddress;
+						w.AbsoluteAddress = prop.Address+cb.PrimitiveModule.SetpointsBufferAddress;
 
 					}
 					else if(prop.MemoryArea==Property.MemoryAreas.WORKBACKUPBUFFER_AREA)
 					{
 						w.Address = string.Format("WBB(+{0:X2}H)",prop.Address);
-						w.AbsoluteAddress = (Int32)prop.Address+cb.PrimitiveModule.BackupWorkingBufferAddress;
+						w.AbsoluteAddress = prop.Address+cb.PrimitiveModule.BackupWorkingBufferAddress;
 					}
 
 					w.Bit = prop.Bit;

@@ -682,7 +682,7 @@ namespace PLCSketch
 			DirectoryInfo info = new DirectoryInfo(path);
 			// The name is passed as a search pattern, so on Windows the match ignores case. Only
 			// the first match is loaded.
-			DirectoryInfo[] dircoll = (DirectoryInfo[])info.GetDirectories("Favourites");
+			DirectoryInfo[] dircoll = info.GetDirectories("Favourites");
 			if (dircoll.Length != 0)
 			{
 				this.LoadLibrary(dircoll[0].FullName, trwFavourites.Nodes, true);
@@ -810,7 +810,7 @@ namespace PLCSketch
             string path = App.GetDocumentsPath() + "\\Libreria\\StandAlone";
 
             DirectoryInfo info = new DirectoryInfo(path);
-            DirectoryInfo[] dircoll = (DirectoryInfo[])info.GetDirectories("Favourites");
+            DirectoryInfo[] dircoll = info.GetDirectories("Favourites");
 
             if (dircoll.Length != 0)
             {

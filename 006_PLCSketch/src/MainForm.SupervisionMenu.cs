@@ -254,7 +254,7 @@ namespace PLCSketch
                         // for all four entries.
                         column.DBQualityColumn = historian.GetColumnName(totCol + iPosition - 1);
                         column.DBValueColumn = historian.GetColumnName(i + iPosition);
-                        column.UM = (hmc as HistorianMC).GetColumnUM(i);
+                        column.UM = hmc.GetColumnUM(i);
                         column.DBIsPowerColumn = false;
                         column.DBIsEnergyColumn = false;
                         if (hmc is HistorianMCEnergyCounter)
@@ -264,7 +264,7 @@ namespace PLCSketch
                             // energy column, never both. All other metacolumns clear both flags.
                             column.DBIsEnergyColumn = !column.DBIsPowerColumn;
                         }
-                        column.Format = (hmc as HistorianMC).GetColumnFormat(i);
+                        column.Format = hmc.GetColumnFormat(i);
                         string desc = historian.GetColumnDescription(i + iPosition);
                         // The column description is appended after a dash only when it is
                         // non-empty. Otherwise the metacolumn description is used on its own.
@@ -615,7 +615,7 @@ namespace PLCSketch
 
                 foreach (HMI hmi1 in App.CurrentProject.HMIs)
                     if (hmi1.UseTele)
-                        (hmi1 as HMI).ConvertToNetOPC("CH" + hmi1.OPCNetChannel + "_Scada", ref OPCNetNamespace1, channels1);
+                        hmi1.ConvertToNetOPC("CH" + hmi1.OPCNetChannel + "_Scada", ref OPCNetNamespace1, channels1);
 
                 SelriVo.IO.OPCNet.Namespace.OPCNetNamespace.Save(SelriVo.Designer.EditorHelper.CurrentProject.ProjectPath + "\\Exe\\Namespace.xml", OPCNetNamespace1);
             }

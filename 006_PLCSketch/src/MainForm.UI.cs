@@ -663,7 +663,7 @@ namespace PLCSketch
                     // subgroups get the same value, but their own child nodes are not reached by
                     // this loop.
                     foreach (PLCSketch.HMINode n in group.Nodes)
-                        ((PLCSketch.HMINode)n).Protocol = PLCSketch.HMINode.Protocols.DRIVER_MODBUSRTU;
+                        n.Protocol = PLCSketch.HMINode.Protocols.DRIVER_MODBUSRTU;
                 }
             }
         }

@@ -64,10 +64,10 @@ namespace PLCSketch
 								// BYTE and SBYTE values are widened to Int16 before GetBytes,
 								// giving two bytes; the Array.Copy below keeps only the first
 								// TypeLen bytes.
-								scontent=System.BitConverter.GetBytes((System.Int16)System.Convert.ToByte(this.txtPropertyWatchModifier.Value));
+								scontent=System.BitConverter.GetBytes(System.Convert.ToByte(this.txtPropertyWatchModifier.Value));
 								break;
 							case Pin.Types.SBYTE:
-								scontent=System.BitConverter.GetBytes((System.Int16)System.Convert.ToSByte(this.txtPropertyWatchModifier.Value));
+								scontent=System.BitConverter.GetBytes(System.Convert.ToSByte(this.txtPropertyWatchModifier.Value));
 								break;
 							case Pin.Types.SHORT:
 								scontent=System.BitConverter.GetBytes(System.Convert.ToInt16(this.txtPropertyWatchModifier.Value));
@@ -124,7 +124,7 @@ namespace PLCSketch
 		{
 			if (this.lswPropertyWatches.SelectedIndices.Count>0)
 			{
-				(this.lswPropertyWatches as Control).Update();
+				this.lswPropertyWatches.Update();
 				int i=lswPropertyWatches.SelectedIndices[0];
 				Watch watch=(Watch)lswPropertyWatches.Items[i].Tag;
 				// Values can only be edited while the controller is running; otherwise a click
@@ -240,10 +240,10 @@ namespace PLCSketch
 						switch(watch.Type)
 						{
 							case Pin.Types.BYTE:
-								scontent=System.BitConverter.GetBytes((System.Int16)System.Convert.ToByte(this.txtWatchModifier.Value));
+								scontent=System.BitConverter.GetBytes(System.Convert.ToByte(this.txtWatchModifier.Value));
 								break;
 							case Pin.Types.SBYTE:
-								scontent=System.BitConverter.GetBytes((System.Int16)System.Convert.ToSByte(this.txtWatchModifier.Value));
+								scontent=System.BitConverter.GetBytes(System.Convert.ToSByte(this.txtWatchModifier.Value));
 								break;
 							case Pin.Types.SHORT:
 								scontent=System.BitConverter.GetBytes(System.Convert.ToInt16(this.txtWatchModifier.Value));

@@ -1100,7 +1100,7 @@ namespace PLCSketch
                     DataObject d = new DataObject();
                     d.SetData((trwLibrary.SelectedNode as ModuleNode).Tag);
 
-                    trwLibrary.DoDragDrop((object)d, DragDropEffects.All);
+                    trwLibrary.DoDragDrop(d, DragDropEffects.All);
                 }
             }
         }
@@ -1285,7 +1285,7 @@ namespace PLCSketch
                     DataObject d = new DataObject();
                     d.SetData((trwResources.SelectedNode as ModuleNode).Tag);
 
-                    trwResources.DoDragDrop((object)d, DragDropEffects.All);
+                    trwResources.DoDragDrop(d, DragDropEffects.All);
                 }
             }
         }
@@ -1305,7 +1305,7 @@ namespace PLCSketch
                     DataObject d = new DataObject();
                     d.SetData((trwFavourites.SelectedNode as ModuleNode).Tag);
 
-                    trwFavourites.DoDragDrop((object)d, DragDropEffects.All);
+                    trwFavourites.DoDragDrop(d, DragDropEffects.All);
                 }
             }
         }
