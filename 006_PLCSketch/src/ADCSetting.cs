@@ -165,7 +165,7 @@ namespace PLCSketch
       // Builds the gain from abin rather than a, so it shows the 1/65536-quantised value the
       // controller receives. For example, a = 1.01 gives abin 655 and a displayed gain of
       // 1.0099945.
-      float aa = 1f + (float)abin / (65536f);
+      float aa = 1f + abin / (65536f);
       float bb = bbin;
       if (aa != 1)
         result += String.Format(System.Globalization.NumberFormatInfo.InvariantInfo, "{0:##0.0000000#}X", aa);
@@ -269,7 +269,7 @@ namespace PLCSketch
       {
         // Offsets outside the short range encode as 0, not as a clamped value.
         if ((b >= -32768) && (b <= 32767))
-          return (short)Math.Round((float)b, 0);
+          return (short)Math.Round(b, 0);
         else
           return 0;
       }

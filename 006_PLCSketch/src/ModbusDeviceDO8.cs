@@ -259,7 +259,7 @@ namespace PLCSketch
 
             // This overwrites the zero written to byte 17 above. The value 8 is the number of bits
             // this message covers.
-            message[17]         = (byte) 8;      // Tipo di pratica (bit, byte, word, double) in discesa (discesa parametro)
+            message[17]         = 8;      // Tipo di pratica (bit, byte, word, double) in discesa (discesa parametro)
             // Byte 18 records the starting bit offset inside the current address, read before the
             // loop below moves it.
             message[18]         = address.DIBitCount;
@@ -366,7 +366,7 @@ namespace PLCSketch
 
             message[0]         |= 0x01;
 
-            message[17]         = (byte) 8;      // Tipo di pratica (bit, byte, word, double) in discesa (discesa parametro)
+            message[17]         = 8;      // Tipo di pratica (bit, byte, word, double) in discesa (discesa parametro)
             message[18]         = address.DIBitCount;
 
             address.DICount += 8;
@@ -422,7 +422,7 @@ namespace PLCSketch
 
             message[0]     |= 0x01;
 
-            message[17]     = (byte) 8;      // Tipo di pratica (bit, byte, word, double) in discesa (discesa parametro)
+            message[17]     = 8;      // Tipo di pratica (bit, byte, word, double) in discesa (discesa parametro)
             message[18]     = address.DIBitCount;
 
             address.DICount += 8;
@@ -521,7 +521,7 @@ namespace PLCSketch
 
             message[0]          |= 0x01;
 
-            message[17]         = (byte) 8;      // Tipo di pratica (bit, byte, word, double) in discesa (discesa parametro)
+            message[17]         = 8;      // Tipo di pratica (bit, byte, word, double) in discesa (discesa parametro)
             message[18]         = address.DIBitCount;
 
             address.DICount += 8;
@@ -578,7 +578,7 @@ namespace PLCSketch
 
             message[0]     |= 0x01;
 
-            message[17]     = (byte) 16;      // Tipo di pratica (bit, byte, word, double) in discesa (discesa parametro)
+            message[17]     = 16;      // Tipo di pratica (bit, byte, word, double) in discesa (discesa parametro)
             message[18]     = address.DIBitCount;
 
             // DICount and the bit loop must both use 16 here, matching byte 17.

@@ -134,7 +134,7 @@ namespace PLCSketch
 				// Only the two low bytes of the int are stored. BitConverter follows the host byte
 				// order, which is little-endian on the .NET Framework platforms this targets, so
 				// 0x1234 is stored as 34 12. Addresses above 0xFFFF are silently cut off.
-				offset=1;myBytes=System.BitConverter.GetBytes((int)value);
+				offset=1;myBytes=System.BitConverter.GetBytes(value);
 				PrimitiveModule.ConfigurationBuffer[offset]=myBytes[0];
 				PrimitiveModule.ConfigurationBuffer[offset+1]=myBytes[1];
 			}
@@ -151,7 +151,7 @@ namespace PLCSketch
 		public int AddressCLK {
 			set {
 				byte[] myBytes;int offset;
-				offset=9;myBytes=System.BitConverter.GetBytes((int)value);
+				offset=9;myBytes=System.BitConverter.GetBytes(value);
 				PrimitiveModule.ConfigurationBuffer[offset]=myBytes[0];
 				PrimitiveModule.ConfigurationBuffer[offset+1]=myBytes[1];
 			}
@@ -167,7 +167,7 @@ namespace PLCSketch
 		public int AddressX {
 			set {
 				byte[] myBytes;int offset;
-				offset=4;myBytes=System.BitConverter.GetBytes((int)value);
+				offset=4;myBytes=System.BitConverter.GetBytes(value);
 				PrimitiveModule.ConfigurationBuffer[offset]=myBytes[0];
 				PrimitiveModule.ConfigurationBuffer[offset+1]=myBytes[1];
 			}
@@ -175,7 +175,7 @@ namespace PLCSketch
 		public int AddressY {
 			set {
 				byte[] myBytes;int offset;
-				offset=6;myBytes=System.BitConverter.GetBytes((int)value);
+				offset=6;myBytes=System.BitConverter.GetBytes(value);
 				PrimitiveModule.ConfigurationBuffer[offset]=myBytes[0];
 				PrimitiveModule.ConfigurationBuffer[offset+1]=myBytes[1];
 			}
@@ -184,7 +184,7 @@ namespace PLCSketch
 		public int AddressS1 {
 			set {
 				byte[] myBytes;int offset;
-				offset=12;myBytes=System.BitConverter.GetBytes((int)value);
+				offset=12;myBytes=System.BitConverter.GetBytes(value);
 				PrimitiveModule.ConfigurationBuffer[offset]=myBytes[0];
 				PrimitiveModule.ConfigurationBuffer[offset+1]=myBytes[1];
 			}
@@ -198,7 +198,7 @@ namespace PLCSketch
 		public int AddressS2 {
 			set {
 				byte[] myBytes;int offset;
-				offset=15;myBytes=System.BitConverter.GetBytes((int)value);
+				offset=15;myBytes=System.BitConverter.GetBytes(value);
 				PrimitiveModule.ConfigurationBuffer[offset]=myBytes[0];
 				PrimitiveModule.ConfigurationBuffer[offset+1]=myBytes[1];
 			}

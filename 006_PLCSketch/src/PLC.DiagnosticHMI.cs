@@ -825,7 +825,7 @@ namespace PLCSketch
 				// Digits = 2 gives "0.00", and Digits = 0 gives "0". The range passed is the one
 				// after the formula is applied.
 				if (exporttype == HMI.ExportTypes.OPC_DATABASETELE)
-					node.Xaml = String.Format(XamlCreator.GetParametrizedXaml(XamlCreator.ObjType.Value, node.Remark), "{0}", node.EU, (node.Digits == 0) ? "0" : "0." + new string('0', (int)node.Digits), node.MinFormulaValue, node.MaxFormulaValue);
+					node.Xaml = String.Format(XamlCreator.GetParametrizedXaml(XamlCreator.ObjType.Value, node.Remark), "{0}", node.EU, (node.Digits == 0) ? "0" : "0." + new string('0', node.Digits), node.MinFormulaValue, node.MaxFormulaValue);
 			}
 		}
 	}

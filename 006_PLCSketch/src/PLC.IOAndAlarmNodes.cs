@@ -83,7 +83,7 @@ namespace PLCSketch
 						state1.OneText = state2.OneText = "ALARM";
 						state1.ZeroText = state2.ZeroText = "RESET";
 						state1.Len = state2.Len = 1;
-						time2.EUCode = time1.EUCode = (byte)(7 & 0x007);
+						time2.EUCode = time1.EUCode = 7 & 0x007;
 						time1.Len = time2.Len = 6;
 						// The trace fields read from the same controller code as the alarm
 						// variable itself.

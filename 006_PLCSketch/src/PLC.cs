@@ -435,7 +435,7 @@ namespace PLCSketch
 					// day, hour, minute, second and milliseconds. GetClock16 reads the same
 					// layout.
 					byte[] dt = BitConverter.GetBytes(datetime_local.Year);
-					App.Channel.WriteRam(LastWrittenCode,(int)0x50100,new byte[16]{dt[0],dt[1],(byte)datetime_local.Month,0,
+					App.Channel.WriteRam(LastWrittenCode,0x50100,new byte[16]{dt[0],dt[1],(byte)datetime_local.Month,0,
 						0,0,(byte)datetime_local.Day,0,(byte)datetime_local.Hour,0,(byte)datetime_local.Minute,0,
 						(byte)datetime_local.Second,0,(byte)datetime_local.Millisecond,0});
 				}
@@ -477,7 +477,7 @@ namespace PLCSketch
 				// Out-of-range fields return a fixed placeholder date instead of MinValue.
 				// MinValue is returned only for a null buffer or one of the wrong length.
 				if (year>=0 && year<2900 && buffer[5]>=1 && buffer[5]<=12 && buffer[4]>=1 && buffer[4]<=31 && buffer[2]>=0 && buffer[2]<=23 && buffer[1]>=0 && buffer[1]<=59 && buffer[0]>=0 && buffer[0]<=59)
-					tmp = new DateTime(year,(int)buffer[5],(int)buffer[4],(int)buffer[2],(int)buffer[1],(int)buffer[0],0);
+					tmp = new DateTime(year,buffer[5],buffer[4],buffer[2],buffer[1],buffer[0],0);
 				else
 					tmp = new DateTime(1800,1,13,17,30,0,0); //data cosa zero della matricola cella
 			}

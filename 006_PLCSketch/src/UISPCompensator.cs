@@ -131,15 +131,15 @@ namespace PLCSketch {
 				try {
 					cmbEUX.SelectedItem = m_block.EURangeX;
 				} catch {
-					m_euX = (EU)m_euNumber;
-					m_euY = (EU)m_euNumber;
+					m_euX = m_euNumber;
+					m_euY = m_euNumber;
 				}
 
 				try {
 					cmbEUY.SelectedItem = m_block.EURangeY;
 				} catch {
-					m_euX = (EU)m_euNumber;
-					m_euY = (EU)m_euNumber;
+					m_euX = m_euNumber;
+					m_euY = m_euNumber;
 				}
 				// Fix Current EUs
 				if ((EU.Ranges)cmbEUX.SelectedItem == EU.Ranges.VPERCENTUAL)
