@@ -495,7 +495,6 @@ namespace PLCSketch
 				return System.DateTime.MinValue;
 			try
 			{
-				System.DateTime tmp;
 				// Each field is two bytes, low byte first.
 				ushort year=(ushort)(buffer[0]|buffer[1]<<8);
 				ushort month=(ushort)(buffer[2]|buffer[3]<<8);
@@ -504,8 +503,7 @@ namespace PLCSketch
 				ushort minute=(ushort)(buffer[10]|buffer[11]<<8);
 				ushort second=(ushort)(buffer[12]|buffer[13]<<8);
 				ushort ms=(ushort)(buffer[14]|buffer[15]<<8);
-				tmp = new DateTime(year,month,day,hour,minute,second,ms);
-				return tmp;
+				return new DateTime(year,month,day,hour,minute,second,ms);
 			}
 			catch
 			{
