@@ -6,7 +6,7 @@ namespace Embedded.Tests.Designer
 {
     public class ConfigurationTests
     {
-        // Job 23 (and the tag registry of jobs 1/3/8): the designer's opc.xml goes through
+        // The designer's opc.xml goes through
         // XMLSerializer and comes back with the fields only 007's copy holds.
         [Fact]
         public void OpcConfigurationRoundTripsThroughXmlSerializer()

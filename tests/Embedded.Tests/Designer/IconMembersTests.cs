@@ -11,7 +11,7 @@ using Xunit;
 
 namespace Embedded.Tests.Designer
 {
-    // Jobs 12, 13 and 15: the designer places icons from XamlCreator's snippets, drops tags bound on them
+    // The designer places icons from XamlCreator's snippets, drops tags bound on them
     // and edits them through PropertyEditor's rows. WPF's XAML reader (and the generated exe's markup
     // compile) fail on a member the icon type lacks; Mono's ignores it and WPF can't run here, so the
     // names are looked up in the built assemblies, loaded reflection-only (WPF's from the net48

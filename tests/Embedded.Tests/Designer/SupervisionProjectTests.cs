@@ -31,7 +31,7 @@ namespace Embedded.Tests.Designer
             return folder;
         }
 
-        // Job 1: the exe a new project builds (Exe\SelriVo.exe) starts the client engine at start-up,
+        // The exe a new project builds (Exe\SelriVo.exe) starts the client engine at start-up,
         // as the web client's App did (UIEngine.Run).
         [Fact]
         public void NewProjectsAppRunsTheClientEngine()
@@ -44,7 +44,7 @@ namespace Embedded.Tests.Designer
             Assert.Contains(typeof(SelriVo.Runtime.UIEngine).GetMethods(), m => m.Name == "Run" && m.IsStatic);
         }
 
-        // Jobs 1 and 3: a created project, and again a saved one, holds in dll\ each assembly its references
+        // A created project, and again a saved one, holds in dll\ each assembly its references
         // name and the assemblies of this build those need.
         [Fact]
         public void CreatedAndSavedProjectHoldsTheAssembliesItsReferencesNeed()

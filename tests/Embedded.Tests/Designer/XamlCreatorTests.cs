@@ -8,7 +8,7 @@ namespace Embedded.Tests.Designer
 {
     public class XamlCreatorTests
     {
-        // Job 13: a PLC value node gets XamlCreator's XAML under 006's type name, filled in two steps
+        // A PLC value node gets XamlCreator's XAML under 006's type name, filled in two steps
         // (unit, format and limits when the node is made, PLC.DiagnosticHMI.cs; the OPC path when it is dropped on a
         // page, MainForm.plcmenu) and the synoptic editor loads it: a display bound to the tag.
         [Fact]
