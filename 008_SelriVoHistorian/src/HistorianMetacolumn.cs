@@ -173,7 +173,7 @@ namespace SelriVo.Historian
                 #region Comandi Validi
                 coor.command = ssplit[0].ToUpper();
 
-                bool balid, breversebytes, breversewords;
+                bool bvalid, breversebytes, breversewords;
 
 
                 if (ssplit[0].ToUpper() == "READTASK")
@@ -182,13 +182,13 @@ namespace SelriVo.Historian
                     if (ssplit != null && ssplit.Length == 4 && HistorianLibrary.TryParse(ssplit[1], 0, 100, out task) && HistorianLibrary.TryParse(ssplit[2], 0, 247, out jump))
                     {
 
-                        coor.type = HistorianLibrary.GetNetType(ssplit[3], out balid, out breversebytes, out breversewords);
+                        coor.type = HistorianLibrary.GetNetType(ssplit[3], out bvalid, out breversebytes, out breversewords);
                         coor.start = jump;
                         coor.task = task;
                         coor.reversebytes = breversebytes;
                         coor.reversewords = breversewords;
                         coor.Formula = formula;
-                        coor.IsValid = balid;
+                        coor.IsValid = bvalid;
 
                     }
                     else
