@@ -236,7 +236,7 @@ namespace SelriVo.LocalAgent
                             CheckMessageText();
                         }));
                         //controllo se il tempo di riavvio è raggiunto e riavvio
-                        if (IsTimeRoRestart(m_configuration.Reboot))
+                        if (IsTimeToRestart(m_configuration.Reboot))
                         {
                             // The 5-second wait below runs while mSyncro is held, so the menu
                             // handlers block until the restart finishes.
@@ -408,7 +408,7 @@ namespace SelriVo.LocalAgent
                 return DateTime.MinValue;
             }
         }
-        private static bool IsTimeRoRestart(string rebootcommand)
+        private static bool IsTimeToRestart(string rebootcommand)
         {
             // MinValue means no restart is scheduled, so it never fires.
             if (NextRestart != DateTime.MinValue && DateTime.Now >= NextRestart)
