@@ -1305,7 +1305,7 @@ namespace SelriVo.IO.Drivers
 
                 for (int ind = 0; ind < bytesid.Length; ind++)
                 {
-                    message.ReceivedBuffer[3 + ind] = (byte)bytesid[ind];
+                    message.ReceivedBuffer[3 + ind] = bytesid[ind];
                 }
 
                 // The CRC covers every byte except the two trailing CRC slots.

@@ -507,7 +507,7 @@ namespace SelriVo.IO.Drivers
                                 data = buffertemp.ToArray();
 
                                 operation.LastSampleTimeStamp = DateTime.Now;
-                                PerformReadCompletedEvent(operation, (byte[])data, operation.Error);
+                                PerformReadCompletedEvent(operation, data, operation.Error);
                             }
                         }
                     }

@@ -525,29 +525,29 @@ namespace SelriVo.IO.OPCNet
                     object icval = null;
                     OPCNetAnalogElement el = NamespaceElement as OPCNetAnalogElement;
                     if (el.NativeDataType == OPCNetTypeCode.Byte)
-                        icval = (byte)GetFromPrimitiveBuffer(itmcache.Primitivebuffer, offset, 1)[0];
+                        icval = GetFromPrimitiveBuffer(itmcache.Primitivebuffer, offset, 1)[0];
                     else if (el.NativeDataType == OPCNetTypeCode.SByte)
                         icval = (sbyte)GetFromPrimitiveBuffer(itmcache.Primitivebuffer, offset, 1)[0];
                     else if (el.NativeDataType == OPCNetTypeCode.Int16)
-                        icval = (Int16)BitConverter.ToInt16(GetFromPrimitiveBuffer(itmcache.Primitivebuffer, offset, 2),0);
+                        icval = BitConverter.ToInt16(GetFromPrimitiveBuffer(itmcache.Primitivebuffer, offset, 2),0);
                     else if (el.NativeDataType == OPCNetTypeCode.UInt16)
-                        icval = (UInt16)BitConverter.ToUInt16(GetFromPrimitiveBuffer(itmcache.Primitivebuffer, offset, 2), 0);
+                        icval = BitConverter.ToUInt16(GetFromPrimitiveBuffer(itmcache.Primitivebuffer, offset, 2), 0);
                     else if (el.NativeDataType == OPCNetTypeCode.Int24)
-                        icval = (Int32)BitConverterExtension.ToInt24(GetFromPrimitiveBuffer(itmcache.Primitivebuffer, offset, 3), 0);
+                        icval = BitConverterExtension.ToInt24(GetFromPrimitiveBuffer(itmcache.Primitivebuffer, offset, 3), 0);
                     else if (el.NativeDataType == OPCNetTypeCode.UInt24)
-                        icval = (UInt32)BitConverterExtension.ToUInt24(GetFromPrimitiveBuffer(itmcache.Primitivebuffer, offset, 3), 0);
+                        icval = BitConverterExtension.ToUInt24(GetFromPrimitiveBuffer(itmcache.Primitivebuffer, offset, 3), 0);
                     else if (el.NativeDataType == OPCNetTypeCode.Int32)
-                        icval = (Int32)BitConverter.ToInt32(GetFromPrimitiveBuffer(itmcache.Primitivebuffer, offset, 4), 0);
+                        icval = BitConverter.ToInt32(GetFromPrimitiveBuffer(itmcache.Primitivebuffer, offset, 4), 0);
                     else if (el.NativeDataType == OPCNetTypeCode.UInt32)
-                        icval = (UInt32)BitConverter.ToUInt32(GetFromPrimitiveBuffer(itmcache.Primitivebuffer, offset, 4), 0);
+                        icval = BitConverter.ToUInt32(GetFromPrimitiveBuffer(itmcache.Primitivebuffer, offset, 4), 0);
                     else if (el.NativeDataType == OPCNetTypeCode.Int64)
-                        icval = (Int64)BitConverter.ToInt64(GetFromPrimitiveBuffer(itmcache.Primitivebuffer, offset, 8), 0);
+                        icval = BitConverter.ToInt64(GetFromPrimitiveBuffer(itmcache.Primitivebuffer, offset, 8), 0);
                     else if (el.NativeDataType == OPCNetTypeCode.UInt64)
-                        icval = (UInt64)BitConverter.ToUInt64(GetFromPrimitiveBuffer(itmcache.Primitivebuffer, offset, 8), 0);
+                        icval = BitConverter.ToUInt64(GetFromPrimitiveBuffer(itmcache.Primitivebuffer, offset, 8), 0);
                     else if (el.NativeDataType == OPCNetTypeCode.Single)
-                        icval = (Single)BitConverter.ToSingle(GetFromPrimitiveBuffer(itmcache.Primitivebuffer, offset, 4), 0);
+                        icval = BitConverter.ToSingle(GetFromPrimitiveBuffer(itmcache.Primitivebuffer, offset, 4), 0);
                     else if (el.NativeDataType == OPCNetTypeCode.Double)
-                        icval = (Double)BitConverter.ToDouble(GetFromPrimitiveBuffer(itmcache.Primitivebuffer, offset, 8), 0);
+                        icval = BitConverter.ToDouble(GetFromPrimitiveBuffer(itmcache.Primitivebuffer, offset, 8), 0);
                     else
                     {
                         NewValue = null; NewQuality = Quality.ConfigError;
@@ -623,7 +623,7 @@ namespace SelriVo.IO.OPCNet
                             NewQuality = Quality.Uncertain | Quality.ConfigError | Quality.SensorFailure | Quality.OPCLimitHigh;
                         else if (val < esu_min)
                             NewQuality = Quality.Uncertain | Quality.ConfigError | Quality.SensorFailure | Quality.OPCLimitLow;
-                        NewValue = (Int32)Convert.ToInt32(icval);
+                        NewValue = Convert.ToInt32(icval);
                     }
                     else if (CanonicalDataType == OPCNetTypeCode.UInt24)
                     {
@@ -631,7 +631,7 @@ namespace SelriVo.IO.OPCNet
                             NewQuality = Quality.Uncertain | Quality.ConfigError | Quality.SensorFailure | Quality.OPCLimitHigh;
                         else if (val < esu_min)
                             NewQuality = Quality.Uncertain | Quality.ConfigError | Quality.SensorFailure | Quality.OPCLimitLow;
-                        NewValue = (UInt32)Convert.ToUInt32(icval);
+                        NewValue = Convert.ToUInt32(icval);
                     }
                     else
                     {
@@ -1171,8 +1171,8 @@ namespace SelriVo.IO.OPCNet
                             // the day, month, year and time fields come back.
                             retvalue[4] = (byte)dt.DayOfWeek;
                             retvalue[2] = (byte)dt.Month;
-                            retvalue[1] = (byte)((((int)dt.Year) & 0xff00) >> 8);
-                            retvalue[0] = (byte)((((int)dt.Year) & 0x00ff));
+                            retvalue[1] = (byte)((dt.Year & 0xff00) >> 8);
+                            retvalue[0] = (byte)(dt.Year & 0x00ff);
                             result = OPCNetWriteResult.Success;
                             return retvalue;
                         }
@@ -1243,29 +1243,29 @@ namespace SelriVo.IO.OPCNet
                 {
                     OPCNetAnalogElement el = item as OPCNetAnalogElement;
                     if (el.NativeDataType == OPCNetTypeCode.Byte)
-                        icval = (byte)GetFromPrimitiveBuffer(buffer, 0, 1, ReverseBytes, ReverseWords)[0];
+                        icval = GetFromPrimitiveBuffer(buffer, 0, 1, ReverseBytes, ReverseWords)[0];
                     else if (el.NativeDataType == OPCNetTypeCode.SByte)
                         icval = (sbyte)GetFromPrimitiveBuffer(buffer, 0, 1, ReverseBytes, ReverseWords)[0];
                     else if (el.NativeDataType == OPCNetTypeCode.Int16)
-                        icval = (Int16)BitConverter.ToInt16(GetFromPrimitiveBuffer(buffer, 0, 2, ReverseBytes, ReverseWords), 0);
+                        icval = BitConverter.ToInt16(GetFromPrimitiveBuffer(buffer, 0, 2, ReverseBytes, ReverseWords), 0);
                     else if (el.NativeDataType == OPCNetTypeCode.UInt16)
-                        icval = (UInt16)BitConverter.ToUInt16(GetFromPrimitiveBuffer(buffer, 0, 2, ReverseBytes, ReverseWords), 0);
+                        icval = BitConverter.ToUInt16(GetFromPrimitiveBuffer(buffer, 0, 2, ReverseBytes, ReverseWords), 0);
                     else if (el.NativeDataType == OPCNetTypeCode.Int24)
-                        icval = (Int32)BitConverterExtension.ToInt24(GetFromPrimitiveBuffer(buffer, (0), 3, ReverseBytes, ReverseWords), 0);
+                        icval = BitConverterExtension.ToInt24(GetFromPrimitiveBuffer(buffer, (0), 3, ReverseBytes, ReverseWords), 0);
                     else if (el.NativeDataType == OPCNetTypeCode.UInt24)
-                        icval = (UInt32)BitConverterExtension.ToUInt24(GetFromPrimitiveBuffer(buffer, (0), 3, ReverseBytes, ReverseWords), 0);
+                        icval = BitConverterExtension.ToUInt24(GetFromPrimitiveBuffer(buffer, (0), 3, ReverseBytes, ReverseWords), 0);
                     else if (el.NativeDataType == OPCNetTypeCode.Int32)
-                        icval = (Int32)BitConverter.ToInt32(GetFromPrimitiveBuffer(buffer, 0, 4, ReverseBytes, ReverseWords), 0);
+                        icval = BitConverter.ToInt32(GetFromPrimitiveBuffer(buffer, 0, 4, ReverseBytes, ReverseWords), 0);
                     else if (el.NativeDataType == OPCNetTypeCode.UInt32)
-                        icval = (UInt32)BitConverter.ToUInt32(GetFromPrimitiveBuffer(buffer, 0, 4, ReverseBytes, ReverseWords), 0);
+                        icval = BitConverter.ToUInt32(GetFromPrimitiveBuffer(buffer, 0, 4, ReverseBytes, ReverseWords), 0);
                     else if (el.NativeDataType == OPCNetTypeCode.Int64)
-                        icval = (Int64)BitConverter.ToInt64(GetFromPrimitiveBuffer(buffer, 0, 8, ReverseBytes, ReverseWords), 0);
+                        icval = BitConverter.ToInt64(GetFromPrimitiveBuffer(buffer, 0, 8, ReverseBytes, ReverseWords), 0);
                     else if (el.NativeDataType == OPCNetTypeCode.UInt64)
-                        icval = (UInt64)BitConverter.ToUInt64(GetFromPrimitiveBuffer(buffer, 0, 8, ReverseBytes, ReverseWords), 0);
+                        icval = BitConverter.ToUInt64(GetFromPrimitiveBuffer(buffer, 0, 8, ReverseBytes, ReverseWords), 0);
                     else if (el.NativeDataType == OPCNetTypeCode.Single)
-                        icval = (Single)BitConverter.ToSingle(GetFromPrimitiveBuffer(buffer, 0, 4, ReverseBytes, ReverseWords), 0);
+                        icval = BitConverter.ToSingle(GetFromPrimitiveBuffer(buffer, 0, 4, ReverseBytes, ReverseWords), 0);
                     else if (el.NativeDataType == OPCNetTypeCode.Double)
-                        icval = (Double)BitConverter.ToDouble(GetFromPrimitiveBuffer(buffer, 0, 8, ReverseBytes, ReverseWords), 0);
+                        icval = BitConverter.ToDouble(GetFromPrimitiveBuffer(buffer, 0, 8, ReverseBytes, ReverseWords), 0);
                     else
                     {
                         icval = null;

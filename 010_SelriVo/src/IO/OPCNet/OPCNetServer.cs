@@ -1461,7 +1461,7 @@ namespace SelriVo.IO.OPCNet
                 }
                 else
                 {
-                    channel = m_channels[itemcache.ChannelID] as IOChannel;
+                    channel = m_channels[itemcache.ChannelID];
 
                     if (channel != null)
                     {
@@ -1601,7 +1601,7 @@ namespace SelriVo.IO.OPCNet
 
                 if (m_channels.ContainsKey(itemcache.ChannelID))
                 {
-                    channel = m_channels[itemcache.ChannelID] as IOChannel;
+                    channel = m_channels[itemcache.ChannelID];
 
                     if (channel != null)
                     {

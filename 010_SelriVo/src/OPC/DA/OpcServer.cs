@@ -251,19 +251,19 @@ namespace SelriVo.OPC.DA
             switch (ID)
             {
                 case Interfaces.IOPCCOMMON:
-                    result = (Object)m_IOPCCommon;
+                    result = m_IOPCCommon;
                     break;
                 case Interfaces.IOPCSERVER:
-                    result = (Object)m_IOPCServer;
+                    result = m_IOPCServer;
                     break;
                 case Interfaces.IOPCBROWSESERVERADDRESSSPACE:
-                    result = (Object)m_IOPCBrowseServerAddressSpace;
+                    result = m_IOPCBrowseServerAddressSpace;
                     break;
                 case Interfaces.IOPCBROWSE:
-                    result = (Object)m_IOPCBrowse;
+                    result = m_IOPCBrowse;
                     break;
                 case Interfaces.IOPCITEMPROPERTIES:
-                    result = (Object)m_IOPCItemProperties;
+                    result = m_IOPCItemProperties;
                     break;
             }
 

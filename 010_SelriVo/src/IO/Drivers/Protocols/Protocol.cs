@@ -709,7 +709,7 @@ namespace SelriVo.IO.Drivers.Protocols
                     foreach (ProtocolMessage message in action.Messages)
                     {
                         uint ID = ModbusTCPProtocol.ID++;
-                        byte[] datatemp = BitConverter.GetBytes((UInt32)ID);
+                        byte[] datatemp = BitConverter.GetBytes(ID);
                         // Only the low 16 bits are written, low byte first. For example, ID
                         // 0x00011234 gives byte 0 = 0x34 and byte 1 = 0x12, so values repeat every
                         // 65536 messages.
@@ -721,7 +721,7 @@ namespace SelriVo.IO.Drivers.Protocols
                     foreach (ProtocolMessage message in action.Messages)
                     {
                         uint ID = SelriVoOverIPProtocol.ID++;
-                        byte[] datatemp = BitConverter.GetBytes((UInt32)ID);
+                        byte[] datatemp = BitConverter.GetBytes(ID);
                         message.SendBuffer[0] = datatemp[0];
                         message.SendBuffer[1] = datatemp[1];
                     }
