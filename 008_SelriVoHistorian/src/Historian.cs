@@ -627,7 +627,7 @@ namespace SelriVo.Historian
                 }
             }
 
-            m_totalsamples = (int)(Configuration.SampleAvgTime / Configuration.SampleTime);
+            m_totalsamples = Configuration.SampleAvgTime / Configuration.SampleTime;
 
             HistorianLibrary.AddEvent(string.Format(Resources.Strings.MESSAGE_FBENGINE_STARTED, m_configuration.ComunicationTask.TaskID) , EventLogEntryType.Information); 
             
