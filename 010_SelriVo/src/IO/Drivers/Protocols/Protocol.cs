@@ -439,8 +439,7 @@ namespace SelriVo.IO.Drivers.Protocols
         /// </summary>
         internal static int GetMaxOptimizedDistance(Protocols protocol, int node, string protocolparameters)
         {
-            int v = GetProtocolParameter(ProtocolParameters.MAXOPTIMIZEDDISTANCE,protocol, node, protocolparameters);
-            return v;
+            return GetProtocolParameter(ProtocolParameters.MAXOPTIMIZEDDISTANCE,protocol, node, protocolparameters);
         }
 
 
