@@ -60,8 +60,7 @@ namespace SelriVo.Serialization
                 fsread = new FileStream(filename, FileMode.Open, FileAccess.Read);
                 XmlSerializer deserializer = new XmlSerializer(typeof(StartUpConfiguration));
                 // The result is null if the root element deserializes to another type.
-                StartUpConfiguration proj = deserializer.Deserialize(fsread) as StartUpConfiguration;
-                return proj;
+                return deserializer.Deserialize(fsread) as StartUpConfiguration;
             }
             catch (Exception ex)
             {
