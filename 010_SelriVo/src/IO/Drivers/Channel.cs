@@ -1,5 +1,3 @@
-#if !IOLIBRARY
-#endif
 #if IOLIBRARY
 using SelriVo.IO.Core;
 #endif
