@@ -13,7 +13,7 @@ namespace SelriVo.IO.Drivers.Protocols
         internal static uint ID;
 
         /// <summary>Fills the MBAP header: transaction ID, protocol 0, length of what follows.</summary>
-        internal static void FillMPAB(ref byte[] buffer)
+        internal static void FillMBAP(ref byte[] buffer)
         {
             byte[] id = BitConverter.GetBytes(ID);
             buffer[0] = id[0];
@@ -81,7 +81,7 @@ namespace SelriVo.IO.Drivers.Protocols
         {
             m_node = (byte)node;
             SendBuffer = new byte[7 + pdu.Length];
-            ModbusTCPProtocol.FillMPAB(ref SendBuffer);
+            ModbusTCPProtocol.FillMBAP(ref SendBuffer);
             SendBuffer[6] = m_node;
             Array.Copy(pdu, 0, SendBuffer, 7, pdu.Length);
         }

@@ -16,10 +16,10 @@ namespace SelriVo.IO.Drivers.Protocols
             m_node = (byte)node;
             byte[] addr = BitConverter.GetBytes(address);
 
-            // The frame is 12 bytes. FillMPAB fills bytes 0-5, then come the unit byte, the
+            // The frame is 12 bytes. FillMBAP fills bytes 0-5, then come the unit byte, the
             // function code, the 2-byte address (high byte first) and the 2-byte coil value.
             SendBuffer = new byte[12];
-            ModbusTCPProtocol.FillMPAB(ref SendBuffer);
+            ModbusTCPProtocol.FillMBAP(ref SendBuffer);
             SendBuffer[6] = (byte)node;
             SendBuffer[7] = 0x05; //function code
             // BitConverter gives little-endian bytes on this platform, so addr[1] is the high byte
