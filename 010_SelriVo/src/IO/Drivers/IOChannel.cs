@@ -1295,7 +1295,7 @@ namespace SelriVo.IO.Drivers
                 // For a 4-character ID this is 3 + 4 + 2 = 9 bytes.
                 message.ReceivedBuffer = new byte[3 + bytesid.Length +2];//HEADER + LEN + CRC
                 message.ReceivedBuffer[0] = (byte)node;
-                message.ReceivedBuffer[1] = (byte)0x65;
+                message.ReceivedBuffer[1] = Protocols.eZ80Protocol.READ;
                 // The length byte is the character count of ID, cast to byte. It matches the ASCII
                 // byte count and wraps for IDs longer than 255 characters.
                 message.ReceivedBuffer[2] = (byte)ID.Length;

@@ -88,7 +88,7 @@ namespace SelriVo.IO.OPCNet
                         if (Cache != null)
                         {
                             if (Cache.UpdateRate > value)
-                                Cache.UpdateRate = Math.Max(value, 100);
+                                Cache.UpdateRate = Math.Max(value, OPCNetServer.MAX_ITEMUPDATERATE);
                         }
                     }
                 }
