@@ -142,7 +142,7 @@ namespace SelriVo.OPC.DA
 			{
 				// Zero is VT_EMPTY, meaning the server keeps the canonical type, so that type is
 				// reported.
-				if (m_RequestedDataType == (System.Runtime.InteropServices.VarEnum)0)
+				if (m_RequestedDataType == VarEnum.VT_EMPTY)
 					return m_CanonicalDataType;
 				return m_RequestedDataType;
 			}
