@@ -242,12 +242,12 @@ namespace SelriVo.IO.Drivers
             return r;
         }
 
-        bool m_dispoosingactions = false;
+        bool m_disposingactions = false;
         internal void DisposeActions()
         {
-            if (m_dispoosingactions)
+            if (m_disposingactions)
                 return;
-            m_dispoosingactions = true;
+            m_disposingactions = true;
             int count = m_hipriorityactionsqueue.Count;
             for (int i = 0; i < count; i++)
             {
@@ -273,7 +273,7 @@ namespace SelriVo.IO.Drivers
             m_actionsqueue.Clear();
             m_hipriorityactionsqueue.Clear();
             m_comunicationTasks.Clear();
-            m_dispoosingactions = false;
+            m_disposingactions = false;
         }
 
         internal Queue<IOAction> HiPriorityActionQueue { get { return m_hipriorityactionsqueue; } }
