@@ -332,10 +332,10 @@ namespace SelriVo.IO.Drivers
         {
             lock (this)
             {
-                foreach (IOChannel chnnls in m_parentiochannels)
+                foreach (IOChannel iochannel in m_parentiochannels)
                 {
-                    chnnls.channelFaultNotified = false;
-                    chnnls.PerformConnectionCompletedEvent(connected, error);
+                    iochannel.channelFaultNotified = false;
+                    iochannel.PerformConnectionCompletedEvent(connected, error);
                 }
             }
         }

@@ -1223,7 +1223,7 @@ namespace SelriVo.IO.Drivers
             }
         }
 
-        public bool WriteBitAsync(Protocols.Protocols protocol, int node, int address, int bit, bool bitsatus, out int ID)
+        public bool WriteBitAsync(Protocols.Protocols protocol, int node, int address, int bit, bool bitstatus, out int ID)
         {
             ID = -1;
 
@@ -1231,7 +1231,7 @@ namespace SelriVo.IO.Drivers
             {
                 if (m_channel.Connected)
                 {
-                    IOWriteAction ar = new IOWriteAction(this, protocol, node, address, bit, bitsatus, m_channel.ProtocolsParameters);
+                    IOWriteAction ar = new IOWriteAction(this, protocol, node, address, bit, bitstatus, m_channel.ProtocolsParameters);
                     ID = ar.ID;
                     ar.Channel = m_channel;
 

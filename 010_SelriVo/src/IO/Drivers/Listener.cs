@@ -38,12 +38,12 @@ namespace SelriVo.IO.Drivers
                 {
                     // If DNS gives no IPv4 address, iplisten stays null and the endpoint
                     // construction throws.
-                    IPHostEntry lisloentry = Dns.GetHostEntry(listenHostName);
-                    for (int a = 0; a < lisloentry.AddressList.Length; a++)
+                    IPHostEntry listenhostentry = Dns.GetHostEntry(listenHostName);
+                    for (int a = 0; a < listenhostentry.AddressList.Length; a++)
                     {
-                        if (lisloentry.AddressList[a].AddressFamily == AddressFamily.InterNetwork)
+                        if (listenhostentry.AddressList[a].AddressFamily == AddressFamily.InterNetwork)
                         {
-                            iplisten = lisloentry.AddressList[a];
+                            iplisten = listenhostentry.AddressList[a];
                             break;
                         }
                     }

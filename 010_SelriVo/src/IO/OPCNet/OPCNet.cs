@@ -154,21 +154,21 @@ namespace SelriVo.IO.OPCNet.Namespace
         public object Clone()
         {
             Object obj;
-            MemoryStream strem = null ;
+            MemoryStream stream = null ;
             try
             {
-                strem = new MemoryStream();
+                stream = new MemoryStream();
                 XmlSerializer ser = new XmlSerializer(this.GetType());
-                ser.Serialize(strem, this);
-                strem.Flush();
-                strem.Position = 0;
-                obj = ser.Deserialize(strem);
+                ser.Serialize(stream, this);
+                stream.Flush();
+                stream.Position = 0;
+                obj = ser.Deserialize(stream);
                 return obj;
             }
             finally
             {
-                if (strem != null)
-                    strem.Close();
+                if (stream != null)
+                    stream.Close();
             }
         }
 

@@ -95,7 +95,7 @@ namespace SelriVo.IO.Drivers.Protocols
         /// </summary>
         internal static int GetProtocolParameter(ProtocolParameters parameter, Protocols protocol, int node, string parameters)
         {
-            bool parmaterIsNull = false;
+            bool parameterIsNull = false;
             string[] strarr = null;
             int readmax = 0;
 
@@ -103,7 +103,7 @@ namespace SelriVo.IO.Drivers.Protocols
             // and returns the defaults.
             if ((parameters == null) || (parameters == "") || (parameters.ToUpper().Contains(protocol.ToString().ToUpper()) == false))
             {
-                parmaterIsNull = true;
+                parameterIsNull = true;
             }
             else
             {
@@ -159,42 +159,42 @@ namespace SelriVo.IO.Drivers.Protocols
                 {
                     if (protocol == Protocols.EZ80_MODBUS)
                     {
-                        parmaterIsNull = (strarr.Length < 5);
+                        parameterIsNull = (strarr.Length < 5);
                     }
                     else if (protocol == Protocols.EZ80_MODBUS_PLUS)
                     {
-                        parmaterIsNull = (strarr.Length < 5);
+                        parameterIsNull = (strarr.Length < 5);
                     }
                     else if (protocol == Protocols.MODBUS_RTU)
                     {
-                        parmaterIsNull = (strarr.Length < 5);
+                        parameterIsNull = (strarr.Length < 5);
                     }
                     else if (protocol == Protocols.MODBUS_TCP)
                     {
-                        parmaterIsNull = (strarr.Length < 5);
+                        parameterIsNull = (strarr.Length < 5);
                     }
                     else if (protocol == Protocols.SELRIVO_OVERIP)
                     {
-                        parmaterIsNull = (strarr.Length < 6);
+                        parameterIsNull = (strarr.Length < 6);
                     }
                     else if (protocol == Protocols.SELRIVO_SERIAL)
                     {
-                        parmaterIsNull = (strarr.Length < 5);
+                        parameterIsNull = (strarr.Length < 5);
                     }
                     else
                     {
-                        parmaterIsNull = true;
+                        parameterIsNull = true;
                     }
                 }
                 else
                 {
-                    parmaterIsNull = true;
+                    parameterIsNull = true;
                 }
             }
             switch (parameter)
             {
                 case ProtocolParameters.READMAX:
-                    if (parmaterIsNull)
+                    if (parameterIsNull)
                     {
                         return GetDefaultReadMaxProtocol(protocol);
                     }
@@ -239,7 +239,7 @@ namespace SelriVo.IO.Drivers.Protocols
                         else { return GetDefaultReadMaxProtocol(protocol); }
                     }
                 case ProtocolParameters.WRITEMAX:
-                    if (parmaterIsNull)
+                    if (parameterIsNull)
                     {
                         return (GetDefaultWriteMaxProtocol(protocol));
                     }
@@ -282,7 +282,7 @@ namespace SelriVo.IO.Drivers.Protocols
                         else { return GetDefaultWriteMaxProtocol(protocol); }
                     }
                 case ProtocolParameters.MAXOPTIMIZEDDISTANCE:
-                    if (parmaterIsNull)
+                    if (parameterIsNull)
                     {
                         return (GetDefaultMaxOptimizedDistance(protocol));
                     }
@@ -297,7 +297,7 @@ namespace SelriVo.IO.Drivers.Protocols
                         else { return GetDefaultMaxOptimizedDistance(protocol); }
                     }
                 case ProtocolParameters.OPTIMIZEMULTIBUFFER:
-                    if (parmaterIsNull)
+                    if (parameterIsNull)
                     {
                         return 1;
                     }

@@ -26,13 +26,13 @@ namespace SelriVo.IO.Drivers.Slave
             m_slaveengine = slaveengine;
 
             // Dns.GetHostEntry throws on a name it cannot resolve, so the engine fails to start.
-            IPHostEntry lisloentry = Dns.GetHostEntry(listenHostName);
+            IPHostEntry listenhostentry = Dns.GetHostEntry(listenHostName);
             IPAddress iplisten = IPAddress.Loopback;
-            for (int a = 0; a < lisloentry.AddressList.Length; a++)
+            for (int a = 0; a < listenhostentry.AddressList.Length; a++)
             {
-                if (lisloentry.AddressList[a].AddressFamily == AddressFamily.InterNetwork)
+                if (listenhostentry.AddressList[a].AddressFamily == AddressFamily.InterNetwork)
                 {
-                    iplisten = lisloentry.AddressList[a];
+                    iplisten = listenhostentry.AddressList[a];
                     break;
                 }
             }
