@@ -153,7 +153,6 @@ namespace SelriVo.IO.OPCNet.Namespace
         /// </summary>
         public object Clone()
         {
-            Object obj;
             MemoryStream stream = null ;
             try
             {
@@ -162,8 +161,7 @@ namespace SelriVo.IO.OPCNet.Namespace
                 ser.Serialize(stream, this);
                 stream.Flush();
                 stream.Position = 0;
-                obj = ser.Deserialize(stream);
-                return obj;
+                return ser.Deserialize(stream);
             }
             finally
             {
