@@ -107,8 +107,8 @@ namespace SelriVo.OPC.DA
         internal void internalAddGroup(OPCServer server)
         {
             Guid riid = typeof(IOPCGroupStateMgt).GUID;
-            object obj2;
-            IOPCServer server2 = (IOPCServer)server.QueryInterface(Interfaces.IOPCSERVER);
+            object ppUnk;
+            IOPCServer iopcServer = (IOPCServer)server.QueryInterface(Interfaces.IOPCSERVER);
             this.m_OPCServer = server;
             IntPtr pTimeBias = Marshal.AllocCoTaskMem(4);
             IntPtr pdwPercentDeadband = Marshal.AllocCoTaskMem(4);
@@ -119,7 +119,7 @@ namespace SelriVo.OPC.DA
                 // The server may revise the requested update rate and writes the revised value
                 // back into m_UpdateRate. m_hServer receives the handle that RemoveGroup later
                 // needs. Items is created only once AddGroup has returned without a COM error.
-                server2.AddGroup(this.m_Name, this.m_Active ? 1 : 0, this.m_UpdateRate, this.m_hClient, pTimeBias, pdwPercentDeadband, (int)this.m_LCID, out this.m_hServer, out this.m_UpdateRate, ref riid, out obj2);
+                iopcServer.AddGroup(this.m_Name, this.m_Active ? 1 : 0, this.m_UpdateRate, this.m_hClient, pTimeBias, pdwPercentDeadband, (int)this.m_LCID, out this.m_hServer, out this.m_UpdateRate, ref riid, out ppUnk);
                 this.Items = new OPCItems(server, this);
             }
             catch (COMException exception)
@@ -133,7 +133,7 @@ namespace SelriVo.OPC.DA
                 Marshal.FreeCoTaskMem(pTimeBias);
                 Marshal.FreeCoTaskMem(pdwPercentDeadband);
             }
-            if (obj2 == null)
+            if (ppUnk == null)
             {
                 throw new OPCException(LorleLor.OPC.Exceptions.HRESULT.E_NOINTERFACE, "Interface IOPCGroupStateMgt not supported");
             }
@@ -141,15 +141,15 @@ namespace SelriVo.OPC.DA
             // throw InvalidCastException when the server lacks that interface. Sync IO 2, item
             // deadband and sampling management use 'as', so they stay null on servers without
             // them; their callers check for null, or for a DA 3.00 server in the deadband case.
-            this.m_IOPCItemMgt = (IOPCItemMgt)obj2;
-            this.m_IOPCGroupStateMgt = (IOPCGroupStateMgt)obj2;
-            this.m_IOPCSyncIO = (IOPCSyncIO)obj2;
-            this.m_IOPCSyncIO2 = obj2 as IOPCSyncIO2;
-            this.m_IOPCItemDeadbandMgt = obj2 as IOPCItemDeadbandMgt;
-            this.m_IOPCItemSamplingMgt = obj2 as IOPCItemSamplingMgt;
-            this.m_IOPCAsyncIO2 = (IOPCAsyncIO2)obj2;
+            this.m_IOPCItemMgt = (IOPCItemMgt)ppUnk;
+            this.m_IOPCGroupStateMgt = (IOPCGroupStateMgt)ppUnk;
+            this.m_IOPCSyncIO = (IOPCSyncIO)ppUnk;
+            this.m_IOPCSyncIO2 = ppUnk as IOPCSyncIO2;
+            this.m_IOPCItemDeadbandMgt = ppUnk as IOPCItemDeadbandMgt;
+            this.m_IOPCItemSamplingMgt = ppUnk as IOPCItemSamplingMgt;
+            this.m_IOPCAsyncIO2 = (IOPCAsyncIO2)ppUnk;
             this.m_ConnectionPointContainer = (IConnectionPointContainer)this.m_IOPCGroupStateMgt;
-            obj2 = null;
+            ppUnk = null;
             // The callback sink is advised last, so the server cannot deliver data or completion
             // callbacks before the interface fields above are set.
             this.AdviseIOPCDataCallback();
@@ -497,12 +497,12 @@ namespace SelriVo.OPC.DA
                 lock (this.m_OPCServer.locker)
                 {
                     IntPtr ppErrors = IntPtr.Zero;
-                    IntPtr zero = IntPtr.Zero;
+                    IntPtr ppItemValues = IntPtr.Zero;
                     if (this.m_IOPCSyncIO2 != null)
                     {
                         try
                         {
-                            this.m_IOPCSyncIO2.Read(source, serverhandles.Length, serverhandles, out zero, out ppErrors);
+                            this.m_IOPCSyncIO2.Read(source, serverhandles.Length, serverhandles, out ppItemValues, out ppErrors);
                             for (int i = 0; i < serverhandles.Length; i++)
                             {
                                 errors[i] = (LorleLor.OPC.Exceptions.HRESULT)Marshal.ReadInt32(ppErrors, i * 4);
@@ -512,7 +512,7 @@ namespace SelriVo.OPC.DA
                                     // back to back, so entry i starts at the block address plus i
                                     // times the struct size. With a 24-byte struct, entry 2 starts
                                     // 48 bytes in.
-                                    OPCITEMSTATE opcitemstate = (OPCITEMSTATE)Marshal.PtrToStructure((IntPtr)((long)zero + (Marshal.SizeOf(typeof(OPCITEMSTATE)) * i)), typeof(OPCITEMSTATE));
+                                    OPCITEMSTATE opcitemstate = (OPCITEMSTATE)Marshal.PtrToStructure((IntPtr)((long)ppItemValues + (Marshal.SizeOf(typeof(OPCITEMSTATE)) * i)), typeof(OPCITEMSTATE));
                                     // The result is matched to a cached item by the client handle
                                     // the server echoes, not by its position. If no cached item
                                     // has that handle, the slot's success is replaced with
@@ -538,7 +538,7 @@ namespace SelriVo.OPC.DA
                             Marshal.FreeCoTaskMem(ppErrors);
                             // This frees the OPCITEMSTATE block. It is IntPtr.Zero when Read
                             // threw.
-                            Marshal.FreeCoTaskMem(zero);
+                            Marshal.FreeCoTaskMem(ppItemValues);
                         }
                     }
                     else
@@ -560,7 +560,7 @@ namespace SelriVo.OPC.DA
                 lock (this.m_OPCServer.locker)
                 {
                     IntPtr ppErrors = IntPtr.Zero;
-                    IntPtr zero = IntPtr.Zero;
+                    IntPtr ppItemValues = IntPtr.Zero;
                     if (this.m_IOPCSyncIO2 != null)
                     {
                         int[] sHandles = new int[items.Length];
@@ -570,13 +570,13 @@ namespace SelriVo.OPC.DA
                         }
                         try
                         {
-                            this.m_IOPCSyncIO2.Read(source, items.Length, sHandles, out zero, out ppErrors);
+                            this.m_IOPCSyncIO2.Read(source, items.Length, sHandles, out ppItemValues, out ppErrors);
                             for (int j = 0; j < items.Length; j++)
                             {
                                 errors[j] = (LorleLor.OPC.Exceptions.HRESULT)Marshal.ReadInt32(ppErrors, j * 4);
                                 if (errors[j] == 0)
                                 {
-                                    OPCITEMSTATE opcitemstate = (OPCITEMSTATE)Marshal.PtrToStructure((IntPtr)((long)zero + (Marshal.SizeOf(typeof(OPCITEMSTATE)) * j)), typeof(OPCITEMSTATE));
+                                    OPCITEMSTATE opcitemstate = (OPCITEMSTATE)Marshal.PtrToStructure((IntPtr)((long)ppItemValues + (Marshal.SizeOf(typeof(OPCITEMSTATE)) * j)), typeof(OPCITEMSTATE));
                                     // This overload fills results by position, so items[j]
                                     // receives state entry j.
                                     items[j].internalFill(opcitemstate.vDataValue, opcitemstate.wQuality, OPCUtility.ConvertFromFileTime(opcitemstate.ftTimeStamp));
@@ -590,7 +590,7 @@ namespace SelriVo.OPC.DA
                         finally
                         {
                             Marshal.FreeCoTaskMem(ppErrors);
-                            Marshal.FreeCoTaskMem(zero);
+                            Marshal.FreeCoTaskMem(ppItemValues);
                         }
                     }
                     else
