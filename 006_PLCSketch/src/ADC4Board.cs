@@ -92,7 +92,7 @@ namespace PLCSketch
             buf[1] = (byte)(RemoteSlot);  //Configurazione WordMask
             buf[2] = 101; //F101
             // Only the lowest three bytes of 0x30 are sent, so 0x30, 0, 0.
-            temp = BitConverter.GetBytes((int)0x00000030);
+            temp = BitConverter.GetBytes(0x00000030);
 
             buf[3] = temp[0]; //Configurazione Word Mask
             buf[4] = temp[1]; //Configurazione Word Mask

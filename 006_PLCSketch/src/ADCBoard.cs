@@ -124,7 +124,7 @@ namespace PLCSketch
 					ret = protocol.ReadMemory(LocalRemoteSlot, (int)TableAddress, buffer.Length, ref buffer, true);
 				}
 				else
-					ret = App.Channel.ReadBoardMappedEEPROM(LocalRemoteSlot, (uint)TableAddress, buffer.Length, ref buffer);
+					ret = App.Channel.ReadBoardMappedEEPROM(LocalRemoteSlot, TableAddress, buffer.Length, ref buffer);
 
 				return ret;
 			}

@@ -550,8 +550,8 @@ namespace PLCSketch
             set
             {
                 int offset = 12;
-                ConfigurationBuffer[offset] = (byte)ConfigurationBuffer[offset];
-                ConfigurationBuffer[offset] = (byte)(value);
+                ConfigurationBuffer[offset] = ConfigurationBuffer[offset];
+                ConfigurationBuffer[offset] = value;
             }
         }
 
@@ -560,17 +560,17 @@ namespace PLCSketch
             get
             {
                 int offset = 10;
-                return (byte)ConfigurationBuffer[offset];
+                return ConfigurationBuffer[offset];
             }
 
             // Values above 48 (two display lines) are ignored and the old length stays.
             set
             {
                 int offset = 10;
-                ConfigurationBuffer[offset] = (byte)ConfigurationBuffer[offset];
+                ConfigurationBuffer[offset] = ConfigurationBuffer[offset];
                 if ((value <= HMINode.DisplayCharacters * 2)&& (value >=0))
                 {
-                    ConfigurationBuffer[offset] = (byte)(value);
+                    ConfigurationBuffer[offset] = value;
                 }
             }
         }

@@ -41,7 +41,7 @@ namespace PLCSketch
                 ConfigurationBuffer[22] = ConfigurationBuffer[22];
                 // A length above 96 is ignored and the stored length is kept.
                 if (value >= 0 & value <= 96)
-                    ConfigurationBuffer[22] = (byte)value;
+                    ConfigurationBuffer[22] = value;
             }
         }
 

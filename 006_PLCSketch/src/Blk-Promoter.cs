@@ -140,7 +140,7 @@ namespace PLCSketch
 				// MOVE_32_32, the untyped INVERT values, PROMOTE_8u_32u, PROMOTE_8s_32s,
 				// PROMOTE_16u_8s, PROMOTE_16s_8u, ABS_F_F, CEIL_F_F through POWER2_F_F) still
 				// write their code but leave the pin types as they were.
-				switch ((PromoterBlockWce.Types)ExtendedType)
+				switch (ExtendedType)
 				{
                     case Types.MOVE_8s_8s:
                     case Types.INVERT_8s_8s:

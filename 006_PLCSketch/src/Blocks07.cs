@@ -801,7 +801,7 @@ namespace PLCSketch
 
             // IN is tested with a bit AND on the shape, while RESET and OUT use equality. A shape
             // that combines Bubble with other bits only counts as inverted here.
-            if (((Pin.PinType)PinIN.Shape & Pin.PinType.Bubble)!=0)
+            if ((PinIN.Shape & Pin.PinType.Bubble)!=0)
             {
                 PrimitiveModule.ConfigurationBuffer[20] |= 4;
             }
@@ -864,7 +864,7 @@ namespace PLCSketch
             // above.
             PinRESET = GetPin("RESET");
 
-            if ((Pin.PinType)PinRESET.Shape == Pin.PinType.Bubble)
+            if (PinRESET.Shape == Pin.PinType.Bubble)
             {
                 PrimitiveModule.ConfigurationBuffer[20] |= 0x10;
             }
@@ -874,7 +874,7 @@ namespace PLCSketch
             AddressOut = PinOUT.AbsoluteAddress;
             MaskOut = PinOUT.Bit;
 
-            if ((Pin.PinType)PinOUT.Shape == Pin.PinType.Bubble)
+            if (PinOUT.Shape == Pin.PinType.Bubble)
             {
                 PrimitiveModule.ConfigurationBuffer[20] |= 8;
             }

@@ -265,49 +265,49 @@ namespace PLCSketch
 
         public bool CodeBySelector
         {
-            get { return (CoreBuffer[(int)0] & 0x01) == 0x01; }
+            get { return (CoreBuffer[0] & 0x01) == 0x01; }
             set
             {
                 if (value)
-                    CoreBuffer[(int)0] |= 0x01;
+                    CoreBuffer[0] |= 0x01;
                 else
-                    CoreBuffer[(int)0] &= unchecked((byte)(~0x01));
+                    CoreBuffer[0] &= unchecked((byte)(~0x01));
             }
         }
 
         public bool RTCChipExists
         {
-            get { return (CoreBuffer[(int)0] & 0x02) == 0x02; }
+            get { return (CoreBuffer[0] & 0x02) == 0x02; }
             set
             {
                 if (value)
-                    CoreBuffer[(int)0] |= 0x02;
+                    CoreBuffer[0] |= 0x02;
                 else
-                    CoreBuffer[(int)0] &= unchecked((byte)(~0x02));
+                    CoreBuffer[0] &= unchecked((byte)(~0x02));
             }
         }
 
         public bool IsProgrammable
         {
-            get { return (CoreBuffer[(int)0] & 0x04) == 0x04; }
+            get { return (CoreBuffer[0] & 0x04) == 0x04; }
             set
             {
                 if (value)
-                    CoreBuffer[(int)0] |= 0x04;
+                    CoreBuffer[0] |= 0x04;
                 else
-                    CoreBuffer[(int)0] &= unchecked((byte)(~0x04));
+                    CoreBuffer[0] &= unchecked((byte)(~0x04));
             }
         }
 
         public bool PrecodeMask
         {
-            get { return (CoreBuffer[(int)0] & 0x08) == 0x08; }
+            get { return (CoreBuffer[0] & 0x08) == 0x08; }
             set
             {
                 if (value)
-                    CoreBuffer[(int)0] |= 0x08;
+                    CoreBuffer[0] |= 0x08;
                 else
-                    CoreBuffer[(int)0] &= unchecked((byte)(~0x08));
+                    CoreBuffer[0] &= unchecked((byte)(~0x08));
             }
         }
 
@@ -318,13 +318,13 @@ namespace PLCSketch
         {
             get
             {
-                return CoreBuffer[(int)1];
+                return CoreBuffer[1];
             }
             set
             {
                 if (value >= 1 && value <= 0x7F)
                 {
-                    CoreBuffer[(int)1] = value;
+                    CoreBuffer[1] = value;
                 }
             }
         }
@@ -1187,7 +1187,7 @@ namespace PLCSketch
             // bytes read low byte first; with the default length 7 that is CRC of bytes 0..4
             // against bytes 5 and 6. The live CoreBuffer is replaced only when the check passes,
             // so a corrupt read leaves the current settings untouched.
-            if (retval && (LorleLor.Protocols.Modbus.CRC16(buffer, (Int32)(buffer.Length - 2)) == (UInt16)(buffer[buffer.Length - 2] | (buffer[buffer.Length - 1] << 8))))
+            if (retval && (LorleLor.Protocols.Modbus.CRC16(buffer, buffer.Length - 2) == (UInt16)(buffer[buffer.Length - 2] | (buffer[buffer.Length - 1] << 8))))
             {
                 crcok = true;
                 Array.Copy(buffer, this.CoreBuffer, buffer.Length);
@@ -1202,7 +1202,7 @@ namespace PLCSketch
             crcok = false;
             byte[] buffer = new byte[ProtocolBuffer1Len];
             bool retval = ReadConfiguration(ref buffer, buffer.Length, 0x4100, useproxy);
-            if (retval && (LorleLor.Protocols.Modbus.CRC16(buffer, (Int32)(buffer.Length - 2)) == (UInt16)(buffer[buffer.Length - 2] | (buffer[buffer.Length - 1] << 8))))
+            if (retval && (LorleLor.Protocols.Modbus.CRC16(buffer, buffer.Length - 2) == (UInt16)(buffer[buffer.Length - 2] | (buffer[buffer.Length - 1] << 8))))
             {
                 crcok = true;
                 Array.Copy(buffer, this.ProtocolBuffer1, buffer.Length);
@@ -1215,7 +1215,7 @@ namespace PLCSketch
             crcok = false;
             byte[] buffer = new byte[ProtocolBuffer2Len];
             bool retval = ReadConfiguration(ref buffer, buffer.Length, 0x4200, useproxy);
-            if (retval && (LorleLor.Protocols.Modbus.CRC16(buffer, (Int32)(buffer.Length - 2)) == (UInt16)(buffer[buffer.Length - 2] | (buffer[buffer.Length - 1] << 8))))
+            if (retval && (LorleLor.Protocols.Modbus.CRC16(buffer, buffer.Length - 2) == (UInt16)(buffer[buffer.Length - 2] | (buffer[buffer.Length - 1] << 8))))
             {
                 crcok = true;
                 Array.Copy(buffer, this.ProtocolBuffer2, buffer.Length);
@@ -1228,7 +1228,7 @@ namespace PLCSketch
             crcok = false;
             byte[] buffer = new byte[ConfigScheduleLen];
             bool retval = ReadConfiguration(ref buffer, buffer.Length, 0x4500, useproxy);
-            if (retval && (LorleLor.Protocols.Modbus.CRC16(buffer, (Int32)(buffer.Length - 2)) == (UInt16)(buffer[buffer.Length - 2] | (buffer[buffer.Length - 1] << 8))))
+            if (retval && (LorleLor.Protocols.Modbus.CRC16(buffer, buffer.Length - 2) == (UInt16)(buffer[buffer.Length - 2] | (buffer[buffer.Length - 1] << 8))))
             {
                 crcok = true;
                 Array.Copy(buffer, this.ConfigSchedule, buffer.Length);
@@ -1241,7 +1241,7 @@ namespace PLCSketch
             crcok = false;
             byte[] buffer = new byte[ComBufferLen];
             bool retval = ReadConfiguration(ref buffer, buffer.Length, 0x4300, useproxy);
-            if (retval && (LorleLor.Protocols.Modbus.CRC16(buffer, (Int32)(buffer.Length - 2)) == (UInt16)(buffer[buffer.Length - 2] | (buffer[buffer.Length - 1] << 8))))
+            if (retval && (LorleLor.Protocols.Modbus.CRC16(buffer, buffer.Length - 2) == (UInt16)(buffer[buffer.Length - 2] | (buffer[buffer.Length - 1] << 8))))
             {
                 crcok = true;
                 Array.Copy(buffer, this.ComBuffer, buffer.Length);
@@ -1256,7 +1256,7 @@ namespace PLCSketch
             // version, day, month, year) and a two-byte CRC.
             byte[] buffer = new byte[7];
             bool retval = ReadConfiguration(ref buffer, buffer.Length, 0x4000, useproxy);
-            if (retval && (LorleLor.Protocols.Modbus.CRC16(buffer, (Int32)(buffer.Length - 2)) == (UInt16)(buffer[buffer.Length - 2] | (buffer[buffer.Length - 1] << 8))))
+            if (retval && (LorleLor.Protocols.Modbus.CRC16(buffer, buffer.Length - 2) == (UInt16)(buffer[buffer.Length - 2] | (buffer[buffer.Length - 1] << 8))))
             {
                 crcok = true;
                 Array.Copy(buffer, this.VersionBuffer, buffer.Length);
@@ -1269,7 +1269,7 @@ namespace PLCSketch
             crcok = false;
             byte[] buffer = new byte[ConfigAIBufferLen];
             bool retval = ReadConfiguration(ref buffer, buffer.Length, this.ConfigAIBufferAddress, useproxy);
-            if (retval && (LorleLor.Protocols.Modbus.CRC16(buffer, (Int32)(buffer.Length - 2)) == (UInt16)(buffer[buffer.Length - 2] | (buffer[buffer.Length - 1] << 8))))
+            if (retval && (LorleLor.Protocols.Modbus.CRC16(buffer, buffer.Length - 2) == (UInt16)(buffer[buffer.Length - 2] | (buffer[buffer.Length - 1] << 8))))
             {
                 crcok = true;
                 // Channel blocks are copied into TargetBuffer at their own begin offsets rather
@@ -1286,7 +1286,7 @@ namespace PLCSketch
             crcok = false;
             byte[] buffer = new byte[ConfigDIBufferLen];
             bool retval = ReadConfiguration(ref buffer, buffer.Length, this.ConfigDIBufferAddress, useproxy);
-            if (retval && (LorleLor.Protocols.Modbus.CRC16(buffer, (Int32)(buffer.Length - 2)) == (UInt16)(buffer[buffer.Length - 2] | (buffer[buffer.Length - 1] << 8))))
+            if (retval && (LorleLor.Protocols.Modbus.CRC16(buffer, buffer.Length - 2) == (UInt16)(buffer[buffer.Length - 2] | (buffer[buffer.Length - 1] << 8))))
             {
                 crcok = true;
                 Array.Copy(buffer, 0, this.TargetBuffer, this.ConfigDIBufferBegin, buffer.Length);
@@ -1299,7 +1299,7 @@ namespace PLCSketch
             crcok = false;
             byte[] buffer = new byte[ConfigDOBufferLen];
             bool retval = ReadConfiguration(ref buffer, buffer.Length, this.ConfigDOBufferAddress, useproxy);
-            if (retval && (LorleLor.Protocols.Modbus.CRC16(buffer, (Int32)(buffer.Length - 2)) == (UInt16)(buffer[buffer.Length - 2] | (buffer[buffer.Length - 1] << 8))))
+            if (retval && (LorleLor.Protocols.Modbus.CRC16(buffer, buffer.Length - 2) == (UInt16)(buffer[buffer.Length - 2] | (buffer[buffer.Length - 1] << 8))))
             {
                 crcok = true;
                 Array.Copy(buffer, 0, this.TargetBuffer, this.ConfigDOBufferBegin, buffer.Length);
@@ -1312,7 +1312,7 @@ namespace PLCSketch
             crcok = false;
             byte[] buffer = new byte[ConfigAOBufferLen];
             bool retval = ReadConfiguration(ref buffer, buffer.Length, this.ConfigAOBufferAddress, useproxy);
-            if (retval && (LorleLor.Protocols.Modbus.CRC16(buffer, (Int32)(buffer.Length - 2)) == (UInt16)(buffer[buffer.Length - 2] | (buffer[buffer.Length - 1] << 8))))
+            if (retval && (LorleLor.Protocols.Modbus.CRC16(buffer, buffer.Length - 2) == (UInt16)(buffer[buffer.Length - 2] | (buffer[buffer.Length - 1] << 8))))
             {
                 crcok = true;
                 Array.Copy(buffer, 0, this.TargetBuffer, this.ConfigAOBufferBegin, buffer.Length);
@@ -1327,7 +1327,7 @@ namespace PLCSketch
             // CoreBuffer, ComBuffer and the other live blocks are overwritten on every write. A
             // block shorter than 3 bytes leaves nothing to checksum and len below 2 indexes out of
             // range.
-            UInt16 crc = LorleLor.Protocols.Modbus.CRC16(buffer, (Int32)(len - 2));
+            UInt16 crc = LorleLor.Protocols.Modbus.CRC16(buffer, len - 2);
             buffer[len - 2] = (byte)(crc & 0xFF);
             buffer[len - 1] = (byte)((crc & 0xFF00) >> 8);
             // The copy trims the 16-byte backing arrays to exactly len bytes, so only the used
@@ -1374,7 +1374,7 @@ namespace PLCSketch
         public bool WriteConfiguration(byte[] buffer, Int32 len, Int32 address, BoardProtocol protocol)
         {
             bool retval = false;
-            UInt16 crc = LorleLor.Protocols.Modbus.CRC16(buffer, (Int32)(len - 2));
+            UInt16 crc = LorleLor.Protocols.Modbus.CRC16(buffer, len - 2);
             buffer[len - 2] = (byte)(crc & 0xFF);
             buffer[len - 1] = (byte)((crc & 0xFF00) >> 8);
             try

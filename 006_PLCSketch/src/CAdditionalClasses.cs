@@ -431,7 +431,7 @@ namespace PLCSketch
             // CRC16 covers every byte except the last two, which hold the checksum itself; any
             // change to Buffer must be followed by this call or the stored checksum no longer
             // matches the data.
-            byte[] BUF = BitConverter.GetBytes(Modbus.CRC16(Buffer, (int)(Buffer.Length - 2)));
+            byte[] BUF = BitConverter.GetBytes(Modbus.CRC16(Buffer, Buffer.Length - 2));
             // The low byte of the CRC goes first, as BitConverter returns bytes in machine order
             // (little-endian on Windows), so the checksum is stored low byte then high byte.
             Buffer[Buffer.Length - 2] = BUF[0];
@@ -554,7 +554,7 @@ namespace PLCSketch
             {
                 // The old value is kept so the sub-program update runs only on a real change;
                 // assigning the same cycle time again does nothing.
-                int oldValue = (int)m_CycleTime;
+                int oldValue = m_CycleTime;
                 m_CycleTime = value;
                 if (oldValue != value)
                 {

@@ -252,19 +252,19 @@ namespace PLCSketch
 			}
 			AddressE=pin.AbsoluteAddress;
 			// Pin bit numbers are turned into one-hot masks by the Mask setters.
-			MaskE=(byte)(pin.Bit);
+			MaskE=pin.Bit;
 
 			pin=GetPin("A<B");
 			AddressLess=pin.AbsoluteAddress;
-			MaskLess=(byte)(pin.Bit);
+			MaskLess=pin.Bit;
 
 			pin=GetPin("A>B");
 			AddressGreater=pin.AbsoluteAddress;
-			MaskGreater=(byte)(pin.Bit);
+			MaskGreater=pin.Bit;
 	
 			pin=GetPin("A=B");
 			AddressEqual=pin.AbsoluteAddress;
-			MaskEqual=(byte)(pin.Bit);
+			MaskEqual=pin.Bit;
 			
 		}  
 	

@@ -711,8 +711,8 @@ namespace PLCSketch
             Pin pin;
 			pin = GetPin("X");
 
-			X = (int)pin.AbsoluteAddress;
-			Y = (int)GetPin("Y").AbsoluteAddress;
+			X = pin.AbsoluteAddress;
+			Y = GetPin("Y").AbsoluteAddress;
 
 			// Byte 0 is 0 for an analog reverse X pin and 1 for any other type.
 			if (pin.Type == Pin.Types.ANALOG_REVERSE)
@@ -730,7 +730,7 @@ namespace PLCSketch
 			}
 			
             // Only the low 16 bits of the address are stored.
-            E = (int) pin.AbsoluteAddress;
+            E = pin.AbsoluteAddress;
 			MaskE = pin.Bit;
 		}
 

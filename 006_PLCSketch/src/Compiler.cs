@@ -2472,7 +2472,7 @@ namespace PLCSketch
                                 p.TypeListPosition = position;
                                 // The low two bits of the flags byte give the run mode of every
                                 // module with this ISC.
-                                p.RunMode = (int)(plc.SchedulerTypeList[position] & 0x03);
+                                p.RunMode = plc.SchedulerTypeList[position] & 0x03;
                             }
                         }
                     }
@@ -4414,9 +4414,9 @@ namespace PLCSketch
                 ((CodeBlock)o).PrimitiveModule.WorkingBufferLen = ((CodeBlock)o).LenVariableWorkBuffer();
                 ((CodeBlock)o).PrimitiveModule.BackupWorkingBufferLen = ((CodeBlock)o).LenVariableBackupWorkBuffer();
 
-                if (((DDCCompact)plc).WorkBuffer.Allocate(pm.WorkingBufferLen, out pm.WorkingBufferAddress, out int iDataRef))
+                if (plc.WorkBuffer.Allocate(pm.WorkingBufferLen, out pm.WorkingBufferAddress, out int iDataRef))
                 {
-                    pm.WorkingBufferAddress += ((DDCCompact)plc).WorkBuffer.Address;
+                    pm.WorkingBufferAddress += plc.WorkBuffer.Address;
                     plc.CompilerDiagnostic.TotalWorkingBufferFilled += pm.WorkingBufferLen;
                 }
                 else
@@ -4424,9 +4424,9 @@ namespace PLCSketch
                     throw new ApplicationException(App.Resources.GetString("REBUILD_ERROR_WORKINGBUFFERFULL"));
                 }
 
-                if (((DDCCompact)plc).BackupWorkBuffer.Allocate(pm.BackupWorkingBufferLen, out pm.BackupWorkingBufferAddress, out iDataRef))
+                if (plc.BackupWorkBuffer.Allocate(pm.BackupWorkingBufferLen, out pm.BackupWorkingBufferAddress, out iDataRef))
                 {
-                    pm.BackupWorkingBufferAddress += ((DDCCompact)plc).BackupWorkBuffer.Address;
+                    pm.BackupWorkingBufferAddress += plc.BackupWorkBuffer.Address;
                     plc.CompilerDiagnostic.TotalBackupWorkingBufferFilled += pm.BackupWorkingBufferLen;
                 }
                 else

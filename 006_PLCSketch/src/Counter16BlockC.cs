@@ -238,27 +238,27 @@ namespace PLCSketch
         {
                 Pin pn;
                 // Counter Direction UP/(Down)
-                    pn = (Pin)GetPin("UP");   
+                    pn = GetPin("UP");   
                     // A hidden direction input is wired to the dummy true bit, so the buffer never
                     // holds an unset address.
                     if(!pn.Hide)    {AddressUP = pn.AbsoluteAddress; MaskUP = pn.Bit;}
                     else            {AddressUP = DummyTrueAddress; MaskUP = DummyTrueBit;}
                 
-                    pn = (Pin)GetPin("DW");   
+                    pn = GetPin("DW");   
                     if(!pn.Hide)    {AddressDOWN = pn.AbsoluteAddress; MaskDOWN = pn.Bit;}
                     else            {AddressDOWN = DummyTrueAddress; MaskDOWN = DummyTrueBit;}
 
                 // Output (OUT)
-                    pn = (Pin)GetPin("OUT"); 
+                    pn = GetPin("OUT"); 
                     AddressOut = pn.AbsoluteAddress;
     
                 // Set (S)
-                    pn = (Pin)GetPin("S");    
+                    pn = GetPin("S");    
                     AddressS = pn.AbsoluteAddress;
                     MaskS = pn.Bit;
                     
                 // (PR)
-                    pn = (Pin)GetPin("PR");
+                    pn = GetPin("PR");
                     // Hiding the PR pin selects the internal setpoint. The flag must be written
                     // before the next line reads it back from byte 0.
                     SPinternal = pn.Hide;
@@ -269,7 +269,7 @@ namespace PLCSketch
                     else AddressSP = pn.AbsoluteAddress;       
                     
                 // (Reset) 
-                    pn = (Pin)GetPin("RESET");      
+                    pn = GetPin("RESET");      
                     // Unlike the time counter, no negation flag is set here for RESET.
                     if(!pn.Hide)            
                     {       AddressReset  = pn.AbsoluteAddress;

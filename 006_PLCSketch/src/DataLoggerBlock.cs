@@ -559,7 +559,7 @@ namespace PLCSketch
         public void SetTriggerValue(int offset, UInt16 value)
         {
             byte[] cbuffer;
-            cbuffer = BitConverter.GetBytes((UInt16)value);
+            cbuffer = BitConverter.GetBytes(value);
             PrimitiveModule.ConfigurationBuffer[offset] = cbuffer[0];
             PrimitiveModule.ConfigurationBuffer[offset + 1] = cbuffer[1];
         }

@@ -210,7 +210,7 @@ namespace PLCSketch
                 byte[] array;
                 int Byte = 1;
 
-                array = System.BitConverter.GetBytes((ushort)value);
+                array = System.BitConverter.GetBytes(value);
                 m_buffer[Byte] = array[0];
                 m_buffer[Byte + 1] = array[1];
             }
@@ -228,7 +228,7 @@ namespace PLCSketch
                 byte[] array;
                 int Byte = 3;
 
-                array = System.BitConverter.GetBytes((ushort)value);
+                array = System.BitConverter.GetBytes(value);
                 m_buffer[Byte] = array[0];
                 m_buffer[Byte + 1] = array[1];
             }
@@ -246,7 +246,7 @@ namespace PLCSketch
                 byte[] array;
                 int Byte = 5;
 
-                array = System.BitConverter.GetBytes((ushort)value);
+                array = System.BitConverter.GetBytes(value);
                 m_buffer[Byte] = array[0];
                 m_buffer[Byte + 1] = array[1];
             }
@@ -264,7 +264,7 @@ namespace PLCSketch
                 byte[] array;
                 int Byte = 7;
 
-                array = System.BitConverter.GetBytes((ushort)value);
+                array = System.BitConverter.GetBytes(value);
                 m_buffer[Byte] = array[0];
                 m_buffer[Byte + 1] = array[1];
             }
@@ -283,7 +283,7 @@ namespace PLCSketch
                 int Byte = 9;
 
 
-                array = System.BitConverter.GetBytes((ushort)value);
+                array = System.BitConverter.GetBytes(value);
                 m_buffer[Byte] = array[0];
                 m_buffer[Byte + 1] = array[1];
             }
@@ -304,7 +304,7 @@ namespace PLCSketch
                 m_buffer[Byte] &= (byte)(0xF8);
                 if (value >= 0 && value <= 4)
                 {
-                    m_buffer[Byte] |= (byte)value;
+                    m_buffer[Byte] |= value;
                 }
             }
         }

@@ -387,7 +387,7 @@ namespace PLCSketch {
 			this.AddressE =  p.AbsoluteAddress;
 			// The cast drops all but the low byte of Bit before MaskE turns it into a one-hot
 			// mask.
-			this.MaskE = (byte)p.Bit;
+			this.MaskE = p.Bit;
 			
 			p= GetPin("EO");
 			if (p.Hide) {
@@ -395,7 +395,7 @@ namespace PLCSketch {
 				p.Bit = DummyTrueBit;
 			}
 			this.AddressEO = p.AbsoluteAddress;
-			this.MaskEO = (byte)p.Bit;
+			this.MaskEO = p.Bit;
 
 			
 		}

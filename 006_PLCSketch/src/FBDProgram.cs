@@ -128,7 +128,7 @@ namespace PLCSketch
                             // The divisor is the PLC scheduling period in milliseconds, so cycles
                             // is how many scheduler ticks fit in one CycleTime. With a CycleTime
                             // of 50 and a 10 ms period, cycles is 5 and the stored value is 4.
-                            int cycles = (int)(CycleTime / PLC.SchedulingMilliseconds());
+                            int cycles = CycleTime / PLC.SchedulingMilliseconds();
                             // Only 1 to 255 is written, because Cycles is a byte holding cycles
                             // minus one. A result of 0 or above 255 leaves the block's previous
                             // Cycles value unchanged.

@@ -527,7 +527,7 @@ namespace PLCSketch
 			// below, because their setters write into it.
 			this.PrimitiveModule.ISC = (byte)19; 
 			//il buffer di configurazione viene riservata internamente							
-			this.PrimitiveModule.ConfigurationBuffer = new byte[(int)CONFIG_BUFFER];
+			this.PrimitiveModule.ConfigurationBuffer = new byte[CONFIG_BUFFER];
 			this.Mask = (byte)0;
 			this.MaskAddress = (byte)0;
 			this.Cycles = (byte)0;

@@ -516,10 +516,10 @@ namespace PLCSketch
                 tag.Source = new Source();
                 tag.Source.Channel = 5;
                 tag.Source.Header = nd.Code;
-                tag.Source.FromAddress = (int)nd.Address;
+                tag.Source.FromAddress = nd.Address;
                 // ToAddress is inclusive. For example, Address 100 with Len 4 gives the range
                 // 100..103.
-                tag.Source.ToAddress = (int)nd.Address + (int)nd.Len - 1;
+                tag.Source.ToAddress = nd.Address + nd.Len - 1;
                 tag.MinValue = nd.MinValue;
                 tag.MaxValue = nd.MaxValue;
                 tag.Formula = new Formula(nd.Formula);
@@ -587,8 +587,8 @@ namespace PLCSketch
                 tag.Source = new Source();
                 tag.Source.Channel = 5;
                 tag.Source.Header = nd.Code;
-                tag.Source.FromAddress = (int)nd.Address;
-                tag.Source.ToAddress = (int)nd.Address + (int)nd.Len - 1;
+                tag.Source.FromAddress = nd.Address;
+                tag.Source.ToAddress = nd.Address + nd.Len - 1;
                 tag.NumberOfBit = (byte)nd.Bit;
                 tag.WriteTag = ((nd.AccessRights & HMI.AccessRights.WRITEABLE) == HMI.AccessRights.WRITEABLE);
                 tag.Trend = true;
@@ -661,8 +661,8 @@ namespace PLCSketch
                 tag.Source.Header = nd.Code;
                 // Clock addresses are masked to their low 24 bits. The clock spans 8 consecutive
                 // addresses, and the mask is applied after adding 7.
-                tag.Source.FromAddress = (int)(nd.Address & 0x00FFFFFF);
-                tag.Source.ToAddress = ((int)nd.Address + 8 -1)& 0x00FFFFFF;
+                tag.Source.FromAddress = nd.Address & 0x00FFFFFF;
+                tag.Source.ToAddress = (nd.Address + 8 -1)& 0x00FFFFFF;
                 tag.WriteTag = ((nd.AccessRights & HMI.AccessRights.WRITEABLE) == HMI.AccessRights.WRITEABLE);
 
                 icon.BackgroundImageURL = @"";
@@ -713,42 +713,42 @@ namespace PLCSketch
 
             subnode = (HMIAnalogNode)node.GetSubNode((int)HMIPID.SubNodes.Processo);
             if (subnode == null) return;
-            tag.Buffer1Address = (int)subnode.Address;
+            tag.Buffer1Address = subnode.Address;
             // TLoop is the process sampling time divided by 10, using integer division. For
             // example, 1250 becomes 125.
-            tag.TLoop = (int)(subnode.SamplingTime / 10);
+            tag.TLoop = subnode.SamplingTime / 10;
             icon.Digits = subnode.Digits;
 
             subnode = (HMIAnalogNode)node.GetSubNode((int)HMIPID.SubNodes.Setpoint);
             if (subnode == null) return;
-            tag.Buffer2Address = (int)subnode.Address;
+            tag.Buffer2Address = subnode.Address;
             tag.BitNumber1 = 0;
 
             HMIDigitalNode subnode2 = (HMIDigitalNode)node.GetSubNode((int)HMIPID.SubNodes.AutoMan);
             if (subnode2 == null) return;
             tag.BitNumber2 = (byte)subnode2.Bit;
-            tag.Buffer3Address = (int)subnode2.Address;
+            tag.Buffer3Address = subnode2.Address;
 
             subnode2 = (HMIDigitalNode)node.GetSubNode((int)HMIPID.SubNodes.MonoDuo);
             if (subnode2 == null) return;
             tag.BitNumber3 = (byte)subnode2.Bit;
-            tag.Buffer4Address = (int)subnode2.Address;
+            tag.Buffer4Address = subnode2.Address;
 
             subnode2 = (HMIDigitalNode)node.GetSubNode((int)HMIPID.SubNodes.AutoTune);
             if (subnode2 == null) return;
             tag.BitNumber4 = (byte)subnode2.Bit;
-            tag.Buffer5Address = (int)subnode2.Address;
+            tag.Buffer5Address = subnode2.Address;
 
             subnode = (HMIAnalogNode)node.GetSubNode((int)HMIPID.SubNodes.Out);
             if (subnode == null) return;
             // The program buffer address is read as two below the Out subnode, and the work buffer
             // address as six below the Work subnode. These offsets assume a fixed memory layout
             // around those subnodes.
-            tag.ProgramBufferAddress = (int)subnode.Address - 2;
+            tag.ProgramBufferAddress = subnode.Address - 2;
 
             subnode = (HMIAnalogNode)node.GetSubNode((int)HMIPID.SubNodes.Work);
             if (subnode == null) return;
-            tag.WorkBufferAddress = (int)subnode.Address - 6;
+            tag.WorkBufferAddress = subnode.Address - 6;
 
             tag.WriteTag = true;
 
@@ -801,12 +801,12 @@ namespace PLCSketch
  
             HMIBufferNode subnode2 = (HMIBufferNode)node.GetSubNode((int)HMIPONOFF.SubNodes.PO);
             if (subnode2 == null) return;
-            tag.ProgramBufferAddress = (int)subnode2.Address;
+            tag.ProgramBufferAddress = subnode2.Address;
 
             HMIDigitalNode subnode = (HMIDigitalNode)node.GetSubNode((int)HMIPONOFF.SubNodes.Out);
             // The Out subnode is not null-checked. If it is missing, a NullReferenceException is
             // thrown.
-            tag.Buffer1Address = (int)subnode.Address;
+            tag.Buffer1Address = subnode.Address;
             tag.OutputBit = Convert.ToByte(subnode.Bit);
 
             tag.Source = new Source();
@@ -857,7 +857,7 @@ namespace PLCSketch
 
             subnode = (HMIAnalogNode)node.GetSubNode((int)HMIRONOFF.SubNodes.Processo);
             if (subnode == null) return;
-            tag.Buffer1Address = (int)subnode.Address;
+            tag.Buffer1Address = subnode.Address;
             icon.Digits = subnode.Digits;
 
             // SetpointH is required. The optional L, HH and LL setpoints each override Type in
@@ -866,55 +866,55 @@ namespace PLCSketch
             HMIDigitalNode subnode2 = (HMIDigitalNode)node.GetSubNode((int)HMIRONOFF.SubNodes.SetpointH);
             if (subnode2 == null) return;
             tag.Type = RegOnOffTag.RegType.TYPE_H;
-            tag.Buffer2Address = (int)subnode2.Address;
+            tag.Buffer2Address = subnode2.Address;
             tag.BitNumber1 = Convert.ToByte(subnode2.Bit);
 
             subnode2 = (HMIDigitalNode)node.GetSubNode((int)HMIRONOFF.SubNodes.SetpointL);
             if (subnode2 != null)
             {
                 tag.Type = RegOnOffTag.RegType.TYPE_L;
-                tag.Buffer7Address = (int)subnode2.Address;
+                tag.Buffer7Address = subnode2.Address;
                 tag.BitNumber5 = Convert.ToByte(subnode2.Bit);
             }
             subnode2 = (HMIDigitalNode)node.GetSubNode((int)HMIRONOFF.SubNodes.SetpointHH);
             if (subnode2 != null)
             {
                 tag.Type = RegOnOffTag.RegType.TYPE_HH;
-                tag.Buffer8Address = (int)subnode2.Address;
+                tag.Buffer8Address = subnode2.Address;
                 tag.BitNumber6 = Convert.ToByte(subnode2.Bit);
             }
             subnode2 = (HMIDigitalNode)node.GetSubNode((int)HMIRONOFF.SubNodes.SetpointLL);
             if (subnode2 != null)
             {
                 tag.Type = RegOnOffTag.RegType.TYPE_LL;
-                tag.Buffer9Address = (int)subnode2.Address;
+                tag.Buffer9Address = subnode2.Address;
                 tag.BitNumber7 = Convert.ToByte(subnode2.Bit);
             }
 
             subnode2 = (HMIDigitalNode)node.GetSubNode((int)HMIRONOFF.SubNodes.AutoMan);
             if (subnode2 == null) return;
             tag.BitNumber2 = (byte)subnode2.Bit;
-            tag.Buffer3Address = (int)subnode2.Address;
+            tag.Buffer3Address = subnode2.Address;
 
             subnode2 = (HMIDigitalNode)node.GetSubNode((int)HMIRONOFF.SubNodes.MonoDuo);
             if (subnode2 == null) return;
             tag.BitNumber3 = (byte)subnode2.Bit;
-            tag.Buffer4Address = (int)subnode2.Address;
+            tag.Buffer4Address = subnode2.Address;
 
             subnode2 = (HMIDigitalNode)node.GetSubNode((int)HMIRONOFF.SubNodes.AutoTune);
             if (subnode2 == null) return;
             tag.BitNumber4 = (byte)subnode2.Bit;
-            tag.Buffer5Address = (int)subnode2.Address;
+            tag.Buffer5Address = subnode2.Address;
 
             subnode = (HMIAnalogNode)node.GetSubNode((int)HMIRONOFF.SubNodes.Out);
             if (subnode == null) return;
-            tag.ProgramBufferAddress = (int)subnode.Address - 2;
+            tag.ProgramBufferAddress = subnode.Address - 2;
 
             subnode = (HMIAnalogNode)node.GetSubNode((int)HMIRONOFF.SubNodes.Work);
             if (subnode == null) return;
             // For RONOFF the work buffer sits three below the Work subnode, compared with six for
             // PID.
-            tag.WorkBufferAddress = (int)subnode.Address - 3;
+            tag.WorkBufferAddress = subnode.Address - 3;
 
             tag.WriteTag = true;
 

@@ -36,12 +36,12 @@ namespace PLCSketch
             byte[] result = new byte[4];
             // Reads a counter byte, sends reset command 0x25, waits a second and reads it again;
             // the reset counts only if the counter moved by one.
-            if (App.Channel.ReadMemory((byte)LocalRemoteSlot, 0x00FFFF00, 4, ref result) == false)
+            if (App.Channel.ReadMemory(LocalRemoteSlot, 0x00FFFF00, 4, ref result) == false)
                 return false;
             byte start = result[0];
-            App.Channel.WriteRam((byte)LocalRemoteSlot, 0x00FFFE00, new byte[] { 0x25 });
+            App.Channel.WriteRam(LocalRemoteSlot, 0x00FFFE00, new byte[] { 0x25 });
             System.Threading.Thread.Sleep(1000);
-            if (App.Channel.ReadMemory((byte)LocalRemoteSlot, 0x00FFFF00, 4, ref result) == false)
+            if (App.Channel.ReadMemory(LocalRemoteSlot, 0x00FFFF00, 4, ref result) == false)
                 return false;
             byte end = result[0];
             if (start != 0xFF && end == start + 1)

@@ -119,9 +119,9 @@ namespace PLCSketch
                 // Only the lower three bytes are stored, so values above 16,777,215 or below zero
                 // lose their top byte and read back as a different number; for example, -1 reads
                 // back as 16,777,215.
-                PrimitiveModule.ConfigurationBuffer[sIndex +0] = (byte)a[0];
-                PrimitiveModule.ConfigurationBuffer[sIndex +1] = (byte)a[1];
-                PrimitiveModule.ConfigurationBuffer[sIndex +2] = (byte)a[2];
+                PrimitiveModule.ConfigurationBuffer[sIndex +0] = a[0];
+                PrimitiveModule.ConfigurationBuffer[sIndex +1] = a[1];
+                PrimitiveModule.ConfigurationBuffer[sIndex +2] = a[2];
             }
         }
 
@@ -151,9 +151,9 @@ namespace PLCSketch
                 // changes.
                 a = BitConverter.GetBytes(value);
 
-                PrimitiveModule.ConfigurationBuffer[sIndex +0] = (byte)a[0];
-                PrimitiveModule.ConfigurationBuffer[sIndex +1] = (byte)a[1];
-                PrimitiveModule.ConfigurationBuffer[sIndex +2] = (byte)a[2];
+                PrimitiveModule.ConfigurationBuffer[sIndex +0] = a[0];
+                PrimitiveModule.ConfigurationBuffer[sIndex +1] = a[1];
+                PrimitiveModule.ConfigurationBuffer[sIndex +2] = a[2];
             }
         }
     }

@@ -72,7 +72,7 @@ namespace PLCSketch
             // Four inputs fit in one byte, so the DI address moves by 1 while the DI count grows
             // by 4.
             address.DIAddress++;
-            address.DICount += (int)4;
+            address.DICount += 4;
 
             i2cBuffers[6] = 0x00;//Configurazione nuova, 01 v2 nuova, 0 e null non leggono auto
             i2cBuffers[7] = 0x00;//Configurazione nuova, 01 v2 nuova, 0 e null non leggono auto
@@ -96,7 +96,7 @@ namespace PLCSketch
             i2cBuffers[15] = tmp[1];
             i2cBuffers[16] = tmp[2];
             address.DOAddress++;
-            address.DOCount += (int)4;
+            address.DOCount += 4;
 
             i2cBuffers[17] = 0x00;//Configurazione nuova, 01 v2 nuova, 0 e null non leggono auto
             i2cBuffers[18] = 0x00;//Configurazione nuova, 01 v2 nuova, 0 e null non leggono auto

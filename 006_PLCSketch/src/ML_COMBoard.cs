@@ -205,7 +205,7 @@ namespace PLCSketch
                 buffers[j + 4] = tmp[1];
                 buffers[j + 5] = tmp[2];
                 address.AIAddress += ADCs.Count * 2;
-                address.AICount += (int)ADCs.Count;
+                address.AICount += ADCs.Count;
 
                 buffers[j + 6] = 0x00; //Configurazione nuova, 01 v2 nuova, 0 e null non leggono automaticamente
                 buffers[j + 7] = 0x00; //Configurazione nuova, 01 v2 nuova, 0 e null non leggono automaticamente
@@ -417,7 +417,7 @@ namespace PLCSketch
                             ConfigurationBuffer2[j] |= 0x40;
                         ConfigurationBuffer2[j] |= 0x80;//checked
 
-                        ConfigurationBuffer2[j + 2] = (byte)message.fc;
+                        ConfigurationBuffer2[j + 2] = message.fc;
                         // The stored address is one less than the configured one, so address 1
                         // becomes 0.
                         tmp = BitConverter.GetBytes(message.address - 1);

@@ -64,7 +64,7 @@ namespace PLCSketch
             buf[1] = (byte)(RemoteSlot);  //Configurazione WordMask
             buf[2] = 101; //F101
             // Only the lowest three bytes of this constant are sent, lowest first.
-            temp = BitConverter.GetBytes((int)0x00FF0000);
+            temp = BitConverter.GetBytes(0x00FF0000);
 
             buf[3] = temp[0];
             buf[4] = temp[1]; 

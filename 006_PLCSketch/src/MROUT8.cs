@@ -53,7 +53,7 @@ namespace PLCSketch
             buf[1] = (byte)(RemoteSlot);
             buf[2] = 103; //F103
             // Only the lowest three bytes of this constant are sent, lowest first.
-            temp = BitConverter.GetBytes((int)0x00FF0100);
+            temp = BitConverter.GetBytes(0x00FF0100);
 
             buf[3] = temp[0];
             buf[4] = temp[1];

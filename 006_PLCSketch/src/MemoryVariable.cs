@@ -114,7 +114,7 @@ namespace PLCSketch
                             
                             case Pin.Types.UINT8 : 
                             {
-                                lab_Buffer[li_Count] = (byte)(Convert.ToByte(ls_Elements[li_j]));
+                                lab_Buffer[li_Count] = Convert.ToByte(ls_Elements[li_j]);
                                 li_Count++;
                             }
                             break;

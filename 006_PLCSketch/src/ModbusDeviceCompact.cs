@@ -151,7 +151,7 @@ namespace PLCSketch
 				{
 					buffer[0] |= 1;
 					buffer[17] = (byte)(msg.nbits);
-					buffer[18] = (byte)(address.DOBitCount);
+					buffer[18] = address.DOBitCount;
 					address.DOCount += msg.nbits;
 					for (int w = 0; w < msg.nbits; w++)
 					{
@@ -203,47 +203,47 @@ namespace PLCSketch
 				byte[] add = new byte[4];
 				// Codes below 99 store the address high byte first, codes 101/103 low byte first,
 				// matching how StoreData writes them.
-				if (CallsBuffer[(int)(offset + 1)] < 99)
+				if (CallsBuffer[offset + 1] < 99)
 				{
-					add[1] = CallsBuffer[(int)(offset + 2)];
-					add[0] = CallsBuffer[(int)(offset + 3)];
+					add[1] = CallsBuffer[offset + 2];
+					add[0] = CallsBuffer[offset + 3];
 					add[2] = 0;
 					add[3] = 0;
 				}
 				else
 				{
-					add[1] = CallsBuffer[(int)(offset + 3)];
-					add[0] = CallsBuffer[(int)(offset + 2)];
+					add[1] = CallsBuffer[offset + 3];
+					add[0] = CallsBuffer[offset + 2];
 					add[2] = 0;
 					add[3] = 0;
 				}
 
-				if (CallsBuffer[(int)(offset + 1)] == 101)
+				if (CallsBuffer[offset + 1] == 101)
 				{
-					readsize = CallsBuffer[(int)(offset + 5)];
+					readsize = CallsBuffer[offset + 5];
 					address = System.BitConverter.ToInt32(add, 0);
 				}
 
-				if (CallsBuffer[(int)(offset + 1)] == 103)
+				if (CallsBuffer[offset + 1] == 103)
 				{
-					maxreadsize = CallsBuffer[(int)(offset + 5)];
+					maxreadsize = CallsBuffer[offset + 5];
 					address = System.BitConverter.ToInt32(add, 0);
 				}
 
-				if (CallsBuffer[(int)(offset + 1)] == 3 ||
-					CallsBuffer[(int)(offset + 1)] == 4)
+				if (CallsBuffer[offset + 1] == 3 ||
+					CallsBuffer[offset + 1] == 4)
 				{
 					// Only the low 6 bits of the length byte count here, so lengths run 0..63.
-					readsize = CallsBuffer[(int)(offset + 5)] & 0x3F;
+					readsize = CallsBuffer[offset + 5] & 0x3F;
 					// Standard Modbus codes store a zero-based register, so one is added back to
 					// get the one-based address shown to the user.
 					address = System.BitConverter.ToInt32(add, 0) + 1;
 				}
 
-				if (CallsBuffer[(int)(offset + 1)] == 16 ||
-					CallsBuffer[(int)(offset + 1)] == 6)
+				if (CallsBuffer[offset + 1] == 16 ||
+					CallsBuffer[offset + 1] == 6)
 				{
-					maxreadsize = CallsBuffer[(int)(offset + 5)] & 0x3F;
+					maxreadsize = CallsBuffer[offset + 5] & 0x3F;
 					address = System.BitConverter.ToInt32(add, 0) + 1;
 				}
 
@@ -462,25 +462,25 @@ namespace PLCSketch
 
 			for (int w = 0; w < mess; w++)
 			{
-				if (CallsBuffer[(int)(offset + 1)] == 101)
+				if (CallsBuffer[offset + 1] == 101)
 				{
 					// For codes 101/103 the length byte is halved; e.g. 4 channels written by
 					// Modulo as 4 << 4 = 64 give 32 here.
-					oADC += CallsBuffer[(int)(offset + 5)] >> 1;
+					oADC += CallsBuffer[offset + 5] >> 1;
 				}
-				else if (CallsBuffer[(int)(offset + 1)] == 103)
+				else if (CallsBuffer[offset + 1] == 103)
 				{
-					oDAC += CallsBuffer[(int)(offset + 5)] >> 1;
+					oDAC += CallsBuffer[offset + 5] >> 1;
 				}
-				else if (CallsBuffer[(int)(offset + 1)] == 3 ||
-					CallsBuffer[(int)(offset + 1)] == 4)
+				else if (CallsBuffer[offset + 1] == 3 ||
+					CallsBuffer[offset + 1] == 4)
 				{
-					oADC += CallsBuffer[(int)(offset + 5)] & 0x3F;
+					oADC += CallsBuffer[offset + 5] & 0x3F;
 				}
-				else if (CallsBuffer[(int)(offset + 1)] == 16 ||
-					CallsBuffer[(int)(offset + 1)] == 6)
+				else if (CallsBuffer[offset + 1] == 16 ||
+					CallsBuffer[offset + 1] == 6)
 				{
-					oDAC += CallsBuffer[(int)(offset + 5)] & 0x3F;
+					oDAC += CallsBuffer[offset + 5] & 0x3F;
 				}
 
 				offset += ModbusDeviceCompact.MESSAGE_BUFFER_SIZE;

@@ -157,7 +157,7 @@ namespace PLCSketch
 
 
 			// Terminator; more than 28 messages would run past the 174-byte buffer.
-			CallsBuffer[(int)(offset)] = 0;
+			CallsBuffer[offset] = 0;
 			CallsBuffer[1 + offset] = (byte)255;
 		}
 	}

@@ -77,12 +77,12 @@ namespace PLCSketch
 
 			if (this.ADCs.Count > 0)
 			{
-				CallsBuffer[(int)(offset)] = (byte)this.Slot;
+				CallsBuffer[offset] = (byte)this.Slot;
 				CallsBuffer[1 + offset] = (byte)101;
 				add = System.BitConverter.GetBytes(pip.INTERNAL_AIBINAREA_ADDRESS);
-				CallsBuffer[2 + offset] = (byte)add[0];
-				CallsBuffer[3 + offset] = (byte)add[1];
-				CallsBuffer[4 + offset] = (byte)add[2];
+				CallsBuffer[2 + offset] = add[0];
+				CallsBuffer[3 + offset] = add[1];
+				CallsBuffer[4 + offset] = add[2];
 				// The channel count goes in the upper nibble, so more than 15 channels overflow
 				// the byte.
 				CallsBuffer[5 + offset] = (byte)(this.ADCs.Count << 4);
@@ -91,41 +91,41 @@ namespace PLCSketch
 
 			if (this.DACs.Count > 0)
 			{
-				CallsBuffer[(int)(offset)] = (byte)this.Slot;
+				CallsBuffer[offset] = (byte)this.Slot;
 				CallsBuffer[1 + offset] = (byte)103;
 				add = System.BitConverter.GetBytes(0xFF0106);
-				CallsBuffer[2 + offset] = (byte)add[0];
-				CallsBuffer[3 + offset] = (byte)add[1];
-				CallsBuffer[4 + offset] = (byte)add[2];
+				CallsBuffer[2 + offset] = add[0];
+				CallsBuffer[3 + offset] = add[1];
+				CallsBuffer[4 + offset] = add[2];
 				CallsBuffer[5 + offset] = (byte)(this.DACs.Count << 4);
 				offset += ModbusDeviceCompact.MESSAGE_BUFFER_SIZE;
 			}
 
 			if (this.DIs.Count > 0)
 			{
-				CallsBuffer[(int)(offset)] = (byte)this.Slot;
+				CallsBuffer[offset] = (byte)this.Slot;
 				CallsBuffer[1 + offset] = (byte)101;
 				add = System.BitConverter.GetBytes(pip.INTERNAL_DIAREA_ADDRESS);
-				CallsBuffer[2 + offset] = (byte)add[0];
-				CallsBuffer[3 + offset] = (byte)add[1];
-				CallsBuffer[4 + offset] = (byte)add[2];
+				CallsBuffer[2 + offset] = add[0];
+				CallsBuffer[3 + offset] = add[1];
+				CallsBuffer[4 + offset] = add[2];
 				CallsBuffer[5 + offset] = (byte)(this.DIs.Count);
 				offset += ModbusDeviceCompact.MESSAGE_BUFFER_SIZE;
 			}
 
 			if (this.DOs.Count > 0)
 			{
-				CallsBuffer[(int)(offset)] = (byte)this.Slot;
+				CallsBuffer[offset] = (byte)this.Slot;
 				CallsBuffer[1 + offset] = (byte)103;
 				add = System.BitConverter.GetBytes(0xFF0112);
-				CallsBuffer[2 + offset] = (byte)add[0];
-				CallsBuffer[3 + offset] = (byte)add[1];
-				CallsBuffer[4 + offset] = (byte)add[2];
+				CallsBuffer[2 + offset] = add[0];
+				CallsBuffer[3 + offset] = add[1];
+				CallsBuffer[4 + offset] = add[2];
 				CallsBuffer[5 + offset] = (byte)(this.DOs.Count);
 				offset += ModbusDeviceCompact.MESSAGE_BUFFER_SIZE;
 			}
 			// Terminator record: slot 0 and function code 255.
-			CallsBuffer[(int)(offset)] = 0;
+			CallsBuffer[offset] = 0;
 			CallsBuffer[1 + offset] = (byte)255;
 		}
 	}

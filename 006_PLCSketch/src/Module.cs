@@ -82,9 +82,9 @@ namespace PLCSketch
 			set
 			{
 				byte[] buffer = BitConverter.GetBytes((uint)value);
-				SchedulerConfigurationBuffer[3] = (byte)buffer[2];
-				SchedulerConfigurationBuffer[2] = (byte)buffer[1];
-				SchedulerConfigurationBuffer[1] = (byte)buffer[0];
+				SchedulerConfigurationBuffer[3] = buffer[2];
+				SchedulerConfigurationBuffer[2] = buffer[1];
+				SchedulerConfigurationBuffer[1] = buffer[0];
 			}
 		}
 		public byte ConfigBufferLength
@@ -165,9 +165,9 @@ namespace PLCSketch
 			set
 			{
 				byte[] buffer = BitConverter.GetBytes((uint)value);
-				ConfigurationBuffer[2] = (byte)buffer[2];
-				ConfigurationBuffer[1] = (byte)buffer[1];
-				ConfigurationBuffer[0] = (byte)buffer[0];
+				ConfigurationBuffer[2] = buffer[2];
+				ConfigurationBuffer[1] = buffer[1];
+				ConfigurationBuffer[0] = buffer[0];
 			}
 		}
 		/// <summary>
@@ -199,9 +199,9 @@ namespace PLCSketch
 			}
 			set
 			{
-				byte[] buffer = BitConverter.GetBytes((ushort)value);
-				ConfigurationBuffer[7] = (byte)buffer[1];
-				ConfigurationBuffer[6] = (byte)buffer[0];
+				byte[] buffer = BitConverter.GetBytes(value);
+				ConfigurationBuffer[7] = buffer[1];
+				ConfigurationBuffer[6] = buffer[0];
 			}
 		}
 

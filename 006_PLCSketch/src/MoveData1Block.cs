@@ -150,7 +150,7 @@ namespace PLCSketch
             set
             {
                 byte[] a;
-                int i = (int)0;
+                int i = 0;
 
                 a = System.BitConverter.GetBytes(value);
                 PrimitiveModule.ConfigurationBuffer[10 + i] = a[0];
@@ -172,7 +172,7 @@ namespace PLCSketch
             set
             {
                 byte[] a;
-                int i = (int)21;
+                int i = 21;
 
                 a = System.BitConverter.GetBytes(value);
                 PrimitiveModule.ConfigurationBuffer[10 + i] = a[0];
@@ -194,7 +194,7 @@ namespace PLCSketch
             set
             {
                 byte[] a;
-                int i = (int)4;
+                int i = 4;
 
                 a = System.BitConverter.GetBytes(value);
                 PrimitiveModule.ConfigurationBuffer[10 + i] = a[0];
@@ -208,7 +208,7 @@ namespace PLCSketch
             set
             {
                 byte[] a;
-                int i = (int)13;
+                int i = 13;
 
                 a = System.BitConverter.GetBytes(value);
                 PrimitiveModule.ConfigurationBuffer[10 + i] = a[0];
@@ -222,7 +222,7 @@ namespace PLCSketch
             set
             {
                 byte[] a;
-                int i = (int)16;
+                int i = 16;
 
                 a = System.BitConverter.GetBytes(value);
                 PrimitiveModule.ConfigurationBuffer[10 + i] = a[0];
@@ -244,7 +244,7 @@ namespace PLCSketch
             set
             {
                 byte[] a;
-                int i = (int)10;
+                int i = 10;
 
                 a = System.BitConverter.GetBytes(value);
                 PrimitiveModule.ConfigurationBuffer[10 + i] = a[0];
@@ -264,7 +264,7 @@ namespace PLCSketch
             set
             {
                 byte[] a;
-                int i = (int)7;
+                int i = 7;
 
                 a = System.BitConverter.GetBytes(value);
                 PrimitiveModule.ConfigurationBuffer[10 + i] = a[0];
@@ -278,7 +278,7 @@ namespace PLCSketch
             set
             {
                 byte[] a;
-                int i = (int)25;
+                int i = 25;
 
                 a = System.BitConverter.GetBytes(value);
                 PrimitiveModule.ConfigurationBuffer[10 + i] = a[0];

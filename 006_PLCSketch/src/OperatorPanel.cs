@@ -1516,7 +1516,7 @@ namespace PLCSketch
                     passport.Code = 0;
                     // Each user has 5 bytes in panel memory, 4 password characters plus one level
                     // byte. For example user 2, character 0 is at 65560 + 0 + 5 = 65565.
-                    passport.Address = (int)(ADDRESS_USER1 + j + 5*(i-1));
+                    passport.Address = ADDRESS_USER1 + j + 5*(i-1);
 
                     passport.Len = 1;
                     passport.Type = RalroVio.Controls.Pin.Types.BINARY;

@@ -1269,7 +1269,7 @@ namespace PLCSketch
 			// E reads from the pin's address. When E is hidden, that is the dummy true address set
 			// in AnalyzePinAndFillCfgBuffer.
 			dn.Address = hmiPin.AbsoluteAddress;
-			dn.Bit = (byte)hmiPin.Bit; 
+			dn.Bit = hmiPin.Bit; 
 			dn.SamplingTime = milliseconds;
 			CodeBlock.FillBlockDigitalNodeXaml(dn, type, this);
 			group.AddNode(dn);
@@ -1293,7 +1293,7 @@ namespace PLCSketch
 			dn.OneText = "Inverse";
 
 			dn.Address = hmiPin.AbsoluteAddress;
-			dn.Bit = (byte)hmiPin.Bit;
+			dn.Bit = hmiPin.Bit;
 			dn.SamplingTime = milliseconds * 4; 
 			CodeBlock.FillBlockDigitalNodeXaml(dn, type, this);
 			group.AddNode(dn);
@@ -1324,7 +1324,7 @@ namespace PLCSketch
 			dn.OneText = "No Correct";
 			
 			dn.Address = hmiPin.AbsoluteAddress;
-			dn.Bit = (byte)hmiPin.Bit;
+			dn.Bit = hmiPin.Bit;
 			dn.SamplingTime = milliseconds * 4; 
 			CodeBlock.FillBlockDigitalNodeXaml(dn, type, this);
 			group.AddNode(dn);

@@ -157,7 +157,7 @@ namespace PLCSketch
 			cw.TimeoutS=2;
 			cw.Cycles=0;
 			// The divisor depends on T, so it has to be set after T; 65535/200 rounds down to 327.
-			cw.Divisor=(ushort)CalcDivisor(cw.T);
+			cw.Divisor=CalcDivisor(cw.T);
 
 			return cw;
 		}
@@ -182,11 +182,11 @@ namespace PLCSketch
 			X = pin.AbsoluteAddress;
 			pin = GetPin("Y");
 			Y = pin.AbsoluteAddress;
-			MaskY=(byte)(pin.Bit);
+			MaskY=pin.Bit;
 
 			// The divisor is worked out again from the current T, so an edited T always reaches
 			// the buffer with a matching divisor.
-			Divisor=(ushort)CalcDivisor(T);
+			Divisor=CalcDivisor(T);
 			Cycles=0;
 		}
 	}

@@ -152,8 +152,8 @@ namespace PLCSketch
                     foreach (Atom v in st.Atoms)
                     {
                         // Split outputs sit in the last column, across from input X at column 0.
-                        if (this is SplitStructureBlock) { Pins.Add(new Pin(v.Name, (Pin.Types)v.Type, true, pindex, Columns - 1)); }
-                        else { Pins.Add(new Pin(v.Name, (Pin.Types)v.Type, false, pindex)); }
+                        if (this is SplitStructureBlock) { Pins.Add(new Pin(v.Name, v.Type, true, pindex, Columns - 1)); }
+                        else { Pins.Add(new Pin(v.Name, v.Type, false, pindex)); }
                         // The pin is looked up by name, so duplicate atom names would let a later
                         // pin's settings overwrite the first one.
                         Pin pp = GetPin(v.Name);

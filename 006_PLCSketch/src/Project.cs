@@ -665,7 +665,7 @@ namespace PLCSketch
 		{
 			foreach (StructType si in Structures)
 			{
-				if (si.IsEqual(strsrc)) return (StructType)si;
+				if (si.IsEqual(strsrc)) return si;
 			}
 			return null;
 		}
@@ -948,7 +948,7 @@ namespace PLCSketch
 			{
 				FileStream f = new FileStream(filename, FileMode.OpenOrCreate, FileAccess.ReadWrite);
 				byte[] bbuff = new byte[f.Length];
-				f.Read(bbuff, 0, (int)bbuff.Length);
+				f.Read(bbuff, 0, bbuff.Length);
 				f.Close();
 
 				MemoryStream m = new MemoryStream(bbuff);
@@ -1214,7 +1214,7 @@ namespace PLCSketch
 
 					// write messages
 					editBuffer[0] = 8;							//command word  0x0004 -> PVAR_OUT TO XY , 0x0008 -> PVAR_IN FROM XY
-					editBuffer[1] = (byte)v.Source;										//port
+					editBuffer[1] = v.Source;										//port
 					editBuffer[2] = 101;						//CPU from which recover data  	(here is CURRENT CPU)
 					// DA NOTA posizione 0x65 -> aggiornato
 

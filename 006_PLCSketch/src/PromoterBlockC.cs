@@ -125,8 +125,8 @@ namespace PLCSketch
 
                 // Requires pins named X and Y to exist already; CreateForLibrary adds them before
                 // setting Type.
-                GetPin("X").Type = (Pin.Types)TypesSource;
-                GetPin("Y").Type = (Pin.Types)TypesDestiny;
+                GetPin("X").Type = TypesSource;
+                GetPin("Y").Type = TypesDestiny;
 
                 // PROMOTE_8s_16s is the only promotion without a TimeToRun here; PROMOTE_16s_8s
                 // lacks one too and keeps the previous value.

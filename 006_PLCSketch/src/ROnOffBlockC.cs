@@ -66,7 +66,7 @@ namespace PLCSketch
 			set {
 				byte[] setpointB;
 				int pos1 = 8;
-				setpointB = BitConverter.GetBytes( (int) value);
+				setpointB = BitConverter.GetBytes( value);
 				PrimitiveModule.ConfigurationBuffer[pos1]   = setpointB[0];
 				PrimitiveModule.ConfigurationBuffer[pos1+1] = setpointB[1];
 			}
@@ -149,7 +149,7 @@ namespace PLCSketch
 			set {
 				byte[] b;
 				int pos1 = 1;
-				b = BitConverter.GetBytes( (int) value);
+				b = BitConverter.GetBytes( value);
 				PrimitiveModule.ConfigurationBuffer[pos1]   = b[0];
 				PrimitiveModule.ConfigurationBuffer[pos1+1] = b[1];
 			}
@@ -168,7 +168,7 @@ namespace PLCSketch
 			set {
 				byte[] b;
 				int pos1 = 4;
-				b = BitConverter.GetBytes( (int) value);
+				b = BitConverter.GetBytes( value);
 				PrimitiveModule.ConfigurationBuffer[pos1]   = b[0];
 				PrimitiveModule.ConfigurationBuffer[pos1+1] = b[1];
 			}
@@ -179,7 +179,7 @@ namespace PLCSketch
 			set {
 				byte[] b;
 				int pos1 = 13;
-				b = BitConverter.GetBytes( (int) value);
+				b = BitConverter.GetBytes( value);
 				PrimitiveModule.ConfigurationBuffer[pos1]   = b[0];
 				PrimitiveModule.ConfigurationBuffer[pos1+1] = b[1];
 			}
@@ -196,7 +196,7 @@ namespace PLCSketch
 			set {
 				byte[] b;
 				int pos1 = 16;
-				b = BitConverter.GetBytes( (int) value);
+				b = BitConverter.GetBytes( value);
 				PrimitiveModule.ConfigurationBuffer[pos1]   = b[0];
 				PrimitiveModule.ConfigurationBuffer[pos1+1] = b[1];
 			}
@@ -213,7 +213,7 @@ namespace PLCSketch
 			set {
 				byte[] b;
 				int pos1 = 19;
-				b = BitConverter.GetBytes( (int) value);
+				b = BitConverter.GetBytes( value);
 				PrimitiveModule.ConfigurationBuffer[pos1]   = b[0];
 				PrimitiveModule.ConfigurationBuffer[pos1+1] = b[1];
 			}
@@ -230,7 +230,7 @@ namespace PLCSketch
 			set {
 				byte[] b;
 				int pos1 = 22;
-				b = BitConverter.GetBytes( (int) value);
+				b = BitConverter.GetBytes( value);
 				PrimitiveModule.ConfigurationBuffer[pos1]   = b[0];
 				PrimitiveModule.ConfigurationBuffer[pos1+1] = b[1];
 			}
@@ -247,7 +247,7 @@ namespace PLCSketch
 			set {
 				byte[] b;
 				int pos1 = 6;
-				b = BitConverter.GetBytes( (int) value);
+				b = BitConverter.GetBytes( value);
 				PrimitiveModule.ConfigurationBuffer[pos1]   = b[0];
 				PrimitiveModule.ConfigurationBuffer[pos1+1] = b[1];
 			}
@@ -258,7 +258,7 @@ namespace PLCSketch
 			set {
 				byte[] b;
 				int pos1 = 10;
-				b = BitConverter.GetBytes( (int) value);
+				b = BitConverter.GetBytes( value);
 				PrimitiveModule.ConfigurationBuffer[pos1]   = b[0];
 				PrimitiveModule.ConfigurationBuffer[pos1+1] = b[1];
 			}
@@ -292,7 +292,7 @@ namespace PLCSketch
 				byte[] setpointB;
 				int pos;
 				pos = 0;
-				setpointB = BitConverter.GetBytes( (Int16) value);
+				setpointB = BitConverter.GetBytes( value);
 				PrimitiveModule.DefaultSetpointBuffer[pos]    = setpointB[0];
 				PrimitiveModule.DefaultSetpointBuffer[pos+1] =  setpointB[1];
 			}
@@ -311,7 +311,7 @@ namespace PLCSketch
 				byte[] setpointB;
 				int pos;
 				pos = 2;
-				setpointB = BitConverter.GetBytes( (Int16) value);
+				setpointB = BitConverter.GetBytes( value);
 				PrimitiveModule.DefaultSetpointBuffer[pos]    = setpointB[0];
 				PrimitiveModule.DefaultSetpointBuffer[pos+1] =  setpointB[1];
 			}

@@ -373,16 +373,16 @@ namespace PLCSketch
                 // Only the low three bytes of the absolute address are stored, low byte first as
                 // BitConverter returns them on little-endian Windows. 0x012345 is stored as 45 23
                 // 01.
-                tmpMessageBlockI2Cbuffer[ixBuffer + 3] = (byte)(address[0]);
-                tmpMessageBlockI2Cbuffer[ixBuffer + 4] = (byte)(address[1]);
-                tmpMessageBlockI2Cbuffer[ixBuffer + 5] = (byte)(address[2]);
+                tmpMessageBlockI2Cbuffer[ixBuffer + 3] = address[0];
+                tmpMessageBlockI2Cbuffer[ixBuffer + 4] = address[1];
+                tmpMessageBlockI2Cbuffer[ixBuffer + 5] = address[2];
                 //trigger
                 if (!GetPin("TRY").Hide)
                 {
                     address = BitConverter.GetBytes(GetPin("TRY").AbsoluteAddress);
-                    tmpMessageBlockI2Cbuffer[ixBuffer + 6] = (byte)(address[0]);
-                    tmpMessageBlockI2Cbuffer[ixBuffer + 7] = (byte)(address[1]);
-                    tmpMessageBlockI2Cbuffer[ixBuffer + 8] = (byte)(address[2]);
+                    tmpMessageBlockI2Cbuffer[ixBuffer + 6] = address[0];
+                    tmpMessageBlockI2Cbuffer[ixBuffer + 7] = address[1];
+                    tmpMessageBlockI2Cbuffer[ixBuffer + 8] = address[2];
                     //trigger bit
                     tmpMessageBlockI2Cbuffer[ixBuffer + 10] = (byte)(1 << GetPin("TRY").Bit);
                     if (!ResetTrigger)
@@ -418,9 +418,9 @@ namespace PLCSketch
                 tmpMessageBlockI2Cbuffer[ixBuffer + 2] = (byte)Math.Max(1, GetPin("X").Parent.GetStructureLen(GetPin("X").StructureName));
                 //Source
                 address = BitConverter.GetBytes(GetPin("X").AbsoluteAddress);
-                tmpMessageBlockI2Cbuffer[ixBuffer + 3] = (byte)(address[0]);
-                tmpMessageBlockI2Cbuffer[ixBuffer + 4] = (byte)(address[1]);
-                tmpMessageBlockI2Cbuffer[ixBuffer + 5] = (byte)(address[2]);
+                tmpMessageBlockI2Cbuffer[ixBuffer + 3] = address[0];
+                tmpMessageBlockI2Cbuffer[ixBuffer + 4] = address[1];
+                tmpMessageBlockI2Cbuffer[ixBuffer + 5] = address[2];
                 //destination
                 tmpMessageBlockI2Cbuffer[ixBuffer + 9] = (byte)(DestAddress >> 8);
 
@@ -428,9 +428,9 @@ namespace PLCSketch
                 if (!GetPin("TRX").Hide)
                 {
                     address = BitConverter.GetBytes(GetPin("TRX").AbsoluteAddress);
-                    tmpMessageBlockI2Cbuffer[ixBuffer + 6] = (byte)(address[0]);
-                    tmpMessageBlockI2Cbuffer[ixBuffer + 7] = (byte)(address[1]);
-                    tmpMessageBlockI2Cbuffer[ixBuffer + 8] = (byte)(address[2]);
+                    tmpMessageBlockI2Cbuffer[ixBuffer + 6] = address[0];
+                    tmpMessageBlockI2Cbuffer[ixBuffer + 7] = address[1];
+                    tmpMessageBlockI2Cbuffer[ixBuffer + 8] = address[2];
                     //trigger bit
                     tmpMessageBlockI2Cbuffer[ixBuffer + 10] = (byte)(1 << GetPin("TRX").Bit);
                     if (!ResetTrigger)
@@ -481,23 +481,23 @@ namespace PLCSketch
                 // Bytes 3-5 hold the low three bytes of the remote address: SrcAddress for output,
                 // DestAddress for input. Bytes 7-9 hold the local pin address.
                 address = BitConverter.GetBytes(SrcAddress);
-                tmpMessageBlock485buffer[ixBuffer + 3] = (byte)(address[0]);
-                tmpMessageBlock485buffer[ixBuffer + 4] = (byte)(address[1]);
-                tmpMessageBlock485buffer[ixBuffer + 5] = (byte)(address[2]);
+                tmpMessageBlock485buffer[ixBuffer + 3] = address[0];
+                tmpMessageBlock485buffer[ixBuffer + 4] = address[1];
+                tmpMessageBlock485buffer[ixBuffer + 5] = address[2];
                 //Msg length
                 tmpMessageBlock485buffer[ixBuffer + 6] = (byte)Math.Max(1, GetPin("Y").Parent.GetStructureLen(GetPin("Y").StructureName));
                 //Source
                 address = BitConverter.GetBytes(GetPin("Y").AbsoluteAddress);
-                tmpMessageBlock485buffer[ixBuffer + 7] = (byte)(address[0]);
-                tmpMessageBlock485buffer[ixBuffer + 8] = (byte)(address[1]);
-                tmpMessageBlock485buffer[ixBuffer + 9] = (byte)(address[2]);
+                tmpMessageBlock485buffer[ixBuffer + 7] = address[0];
+                tmpMessageBlock485buffer[ixBuffer + 8] = address[1];
+                tmpMessageBlock485buffer[ixBuffer + 9] = address[2];
                 //trigger
                 if (!GetPin("TRY").Hide)
                 {
                     address = BitConverter.GetBytes(GetPin("TRY").AbsoluteAddress);
-                    tmpMessageBlock485buffer[ixBuffer + 10] = (byte)(address[0]);
-                    tmpMessageBlock485buffer[ixBuffer + 11] = (byte)(address[1]);
-                    tmpMessageBlock485buffer[ixBuffer + 12] = (byte)(address[2]);
+                    tmpMessageBlock485buffer[ixBuffer + 10] = address[0];
+                    tmpMessageBlock485buffer[ixBuffer + 11] = address[1];
+                    tmpMessageBlock485buffer[ixBuffer + 12] = address[2];
                     //trigger bit
                     tmpMessageBlock485buffer[ixBuffer + 13] = (byte)(1 << GetPin("TRY").Bit);
                 }                
@@ -520,24 +520,24 @@ namespace PLCSketch
                     tmpMessageBlock485buffer[ixBuffer + 2] = (byte)(0x67);
 
                 address = BitConverter.GetBytes(DestAddress);
-                tmpMessageBlock485buffer[ixBuffer + 3] = (byte)(address[0]);
-                tmpMessageBlock485buffer[ixBuffer + 4] = (byte)(address[1]);
-                tmpMessageBlock485buffer[ixBuffer + 5] = (byte)(address[2]);
+                tmpMessageBlock485buffer[ixBuffer + 3] = address[0];
+                tmpMessageBlock485buffer[ixBuffer + 4] = address[1];
+                tmpMessageBlock485buffer[ixBuffer + 5] = address[2];
                 //msg length
                 tmpMessageBlock485buffer[ixBuffer + 6] = (byte)Math.Max(1, GetPin("X").Parent.GetStructureLen(GetPin("X").StructureName));
 
                 address = BitConverter.GetBytes(GetPin("X").AbsoluteAddress);
-                tmpMessageBlock485buffer[ixBuffer + 7] = (byte)(address[0]);
-                tmpMessageBlock485buffer[ixBuffer + 8] = (byte)(address[1]);
-                tmpMessageBlock485buffer[ixBuffer + 9] = (byte)(address[2]);
+                tmpMessageBlock485buffer[ixBuffer + 7] = address[0];
+                tmpMessageBlock485buffer[ixBuffer + 8] = address[1];
+                tmpMessageBlock485buffer[ixBuffer + 9] = address[2];
                 
                 //trigger
                 if (!GetPin("TRX").Hide)
                 {
                     address = BitConverter.GetBytes(GetPin("TRX").AbsoluteAddress);
-                    tmpMessageBlock485buffer[ixBuffer + 10] = (byte)(address[0]);
-                    tmpMessageBlock485buffer[ixBuffer + 11] = (byte)(address[1]);
-                    tmpMessageBlock485buffer[ixBuffer + 12] = (byte)(address[2]);
+                    tmpMessageBlock485buffer[ixBuffer + 10] = address[0];
+                    tmpMessageBlock485buffer[ixBuffer + 11] = address[1];
+                    tmpMessageBlock485buffer[ixBuffer + 12] = address[2];
                     //trigger bit
                     tmpMessageBlock485buffer[ixBuffer + 13] = (byte)(1 << GetPin("TRX").Bit);
                 }                

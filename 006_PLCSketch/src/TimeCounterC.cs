@@ -173,28 +173,28 @@ namespace PLCSketch
 
 // Inputs and outputs
     // (INS) 
-                pn = (Pin)GetPin("INS");
+                pn = GetPin("INS");
                 // INS and OUT are word values, so only their addresses are written and no bit mask
                 // is written.
                 AddressINS = pn.AbsoluteAddress;
 
    // (OUT)
-                pn = (Pin)GetPin("OUT");  
+                pn = GetPin("OUT");  
                 AddressOut = pn.AbsoluteAddress;
 
    // (S)
-                pn = (Pin)GetPin("S");    
+                pn = GetPin("S");    
                 AddressS = pn.AbsoluteAddress;
                 MaskS = pn.Bit;
 
    // (IN) 
-                pn = (Pin)GetPin("IN");         
+                pn = GetPin("IN");         
                 AddressIN = pn.AbsoluteAddress;
                 MaskIN = pn.Bit;
                 if(pn.Shape == Pin.PinType.LINE_NOT) 
                     PrimitiveModule.ConfigurationBuffer[0] |= 0x02;
    // (Reset) 
-                pn = (Pin)GetPin("RESET");  
+                pn = GetPin("RESET");  
                 if(!pn.Hide)           
                 {   AddressReset  = pn.AbsoluteAddress;
                     MaskReset = pn.Bit;

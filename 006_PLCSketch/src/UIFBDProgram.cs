@@ -1025,7 +1025,7 @@ namespace PLCSketch
 			try
 			{
 				byte[] buffer = new byte[block.PrimitiveModule.DefaultSetpointBuffer.Length];
-				if(App.Channel.ReadMemory(Program.PLC.Code, block.SetpointAddress, (int)block.PrimitiveModule.DefaultSetpointBuffer.Length, ref buffer))
+				if(App.Channel.ReadMemory(Program.PLC.Code, block.SetpointAddress, block.PrimitiveModule.DefaultSetpointBuffer.Length, ref buffer))
 				{
 					copysetpointbuffer = new byte[block.PrimitiveModule.DefaultSetpointBuffer.Length];
 					Array.Copy(block.PrimitiveModule.DefaultSetpointBuffer,copysetpointbuffer,copysetpointbuffer.Length);
@@ -1775,7 +1775,7 @@ namespace PLCSketch
 		/// </summary>
 		private void newfbd_ClickOnBlock(FBD.ClickOnBlockArgs e)
 		{
-			Block block = (Block)e.Block;
+			Block block = e.Block;
 			if(!((MainForm)ParentForm).DebugMode)
 			{
 				if(block is CodeBlock)
@@ -2215,7 +2215,7 @@ namespace PLCSketch
 				{
 					// The execution-order entry is offered only when the program's CompilerReorder
 					// equals 3.
-					if (((FBDProgram)m_program).CompilerReorder == 3)
+					if (m_program.CompilerReorder == 3)
 					{
 						CodeBlock blocc = (CodeBlock)e.Drawable;
 						m_beforeMenuShowObject = (CodeBlock)e.Drawable;

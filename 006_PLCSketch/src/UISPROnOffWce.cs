@@ -426,7 +426,7 @@ namespace PLCSketch
             if (value >= min && value <= max) {
                 // Convert.ToInt16 rounds to the nearest integer, with halves going to the even
                 // value. Example: 25.004 kJ/kg gives 2500.4, which is stored as 2500.
-                sp = (short)Convert.ToInt16(value);
+                sp = Convert.ToInt16(value);
             }
             else {
                 // The raw limits are converted back with FormulaY so the message shows them in the
@@ -447,7 +447,7 @@ namespace PLCSketch
             parser.SetVariableValue("Me", Convert.ToDouble(txtXpi.Value));
             value = parser.Evaluate(eu.FormulaYInv);
             if (value >= min && value <= max) {
-                spinv = (short)Convert.ToInt16(value);
+                spinv = Convert.ToInt16(value);
             }
             else {
                 parser.SetVariableValue("Me", min);
@@ -470,7 +470,7 @@ namespace PLCSketch
             parser.SetVariableValue("Me", double.TryParse(Convert.ToString(txtBp.Value), out bp) ? bp : double.NaN);
             value = parser.Evaluate(eu.FormulaYInv);
             if (value >= min && value <= max) {
-                m_block.Bp = (short)Convert.ToInt16(value);
+                m_block.Bp = Convert.ToInt16(value);
             }
             else {
                 parser.SetVariableValue("Me", min);

@@ -361,7 +361,7 @@ namespace PLCSketch.Serialization
                 if (tr.NodeType == XmlNodeType.Element && members.ContainsKey(tr.Name))
                 {
                     Type objectType;
-                    MemberInfo mi = (MemberInfo)(members[tr.Name]);
+                    MemberInfo mi = members[tr.Name];
                     object value = null;
 
                     if (mi.MemberType == MemberTypes.Field)

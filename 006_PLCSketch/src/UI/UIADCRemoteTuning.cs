@@ -508,7 +508,7 @@ namespace PLCSketch.UI
 				State = States.INSERT_SAMPLE;
 			}
 			else if(m_state<States.SAMPLE_CALCULUS)
-				State = (States)(m_state+1);
+				State = m_state+1;
 		}
 		/// <summary>
 		/// Proc. Evento di OnPaint del controllo
@@ -745,8 +745,8 @@ namespace PLCSketch.UI
 				{
 					for(int j=0;j<m_board.ADCs.Count;j++)
 					{
-						tempbuffer[0] = bufferMemory[(int)j*2];
-						tempbuffer[1] = bufferMemory[(int)j*2+1];
+						tempbuffer[0] = bufferMemory[j*2];
+						tempbuffer[1] = bufferMemory[j*2+1];
 						// Two bytes per ADC, decoded as an unsigned 16-bit value in the host's
 						// byte order.
 						doubt[j]+=System.BitConverter.ToUInt16(tempbuffer,0);

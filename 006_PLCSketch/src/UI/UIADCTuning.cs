@@ -374,7 +374,7 @@ namespace PLCSketch.UI
 						// Disegna su due colonne se non ci stanno tutti i valori
 						if (displacement >= lblDescription.Bottom + 20 + 180)
 						{
-							displacement = (int)lblDescription.Bottom + 20;
+							displacement = lblDescription.Bottom + 20;
 							horloc += 105;
 						}
 					}
@@ -408,7 +408,7 @@ namespace PLCSketch.UI
 						
 						if (displacement >= 180 + lblDescription.Bottom + 20) 
 						{
-							displacement = (int)lblDescription.Bottom + 20;
+							displacement = lblDescription.Bottom + 20;
 							horloc += 105;
 						}
 					}
@@ -416,17 +416,17 @@ namespace PLCSketch.UI
 					horloc = lblDescription.Left;
 					if (m_stable == true)
 					{
-                        g.DrawString("INGRESSI STABILI", lblDescription.Font, Brushes.Blue, horloc + 140, (int)this.panBottom.Top - 30);
+                        g.DrawString("INGRESSI STABILI", lblDescription.Font, Brushes.Blue, horloc + 140, this.panBottom.Top - 30);
  					}
 					else
 					{
-						g.DrawString("INGRESSI INSTABILI", lblDescription.Font, Brushes.Red, horloc + 130, (int)this.panBottom.Top - 30);
+						g.DrawString("INGRESSI INSTABILI", lblDescription.Font, Brushes.Red, horloc + 130, this.panBottom.Top - 30);
 					}
 					break;
 
 				case States.SAMPLE_CALCULUS:
-					displacement = lblDescription.Bottom + (int)5;
-					int offset = (int)140;
+					displacement = lblDescription.Bottom + 5;
+					int offset = 140;
 					for (int count=0; count <= this.m_measuredvalues.GetUpperBound(0); count++)
 					{
 						string riga = ((ADCSetting)m_adctotune[count]).Name + ":";
@@ -438,7 +438,7 @@ namespace PLCSketch.UI
 						// Disegna su due colonne se non ci stanno tutti i valori
 						if (displacement >= 230 - 15 +  lblDescription.Bottom + 5)
 						{
-							displacement = (int)lblDescription.Bottom + 5;
+							displacement = lblDescription.Bottom + 5;
 							horloc += offset;
 						}
 					}

@@ -53,10 +53,10 @@ namespace PLCSketch.UI
             chk2.Checked = m_block.EnableOut;
             chk1.Checked = m_block.Enable;
 
-            Pin pX = (Pin)m_block.GetPin("X");
-            Pin pY = (Pin)m_block.GetPin("Y");
-            Pin pE = (Pin)m_block.GetPin("E");
-            Pin pEO = (Pin)m_block.GetPin("EO");
+            Pin pX = m_block.GetPin("X");
+            Pin pY = m_block.GetPin("Y");
+            Pin pE = m_block.GetPin("E");
+            Pin pEO = m_block.GetPin("EO");
 
             // An enable option is locked while its matching pin is wired.
             chk1.Enabled = !(pE.Connected);

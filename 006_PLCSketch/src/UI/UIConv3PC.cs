@@ -50,52 +50,52 @@ namespace PLCSketch.UI
 			// The constant stays editable unless TR is both visible and wired.
 			cmbCoarse.Enabled = (m_block.GetPin("TR").Hide || !m_block.GetPin("TR").Connected);
 
-			cmbMinAlign.AddItem((int)0, Resources.ResStrings.STRING_3P_NOALIGN);
-			cmbMinAlign.AddItem((int)100, Resources.ResStrings.STRING_3P_ALIGN100);
-            cmbMinAlign.AddItem((int)10, Resources.ResStrings.STRING_3P_ALIGN10);
-            cmbMinAlign.AddItem((int)2, Resources.ResStrings.STRING_3P_ALIGN2);
+			cmbMinAlign.AddItem(0, Resources.ResStrings.STRING_3P_NOALIGN);
+			cmbMinAlign.AddItem(100, Resources.ResStrings.STRING_3P_ALIGN100);
+            cmbMinAlign.AddItem(10, Resources.ResStrings.STRING_3P_ALIGN10);
+            cmbMinAlign.AddItem(2, Resources.ResStrings.STRING_3P_ALIGN2);
             // Flags are tested in this order, so if several are set, the first one decides the
             // selection.
             if (m_block.RepeatMin)
             {
-                cmbMinAlign.SelectedItem = (int)100;
+                cmbMinAlign.SelectedItem = 100;
             }
             else if(m_block.RepeatMin10)
             {
-                cmbMinAlign.SelectedItem = (int)10;
+                cmbMinAlign.SelectedItem = 10;
             }
             else
             if (m_block.RepeatMin2)
             {
-                cmbMinAlign.SelectedItem = (int)2;
+                cmbMinAlign.SelectedItem = 2;
             }
             else
             {
-                cmbMinAlign.SelectedItem = (int)0;
+                cmbMinAlign.SelectedItem = 0;
             }
 
-			cmbMaxAlign.AddItem((int)0, Resources.ResStrings.STRING_3P_NOALIGN);
-			cmbMaxAlign.AddItem((int)100, Resources.ResStrings.STRING_3P_ALIGN100);
-            cmbMaxAlign.AddItem((int)10, Resources.ResStrings.STRING_3P_ALIGN10);
-            cmbMaxAlign.AddItem((int)2, Resources.ResStrings.STRING_3P_ALIGN2);
+			cmbMaxAlign.AddItem(0, Resources.ResStrings.STRING_3P_NOALIGN);
+			cmbMaxAlign.AddItem(100, Resources.ResStrings.STRING_3P_ALIGN100);
+            cmbMaxAlign.AddItem(10, Resources.ResStrings.STRING_3P_ALIGN10);
+            cmbMaxAlign.AddItem(2, Resources.ResStrings.STRING_3P_ALIGN2);
 
             // This uses the same precedence as the minimum list.
             if (m_block.RepeatMax)
 			{
-                cmbMaxAlign.SelectedItem = (int)100;
+                cmbMaxAlign.SelectedItem = 100;
 			}
             else if (m_block.RepeatMax10)
             {
-                cmbMaxAlign.SelectedItem = (int)10;
+                cmbMaxAlign.SelectedItem = 10;
             }
             else
             if (m_block.RepeatMax2)
             {
-                cmbMaxAlign.SelectedItem = (int)2;
+                cmbMaxAlign.SelectedItem = 2;
             }
 			else
             {
-                cmbMaxAlign.SelectedItem = (int)0;
+                cmbMaxAlign.SelectedItem = 0;
             }
 
 

@@ -300,9 +300,9 @@ namespace PLCSketch.UI
             m_dactotune = dactotune;
             m_board = board;
             if (m_board.Remote)
-                m_slot = (int)m_board.RemoteSlot;
+                m_slot = m_board.RemoteSlot;
             else
-                m_slot = (int)m_board.Slot;
+                m_slot = m_board.Slot;
             this.Text = this.Text + " " + m_board.Name;
 
             m_textboxes = new ExTextBox[m_dactotune.Count];

@@ -40,7 +40,7 @@ namespace PLCSketch.UI
 				Byte[]  dataBuf = new Byte[m_plc.SIZE_LOG];
 				
 				// The whole log area is read in one call. If the read fails, the list stays empty.
-				if(App.Channel.ReadMemory(m_plc.Code,m_plc.ADDRESS_LOG,(int)m_plc.SIZE_LOG,ref  dataBuf))
+				if(App.Channel.ReadMemory(m_plc.Code,m_plc.ADDRESS_LOG,m_plc.SIZE_LOG,ref  dataBuf))
 				{
 					List<LogEntry> arrEntries= new List<LogEntry>();
 					// Each record is 24 bytes: id (2), parameters1 (2), parameters2 (4), then a

@@ -438,16 +438,16 @@ namespace PLCSketch.UI
 				lblSerialIODelay.Visible=true;
 			}
 
-			cmbNetworkBoard.AddItem((int)0,"ETH 0");
-			cmbNetworkBoard.AddItem((int)1,"ETH 1");
+			cmbNetworkBoard.AddItem(0,"ETH 0");
+			cmbNetworkBoard.AddItem(1,"ETH 1");
 			// The handler is attached before the first selection is made. Its first SaveIP relies
 			// on m_currentnetworkindex, and the int field defaults to 0.
 			cmbNetworkBoard.SelectIndexChanged+=new RalroVio.Controls.SelectBox.SelectIndexChangedDelegate(cmbNetworkBoard_SelectIndexChanged);
-			cmbNetworkBoard.SelectedItem=(int)0;
+			cmbNetworkBoard.SelectedItem=0;
 			// Must name the adapter now shown in the boxes, because SaveIP writes to whatever
 			// index this holds. The board values 0 and 1 are added in order, so index and value
 			// agree.
-			m_currentnetworkindex=(int)0;
+			m_currentnetworkindex=0;
 			// Both yes/no lists must be filled before FillIP, since FillIP selects by value and
 			// needs the items to exist.
 			cmbEnableDHCP.AddItem(false,PLCSketch.Resources.ResStrings.STRING_NO);
@@ -456,7 +456,7 @@ namespace PLCSketch.UI
 			cmbEnableNetwork.AddItem(true,PLCSketch.Resources.ResStrings.STRING_YES);
 			// SelectedIndex is used here as the adapter index. This holds because the board items
 			// were added as 0 then 1.
-			FillIP((int)cmbNetworkBoard.SelectedIndex);
+			FillIP(cmbNetworkBoard.SelectedIndex);
 		}
 
         private void cmbNetworkBoard_SelectIndexChanged(object sender, EventArgs e)
@@ -466,7 +466,7 @@ namespace PLCSketch.UI
             // the newly chosen adapter. These values go into m_plc when the adapter is switched,
             // not when OK is pressed.
             SaveIP(m_currentnetworkindex);
-            m_currentnetworkindex = (int)cmbNetworkBoard.SelectedIndex;
+            m_currentnetworkindex = cmbNetworkBoard.SelectedIndex;
             FillIP(m_currentnetworkindex);
         }
         /// <summary>
@@ -506,26 +506,26 @@ namespace PLCSketch.UI
         {
             cmbEnableDHCP.SelectedItem = m_plc.GetDHCP(index);
             cmbEnableNetwork.SelectedItem = m_plc.GetNetworkToRuntime(index);
-            txtIP0.Value = m_plc.GetIP(index, (int)0);
-            txtIP1.Value = m_plc.GetIP(index, (int)1);
-            txtIP2.Value = m_plc.GetIP(index, (int)2);
-            txtIP3.Value = m_plc.GetIP(index, (int)3);
-            txtMask0.Value = m_plc.GetMask(index, (int)0);
-            txtMask1.Value = m_plc.GetMask(index, (int)1);
-            txtMask2.Value = m_plc.GetMask(index, (int)2);
-            txtMask3.Value = m_plc.GetMask(index, (int)3);
-            txtGW0.Value = m_plc.GetGateway(index, (int)0);
-            txtGW1.Value = m_plc.GetGateway(index, (int)1);
-            txtGW2.Value = m_plc.GetGateway(index, (int)2);
-            txtGW3.Value = m_plc.GetGateway(index, (int)3);
-            txtDNSP0.Value = m_plc.GetDNSP(index, (int)0);
-            txtDNSP1.Value = m_plc.GetDNSP(index, (int)1);
-            txtDNSP2.Value = m_plc.GetDNSP(index, (int)2);
-            txtDNSP3.Value = m_plc.GetDNSP(index, (int)3);
-            txtDNSS0.Value = m_plc.GetDNSS(index, (int)0);
-            txtDNSS1.Value = m_plc.GetDNSS(index, (int)1);
-            txtDNSS2.Value = m_plc.GetDNSS(index, (int)2);
-            txtDNSS3.Value = m_plc.GetDNSS(index, (int)3);
+            txtIP0.Value = m_plc.GetIP(index, 0);
+            txtIP1.Value = m_plc.GetIP(index, 1);
+            txtIP2.Value = m_plc.GetIP(index, 2);
+            txtIP3.Value = m_plc.GetIP(index, 3);
+            txtMask0.Value = m_plc.GetMask(index, 0);
+            txtMask1.Value = m_plc.GetMask(index, 1);
+            txtMask2.Value = m_plc.GetMask(index, 2);
+            txtMask3.Value = m_plc.GetMask(index, 3);
+            txtGW0.Value = m_plc.GetGateway(index, 0);
+            txtGW1.Value = m_plc.GetGateway(index, 1);
+            txtGW2.Value = m_plc.GetGateway(index, 2);
+            txtGW3.Value = m_plc.GetGateway(index, 3);
+            txtDNSP0.Value = m_plc.GetDNSP(index, 0);
+            txtDNSP1.Value = m_plc.GetDNSP(index, 1);
+            txtDNSP2.Value = m_plc.GetDNSP(index, 2);
+            txtDNSP3.Value = m_plc.GetDNSP(index, 3);
+            txtDNSS0.Value = m_plc.GetDNSS(index, 0);
+            txtDNSS1.Value = m_plc.GetDNSS(index, 1);
+            txtDNSS2.Value = m_plc.GetDNSS(index, 2);
+            txtDNSS3.Value = m_plc.GetDNSS(index, 3);
         }
 
 		/// <summary>

@@ -188,7 +188,7 @@ namespace PLCSketch.UI {
             // The input count is set last, after every type and trigger combo is filled. The two
             // handler calls below then bring row visibility and the trigger-column layout in line
             // with the stored block state.
-            cmbInputs.SelectedItem = (ushort)m_block.VarCount;
+            cmbInputs.SelectedItem = m_block.VarCount;
             cmbType_SelectIndexChanged(null, null);
             cmbInputs_SelectIndexChanged(null, null);
 

@@ -533,7 +533,7 @@ namespace PLCSketch.UI
 			// name.
 			if(((int)(RalroVio.Controls.Pin.Types)cmbType.SelectedItem & 0x0f) == 0x0f)
 			{
-				StructType s = App.CurrentProject.GetStructure((string)cmbType.SelectedText);
+				StructType s = App.CurrentProject.GetStructure(cmbType.SelectedText);
 				m_block.GetPin("X").StructureName = s.Name;
 				m_block.GetPin("Y").StructureName = s.Name;
 			}

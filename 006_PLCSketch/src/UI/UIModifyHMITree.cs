@@ -130,7 +130,7 @@ namespace PLCSketch.UI
 			tn.Checked=true;
 			trw.Nodes.Add(tn);
 			
-			FillTree(trw.Nodes[0].Nodes,(System.Collections.ArrayList)this.HMI.Root.Nodes,-1);
+			FillTree(trw.Nodes[0].Nodes,this.HMI.Root.Nodes,-1);
 			CreateProjectMenu();
 			if(hmi.UseTele) {
 				trw.Nodes[0].SelectedImageIndex = 10;
@@ -208,7 +208,7 @@ namespace PLCSketch.UI
 				//Vista ad oggetti singoli
 				if (HMInode.Parent.DisplayViewType==HMINode.DisplayViewTypes.ITEMLIST)
 				{
-					txtreccnt=new Rectangle(new Point(Rect.Location.X+5, Rect.Location.Y+30-(int) (16)),new Size(mcharacters*((int)(sstring1.Width-2)),16));
+					txtreccnt=new Rectangle(new Point(Rect.Location.X+5, Rect.Location.Y+30-16),new Size(mcharacters*((int)(sstring1.Width-2)),16));
 				}
 				else
 					txtreccnt=new Rectangle(new Point(Rect.Location.X+5, Rect.Location.Y+1),new Size(mcharacters*((int)(sstring1.Width-2)),29));
@@ -1034,7 +1034,7 @@ namespace PLCSketch.UI
 				this.HMI.Merge(newhmi);
 				//Svuoto il tree
 				trw.Nodes.Clear();
-				FillTree(trw.Nodes,(System.Collections.ArrayList)HMI.Root.Nodes,-1);
+				FillTree(trw.Nodes,HMI.Root.Nodes,-1);
 			}
 		}
 

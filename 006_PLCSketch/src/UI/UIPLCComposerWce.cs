@@ -1224,7 +1224,7 @@ namespace PLCSketch.UI
                                         int subDOs = ((ML_COMBoard)m_selectedboard).GetSubDOn();
 
 
-                                        parentBoard = (Board)m_selectedboard;
+                                        parentBoard = m_selectedboard;
                                         // These are the limits per COM board: 16 analog inputs, 8
                                         // analog outputs, 16 digital inputs and 16 digital
                                         // outputs. Each counts what is already under the COM board

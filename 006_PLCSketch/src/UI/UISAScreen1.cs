@@ -237,10 +237,10 @@ namespace PLCSketch.UI
             cmbV1.ValueMember = "code";
             cmbV1.DisplayMember = "Description";
      
-            cmbV1.Items.Add(new TItem() { code = (int)0, Description = "T(°C)"});
-            cmbV1.Items.Add(new TItem() { code = (int)1, Description = "UR(%)" });
-            cmbV1.Items.Add(new TItem() { code = (int)2, Description = "Password" });
-            cmbV1.Items.Add(new TItem() { code = (int)3, Description = "Numero Positivo" });
+            cmbV1.Items.Add(new TItem() { code = 0, Description = "T(°C)"});
+            cmbV1.Items.Add(new TItem() { code = 1, Description = "UR(%)" });
+            cmbV1.Items.Add(new TItem() { code = 2, Description = "Password" });
+            cmbV1.Items.Add(new TItem() { code = 3, Description = "Numero Positivo" });
 
             // A Var1Type outside 0 to 3 matches no item and leaves the selection empty.
             foreach (TItem ai in cmbV1.Items)
@@ -272,10 +272,10 @@ namespace PLCSketch.UI
 
             cmbV2.DisplayMember = "Description";
 
-            cmbV2.Items.Add(new TItem() { code = (int)0, Description = "T(°C)" });
-            cmbV2.Items.Add(new TItem() { code = (int)1, Description = "UR(%)" });
-            cmbV2.Items.Add(new TItem() { code = (int)2, Description = "Password" });
-            cmbV2.Items.Add(new TItem() { code = (int)3, Description = "Numero Positivo" });
+            cmbV2.Items.Add(new TItem() { code = 0, Description = "T(°C)" });
+            cmbV2.Items.Add(new TItem() { code = 1, Description = "UR(%)" });
+            cmbV2.Items.Add(new TItem() { code = 2, Description = "Password" });
+            cmbV2.Items.Add(new TItem() { code = 3, Description = "Numero Positivo" });
 
             foreach (TItem ai in cmbV2.Items)
             {
