@@ -629,7 +629,7 @@ namespace PLCSketch
             // OpenOrCreate creates an empty file when the name does not exist, and deserialization
             // then runs on that empty stream.
             FileStream s = new FileStream(filename, FileMode.OpenOrCreate, FileAccess.ReadWrite);
-            EU eu = (EU)(object)new BinarySerializer().Deserialize(s);
+            EU eu = (EU)new BinarySerializer().Deserialize(s);
             s.Close();
             return eu;
         }

@@ -163,7 +163,7 @@ namespace PLCSketch
         {
             set
             {
-                PrimitiveModule.ConfigurationBuffer[13] = (byte)(((int)1) << value);
+                PrimitiveModule.ConfigurationBuffer[13] = (byte)(1 << value);
             }
         }
 
@@ -185,7 +185,7 @@ namespace PLCSketch
         {
             set
             {
-                PrimitiveModule.ConfigurationBuffer[34] = (byte)(((int)1) << value);
+                PrimitiveModule.ConfigurationBuffer[34] = (byte)(1 << value);
             }
         }
 
@@ -235,7 +235,7 @@ namespace PLCSketch
         {
             set
             {
-                PrimitiveModule.ConfigurationBuffer[29] = (byte)(((int)1) << value);
+                PrimitiveModule.ConfigurationBuffer[29] = (byte)(1 << value);
             }
         }
 

@@ -743,7 +743,7 @@ namespace PLCSketch
 			hmignode.DisplayString=HMI.CreateDisplayString(Name, Name,HMINode.DisplayViewTypes.ITEMLIST);
 			// The sampling time is 50 scheduling periods. For example, a 20 ms schedule gives 1000
 			// ms.
-			int samplingTIme = (int)((Program)Diagram.Parent).SchedulingMilliseconds () * 50;
+			int samplingTIme = ((Program)Diagram.Parent).SchedulingMilliseconds () * 50;
 			// Info tells the consumer which layout to expect: "0" for daily and "1" for weekly.
 			hmignode.Info="0";
 			if(Daily) {
@@ -1326,7 +1326,7 @@ namespace PLCSketch
 			HMINode.HMIID_SetSubCode (ref hmignode.HMIID, 0);
 			hmignode.Category=HMI.Categories.PONOFFSA_NODE;
 			hmignode.Syncronize=true;
-			int samplingTIme = (int)((Program)Diagram.Parent).SchedulingMilliseconds () * 50;
+			int samplingTIme = ((Program)Diagram.Parent).SchedulingMilliseconds () * 50;
 			hmignode.Info="0";
 			if(Daily) {
 				hmignode.Info="0";

@@ -608,7 +608,7 @@ namespace PLCSketch
 
 					// la bitmapnode prevede il caricamento di un'immagine
 					if(node is BitmapNode) {
-						((BitmapNode)node).BitmapAddress = (ushort)(OperatorPanel.BITMAP_ADDRESS + (ushort)this.mbitmapAllocator.AddBitmap(((BitmapNode)node).BitmapStream));
+						((BitmapNode)node).BitmapAddress = (ushort)(OperatorPanel.BITMAP_ADDRESS + this.mbitmapAllocator.AddBitmap(((BitmapNode)node).BitmapStream));
 						((BitmapNode)node).BitmapLen = (byte)((BitmapNode)node).BitmapStream.Length;
 					}
 					

@@ -532,7 +532,7 @@ namespace PLCSketch.UI
 						//::::::::::::::::::::::::::::::::::::::::
 					
 						g.DrawString(
-							(string)((ADCSetting)m_adctotune[iAD]).Name,
+							((ADCSetting)m_adctotune[iAD]).Name,
 							lblDescription.Font,
 							System.Drawing.Brushes.Black,
 							ax,
@@ -555,7 +555,7 @@ namespace PLCSketch.UI
 						//::::::::::::::::::::::::::::::::::::::::
 						
 						g.DrawString(
-							(string)((ADCSetting)m_adctotune[iAD]).Name+":",
+							((ADCSetting)m_adctotune[iAD]).Name+":",
 							lblDescription.Font,
 							System.Drawing.Brushes.Black,
 							ax,
@@ -612,7 +612,7 @@ namespace PLCSketch.UI
 						//::::::::::::::::::::::::::::::::::::::::
 				
 						g.DrawString(
-							(string)((ADCSetting)m_adctotune[iAD]).Name+":",
+							((ADCSetting)m_adctotune[iAD]).Name+":",
 							lblDescription.Font,
 							System.Drawing.Brushes.Blue,
 							ax,

@@ -554,7 +554,7 @@ namespace PLCSketch.UI
             m_variable.Remark = txtRemark.Text;
             // Only the low byte is kept as the Pin type, which drops the 0x100 array flag of
             // structure items.
-            m_variable.Type = (RalroVio.Controls.Pin.Types)((int)((int)cmbTypes.SelectedItem) & 0xFF);
+            m_variable.Type = (RalroVio.Controls.Pin.Types)((int)cmbTypes.SelectedItem & 0xFF);
             
             if ((((int)m_variable.Type & 0x0f) == (int)RalroVio.Controls.Pin.Types.Structure))
             {
@@ -701,7 +701,7 @@ namespace PLCSketch.UI
                 }
                 else
                 {
-                    txtLen.Text = RalroVio.Controls.Pin.TypeLen[(int)((int)(RalroVio.Controls.Pin.Types)cmbTypes.SelectedItem & 0xff)] .ToString();
+                    txtLen.Text = RalroVio.Controls.Pin.TypeLen[(int)(RalroVio.Controls.Pin.Types)cmbTypes.SelectedItem & 0xff] .ToString();
                 }
 
                 lblLen.Visible = false;
@@ -713,8 +713,8 @@ namespace PLCSketch.UI
                 //Imposta il valore minimo e massimo della variabile se è stato cambiato il tipo
                 if ( m_originaltype != (RalroVio.Controls.Pin.Types)((int)cmbTypes.SelectedItem & 0xFF) )
                 {
-                    m_variable.MinValue = RalroVio.Controls.Pin.MinValues [(int)((int)(RalroVio.Controls.Pin.Types)cmbTypes.SelectedItem & 0xff)];
-                    m_variable.MaxValue = RalroVio.Controls.Pin.MaxValues [(int)((int)(RalroVio.Controls.Pin.Types)cmbTypes.SelectedItem & 0xff)];
+                    m_variable.MinValue = RalroVio.Controls.Pin.MinValues [(int)(RalroVio.Controls.Pin.Types)cmbTypes.SelectedItem & 0xff];
+                    m_variable.MaxValue = RalroVio.Controls.Pin.MaxValues [(int)(RalroVio.Controls.Pin.Types)cmbTypes.SelectedItem & 0xff];
                 }
                 else
                 {

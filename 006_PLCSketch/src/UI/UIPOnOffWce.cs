@@ -420,8 +420,8 @@ namespace PLCSketch.UI
 				m_block.BandNames=txtBandNames.Text.Split(',',';');
 			}
 			catch{}
-			m_block.TotalFestivities= (int) Math.Min(15,((int)cmbFestivities.SelectedItem));
-			m_block.TotalHolidays=	(int) Math.Min(7,((int)cmbHolidays.SelectedItem));
+			m_block.TotalFestivities= Math.Min(15,((int)cmbFestivities.SelectedItem));
+			m_block.TotalHolidays=	Math.Min(7,((int)cmbHolidays.SelectedItem));
 			m_block.TotalBands=8;
 
 			// One checkbox shows or hides both offset pins, T1 and T0.
