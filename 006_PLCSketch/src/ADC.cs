@@ -203,7 +203,7 @@ namespace PLCSketch
 
         public IOVariable CreateVariable(PLC plc)
         {
-            IOVariable v = new IOVariable
+            return new IOVariable
             {
                 Name = Name,
                 Type = Pin.Types.AnalogInput,
@@ -211,7 +211,6 @@ namespace PLCSketch
                 Readable = true,
                 Writeable = false
             };
-            return v;
 
         }
     }

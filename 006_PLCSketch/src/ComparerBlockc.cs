@@ -16,8 +16,7 @@ namespace PLCSketch
 			get
 			{
 				Pin pin=GetPin("E");
-				bool s=!pin.Hide;
-				return s;
+				return !pin.Hide;
 			}
 			set
 			{

@@ -84,8 +84,7 @@ namespace PLCSketch
                 v[1] = PrimitiveModule.ConfigurationBuffer[i + 1];
                 v[2] = PrimitiveModule.ConfigurationBuffer[i + 2];
                 v[3] = 0;
-                int R = BitConverter.ToInt32(v, 0);
-                return R;
+                return BitConverter.ToInt32(v, 0);
 
             }
             set

@@ -119,9 +119,7 @@ namespace PLCSketch
 		public int PWMLoopMilliseconds()
 		{
 			// Example: Cycles 0, PWMLoopCycles 9 and a 10 ms PLC cycle give 1*10*10 = 100 ms.
-			int t_pwm = (Cycles+1)*(PWMLoopCycles+1)*PLCCycle();
-
-			return t_pwm;
+			return (Cycles+1)*(PWMLoopCycles+1)*PLCCycle();
 		}
 
 

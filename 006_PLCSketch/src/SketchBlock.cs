@@ -56,8 +56,7 @@ namespace PLCSketch
             HMINodeGroup hmigroup = this.GenerateHMINode(plc, false, HMI.ExportTypes.DISPLAY);
             if(hmigroup==null)
                 return null;
-            GroupNode node = CopyFromHMINode(hmigroup);
-            return node;
+            return CopyFromHMINode(hmigroup);
         }
 
         /// <summary>

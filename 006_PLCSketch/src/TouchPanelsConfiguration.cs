@@ -33,8 +33,7 @@ namespace PLCSketch
                 stream = new FileStream(filename, FileMode.Open, FileAccess.Read);
                 XmlSerializer xmlSerializer = new XmlSerializer(typeof(TouchPanelsConfiguration));
                 // The result is null only if the root deserializes as some other type.
-                TouchPanelsConfiguration config = xmlSerializer.Deserialize(stream) as TouchPanelsConfiguration;
-                return config;
+                return xmlSerializer.Deserialize(stream) as TouchPanelsConfiguration;
             }
             catch (Exception exc)
             {
