@@ -1250,7 +1250,7 @@ namespace PLCSketch
                     iOffset = 0;
                     EUArea = 10;
                     availableEU = 0;
-                    Hashtable dummy = new Hashtable();
+                    Hashtable placedSensors = new Hashtable();
 
                     foreach (ADC p in plc.Boards.ADCs)
                     {
@@ -1264,14 +1264,14 @@ namespace PLCSketch
                         }
                         else
                         {
-                            if (!dummy.ContainsKey(p.SensorID))
+                            if (!placedSensors.ContainsKey(p.SensorID))
                             {
                                 // Only 10 slots are available. The check looks only at the start
                                 // slot, so a table that starts inside the limit is still placed.
                                 if (availableEU < 10)
                                 {
 
-                                    dummy.Add(p.SensorID, "dummy");
+                                    placedSensors.Add(p.SensorID, "dummy");
 
                                     sensorbuffer = eu.GetBinTableSA();                      //Genera la sequenza binaria
                                     System.Array.Copy(sensorbuffer, 0, buffer, EUArea, sensorbuffer.Length);   // Copia la tabella nel buffer di interscambio
@@ -1331,7 +1331,7 @@ namespace PLCSketch
                         // from byte 96 the 3-byte absolute address of each channel's EU table.
                         iOffset = 96;
 
-                        Hashtable dummy = new Hashtable();
+                        Hashtable placedSensors = new Hashtable();
                         foreach (ADC p in plc.Boards.ADCs)
                         {
                             EU eu = App.GetEU(p.SensorID);
@@ -1346,9 +1346,9 @@ namespace PLCSketch
                             {
                                 // A sensor shared by several channels stores its table once. Later
                                 // channels only point at it.
-                                if (!dummy.ContainsKey(p.SensorID))
+                                if (!placedSensors.ContainsKey(p.SensorID))
                                 {
-                                    dummy.Add(p.SensorID, "dummy");
+                                    placedSensors.Add(p.SensorID, "dummy");
 
                                     sensorbuffer = eu.GetBinTable();
                                     System.Array.Copy(sensorbuffer, 0, buffer, offset, sensorbuffer.Length);
@@ -2281,7 +2281,7 @@ namespace PLCSketch
         {
 
             int offset;
-            ArrayList dummyarray = new ArrayList(1024);
+            ArrayList configurationBytes = new ArrayList(1024);
 
             offset = 0;
 
@@ -2292,7 +2292,7 @@ namespace PLCSketch
                 if (!cb.Packed)
                 {
                     byte[] subbuffer = cb.GetConfigurationBuffer();
-                    dummyarray.AddRange(subbuffer);
+                    configurationBytes.AddRange(subbuffer);
                     cb.PrimitiveModule.ConfigurationBufferAddress = offset;
                     cb.PrimitiveModule.ConfigurationBufferLen = subbuffer.Length;
 
@@ -2313,14 +2313,14 @@ namespace PLCSketch
 
             // The layout is 2 length bytes, the payload, then 2 CRC bytes. The length counts the
             // payload plus the CRC: 10 payload bytes give a 14-byte buffer with header 0x0C 0x00.
-            plc.ConfigurationBuffer = new byte[dummyarray.Count + 2 + 2];
+            plc.ConfigurationBuffer = new byte[configurationBytes.Count + 2 + 2];
 
             //Mette la lunghezza dei messaggi
-            plc.ConfigurationBuffer[0] = (byte)((dummyarray.Count + 2) & 0xFF);
-            plc.ConfigurationBuffer[1] = (byte)(((dummyarray.Count + 2) & 0xFF00) >> 8);
-            for (int j = 0; j < dummyarray.Count; j++)
+            plc.ConfigurationBuffer[0] = (byte)((configurationBytes.Count + 2) & 0xFF);
+            plc.ConfigurationBuffer[1] = (byte)(((configurationBytes.Count + 2) & 0xFF00) >> 8);
+            for (int j = 0; j < configurationBytes.Count; j++)
             {
-                plc.ConfigurationBuffer[j + 2] = (byte)dummyarray[j];
+                plc.ConfigurationBuffer[j + 2] = (byte)configurationBytes[j];
             }
 
             iDataCRC16 = Modbus.CRC16(plc.ConfigurationBuffer, plc.ConfigurationBuffer.Length - 2);
@@ -3709,7 +3709,7 @@ namespace PLCSketch
 
                         if (board.ADCs.Count > 0 && !(board is SmartBoardCOM) && !(board is SmartBoardCOMEx))
                         {
-                            Hashtable dummy = new Hashtable();
+                            Hashtable placedSensors = new Hashtable();
 
                             int availableEU = 0;
                             int EUOffset = 0;
@@ -3761,9 +3761,9 @@ namespace PLCSketch
                                 if (eu == null)
                                 {
                                     #region EUSENSOR==NULL
-                                    if (!dummy.ContainsKey(padc.SensorID))
+                                    if (!placedSensors.ContainsKey(padc.SensorID))
                                     {
-                                        dummy.Add(padc.SensorID, "dummy");
+                                        placedSensors.Add(padc.SensorID, "dummy");
                                     }
 
                                     // A channel without an EU clears its bit in byte 1 and gets
@@ -3778,14 +3778,14 @@ namespace PLCSketch
                                 else
                                 {
                                     #region EUSENSOR!=NULL
-                                    if (!dummy.ContainsKey(padc.SensorID))
+                                    if (!placedSensors.ContainsKey(padc.SensorID))
                                     {
                                         //aggiunge la eu in uso alla cache
                                         if (availableEU < 16)
                                         {
                                             try
                                             {
-                                                dummy.Add(padc.SensorID, "dummy");
+                                                placedSensors.Add(padc.SensorID, "dummy");
 
                                                 sensorbuffer = eu.GetBinTableSA();
                                                 Array.Copy(sensorbuffer, 0, buffer, Numsens, sensorbuffer.Length);
@@ -4257,7 +4257,7 @@ namespace PLCSketch
         private void FillConfigurationBufferDDCCompact(PLC plc, ref ArrayList primitivemodules)
         {
             int offset;
-            ArrayList dummyarray = new ArrayList(768);
+            ArrayList configurationBytes = new ArrayList(768);
 
             offset = 0;
 
@@ -4268,7 +4268,7 @@ namespace PLCSketch
                 if (p.Packed == false)
                 {
                     byte[] subbuffer = p.GetConfigurationBuffer();
-                    dummyarray.AddRange(subbuffer);
+                    configurationBytes.AddRange(subbuffer);
                     p.PrimitiveModule.ConfigurationBufferAddress = offset;
                     p.PrimitiveModule.ConfigurationBufferLen = subbuffer.Length;
 
@@ -4285,15 +4285,15 @@ namespace PLCSketch
                 }
             }
 
-            plc.ConfigurationBuffer = new byte[dummyarray.Count + 2 + 2];
+            plc.ConfigurationBuffer = new byte[configurationBytes.Count + 2 + 2];
 
             //Mette la lunghezza dei messaggi
-            plc.ConfigurationBuffer[0] = (byte)((dummyarray.Count) & 0xFF);
-            plc.ConfigurationBuffer[1] = (byte)(((dummyarray.Count) & 0xFF00) >> 8);
+            plc.ConfigurationBuffer[0] = (byte)((configurationBytes.Count) & 0xFF);
+            plc.ConfigurationBuffer[1] = (byte)(((configurationBytes.Count) & 0xFF00) >> 8);
 
-            for (int j = 0; j < dummyarray.Count; j++)
+            for (int j = 0; j < configurationBytes.Count; j++)
             {
-                plc.ConfigurationBuffer[j + 2] = (byte)dummyarray[j];
+                plc.ConfigurationBuffer[j + 2] = (byte)configurationBytes[j];
             }
 
             iDataCRC16 = Modbus.CRC16(plc.ConfigurationBuffer, plc.ConfigurationBuffer.Length - 2);
@@ -4745,7 +4745,7 @@ namespace PLCSketch
 
             int offset = 8;
             int euoffset = 0;
-            Hashtable dummy = new Hashtable();
+            Hashtable placedSensors = new Hashtable();
 
             foreach (ADC adc in plc.Boards.ADCs)
             {
@@ -4818,9 +4818,9 @@ namespace PLCSketch
 
                     if (eu != null)
                     {
-                        if (!dummy.ContainsKey(adc.SensorID))
+                        if (!placedSensors.ContainsKey(adc.SensorID))
                         {
-                            dummy.Add(adc.SensorID, "dummy");
+                            placedSensors.Add(adc.SensorID, "dummy");
 
                             temparray = eu.GetBinTableDDCWce();
                             Array.Copy(temparray, 0, eutables, euoffset, temparray.Length);
@@ -5277,7 +5277,7 @@ namespace PLCSketch
         private void FillConfigurationBufferDDCWce(PLC plc, ref ArrayList primitivemodules)
         {
             int offset;
-            ArrayList dummyarray = new ArrayList(1024);
+            ArrayList configurationBytes = new ArrayList(1024);
 
             offset = 0;
 
@@ -5288,7 +5288,7 @@ namespace PLCSketch
                 if (!cb.Packed)
                 {
                     byte[] subbuffer = cb.GetConfigurationBuffer();
-                    dummyarray.AddRange(subbuffer);
+                    configurationBytes.AddRange(subbuffer);
                     cb.PrimitiveModule.ConfigurationBufferAddress = offset;
                     cb.PrimitiveModule.ConfigurationBufferLen = subbuffer.Length;
 
@@ -5305,14 +5305,14 @@ namespace PLCSketch
                 }
             }
 
-            plc.ConfigurationBuffer = new byte[dummyarray.Count + 2 + 2];
+            plc.ConfigurationBuffer = new byte[configurationBytes.Count + 2 + 2];
 
             //Mette la lunghezza dei messaggi
-            plc.ConfigurationBuffer[0] = (byte)((dummyarray.Count + 2) & 0xFF);
-            plc.ConfigurationBuffer[1] = (byte)(((dummyarray.Count + 2) & 0xFF00) >> 8);
-            for (int j = 0; j < dummyarray.Count; j++)
+            plc.ConfigurationBuffer[0] = (byte)((configurationBytes.Count + 2) & 0xFF);
+            plc.ConfigurationBuffer[1] = (byte)(((configurationBytes.Count + 2) & 0xFF00) >> 8);
+            for (int j = 0; j < configurationBytes.Count; j++)
             {
-                plc.ConfigurationBuffer[j + 2] = (byte)dummyarray[j];
+                plc.ConfigurationBuffer[j + 2] = (byte)configurationBytes[j];
             }
 
             iDataCRC16 = Modbus.CRC16(plc.ConfigurationBuffer, plc.ConfigurationBuffer.Length - 2);

@@ -391,9 +391,9 @@ namespace PLCSketch
                 FileInfo fi = new FileInfo(ExportFileName1);
                 if (fi.Exists)
                 {
-                    int tt=0;
-                    if (SysCNET5Syncro(ExportFileName1, template, ref tt) == true)
-                        MessageBox.Show(string.Format(App.Resources.GetString("MESSAGE_SYSCNET_SYNCRO"), tt, fi.FullName), "CalvoRix NET", MessageBoxButtons.OK, MessageBoxIcon.Information); 
+                    int totaltags=0;
+                    if (SysCNET5Syncro(ExportFileName1, template, ref totaltags) == true)
+                        MessageBox.Show(string.Format(App.Resources.GetString("MESSAGE_SYSCNET_SYNCRO"), totaltags, fi.FullName), "CalvoRix NET", MessageBoxButtons.OK, MessageBoxIcon.Information); 
                     else
                         MessageBox.Show(string.Format(App.Resources.GetString("MESSAGE_SYSCNET_SYNCRO_CANNOTEXPORT"), fi.FullName), "CalvoRix NET", MessageBoxButtons.OK, MessageBoxIcon.Error);
                 }

@@ -405,8 +405,8 @@ namespace PLCSketch.UI
         private void btnOK_Click(object sender, EventArgs e)
         {
             Double CavallerY = Convert.ToDouble(Convert.ToUInt16(cmbCoarse.SelectedItem));
-            double xx = Convert.ToDouble(Convert.ToUInt16(cmbMinAlign.SelectedItem));
-            if ((CavallerY + xx) > 65535 || (CavallerY - xx) < 0)
+            double tolerance = Convert.ToDouble(Convert.ToUInt16(cmbMinAlign.SelectedItem));
+            if ((CavallerY + tolerance) > 65535 || (CavallerY - tolerance) < 0)
             {
                 MessageBox.Show(String.Format(App.Resources.GetString("MESSAGE_CONFIGURATION_BADVALUES")), App.Resources.GetString("MESSAGE_CAPTION_CONFIGURATION"), MessageBoxButtons.OK, MessageBoxIcon.Hand);
                 DialogResult = DialogResult.None;
@@ -433,10 +433,10 @@ namespace PLCSketch.UI
                 m_block.DisableOutput = chk4.Checked;
             }
             CavallerY = Convert.ToDouble(m_block.Coarse);
-            xx = Convert.ToDouble(m_block.FCTollValue);
+            tolerance = Convert.ToDouble(m_block.FCTollValue);
             // The alignment tolerance must not push Coarse below 0 or above 65535. For example,
             // Coarse 50 with tolerance 100 is rejected.
-            if ((CavallerY + xx) <= 65535 && (CavallerY - xx) >= 0)
+            if ((CavallerY + tolerance) <= 65535 && (CavallerY - tolerance) >= 0)
             {
                 DialogResult = DialogResult.OK;
             }

@@ -233,7 +233,7 @@ namespace PLCSketch.UI
             buffer = new byte[m_dactotune.Count * 4 + 2];
             a = new float[m_dactotune.Count];
             b = new float[m_dactotune.Count];
-            byte[] temporary1 = new byte[2];
+            byte[] wordBytes = new byte[2];
             int index = 0;
             for (int i = 0; i < m_dactotune.Count; i++)
             {
@@ -254,12 +254,12 @@ namespace PLCSketch.UI
                     // used by SetDAC. With a ≈ 1.0084, b = 2 - 1.0084*2.1 ≈ -0.118 V, stored as
                     // about -771. Only offsets from -5 V to just under 5 V fit in a short.
                     short bInt16 = (short)Math.Round(b[i] * 65536 / 10);
-                    temporary1 = BitConverter.GetBytes(aInt16);
-                    buffer[index++] = temporary1[0];
-                    buffer[index++] = temporary1[1];
-                    temporary1 = BitConverter.GetBytes(bInt16);
-                    buffer[index++] = temporary1[0];
-                    buffer[index++] = temporary1[1];
+                    wordBytes = BitConverter.GetBytes(aInt16);
+                    buffer[index++] = wordBytes[0];
+                    buffer[index++] = wordBytes[1];
+                    wordBytes = BitConverter.GetBytes(bInt16);
+                    buffer[index++] = wordBytes[0];
+                    buffer[index++] = wordBytes[1];
                 }
                 catch
                 {

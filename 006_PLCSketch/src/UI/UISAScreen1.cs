@@ -1633,8 +1633,8 @@ namespace PLCSketch.UI
 
             if (chkUseV1.Checked)
             {
-                string test = txtVar1.Text.ToUpper();
-                SizeF size = gc.MeasureString(test, fontVarValues);
+                string var1Text = txtVar1.Text.ToUpper();
+                SizeF size = gc.MeasureString(var1Text, fontVarValues);
                 if (!chkUseIconV1.Checked)
                 {
                     DrawLittleString(gc, m_var1X - 1, m_var1Y - 1, txtVar1.Text.ToUpper());
@@ -1688,8 +1688,8 @@ namespace PLCSketch.UI
 
             if (chkUseV2.Checked)
             {
-                string testV2 = txtVar2.Text.ToUpper();
-                SizeF size = gc.MeasureString(testV2, fontVarValues);
+                string var2Text = txtVar2.Text.ToUpper();
+                SizeF size = gc.MeasureString(var2Text, fontVarValues);
                 if (!chkUseIconV2.Checked)
                 {
                     DrawLittleString(gc, m_var2X - 1, m_var2Y - 1, txtVar2.Text.ToUpper());

@@ -860,14 +860,14 @@ namespace PLCSketch.UI
 				// Crea oggetto
 				DataLoggers.DataLogger.TrackDescriptor desc = new DataLoggers.DataLogger.TrackDescriptor();
 				// Valorizza con il primitivo
-				RalroVio.Controls.Pin   xx = m_block.GetPin ("X1");
-				desc.Name    = xx.Text;
-				desc.Formula = xx.Formula;
+				RalroVio.Controls.Pin   pin = m_block.GetPin ("X1");
+				desc.Name    = pin.Text;
+				desc.Formula = pin.Formula;
 				// Digits sets the decimal places, for example Digits 2 gives "{0:0.00}". With
 				// Digits 0 the format is "{0:0.}".
-				desc.Format  = "{0:0." + new String ('0', (int) xx.Digits) + "}";
-				desc.EU      = xx.EU;
-				desc.Type    = Pin.TypeName(xx.Type);
+				desc.Format  = "{0:0." + new String ('0', (int) pin.Digits) + "}";
+				desc.EU      = pin.EU;
+				desc.Type    = Pin.TypeName(pin.Type);
 				// Override se selezionato
 				if (m_block.Pointer1)
 				{
@@ -889,12 +889,12 @@ namespace PLCSketch.UI
 				// Crea oggetto
 				DataLoggers.DataLogger.TrackDescriptor desc = new DataLoggers.DataLogger.TrackDescriptor();
 				// Valorizza con il primitivo
-				RalroVio.Controls.Pin   xx = m_block.GetPin ("X2");
-				desc.Name    = xx.Text;
-				desc.Formula = xx.Formula;
-				desc.Format  = "{0:0." + new String ('0', (int) xx.Digits) + "}";
-				desc.EU      = xx.EU;
-				desc.Type    = Pin.TypeName(xx.Type);
+				RalroVio.Controls.Pin   pin = m_block.GetPin ("X2");
+				desc.Name    = pin.Text;
+				desc.Formula = pin.Formula;
+				desc.Format  = "{0:0." + new String ('0', (int) pin.Digits) + "}";
+				desc.EU      = pin.EU;
+				desc.Type    = Pin.TypeName(pin.Type);
 				// Override se selezionato
 				if (m_block.Pointer2)
 				{
@@ -914,12 +914,12 @@ namespace PLCSketch.UI
 				// Crea oggetto
 				DataLoggers.DataLogger.TrackDescriptor desc = new DataLoggers.DataLogger.TrackDescriptor();
 				// Valorizza con il primitivo
-				RalroVio.Controls.Pin   xx = m_block.GetPin ("X3");
-				desc.Name    = xx.Text;
-				desc.Formula = xx.Formula;
-				desc.Format  = "{0:0." + new String ('0', (int) xx.Digits) + "}";
-				desc.EU      = xx.EU;
-				desc.Type    = Pin.TypeName(xx.Type);
+				RalroVio.Controls.Pin   pin = m_block.GetPin ("X3");
+				desc.Name    = pin.Text;
+				desc.Formula = pin.Formula;
+				desc.Format  = "{0:0." + new String ('0', (int) pin.Digits) + "}";
+				desc.EU      = pin.EU;
+				desc.Type    = Pin.TypeName(pin.Type);
 				// Override se selezionato
 				if (m_block.Pointer3)
 				{
@@ -939,12 +939,12 @@ namespace PLCSketch.UI
 				// Crea oggetto
 				DataLoggers.DataLogger.TrackDescriptor desc = new DataLoggers.DataLogger.TrackDescriptor();
 				// Valorizza con il primitivo
-				RalroVio.Controls.Pin   xx = m_block.GetPin ("X4");
-				desc.Name    = xx.Text;
-				desc.Formula = xx.Formula;
-				desc.Format  = "{0:0." + new String ('0', (int) xx.Digits) + "}";
-				desc.EU      = xx.EU;
-				desc.Type    = Pin.TypeName(xx.Type);
+				RalroVio.Controls.Pin   pin = m_block.GetPin ("X4");
+				desc.Name    = pin.Text;
+				desc.Formula = pin.Formula;
+				desc.Format  = "{0:0." + new String ('0', (int) pin.Digits) + "}";
+				desc.EU      = pin.EU;
+				desc.Type    = Pin.TypeName(pin.Type);
 				// Override se selezionato
 				if (m_block.Pointer4)
 				{
@@ -964,12 +964,12 @@ namespace PLCSketch.UI
 				// Crea oggetto
 				DataLoggers.DataLogger.TrackDescriptor desc = new DataLoggers.DataLogger.TrackDescriptor();
 				// Valorizza con il primitivo
-				RalroVio.Controls.Pin   xx = m_block.GetPin ("X5");
-				desc.Name    = xx.Text;
-				desc.Formula = xx.Formula;
-				desc.Format  = "{0:0." + new String ('0', (int) xx.Digits) + "}";
-				desc.EU      = xx.EU;
-				desc.Type    = Pin.TypeName(xx.Type);
+				RalroVio.Controls.Pin   pin = m_block.GetPin ("X5");
+				desc.Name    = pin.Text;
+				desc.Formula = pin.Formula;
+				desc.Format  = "{0:0." + new String ('0', (int) pin.Digits) + "}";
+				desc.EU      = pin.EU;
+				desc.Type    = Pin.TypeName(pin.Type);
 				// Override se selezionato
 				if (m_block.Pointer5)
 				{

@@ -801,10 +801,10 @@ namespace PLCSketch.UI.HMIDesigner
                                 if (dif.ItemID.Contains(str))
                                 {
                                     int t = dif.ItemID.IndexOf(str) + str.Length;
-                                    string str1 = dif.ItemID.Substring(t, dif.ItemID.Length - t).ToLower();
+                                    string itemName = dif.ItemID.Substring(t, dif.ItemID.Length - t).ToLower();
                                     foreach (OPCNetElement element in m_namespace.Items)
                                     {
-                                        if (element.ItemID.ToLower().Contains(str1))
+                                        if (element.ItemID.ToLower().Contains(itemName))
                                         {
                                             dif.ItemID = element.ItemID;
                                             found = true;
