@@ -736,7 +736,7 @@ namespace PLCSketch
                 return FBDProgram.Load(filename);
             else if (type == CProgramType)
             {
-                return (Program)CProgram.Load(filename);
+                return CProgram.Load(filename);
             }
 
 

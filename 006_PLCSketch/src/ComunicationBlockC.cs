@@ -49,7 +49,7 @@ namespace PLCSketch
                 // names are tried. One of them must already exist, which is why CreateForLibrary
                 // sets Mode only after adding E.
                 Pin pin = GetPin("CLK");
-                if ((object)pin == null)
+                if (pin == null)
                 {
                     pin = GetPin("E");
                 }
@@ -163,7 +163,7 @@ namespace PLCSketch
             pin = GetPin("Y");
             // A visible Y takes the data pointer; otherwise a visible X does. A hidden X zeroes
             // it, and with no X the previous value is kept.
-            if ((object)pin != null && !pin.Hide)
+            if (pin != null && !pin.Hide)
             {
                 DataPointer = pin.AbsoluteAddress;
                 MaskDataPointer = pin.Bit;
@@ -171,12 +171,12 @@ namespace PLCSketch
             else
             {
                 pin = GetPin("X");
-                if ((object)pin != null && !pin.Hide)
+                if (pin != null && !pin.Hide)
                 {
                     DataPointer = pin.AbsoluteAddress;
                     MaskDataPointer = pin.Bit;
                 }
-                if ((object)pin != null && pin.Hide)
+                if (pin != null && pin.Hide)
                 {
                     DataPointer = 0;
                     MaskDataPointer = 0;
@@ -184,7 +184,7 @@ namespace PLCSketch
             }
 
             pin = GetPin("CLK");
-            if ((object)pin == null)
+            if (pin == null)
             {
                 pin = GetPin("E");
             }

@@ -1167,7 +1167,7 @@ namespace PLCSketch
 
 		internal bool CalcExchangeTXAddresses()
 		{
-			return CalcExchangeTXAddresses(TXVariables, (PLC)this);
+			return CalcExchangeTXAddresses(TXVariables, this);
 		}
 
 		public Variable GetVariableTXByID(int ID)
@@ -1455,7 +1455,7 @@ namespace PLCSketch
 
 		internal bool CalcExchangeRXAddresses()
 		{
-			return CalcExchangeRXAddresses(RXVariables, (PLC)this);
+			return CalcExchangeRXAddresses(RXVariables, this);
 		}
 
 		public override DateTime GetClock(byte[] buffer)

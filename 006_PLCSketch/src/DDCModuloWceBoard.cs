@@ -33,7 +33,7 @@ namespace PLCSketch
             ExecuteMask = 0x3FF;
         }
         public DDCModuloWceBoard(DDCModuloWce plc)
-            : base((PLC)plc)
+            : base(plc)
         {
             ExecuteMask = 0x3FF;
         }

@@ -169,7 +169,7 @@ namespace PLCSketch
 					buffer[0] |= 0x80;
 
 				messages++;
-				Array.Copy((Array)buffer, 0, (Array)buffers, offset, 32);
+				Array.Copy(buffer, 0, buffers, offset, 32);
 				offset += 32;
 			}
 			return buffers;

@@ -47,7 +47,7 @@ namespace PLCSketch
 
 		internal override DialogResult ShowDialog(PLC plc, SmartBoardCOM comboard)
 		{
-			UIModbusDeviceCompact ui = new UIModbusDeviceCompact((ModbusDeviceCompact)this, plc, comboard);
+			UIModbusDeviceCompact ui = new UIModbusDeviceCompact(this, plc, comboard);
 			if (ui.ShowDialog() == DialogResult.OK)
 			{
 				int nadc, ndac, ndi, ndo;

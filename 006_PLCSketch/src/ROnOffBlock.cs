@@ -1337,7 +1337,7 @@ namespace PLCSketch
 			{
 				SketchBlock.FillPinByPin(T,X_Pin);
 
-				if ((object)T.Parent != (object)this)
+				if (T.Parent != this)
 				{
 					T.Parent.FillPinsbyHMI();
 				}
@@ -1352,7 +1352,7 @@ namespace PLCSketch
 			{
 				SketchBlock.FillPinByPin(T,X_Pin);
 
-				if ((object)T.Parent != (object)this)
+				if (T.Parent != this)
 				{
 					T.Parent.FillPinsbyHMI();
 				}

@@ -1824,7 +1824,7 @@ namespace PLCSketch
 				// rest.
 				if(block is DataLoggerBlock)
 				{
-					UISetDataLogger m = new UISetDataLogger(Plc, (DataLoggerBlock)block, (Program)Program);
+					UISetDataLogger m = new UISetDataLogger(Plc, (DataLoggerBlock)block, Program);
 					m.ShowDialog();
 					return;
 				}
@@ -2305,7 +2305,7 @@ namespace PLCSketch
 				if (e.Drawable is SharedVariableBlock)
 					v = Program.PLC.Project.GetSharedVariableByID((e.Drawable as SharedVariableBlock).VariableID);
 				else
-					v = blocc.GetVariable((Program)m_program);
+					v = blocc.GetVariable(m_program);
 				m_beforeMenuShowObject = blocc;
 				if(Program.PLC.Debugging)
 				{
@@ -2499,7 +2499,7 @@ namespace PLCSketch
 			if(m_beforeMenuShowObject is VariableBlock)
 			{
 				VariableBlock block = (VariableBlock)m_beforeMenuShowObject;
-				Variable v = block.GetVariable((Program)m_program);
+				Variable v = block.GetVariable(m_program);
 				Pin blockpin = (Pin)block.Pins[0];
 				// Watches are added only for a pin that is both allocated and connected.
 				if(blockpin.Allocated && blockpin.Connected)
@@ -2583,7 +2583,7 @@ namespace PLCSketch
 			// DDCWce.
 			if(e.Block is CodeBlock && ((CodeBlock)e.Block).PrimitiveModule.SetpointsBufferLen>0)
 			{
-				((Program)Program).PLC.SetpointsBuffer.Deallocate(((CodeBlock)e.Block).PrimitiveModule.SetpointsBufferAddressRef);
+				Program.PLC.SetpointsBuffer.Deallocate(((CodeBlock)e.Block).PrimitiveModule.SetpointsBufferAddressRef);
 			}
 			if(e.Block is CodeBlockWce)
 			{
@@ -2731,7 +2731,7 @@ namespace PLCSketch
 			if(m_beforeMenuShowObject is VariableBlock)
 			{
 				VariableBlock block = (VariableBlock)m_beforeMenuShowObject;
-				Variable v = block.GetVariable((Program)m_program);
+				Variable v = block.GetVariable(m_program);
 				Pin blockpin = (Pin)block.Pins[0];
 				if(blockpin.Allocated && blockpin.Connected)
 				{

@@ -74,7 +74,7 @@ namespace PLCSketch.UI
                 MessageBox.Show(this, App.Resources.GetString("MESSAGE_NAMEMISSING"), Text, MessageBoxButtons.OK, MessageBoxIcon.Warning);
                 return;
             }
-            Program = (string)cmbKind.SelectedItem == Program.CProgramType ? (Program)new CProgram() : new FBDProgram();
+            Program = (string)cmbKind.SelectedItem == Program.CProgramType ? new CProgram() : new FBDProgram();
             Program.PLC = m_plc;
             Program.Name = name;
             Program.ExecutionMode = (Program.ExecutionModes)cmbMode.SelectedItem;

@@ -461,7 +461,7 @@ namespace PLCSketch.UI
                             // The tuning dialog's table replaces exactly TargetDACTuneLen bytes
                             // starting at TargetDACTuneBegin. FillAB then reads the same area back
                             // into the list.
-                            Array.Copy((Array)ut.BinTable, 0, (Array)m_board.TargetBuffer, m_board.TargetDACTuneBegin, m_board.TargetDACTuneLen);
+                            Array.Copy(ut.BinTable, 0, m_board.TargetBuffer, m_board.TargetDACTuneBegin, m_board.TargetDACTuneLen);
                             FillAB();
                         }
                     }
@@ -478,7 +478,7 @@ namespace PLCSketch.UI
         private void FillAB()
         {
             byte[] tmp = new byte[m_board.TargetDACTuneLen];
-            Array.Copy((Array)m_board.TargetBuffer, m_board.TargetDACTuneBegin, tmp, 0, m_board.TargetDACTuneLen);
+            Array.Copy(m_board.TargetBuffer, m_board.TargetDACTuneBegin, tmp, 0, m_board.TargetDACTuneLen);
             int idx = 0;
             for (int i = 0; i < m_board.DACs.Count; i++)
             {

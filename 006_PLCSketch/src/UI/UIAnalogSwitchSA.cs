@@ -25,7 +25,7 @@ public class UIAnalogSwitchSA : UICodeBlockBase
   public UIAnalogSwitchSA() => this.InitializeComponent();
 
   public UIAnalogSwitchSA(AnalogSwitchBlockSA block, FBDProgram program)
-    : base((Block) block, program)
+    : base(block, program)
   {
     this.m_block = block;
     this.InitializeComponent();

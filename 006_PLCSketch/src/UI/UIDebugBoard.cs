@@ -22,7 +22,7 @@ namespace PLCSketch.UI
         public UIDebugBoard(bool local, byte plccode, byte slot)
         {
             InitializeComponent();
-            m_protocol = local ? (BoardProtocol)new I2CBoardProtocol(plccode) : new RS485BoardProtocol(plccode);
+            m_protocol = local ? new I2CBoardProtocol(plccode) : new RS485BoardProtocol(plccode);
             m_slot = slot;
             Text = string.Format("Board {0:X2}H", slot);
         }

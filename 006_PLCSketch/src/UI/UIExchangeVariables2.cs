@@ -104,8 +104,8 @@ namespace PLCSketch.UI
             lswTXVariables.Items.Clear();
             // Addresses depend on order and content, so they are recomputed before every rebuild;
             // otherwise an add, delete or move would show stale addresses.
-            DDCCompact.CalcExchangeTXAddresses(m_TXVariables, (PLC)m_plc);
-            DDCCompact.CalcExchangeRXAddresses(m_RXVariables, (PLC)m_plc);
+            DDCCompact.CalcExchangeTXAddresses(m_TXVariables, m_plc);
+            DDCCompact.CalcExchangeRXAddresses(m_RXVariables, m_plc);
             
             foreach (XExchangeAdvancedIOVariable v in m_TXVariables)
             {
@@ -715,7 +715,7 @@ namespace PLCSketch.UI
                 m_TXVariables.Add(v);
 
                 // A false result means the variables no longer fit the exchange area.
-                if (DDCCompact.CalcExchangeTXAddresses(m_TXVariables,(PLC)m_plc))
+                if (DDCCompact.CalcExchangeTXAddresses(m_TXVariables,m_plc))
                 {
                     AddVariable(v, true, -1);
 
@@ -747,7 +747,7 @@ namespace PLCSketch.UI
             {
                 m_RXVariables.Add(v);
 
-                if (DDCCompact.CalcExchangeRXAddresses(m_RXVariables, (PLC)m_plc))
+                if (DDCCompact.CalcExchangeRXAddresses(m_RXVariables, m_plc))
                 {
                     AddVariable(v, false, -1);
 
@@ -835,7 +835,7 @@ namespace PLCSketch.UI
                 // modify keeps the order.
                 int index = lswTXVariables.SelectedIndices[0];
 
-                if (!DDCCompact.CalcExchangeTXAddresses(m_TXVariables, (PLC)m_plc))
+                if (!DDCCompact.CalcExchangeTXAddresses(m_TXVariables, m_plc))
                 {
                     MessageBox.Show(ResStrings.MESSAGE_FILLEDXAREA, App.Resources.GetString("MESSAGE_CAPTION_DELETE"), MessageBoxButtons.OK, MessageBoxIcon.Warning);
                     m_TXVariables[index] = backup;
@@ -869,7 +869,7 @@ namespace PLCSketch.UI
             {
                 int index = lswRXVariables.SelectedIndices[0];
 
-                if (!DDCCompact.CalcExchangeRXAddresses(m_RXVariables, (PLC)m_plc))
+                if (!DDCCompact.CalcExchangeRXAddresses(m_RXVariables, m_plc))
                 {
                     MessageBox.Show(ResStrings.MESSAGE_FILLEDXAREA, App.Resources.GetString("MESSAGE_CAPTION_DELETE"), MessageBoxButtons.OK, MessageBoxIcon.Warning);
                     m_RXVariables[index] = backup;

@@ -30,7 +30,7 @@ namespace PLCSketch.UI
 		/// The base class receives the block and program. This class keeps its own typed reference
 		/// so it can read and write Type.
 		/// </summary>
-		public UIMath2ArgsC(Math2ArgsBlockC block, FBDProgram program) : base((RalroVio.Controls.Block)block, program)
+		public UIMath2ArgsC(Math2ArgsBlockC block, FBDProgram program) : base(block, program)
 		{
 			m_block = block;
 			InitializeComponent();

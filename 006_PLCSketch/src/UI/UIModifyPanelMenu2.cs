@@ -1517,7 +1517,7 @@ using PLCSketch.Properties;
       {
         VariablesNode node = new VariablesNode();
         node.DisplayViewType = Panel.RootToDownload.DisplayViewType;
-        node.Parent = (BaseNode)Panel.RootToDownload;
+        node.Parent = Panel.RootToDownload;
         
         PanelVariable variable = new PanelVariable();
         // Only the first PLC's code is used. With no PLCs the variable keeps its default code.
@@ -1570,7 +1570,7 @@ using PLCSketch.Properties;
       {
         ClockNode node = new ClockNode();
         node.DisplayViewType = Panel.RootToDownload.DisplayViewType;
-        node.Parent = (BaseNode)Panel.RootToDownload;
+        node.Parent = Panel.RootToDownload;
         node.ID = -1;
         node.Syncronize = false;
         nodes.Add( node );

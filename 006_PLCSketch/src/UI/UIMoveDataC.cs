@@ -25,7 +25,7 @@ namespace PLCSketch.UI
 		}
 
 		public UIMoveDataC(MoveDataBlockC block, FBDProgram program)
-			: base((Block)block, program)
+			: base(block, program)
 		{
 			InitializeComponent();
 

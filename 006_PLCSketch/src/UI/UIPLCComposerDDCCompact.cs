@@ -1308,7 +1308,7 @@ namespace PLCSketch.UI
 					if(e.Board is MRSmartBoardGeneric)
 					{
 						SmartBoardCOMEx cop = e.Parent as SmartBoardCOMEx;
-						UIDDCCompactProperties dlg = new UIDDCCompactProperties((SmartBoard)(e.Board as MRSmartBoardGeneric), graphPLC.Plc as DDCCompact, cop);
+						UIDDCCompactProperties dlg = new UIDDCCompactProperties(e.Board as MRSmartBoardGeneric, graphPLC.Plc as DDCCompact, cop);
 						dlg.ShowDialog();
 					}
 					else

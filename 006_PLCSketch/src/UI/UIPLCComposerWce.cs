@@ -56,7 +56,7 @@ namespace PLCSketch.UI
 		    // for the same PLC does not add a duplicate key.
 		    if (!App.CurrentProject.m_PLCOpened.ContainsKey(plc.Path))
 		    {
-		        App.CurrentProject.m_PLCOpened.Add(plc.Path, (PLC)plc);
+		        App.CurrentProject.m_PLCOpened.Add(plc.Path, plc);
 		    }
             graphPLC.ClickOnSlot += new GraphPlc.ClickOnSlotDelegate(graphPLC_ClickOnSlot);
             graphPLC.DoubleClickOnSlot += new GraphPlc.ClickOnSlotDelegate(graphPLC_DoubleClickOnSlot);

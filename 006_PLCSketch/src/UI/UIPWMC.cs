@@ -24,7 +24,7 @@ namespace PLCSketch.UI
 		}
 
 		public UIPWMC(PWMBlockC block, FBDProgram program)
-			: base((Block)block, program)
+			: base(block, program)
 		{
 			m_block = block;
 			InitializeComponent();

@@ -22,7 +22,7 @@ namespace PLCSketch.UI
 		}
 
 		public UIPopulatorc(PopulatorBlockc block, FBDProgram program)
-			: base((Block)block, program)
+			: base(block, program)
 		{
 			InitializeComponent();
 
@@ -45,13 +45,13 @@ namespace PLCSketch.UI
 
 				cmbStructures.AddItem(structure, structure.Name);
 
-				if ((CodeBlockc)m_block is CreateStructureBlockc && m_block.GetPin("Y").StructureName == structure.Name)
+				if (m_block is CreateStructureBlockc && m_block.GetPin("Y").StructureName == structure.Name)
 				{
 					// Count - 1 is the entry just added.
 					index = cmbStructures.Count - 1;
 				}
 
-				if ((CodeBlockc)m_block is SplitStructureBlockc && m_block.GetPin("X").StructureName == structure.Name)
+				if (m_block is SplitStructureBlockc && m_block.GetPin("X").StructureName == structure.Name)
 				{
 					index = cmbStructures.Count - 1;
 				}

@@ -1307,8 +1307,8 @@ namespace PLCSketch.UI {
 			fbd.Zoom=1;
 			fbd.Diagram=diagram;
 
-			((Control)fbd).Width=(int)(fbd.SheetPixelSize.Width + 10);
-			((Control)fbd).Height=(int)(fbd.SheetPixelSize.Height + 10);
+			fbd.Width=(int)(fbd.SheetPixelSize.Width + 10);
+			fbd.Height=(int)(fbd.SheetPixelSize.Height + 10);
 			Bitmap map=fbd.PaintMe();
 			// Rotated 270° and drawn into m_sheet. DrawImage stretches the bitmap to that
 			// rectangle.
@@ -1316,7 +1316,7 @@ namespace PLCSketch.UI {
 
 			e.Graphics.DrawImage(map, m_sheet);
 			map.Dispose();
-			((Component)fbd).Dispose();
+			fbd.Dispose();
 
 			m_page++;
 		}

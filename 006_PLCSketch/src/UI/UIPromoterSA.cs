@@ -24,7 +24,7 @@ public class UIPromoterSA : UICodeBlockBase
   public UIPromoterSA() => this.InitializeComponent();
 
   public UIPromoterSA(PromoterBlockSA block, FBDProgram program)
-    : base((Block) block, program)
+    : base(block, program)
   {
     this.m_block = block;
     this.InitializeComponent();

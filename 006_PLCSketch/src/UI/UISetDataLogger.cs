@@ -109,7 +109,7 @@ namespace PLCSketch.UI
 						addresses [0] = BitConverter.ToInt32 (wdata, 0);
 					}
 				}
-				else ((Control)cmbX1).Enabled = false;
+				else cmbX1.Enabled = false;
 				if (block.Pointer2)
 				{
 					if (block.XType2 == RalroVio.Controls.Pin.Types.BIT)
@@ -134,7 +134,7 @@ namespace PLCSketch.UI
 						addresses [1] = BitConverter.ToInt32 (wdata, 0);
 					}
 				}
-				else ((Control)cmbX2).Enabled = false;
+				else cmbX2.Enabled = false;
 				if (block.Pointer3)
 				{
 					if (block.XType3 == RalroVio.Controls.Pin.Types.BIT)
@@ -159,7 +159,7 @@ namespace PLCSketch.UI
 						addresses [2] = BitConverter.ToInt32 (wdata, 0);
 					}
 				}
-				else ((Control)cmbX3).Enabled = false;
+				else cmbX3.Enabled = false;
 				if (block.Pointer4)
 				{
 					if (block.XType4 == RalroVio.Controls.Pin.Types.BIT)
@@ -184,7 +184,7 @@ namespace PLCSketch.UI
 						addresses [3] = BitConverter.ToInt32 (wdata, 0);
 					}
 				}
-				else ((Control)cmbX4).Enabled = false;
+				else cmbX4.Enabled = false;
 				if (block.Pointer5)
 				{
 					if (block.XType5 == RalroVio.Controls.Pin.Types.BIT)
@@ -209,7 +209,7 @@ namespace PLCSketch.UI
 						addresses [4] = BitConverter.ToInt32 (wdata, 0);
 					}
 				}
-				else ((Control)cmbX5).Enabled = false;
+				else cmbX5.Enabled = false;
 									
 				// Released before the variable lists are built, which touch no controller memory.
 				System.Threading.Monitor.Exit (App.MainForm.DebugSemaphore);
