@@ -81,7 +81,7 @@ namespace PLCSketch
             for (int i=0; i<count; i++)
             {
                 MapType type = (MapType)ConfigurationBuffer1[start+5];
-                if ((int)type == 0)
+                if (type == MapType.AI)
                 {
                     ushort len = BitConverter.ToUInt16 (ConfigurationBuffer1, start+3);
                     for (int j=0; j<len; j++)

@@ -2715,7 +2715,7 @@ namespace PLCSketch
 				// decoder, which is also the answer when the code is unknown.
 				if (plc.Code == code && (plc as DDCWce) != null)
 				{
-					if((int)App.ConnectionType != 0)
+					if(App.ConnectionType != Channel.ConnectionTypes.SerialConnection)
 					{
 						return SelriVo.IO.Drivers.Protocols.Protocols.MULTIPROTOCOL_SELRIVOOVERIP;
 					}
