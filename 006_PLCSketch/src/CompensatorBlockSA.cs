@@ -234,9 +234,9 @@ namespace PLCSketch
 			CompensatorBlockSA b = new CompensatorBlockSA();
             b.Pins = new ArrayList();
 			b.Pins.Clear();
-			b.Pins.Add(new Pin("X",(Pin.Types)(int)Pin.Types.VNUMBER,false,1,0,(Pin.PinType)0));
-			b.Pins.Add(new Pin("E",(Pin.Types)(int)Pin.Types.BOOL	,false,3,0,(Pin.PinType)0));
-			b.Pins.Add(new Pin("Y",(Pin.Types)(int)Pin.Types.VNUMBER,true ,1,3,(Pin.PinType)0));
+			b.Pins.Add(new Pin("X",Pin.Types.VNUMBER,false,1,0,Pin.PinType.NORMAL));
+			b.Pins.Add(new Pin("E",Pin.Types.BOOL	,false,3,0,Pin.PinType.NORMAL));
+			b.Pins.Add(new Pin("Y",Pin.Types.VNUMBER,true ,1,3,Pin.PinType.NORMAL));
 			b.ImageResource = "IMG_COMPENSATOR";
 			
 			// Initial type flag. AnalyzePinAndFillCfgBuffer overwrites it with 0 or 1 from the X

@@ -606,7 +606,7 @@ namespace PLCSketch
 					item.NativeDataType	= typeof(System.Byte[]).FullName;
 					item.CanonicalDataType	= typeof(DateTime).FullName;
 					item.SamplingRate			= cnode.SamplingTime;
-					item.ItemType				= (NativeItemType)16;
+					item.ItemType				= NativeItemType.Time;
 					item.Description			= this.Remark;
 					item.ProtocolFlags			= this.ProtocolFlags;
 				}

@@ -427,8 +427,8 @@ namespace PLCSketch {
 		#endregion
 
 		private void FillData() {
-			txtXp.Filter = (RalroVio.Controls.ExTextBox.Filters)11;
-            txtBp.Filter = (RalroVio.Controls.ExTextBox.Filters)14;
+			txtXp.Filter = RalroVio.Controls.ExTextBox.Filters.REAL_NUMBER;
+            txtBp.Filter = RalroVio.Controls.ExTextBox.Filters.REAL_POSITIVENUMBER;
 			chkAuto.Checked = m_block.Auto;
 
 			DoubleParser parser = new DoubleParser();

@@ -30,7 +30,7 @@ namespace PLCSketch.UI
 
             // Filtri di immissione dati
             this.txtDescription.Filter = this.txtName.Filter = RalroVio.Controls.ExTextBox.Filters.NAME;
-            this.txtName.Filter = this.txtName.Filter = (RalroVio.Controls.ExTextBox.Filters)1;
+            this.txtName.Filter = this.txtName.Filter = RalroVio.Controls.ExTextBox.Filters.VARIABLE_NAME;
 
             // Nome della tendenza
             txtName.Text = m_trend.Name;
