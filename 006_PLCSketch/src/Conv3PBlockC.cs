@@ -212,8 +212,8 @@ namespace PLCSketch
             PrimitiveModule.ISC = 20;
             PrimitiveModule.ConfigurationBuffer = new byte[CONFIG_BUFFER];
             // Empty setpoint buffers, since this block takes no setpoint.
-            PrimitiveModule.DefaultSetpointBuffer = new byte[0];                             // No hay consigna
-            PrimitiveModule.FieldSetpointBuffer = new byte[0];
+            PrimitiveModule.DefaultSetpointBuffer = new byte[SP_BUFFER];                             // No hay consigna
+            PrimitiveModule.FieldSetpointBuffer = new byte[SP_BUFFER];
 
             Mask = 0;                                               // Por ahora no hay variable de máscara
             TR = 18000;               // El resto de offsets se inicializan al copiar los pines

@@ -424,8 +424,8 @@ namespace PLCSketch
 
 			PrimitiveModule.ConfigurationBuffer = new byte[CONFIG_BUFFER];
 			// This size must match SP_BUFFER and the highest setpoint offset, which is byte 4.
-			PrimitiveModule.DefaultSetpointBuffer = new byte[5];
-			PrimitiveModule.FieldSetpointBuffer = new byte[5];
+			PrimitiveModule.DefaultSetpointBuffer = new byte[SP_BUFFER];
+			PrimitiveModule.FieldSetpointBuffer = new byte[SP_BUFFER];
 			EURange = EU.Ranges.TEMPERATURE_A;
 
 			Mask					= 0;

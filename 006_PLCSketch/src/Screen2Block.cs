@@ -24,8 +24,8 @@ namespace PLCSketch
         {
             PrimitiveModule.ISC = 49;
             PrimitiveModule.ConfigurationBuffer = new byte[CONFIG_BUFFER];
-            PrimitiveModule.DefaultSetpointBuffer = new byte[0];
-            PrimitiveModule.FieldSetpointBuffer = new byte[0];
+            PrimitiveModule.DefaultSetpointBuffer = new byte[SP_BUFFER];
+            PrimitiveModule.FieldSetpointBuffer = new byte[SP_BUFFER];
             Cycles = 0;
             QuantumTime = 0;
             StackSegment = 0;
