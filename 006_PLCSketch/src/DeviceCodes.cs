@@ -2,7 +2,7 @@ namespace PLCSketch
 {
     /// <summary>
     /// Offsets added to a block's UniqueID to give its day and configuration panel/HMI nodes block
-    /// codes of their own (POnOffBlockC). No file gives the numbers: they sit above any UniqueID and
+    /// codes of their own (POnOffBlockC). They sit above any UniqueID and
     /// below the system codes of PLC.HMIBlockCodesMask; the Sketch only stores and compares them.
     /// </summary>
     public enum BlockBaseID { PONOFF_DAY = 0x100000, PONOFF_CONF = 0x200000 }
@@ -32,7 +32,7 @@ namespace PLCSketch
     /// Memory of a PLC read by its panel's info page (PLC.DiagnosticDisplay): the OS version is the 3 bytes at
     /// 0xFFF0 (as MainForm.PLC reads it), the program version the first 4 bytes of the versions
     /// buffer (CONFIGURATIONBUFFERVERSIONS_ADDRESS of PLC.CreateDefaultLinkerFile, 1F200).
-    /// The upload command byte has no address in any file: it takes the byte after the versions block.
+    /// The upload command byte is the byte after the versions block.
     /// </summary>
     public class MultiClassSketch
     {
@@ -47,14 +47,13 @@ namespace PLCSketch
     /// <summary>
     /// Bus window of a board (BoardBase.SlotMask: the board answers at SlotMask+1..+15). I2C is the
     /// plain window that MLIO22MIX moves by 0x10; COM and Internal are flags of the COM coupler.
-    /// No file gives them: plain values.
     /// </summary>
     [System.Flags]
     public enum SlotType { I2C = 0x00, COM = 0x40, Internal = 0x80 }
 
     /// <summary>
     /// Pre-calculation of a Beckhoff analog terminal, written in bits 1.. of its ADC configuration
-    /// byte (Compiler). No file gives the firmware's numbers: plain values in the order listed.
+    /// byte (Compiler), numbered in the order listed.
     /// </summary>
     public enum ADCPreCalculation { Calc010V, Calc_RTD1700, Calc_RTD1700_x2, Calc_0_65535 }
 

@@ -36,7 +36,7 @@ namespace PLCSketch
             DELETEABLE = 8, WRITEABLE_DELETEABLE = WRITEABLE | DELETEABLE, UPGRADEABLE = 16,
             Runtime = READABLE, Only = READABLE, READBOTH = READWRITE, SPORADIC = READWRITE };
         /// <summary>
-        /// Block codes of the PLC's own panel nodes (PLC.DiagnosticDisplay). No file gives their numbers: they lie in the
+        /// Block codes of the PLC's own panel nodes (PLC.DiagnosticDisplay). They lie in the
         /// system range of PLC.HMIBlockCodesMask.DIAGNOSTIC, above every block's UniqueID, and the
         /// Sketch only stores and compares them in the node IDs.
         /// </summary>

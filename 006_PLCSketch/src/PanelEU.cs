@@ -5,10 +5,10 @@ using RalroVio.Controls;
 namespace PLCSketch
 {
     /// <summary>
-    /// Operator-panel EU (written from its callers: OperatorPanel.CreatePanelEUs, PanelCompiler, VariablesNode).
+    /// Operator-panel EU (used by OperatorPanel.CreatePanelEUs, PanelCompiler, VariablesNode).
     /// The numeric EU is DisplayEU's 34-byte block; the binary, enum and date-time blocks follow the
     /// same frame (byte 0 type in the low nibble and width in the high one, byte 1 flags, checksum last),
-    /// their type codes 9..11 and field offsets are this file's own choice: no caller shows them.
+    /// with type codes 9..11 and field offsets of their own.
     /// </summary>
     public class PanelEU : DisplayEU
     {

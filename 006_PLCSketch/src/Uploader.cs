@@ -6,7 +6,7 @@ using LorleLor.Serialization;
 namespace PLCSketch
 {
     /// <summary>
-    /// Downloads the compiled HEX images to the controllers (written from its callers: MainForm.ProgramsAndDebugBar's
+    /// Downloads the compiled HEX images to the controllers (used by MainForm.ProgramsAndDebugBar's
     /// download of one or all controllers after UploadConfigurationForm, MainForm.DebugLists's calibration
     /// ("farm") block, MainForm.PLC's check that reads the linker symbols). Each image goes to flash
     /// the way MainForm.plcmenu writes a configuration: the controller's OS and scheduler stopped,
@@ -14,7 +14,7 @@ namespace PLCSketch
     /// setpoints lie in RAM (the setpoint dialogs write them with WriteRam) and are written there.
     /// Communication errors are reported in the output window, as the other PLC commands do
     /// (the callers catch nothing). The boards' own images of a DDC Compact (UploadConfigurationBoards,
-    /// UploadFieldBoards) are not written: no file shows how they reach the boards.
+    /// UploadFieldBoards) are not written.
     /// </summary>
     public class Uploader
     {

@@ -1,5 +1,5 @@
-// The data and message contracts that IConfigurationServices (ConfigurationService.cs) names and no file held,
-// written from the calls of UI.ExportWeb and the server's descriptors they travel to (Scada.Server.NameSpace).
+// The data and message contracts that IConfigurationServices (ConfigurationService.cs) names,
+// matching the calls of UI.ExportWeb and the server's descriptors they travel to (Scada.Server.NameSpace).
 // SelriVo Server compiles this file and ConfigurationService.cs too, so both ends share one contract.
 namespace PLCSketch.ConfigurationService {
     using System.Runtime.Serialization;

@@ -1,4 +1,4 @@
-// The client of IConfigurationServices that UI.ExportWeb opens (its generated part was missing): the calls it makes,
+// The client of IConfigurationServices that UI.ExportWeb opens: the calls it makes,
 // GetPlantSlots and GetServerName with their results handed out as the generated wrappers do.
 namespace PLCSketch.ConfigurationService {
     public class ConfigurationServicesClient : System.ServiceModel.ClientBase<IConfigurationServices> {

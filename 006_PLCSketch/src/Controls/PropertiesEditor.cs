@@ -3,7 +3,7 @@ using System.Windows.Forms;
 namespace PLCSketch.Controls
 {
     /// <summary>
-    /// Property grid of the panel-menu editor (written from its caller, UIModifyPanelMenu2): the
+    /// Property grid of the panel-menu editor (used by UIModifyPanelMenu2): the
     /// selected object is shown through PropertyWrapper, so only the members it exposes appear.
     /// </summary>
     public class PropertiesEditor : PropertyGrid

@@ -5,7 +5,7 @@ namespace PLCSketch.UI
     using System.Windows.Forms;
 
     /// <summary>
-    /// New controller (written from its caller, MainForm.m_mnuAddPLC_Click): the user picks a
+    /// New controller (used by MainForm.m_mnuAddPLC_Click): the user picks a
     /// family (PLC or a class derived straight from it) and a model of it (the family's class or one
     /// derived from it), a name and a code unused in the project, and an area. OK
     /// builds the controller in PLC, bound to the project; the caller adds and saves it.

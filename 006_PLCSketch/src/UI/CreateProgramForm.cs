@@ -5,7 +5,7 @@ namespace PLCSketch.UI
     using System.Windows.Forms;
 
     /// <summary>
-    /// New program of a controller (written from its caller, MainForm.m_mnuPLCAddProgram_Click,
+    /// New program of a controller (used by MainForm.m_mnuPLCAddProgram_Click,
     /// which checks the name, adds, saves and opens it): name, kind (FBD or C) and execution mode.
     /// </summary>
     public class CreateProgramForm : Form

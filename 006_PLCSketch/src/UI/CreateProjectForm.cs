@@ -6,7 +6,7 @@ namespace PLCSketch.UI
     using System.Windows.Forms;
 
     /// <summary>
-    /// New project (written from its caller, MainForm.m_mnuNewProject_Click): a name and the
+    /// New project (used by MainForm.m_mnuNewProject_Click): a name and the
     /// folder it goes in (the documents' projects folder at first). OK makes the project's own
     /// folder there (Project.CreateDirectory) with its supervision project (CreateVSProject) and gives
     /// the new Project, which the caller shows and saves.

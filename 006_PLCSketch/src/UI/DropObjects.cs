@@ -3,7 +3,7 @@ namespace PLCSketch.UI
     using System.Windows.Forms;
 
     /// <summary>
-    /// Drag-and-drop payload of the HMI tree editor (written from its caller, UIModifyHMITree): the
+    /// Drag-and-drop payload of the HMI tree editor (used by UIModifyHMITree): the
     /// dragged tree node and the HMI node it stands for.
     /// </summary>
     public class dropobject
@@ -22,7 +22,7 @@ namespace PLCSketch.UI
     }
 
     /// <summary>
-    /// Drag-and-drop payload of the panel-menu editor (written from its caller, UIModifyPanelMenu2):
+    /// Drag-and-drop payload of the panel-menu editor (used by UIModifyPanelMenu2):
     /// the dragged tree node and the panel node it stands for.
     /// </summary>
     public class dropPanelobject

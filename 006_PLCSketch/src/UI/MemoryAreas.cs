@@ -5,7 +5,7 @@ namespace PLCSketch.UI
     using System.Windows.Forms;
 
     /// <summary>
-    /// Compiled memory images of the project's controllers (written from its callers, MainForm.ProgramsAndDebugBar/.WindowsAndRunStop,
+    /// Compiled memory images of the project's controllers (used by MainForm.ProgramsAndDebugBar/.WindowsAndRunStop,
     /// which read them from the HEX files): one page per controller with a hex dump, 16 bytes a
     /// line from its start address; a controller whose image could not be read shows none.
     /// </summary>

@@ -5,7 +5,7 @@ namespace PLCSketch.UI
     using System.Windows.Forms;
 
     /// <summary>
-    /// Asks a new name (written from its callers: library modules and folders, programs, diagrams,
+    /// Asks a new name (for library modules and folders, programs, diagrams,
     /// enum texts). OK keeps it in newName and in the window's Text, which the callers compare
     /// with the old name.
     /// </summary>

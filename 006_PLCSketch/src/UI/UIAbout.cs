@@ -3,7 +3,7 @@ namespace PLCSketch.UI
     using System.Drawing;
     using System.Windows.Forms;
 
-    /// <summary>The About box (written from its caller, MainForm.ProjectLoadSave): program name and version.</summary>
+    /// <summary>The About box (used by MainForm.ProjectLoadSave): program name and version.</summary>
     public class UIAbout : Form
     {
         public UIAbout()

@@ -8,7 +8,7 @@ namespace PLCSketch.UI
     using RalroVio.Controls;
 
     /// <summary>
-    /// Parameters of a block (written from its caller, UIFBDProgram, for the blocks whose own
+    /// Parameters of a block (used by UIFBDProgram, for the blocks whose own
     /// dialog is not in the project): UICodeBlockBase's name and remark, and below them the
     /// block's own settings (the public fields and read/write properties its class adds, of
     /// text, number, switch or list type) one a row, taken back when OK is pressed.

@@ -87,7 +87,7 @@ namespace PLCSketch.UI
     }
 
     /// <summary>
-    /// The live setpoints of a Modulo ROnOff block (written from its caller, UIFBDProgram, which
+    /// The live setpoints of a Modulo ROnOff block (used by UIFBDProgram, which
     /// reads them from the device into the block first and writes them back after OK).
     /// </summary>
     public class UISPROnOff : UIBlockSettings
@@ -95,7 +95,7 @@ namespace PLCSketch.UI
         public UISPROnOff(ROnOffBlock block) : base(block, "Sp", "Bp", "Y1Man", "Y2Man", "Y3Man", "Y4Man", "Auto") { }
     }
 
-    /// <summary>The tuning settings of a PID block (written from its caller, UIFBDProgram's PID menu).</summary>
+    /// <summary>The tuning settings of a PID block (used by UIFBDProgram's PID menu).</summary>
     public class UITunePid : UIBlockSettings
     {
         public UITunePid(PIDBlock block) : base(block) { }

@@ -5,7 +5,7 @@ namespace PLCSketch.UI
     using System.Windows.Forms;
     using RalroVio.Controls;
 
-    /// <summary>The text of a sheet's text cell (written from its caller, UIFBDProgram).</summary>
+    /// <summary>The text of a sheet's text cell (used by UIFBDProgram).</summary>
     public class UIText : Form
     {
         public UIText(TextCell cell)
@@ -37,7 +37,7 @@ namespace PLCSketch.UI
     }
 
     /// <summary>
-    /// A block's place in its program's execution order (written from its caller, UIFBDProgram's
+    /// A block's place in its program's execution order (used by UIFBDProgram's
     /// execution-order menu): PrimitiveModule.ExecutionOrder, by which BlockExecutionOrderComparer sorts.
     /// </summary>
     public class UIExeCode : Form
@@ -60,7 +60,7 @@ namespace PLCSketch.UI
     }
 
     /// <summary>
-    /// The chart a watched value goes to (written from its caller, UIFBDProgram, which adds the
+    /// The chart a watched value goes to (used by UIFBDProgram, which adds the
     /// track to GraphForm and shows it): one of the main window's open charts, or a new one.
     /// </summary>
     public class UISelectGraph : Form

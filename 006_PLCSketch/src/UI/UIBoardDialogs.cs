@@ -6,7 +6,7 @@ namespace PLCSketch.UI
     using System.Windows.Forms;
 
     /// <summary>
-    /// Property dialogs of particular boards (written from their callers, the boards' ShowDialog):
+    /// Property dialogs of particular boards (used by the boards' ShowDialog):
     /// UIBoardProperties' general page for each of them; the board page holds the board's own
     /// settings (UIBoardParameters) or its Modbus message table (UIModbusMessages).
     /// </summary>

@@ -5,7 +5,7 @@ namespace PLCSketch
     using System.Windows.Forms;
 
     /// <summary>
-    /// Editor window of a C program (written from its callers, MainForm.ProgramsAndDebugBar which opens it as an
+    /// Editor window of a C program (used by MainForm.ProgramsAndDebugBar which opens it as an
     /// MDI child and MainForm.Explorer which finds it by Program): the program's code, kept in the program
     /// as it is typed and saved with it.
     /// </summary>

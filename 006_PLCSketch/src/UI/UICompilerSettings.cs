@@ -5,7 +5,7 @@ namespace PLCSketch.UI
     using System.Windows.Forms;
 
     /// <summary>
-    /// A controller's compiler options (written from its caller, MainForm.ProgramsAndDebugBar): the option text the
+    /// A controller's compiler options (used by MainForm.ProgramsAndDebugBar): the option text the
     /// compiler reads (PLCCompilerSettings: %PackedFull, %DisablePacking), with a check box per option.
     /// </summary>
     public class UICompilerSettings : Form

@@ -5,7 +5,7 @@ namespace PLCSketch.UI
     using System.Windows.Forms;
 
     /// <summary>
-    /// The digital outputs of a controller (written from its caller, MainForm.DebugLists, as UIDIList lists
+    /// The digital outputs of a controller (used by MainForm.DebugLists, as UIDIList lists
     /// the inputs): name, board and remark; Modify (or a double click) edits one in UIDO and carries
     /// its remark into the output's variable.
     /// </summary>

@@ -3,7 +3,7 @@ namespace PLCSketch.UI
     using System.Drawing;
     using System.Windows.Forms;
 
-    /// <summary>The notice the demo timer shows (written from its caller, MainForm.ModesAndTrees).</summary>
+    /// <summary>The notice the demo timer shows (used by MainForm.ModesAndTrees).</summary>
     public class UIDemo : Form
     {
         public UIDemo()

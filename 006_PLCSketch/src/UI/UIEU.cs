@@ -7,7 +7,7 @@ namespace PLCSketch
     using System.Windows.Forms;
 
     /// <summary>
-    /// A sensor (EU) (written from its callers, UIEUList and MainForm.ForcingAndRefill, which reload the sensors
+    /// A sensor (EU) (used by UIEUList and MainForm.ForcingAndRefill, which reload the sensors
     /// after OK): its settings (name, units, formats, formulas, range, input kind...) one a row and
     /// its linearisation points (X, Y); OK saves it as Name.sen among the shared sensors, or the
     /// project's own ones for a project sensor, in place of the file it had.

@@ -7,7 +7,7 @@ using PLCSketch.Factory;
 namespace PLCSketch.UI
 {
     /// <summary>
-    /// Factory tools (written from its caller, MainForm.m_mnuFactory_Click, behind the PLC's advanced
+    /// Factory tools (used by MainForm.m_mnuFactory_Click, behind the PLC's advanced
     /// login, and from the src/Factory model it is the only user of). It keeps the product list
     /// (FactoryConfiguration, Factory.xml) and the production record (FactoryProduction,
     /// Production.xml) in the configuration folder: a product is added and edited in the property

@@ -6,7 +6,7 @@ using RalroVio.Controls;
 namespace PLCSketch.UI
 {
 	/// <summary>
-	/// A static block at an address the user gives (written from its caller, UIFBDProgram, like
+	/// A static block at an address the user gives (used by UIFBDProgram, like
 	/// UIFixedAddressConst): the name is the address in the library's form, "hhhhhhH" or "hhhhhhH:b"
 	/// for a bit; OK sets the pin's address and bit from it, as CreateLibrary does.
 	/// </summary>

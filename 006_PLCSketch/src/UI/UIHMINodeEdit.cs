@@ -6,7 +6,7 @@ namespace PLCSketch.UI
     using System.Windows.Forms;
 
     /// <summary>
-    /// Properties of an HMI node (written from its caller, UIModifyHMITree, which redraws the node
+    /// Properties of an HMI node (used by UIModifyHMITree, which redraws the node
     /// after OK): the node's settings (name, remark, export, access, sampling, formulas, limits...)
     /// one a row, edited as text and taken back on OK.
     /// </summary>

@@ -5,7 +5,7 @@ namespace PLCSketch.UI
     using System.Windows.Forms;
 
     /// <summary>
-    /// Properties of one I/O channel of a controller (written from their caller, MainForm.ModesAndTrees, which
+    /// Properties of one I/O channel of a controller (used by MainForm.ModesAndTrees, which
     /// then renames the boards and carries the remark and the sensor into the channel's variable):
     /// the channel's remark; for an analog input its sensor among the EUs fit for its input and its
     /// average samples, for an analog output whether its actuator is digital (what the lists show).

@@ -5,7 +5,7 @@ using System.Windows.Forms;
 namespace PLCSketch.UI
 {
     /// <summary>
-    /// Edits an alarm variable (written from its caller, UIVariables.btnModify_Click). The alarm's
+    /// Edits an alarm variable (used by UIVariables.btnModify_Click). The alarm's
     /// name and address are fixed (EV.n.b); its text is the Remark, which the print-out lists and
     /// the compiler syncs to the tele alarms. OK writes the text back into the variable.
     /// </summary>

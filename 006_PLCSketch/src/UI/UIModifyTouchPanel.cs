@@ -6,7 +6,7 @@ namespace PLCSketch.UI
     using System.Windows.Forms;
 
     /// <summary>
-    /// Settings of a touch panel (written from its caller, MainForm.PanelTouch, which puts Panel in
+    /// Settings of a touch panel (used by MainForm.PanelTouch, which puts Panel in
     /// the old one's place after OK): a copy of the panel whose settings (name, address, pages shown,
     /// Wi-Fi, channels...) are listed one a row and edited as text; OK takes them back into the copy.
     /// </summary>

@@ -5,7 +5,7 @@ namespace PLCSketch.UI
     using RalroVio.Controls;
 
     /// <summary>
-    /// Editor of an operator-panel node (written from its callers: BaseNode.CreateDialog and the
+    /// Editor of an operator-panel node (used by BaseNode.CreateDialog and the
     /// Clock/Variables editors that extend it): the node's text on the panel display, OK/Cancel.
     /// </summary>
     public class UIPanelNodeEditBase : Form

@@ -5,7 +5,7 @@ namespace PLCSketch.UI
     using System.Windows.Forms;
 
     /// <summary>
-    /// Project properties (written from its caller, MainForm.SupervisionMenu, which opens it on a chosen page and
+    /// Project properties (used by MainForm.SupervisionMenu, which opens it on a chosen page and
     /// refills the areas' trees when AreaModified): general data (maker, client, job, designer,
     /// version), the plant areas (UIAreaProperties edits one) and the supervision's own settings.
     /// </summary>

@@ -6,7 +6,7 @@ namespace PLCSketch.UI
     using RalroVio.Controls;
 
     /// <summary>
-    /// The project's structures (written from its caller, MainForm.WindowsAndRunStop): add, rename (through
+    /// The project's structures (used by MainForm.WindowsAndRunStop): add, rename (through
     /// Project.ModifyStructure, which renames the variables' references) and remove (through
     /// Project.RemoveStructure) structures, and add or remove their fields (name, type, remark).
     /// </summary>

@@ -23,7 +23,7 @@ namespace PLCSketch.UI
     }
 
     /// <summary>
-    /// Offset to add to the addresses of an HMI branch (written from its caller, UIModifyHMITree,
+    /// Offset to add to the addresses of an HMI branch (used by UIModifyHMITree,
     /// which takes 1..9999).
     /// </summary>
     public class UIOffsetSubstitute : Form

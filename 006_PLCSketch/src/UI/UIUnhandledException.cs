@@ -4,7 +4,7 @@ namespace PLCSketch.UI
     using System.Windows.Forms;
 
     /// <summary>
-    /// Report of an exception nothing caught (written from its caller, App's unhandled-exception
+    /// Report of an exception nothing caught (used by App's unhandled-exception
     /// handler): the report text, to read and copy, and a Close button.
     /// </summary>
     public class UIUnhandledException : Form

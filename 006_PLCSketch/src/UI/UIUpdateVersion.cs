@@ -5,7 +5,7 @@ namespace PLCSketch.UI
     using System.Windows.Forms;
 
     /// <summary>
-    /// A newer version is out (written from its caller, MainForm.ForcingAndRefill's update check): its
+    /// A newer version is out (used by MainForm.ForcingAndRefill's update check): its
     /// description and features and the link to download it. OK means the user goes to update
     /// (the caller then closes the program).
     /// </summary>

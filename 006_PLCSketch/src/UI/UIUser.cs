@@ -6,7 +6,7 @@ namespace PLCSketch.UI
     using User = Scada.Server.Security.User;
 
     /// <summary>
-    /// A supervision user (written from its caller, MainForm.LibraryAndPLCMenus, which refreshes the user's node
+    /// A supervision user (used by MainForm.LibraryAndPLCMenus, which refreshes the user's node
     /// after OK): name, user name, password, e-mail and security category, changed in place.
     /// </summary>
     public class UIUser : Form

@@ -5,7 +5,7 @@ namespace PLCSketch.UI
     using SelriVo.IO.Drivers;
 
     /// <summary>
-    /// Reverse TCP connection (written from its caller, Channel.Open): listens at
+    /// Reverse TCP connection (used by Channel.Open): listens at
     /// App.TcpIpReverseChannelSettings and waits until the device connects (OK) or the user cancels.
     /// </summary>
     public class UIWaitForConnect : Form
