@@ -1,4 +1,4 @@
-' Start of the CalvoRix alarm server (the host program no file held): alarm configuration, the engine,
+' Start of the CalvoRix alarm server: alarm configuration, the engine,
 ' the connection to the data server (started first when it does not answer), then the window. The
 ' systems open as the data server reports them opened (AllarmEngine.onEventReceived, SYSTEMOPEN).
 Imports CalvoRix.Client

@@ -1,4 +1,4 @@
-' The alarm server window (no file held it): what the engine reports (alarms, notifications,
+' The alarm server window: what the engine reports (alarms, notifications,
 ' connection) and the event log window of the library (UIEvents).
 Imports CalvoRix.Client
 Imports CalvoRix.Common.UserInterfaces

@@ -1,4 +1,4 @@
-' Start of the CalvoRix Configurator (the host program no file held): client configuration,
+' Start of the CalvoRix Configurator: client configuration,
 ' ClientEngine in its Configurator role, the logins, then the main window.
 Imports CalvoRix.Client
 

@@ -1,4 +1,4 @@
-' The Configurator main window (no file held it): an MDI frame whose menus open the dialogs the
+' The Configurator main window: an MDI frame whose menus open the dialogs the
 ' library has: open, save and close a system, its design-time pages, the tags, the logins, the client
 ' configuration and the info window. A palette at the left lists the icons of the page templates in
 ' <DataServerPath>\Templates; dragging one onto a design-time page places a copy with its tags.

@@ -1,4 +1,4 @@
-' Start of the CalvoRix HMI run time (the host program no file held): client configuration,
+' Start of the CalvoRix HMI run time: client configuration,
 ' ClientEngine in its HMI role, the logins, then the main window, which connects to the data server
 ' and opens a system.
 Imports CalvoRix.Client

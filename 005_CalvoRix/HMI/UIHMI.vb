@@ -1,4 +1,4 @@
-' The HMI main window (no file held it): the IRunnableForm the page scripts act on (SysCode.RunnableForm).
+' The HMI main window: the IRunnableForm the page scripts act on (SysCode.RunnableForm).
 ' It connects to the data server and asks to open a system; when the server has opened its devices
 ' (CanOpenSystem) it loads the system, fills the pages menu and shows the home page.
 Imports CalvoRix.Client

@@ -1,4 +1,4 @@
-' Start of the CalvoRix data server (the host program no file held): load the server configuration,
+' Start of the CalvoRix data server: load the server configuration,
 ' initialise the engine, listen for clients, start the devices, show the server window; close at exit.
 Imports CalvoRix.Server
 

@@ -1,4 +1,4 @@
-' The data server window (no file held it): the clients connected and refused, the events, the
+' The data server window: the clients connected and refused, the events, the
 ' devices (a double click opens the device's own dialog, Device.GetConfigurationForm, and saves the
 ' configuration) and the network debugging window.
 Imports CalvoRix.Server

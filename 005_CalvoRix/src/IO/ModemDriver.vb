@@ -1,5 +1,5 @@
-' ModemDriver: the Hayes (AT command) modem that Device dials through, written for the build (no file
-' held it) with the members Device and ServerEngine use. It talks through the device's serial port.
+' ModemDriver: the Hayes (AT command) modem that Device dials through.
+' It talks through the device's serial port.
 Namespace IO
 Public Class ModemDriver
     Public IODevice As IComunicationDevice

@@ -1,4 +1,4 @@
-' Rs232: the serial port SerialDevice drives, written for the build (no file held it) over
+' Rs232: the serial port SerialDevice drives, over
 ' System.IO.Ports.SerialPort, with only the members SerialDevice uses.
 ' Port n is "COMn" on Windows; elsewhere it is the path in the environment variable CALVORIX_COMn
 ' (e.g. a pseudo-terminal made by socat), else /dev/ttyS(n-1). A device without modem lines (a

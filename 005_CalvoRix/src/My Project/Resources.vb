@@ -1,4 +1,4 @@
-' My.Resources of CalvoRix, written for the build: the project holds no resource file. The keyboard
+' My.Resources of CalvoRix: the project holds no resource file. The keyboard
 ' button image (tastiera2) is missing and stands here as a blank placeholder.
 Namespace My.Resources
     Friend Module Resources

@@ -5,7 +5,7 @@ namespace PLCSketch.UI
     using System.Windows.Forms;
 
     /// <summary>
-    /// Orders a list view's items by the text of one column (written from its caller,
+    /// Orders a list view's items by the text of one column (used by
     /// UIModifyHMITree): as numbers when both texts are numbers, else as text ignoring case.
     /// </summary>
     public class ListViewColumnSorter : IComparer

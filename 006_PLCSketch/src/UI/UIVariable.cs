@@ -7,7 +7,7 @@ namespace PLCSketch.UI
 {
 	/// <summary>
 	/// Binds a variable block to a memory variable of the program (L:) or of its PLC (G:) of the
-	/// block's pin type, or unbinds it, as UIIO does for I/O blocks (written from its caller,
+	/// block's pin type, or unbinds it, as UIIO does for I/O blocks (used by
 	/// UIFBDProgram; the L:/G: names are those of the resources tree).
 	/// </summary>
 	public class UIVariable : UICodeBlockBase

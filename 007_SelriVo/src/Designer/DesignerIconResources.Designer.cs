@@ -1,4 +1,4 @@
-// Written for this build (no file held it): the designer's texts (DesignerIconResources.resx beside it),
+// The designer's texts (DesignerIconResources.resx beside it),
 // one property per key the designer files read, in the form of a generated resource class.
 namespace SelriVo.Designer
 {

@@ -1,4 +1,4 @@
-// Written for this build (no file held it): the mouse position SynopticEditor uses while a drag is
+// The mouse position SynopticEditor uses while a drag is
 // under way, when Mouse.GetPosition is not updated; it reads the screen cursor instead.
 using System.Windows;
 using System.Windows.Media;

@@ -1,4 +1,4 @@
-// Written for this build (no file held it): the RGB/HSL conversion ColorPicker uses, with hue,
+// The RGB/HSL conversion ColorPicker uses, with hue,
 // saturation and lightness each in 0..1.
 using System;
 

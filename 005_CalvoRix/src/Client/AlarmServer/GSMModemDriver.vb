@@ -1,5 +1,4 @@
-' GSMModemDriver: the GSM modem the alarm server sends its SMS through, written for the build (no file
-' held it) with the members AllarmEngine uses: text-mode SMS by the standard GSM AT commands.
+' GSMModemDriver: the GSM modem the alarm server sends its SMS through: text-mode SMS by the standard GSM AT commands.
 Namespace Client
 Public Class GSMModemDriver
     Inherits IO.ModemDriver

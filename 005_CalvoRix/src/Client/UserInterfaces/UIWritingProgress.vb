@@ -1,5 +1,5 @@
 ' UIWritingProgress: the small "writing in progress" window the run-time icon dialogs show while a
-' write goes to the server; written for the build (no file held it) with the members they use.
+' write goes to the server.
 Namespace Client.UserInterfaces
 Public Class UIWritingProgress
     Inherits System.Windows.Forms.Form

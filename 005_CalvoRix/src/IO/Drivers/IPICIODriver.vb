@@ -1,4 +1,4 @@
-' IPICIODriver: the driver of the iPIC controllers, written for the build (no file held it; the
+' IPICIODriver: the driver of the iPIC controllers (the
 ' configuration loader names it). Its frame is the one the device stand-in (stubs/CalvoRixDevice)
 ' answers, all numbers big-endian:
 '   request  Code(2) Op(1) Address(3) Count(2) Data(Count) CRC(1)

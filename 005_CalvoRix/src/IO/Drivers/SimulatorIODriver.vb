@@ -1,5 +1,5 @@
-' SimulatorIODriver: the driver that simulates a controller in memory, written for the build (no file
-' held it; the configuration loader names it). Each Code has its own 64 KB; what is written is read back.
+' SimulatorIODriver: the driver that simulates a controller in memory (the
+' configuration loader names it). Each Code has its own 64 KB; what is written is read back.
 Namespace IO.Drivers
 Public Class SimulatorIODriver
     Implements IIODriver

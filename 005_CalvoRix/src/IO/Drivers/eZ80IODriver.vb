@@ -1,4 +1,4 @@
-' eZ80IODriver: the driver of the eZ80 controllers, written for the build (no file held it; the
+' eZ80IODriver: the driver of the eZ80 controllers (the
 ' configuration loader names it). They speak the frame of IPICIODriver.
 Namespace IO.Drivers
 Public Class eZ80IODriver

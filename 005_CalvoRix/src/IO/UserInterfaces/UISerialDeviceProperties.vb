@@ -1,5 +1,5 @@
-' UISerialDeviceProperties: the device dialog for a serial device (Device.GetConfigurationForm), written
-' for the build (no file held it): the common device fields plus port and speed, kept in
+' UISerialDeviceProperties: the device dialog for a serial device (Device.GetConfigurationForm):
+' the common device fields plus port and speed, kept in
 ' Device.Configuration as "COMn,baud,n,8,1" (the form SerialDevice.Configure reads).
 Namespace IO.UserInterfaces
 Public Class UISerialDeviceProperties

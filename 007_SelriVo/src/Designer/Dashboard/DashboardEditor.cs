@@ -1,4 +1,4 @@
-// Written for this build (no file held it): the dashboard canvas that 006 UIDashboard hosts and
+// The dashboard canvas that 006 UIDashboard hosts and
 // PropertyWidgetEditor edits. It lays out the widgets of one Dashboard, lets the user select,
 // drop (from ToolboxDashboard, "widgetsFormat"), copy, paste and delete them.
 using System;

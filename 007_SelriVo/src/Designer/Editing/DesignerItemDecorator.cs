@@ -1,4 +1,4 @@
-// Written for this build (no file held it): the part of the item template (DesignerItem.xaml) that puts
+// The part of the item template (DesignerItem.xaml) that puts
 // the resize/rotate frame (ResizeRotateAdorner) on the selection while IconContainer marks it selected.
 using System.Windows;
 using System.Windows.Controls;

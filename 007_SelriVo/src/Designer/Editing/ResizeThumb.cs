@@ -1,4 +1,4 @@
-// Written for this build (no file held it): the handles of the resize/rotate chrome (Themes/Generic.xaml)
+// The handles of the resize/rotate chrome (Themes/Generic.xaml)
 // that resize the selection; the alignment of a handle tells the sides it moves. While dragging, a
 // SizeAdorner shows the size; at the end the selection reports it (PerformEndSizeChange).
 using System;

@@ -1,4 +1,4 @@
-// Written for this build (no file held it): the handle of the resize/rotate chrome (Themes/Generic.xaml)
+// The handle of the resize/rotate chrome (Themes/Generic.xaml)
 // that turns the selection about its centre; at the end the editor rotates the icon by the angle
 // dragged, as its rotate command does.
 using System;

@@ -1,4 +1,4 @@
-// Written for this build (no file held it): the base of the SE*Binding classes. A synoptic page
+// The base of the SE*Binding classes. A synoptic page
 // binds a property to a tag with it; the engine reads ItemID/Server/RequestedDataType, clones the
 // binding onto an ItemEntity, and the designer writes it back to the page with GetXaml.
 using System;

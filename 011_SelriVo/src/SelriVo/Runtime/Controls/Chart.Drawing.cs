@@ -1,5 +1,5 @@
-// Written for this build: the members of the runtime Chart that its other parts and the trend
-// icon (009 Chart) call and no file holds: the data range and redraw, legends, series list,
+// The members of the runtime Chart that its other parts and the trend
+// icon (009 Chart) call: the data range and redraw, legends, series list,
 // cursor/command strips, size, scroll and zoom handling, play timer and stop. Drawing itself is
 // DrawSeries (Chart.SeriesAndCursors.cs); this part keeps the ranges and calls it.
 using System;

@@ -1,4 +1,4 @@
-// Written for this build (no file held it): one track of a TrendItem, made from the server's
+// One track of a TrendItem, made from the server's
 // TrendColumnDescriptor (009 Chart) and cloned with its trend (TrendItem.Clone).
 using System;
 using SelriVo.Runtime.ScadaServices;

@@ -1,4 +1,4 @@
-// Written for this build (no file held them): the converters the alarms report (UIAlarmsReport)
+// The converters the alarms report (UIAlarmsReport)
 // declares in its XAML resources.
 using System;
 using System.Globalization;

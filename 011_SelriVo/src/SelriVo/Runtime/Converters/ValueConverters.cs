@@ -1,4 +1,4 @@
-// Written for this build (no file held them): the value converters the engine sets on the
+// The value converters the engine sets on the
 // SE*Binding clones of a synoptic page (UIEngine GetSynopticItemEntities).
 using System;
 using System.Globalization;

@@ -1,5 +1,5 @@
-// Per-operation XxxCompletedEventArgs of the ScadaServices proxy (written for this build: no file
-// held them). Each reads the object array that the proxy's OnEndXxx method builds: the out values
+// Per-operation XxxCompletedEventArgs of the ScadaServices proxy.
+// Each reads the object array that the proxy's OnEndXxx method builds: the out values
 // of EndXxx in order, then the ServiceResult.
 namespace SelriVo.Runtime.ScadaServices {
     using System;

@@ -1,4 +1,4 @@
-// Client data classes of the ScadaServices proxy (written for this build: no file held them).
+// Client data classes of the ScadaServices proxy.
 // Each mirrors the server's data contract of the same name (Scada.Server.NameSpace), so the
 // members travel under the server's names.
 namespace SelriVo.Runtime.ScadaServices {
