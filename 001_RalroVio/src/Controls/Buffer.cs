@@ -443,11 +443,11 @@ namespace RalroVio.Controls
 			// Rows and columns are truncated to whole cells. For example, a data area 150 px high
 			// gives 150/18 = 8 rows.
 			m_Rows =  (int)((float)m_DataRectangle.Height /
-				(float)m_VerticalMarginBetweenData);
+				m_VerticalMarginBetweenData);
 
 
 			m_Columns = (int)((float)m_DataRectangle.Width /
-				(float)m_HorizontalMarginBetweenData);
+				m_HorizontalMarginBetweenData);
 
 
 			// The scrollbar appears only when the bytes do not fit in one page. With 256 bytes, 8

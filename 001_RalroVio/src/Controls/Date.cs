@@ -18,7 +18,7 @@ namespace RalroVio.Controls
 			// Year 2000 is a leap year, so February 29 is accepted; noon avoids day boundary
 			// effects.
 			DateTime aux = new DateTime(2000,Month,Day,12,0,0,0);
-			aux = aux.AddDays( (double) days);
+			aux = aux.AddDays( days);
 			// Year is dropped, so shifts wrap around: December 31 plus 1 gives January 1.
 			return new Date(aux.Month, aux.Day);
 		}

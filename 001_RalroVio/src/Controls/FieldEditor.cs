@@ -1185,7 +1185,7 @@ namespace RalroVio.Controls
 				groupRectangle2 = new Rectangle(groupRectangle.Left,groupRectangle.Bottom - 3,(int)(groupRectangle.Width/1.2),1);
 				lb = new LinearGradientBrush(groupRectangle2,m_themeColor,Color.White,0,true);
 
-				graph.DrawString(groupDescriptor.Description,m_groupFont,m_groupBrushColor,(float)groupRectangle.Left,(float)groupRectangle.Top);
+				graph.DrawString(groupDescriptor.Description,m_groupFont,m_groupBrushColor,groupRectangle.Left,groupRectangle.Top);
 				graph.FillRectangle(lb,groupRectangle2);
 				fieldStartY = groupRectangle.Bottom;
 				

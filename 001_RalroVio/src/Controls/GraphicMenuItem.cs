@@ -273,7 +273,7 @@ namespace RalroVio.Controls
 			// The shortcut label is rebuilt from the Shortcut keys: modifier prefixes, then F1 to
 			// F12, Del, or the low byte read as a character. For example Ctrl with F5 gives
 			// "Ctrl+F5".
-			if(Text!="-" && ShowShortcut && (int)Shortcut!=0)
+			if(Text!="-" && ShowShortcut && Shortcut!=0)
 			{
 				int key=((int)Shortcut);
 				int key1=key & 0xFF;
