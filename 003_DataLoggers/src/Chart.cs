@@ -1491,8 +1491,8 @@ namespace DataLoggers
                     // The data-to-pixel mapping is px = (x - Xmin) * xscale + Left and py = Bottom
                     // - (y - Ymin) * yscale. For example, with a 400 px width and X from 0 to 10,
                     // x = 2.5 maps to Left + 100.
-                    float xscale = (float)m_chartRectangle.Width / (float)(m_XmaxValue - m_XminValue);
-                    float yscale = (float)m_chartRectangle.Height / (float)(m_Y1maxValue - m_Y1minValue);
+                    float xscale = m_chartRectangle.Width / (float)(m_XmaxValue - m_XminValue);
+                    float yscale = m_chartRectangle.Height / (float)(m_Y1maxValue - m_Y1minValue);
                     foreach (Track t in m_drawtracks)
                         if (t.Axis == 0 && t.Visible)
                         {
@@ -1587,8 +1587,8 @@ namespace DataLoggers
             {
                 using (SolidBrush br = new SolidBrush(m_markerColor))
                 {
-                    float xscale = (float)m_chartRectangle.Width / (float)(m_XmaxValue - m_XminValue);
-                    float yscale = (float)m_chartRectangle.Height / (float)(m_Y2maxValue - m_Y2minValue);
+                    float xscale = m_chartRectangle.Width / (float)(m_XmaxValue - m_XminValue);
+                    float yscale = m_chartRectangle.Height / (float)(m_Y2maxValue - m_Y2minValue);
                     foreach (Track t in m_drawtracks)
                         if (t.Axis == 1 && t.Visible)
                         {
@@ -1686,10 +1686,10 @@ namespace DataLoggers
                 p.Width = 1;
                 PointF point;
                 float x1, y1, xn, yn;
-                float xscale = (float)m_chartRectangle.Width / (float)(m_XmaxValue - m_XminValue);
+                float xscale = m_chartRectangle.Width / (float)(m_XmaxValue - m_XminValue);
                 // Special tracks use only the X mapping. The band height is always the full plot
                 // height, so Y2 scaling has no effect on the result.
-                float yscale = (float)m_chartRectangle.Height / (float)(m_Y2maxValue - m_Y2minValue);
+                float yscale = m_chartRectangle.Height / (float)(m_Y2maxValue - m_Y2minValue);
                 float leftEdge;
                 float rightEdge;
                 foreach (SpecialTrack t in m_specialtracks)
@@ -1793,13 +1793,13 @@ namespace DataLoggers
                 float xscale, yscale;
                 if (SelectTrack.Axis == 0)
                 {
-                    xscale = (float)m_chartRectangle.Width / (float)(m_XmaxValue - m_XminValue);
-                    yscale = (float)m_chartRectangle.Height / (float)(m_Y1maxValue - m_Y1minValue);
+                    xscale = m_chartRectangle.Width / (float)(m_XmaxValue - m_XminValue);
+                    yscale = m_chartRectangle.Height / (float)(m_Y1maxValue - m_Y1minValue);
                 }
                 else
                 {
-                    xscale = (float)m_chartRectangle.Width / (float)(m_XmaxValue - m_XminValue);
-                    yscale = (float)m_chartRectangle.Height / (float)(m_Y2maxValue - m_Y2minValue);
+                    xscale = m_chartRectangle.Width / (float)(m_XmaxValue - m_XminValue);
+                    yscale = m_chartRectangle.Height / (float)(m_Y2maxValue - m_Y2minValue);
                 }
                 // If the axis range is empty, the scale becomes infinite and no cursor is drawn.
                 if (Single.IsInfinity(xscale) || Single.IsInfinity(yscale))
@@ -1919,9 +1919,9 @@ namespace DataLoggers
         #region EventHandlers
         void Chart_MouseMove(object sender, MouseEventArgs e)
         {
-            float xscale = (float)m_chartRectangle.Width / (float)(m_XmaxValue - m_XminValue);
-            float yscale = (float)m_chartRectangle.Height / (float)(m_Y1maxValue - m_Y1minValue);
-            float yscale2 = (float)m_chartRectangle.Height / (float)(m_Y2maxValue - m_Y2minValue);
+            float xscale = m_chartRectangle.Width / (float)(m_XmaxValue - m_XminValue);
+            float yscale = m_chartRectangle.Height / (float)(m_Y1maxValue - m_Y1minValue);
+            float yscale2 = m_chartRectangle.Height / (float)(m_Y2maxValue - m_Y2minValue);
             // This converts a pixel back to data coordinates, which is the inverse of the draw
             // mapping. It stops early when the X range is empty and the value comes out infinite
             // or NaN.
@@ -1978,7 +1978,7 @@ namespace DataLoggers
                 }
                 else
                 {
-                    float xscale = (float)m_chartRectangle.Width / (float)(m_XmaxValue - m_XminValue);
+                    float xscale = m_chartRectangle.Width / (float)(m_XmaxValue - m_XminValue);
                     if (m_chartRectangle.Contains(e.X, e.Y))
                         CurrentX = (float)(1 / xscale) * (e.X - m_chartRectangle.Left) + m_XminValue;
                 }
@@ -2015,9 +2015,9 @@ namespace DataLoggers
             if (m_zoomMode && m_zooming)
             {
                 m_zooming = false;
-                float xscale = (float)m_chartRectangle.Width / (float)(m_XmaxValue - m_XminValue);
-                float yscale = (float)m_chartRectangle.Height / (float)(m_Y1maxValue - m_Y1minValue);
-                float yscale2 = (float)m_chartRectangle.Height / (float)(m_Y2maxValue - m_Y2minValue);
+                float xscale = m_chartRectangle.Width / (float)(m_XmaxValue - m_XminValue);
+                float yscale = m_chartRectangle.Height / (float)(m_Y1maxValue - m_Y1minValue);
+                float yscale2 = m_chartRectangle.Height / (float)(m_Y2maxValue - m_Y2minValue);
                 int x1, x2, y1, y2;
                 x1 = m_startzoom.X;
                 y1 = m_startzoom.Y;

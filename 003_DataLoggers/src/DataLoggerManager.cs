@@ -652,11 +652,11 @@ namespace DataLoggers
             {
                 t = new DateTime(
                     2000 + buffer[index + 5],
-                    (int)buffer[index + 4],
-                    (int)buffer[index + 3],
-                    (int)buffer[index + 2],
-                    (int)buffer[index + 1],
-                    (int)buffer[index + 0]);
+                    buffer[index + 4],
+                    buffer[index + 3],
+                    buffer[index + 2],
+                    buffer[index + 1],
+                    buffer[index + 0]);
             }
             catch
             {

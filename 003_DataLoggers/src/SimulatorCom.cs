@@ -97,7 +97,7 @@ namespace DataLoggers
 
                 now = now.AddSeconds(30);
 
-                m_buffer[batch + index + 7] = (byte)50;  //Var 32
+                m_buffer[batch + index + 7] = 50;  //Var 32
                 m_buffer[batch + index + 8] = 0x00;
 
                 m_buffer[batch + index + 9] = 60;  //Var 8
@@ -138,7 +138,7 @@ namespace DataLoggers
 
                 now = now.AddSeconds(30);
 
-                m_buffer[batch + index + 7] = (byte)50;  //Var 32
+                m_buffer[batch + index + 7] = 50;  //Var 32
                 m_buffer[batch + index + 8] = 0x00;
 
                 m_buffer[batch + index + 9] = 60;  //Var 8
