@@ -164,10 +164,10 @@ namespace LorleLor.Serialization
 					WriteStringBSTR(m_FileStream, (string)data);
 					return;
 				case TypeCode.Byte:
-					m_FileStream.Write(BitConverter.GetBytes((short)(Byte)data), 0, 1);
+					m_FileStream.Write(BitConverter.GetBytes((Byte)data), 0, 1);
 					return;
 				case TypeCode.SByte:
-					m_FileStream.Write(BitConverter.GetBytes((short)(SByte)data), 0, 1);
+					m_FileStream.Write(BitConverter.GetBytes((SByte)data), 0, 1);
 					return;
 				case TypeCode.Int16:
 					m_FileStream.Write(BitConverter.GetBytes((Int16)data), 0, 2);
@@ -710,13 +710,13 @@ namespace LorleLor.Serialization
 				fs.Write(BitConverter.GetBytes((UInt16)(data.Length+1)), 0, 2);
 				Byte[] btBuffer=Encoding.GetBytes(data);
 				fs.Write(btBuffer, 0, btBuffer.Length);
-				fs.WriteByte((Byte)0);
-				fs.WriteByte((Byte)0);				
+				fs.WriteByte(0);
+				fs.WriteByte(0);				
 			}
 			else
 			{
-				fs.WriteByte((Byte)0);
-				fs.WriteByte((Byte)0);
+				fs.WriteByte(0);
+				fs.WriteByte(0);
 			}
 		}
 		

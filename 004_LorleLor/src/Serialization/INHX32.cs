@@ -248,7 +248,7 @@ namespace LorleLor.Serialization
             byte sum = 0;
             for (int i = 1; i < str.Length; i += 2)
             {
-                sum = (byte)((int)sum + Convert.ToByte(str.Substring(i, 2), 16));
+                sum = (byte)(sum + Convert.ToByte(str.Substring(i, 2), 16));
             }
             sum = (byte)(~sum);
             sum++;
