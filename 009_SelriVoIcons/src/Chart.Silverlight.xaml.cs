@@ -488,8 +488,8 @@ namespace SelriVo.Icons
                     // stays 0, so the loop below reads this record again.
                     if (numrec > 0)
                     {
-                        DateTime srvtime = new DateTime(((int)e.Data[i + 7] * 100) + (int)e.Data[i + 6], (int)e.Data[i + 5],
-                            (int)e.Data[i + 4], (int)e.Data[i + 3], (int)e.Data[i + 2], (int)e.Data[i + 1], (int)e.Data[i + 0]);
+                        DateTime srvtime = new DateTime((e.Data[i + 7] * 100) + e.Data[i + 6], e.Data[i + 5],
+                            e.Data[i + 4], e.Data[i + 3], e.Data[i + 2], e.Data[i + 1], e.Data[i + 0]);
                         if (chart.StartDateTime == DateTime.MinValue) chart.StartDateTime = srvtime;
                     }
                 }
@@ -499,8 +499,8 @@ namespace SelriVo.Icons
 
                 for (int count = 0; count < numrec; count++)
                 {
-                    DateTime srvtime = new DateTime(((int)e.Data[i + 7] * 100) + (int)e.Data[i + 6], (int)e.Data[i + 5],
-                        (int)e.Data[i + 4], (int)e.Data[i + 3], (int)e.Data[i + 2], (int)e.Data[i + 1], (int)e.Data[i + 0]);
+                    DateTime srvtime = new DateTime((e.Data[i + 7] * 100) + e.Data[i + 6], e.Data[i + 5],
+                        e.Data[i + 4], e.Data[i + 3], e.Data[i + 2], e.Data[i + 1], e.Data[i + 0]);
 
                     double tstime = srvtime.Subtract(chart.StartDateTime).TotalSeconds;
 
@@ -623,8 +623,8 @@ namespace SelriVo.Icons
 
                     if (numrec > 0)
                     {
-                        DateTime firsttime = new DateTime(((int)e.Data[i + 7] * 100) + (int)e.Data[i + 6], (int)e.Data[i + 5],
-                            (int)e.Data[i + 4], (int)e.Data[i + 3], (int)e.Data[i + 2], (int)e.Data[i + 1], (int)e.Data[i + 0]);
+                        DateTime firsttime = new DateTime((e.Data[i + 7] * 100) + e.Data[i + 6], e.Data[i + 5],
+                            e.Data[i + 4], e.Data[i + 3], e.Data[i + 2], e.Data[i + 1], e.Data[i + 0]);
                         if (chart.StartDateTime == DateTime.MinValue) chart.StartDateTime = firsttime;
                     }
 
@@ -634,8 +634,8 @@ namespace SelriVo.Icons
 
                     for (int count = 0; count < numrec; count++)
                     {
-                        srvtime = new DateTime(((int)e.Data[i + 7] * 100) + (int)e.Data[i + 6], (int)e.Data[i + 5],
-                            (int)e.Data[i + 4], (int)e.Data[i + 3], (int)e.Data[i + 2], (int)e.Data[i + 1], (int)e.Data[i + 0]);
+                        srvtime = new DateTime((e.Data[i + 7] * 100) + e.Data[i + 6], e.Data[i + 5],
+                            e.Data[i + 4], e.Data[i + 3], e.Data[i + 2], e.Data[i + 1], e.Data[i + 0]);
                         double tstime = srvtime.Subtract(chart.StartDateTime).TotalSeconds;
                         // Keeps the trend's point count in step with the records received.
                         CurrentTrend.Points++;

@@ -463,7 +463,7 @@ namespace SelriVo.Icons
         {
             Image button = new Image() { Stretch = Stretch.Uniform };
             IconHelper.Bind(button, Image.SourceProperty, this, v => (bool)v[0] ? v[2] : v[1], "IsPressed", "ButtonSource", "ButtonPressedSource");
-            button.MouseLeftButtonDown += (s, e) => Press(ShowDoubleButton ? (bool?)on : null);
+            button.MouseLeftButtonDown += (s, e) => Press(ShowDoubleButton ? on : null);
             button.MouseLeftButtonUp += (s, e) => Release();
             return button;
         }
