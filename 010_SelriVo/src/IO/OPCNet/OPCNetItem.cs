@@ -721,14 +721,14 @@ namespace SelriVo.IO.OPCNet
                     {
                         try
                         {
-                            int iseconds = (int)v[0];
-                            int iminutes = (int)v[1];
-                            int ihours = (int)v[2];
-                            int iday = (int)v[4];
-                            int imonth = (int)v[5];
+                            int iseconds = v[0];
+                            int iminutes = v[1];
+                            int ihours = v[2];
+                            int iday = v[4];
+                            int imonth = v[5];
                             // Century and year within the century are kept in separate bytes, so
                             // the year is v[6] + v[7]*100.
-                            int iyear = ((int)v[6]) + (((int)v[7]) * 100);
+                            int iyear = v[6] + (v[7] * 100);
                             DateTime dt = new DateTime(iyear, imonth, iday, ihours, iminutes, iseconds);
                             if (CanonicalDataType == OPCNetTypeCode.String)
                             {
@@ -751,12 +751,12 @@ namespace SelriVo.IO.OPCNet
                     {
                         try
                         {
-                            int iseconds = (int)v[12];
-                            int iminutes = (int)v[10];
-                            int ihours = (int)v[8];
-                            int iday = (int)v[6];
-                            int imonth = (int)v[2];
-                            int iyear = ((int)v[0]) + (((int)v[1]) * 256);
+                            int iseconds = v[12];
+                            int iminutes = v[10];
+                            int ihours = v[8];
+                            int iday = v[6];
+                            int imonth = v[2];
+                            int iyear = v[0] + (v[1] * 256);
                             DateTime dt = new DateTime(iyear, imonth, iday, ihours, iminutes, iseconds); 
                             if (CanonicalDataType == OPCNetTypeCode.String)
                             {
@@ -1417,12 +1417,12 @@ namespace SelriVo.IO.OPCNet
                     Array.Copy(buffer, 0, v, 0, v.Length);
                     try
                     {
-                        int iseconds = (int)v[0];
-                        int iminutes = (int)v[1];
-                        int ihours = (int)v[2];
-                        int iday = (int)v[4];
-                        int imonth = (int)v[5];
-                        int iyear = ((int)v[6]) + (((int)v[7]) * 100);
+                        int iseconds = v[0];
+                        int iminutes = v[1];
+                        int ihours = v[2];
+                        int iday = v[4];
+                        int imonth = v[5];
+                        int iyear = v[6] + (v[7] * 100);
                         DateTime dt = new DateTime(iyear, imonth, iday, ihours, iminutes, iseconds);
                         if (requestdatatype == OPCNetTypeCode.String)
                         {
