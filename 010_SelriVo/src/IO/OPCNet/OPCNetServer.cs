@@ -2059,7 +2059,7 @@ namespace SelriVo.IO.OPCNet
                                     {
                                         if (pollingitem.ChannelID.ToLower() == channel.Name.ToLower())
                                         {
-                                            stats.AppendInfoLine(string.Format("{0:00}: 0x{1:X2}({1}) 0x{2:X6}({2}) {3} {4} {7:0.00}sec Q:{5} OptItems:{6} Data:{8}", i, pollingitem.Node, pollingitem.Address, pollingitem.Len, pollingitem.Protocol, pollingitem.Quality, pollingitem.OptimizedItems.Count, ((double)pollingitem.UpdateRate)/1000.0, System.BitConverter.ToString(pollingitem.Primitivebuffer)));
+                                            stats.AppendInfoLine(string.Format("{0:00}: 0x{1:X2}({1}) 0x{2:X6}({2}) {3} {4} {7:0.00}sec Q:{5} OptItems:{6} Data:{8}", i, pollingitem.Node, pollingitem.Address, pollingitem.Len, pollingitem.Protocol, pollingitem.Quality, pollingitem.OptimizedItems.Count, pollingitem.UpdateRate/1000.0, System.BitConverter.ToString(pollingitem.Primitivebuffer)));
                                             i++;
                                         }
                                     }
