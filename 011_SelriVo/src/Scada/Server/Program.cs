@@ -97,7 +97,7 @@ namespace Scada.Server
             {
                 WindowsLog.WriteEntry(string.Format(Resources.MESSAGE_STARTSERVICEHOST, m_configuration.WebEndPoint), System.Diagnostics.EventLogEntryType.Information);
                 Uri address = new Uri(m_configuration.WebEndPoint);
-                Binding binding = address.Scheme == Uri.UriSchemeNetTcp ? (Binding)new NetTcpBinding(SecurityMode.None) : new WSDualHttpBinding(WSDualHttpSecurityMode.None);
+                Binding binding = address.Scheme == Uri.UriSchemeNetTcp ? new NetTcpBinding(SecurityMode.None) : new WSDualHttpBinding(WSDualHttpSecurityMode.None);
                 m_host = new ServiceHost(typeof(ScadaServices));
                 m_host.AddServiceEndpoint(typeof(IScadaServices), binding, address);
 

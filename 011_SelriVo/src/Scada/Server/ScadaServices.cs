@@ -2986,7 +2986,7 @@ namespace Scada.Server
                                 recordlen = (columnfilter.Length + sts.Trend.TrendLineColumns.Count) * (4 * 2 + 1) + 2 * 4;
                             }
 
-                            int datamaxrecords = (int)Math.Max(10000 / recordlen, 10);
+                            int datamaxrecords = Math.Max(10000 / recordlen, 10);
 
                             DateTime startbandquery = DateTime.MinValue;
                             DateTime endbandquery = DateTime.MaxValue;
@@ -3579,8 +3579,8 @@ namespace Scada.Server
                         foreach (FileDescriptor f in fs.Files)
                         {
                             if ((f.idFilter == filter.idFilter) &&
-                                (((int)m_session.User.Category > (int)f.UserLevelCreated) ||
-                                ((f.idFilter == filter.idFilter) && (int)m_session.User.Category == (int)f.UserLevelCreated &&
+                                (((int)m_session.User.Category > f.UserLevelCreated) ||
+                                ((f.idFilter == filter.idFilter) && (int)m_session.User.Category == f.UserLevelCreated &&
                                 m_session.User.UserName == f.UsernameCreated)))
                             {
                                 try
@@ -3739,7 +3739,7 @@ namespace Scada.Server
             for (int i = 0; i < values.Length; i++)
             {
                 newCHs[i] = e.ClientHandles[i];
-                values[i].Value = ((object[])e.DataValues)[i];
+                values[i].Value = e.DataValues[i];
                 values[i].Timestamp = e.Timestamps[i];
                 values[i].Quality = (short)e.Qualities[i];
             }

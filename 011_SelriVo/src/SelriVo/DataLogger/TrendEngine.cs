@@ -462,7 +462,7 @@ namespace SelriVo.DataLogger
             double[] values = new double[Columns.Count];
             Quality[] qualities = new Quality[Columns.Count];
             int valueindex = 0;
-            object[] readvalues = (object[])e.Values;
+            object[] readvalues = e.Values;
 
             for (int index = 0; index < Columns.Count; index++)
             {

@@ -188,7 +188,7 @@ namespace SelriVo.Serialization
                 {
                     // Value must be a boxed byte. Any other boxed type throws
                     // InvalidCastException, and null throws NullReferenceException.
-                    if ((Byte)Value != (Byte)0 && State == false)
+                    if ((Byte)Value != 0 && State == false)
                     {
                         State = true;
                         Notified = false;
@@ -198,7 +198,7 @@ namespace SelriVo.Serialization
                         dispatcher.StateChanged = true;
                     }
                     else
-                        if ((Byte)Value == (Byte)0 && State == true)
+                        if ((Byte)Value == 0 && State == true)
                         {
 						    Acquired = false;
 						    AcquiredTimestamp = DateTime.MinValue;
@@ -211,7 +211,7 @@ namespace SelriVo.Serialization
 				    if (Condition.ToUpper() == "RESET")
 				    {
                         // The inverse of SET: the alarm is active while the value is 0.
-                        if ((Byte)Value == (Byte)0 && State == false)
+                        if ((Byte)Value == 0 && State == false)
 					    {
 						    State = true;
 						    Notified = false;
@@ -219,7 +219,7 @@ namespace SelriVo.Serialization
 						    dispatcher.StateChanged = true;
 					    }
 					    else
-						    if ((Byte)Value != (Byte)0 && State == true)
+						    if ((Byte)Value != 0 && State == true)
 					    {
 						    Acquired = false;
 						    AcquiredTimestamp = DateTime.MinValue;

@@ -143,7 +143,7 @@ namespace Scada.Server.Alarms
                 // EncodeString has already turned the body into ASCII percent escapes, so ASCII
                 // encoding is enough here.
                 byte[] bytes = System.Text.Encoding.ASCII.GetBytes(str);               
-                webrequest.ContentLength = (long)bytes.Length;
+                webrequest.ContentLength = bytes.Length;
                 dataStream = webrequest.GetRequestStream();
                 dataStream.Write(bytes, 0, bytes.Length);    
                 try
