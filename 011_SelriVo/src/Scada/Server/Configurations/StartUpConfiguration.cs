@@ -98,7 +98,6 @@ namespace Scada.Server.Configurations
         /// <returns></returns>
         public static StartUpConfiguration Load(string filename)
         {
-            StartUpConfiguration config = null;
             FileStream fs = null;
 
             try
@@ -111,9 +110,7 @@ namespace Scada.Server.Configurations
 
                 // The "as" cast yields null rather than throwing if the result is not a
                 // StartUpConfiguration, so callers can receive null.
-                config = xmlserializer.Deserialize(fs) as StartUpConfiguration;
-
-                return config;
+                return xmlserializer.Deserialize(fs) as StartUpConfiguration;
             }
             catch (Exception ex)
             {
@@ -135,7 +132,6 @@ namespace Scada.Server.Configurations
         /// <returns></returns>
         public static StartUpConfiguration LoadFromString(string xml)
         {
-            StartUpConfiguration config = null;
             MemoryStream fs = null;
             try
             {
@@ -144,9 +140,7 @@ namespace Scada.Server.Configurations
                 fs = new MemoryStream(Encoding.UTF8.GetBytes(xml));
                 XmlSerializer xmlserializer = new XmlSerializer(typeof(StartUpConfiguration));
 
-                config = xmlserializer.Deserialize(fs) as StartUpConfiguration;
-
-                return config;
+                return xmlserializer.Deserialize(fs) as StartUpConfiguration;
             }
             catch (Exception ex)
             {
