@@ -174,7 +174,7 @@ namespace SelriVo.Runtime
             // PropertyChanged event.
             if (m_visual != null && IsIconBase(m_visual.GetType()))
             {
-                ((FrameworkElement)m_visual).GetType().InvokeMember("BindingUpdated", BindingFlags.InvokeMethod, null, m_visual, new object[] { propName });
+                m_visual.GetType().InvokeMember("BindingUpdated", BindingFlags.InvokeMethod, null, m_visual, new object[] { propName });
             }
 
             if (PropertyChanged != null)
@@ -205,7 +205,7 @@ namespace SelriVo.Runtime
             ready = true;
             foreach (OPCItem i in m_items)
             {
-                l = (OPCItem)i;
+                l = i;
                 // Nothing is published until every item has left the waiting-for-initial-data
                 // quality.
                 if (OPCGroup.QualityIsWaitingForInitialData(l.Quality))

@@ -25,7 +25,7 @@ namespace SelriVo.Runtime.Controls
             // string throws here.
             Uri imageUri = new Uri(resource, UriKind.Relative);
             BitmapImage bmpImage = new BitmapImage(imageUri);
-            m_cursorimage.Source = (ImageSource) bmpImage;
+            m_cursorimage.Source = bmpImage;
         }
 
         public void MoveTo(Point pt)

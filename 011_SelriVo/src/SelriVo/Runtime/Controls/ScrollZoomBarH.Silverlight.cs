@@ -138,7 +138,7 @@ namespace SelriVo.Runtime.Controls
             if (Visibility == System.Windows.Visibility.Collapsed) return;
             if (!m_update) return;
 
-            m_minspan = (double)MinCursorSizePixels / ThumbCursorCanvas.Width * (Maximum - Minimum);
+            m_minspan = MinCursorSizePixels / ThumbCursorCanvas.Width * (Maximum - Minimum);
 
             // Mod for Slice
             double den = (Maximum - Minimum);
@@ -164,7 +164,7 @@ namespace SelriVo.Runtime.Controls
             ThumbCursor.UpdateLayout();
             ThumbCursorCanvas.UpdateLayout();
 
-            m_minspan = (double)MinCursorSizePixels / ThumbCursorCanvas.Width * (Maximum - Minimum);
+            m_minspan = MinCursorSizePixels / ThumbCursorCanvas.Width * (Maximum - Minimum);
             
             m_span = ThumbCursor.ActualWidth / ThumbCursorCanvas.Width * (Maximum - Minimum);
             double wwoffset = ThumbCursorCanvas.ActualWidth - ThumbCursor.ActualWidth;
@@ -216,7 +216,7 @@ namespace SelriVo.Runtime.Controls
 
         internal void ZoomToSpan()
         {
-            m_minspan = (double)MinCursorSizePixels / ThumbCursorCanvas.Width * (Maximum - Minimum);
+            m_minspan = MinCursorSizePixels / ThumbCursorCanvas.Width * (Maximum - Minimum);
             Span = Maximum-Minimum;
         }
 
@@ -434,7 +434,7 @@ namespace SelriVo.Runtime.Controls
         {
             if (ThumbCursorCanvas.Width == 0) return;
 
-            m_minspan = (double)MinCursorSizePixels / ThumbCursorCanvas.Width * (Maximum - Minimum);
+            m_minspan = MinCursorSizePixels / ThumbCursorCanvas.Width * (Maximum - Minimum);
 
             ThumbCursorCanvas.Width = layoutRoot.ColumnDefinitions[1].ActualWidth;
 
