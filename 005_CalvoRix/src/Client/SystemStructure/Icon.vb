@@ -99,8 +99,7 @@ Namespace Client.SystemStructure
         ''' collection is built on every call.
         ''' </summary>
         Public Overridable Function GetValidTagsType() As StringCollection
-            Dim Collection As New StringCollection
-            Return Collection
+            Return New StringCollection
         End Function
 
         Public Sub CreateGraphic()
