@@ -372,7 +372,7 @@ Public Class MissionAlarmThread : Inherits CalvoRix.Common.Threading.PollingThre
 
         Dim bufmessage As CalvoRix.Common.Network.TCPMessage
         Dim p As CalvoRix.Common.Network.TCPReadBuffer
-        p = New CalvoRix.Common.Network.TCPReadBuffer(CType(Mission, ReadBufferMission), CalvoRix.Common.Network.TCPMessage.TypeOfClients.CLIENT)
+        p = New CalvoRix.Common.Network.TCPReadBuffer(Mission, CalvoRix.Common.Network.TCPMessage.TypeOfClients.CLIENT)
 
         bufmessage = p
 
@@ -387,7 +387,7 @@ Public Class MissionAlarmThread : Inherits CalvoRix.Common.Threading.PollingThre
 
     Private Sub SendWriteBufferMission(ByVal Mission As WriteBufferMission)
         Dim p As CalvoRix.Common.Network.TCPWriteBuffer
-        p = New CalvoRix.Common.Network.TCPWriteBuffer(CType(Mission, WriteBufferMission), CalvoRix.Common.Network.TCPMessage.TypeOfClients.CLIENT)
+        p = New CalvoRix.Common.Network.TCPWriteBuffer(Mission, CalvoRix.Common.Network.TCPMessage.TypeOfClients.CLIENT)
         Mission.Requested = True : Mission.Responsed = False : Mission.ToUpdate = False : Mission.IDOfRequest = p.ID
 
         AllarmEngine.SendMessage(p)
@@ -395,7 +395,7 @@ Public Class MissionAlarmThread : Inherits CalvoRix.Common.Threading.PollingThre
     End Sub
     Private Sub SendWriteBitMission(ByVal Mission As WriteBitMission)
         Dim p As CalvoRix.Common.Network.TCPWriteBit
-        p = New CalvoRix.Common.Network.TCPWriteBit(CType(Mission, WriteBitMission), CalvoRix.Common.Network.TCPMessage.TypeOfClients.CLIENT)
+        p = New CalvoRix.Common.Network.TCPWriteBit(Mission, CalvoRix.Common.Network.TCPMessage.TypeOfClients.CLIENT)
         Mission.Requested = True : Mission.Responsed = False : Mission.ToUpdate = False : Mission.IDOfRequest = p.ID
 
         AllarmEngine.SendMessage(p)
@@ -411,7 +411,7 @@ Public Class MissionAlarmThread : Inherits CalvoRix.Common.Threading.PollingThre
             Mission.Requested = True : Mission.Responsed = True : Mission.ToUpdate = False : Mission.Invalid = True : Mission.TimeOfResponse = Now : Mission.TimedOut = True : Exit Sub
         End If
 
-        p = New CalvoRix.Common.Network.TCPSpecial(CType(Mission, SpecialMission), CalvoRix.Common.Network.TCPMessage.TypeOfClients.CLIENT)
+        p = New CalvoRix.Common.Network.TCPSpecial(Mission, CalvoRix.Common.Network.TCPMessage.TypeOfClients.CLIENT)
         Mission.Requested = True : Mission.Responsed = False : Mission.ToUpdate = False : Mission.IDOfRequest = p.ID
 
         AllarmEngine.SendMessage(p)

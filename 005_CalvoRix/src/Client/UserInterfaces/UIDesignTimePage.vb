@@ -106,7 +106,7 @@ Public Class UIDesignTimePage
             AddHandler CType(Icon.UI, CalvoRix.Lib.GraphicModifyIcon).Delete, AddressOf DeleteIcon
             AddHandler CType(Icon.UI, CalvoRix.Lib.GraphicModifyIcon).Copy, AddressOf CopyIcon
             AddHandler CType(Icon.UI, CalvoRix.Lib.GraphicModifyIcon).TextLocationChanged, AddressOf TextPositionChanged
-            CType(Icon.UI, System.Windows.Forms.Control).Select()
+            Icon.UI.Select()
         End If
         ' Both text menu items stay hidden unless the selection is a TextIcon; then exactly one of
         ' them is shown.
@@ -136,7 +136,7 @@ Public Class UIDesignTimePage
         If Icon Is Nothing Then Exit Sub
         Icon.Location = Icon.UI.RealLocation
         Icon.Size = Icon.UI.Size
-        Icon.SizeMode = CType(Icon.UI, PictureBox).SizeMode
+        Icon.SizeMode = Icon.UI.SizeMode
 
         Icon.BordColor = Icon.UI.BordColor
     End Sub
@@ -362,7 +362,7 @@ Public Class UIDesignTimePage
     End Sub
 
     Private Sub RotateImage(ByRef Icon As Icon, ByVal Rotation As RotateFlipType)
-        If Icon Is Nothing OrElse CType(Icon.UI, PictureBox).Image Is Nothing Then Exit Sub
+        If Icon Is Nothing OrElse Icon.UI.Image Is Nothing Then Exit Sub
         Icon.UI.Refresh()
         Icon.Rotation = Rotation
         Icon.UpdateToGraphic()

@@ -135,9 +135,9 @@ Public Class UIPage
     Private Sub UIPage_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
         For Each obj As SystemStructure.Icon In Page.Icons
             If Not obj.UI Is Nothing Then
-                RemoveHandler CType(obj.UI, Control).MouseDown, AddressOf MouseDownOnIcon
-                RemoveHandler CType(obj.UI, Control).MouseMove, AddressOf MouseMoveOnIcon
-                RemoveHandler CType(obj.UI, Control).DoubleClick, AddressOf DoubleClickOnIcon
+                RemoveHandler obj.UI.MouseDown, AddressOf MouseDownOnIcon
+                RemoveHandler obj.UI.MouseMove, AddressOf MouseMoveOnIcon
+                RemoveHandler obj.UI.DoubleClick, AddressOf DoubleClickOnIcon
                 obj.UI.Dispose()
             End If
         Next
