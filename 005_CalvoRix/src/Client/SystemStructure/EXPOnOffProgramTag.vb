@@ -77,14 +77,14 @@ Namespace Client.SystemStructure
 
                         band = CType(Bands(band_index - 1), Band)
 
-                        band.StartTime(b).Minutes = CShort(Buffer(buf_index))
+                        band.StartTime(b).Minutes = Buffer(buf_index)
                         buf_index = buf_index + 1
-                        band.StartTime(b).Hours = CShort(Buffer(buf_index))
+                        band.StartTime(b).Hours = Buffer(buf_index)
                         buf_index = buf_index + 1
 
-                        band.StopTime(b).Minutes = CShort(Buffer(buf_index))
+                        band.StopTime(b).Minutes = Buffer(buf_index)
                         buf_index = buf_index + 1
-                        band.StopTime(b).Hours = CShort(Buffer(buf_index))
+                        band.StopTime(b).Hours = Buffer(buf_index)
                         buf_index = buf_index + 1
 
                         count = count + 4

@@ -110,12 +110,12 @@ Public Class PICCompensatorTag
 
             '-----> DELTADX
 
-            NI = (CType(Buffer(2), Int16)) * 50
+            NI = Buffer(2) * 50
             DeltaDX = CalcFormula(NI)
 
             '-----> DELTASX
 
-            NI = (CType(Buffer(3), Int16)) * 50
+            NI = Buffer(3) * 50
             DeltaSX = CalcFormula(NI)
 
             '-----> A
