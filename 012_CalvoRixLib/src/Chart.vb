@@ -403,7 +403,7 @@ Public Class Chart
         ' With Min 0, Max 100 and 10 lines, the step is 10 and the labels read 0, 10 ... 100. If
         ' Max < Min the labels descend. Labels use the current track's YFormat, so a track must be
         ' selected first.
-        dblStep = (Max - Min) / CDbl(mintLines)
+        dblStep = (Max - Min) / mintLines
         dblLabel = Min
         For intIndex = 0 To mintLines
             marrYLabel(intIndex) = String.Format(mCurrentTrack.YFormat, dblLabel)

@@ -122,8 +122,8 @@ Public Class ScrollablePage
             Me.SuspendLayout()
             ' Panel size over image size. For example, a 600x400 panel on a 300x200 image
             ' gives factors of 2 and 2.
-            Dim StX As Single = CSng((CDbl(Me.Width) / CDbl(mImage.Width)))
-            Dim StY As Single = CSng((CDbl(Me.Height) / CDbl(mImage.Height)))
+            Dim StX As Single = CSng((Me.Width / mImage.Width))
+            Dim StY As Single = CSng((Me.Height / mImage.Height))
             For Each lL As GraphicIcon In Me.Controls
                 lL.Scale(StX, StY)
             Next

@@ -109,7 +109,7 @@ Public Class TYChart : Inherits Chart
     Dim Period As Long
     ' Pixels per 100 ms unit. With 600 px over 6000 units, a point 30 s after the minimum (300
     ' units) lands 30 px right of mintMinX.
-    Dim Factor As Double = CDbl(mintMaxX - mintMinX) / CDbl(mintTotalCentSeconds)
+    Dim Factor As Double = (mintMaxX - mintMinX) / mintTotalCentSeconds
     Period = CLng(X.Subtract(mdatMinX).TotalMilliseconds / 100.0)
     Return CInt((Period) * Factor + mintMinX)
   End Function
@@ -118,7 +118,7 @@ Public Class TYChart : Inherits Chart
   Private Function PixeltoX(ByVal XPixel As Integer) As DateTime
     Dim Period As Long
     ' Inverse of XtoPixel: 100 ms units per pixel.
-    Dim Factor As Double = CDbl(mintTotalCentSeconds) / CDbl(mintMaxX - mintMinX)
+    Dim Factor As Double = mintTotalCentSeconds / (mintMaxX - mintMinX)
     Period = CLng(Factor * (XPixel - mintMinX))
     PixeltoX = mdatMinX
     PixeltoX = PixeltoX.AddMilliseconds(Period * 100)
