@@ -61,11 +61,7 @@ namespace PLCSketch
 		// Calcula el espacio libre
 		public int FreeSpace()
 		{
-			int Units = 0;
-			
-			Units = this.MaxLength - UsedSpace();
-
-			return Units;
+			return this.MaxLength - UsedSpace();
 		}
 
 		// Calcula el espacio utilizado
