@@ -51,7 +51,7 @@ namespace PLCSketch
             byte[] buf = new byte[11];
             byte[] temp = new byte[4];
             // The data length is 8, which is 8 * 1.
-            buf[0] = (byte)(8 * 1); //DataLen
+            buf[0] = 8 * 1; //DataLen
             // Odd read code: slot 2 gives 5.
             buf[1] = (byte)((1) + Slot * 2); //Configurazione WordMask
             buf[2] = 8; //Dati RAIN
@@ -88,7 +88,7 @@ namespace PLCSketch
             byte[] temp = new byte[4];
 
             // The data length is 4 channels * 2 = 8.
-            buf[0] = (byte)(4 * 2); //DataLen
+            buf[0] = 4 * 2; //DataLen
             buf[1] = (byte)(RemoteSlot);  //Configurazione WordMask
             buf[2] = 101; //F101
             // Only the lowest three bytes of 0x30 are sent, so 0x30, 0, 0.

@@ -43,11 +43,11 @@ namespace PLCSketch
 
 			Array.Clear(ConfigurationBuffer, 0, ConfigurationBuffer.Length);
 			ConfigurationBuffer[0] = 0x26;
-			ConfigurationBuffer[1] = (byte)5;		//Enable					0xF0001041
-			ConfigurationBuffer[2] = (byte)63;		//ADC_ACQ_C				0xF0001003
-			ConfigurationBuffer[3] = (byte)2;		//ADC_BUFFER_C				0xF0001006
-			ConfigurationBuffer[4] = (byte)9;		//ADC_COEFF_PGA25			0xF0001007
-			ConfigurationBuffer[5] = (byte)9;		//ADC_COEFF_PGA4			0xF0001008
+			ConfigurationBuffer[1] = 5;		//Enable					0xF0001041
+			ConfigurationBuffer[2] = 63;		//ADC_ACQ_C				0xF0001003
+			ConfigurationBuffer[3] = 2;		//ADC_BUFFER_C				0xF0001006
+			ConfigurationBuffer[4] = 9;		//ADC_COEFF_PGA25			0xF0001007
+			ConfigurationBuffer[5] = 9;		//ADC_COEFF_PGA4			0xF0001008
 			ConfigurationBuffer[6] = 0;				//0xF0001009
 			ConfigurationBuffer[7] = 0;				//0xF000100A
 			ConfigurationBuffer[8] = 0;				//0xF000100B

@@ -953,7 +953,7 @@ namespace PLCSketch
                     // For example Bit 3 gives the mask 0x08; Bit must be 0..7 to fit in a byte.
                     buffer[index + 13] = (byte)(1 << v.Bit);
                     if (!this.ResetTriggerR)
-                        buffer[index] |= (byte)0x80;
+                        buffer[index] |= 0x80;
                 }
             }
             else
@@ -970,7 +970,7 @@ namespace PLCSketch
                     buffer[index + 8] = t[2];
                     buffer[index + 10] = (byte)(1 << v.Bit);
                     if (!this.ResetTriggerR)
-                        buffer[index] |= (byte)0x80;
+                        buffer[index] |= 0x80;
                 }
             }
 
@@ -996,7 +996,7 @@ namespace PLCSketch
                     buffer[index + 12] = t[2];
                     buffer[index + 13] = (byte)(1 << v.Bit);
                     if (!this.ResetTriggerR)
-                        buffer[index] |= (byte)0x80;
+                        buffer[index] |= 0x80;
                 }
             }
             else
@@ -1013,7 +1013,7 @@ namespace PLCSketch
                     buffer[index + 8] = t[2];
                     buffer[index + 10] = (byte)(1 << v.Bit);
                     if (!this.ResetTriggerR)
-                        buffer[index] |= (byte)0x80;
+                        buffer[index] |= 0x80;
                 }
             }
         }
@@ -1038,7 +1038,7 @@ namespace PLCSketch
                     buffer[index + 12] = t[2];
                     buffer[index + 13] = (byte)(1 << v.Bit);
                     if (!this.ResetTriggerW)
-                        buffer[index] |= (byte)0x80;
+                        buffer[index] |= 0x80;
                 }
             }
             else
@@ -1055,7 +1055,7 @@ namespace PLCSketch
                     buffer[index + 8] = t[2];
                     buffer[index + 10] = (byte)(1 << v.Bit);
                     if (!this.ResetTriggerW)
-                        buffer[index] |= (byte)0x80;
+                        buffer[index] |= 0x80;
                 }
             }
         }
@@ -1079,7 +1079,7 @@ namespace PLCSketch
                     buffer[index + 12] = t[2];
                     buffer[index + 13] = (byte)(1 << v.Bit);
                     if (!this.ResetTriggerW)
-                        buffer[index] |= (byte)0x80;
+                        buffer[index] |= 0x80;
                 }
             }
             else
@@ -1096,7 +1096,7 @@ namespace PLCSketch
                     buffer[index + 8] = t[2];
                     buffer[index + 10] = (byte)(1 << v.Bit);
                     if (!this.ResetTriggerW)
-                        buffer[index] |= (byte)0x80;
+                        buffer[index] |= 0x80;
                 }
             }
         }

@@ -2378,7 +2378,7 @@ namespace PLCSketch
             if (nextISCtoinsert <= plc.SchedulerProgramList.Length - 3)
             {
 
-                plc.SchedulerProgramList[nextISCtoinsert++] = (byte)0; //Aggiunge lo 0 terminatore di lista
+                plc.SchedulerProgramList[nextISCtoinsert++] = 0; //Aggiunge lo 0 terminatore di lista
                 ushort iCRC16 = 0;
 
                 if (plc is StandAlonePLC)

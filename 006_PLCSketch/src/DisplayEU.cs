@@ -59,7 +59,7 @@ namespace PLCSketch
                 // Byte 0 for a text pair has type code 8 in the low nibble and the longer text
                 // length in the high nibble. A length over 15 spills past the nibble and is lost
                 // when cast to byte.
-                m_buffer[0] = (byte)8;
+                m_buffer[0] = 8;
                 len = Math.Max(ZeroText.Length, OneText.Length);
                 m_buffer[0] |= (byte)(len << 4);
 
@@ -67,11 +67,11 @@ namespace PLCSketch
 
                 if (ModifyByReset)
                 {
-                    m_buffer[1] |= (byte)1;
+                    m_buffer[1] |= 1;
                 }
                 if (RightAlign)
                 {
-                    m_buffer[1] |= (byte)2;
+                    m_buffer[1] |= 2;
                 }
 
                 // ZeroText occupies bytes 2..14 and OneText starts at 15. The 12-character limit
@@ -143,11 +143,11 @@ namespace PLCSketch
                 {
                     // Resolution is the smallest displayed step, for example 0.01 when
                     // DecimalDigits is 2.
-                    Resolution = (double)1 / System.Math.Pow(10, DecimalDigits);
+                    Resolution = 1 / System.Math.Pow(10, DecimalDigits);
                 }
                 else
                 {
-                    Resolution = (double)1;
+                    Resolution = 1;
                 }
                 // The formula is sampled at Me=0 and Me=1 to get a linear offset and factor. Any
                 // nonlinear formula is reduced to that straight line.
@@ -167,7 +167,7 @@ namespace PLCSketch
                 // Lsb is how many raw counts make one displayed step. For example, with Resolution
                 // 0.01 and Factor 0.001 it is 10. It is clamped to 1 when the factor is coarser
                 // than the step.
-                Lsb = (int)((Resolution * (double)1) / Factor);
+                Lsb = (int)((Resolution * 1) / Factor);
                 if (Lsb == 0)
                 {
                     Lsb = 1;
@@ -322,11 +322,11 @@ namespace PLCSketch
 
                 if (ModifyByReset)
                 {
-                    m_buffer[1] |= (byte)1;
+                    m_buffer[1] |= 1;
                 }
                 if (RightAlign)
                 {
-                    m_buffer[1] |= (byte)2;
+                    m_buffer[1] |= 2;
                 }
 
                 // The 32-bit values are written little-endian at bytes 2, 6, 10 and 14. Lsb uses
@@ -396,28 +396,28 @@ namespace PLCSketch
                 switch (Type)
                 {
                     case Pin.Types.UCHAR:
-                        m_buffer[0] |= (byte)0;
+                        m_buffer[0] |= 0;
                         break;
                     case Pin.Types.UINT:
-                        m_buffer[0] |= (byte)1;
+                        m_buffer[0] |= 1;
                         break;
                     case Pin.Types.UDINT:
-                        m_buffer[0] |= (byte)2;
+                        m_buffer[0] |= 2;
                         break;
                     case Pin.Types.ULINT:
-                        m_buffer[0] |= (byte)3;
+                        m_buffer[0] |= 3;
                         break;
                     case Pin.Types.SINT:
-                        m_buffer[0] |= (byte)4;
+                        m_buffer[0] |= 4;
                         break;
                     case Pin.Types.INT:
-                        m_buffer[0] |= (byte)5;
+                        m_buffer[0] |= 5;
                         break;
                     case Pin.Types.DINT:
-                        m_buffer[0] |= (byte)6;
+                        m_buffer[0] |= 6;
                         break;
                     case Pin.Types.LINT:
-                        m_buffer[0] |= (byte)7;
+                        m_buffer[0] |= 7;
                         break;
                 }
                 // The high nibble holds the display width, saturated at 15.
@@ -427,7 +427,7 @@ namespace PLCSketch
                 }
                 else
                 {
-                    m_buffer[0] |= (byte)(15 << 4);
+                    m_buffer[0] |= 15 << 4;
                 }
 
             }

@@ -301,7 +301,7 @@ namespace PLCSketch
             set
             {
                 int Byte = 11;
-                m_buffer[Byte] &= (byte)(0xF8);
+                m_buffer[Byte] &= 0xF8;
                 if (value >= 0 && value <= 4)
                 {
                     m_buffer[Byte] |= value;
@@ -351,7 +351,7 @@ namespace PLCSketch
             // A code of 0 forces the slot to be treated as internal, whatever source was passed.
             if (code == 0)
             {
-                m_buffer[11] |= (byte)(1 << 3);
+                m_buffer[11] |= 1 << 3;
                 source = DisplayNode.Sources.INTERNAL;
             }
 
@@ -408,7 +408,7 @@ namespace PLCSketch
                 if (source == Sources.EZ80)
                 {
                     InternalVariable = false;
-                    m_buffer[Byte + 5] |= (byte)(0x0);
+                    m_buffer[Byte + 5] |= 0x0;
                 }
             }
             else
@@ -497,7 +497,7 @@ namespace PLCSketch
                 }
                 else
                 {
-                    buffer[i] = (byte)32;
+                    buffer[i] = 32;
                 }
             }
             return buffer;
@@ -517,7 +517,7 @@ namespace PLCSketch
                 {
                     // This variant maps the degree sign to 0, which ends the string at that point
                     // on the panel.
-                    buffer[i] = (byte)0;
+                    buffer[i] = 0;
                 }
                 else if (s[i] == 0)
                 {
@@ -525,7 +525,7 @@ namespace PLCSketch
                 }
                 else
                 {
-                    buffer[i] = (byte)32;
+                    buffer[i] = 32;
                 }
             }
             return buffer;

@@ -794,7 +794,7 @@ namespace PLCSketch
             GetTable(out vals, out intcoef, out padcoef, out minval, out maxval);
 
             tmp[0] = (byte)(Points.Count);      //n° punti
-            tmp[1] = (byte)(0);      //Raddoppio n° punti per DDC
+            tmp[1] = 0;      //Raddoppio n° punti per DDC
             int ti = 2;
             int pad = 0;
             for (int i = 0; i < (Points.Count - 1); i++)

@@ -43,13 +43,13 @@ namespace PLCSketch
             byte[] tmp = new byte[4];
 
             //Tx - Message
-            i2cBuffers[0] = (byte)(0x1);//Type
+            i2cBuffers[0] = 0x1;//Type
             // Bit 0 of the slot byte is 0 for a write to the board; the slot sits in the upper
             // bits, e.g. slot 3 gives 0x06.
             i2cBuffers[1] = (byte)(0x0 | (Slot << 1));//Slot
 
             //Tx - Len
-            i2cBuffers[2] = (byte)8;
+            i2cBuffers[2] = 8;
 
             //Tx - AO Base address
             tmp = BitConverter.GetBytes(address.AOAddress);

@@ -69,7 +69,7 @@ namespace PLCSketch
             byte[] i2cBuffers = new byte[22];
 
             //Tx - Message
-            i2cBuffers[j] = (byte)(0x0A);//Type
+            i2cBuffers[j] = 0x0A;//Type
             i2cBuffers[j + 1] = (byte)(0x1 | (Slot << 1));//Slot
 
             //Tx - Len
@@ -99,7 +99,7 @@ namespace PLCSketch
             j += 11;
 
             //Tx - Message
-            i2cBuffers[j] = (byte)(0x0003);//Type
+            i2cBuffers[j] = 0x0003;//Type
             i2cBuffers[j + 1] = (byte)(0x0 | (Slot << 1));//Slot
 
             //Tx - Len

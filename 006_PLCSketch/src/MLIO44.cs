@@ -57,12 +57,12 @@ namespace PLCSketch
             byte[] tmp = new byte[4];
 
             //Tx - Message
-            i2cBuffers[0] = (byte)(0x8);//Type
+            i2cBuffers[0] = 0x8;//Type
             // Bit 0 set marks the read direction; the output message below clears it.
             i2cBuffers[1] = (byte)(0x1 | (Slot << 1));//Slot
 
             //Tx - Len
-            i2cBuffers[2] = (byte)(0x1);
+            i2cBuffers[2] = 0x1;
 
             //Tx - AO Base address
             tmp = BitConverter.GetBytes(address.DIAddress);
@@ -84,11 +84,11 @@ namespace PLCSketch
             FillUpdateRMode(ref i2cBuffers, 0);
 
             //Tx - Message
-            i2cBuffers[11] = (byte)(0x1);//Type
+            i2cBuffers[11] = 0x1;//Type
             i2cBuffers[12] = (byte)(0x0 | (Slot << 1));//Slot
 
             //Tx - Len
-            i2cBuffers[13] = (byte)(0x1);
+            i2cBuffers[13] = 0x1;
 
             //Tx - AO Base address
             tmp = BitConverter.GetBytes(address.DOAddress);

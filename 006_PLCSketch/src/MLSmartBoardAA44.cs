@@ -87,7 +87,7 @@ namespace PLCSketch
 
             returnbuffer[indexMsg + 7] = (byte)InBoardDDCX_Command.WRITE_AO;
 
-            returnbuffer[indexMsg + 8] = (byte)0x00;
+            returnbuffer[indexMsg + 8] = 0x00;
 
             // The four bytes come from BitConverter in machine byte order, which is little-endian
             // on the x86 targets of .NET Framework.
@@ -98,7 +98,7 @@ namespace PLCSketch
             returnbuffer[indexMsg + 11] = bufferAO[2];
             returnbuffer[indexMsg + 12] = bufferAO[3];
 
-            returnbuffer[indexMsg + 13] = (byte)1;
+            returnbuffer[indexMsg + 13] = 1;
             returnbuffer[indexMsg + 14] = (byte)InBoardAOPT_Command.INIT;
             // The bit count is derived from the command byte at offset 14, so that byte must be
             // written first.
@@ -115,7 +115,7 @@ namespace PLCSketch
             //////////           
             returnbuffer[indexMsg + 0] = 0x00;
             // Shifting zero leaves byte 0 at zero, so bit 1 stays clear here.
-            returnbuffer[indexMsg + 0] |= (byte)(0x00 << 1);
+            returnbuffer[indexMsg + 0] |= 0x00 << 1;
             returnbuffer[indexMsg + 1] = 0x00;
             returnbuffer[indexMsg + 2] = 0x00;
             returnbuffer[indexMsg + 3] = 0x00;
@@ -123,7 +123,7 @@ namespace PLCSketch
 
             returnbuffer[indexMsg + 7] = (byte)InBoardDDCX_Command.WRITE_AO;
 
-            returnbuffer[indexMsg + 8] = (byte)0x00;
+            returnbuffer[indexMsg + 8] = 0x00;
 
             bufferAO = System.BitConverter.GetBytes(address.AOAddress);
 
@@ -132,9 +132,9 @@ namespace PLCSketch
             returnbuffer[indexMsg + 11] = bufferAO[2];
             returnbuffer[indexMsg + 12] = bufferAO[3];
 
-            returnbuffer[indexMsg + 13] = (byte)8;
-            returnbuffer[indexMsg + 14] = (byte)0;
-            returnbuffer[indexMsg + 15] = (byte)0;
+            returnbuffer[indexMsg + 13] = 8;
+            returnbuffer[indexMsg + 14] = 0;
+            returnbuffer[indexMsg + 15] = 0;
 
             FillPriorityMode(ref returnbuffer, indexMsg);
             messages++;

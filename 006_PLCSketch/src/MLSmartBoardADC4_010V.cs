@@ -74,7 +74,7 @@ namespace PLCSketch
 
             // WRITE_AO is sent even on this input board, and it carries the AI address.
             returnbuffer[indexMsg + 7] = (byte)InBoardDDCX_Command.WRITE_AO;
-            returnbuffer[indexMsg + 8] = (byte)0x00;
+            returnbuffer[indexMsg + 8] = 0x00;
 
             // The input address goes in four bytes, in machine byte order.
             bufferAO = System.BitConverter.GetBytes(address.AIAddress);
@@ -84,9 +84,9 @@ namespace PLCSketch
             returnbuffer[indexMsg + 11] = bufferAO[2];
             returnbuffer[indexMsg + 12] = bufferAO[3];
 
-            returnbuffer[indexMsg + 13] = (byte)8;
-            returnbuffer[indexMsg + 14] = (byte)0;
-            returnbuffer[indexMsg + 15] = (byte)0;
+            returnbuffer[indexMsg + 13] = 8;
+            returnbuffer[indexMsg + 14] = 0;
+            returnbuffer[indexMsg + 15] = 0;
 
             // FillPriorityMode runs after the payload bytes are filled in.
             FillPriorityMode(ref returnbuffer, indexMsg);

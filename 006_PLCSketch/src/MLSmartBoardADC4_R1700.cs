@@ -75,7 +75,7 @@ namespace PLCSketch
             returnbuffer[indexMsg + 6] = (byte)this.Slot;
 
             returnbuffer[indexMsg + 7] = (byte)InBoardDDCX_Command.WRITE_AO;
-            returnbuffer[indexMsg + 8] = (byte)0x00;
+            returnbuffer[indexMsg + 8] = 0x00;
 
             // The AI address is written at offsets 9 to 12, in machine byte order.
             bufferAO = System.BitConverter.GetBytes(address.AIAddress);
@@ -85,9 +85,9 @@ namespace PLCSketch
             returnbuffer[indexMsg + 11] = bufferAO[2];
             returnbuffer[indexMsg + 12] = bufferAO[3];
 
-            returnbuffer[indexMsg + 13] = (byte)8;
-            returnbuffer[indexMsg + 14] = (byte)0;
-            returnbuffer[indexMsg + 15] = (byte)0;
+            returnbuffer[indexMsg + 13] = 8;
+            returnbuffer[indexMsg + 14] = 0;
+            returnbuffer[indexMsg + 15] = 0;
 
             FillPriorityMode(ref returnbuffer, indexMsg);
             messages++;

@@ -77,7 +77,7 @@ namespace PLCSketch
 
             returnbuffer[indexMsg + 7] = (byte)InBoardDDCX_Command.WRITE_AO;
 
-            returnbuffer[indexMsg + 8] = (byte)0x00;
+            returnbuffer[indexMsg + 8] = 0x00;
 
             // The output address is split into four bytes at offsets 9 to 12, in machine byte
             // order.
@@ -89,9 +89,9 @@ namespace PLCSketch
             returnbuffer[indexMsg + 12] = bufferAO[3];
 
             // Offset 13 holds 8, the same value the other boards use for their analog messages.
-            returnbuffer[indexMsg + 13] = (byte)8;
-            returnbuffer[indexMsg + 14] = (byte)0;
-            returnbuffer[indexMsg + 15] = (byte)0;
+            returnbuffer[indexMsg + 13] = 8;
+            returnbuffer[indexMsg + 14] = 0;
+            returnbuffer[indexMsg + 15] = 0;
 
             FillPriorityMode(ref returnbuffer, indexMsg);
             messages++;

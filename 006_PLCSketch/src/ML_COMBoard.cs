@@ -175,11 +175,11 @@ namespace PLCSketch
                 buffers.AddRange(new byte[11]);
 
                 //Rx - Message
-                buffers[j] = (byte)(5);//Type
+                buffers[j] = 5;//Type
                 buffers[j + 1] = (byte)(0x0 | (Slot << 1));//Slot slave address
 
                 //Rx - Len
-                buffers[j + 2] = (byte)1;
+                buffers[j + 2] = 1;
                 // Setup message ahead of the AI read; byte 9 is set before FillUpdateRMode and
                 // byte 6 is forced to 1 after it.
                 buffers[j + 9] = 132;
@@ -193,7 +193,7 @@ namespace PLCSketch
                 buffers.AddRange(new byte[11]);
 
                 //Rx - Message
-                buffers[j] = (byte)(8);//Type
+                buffers[j] = 8;//Type
                 buffers[j + 1] = (byte)(0x1 | (Slot << 1));//Slot slave address
 
                 //Rx - Len
@@ -234,11 +234,11 @@ namespace PLCSketch
                     buffers.AddRange(new byte[11]);
 
                     //Rx - Message
-                    buffers[j] = (byte)(5);//Type
+                    buffers[j] = 5;//Type
                     buffers[j + 1] = (byte)(0x0 | (Slot << 1));//Slot
 
                     //Rx - Len
-                    buffers[j + 2] = (byte)1;
+                    buffers[j + 2] = 1;
                     buffers[j + 9] = 135;
                     FillUpdateRMode(buffers, j);
                     buffers[j + 6] = 1;
@@ -249,7 +249,7 @@ namespace PLCSketch
                 buffers.AddRange(new byte[11]);
 
                 //Rx - Message
-                buffers[j] = (byte)(8);//Type
+                buffers[j] = 8;//Type
                 buffers[j + 1] = (byte)(0x1 | (Slot << 1));//Slot
 
                 //Rx - Len
@@ -282,7 +282,7 @@ namespace PLCSketch
                 buffers.AddRange(new byte[11]);
 
                 //Tx - Message
-                buffers[j] = (byte)(1);//Type
+                buffers[j] = 1;//Type
                 buffers[j + 1] = (byte)(0x00 | (Slot << 1));//Slot
 
                 //Tx - Len
@@ -314,7 +314,7 @@ namespace PLCSketch
                 buffers.AddRange(new byte[11]);
 
                 //Rx - Message
-                buffers[j] = (byte)(1);//Type
+                buffers[j] = 1;//Type
                 buffers[j + 1] = (byte)(0x0 | (Slot << 1));//Slot
 
                 //Rx - Len

@@ -42,7 +42,7 @@ namespace PLCSketch
             byte[] tmp = new byte[4];
 
             //Tx - Message
-            rs485Buffers[0] = (byte)(0x2);//Type
+            rs485Buffers[0] = 0x2;//Type
             rs485Buffers[1] = (byte)RemoteSlot;//Slot
 
             rs485Buffers[2] = 0x67;//fc 103
@@ -54,7 +54,7 @@ namespace PLCSketch
             rs485Buffers[5] = tmp[2];
 
             //Tx - Len
-            rs485Buffers[6] = (byte)8;
+            rs485Buffers[6] = 8;
 
             //Tx - AO Base address
             tmp = BitConverter.GetBytes(address.AOAddress);

@@ -109,7 +109,7 @@ namespace PLCSketch
 				// Function codes 3 and 4 read registers, so length is doubled into a byte count;
 				// e.g. len 10 gives 20. Values above 255 are truncated by the byte cast.
 				buffer[16] = (byte)(msg.len * ((msg.fc == 3 || msg.fc == 4) ? 2 : 1));
-				buffer[17] = (byte)0;
+				buffer[17] = 0;
 				buffer[18] = 0;
 				buffer[19] = (byte)comn;
 

@@ -136,7 +136,7 @@ namespace PLCSketch
 					add = System.BitConverter.GetBytes(x.address - 1);
 					CallsBuffer[2 + offset] = add[1];
 					CallsBuffer[3 + offset] = add[0];
-					CallsBuffer[4 + offset] = (byte)0;
+					CallsBuffer[4 + offset] = 0;
 					CallsBuffer[5 + offset] = (byte)x.len;
 					offset += ModbusDeviceCompact.MESSAGE_BUFFER_SIZE;
 				}
@@ -145,11 +145,11 @@ namespace PLCSketch
 					CallsBuffer[offset] = (byte)this.Slot;
 					// Analog outputs are always written with function code 16, whatever fc the
 					// message has.
-					CallsBuffer[1 + offset] = (byte)16;
+					CallsBuffer[1 + offset] = 16;
 					add = System.BitConverter.GetBytes(x.address - 1);
 					CallsBuffer[2 + offset] = add[1];
 					CallsBuffer[3 + offset] = add[0];
-					CallsBuffer[4 + offset] = (byte)0;
+					CallsBuffer[4 + offset] = 0;
 					CallsBuffer[5 + offset] = (byte)x.len;
 					offset += ModbusDeviceCompact.MESSAGE_BUFFER_SIZE;
 				}
@@ -158,7 +158,7 @@ namespace PLCSketch
 
 			// Terminator; more than 28 messages would run past the 174-byte buffer.
 			CallsBuffer[offset] = 0;
-			CallsBuffer[1 + offset] = (byte)255;
+			CallsBuffer[1 + offset] = 255;
 		}
 	}
 }

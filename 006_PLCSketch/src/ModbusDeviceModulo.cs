@@ -78,7 +78,7 @@ namespace PLCSketch
 			if (this.ADCs.Count > 0)
 			{
 				CallsBuffer[offset] = (byte)this.Slot;
-				CallsBuffer[1 + offset] = (byte)101;
+				CallsBuffer[1 + offset] = 101;
 				add = System.BitConverter.GetBytes(pip.INTERNAL_AIBINAREA_ADDRESS);
 				CallsBuffer[2 + offset] = add[0];
 				CallsBuffer[3 + offset] = add[1];
@@ -92,7 +92,7 @@ namespace PLCSketch
 			if (this.DACs.Count > 0)
 			{
 				CallsBuffer[offset] = (byte)this.Slot;
-				CallsBuffer[1 + offset] = (byte)103;
+				CallsBuffer[1 + offset] = 103;
 				add = System.BitConverter.GetBytes(0xFF0106);
 				CallsBuffer[2 + offset] = add[0];
 				CallsBuffer[3 + offset] = add[1];
@@ -104,7 +104,7 @@ namespace PLCSketch
 			if (this.DIs.Count > 0)
 			{
 				CallsBuffer[offset] = (byte)this.Slot;
-				CallsBuffer[1 + offset] = (byte)101;
+				CallsBuffer[1 + offset] = 101;
 				add = System.BitConverter.GetBytes(pip.INTERNAL_DIAREA_ADDRESS);
 				CallsBuffer[2 + offset] = add[0];
 				CallsBuffer[3 + offset] = add[1];
@@ -116,7 +116,7 @@ namespace PLCSketch
 			if (this.DOs.Count > 0)
 			{
 				CallsBuffer[offset] = (byte)this.Slot;
-				CallsBuffer[1 + offset] = (byte)103;
+				CallsBuffer[1 + offset] = 103;
 				add = System.BitConverter.GetBytes(0xFF0112);
 				CallsBuffer[2 + offset] = add[0];
 				CallsBuffer[3 + offset] = add[1];
@@ -126,7 +126,7 @@ namespace PLCSketch
 			}
 			// Terminator record: slot 0 and function code 255.
 			CallsBuffer[offset] = 0;
-			CallsBuffer[1 + offset] = (byte)255;
+			CallsBuffer[1 + offset] = 255;
 		}
 	}
 }

@@ -70,15 +70,15 @@ namespace PLCSketch
             {
                 // The flag is bit 0 of byte 9 in RTConfigurationBuffer. The other bits of that
                 // byte are kept as they are.
-                if ((RTConfigurationBuffer[9] & (byte)1) == (byte)1) return true;
+                if ((RTConfigurationBuffer[9] & 1) == 1) return true;
                 else return false;
             }
             set
             {
                 // Masking with 0xFE clears only bit 0, so the neighbouring flags stored in byte 9
                 // survive.
-                if (value == true) this.RTConfigurationBuffer[9] = (byte)(this.RTConfigurationBuffer[9] | (byte)1);
-                else this.RTConfigurationBuffer[9] = (byte)(this.RTConfigurationBuffer[9] & (byte)0xFE);
+                if (value == true) this.RTConfigurationBuffer[9] = (byte)(this.RTConfigurationBuffer[9] | 1);
+                else this.RTConfigurationBuffer[9] = (byte)(this.RTConfigurationBuffer[9] & 0xFE);
             }
         }
 
@@ -142,12 +142,12 @@ namespace PLCSketch
                         {
                             // A board whose bytes would overrun the 62-message buffer is reported
                             // and not copied.
-                            if (fitstmessage * (int)64 + boardbyte.Length > buffer.Length)
+                            if (fitstmessage * 64 + boardbyte.Length > buffer.Length)
                             {
                                 App.AddError(new Error(App.Resources.GetString("REBUILD_ERROR_I2C_MAXMESSAGES")));
                                 return buffer;
                             }
-                            Array.Copy(boardbyte, 0, buffer, fitstmessage * (int)64, boardbyte.Length);
+                            Array.Copy(boardbyte, 0, buffer, fitstmessage * 64, boardbyte.Length);
                         }
                     }
                 }
@@ -200,13 +200,13 @@ namespace PLCSketch
             {
                 // The flag is bit 2 of byte 8 (mask 4). Setting it to false ANDs with 0xFB, which
                 // clears only that bit.
-                if ((RTConfigurationBuffer[8] & (byte)4) == (byte)4) return true;
+                if ((RTConfigurationBuffer[8] & 4) == 4) return true;
                 else return false;
             }
             set
             {
-                if (value == true) this.RTConfigurationBuffer[8] = (byte)(this.RTConfigurationBuffer[8] | (byte)4);
-                else this.RTConfigurationBuffer[8] = (byte)(this.RTConfigurationBuffer[8] & (byte)0xFB);
+                if (value == true) this.RTConfigurationBuffer[8] = (byte)(this.RTConfigurationBuffer[8] | 4);
+                else this.RTConfigurationBuffer[8] = (byte)(this.RTConfigurationBuffer[8] & 0xFB);
             }
         }
     }
@@ -351,12 +351,12 @@ namespace PLCSketch
                         }
                         if (boardbyte != null)
                         {
-                            if (fitstmessage * (int)64 + boardbyte.Length > buffer.Length)
+                            if (fitstmessage * 64 + boardbyte.Length > buffer.Length)
                             {
                                 App.AddError(new Error(App.Resources.GetString("REBUILD_ERROR_I2C_MAXMESSAGES")));
                                 return buffer;
                             }
-                            Array.Copy(boardbyte, 0, buffer, fitstmessage * (int)64, boardbyte.Length);
+                            Array.Copy(boardbyte, 0, buffer, fitstmessage * 64, boardbyte.Length);
                         }
                     }
                 }
@@ -390,12 +390,12 @@ namespace PLCSketch
                         boardbyte = b.GetDDCXSerialBuffers(((ModbusDeviceCompact)b).ComPort, ref messages, ref ioaddress);
                         if (boardbyte != null)
                         {
-                            if (fitstmessage * (int)IOSERIAL_MESSAGE_LEN + boardbyte.Length > buffer.Length)
+                            if (fitstmessage * IOSERIAL_MESSAGE_LEN + boardbyte.Length > buffer.Length)
                             {
                                 App.AddError(new Error("Serial messages exceed the maximum of " + IOSERIAL_MAXMESSAGES.ToString()));
                                 return buffer;
                             }
-                            Array.Copy(boardbyte, 0, buffer, fitstmessage * (int)IOSERIAL_MESSAGE_LEN, boardbyte.Length);
+                            Array.Copy(boardbyte, 0, buffer, fitstmessage * IOSERIAL_MESSAGE_LEN, boardbyte.Length);
                         }
                     }
                 }

@@ -278,14 +278,14 @@ namespace PLCSketch
 
 			// access rights
 			if(access == HMI.AccessRights.WRITEABLE)
-				ConfigurationBuffer[o + 8] |= (byte)0x10;	// questa variabile è writeable
+				ConfigurationBuffer[o + 8] |= 0x10;	// questa variabile è writeable
 
             if (protocol == OperatorPanel.Protocols.MODULO)
-                ConfigurationBuffer[o + 8] |= (byte)(0x01);     // variabile di tipo MODULO
+                ConfigurationBuffer[o + 8] |= 0x01;     // variabile di tipo MODULO
             else if (protocol == OperatorPanel.Protocols.EZ80)
-                ConfigurationBuffer[o + 8] |= (byte)(0x00);     // variabile di tipo EZ80
+                ConfigurationBuffer[o + 8] |= 0x00;     // variabile di tipo EZ80
             else if (protocol == OperatorPanel.Protocols.MODBUS)
-                ConfigurationBuffer[o + 8] |= (byte)(0x02);     // variabile di tipo Modbus
+                ConfigurationBuffer[o + 8] |= 0x02;     // variabile di tipo Modbus
 
             // Bit 6 set means enter mode is off.
             ConfigurationBuffer[o + 8] |= (byte)((entermode) ? ((0x00)) : ((0x40)));     // if enter advance next or prev otherwise ENT_CYCLICABLE!!

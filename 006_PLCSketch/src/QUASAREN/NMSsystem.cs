@@ -745,7 +745,7 @@ namespace QUASAREN
 			// Only the phone number and channel are set here; Driver keeps whatever value the base
 			// class gives it.
 			TelephoneNumber = "";
-			Channel = (byte)199;
+			Channel = 199;
 		}
 	}
 	//================================================================
@@ -759,8 +759,8 @@ namespace QUASAREN
 		{
 			TelephoneNumber = "";
 			// The simulator uses the same value 199 for both driver and channel.
-			Driver = (byte)199;
-			Channel = (byte)199;
+			Driver = 199;
+			Channel = 199;
 		}
 	}
 }
