@@ -525,17 +525,17 @@ namespace PLCSketch
 		{
 			// The configuration buffer must be created before SlaveCode and LoopCycles are set
 			// below, because their setters write into it.
-			this.PrimitiveModule.ISC = (byte)19; 
+			this.PrimitiveModule.ISC = 19; 
 			//il buffer di configurazione viene riservata internamente							
 			this.PrimitiveModule.ConfigurationBuffer = new byte[CONFIG_BUFFER];
-			this.Mask = (byte)0;
-			this.MaskAddress = (byte)0;
-			this.Cycles = (byte)0;
-			this.QuantumTime = (byte)0;
-			this.StackSegment = (byte)0;
+			this.Mask = 0;
+			this.MaskAddress = 0;
+			this.Cycles = 0;
+			this.QuantumTime = 0;
+			this.StackSegment = 0;
             // The byte cast widens to UInt16, so bytes 90 and 91 become 1 and 0 on a little-endian
             // host.
-            this.SlaveCode = (byte)1;
+            this.SlaveCode = 1;
             this.LoopCycles = 499;
             this.Help1 = @"intro_fancoil01.htm";
             this.Help2 = @"configuration_fancoil01.htm";

@@ -27,7 +27,7 @@ namespace PLCSketch
 			
 			// ISC and TimeToRun are set in the constructor, so subclasses built from here (the
 			// pump blocks) inherit them unless they override them.
-			PrimitiveModule.ISC = (byte)18;
+			PrimitiveModule.ISC = 18;
 			TimeToRun = 300;
 		}
 

@@ -70,9 +70,9 @@ namespace PLCSketch
 			set
 			{
 				if (value == true)
-					PrimitiveModule.ConfigurationBuffer[8] |= (byte)(1 << 6);
+					PrimitiveModule.ConfigurationBuffer[8] |= 1 << 6;
 				else
-					PrimitiveModule.ConfigurationBuffer[8] &= (byte)(0xFF & ~(1 << 6));
+					PrimitiveModule.ConfigurationBuffer[8] &= 0xFF & ~(1 << 6);
 			}
 		}
 
@@ -88,9 +88,9 @@ namespace PLCSketch
 			set
 			{
 				if (value == true)
-					PrimitiveModule.ConfigurationBuffer[8] |= (byte)(1 << 5);
+					PrimitiveModule.ConfigurationBuffer[8] |= 1 << 5;
 				else
-					PrimitiveModule.ConfigurationBuffer[8] &= (byte)(0xFF & ~(1 << 5));
+					PrimitiveModule.ConfigurationBuffer[8] &= 0xFF & ~(1 << 5);
 			}
 		}
 

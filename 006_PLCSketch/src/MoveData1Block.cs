@@ -106,9 +106,9 @@ namespace PLCSketch
             set
             {
                 if (value)
-                    PrimitiveModule.ConfigurationBuffer[9] |= (byte)0x01;
+                    PrimitiveModule.ConfigurationBuffer[9] |= 0x01;
                 else
-                    PrimitiveModule.ConfigurationBuffer[9] &= (byte)0xFE;
+                    PrimitiveModule.ConfigurationBuffer[9] &= 0xFE;
             }
         }
 
@@ -117,9 +117,9 @@ namespace PLCSketch
             set
             {
                 if (value)
-                    PrimitiveModule.ConfigurationBuffer[9] |= (byte)0x02;
+                    PrimitiveModule.ConfigurationBuffer[9] |= 0x02;
                 else
-                    PrimitiveModule.ConfigurationBuffer[9] &= (byte)0xFD;
+                    PrimitiveModule.ConfigurationBuffer[9] &= 0xFD;
             }
         }
 
@@ -128,9 +128,9 @@ namespace PLCSketch
             set
             {
                 if (value)
-                    PrimitiveModule.ConfigurationBuffer[9] |= (byte)0x04;
+                    PrimitiveModule.ConfigurationBuffer[9] |= 0x04;
                 else
-                    PrimitiveModule.ConfigurationBuffer[9] &= (byte)0xFB;
+                    PrimitiveModule.ConfigurationBuffer[9] &= 0xFB;
             }
         }
 
@@ -139,9 +139,9 @@ namespace PLCSketch
             set
             {
                 if (value)
-                    PrimitiveModule.ConfigurationBuffer[9] |= (byte)0x08;
+                    PrimitiveModule.ConfigurationBuffer[9] |= 0x08;
                 else
-                    PrimitiveModule.ConfigurationBuffer[9] &= (byte)0xF7;
+                    PrimitiveModule.ConfigurationBuffer[9] &= 0xF7;
             }
         }
 
@@ -425,8 +425,8 @@ namespace PLCSketch
             }
             NegateET = (p.Shape == Pin.PinType.NEGATIVE);
 
-            PrimitiveModule.ConfigurationBuffer[8] &= (byte)0xF3;
-            PrimitiveModule.ConfigurationBuffer[8] &= (byte)0xCF;
+            PrimitiveModule.ConfigurationBuffer[8] &= 0xF3;
+            PrimitiveModule.ConfigurationBuffer[8] &= 0xCF;
             PrimitiveModule.ConfigurationBuffer[8] |= 0xC0;
 
             switch (TypeData)
@@ -470,7 +470,7 @@ namespace PLCSketch
                         App.AddError(new Error(App.Resources.GetString("REBUILD_ERROR_ARRAYUNDFINED"),
                             string.Format(App.Resources.GetString("REBUILD_CONTEXT_COMPILINGPROGRAM"), ((Program)Diagram.Parent).PLC.Name, ((Program)Diagram.Parent).PLC.Code, ((Program)Diagram.Parent).Name, Diagram.Name),
                             new FBDMessageFinder(p.PinLocation, ((Program)Diagram.Parent).PLC.Name, ((Program)Diagram.Parent).Name, Diagram.Name)));
-                    PrimitiveModule.ConfigurationBuffer[8] &= (byte)0xFC;
+                    PrimitiveModule.ConfigurationBuffer[8] &= 0xFC;
                     PrimitiveModule.ConfigurationBuffer[8] |= 0x02;
                     PrimitiveModule.ConfigurationBuffer[9] |= 0x10;
                     break;
@@ -496,7 +496,7 @@ namespace PLCSketch
                         App.AddError(new Error(App.Resources.GetString("REBUILD_ERROR_ARRAYUNDFINED"),
                             string.Format(App.Resources.GetString("REBUILD_CONTEXT_COMPILINGPROGRAM"), ((Program)Diagram.Parent).PLC.Name, ((Program)Diagram.Parent).PLC.Code, ((Program)Diagram.Parent).Name, Diagram.Name),
                             new FBDMessageFinder(p.PinLocation, ((Program)Diagram.Parent).PLC.Name, ((Program)Diagram.Parent).Name, Diagram.Name)));
-                    PrimitiveModule.ConfigurationBuffer[8] &= (byte)0xFC;
+                    PrimitiveModule.ConfigurationBuffer[8] &= 0xFC;
                     PrimitiveModule.ConfigurationBuffer[8] |= 0x03;
                     break;
 
@@ -520,7 +520,7 @@ namespace PLCSketch
                         App.AddError(new Error(App.Resources.GetString("REBUILD_ERROR_ARRAYMISMATCH"),
                             string.Format(App.Resources.GetString("REBUILD_CONTEXT_COMPILINGPROGRAM"), ((Program)Diagram.Parent).PLC.Name, ((Program)Diagram.Parent).PLC.Code, ((Program)Diagram.Parent).Name, Diagram.Name),
                             new FBDMessageFinder(p.PinLocation, ((Program)Diagram.Parent).PLC.Name, ((Program)Diagram.Parent).Name, Diagram.Name)));
-                    PrimitiveModule.ConfigurationBuffer[8] &= (byte)0xFC;
+                    PrimitiveModule.ConfigurationBuffer[8] &= 0xFC;
                     break;
 
                 case MoveDataTypes.MOVECLOCKED:
@@ -543,7 +543,7 @@ namespace PLCSketch
                         App.AddError(new Error(App.Resources.GetString("REBUILD_ERROR_ARRAYMISMATCH"),
                             string.Format(App.Resources.GetString("REBUILD_CONTEXT_COMPILINGPROGRAM"), ((Program)Diagram.Parent).PLC.Name, ((Program)Diagram.Parent).PLC.Code, ((Program)Diagram.Parent).Name, Diagram.Name),
                             new FBDMessageFinder(p.PinLocation, ((Program)Diagram.Parent).PLC.Name, ((Program)Diagram.Parent).Name, Diagram.Name)));
-                    PrimitiveModule.ConfigurationBuffer[8] &= (byte)0xFC;
+                    PrimitiveModule.ConfigurationBuffer[8] &= 0xFC;
                     PrimitiveModule.ConfigurationBuffer[8] |= 0x01;
                     break;
 
@@ -567,7 +567,7 @@ namespace PLCSketch
                             string.Format(App.Resources.GetString("REBUILD_CONTEXT_COMPILINGPROGRAM"), ((Program)Diagram.Parent).PLC.Name, ((Program)Diagram.Parent).PLC.Code, ((Program)Diagram.Parent).Name, Diagram.Name),
                             new FBDMessageFinder(p.PinLocation, ((Program)Diagram.Parent).PLC.Name, ((Program)Diagram.Parent).Name, Diagram.Name)));
 
-                    PrimitiveModule.ConfigurationBuffer[8] &= (byte)0xFC;
+                    PrimitiveModule.ConfigurationBuffer[8] &= 0xFC;
                     break;
 
                 case MoveDataTypes.SELECTORCLOCKED:
@@ -588,7 +588,7 @@ namespace PLCSketch
                         App.AddError(new Error(App.Resources.GetString("REBUILD_ERROR_ARRAYUNDFINED"),
                            string.Format(App.Resources.GetString("REBUILD_CONTEXT_COMPILINGPROGRAM"), ((Program)Diagram.Parent).PLC.Name, ((Program)Diagram.Parent).PLC.Code, ((Program)Diagram.Parent).Name, Diagram.Name),
                            new FBDMessageFinder(p.PinLocation, ((Program)Diagram.Parent).PLC.Name, ((Program)Diagram.Parent).Name, Diagram.Name)));
-                    PrimitiveModule.ConfigurationBuffer[8] &= (byte)0xFC;
+                    PrimitiveModule.ConfigurationBuffer[8] &= 0xFC;
                     PrimitiveModule.ConfigurationBuffer[8] |= 0x01;
                     break;
 
@@ -614,7 +614,7 @@ namespace PLCSketch
                         App.AddError(new Error(App.Resources.GetString("REBUILD_ERROR_ARRAYMISMATCH"),
                             string.Format(App.Resources.GetString("REBUILD_CONTEXT_COMPILINGPROGRAM"), ((Program)Diagram.Parent).PLC.Name, ((Program)Diagram.Parent).PLC.Code, ((Program)Diagram.Parent).Name, Diagram.Name),
                             new FBDMessageFinder(p.PinLocation, ((Program)Diagram.Parent).PLC.Name, ((Program)Diagram.Parent).Name, Diagram.Name)));
-                    PrimitiveModule.ConfigurationBuffer[8] &= (byte)0xFC;
+                    PrimitiveModule.ConfigurationBuffer[8] &= 0xFC;
                     PrimitiveModule.ConfigurationBuffer[8] |= 0x00;
                     break;
 
@@ -647,7 +647,7 @@ namespace PLCSketch
                                 string.Format(App.Resources.GetString("REBUILD_CONTEXT_COMPILINGPROGRAM"), ((Program)Diagram.Parent).PLC.Name, ((Program)Diagram.Parent).PLC.Code, ((Program)Diagram.Parent).Name, Diagram.Name),
                                 new FBDMessageFinder(p.PinLocation, ((Program)Diagram.Parent).PLC.Name, ((Program)Diagram.Parent).Name, Diagram.Name)));
 
-                    PrimitiveModule.ConfigurationBuffer[8] &= (byte)0xFC;
+                    PrimitiveModule.ConfigurationBuffer[8] &= 0xFC;
                     break;
             }
         }

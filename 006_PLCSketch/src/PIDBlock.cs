@@ -468,8 +468,8 @@ namespace PLCSketch
 			this.Ymin = 0;
 			// Output limits default to the full WORD span (0..100 % after the Y formula). Yman
 			// starts at 32767, about 50.0 %.
-			this.Ymax = (int)ushort.MaxValue;
-			this.Yman = (int)ushort.MaxValue/2;
+			this.Ymax = ushort.MaxValue;
+			this.Yman = ushort.MaxValue/2;
 			this.Auto = true;
 			this.Windup = ushort.MaxValue;
 		}
@@ -929,7 +929,7 @@ namespace PLCSketch
 			this.FillAnalogNode(ref analog, ref pin);
 			analog.Address = this.PrimitiveModule.SetpointsBufferAddress + 2; 
 			analog.MinValue = 20;
-			analog.MaxValue = (int)Int16.MaxValue;
+			analog.MaxValue = Int16.MaxValue;
 			analog.SamplingTime = SamplingTime;
 			CodeBlock.FillBlockAnalogNodeXaml(analog, type, this);
 			group.AddNode(analog);

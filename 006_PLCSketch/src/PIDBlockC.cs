@@ -53,7 +53,7 @@ namespace PLCSketch
 				int index = 10;
 				// Setpoint address is a 16-bit field at config bytes 10..11; the two upper bytes
 				// are padded with zero, so the getter returns only 0..65535.
-				return (BitConverter.ToInt32(new byte[] { PrimitiveModule.ConfigurationBuffer[index], PrimitiveModule.ConfigurationBuffer[index + 1], (byte)0, (byte)0 }, 0));
+				return (BitConverter.ToInt32(new byte[] { PrimitiveModule.ConfigurationBuffer[index], PrimitiveModule.ConfigurationBuffer[index + 1], 0, 0 }, 0));
 			}
 			set
 			{
@@ -698,7 +698,7 @@ namespace PLCSketch
 			HMINodeGroup.HMIID_SetBlockCode(ref node.HMIID,UniqueID);
 			// The sub-code here is CONFIG_BUFFER (15), which is also the value of CODE_XWP;
 			// sub-codes must stay unique within the group.
-			HMINodeGroup.HMIID_SetSubCode(ref node.HMIID,(byte)(CONFIG_BUFFER));
+			HMINodeGroup.HMIID_SetSubCode(ref node.HMIID,CONFIG_BUFFER);
 			node.Export = true;
             node.Name = "Xwp";
             node.Remark = global::PLCSketch.App.Resources.GetString("STRING_BLOCK_PID_XWP");

@@ -561,14 +561,14 @@ namespace PLCSketch
             this.PrimitiveModule.DefaultSetpointBuffer = new byte[SP_BUFFER];
             this.PrimitiveModule.FieldSetpointBuffer = new byte[SP_BUFFER];
 			this.EURange = EU.Ranges.TEMPERATURE_A;
-			this.Mask = (byte)0;
-			this.MaskAddress = (byte)0;
+			this.Mask = 0;
+			this.MaskAddress = 0;
 			// CentralXp is set after the buffer exists. It turns on bit 1 of byte 20 as the
 			// default.
 			this.CentralXp = true;
 			// 49 means 50 PLC cycles per PID step, because PIDLoopMilliseconds adds 1.
 			this.PIDLoopCycles = 49;
-			this.QuantumTime = (ushort)0; 
+			this.QuantumTime = 0; 
 			this.StackSegment = 0; 
 			this.TimeToRun = 620; 
 			this.MultipleRun = 1;

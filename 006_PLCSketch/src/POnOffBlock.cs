@@ -112,7 +112,7 @@ namespace PLCSketch
                 else
                 {
                     // 0xff - 0x01 is 0xFE, which clears only bit 0.
-                    PrimitiveModule.ConfigurationBuffer[8] &= (byte)(0xff - 0x01);
+                    PrimitiveModule.ConfigurationBuffer[8] &= 0xff - 0x01;
                     ImageResource = "IMG_PONOFF";
                     if (PrimitiveModule.DefaultSetpointBuffer == null ||
                         PrimitiveModule.DefaultSetpointBuffer.Length != SETPOINTS_BUFFER_YEAR)
@@ -132,7 +132,7 @@ namespace PLCSketch
                 if (value)
                     PrimitiveModule.ConfigurationBuffer[8] |= 0x02;
                 else
-                    PrimitiveModule.ConfigurationBuffer[8] &= (byte)(0xff - 0x02);
+                    PrimitiveModule.ConfigurationBuffer[8] &= 0xff - 0x02;
             }
         }
         /// <summary>
@@ -257,7 +257,7 @@ namespace PLCSketch
                     eh.StartData=19;
                     em.StartData=22;
                     vh.Code = plc.Code;
-                    vh.EUCode = (byte)1;
+                    vh.EUCode = 1;
                     vh.AccessRights = HMI.AccessRights.WRITEABLE;
                     vh.Type = RalroVio.Controls.Pin.Types.INTEGER;
                     vh.Len = 1;
@@ -272,7 +272,7 @@ namespace PLCSketch
                     vh.Address = PrimitiveModule.SetpointsBufferAddress + (n * 4) + 1;
 
                     vm.Code = plc.Code;
-                    vm.EUCode = (byte)0;
+                    vm.EUCode = 0;
                     vm.AccessRights = HMI.AccessRights.WRITEABLE;
                     vm.Type = RalroVio.Controls.Pin.Types.INTEGER;
                     vm.Len = 1;
@@ -285,7 +285,7 @@ namespace PLCSketch
                     vm.Address = PrimitiveModule.SetpointsBufferAddress + (n * 4) + 0;
 
                     eh.Code = plc.Code;
-                    eh.EUCode = (byte)1;
+                    eh.EUCode = 1;
                     eh.AccessRights = HMI.AccessRights.WRITEABLE;
                     eh.Type = RalroVio.Controls.Pin.Types.INTEGER;
                     eh.Len = 1;
@@ -298,7 +298,7 @@ namespace PLCSketch
                     eh.Address = PrimitiveModule.SetpointsBufferAddress + (n * 4) + 3;
 
                     em.Code = plc.Code;
-                    em.EUCode = (byte)0;
+                    em.EUCode = 0;
                     em.AccessRights = HMI.AccessRights.WRITEABLE;
                     em.Type = RalroVio.Controls.Pin.Types.INTEGER;
                     em.Len = 1;
@@ -376,7 +376,7 @@ namespace PLCSketch
                         eh.StartData=19;
                         em.StartData=22;
                         vh.Code = plc.Code;
-                        vh.EUCode = (byte)1;
+                        vh.EUCode = 1;
                         vh.AccessRights = HMI.AccessRights.WRITEABLE;
                         vh.Type = RalroVio.Controls.Pin.Types.INTEGER;
                         vh.Len = 1;
@@ -390,7 +390,7 @@ namespace PLCSketch
                         vh.Address = PrimitiveModule.SetpointsBufferAddress + (i * 8 * 4) + (n * 4) + 1;
 
                         vm.Code = plc.Code;
-                        vm.EUCode = (byte)0;
+                        vm.EUCode = 0;
                         vm.AccessRights = HMI.AccessRights.WRITEABLE;
                         vm.Type = RalroVio.Controls.Pin.Types.INTEGER;
                         vm.Len = 1;
@@ -402,7 +402,7 @@ namespace PLCSketch
                         vm.Address = PrimitiveModule.SetpointsBufferAddress + (i * 8 * 4) + (n * 4) + 0;
 
                         eh.Code = plc.Code;
-                        eh.EUCode = (byte)1;
+                        eh.EUCode = 1;
                         eh.AccessRights = HMI.AccessRights.WRITEABLE;
                         eh.Type = RalroVio.Controls.Pin.Types.INTEGER;
                         eh.Len = 1;
@@ -414,7 +414,7 @@ namespace PLCSketch
                         eh.Address = PrimitiveModule.SetpointsBufferAddress + (i * 8 * 4) + (n * 4) + 3;
 
                         em.Code = plc.Code;
-                        em.EUCode = (byte)0;
+                        em.EUCode = 0;
                         em.AccessRights = HMI.AccessRights.WRITEABLE;
                         em.Type = RalroVio.Controls.Pin.Types.INTEGER;
                         em.Len = 1;
@@ -533,7 +533,7 @@ namespace PLCSketch
                     eh.StartData=19;
                     em.StartData=22;
                     vh.Code = plc.Code;
-                    vh.EUCode = (byte)1;
+                    vh.EUCode = 1;
                     vh.AccessRights = HMI.AccessRights.WRITEABLE;
                     vh.Type = RalroVio.Controls.Pin.Types.INTEGER;
                     vh.Len = 1;
@@ -546,7 +546,7 @@ namespace PLCSketch
                     vh.Address = PrimitiveModule.SetpointsBufferAddress + (n * 4) + 1;
 
                     vm.Code = plc.Code;
-                    vm.EUCode = (byte)0;
+                    vm.EUCode = 0;
                     vm.AccessRights = HMI.AccessRights.WRITEABLE;
                     vm.Type = RalroVio.Controls.Pin.Types.INTEGER;
                     vm.Len = 1;
@@ -559,7 +559,7 @@ namespace PLCSketch
                     vm.Address = PrimitiveModule.SetpointsBufferAddress + (n * 4) + 0;
 
                     eh.Code = plc.Code;
-                    eh.EUCode = (byte)1;
+                    eh.EUCode = 1;
                     eh.AccessRights = HMI.AccessRights.WRITEABLE;
                     eh.Type = RalroVio.Controls.Pin.Types.INTEGER;
                     eh.Len = 1;
@@ -572,7 +572,7 @@ namespace PLCSketch
                     eh.Address = PrimitiveModule.SetpointsBufferAddress + (n * 4) + 3;
 
                     em.Code = plc.Code;
-                    em.EUCode = (byte)0;
+                    em.EUCode = 0;
                     em.AccessRights = HMI.AccessRights.WRITEABLE;
                     em.Type = RalroVio.Controls.Pin.Types.INTEGER;
                     em.Len = 1;
@@ -638,7 +638,7 @@ namespace PLCSketch
                         eh.StartData=19;
                         em.StartData=22;
                         vh.Code = plc.Code;
-                        vh.EUCode = (byte)1;
+                        vh.EUCode = 1;
                         vh.AccessRights = HMI.AccessRights.WRITEABLE;
                         vh.Type = RalroVio.Controls.Pin.Types.INTEGER;
                         vh.Len = 1;
@@ -652,7 +652,7 @@ namespace PLCSketch
                         vh.Address = PrimitiveModule.SetpointsBufferAddress + (n * 8 * 4) + (i * 4) + 1;
 
                         vm.Code = plc.Code;
-                        vm.EUCode = (byte)0;
+                        vm.EUCode = 0;
                         vm.AccessRights = HMI.AccessRights.WRITEABLE;
                         vm.Type = RalroVio.Controls.Pin.Types.INTEGER;
                         vm.Len = 1;
@@ -664,7 +664,7 @@ namespace PLCSketch
                         vm.Address = PrimitiveModule.SetpointsBufferAddress + (n * 8 * 4) + (i * 4) + 0;
 
                         eh.Code = plc.Code;
-                        eh.EUCode = (byte)1;
+                        eh.EUCode = 1;
                         eh.AccessRights = HMI.AccessRights.WRITEABLE;
                         eh.Type = RalroVio.Controls.Pin.Types.INTEGER;
                         eh.Len = 1;
@@ -676,7 +676,7 @@ namespace PLCSketch
                         eh.Address = PrimitiveModule.SetpointsBufferAddress + (n * 8 * 4) + (i * 4) + 3;
 
                         em.Code = plc.Code;
-                        em.EUCode = (byte)0;
+                        em.EUCode = 0;
                         em.AccessRights = HMI.AccessRights.WRITEABLE;
                         em.Type = RalroVio.Controls.Pin.Types.INTEGER;
                         em.Len = 1;

@@ -545,7 +545,7 @@ namespace PLCSketch
                     PanelVariable start_mm = new PanelVariable();
                     PanelVariable stop_hh = new PanelVariable();
                     PanelVariable stop_mm = new PanelVariable();
-                    vnode.AccessLevel = (byte)1;                                    // Vado in modifica con m001 user livello 1
+                    vnode.AccessLevel = 1;                                    // Vado in modifica con m001 user livello 1
                     vnode.Variables.Add(start_hh);
                     vnode.Variables.Add(start_mm);
                     vnode.Variables.Add(stop_hh);
@@ -650,7 +650,7 @@ namespace PLCSketch
                     {
                         vnode = new VariablesNode();
                         vnode.VariablesCompare = 1;
-                        vnode.AccessLevel = (byte)1;                                    // Vado in modifica con m001 user livello 1
+                        vnode.AccessLevel = 1;                                    // Vado in modifica con m001 user livello 1
                         // Only the first PONOFFBands bands of each day are exported to the
                         // compiling panel.
                         if (b < PanelCompiler.CompilingPanel.PONOFFBands)

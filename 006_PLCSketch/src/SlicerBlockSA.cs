@@ -54,13 +54,13 @@ namespace PLCSketch
 				// The width codes are 0 for 8-bit, 1 for 16-bit, 2 for 32-bit, and 3 for any other
 				// type. For example, INT_16 sets byte 8 bits 5..6 to 01, which is 0x20.
 				if (value == Pin.Types.BIT_8 || value ==  Pin.Types.INT_8)
-					typeindicator = (byte)0x00;
+					typeindicator = 0x00;
 				else if (value ==  Pin.Types.INT_16 || value == Pin.Types.BIT_16)
-					typeindicator = (byte)0x01;
+					typeindicator = 0x01;
 				else if (value ==  Pin.Types.BIT_32 || value == Pin.Types.BYTE_32)
-					typeindicator = (byte)0x02;
+					typeindicator = 0x02;
 				else
-					typeindicator = (byte)0x03;
+					typeindicator = 0x03;
 				this.PrimitiveModule.ConfigurationBuffer[Pos] &= (byte)~(0x03 << Shifter);
 				this.PrimitiveModule.ConfigurationBuffer[Pos] |= (byte)(typeindicator<<Shifter);
 			}

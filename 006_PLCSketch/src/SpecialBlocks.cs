@@ -342,21 +342,21 @@ namespace PLCSketch
                 // Flag byte. Bit 0 gives the direction (0 output, 1 input), bits 5-6 the update
                 // mode, bit 3 the default output, bit 4 the default destination, bit 2 ack only
                 // and bit 7 keep the trigger. Any UpdateMode outside 0-2 is encoded as 3.
-                tmpMessageBlockI2Cbuffer[ixBuffer] = (byte)(0);
+                tmpMessageBlockI2Cbuffer[ixBuffer] = 0;
                 if (UpdateMode == 0)
-                    tmpMessageBlockI2Cbuffer[ixBuffer] |= (byte)(0x0);//always
+                    tmpMessageBlockI2Cbuffer[ixBuffer] |= 0x0;//always
                 else if (UpdateMode == 1)
-                    tmpMessageBlockI2Cbuffer[ixBuffer] |= (byte)(1 << 5);//as y
+                    tmpMessageBlockI2Cbuffer[ixBuffer] |= 1 << 5;//as y
                 else if (UpdateMode == 2)
-                    tmpMessageBlockI2Cbuffer[ixBuffer] |= (byte)(2 << 5);//on off
+                    tmpMessageBlockI2Cbuffer[ixBuffer] |= 2 << 5;//on off
                 else
-                    tmpMessageBlockI2Cbuffer[ixBuffer] |= (byte)(3 << 5);//on false/off true
+                    tmpMessageBlockI2Cbuffer[ixBuffer] |= 3 << 5;//on false/off true
 
                 if (DefaultValue)
-                    tmpMessageBlockI2Cbuffer[ixBuffer] |= (byte)(1 << 3);//default output 1
+                    tmpMessageBlockI2Cbuffer[ixBuffer] |= 1 << 3;//default output 1
 
                 if (DefaultFF)
-                    tmpMessageBlockI2Cbuffer[ixBuffer] |= (byte)(1 << 4);//default destination for unrecognized messages
+                    tmpMessageBlockI2Cbuffer[ixBuffer] |= 1 << 4;//default destination for unrecognized messages
 
                 //Slave 1 - Slave Y
                 //-----------------
@@ -386,7 +386,7 @@ namespace PLCSketch
                     //trigger bit
                     tmpMessageBlockI2Cbuffer[ixBuffer + 10] = (byte)(1 << GetPin("TRY").Bit);
                     if (!ResetTrigger)
-                        tmpMessageBlockI2Cbuffer[ixBuffer] |= (byte)(1 << 7);//don't reset after   
+                        tmpMessageBlockI2Cbuffer[ixBuffer] |= 1 << 7;//don't reset after   
                 }                
                 ixBuffer += 11;
                 I2Cmessages++;
@@ -396,19 +396,19 @@ namespace PLCSketch
             if (!GetPin("X").Hide)
             {
                 byte[] address = new byte[4];
-                tmpMessageBlockI2Cbuffer[ixBuffer] = (byte)(1);
+                tmpMessageBlockI2Cbuffer[ixBuffer] = 1;
                 if (UpdateMode == 0)
-                    tmpMessageBlockI2Cbuffer[ixBuffer] |= (byte)(0x0);//always
+                    tmpMessageBlockI2Cbuffer[ixBuffer] |= 0x0;//always
                 else if (UpdateMode == 1)
-                    tmpMessageBlockI2Cbuffer[ixBuffer] |= (byte)(1 << 5);//as y
+                    tmpMessageBlockI2Cbuffer[ixBuffer] |= 1 << 5;//as y
                 else if (UpdateMode == 2)
-                    tmpMessageBlockI2Cbuffer[ixBuffer] |= (byte)(2 << 5);//on off
+                    tmpMessageBlockI2Cbuffer[ixBuffer] |= 2 << 5;//on off
                 else
-                    tmpMessageBlockI2Cbuffer[ixBuffer] |= (byte)(3 << 5);//on false/off true
+                    tmpMessageBlockI2Cbuffer[ixBuffer] |= 3 << 5;//on false/off true
 
                 // SlaveCode 0 marks an input record as ack only.
                 if (SlaveCode == 0)
-                    tmpMessageBlockI2Cbuffer[ixBuffer] |= (byte)(1 << 2);//ack only message
+                    tmpMessageBlockI2Cbuffer[ixBuffer] |= 1 << 2;//ack only message
                 //Slave 1 - Slave Y
                 //-----------------
                 //SLSA
@@ -434,7 +434,7 @@ namespace PLCSketch
                     //trigger bit
                     tmpMessageBlockI2Cbuffer[ixBuffer + 10] = (byte)(1 << GetPin("TRX").Bit);
                     if (!ResetTrigger)
-                        tmpMessageBlockI2Cbuffer[ixBuffer] |= (byte)(1 << 7);//don't reset after   
+                        tmpMessageBlockI2Cbuffer[ixBuffer] |= 1 << 7;//don't reset after   
                 }               
                 ixBuffer += 11;
                 I2Cmessages++;
@@ -466,17 +466,17 @@ namespace PLCSketch
                 byte[] address = new byte[4];
                 // Flag value 0 marks an output record and 2 marks an input record. Bits 3 and 4
                 // carry the default output and the default destination.
-                tmpMessageBlock485buffer[ixBuffer] = (byte)(0);
+                tmpMessageBlock485buffer[ixBuffer] = 0;
                 if (DefaultValue)
-                    tmpMessageBlock485buffer[ixBuffer] |= (byte)( 1 << 3);//default output 1
+                    tmpMessageBlock485buffer[ixBuffer] |= 1 << 3;//default output 1
 
                 if (DefaultFF)
-                    tmpMessageBlock485buffer[ixBuffer] |= (byte)(1 << 4);//default destination for unrecognized messages
+                    tmpMessageBlock485buffer[ixBuffer] |= 1 << 4;//default destination for unrecognized messages
 
                 tmpMessageBlock485buffer[ixBuffer + 1] = (byte)(SlaveCode);
                 // Byte 2 is set only for eZ80. For MODBUS_RTU it stays 0.
                 if (Protocol == Protocols.eZ80)
-                    tmpMessageBlock485buffer[ixBuffer + 2] = (byte)(0x65);
+                    tmpMessageBlock485buffer[ixBuffer + 2] = 0x65;
                 
                 // Bytes 3-5 hold the low three bytes of the remote address: SrcAddress for output,
                 // DestAddress for input. Bytes 7-9 hold the local pin address.
@@ -511,13 +511,13 @@ namespace PLCSketch
                 byte[] address = new byte[4];
                 // Flag value 2 marks an input record. SlaveCode 0 also sets bit 2, which marks an
                 // ack-only message.
-                tmpMessageBlock485buffer[ixBuffer] = (byte)2;
+                tmpMessageBlock485buffer[ixBuffer] = 2;
                 if (SlaveCode == 0)
-                    tmpMessageBlock485buffer[ixBuffer] |= (byte)(1 << 2);//ack only message
+                    tmpMessageBlock485buffer[ixBuffer] |= 1 << 2;//ack only message
 
                 tmpMessageBlock485buffer[ixBuffer + 1] = (byte)SlaveCode;
                 if (Protocol == Protocols.eZ80)
-                    tmpMessageBlock485buffer[ixBuffer + 2] = (byte)(0x67);
+                    tmpMessageBlock485buffer[ixBuffer + 2] = 0x67;
 
                 address = BitConverter.GetBytes(DestAddress);
                 tmpMessageBlock485buffer[ixBuffer + 3] = address[0];

@@ -299,9 +299,9 @@ namespace PLCSketch
 			set
 			{
 				if (value == true)
-					PrimitiveModule.ConfigurationBuffer[8] |= (byte) (1 << 3);
+					PrimitiveModule.ConfigurationBuffer[8] |= 1 << 3;
 				else
-					PrimitiveModule.ConfigurationBuffer[8] &= (byte) (0xFF & ~(1 << 3));
+					PrimitiveModule.ConfigurationBuffer[8] &= 0xFF & ~(1 << 3);
 			}
 		}
 
