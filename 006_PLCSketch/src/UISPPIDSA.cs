@@ -433,7 +433,7 @@ namespace PLCSketch
 
 			string parname = "Xp";
 			double minrange = -(double)Int16.MaxValue;
-			double maxrange = (double) Int16.MaxValue;
+			double maxrange = Int16.MaxValue;
 
 			dp.SetVariableValue("Me", Convert.ToDouble(txtXp.Value));
 			// FormulaYInv turns the displayed value into a raw one. With the enthalpy unit, 12.5
@@ -460,7 +460,7 @@ namespace PLCSketch
 			parname = "Bp";
 			// Bp accepts raw values from 20 up to Int16.MaxValue.
 			minrange = 20d;
-			maxrange = (double) Int16.MaxValue;
+			maxrange = Int16.MaxValue;
 
 			dp.SetVariableValue("Me", Convert.ToDouble(txtBp.Value));
 			double bpvalue = dp.Evaluate(eu.FormulaYInv);
@@ -482,7 +482,7 @@ namespace PLCSketch
 
 			parname = "Ymin";
 			minrange = 0d;
-			maxrange = (double) UInt16.MaxValue;
+			maxrange = UInt16.MaxValue;
 
 			// Output percentages map onto the full UInt16 range: 100 % × 655.35 = 65535 raw, 50 %
 			// gives 32767.5, which Convert.ToUInt16 rounds to the nearest even integer, 32768.
@@ -502,7 +502,7 @@ namespace PLCSketch
 
 			parname = "Ymax";
 			minrange = 0d;
-			maxrange = (double) UInt16.MaxValue;
+			maxrange = UInt16.MaxValue;
 			double pidymax = Convert.ToDouble(txtYmax.Value) * 655.35d;
 			double ymax = pidymax;
 
@@ -519,7 +519,7 @@ namespace PLCSketch
 
 			parname = "Yman";
 			minrange = 0d;
-			maxrange = (double) UInt16.MaxValue;
+			maxrange = UInt16.MaxValue;
 
 			double pidyman = Convert.ToDouble(txtYman.Value) * 655.35d;
 	
@@ -552,7 +552,7 @@ namespace PLCSketch
 			{
 				parname = "Ti";
 				minrange = 20d;
-				maxrange = (double) Int16.MaxValue;
+				maxrange = Int16.MaxValue;
 
 				// Ti is entered in seconds but stored as loop cycles. For example, 10 s with a 100
 				// ms loop gives 10 / 100 × 1000 = 100 cycles. The accepted range is 20 to 32767

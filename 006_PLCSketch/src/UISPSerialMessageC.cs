@@ -601,12 +601,12 @@ namespace PLCSketch
 				{
 					// Bytes is a byte, so counts above 127 overflow and throw, e.g. 130 × 2 = 260.
 					// Counts above 255 throw in Byte.Parse.
-					Bytes = checked((byte)(Byte.Parse(txtLen.Text) * (Int16)2));
+					Bytes = checked((byte)(Byte.Parse(txtLen.Text) * 2));
 					ArrayLen = (byte)(Bytes / 2);
 				}
 				else if ((Pin.Types)cmbType.SelectedItem == Pin.Types.ArrayUns16)
 				{
-					Bytes = checked((byte)(Byte.Parse(txtLen.Text) * (Int16)2));
+					Bytes = checked((byte)(Byte.Parse(txtLen.Text) * 2));
 					ArrayLen = (byte)(Bytes / 2);
 				}
 				else

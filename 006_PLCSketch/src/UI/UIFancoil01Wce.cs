@@ -55,25 +55,25 @@ namespace PLCSketch.UI
             double PLCCycle = Math.Max((int)(this.m_block.PLCCycle()), 2); // [ms]
 
             // Loop
-            cmbTloop.AddItem((int)(  20-1), string.Format("{0:##0.00} s", 1 * PLCCycle * (  20-0) / 1000.0));
+            cmbTloop.AddItem(  20-1, string.Format("{0:##0.00} s", 1 * PLCCycle * (  20-0) / 1000.0));
             // Each item's value is the cycle count minus one, and its label is the full count
             // times the PLC cycle. With a 10 ms cycle, item 24 reads 25 × 10 / 1000 = "0.25 s".
-            cmbTloop.AddItem((int)(  25-1), string.Format("{0:##0.00} s", 1 * PLCCycle * (  25-0) / 1000.0));
-            cmbTloop.AddItem((int)(  30-1), string.Format("{0:##0.00} s", 1 * PLCCycle * (  30-0) / 1000.0));
-            cmbTloop.AddItem((int)(  40-1), string.Format("{0:##0.00} s", 1 * PLCCycle * (  40-0) / 1000.0));
-            cmbTloop.AddItem((int)(  50-1), string.Format("{0:##0.00} s", 1 * PLCCycle * (  50-0) / 1000.0));
-            cmbTloop.AddItem((int)( 100-1), string.Format("{0:##0.00} s", 1 * PLCCycle * ( 100-0) / 1000.0));
-            cmbTloop.AddItem((int)( 200-1), string.Format("{0:##0.00} s", 1 * PLCCycle * ( 200-0) / 1000.0));
-            cmbTloop.AddItem((int)( 500-1), string.Format("{0:##0.00} s", 1 * PLCCycle * ( 500-0) / 1000.0));
-            cmbTloop.AddItem((int)(1000-1), string.Format("{0:##0.00} s", 1 * PLCCycle * (1000-0) / 1000.0));
-            cmbTloop.AddItem((int)(2000-1), string.Format("{0:##0.00} s", 1 * PLCCycle * (2000-0) / 1000.0));
-            cmbTloop.AddItem((int)(3000-1), string.Format("{0:##0.00} s", 1 * PLCCycle * (3000-0) / 1000.0));
-            cmbTloop.AddItem((int)(5000-1), string.Format("{0:##0.00} s", 1 * PLCCycle * (5000-0) / 1000.0));
+            cmbTloop.AddItem(  25-1, string.Format("{0:##0.00} s", 1 * PLCCycle * (  25-0) / 1000.0));
+            cmbTloop.AddItem(  30-1, string.Format("{0:##0.00} s", 1 * PLCCycle * (  30-0) / 1000.0));
+            cmbTloop.AddItem(  40-1, string.Format("{0:##0.00} s", 1 * PLCCycle * (  40-0) / 1000.0));
+            cmbTloop.AddItem(  50-1, string.Format("{0:##0.00} s", 1 * PLCCycle * (  50-0) / 1000.0));
+            cmbTloop.AddItem( 100-1, string.Format("{0:##0.00} s", 1 * PLCCycle * ( 100-0) / 1000.0));
+            cmbTloop.AddItem( 200-1, string.Format("{0:##0.00} s", 1 * PLCCycle * ( 200-0) / 1000.0));
+            cmbTloop.AddItem( 500-1, string.Format("{0:##0.00} s", 1 * PLCCycle * ( 500-0) / 1000.0));
+            cmbTloop.AddItem(1000-1, string.Format("{0:##0.00} s", 1 * PLCCycle * (1000-0) / 1000.0));
+            cmbTloop.AddItem(2000-1, string.Format("{0:##0.00} s", 1 * PLCCycle * (2000-0) / 1000.0));
+            cmbTloop.AddItem(3000-1, string.Format("{0:##0.00} s", 1 * PLCCycle * (3000-0) / 1000.0));
+            cmbTloop.AddItem(5000-1, string.Format("{0:##0.00} s", 1 * PLCCycle * (5000-0) / 1000.0));
             // Labelled in whole minutes: with a 10 ms cycle, 6000 cycles are 60 s, shown as "1
             // min".
-            cmbTloop.AddItem((int)(6000-1), string.Format("{0:##0} min", 1 * PLCCycle * (6000-0) / 60000.0));
-            cmbTloop.AddItem((int)(12000-1), string.Format("{0:##0} min", 1 * PLCCycle * (12000-0) / 60000.0));
-            cmbTloop.AddItem((int)(30000-1), string.Format("{0:##0} min", 1 * PLCCycle * (30000-0) / 60000.0));
+            cmbTloop.AddItem(6000-1, string.Format("{0:##0} min", 1 * PLCCycle * (6000-0) / 60000.0));
+            cmbTloop.AddItem(12000-1, string.Format("{0:##0} min", 1 * PLCCycle * (12000-0) / 60000.0));
+            cmbTloop.AddItem(30000-1, string.Format("{0:##0} min", 1 * PLCCycle * (30000-0) / 60000.0));
             // Cast to int to match the boxed item values, which use the same cycles-minus-one
             // form.
             cmbTloop.SelectedItem = (int)m_block.LoopCycles;

@@ -180,7 +180,7 @@ namespace PLCSketch.UI
 				if (e.Node.TreeView.SelectedNode==e.Node)
 				{
 					Tpen.Color=Color.Black;
-					Tpen.Width=(float)2;
+					Tpen.Width=2;
 					backbrush.Color=Color.FromArgb(150,230,230,230);
 					e.Graphics.FillRectangle(backbrush,Rect.Location.X+3,Rect.Y,
 						imlNodeExt.Images[0].Width,imlNodeExt.Images[0].Height+1);
@@ -253,7 +253,7 @@ namespace PLCSketch.UI
 			//Nodo Selezionato
 			if (e.Node.TreeView.SelectedNode==e.Node)
 			{
-				Tpen.Width=(float)2;
+				Tpen.Width=2;
 				Tpen.Color=Color.Black;
 				e.Graphics.DrawRectangle(Tpen,txtreccnt);
 				backbrush.Color=Color.FromArgb(150,230,230,230);

@@ -511,7 +511,7 @@ namespace PLCSketch.UI
 					System.Windows.Forms.ListViewItem.ListViewSubItem Module = new System.Windows.Forms.ListViewItem.ListViewSubItem();
 					// Bit 0 of byte 1 is the I2C read/write bit (1 = read). The remaining seven
 					// bits, byte 1 >> 1, are the device address shown and matched below.
-					if((msg[1] &(byte)1)==(byte)1)
+					if((msg[1] &1)==1)
 						Module.Text = "Read (I2C)";
 					else
 						Module.Text = "Write (I2C)";
@@ -528,7 +528,7 @@ namespace PLCSketch.UI
 					Module.Text = string.Format("{0:X6}H",System.BitConverter.ToUInt32( ExchangeAdd,0));
 					// When bit 1 of byte 0 is set, a second 24-bit address from bytes 6..8 is
 					// appended after a slash.
-					if((msg[0] &(byte)2)==(byte)2)
+					if((msg[0] &2)==2)
 					{
 						ExchangeAdd[0] = msg[6];
 						ExchangeAdd[1] = msg[7];
