@@ -37,8 +37,8 @@ namespace PLCSketch.UI {
 			cmbEY.AddItem(false, App.Resources.GetString("STRING_BLOCK_PID_EIY0"));
 			cmbEY.AddItem(true, App.Resources.GetString("STRING_BLOCK_PID_EIYMIN"));
 
-			cmbXp.AddItem((object)false, App.Resources.GetString("STRING_BLOCK_PID_XPSIDE"));  
-			cmbXp.AddItem((object)true, App.Resources.GetString("STRING_BLOCK_PID_XPCENTRAL"));  
+			cmbXp.AddItem(false, App.Resources.GetString("STRING_BLOCK_PID_XPSIDE"));  
+			cmbXp.AddItem(true, App.Resources.GetString("STRING_BLOCK_PID_XPCENTRAL"));  
 
 			int i, maxTime = Math.Max((int)m_block.PLCCycle(), 2);
 			
@@ -48,7 +48,7 @@ namespace PLCSketch.UI {
 			for( i =1 ; i <= 15 ; i++ ) {
 			  cmbTloop.AddItem(i, String.Format("{0:##0} ms", i * 100));
 			}
-			cmbTloop.SelectedItem = (object)m_block.Loops;
+			cmbTloop.SelectedItem = m_block.Loops;
 			
 			cmbEY.SelectedItem = m_block.EY;
 			cmbXp.SelectedItem = m_block.CentralXp;
@@ -392,7 +392,7 @@ namespace PLCSketch.UI {
 			cmbType.Enabled = !pX.Connected && !pY.Connected;
 
 			// This runs after the list is filled, so the current type is among the items.
-			cmbType.SelectedItem = (object)m_block.Type;
+			cmbType.SelectedItem = m_block.Type;
 		}
 		/// <summary>
 		/// Clean up any resources being used.

@@ -29,17 +29,17 @@ public class UIAnalogSwitchSA : UICodeBlockBase
   {
     this.m_block = block;
     this.InitializeComponent();
-    this.cmbDevType.AddItem((object) 0, App.Resources.GetString("STRING_ANALOHSWITCH_21"));
-    this.cmbDevType.AddItem((object) 1, App.Resources.GetString("STRING_ANALOHSWITCH_12"));
+    this.cmbDevType.AddItem(0, App.Resources.GetString("STRING_ANALOHSWITCH_21"));
+    this.cmbDevType.AddItem(1, App.Resources.GetString("STRING_ANALOHSWITCH_12"));
     // Layout is 0 when every R_8s bit is set in the stored type, otherwise 1.
     if ((this.m_block.Type & AnalogSwitchBlockSA.Types.R_8s) == AnalogSwitchBlockSA.Types.R_8s)
-      this.cmbDevType.SelectedItem = (object) 0;
+      this.cmbDevType.SelectedItem = 0;
     else
-      this.cmbDevType.SelectedItem = (object) 1;
+      this.cmbDevType.SelectedItem = 1;
     // Subscribed only after the initial layout is set, then run once directly; a null sender makes
     // the handler start from the block's stored type.
     this.cmbDevType.SelectIndexChanged += new SelectBox.SelectIndexChangedDelegate(this.cmbDevType_SelectIndexChanged);
-    this.cmbDevType_SelectIndexChanged((object) null, (EventArgs) null);
+    this.cmbDevType_SelectIndexChanged(null, null);
     Pin pin1 = this.m_block.GetPin("A");
     Pin pin2 = this.m_block.GetPin("B");
     Pin pin3 = this.m_block.GetPin("C");
@@ -146,31 +146,31 @@ public class UIAnalogSwitchSA : UICodeBlockBase
     if ((int) this.cmbDevType.SelectedItem == 0)
     {
       this.cmbType.Clear();
-      this.cmbDevType.SelectedItem = (object) 0;
-      this.cmbType.AddItem((object) AnalogSwitchBlockSA.Types.SW_AB_C_8u, "Byte");
-      this.cmbType.AddItem((object) AnalogSwitchBlockSA.Types.SW_AB_C_8s, "Signed Byte");
-      this.cmbType.AddItem((object) AnalogSwitchBlockSA.Types.SW_AB_C_16u, "Unsigned Short");
-      this.cmbType.AddItem((object) AnalogSwitchBlockSA.Types.SW_AB_C_16s, "Short");
+      this.cmbDevType.SelectedItem = 0;
+      this.cmbType.AddItem(AnalogSwitchBlockSA.Types.SW_AB_C_8u, "Byte");
+      this.cmbType.AddItem(AnalogSwitchBlockSA.Types.SW_AB_C_8s, "Signed Byte");
+      this.cmbType.AddItem(AnalogSwitchBlockSA.Types.SW_AB_C_16u, "Unsigned Short");
+      this.cmbType.AddItem(AnalogSwitchBlockSA.Types.SW_AB_C_16s, "Short");
       // A type from the other layout keeps its TYPE_Mask data-type bits and gets R_8s, so the data
       // type survives a layout switch.
       if ((selectedItem & AnalogSwitchBlockSA.Types.R_1s) == AnalogSwitchBlockSA.Types.R_1s)
-        this.cmbType.SelectedItem = (object) ((selectedItem & AnalogSwitchBlockSA.Types.TYPE_Mask) | AnalogSwitchBlockSA.Types.R_8s);
+        this.cmbType.SelectedItem = (selectedItem & AnalogSwitchBlockSA.Types.TYPE_Mask) | AnalogSwitchBlockSA.Types.R_8s;
       else
-        this.cmbType.SelectedItem = (object) selectedItem;
+        this.cmbType.SelectedItem = selectedItem;
     }
     else
     {
       this.cmbType.Clear();
-      this.cmbDevType.SelectedItem = (object) 1;
-      this.cmbType.AddItem((object) AnalogSwitchBlockSA.Types.SW_A_BC_8u, "Byte");
-      this.cmbType.AddItem((object) AnalogSwitchBlockSA.Types.SW_A_BC_8s, "Signed Byte");
-      this.cmbType.AddItem((object) AnalogSwitchBlockSA.Types.SW_A_BC_16u, "Unsigned Short");
-      this.cmbType.AddItem((object) AnalogSwitchBlockSA.Types.SW_A_BC_16s, "Short");
+      this.cmbDevType.SelectedItem = 1;
+      this.cmbType.AddItem(AnalogSwitchBlockSA.Types.SW_A_BC_8u, "Byte");
+      this.cmbType.AddItem(AnalogSwitchBlockSA.Types.SW_A_BC_8s, "Signed Byte");
+      this.cmbType.AddItem(AnalogSwitchBlockSA.Types.SW_A_BC_16u, "Unsigned Short");
+      this.cmbType.AddItem(AnalogSwitchBlockSA.Types.SW_A_BC_16s, "Short");
       // The same carry-over in the other direction, with R_1s_BC as the layout bits.
       if ((selectedItem & AnalogSwitchBlockSA.Types.R_8s) == AnalogSwitchBlockSA.Types.R_8s)
-        this.cmbType.SelectedItem = (object) ((selectedItem & AnalogSwitchBlockSA.Types.TYPE_Mask) | AnalogSwitchBlockSA.Types.R_1s_BC);
+        this.cmbType.SelectedItem = (selectedItem & AnalogSwitchBlockSA.Types.TYPE_Mask) | AnalogSwitchBlockSA.Types.R_1s_BC;
       else
-        this.cmbType.SelectedItem = (object) selectedItem;
+        this.cmbType.SelectedItem = selectedItem;
     }
   }
 }

@@ -32,42 +32,42 @@ public class UIPromoterSA : UICodeBlockBase
     // classes leaves the list empty.
     if (block is MoveBlockSA)
     {
-      this.cmbType.AddItem((object) PromoterBlockSA.Types.MOVE_8u_8u, "Byte");
-      this.cmbType.AddItem((object) PromoterBlockSA.Types.MOVE_8s_8s, "Signed Byte");
-      this.cmbType.AddItem((object) PromoterBlockSA.Types.MOVE_16u_16u, "Unsigned Short");
-      this.cmbType.AddItem((object) PromoterBlockSA.Types.MOVE_16s_16s, "Short");
+      this.cmbType.AddItem(PromoterBlockSA.Types.MOVE_8u_8u, "Byte");
+      this.cmbType.AddItem(PromoterBlockSA.Types.MOVE_8s_8s, "Signed Byte");
+      this.cmbType.AddItem(PromoterBlockSA.Types.MOVE_16u_16u, "Unsigned Short");
+      this.cmbType.AddItem(PromoterBlockSA.Types.MOVE_16s_16s, "Short");
       this.Text = App.Resources.GetString("STRING_MOVE");
     }
     else if (block is ChangeBlockSA)
     {
-      this.cmbType.AddItem((object) PromoterBlockSA.Types.CHANGE_8s_8s, "Signed Byte");
-      this.cmbType.AddItem((object) PromoterBlockSA.Types.CHANGE_16s_16s, "Short");
+      this.cmbType.AddItem(PromoterBlockSA.Types.CHANGE_8s_8s, "Signed Byte");
+      this.cmbType.AddItem(PromoterBlockSA.Types.CHANGE_16s_16s, "Short");
       this.Text = App.Resources.GetString("STRING_CHANGESIGN");
     }
     else if (block is ABSBlockSA)
     {
-      this.cmbType.AddItem((object) PromoterBlockSA.Types.ABS_8s_8s, "Signed Byte");
-      this.cmbType.AddItem((object) PromoterBlockSA.Types.ABS_16s_16s, "Short");
+      this.cmbType.AddItem(PromoterBlockSA.Types.ABS_8s_8s, "Signed Byte");
+      this.cmbType.AddItem(PromoterBlockSA.Types.ABS_16s_16s, "Short");
       this.Text = App.Resources.GetString("STRING_ABSVALUE");
     }
     else if (block is InvertBlockSA)
     {
-      this.cmbType.AddItem((object) PromoterBlockSA.Types.INVERT_8u_8u, "Byte");
-      this.cmbType.AddItem((object) PromoterBlockSA.Types.INVERT_8s_8s, "Signed Byte");
-      this.cmbType.AddItem((object) PromoterBlockSA.Types.INVERT_16u_16u, "Unsigned Short");
-      this.cmbType.AddItem((object) PromoterBlockSA.Types.INVERT_16s_16s, "Short");
+      this.cmbType.AddItem(PromoterBlockSA.Types.INVERT_8u_8u, "Byte");
+      this.cmbType.AddItem(PromoterBlockSA.Types.INVERT_8s_8s, "Signed Byte");
+      this.cmbType.AddItem(PromoterBlockSA.Types.INVERT_16u_16u, "Unsigned Short");
+      this.cmbType.AddItem(PromoterBlockSA.Types.INVERT_16s_16s, "Short");
       this.Text = App.Resources.GetString("STRING_INVERT");
     }
     else if (block is PromoBlockSA)
     {
-      this.cmbType.AddItem((object) PromoterBlock.Types.MOVE_8s_8u, "Signed Byte -> Byte");
-      this.cmbType.AddItem((object) PromoterBlock.Types.MOVE_8u_8s, "Byte -> Signed Byte");
-      this.cmbType.AddItem((object) PromoterBlock.Types.MOVE_16s_16u, "Short -> Unsigned Short");
-      this.cmbType.AddItem((object) PromoterBlock.Types.MOVE_16u_16s, "Unsigned Short -> Short");
-      this.cmbType.AddItem((object) PromoterBlockSA.Types.PROMOTE_8u_16u, "Byte -> Unsigned Short");
-      this.cmbType.AddItem((object) PromoterBlockSA.Types.PROMOTE_8s_16s, "Signed Byte -> Short");
-      this.cmbType.AddItem((object) PromoterBlockSA.Types.PROMOTE_16s_8s, "Short -> Signed Byte");
-      this.cmbType.AddItem((object) PromoterBlockSA.Types.PROMOTE_16u_8u, "Unsigned Short -> Byte");
+      this.cmbType.AddItem(PromoterBlock.Types.MOVE_8s_8u, "Signed Byte -> Byte");
+      this.cmbType.AddItem(PromoterBlock.Types.MOVE_8u_8s, "Byte -> Signed Byte");
+      this.cmbType.AddItem(PromoterBlock.Types.MOVE_16s_16u, "Short -> Unsigned Short");
+      this.cmbType.AddItem(PromoterBlock.Types.MOVE_16u_16s, "Unsigned Short -> Short");
+      this.cmbType.AddItem(PromoterBlockSA.Types.PROMOTE_8u_16u, "Byte -> Unsigned Short");
+      this.cmbType.AddItem(PromoterBlockSA.Types.PROMOTE_8s_16s, "Signed Byte -> Short");
+      this.cmbType.AddItem(PromoterBlockSA.Types.PROMOTE_16s_8s, "Short -> Signed Byte");
+      this.cmbType.AddItem(PromoterBlockSA.Types.PROMOTE_16u_8u, "Unsigned Short -> Byte");
       this.Text = App.Resources.GetString("STRING_CHANGETYPE");
     }
     Pin pin1 = this.m_block.GetPin("X");
@@ -76,7 +76,7 @@ public class UIPromoterSA : UICodeBlockBase
     this.cmbType.Enabled = !pin1.Connected && !pin2.Connected;
     // This must come after the list is filled, so that the block's current type is among the
     // items.
-    this.cmbType.SelectedItem = (object) this.m_block.Type;
+    this.cmbType.SelectedItem = this.m_block.Type;
   }
 
   protected override void Dispose(bool disposing)

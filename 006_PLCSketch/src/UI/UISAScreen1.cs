@@ -306,8 +306,8 @@ namespace PLCSketch.UI
             chkModifyState2.Checked = block.ModifyS2;
 
             // V2Min and V2Max are edited as text and converted back on OK.
-            txtMinV2.Value = (object)block.V2Min;
-            txtMaxV2.Value = (object)block.V2Max;
+            txtMinV2.Value = block.V2Min;
+            txtMaxV2.Value = block.V2Max;
             
 
             // This first Recalc applies the per-type enable rules and builds the preview strings
