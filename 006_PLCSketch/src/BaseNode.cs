@@ -382,7 +382,7 @@ namespace PLCSketch
         /// </summary>
         public static void Panel_SetSubCode(ref long hmiid, byte newvalue)
         {
-            hmiid = (hmiid & 0xffffffffffff00L) | (long)(newvalue);
+            hmiid = (hmiid & 0xffffffffffff00L) | newvalue;
         }
 
         public static string CreateDisplayString(string strname, string str, DisplayViewTypes parentviewtype)

@@ -245,7 +245,7 @@ namespace PLCSketch
                     // data 01 02 gives 0xAD.
                     int checksum = 0xAA;
                     for (int i = 0; i < bytes; i++)
-                        checksum += (int)test[i];
+                        checksum += test[i];
 
                     if (test[test.Length - 1] == (byte)checksum)
                     {

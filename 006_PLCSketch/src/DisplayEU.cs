@@ -190,7 +190,7 @@ namespace PLCSketch
 
                         MaxPossibleLeftShifts = 0; MinPossibleLeftShifts = 0; MaxLeftShifts = 0; MinLeftShifts = 0; 
 
-                        while ((System.Math.Abs(Factor * (double)(Max) * ShiftLeft) < 2147483647) && MaxPossibleLeftShifts < 8)
+                        while ((System.Math.Abs(Factor * Max * ShiftLeft) < 2147483647) && MaxPossibleLeftShifts < 8)
                         {
                             ShiftLeft = ShiftLeft * 10;
                             MaxPossibleLeftShifts++;
@@ -198,7 +198,7 @@ namespace PLCSketch
                         MaxPossibleLeftShifts--;
                         ShiftLeft = 1;
 
-                        while ((System.Math.Abs(Factor * (double)(Min) * ShiftLeft) < 2147483647) && MinPossibleLeftShifts < 8)
+                        while ((System.Math.Abs(Factor * Min * ShiftLeft) < 2147483647) && MinPossibleLeftShifts < 8)
                         {
                             ShiftLeft = ShiftLeft * 10;
                             MinPossibleLeftShifts++;
@@ -207,7 +207,7 @@ namespace PLCSketch
 
                         ShiftLeft = 1;
 
-                        while ((System.Math.Abs(Factor * (double)(Max) * ShiftLeft + Offset * ShiftLeft) < 2147483647) && MaxLeftShifts < 8)
+                        while ((System.Math.Abs(Factor * Max * ShiftLeft + Offset * ShiftLeft) < 2147483647) && MaxLeftShifts < 8)
                         {
                             ShiftLeft = ShiftLeft * 10;
                             MaxLeftShifts++;
@@ -216,7 +216,7 @@ namespace PLCSketch
 
                         ShiftLeft = 1;
 
-                        while ((System.Math.Abs(Factor * (double)(Min) * ShiftLeft + Offset * ShiftLeft) < 2147483647) && MinLeftShifts < 8)
+                        while ((System.Math.Abs(Factor * Min * ShiftLeft + Offset * ShiftLeft) < 2147483647) && MinLeftShifts < 8)
                         {
                             ShiftLeft = ShiftLeft * 10;
                             MinLeftShifts++;
@@ -252,7 +252,7 @@ namespace PLCSketch
 
                         MaxPossibleLeftShifts = 0; MinPossibleLeftShifts = 0; MaxLeftShifts = 0; MinLeftShifts = 0;
 
-                        while ((Factor * (double)(uMax) * ShiftLeft < 4294967295) && MaxPossibleLeftShifts < 8)
+                        while ((Factor * uMax * ShiftLeft < 4294967295) && MaxPossibleLeftShifts < 8)
                         {
                             ShiftLeft = ShiftLeft * 10;
                             MaxPossibleLeftShifts++;
@@ -260,7 +260,7 @@ namespace PLCSketch
                         MaxPossibleLeftShifts--;
                         ShiftLeft = 1;
 
-                        while ((Factor * (double)(uMin) * ShiftLeft < 4294967295) && MinPossibleLeftShifts < 8)
+                        while ((Factor * uMin * ShiftLeft < 4294967295) && MinPossibleLeftShifts < 8)
                         {
                             ShiftLeft = ShiftLeft * 10;
                             MinPossibleLeftShifts++;
@@ -269,7 +269,7 @@ namespace PLCSketch
 
                         ShiftLeft = 1;
 
-                        while ((Factor * (double)(uMax) * ShiftLeft + Offset * ShiftLeft < 4294967295) && MaxLeftShifts < 8)
+                        while ((Factor * uMax * ShiftLeft + Offset * ShiftLeft < 4294967295) && MaxLeftShifts < 8)
                         {
                             ShiftLeft = ShiftLeft * 10;
                             MaxLeftShifts++;
@@ -278,7 +278,7 @@ namespace PLCSketch
 
                         ShiftLeft = 1;
 
-                        while ((Factor * (double)(uMin) * ShiftLeft + Offset * ShiftLeft < 4294967295) && MinLeftShifts < 8)
+                        while ((Factor * uMin * ShiftLeft + Offset * ShiftLeft < 4294967295) && MinLeftShifts < 8)
                         {
                             ShiftLeft = ShiftLeft * 10;
                             MinLeftShifts++;

@@ -148,7 +148,7 @@ namespace PLCSketch
 		{
 			// The mask keeps bits 8-55 and zeroes the subcode and the top byte, so a value set
 			// above bit 55 is lost here.
-			hmiid = (hmiid & 0x00ffffffffffff00) | (long)newvalue;		// cancello la parte subcode e la metto con il nuovo valore
+			hmiid = (hmiid & 0x00ffffffffffff00) | newvalue;		// cancello la parte subcode e la metto con il nuovo valore
 		}
 
 		public virtual bool IsExportable()

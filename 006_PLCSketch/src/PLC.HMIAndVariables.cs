@@ -568,7 +568,7 @@ namespace PLCSketch
             {
                 FileStream fileStream = new FileStream(filename, FileMode.OpenOrCreate, FileAccess.ReadWrite);
                 byte[] bytes = new byte[fileStream.Length];
-                fileStream.Read(bytes, 0, (int)bytes.Length);
+                fileStream.Read(bytes, 0, bytes.Length);
                 fileStream.Close();
                 MemoryStream memoryStream = new MemoryStream(bytes);
                 BinarySerializer serializer = new BinarySerializer();

@@ -781,7 +781,7 @@ namespace PLCSketch
         /// </summary>
         public double CalcTotalTimeByQuantum(int quantumtime)
         {
-            return ((((double) quantumtime) / 1500.0) * 250.0);
+            return ((quantumtime / 1500.0) * 250.0);
         }
 
         /// <summary>
@@ -791,7 +791,7 @@ namespace PLCSketch
         {
             double num = 200000000.0;
             double num2 = 1.25;
-            return (((((double) cycles) / num) * num2) * 1E+07);
+            return (((cycles / num) * num2) * 1E+07);
         }
 
         /// <summary>

@@ -43,7 +43,7 @@ namespace PLCSketch
                 }
                 // After two failed reads on the same CPU code, later blocks for that CPU are not
                 // read and are marked failed without contacting it.
-                if (errcount < 2 && App.Channel.ReadMemory((byte)update.Code, update.StartAddress, (int)update.Len, ref update.Buffer))
+                if (errcount < 2 && App.Channel.ReadMemory((byte)update.Code, update.StartAddress, update.Len, ref update.Buffer))
                     update.Result = true;
                 else
                 {

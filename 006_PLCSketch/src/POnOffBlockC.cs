@@ -95,7 +95,7 @@ namespace PLCSketch
 				string [] bands;
 				// The low nibble is cleared first so the high nibble, which holds the festivity
 				// count, survives the update.
-				PrimitiveModule.ConfigurationBuffer [1] = (byte)((int)PrimitiveModule.ConfigurationBuffer [1] & ~0x0F);
+				PrimitiveModule.ConfigurationBuffer [1] = (byte)(PrimitiveModule.ConfigurationBuffer [1] & ~0x0F);
 				PrimitiveModule.ConfigurationBuffer [1] |= (byte)((value - 1) & 0x0F);
 				// Pins Y1..Y{MaxBands} must already exist, because GetPin is called for every
 				// index up to MaxBands and not only up to the new count.

@@ -1227,7 +1227,7 @@ namespace PLCSketch
 					editBuffer[6] = (byte)CompilerSettings.SharedAreaSlotSize;
 
 					//  + IT'S THE DESTINATION OFFSET IN A PLC THAT LOOK FOR A SPECIFIC ADRESS e.g 0x100 if port 1, 0x200 if port 2, 0x264 if port 3, etc.
-					b = BitConverter.GetBytes(mastersharedaddress + ((int)v.Source - this.CompilerSettings.SharedAreaFirstPLC + 1 + 1) * this.CompilerSettings.SharedAreaSlotSize);
+					b = BitConverter.GetBytes(mastersharedaddress + (v.Source - this.CompilerSettings.SharedAreaFirstPLC + 1 + 1) * this.CompilerSettings.SharedAreaSlotSize);
 					editBuffer[7] = b[0];						//OFFSET SHARED AREA READ FROM CPU PORT1
 					editBuffer[8] = b[1];						//IN THIS SAMPLE WILL BE AN ADRESS $200
 					editBuffer[9] = b[2];						//TO READ FROM DESIGNED PLC

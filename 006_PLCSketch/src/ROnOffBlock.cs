@@ -520,7 +520,7 @@ namespace PLCSketch
 
 			loopMs = Math.Max((int)PLCCycle(),2);
 		
-			loopMs = loopMs * ((int)Cycles+1);
+			loopMs = loopMs * (Cycles+1);
 			
 			return loopMs;
 		}

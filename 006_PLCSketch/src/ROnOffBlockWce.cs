@@ -200,7 +200,7 @@ namespace PLCSketch
                 // The mask holds a single set bit, 1 shifted by the pin's bit number, so bit 3
                 // stores 0x08. A bit number of 0 stores 0x01, not zero. Shifts of 8 or more drop
                 // out of the byte cast and store 0.
-                PrimitiveModule.ConfigurationBuffer[36] = (byte) ( 1 << (int) value );
+                PrimitiveModule.ConfigurationBuffer[36] = (byte) ( 1 << value );
             }
         }
 
@@ -234,7 +234,7 @@ namespace PLCSketch
         {
             set
             {
-                PrimitiveModule.ConfigurationBuffer[55] = (byte) ( 1 << (int) value );
+                PrimitiveModule.ConfigurationBuffer[55] = (byte) ( 1 << value );
             }
         }
 
@@ -255,7 +255,7 @@ namespace PLCSketch
         {
             set
             {
-                PrimitiveModule.ConfigurationBuffer[60] = (byte) ( 1 << (int) value );
+                PrimitiveModule.ConfigurationBuffer[60] = (byte) ( 1 << value );
             }
         }
 
@@ -276,7 +276,7 @@ namespace PLCSketch
         {
             set
             {
-                PrimitiveModule.ConfigurationBuffer[65] = (byte) ( 1 << (int) value );
+                PrimitiveModule.ConfigurationBuffer[65] = (byte) ( 1 << value );
             }
         }
 
@@ -297,7 +297,7 @@ namespace PLCSketch
         {
             set
             {
-                PrimitiveModule.ConfigurationBuffer[70] = (byte) ( 1 << (int) value );
+                PrimitiveModule.ConfigurationBuffer[70] = (byte) ( 1 << value );
             }
         }
 
@@ -344,7 +344,7 @@ namespace PLCSketch
         {
             set
             {
-                PrimitiveModule.ConfigurationBuffer[41] = (byte) ( 1 << (int) value );
+                PrimitiveModule.ConfigurationBuffer[41] = (byte) ( 1 << value );
             }
         }
 
@@ -365,7 +365,7 @@ namespace PLCSketch
         {
             set
             {
-                PrimitiveModule.ConfigurationBuffer[50] = (byte) ( 1 << (int) value );
+                PrimitiveModule.ConfigurationBuffer[50] = (byte) ( 1 << value );
             }
         }
 

@@ -444,7 +444,7 @@ namespace PLCSketch
 					if (pin.Address.Length>=3 && pin.Address.Substring(0,3)=="VI.")
 					{
 						Console.WriteLine(pin.Address);
-						Console.WriteLine((int)pin.Bit);
+						Console.WriteLine(pin.Bit);
 						// The start index "VI".Length+1 skips the prefix and its separator.
 						offset=pin.Address.Substring("VI".Length+1,pin.Address.Length-"VI".Length-1);
 						// VI offsets are read as hexadecimal, so "VI.1A" gives 26. Other areas

@@ -159,10 +159,10 @@ namespace PLCSketch
 					case 1:
 						// Types 1 and 2 expect a boxed byte, which is widened to short before
 						// copying one byte.
-						buf = BitConverter.GetBytes((short)(byte)value);
+						buf = BitConverter.GetBytes((byte)value);
 						break;
 					case 2:
-						buf = BitConverter.GetBytes((short)(byte)value);
+						buf = BitConverter.GetBytes((byte)value);
 						break;
 					case 3:
 						buf = BitConverter.GetBytes((short)value);
