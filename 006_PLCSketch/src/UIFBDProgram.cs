@@ -1395,7 +1395,7 @@ namespace PLCSketch
 			}
 			if(block is SharedVariableBlock)
 			{
-				UIVariable m = new UIVariable((VariableBlock)(SharedVariableBlock)block, m_program);
+				UIVariable m = new UIVariable((SharedVariableBlock)block, m_program);
 				m.ShowDialog(this);
 				UpdateSelectionRectangle();
 				return;

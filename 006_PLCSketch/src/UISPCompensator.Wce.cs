@@ -100,7 +100,7 @@ namespace PLCSketch {
 				foreach (EU eu in App.EUs)	{
 					// No break, so when several EUs share the block's range, m_euX ends up as the
 					// last of them.
-					if (eu.Range == (EU.Ranges) m_block.EURangeX) m_euX = eu;
+					if (eu.Range == m_block.EURangeX) m_euX = eu;
 					if (!hashX.Contains(eu.Range))	{
 						cmbEUX.AddItem(eu.Range, eu.GetRangeDescription());
 						hashX.Add(eu.Range, eu);
@@ -109,7 +109,7 @@ namespace PLCSketch {
 				// If the stored range cannot be selected, the first application EU becomes the X
 				// unit.
 				try	{
-					cmbEUX.SelectedItem = (EU.Ranges)m_block.EURangeX;
+					cmbEUX.SelectedItem = m_block.EURangeX;
 				}
 				catch	{
 					m_euX = (EU) App.EUs[0];
@@ -128,7 +128,7 @@ namespace PLCSketch {
 				m_euNumber.MinXValue = 0;
 				m_euNumber.MaxXValue = 10;
 				cmbEUX.AddItem(m_euNumber.Range, m_euNumber.GetRangeDescription());
-				if (m_euNumber.Range == (EU.Ranges) m_block.EURangeX) m_euX = m_euNumber;
+				if (m_euNumber.Range == m_block.EURangeX) m_euX = m_euNumber;
 
 				// Maps raw 0..65535 to 0..100 %. Raw 32767 shows as 32767 / 655.35 = 49.999, i.e.
 				// "50.00". An entry of 50 % gives 50 × 655.35 = 32767.5 before it is stored.
@@ -147,7 +147,7 @@ namespace PLCSketch {
 				cmbEUX.AddItem(m_euPercentual.Range, m_euPercentual.GetRangeDescription());
 				
 				try	{
-					cmbEUX.SelectedItem = (EU.Ranges)m_block.EURangeX;
+					cmbEUX.SelectedItem = m_block.EURangeX;
 				}
 				catch	{
 					m_euX = m_euNumber;
@@ -162,14 +162,14 @@ namespace PLCSketch {
 
 			if (m_block.GetPin("Y").Type == Pin.Types.DIGITAL)	{
 				foreach (EU eu in App.EUs)	{
-					if (eu.Range == (EU.Ranges) m_block.EURangeY) m_euY = eu;
+					if (eu.Range == m_block.EURangeY) m_euY = eu;
 					if (!hashY.Contains(eu.Range))	{
 						cmbEUY.AddItem(eu.Range, eu.GetRangeDescription());
 						hashY.Add(eu.Range, eu);
 					}
 				}
 				try	{
-					cmbEUY.SelectedItem = (EU.Ranges)m_block.EURangeY;
+					cmbEUY.SelectedItem = m_block.EURangeY;
 				}
 				catch	{
 					m_euY = (EU) App.EUs[0];
@@ -188,7 +188,7 @@ namespace PLCSketch {
 				m_euNumber.MinXValue = 0;
 				m_euNumber.MaxXValue = 10;
 				cmbEUY.AddItem(m_euNumber.Range, m_euNumber.GetRangeDescription());
-				if (m_euNumber.Range == (EU.Ranges) m_block.EURangeY) m_euY = m_euNumber;
+				if (m_euNumber.Range == m_block.EURangeY) m_euY = m_euNumber;
 				m_euPercentual = new EU();
 				m_euPercentual.Range = EU.Ranges.VPERCENTUAL;
 				m_euPercentual.ID = 10003;
@@ -199,7 +199,7 @@ namespace PLCSketch {
 				cmbEUY.AddItem(m_euPercentual.Range, m_euPercentual.GetRangeDescription());
 
 				try	{
-					cmbEUY.SelectedItem = (EU.Ranges)m_block.EURangeY;
+					cmbEUY.SelectedItem = m_block.EURangeY;
 				}
 				catch	{
 					m_euY = m_euNumber;

@@ -557,7 +557,7 @@ namespace PLCSketch
 				// Ti is entered in seconds but stored as loop cycles. For example, 10 s with a 100
 				// ms loop gives 10 / 100 × 1000 = 100 cycles. The accepted range is 20 to 32767
 				// cycles.
-				double result = Convert.ToDouble(txtTi.Value) / (double)m_block.PIDLoopMilliseconds() * 1000d;
+				double result = Convert.ToDouble(txtTi.Value) / m_block.PIDLoopMilliseconds() * 1000d;
 
 				if( (result >= minrange) && (result <= maxrange))
 				{
@@ -567,8 +567,8 @@ namespace PLCSketch
 				{
 					// The cycle limits are converted back to seconds for the message. With a 100
 					// ms loop, 20 cycles is 2 s.
-					double min = minrange * (double)m_block.PIDLoopMilliseconds() / 1000d;
-					double max = (double)maxrange * (double)m_block.PIDLoopMilliseconds() / 1000d;
+					double min = minrange * m_block.PIDLoopMilliseconds() / 1000d;
+					double max = (double)maxrange * m_block.PIDLoopMilliseconds() / 1000d;
 					MessageBox.Show(string.Format(App.Resources.GetString("MESSAGE_DEFAULTSETPOINT_SP_OUTOFRANGE"), parname, min.ToString() + " s", max.ToString() + " s"), App.Resources.GetString("MESSAGE_CAPTION_DEFAULTSETPOINT"), MessageBoxButtons.OK, MessageBoxIcon.Error);
 					txtTi.Focus();
 					return;

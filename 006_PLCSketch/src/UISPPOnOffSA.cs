@@ -51,10 +51,10 @@ namespace PLCSketch
 				Band band = new Band();
 				for (int j=0;j<program.Days;j++)
 				{
-					band.StartTime[j].Hours = (short)program.StartTime[j, i].Hours;
-					band.StartTime[j].Minutes = (short)program.StartTime[j, i].Minutes;
-					band.StopTime[j].Hours = (short)program.StopTime[j, i].Hours;
-					band.StopTime[j].Minutes = (short)program.StopTime[j, i].Minutes;
+					band.StartTime[j].Hours = program.StartTime[j, i].Hours;
+					band.StartTime[j].Minutes = program.StartTime[j, i].Minutes;
+					band.StopTime[j].Hours = program.StopTime[j, i].Hours;
+					band.StopTime[j].Minutes = program.StopTime[j, i].Minutes;
 				}
 				command.Add(band);
 			}

@@ -115,7 +115,7 @@ namespace PLCSketch
 			get
 			{
 				int x = 2;
-				return (int)Buffer[x] + ((int)Buffer[x + 1] << 8) + ((int)Buffer[x + 2] << 16);
+				return Buffer[x] + (Buffer[x + 1] << 8) + (Buffer[x + 2] << 16);
 			}
 			set
 			{
@@ -134,7 +134,7 @@ namespace PLCSketch
 			get
 			{
 				int x = 6;
-				return (int)Buffer[x] + ((int)Buffer[x + 1] << 8);
+				return Buffer[x] + (Buffer[x + 1] << 8);
 			}
 			set
 			{

@@ -213,10 +213,10 @@ namespace PLCSketch.UI
                                 // before fitting, so the fit is against the mapped value, not the
                                 // raw sample.
                                 xi[j] = (double)m_samples[i, j] *
-                                    (double)((ADCSetting)m_adctotune[i]).Ca + ((ADCSetting)m_adctotune[i]).Cb;
-                                sumd += m_measuredvalues[i, j] * (double)xi[j];
-                                sumx += (double)xi[j];
-                                sumxx += (double)xi[j] * (double)xi[j];
+                                    ((ADCSetting)m_adctotune[i]).Ca + ((ADCSetting)m_adctotune[i]).Cb;
+                                sumd += m_measuredvalues[i, j] * xi[j];
+                                sumx += xi[j];
+                                sumxx += xi[j] * xi[j];
                                 sumxd += m_measuredvalues[i, j];
                             }
                             // Least-squares fit of measured value y against reference x. Here sumd

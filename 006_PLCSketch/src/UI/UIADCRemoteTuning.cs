@@ -163,11 +163,11 @@ namespace PLCSketch.UI
 							{
 								// Each reference is passed through the setting's Ca/Cb before
 								// fitting, so the fit relates raw readings to scaled references.
-								rVal[iMS] = (double)m_samples[iAD,iMS]*(double)((ADCSetting)m_adctotune[iAD]).Ca+((ADCSetting)m_adctotune[iAD]).Cb;
-								a+=((double)m_measuredvalues[iAD,iMS]*(double)rVal[iMS]);
-								c+=(double)rVal[iMS];
-								d+=((double)rVal[iMS]*(double)rVal[iMS]);
-								f+=(double)m_measuredvalues[iAD,iMS];
+								rVal[iMS] = (double)m_samples[iAD,iMS]*((ADCSetting)m_adctotune[iAD]).Ca+((ADCSetting)m_adctotune[iAD]).Cb;
+								a+=(m_measuredvalues[iAD,iMS]*rVal[iMS]);
+								c+=rVal[iMS];
+								d+=(rVal[iMS]*rVal[iMS]);
+								f+=m_measuredvalues[iAD,iMS];
 							}
 							// Least-squares fit of measured = m*reference + q, with a = Σxy, c =
 							// Σx, d = Σx², f = Σy. For references 0 and 1000 read as 10 and 1010,

@@ -177,9 +177,9 @@ namespace PLCSketch.UI
 							{
 								// The x value is the reference sample passed through the input's
 								// current Ca and Cb coefficients.
-								calculatedvalues[count] = (double)m_samples[adc, count] * (double)((ADCSetting)m_adctotune[adc]).Ca + (double)((ADCSetting)m_adctotune[adc]).Cb;
+								calculatedvalues[count] = (double)m_samples[adc, count] * ((ADCSetting)m_adctotune[adc]).Ca + ((ADCSetting)m_adctotune[adc]).Cb;
 								
-								sum1 = sum1 + ((double)m_measuredvalues[adc, count] * calculatedvalues[count]);
+								sum1 = sum1 + (m_measuredvalues[adc, count] * calculatedvalues[count]);
 								sum2 = sum2 + calculatedvalues[count];
 								sum4 = sum4 + calculatedvalues[count] * calculatedvalues[count];
 								Media_x = Media_x + m_measuredvalues[adc, count];
@@ -475,7 +475,7 @@ namespace PLCSketch.UI
                         tmp[1] = output[i*2+1];
                         // BitConverter follows the host byte order, which is little-endian on
                         // usual Windows hosts, so output[i*2] is the low byte.
-                        values[i] += (double)BitConverter.ToUInt16(tmp,0);
+                        values[i] += BitConverter.ToUInt16(tmp,0);
                     }
                     System.Threading.Thread.Sleep(100);
                 }

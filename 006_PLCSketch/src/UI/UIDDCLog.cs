@@ -237,8 +237,8 @@ namespace PLCSketch.UI
 								// The alarm number selects byte and bit of the EV variables. For
 								// example, 19 gives EV.2.3. If no variable has that name, the raw
 								// number is shown.
-								int index1 = (int)entry.parameters1 / 8;
-								int index2 = (int )entry.parameters1 % 8;
+								int index1 = entry.parameters1 / 8;
+								int index2 = entry.parameters1 % 8;
 								Variable v=m_plc.GetVariableByName(string.Format("EV.{0}.{1}",index1,index2));
 								msg=string.Format("Allarme - {0}",v!=null?v.Remark:entry.parameters1.ToString());
 								// Alarm 63 (EV.7.7) also shows parameters2 as eight hex digits in
@@ -250,8 +250,8 @@ namespace PLCSketch.UI
 								image=2;
 								break;
 							case 101: // Reset Allarme
-								index1 = (int)entry.parameters1 / 8;
-								index2 = (int )entry.parameters1 % 8;
+								index1 = entry.parameters1 / 8;
+								index2 = entry.parameters1 % 8;
 								v=m_plc.GetVariableByName(string.Format("EV.{0}.{1}",index1,index2));
 								msg=string.Format("Allarme Rientrato - {0}",v!=null?v.Remark:entry.parameters1.ToString());
 								if (entry.parameters1==63)

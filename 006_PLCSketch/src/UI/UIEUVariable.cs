@@ -473,8 +473,8 @@ namespace PLCSketch.UI
 		{
 			// The defaults are shown in the boxes and stored on the variable only on OK. Only
 			// the low byte of the type value indexes the default tables.
-			txtMin.Value=(double)RalroVio.Controls.Pin.MinValues[(int)(m_variable.Type)&0xFF];
-			txtMax.Value=(double)RalroVio.Controls.Pin.MaxValues[(int)(m_variable.Type)&0xFF];
+			txtMin.Value=RalroVio.Controls.Pin.MinValues[(int)(m_variable.Type)&0xFF];
+			txtMax.Value=RalroVio.Controls.Pin.MaxValues[(int)(m_variable.Type)&0xFF];
 		}
 	}
 }

@@ -54,30 +54,30 @@ namespace PLCSketch.UI
 			int t1 = Math.Max((int)m_block.PLCCycle(), 2);
 
 			cmbTloop.AddItem(0, string.Format("{0:##0} ms", (double)t1));						
-			cmbTloop.AddItem(1, string.Format("{0:##0} ms", (double)t1 * 2.0));
-			cmbTloop.AddItem(3, string.Format("{0:##0} ms", (double)t1 * 4.0));
-			cmbTloop.AddItem(4, string.Format("{0:##0} ms", (double)t1 * 5.0));
-			cmbTloop.AddItem(9, string.Format("{0:##0} ms", (double)t1 * 10.0));
-			cmbTloop.AddItem(14, string.Format("{0:##0} ms", (double)t1 * 15.0));
+			cmbTloop.AddItem(1, string.Format("{0:##0} ms", t1 * 2.0));
+			cmbTloop.AddItem(3, string.Format("{0:##0} ms", t1 * 4.0));
+			cmbTloop.AddItem(4, string.Format("{0:##0} ms", t1 * 5.0));
+			cmbTloop.AddItem(9, string.Format("{0:##0} ms", t1 * 10.0));
+			cmbTloop.AddItem(14, string.Format("{0:##0} ms", t1 * 15.0));
 			// From 20 cycles up the label is in seconds. With t1 = 10, key 19 is 200 ms and shows
 			// "0.20 s".
-			cmbTloop.AddItem(19, string.Format("{0:##0.00} s", (double)t1 * 20.0 / 1000.0));
-			cmbTloop.AddItem(24, string.Format("{0:##0.00} s", (double)t1 * 25.0 / 1000.0));
-			cmbTloop.AddItem(29, string.Format("{0:##0.00} s", (double)t1 * 30.0 / 1000.0));
-			cmbTloop.AddItem(39, string.Format("{0:##0.00} s", (double)t1 * 40.0 / 1000.0));
-			cmbTloop.AddItem(49, string.Format("{0:##0.00} s", (double)t1 * 50.0 / 1000.0));
-			cmbTloop.AddItem(99, string.Format("{0:##0.00} s", (double)t1 * 100.0 / 1000.0));
-			cmbTloop.AddItem(199, string.Format("{0:##0.00} s", (double)t1 * 200.0 / 1000.0));
-			cmbTloop.AddItem(499, string.Format("{0:##0.00} s", (double)t1 * 500.0 / 1000.0));
-			cmbTloop.AddItem(999, string.Format("{0:##0.00} s", (double)t1 * 1000.0 / 1000.0));
-			cmbTloop.AddItem(1999, string.Format("{0:##0.00} s", (double)t1 * 2000.0 / 1000.0));
-			cmbTloop.AddItem(2999, string.Format("{0:##0.00} s", (double)t1 * 3000.0 / 1000.0));
-			cmbTloop.AddItem(4999, string.Format("{0:##0.00} s", (double)t1 * 5000.0 / 1000.0));
+			cmbTloop.AddItem(19, string.Format("{0:##0.00} s", t1 * 20.0 / 1000.0));
+			cmbTloop.AddItem(24, string.Format("{0:##0.00} s", t1 * 25.0 / 1000.0));
+			cmbTloop.AddItem(29, string.Format("{0:##0.00} s", t1 * 30.0 / 1000.0));
+			cmbTloop.AddItem(39, string.Format("{0:##0.00} s", t1 * 40.0 / 1000.0));
+			cmbTloop.AddItem(49, string.Format("{0:##0.00} s", t1 * 50.0 / 1000.0));
+			cmbTloop.AddItem(99, string.Format("{0:##0.00} s", t1 * 100.0 / 1000.0));
+			cmbTloop.AddItem(199, string.Format("{0:##0.00} s", t1 * 200.0 / 1000.0));
+			cmbTloop.AddItem(499, string.Format("{0:##0.00} s", t1 * 500.0 / 1000.0));
+			cmbTloop.AddItem(999, string.Format("{0:##0.00} s", t1 * 1000.0 / 1000.0));
+			cmbTloop.AddItem(1999, string.Format("{0:##0.00} s", t1 * 2000.0 / 1000.0));
+			cmbTloop.AddItem(2999, string.Format("{0:##0.00} s", t1 * 3000.0 / 1000.0));
+			cmbTloop.AddItem(4999, string.Format("{0:##0.00} s", t1 * 5000.0 / 1000.0));
 			// From 6000 cycles up the label is in whole minutes. With t1 = 10, key 5999 shows "1
 			// min".
-			cmbTloop.AddItem(5999, string.Format("{0:##0} min", (double)t1 * 6000.0 / 60000.0));
-			cmbTloop.AddItem(11999, string.Format("{0:##0} min", (double)t1 * 12000.0 / 60000.0));
-			cmbTloop.AddItem(29999, string.Format("{0:##0} min", (double)t1 * 30000.0 / 60000.0));
+			cmbTloop.AddItem(5999, string.Format("{0:##0} min", t1 * 6000.0 / 60000.0));
+			cmbTloop.AddItem(11999, string.Format("{0:##0} min", t1 * 12000.0 / 60000.0));
+			cmbTloop.AddItem(29999, string.Format("{0:##0} min", t1 * 30000.0 / 60000.0));
 
 			cmbTloop.SelectedItem = (int)m_block.LoopCycles;
 

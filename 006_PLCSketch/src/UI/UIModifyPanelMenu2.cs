@@ -745,7 +745,7 @@ using PLCSketch.Properties;
         SuspendLayout();
         foreach ( BaseNode node in subnodes )
         {
-          TreeNode treenode = new TreeNode( node.Name , (int)node.NodeType , (int)node.NodeType );
+          TreeNode treenode = new TreeNode( node.Name , node.NodeType , node.NodeType );
           if ( insertindex == -1 )
           {
             nodes.Add( treenode );
@@ -788,7 +788,7 @@ using PLCSketch.Properties;
       SuspendLayout();
       foreach ( BaseNode node in subnodes )
       {
-          TreeNode treenode = new TreeNode( node.Name , (int)node.NodeType , (int)node.NodeType );
+          TreeNode treenode = new TreeNode( node.Name , node.NodeType , node.NodeType );
           if ( insertindex == -1 )
           {
             nodes.Add( treenode );
@@ -831,7 +831,7 @@ using PLCSketch.Properties;
 
     private TreeNode AddNodeToTree( TreeNodeCollection nodes , BaseNode node , int insertindex )
     {
-      TreeNode treenode = new TreeNode( node.Name , (int)node.NodeType , (int)node.NodeType );
+      TreeNode treenode = new TreeNode( node.Name , node.NodeType , node.NodeType );
       if ( insertindex == -1 )
       {
         nodes.Add( treenode );

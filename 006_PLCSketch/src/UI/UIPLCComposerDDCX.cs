@@ -888,7 +888,7 @@ namespace PLCSketch.UI
         // stops below 0.2 (about 0.1 at least). Float steps make the bounds approximate.
         if (graphPLC.scale <= 1.2f)
         {
-            graphPLC.scale = (float)(graphPLC.scale + .1f);
+            graphPLC.scale = graphPLC.scale + .1f;
         }
         graphPLC.Invalidate();
     }
@@ -897,7 +897,7 @@ namespace PLCSketch.UI
     {
         if (graphPLC.scale >= 0.2f)
         {
-            graphPLC.scale = (float)(graphPLC.scale - .1f);
+            graphPLC.scale = graphPLC.scale - .1f;
         }
         graphPLC.Invalidate();
     }

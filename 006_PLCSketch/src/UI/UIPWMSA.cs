@@ -76,7 +76,7 @@ namespace PLCSketch.UI
                 calcDivisor = PWMBlockSA.CalcDivisor(divisor);
                 // This is (1 - divisor * calcDivisor / 65535) * 100; for example divisor 100 with
                 // calcDivisor 655 gives about 0.053.
-                percDutyActual = (1 - (double)divisor / (65535.0 / (double)calcDivisor)) * 100;
+                percDutyActual = (1 - divisor / (65535.0 / calcDivisor)) * 100;
                 if (cycles > 0 && cycles <= 50000 && percDutyActual >= 0 && percDutyActual <= 1 && calcDivisor >= 2 && calcDivisor < MAX_DIVISOR)
                 {
                     // Each entry shows step length and divisor + 1; a 10 s period with divisor 20
@@ -90,7 +90,7 @@ namespace PLCSketch.UI
                 divisor = k;
                 cycles = PWMBlockSA.CalcCycle((double)cmbT.SelectedItem, divisor, m_block.PLCCycle());
                 calcDivisor = PWMBlockSA.CalcDivisor(divisor);
-                percDutyActual = (1 - (double)divisor / (65535.0 / (double)calcDivisor)) * 100;
+                percDutyActual = (1 - divisor / (65535.0 / calcDivisor)) * 100;
                 if (cycles > 0 && cycles <= 50000 && percDutyActual >= 0 && percDutyActual <= 1 && calcDivisor >= 2 && calcDivisor < MAX_DIVISOR)
                 {
                     if (cycles == Math.Floor(cycles))
@@ -102,7 +102,7 @@ namespace PLCSketch.UI
                 divisor = k;
                 cycles = PWMBlockSA.CalcCycle((double)cmbT.SelectedItem, divisor, m_block.PLCCycle());
                 calcDivisor = PWMBlockSA.CalcDivisor(divisor);
-                percDutyActual = (1 - (double)divisor / (65535.0 / (double)calcDivisor)) * 100;
+                percDutyActual = (1 - divisor / (65535.0 / calcDivisor)) * 100;
                 if (cycles > 0 && cycles <= 50000 && percDutyActual >= 0 && percDutyActual <= 1 && calcDivisor >= 2 && calcDivisor < MAX_DIVISOR)
                 {
                     if (cycles == Math.Floor(cycles))
@@ -114,7 +114,7 @@ namespace PLCSketch.UI
                 divisor = k;
                 cycles = PWMBlockSA.CalcCycle((double)cmbT.SelectedItem, divisor, m_block.PLCCycle());
                 calcDivisor = PWMBlockSA.CalcDivisor(divisor);
-                percDutyActual = (1 - (double)divisor / (65535.0 / (double)calcDivisor)) * 100;
+                percDutyActual = (1 - divisor / (65535.0 / calcDivisor)) * 100;
                 if (cycles > 0 && cycles <= 50000 && percDutyActual >= 0 && percDutyActual <= 1 && calcDivisor >= 2 && calcDivisor < MAX_DIVISOR)
                 {
                     if (cycles == Math.Floor(cycles))

@@ -958,7 +958,7 @@ namespace PLCSketch.UI
 			}
 			// Enumeration values run consecutively from the minimum: a minimum of 0 with 3 texts
 			// gives a maximum of 2.
-			txtMax.Value = (double)txtMin.Value + (double)lstEnumStrings.Items.Count - 1;
+			txtMax.Value = (double)txtMin.Value + lstEnumStrings.Items.Count - 1;
 		}
 
 
@@ -969,7 +969,7 @@ namespace PLCSketch.UI
 			if (CreateEnumString().Length < 23)
 			{
 				lstEnumStrings.Items.Add("en" + (lstEnumStrings.Items.Count + 1).ToString());
-				txtMax.Value = (double)txtMin.Value + (double)lstEnumStrings.Items.Count - 1;
+				txtMax.Value = (double)txtMin.Value + lstEnumStrings.Items.Count - 1;
 				SelectedVariable.EnumStrings = CreateEnumString();
 			}
 			else
@@ -1033,7 +1033,7 @@ namespace PLCSketch.UI
 					lstEnumStrings.Items.Remove(lstEnumStrings.SelectedItem);
 					SelectedVariable.EnumStrings = CreateEnumString();
 				}
-				txtMax.Value = (double)txtMin.Value + (double)lstEnumStrings.Items.Count - 1;
+				txtMax.Value = (double)txtMin.Value + lstEnumStrings.Items.Count - 1;
 			}
 		}
 

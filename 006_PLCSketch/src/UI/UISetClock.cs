@@ -56,12 +56,12 @@ namespace PLCSketch.UI {
             // Impostare i valori iniziali per data e ora
             DateTime a = DateTime.Now;
             this.m_now = a;
-            this.txtDD.Value = (long)a.Day;
-            this.txtMM.Value = (long)a.Month;
-            this.txtYY.Value = (long)(a.Year % 100);
-            this.txtHH.Value = (long)a.Hour;
-            this.txtMin.Value = (long)a.Minute;
-            this.txtss.Value = (long)a.Second;
+            this.txtDD.Value = a.Day;
+            this.txtMM.Value = a.Month;
+            this.txtYY.Value = a.Year % 100;
+            this.txtHH.Value = a.Hour;
+            this.txtMin.Value = a.Minute;
+            this.txtss.Value = a.Second;
             this.txtDD.LostFocus += txt_LostFocus;
             this.txtMM.LostFocus += txt_LostFocus;
             this.txtYY.LostFocus += txt_LostFocus;
@@ -328,22 +328,22 @@ namespace PLCSketch.UI {
             // A focused field, or one whose Tag is set, is left as it is, so typing is not
             // overwritten.
             if (!this.txtDD.Focused && (this.txtDD.Tag == null)) {
-                this.txtDD.Value = (long)this.m_now.Day;
+                this.txtDD.Value = this.m_now.Day;
             }
             if (!this.txtMM.Focused && (this.txtMM.Tag == null)) {
-                this.txtMM.Value = (long)this.m_now.Month;
+                this.txtMM.Value = this.m_now.Month;
             }
             if (!this.txtYY.Focused && (this.txtYY.Tag == null)) {
-                this.txtYY.Value = (long)(this.m_now.Year % 100);
+                this.txtYY.Value = this.m_now.Year % 100;
             }
             if (!this.txtHH.Focused && (this.txtHH.Tag == null)) {
-                this.txtHH.Value = (long)this.m_now.Hour;
+                this.txtHH.Value = this.m_now.Hour;
             }
             if (!this.txtMin.Focused && (this.txtMin.Tag == null)) {
-                this.txtMin.Value = (long)this.m_now.Minute;
+                this.txtMin.Value = this.m_now.Minute;
             }
             if (!this.txtss.Focused && (this.txtss.Tag == null)) {
-                this.txtss.Value = (long)this.m_now.Second;
+                this.txtss.Value = this.m_now.Second;
             }
         }
     }

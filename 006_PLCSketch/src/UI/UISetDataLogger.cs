@@ -865,7 +865,7 @@ namespace PLCSketch.UI
 				desc.Formula = pin.Formula;
 				// Digits sets the decimal places, for example Digits 2 gives "{0:0.00}". With
 				// Digits 0 the format is "{0:0.}".
-				desc.Format  = "{0:0." + new String ('0', (int) pin.Digits) + "}";
+				desc.Format  = "{0:0." + new String ('0', pin.Digits) + "}";
 				desc.EU      = pin.EU;
 				desc.Type    = Pin.TypeName(pin.Type);
 				// Override se selezionato
@@ -892,7 +892,7 @@ namespace PLCSketch.UI
 				RalroVio.Controls.Pin   pin = m_block.GetPin ("X2");
 				desc.Name    = pin.Text;
 				desc.Formula = pin.Formula;
-				desc.Format  = "{0:0." + new String ('0', (int) pin.Digits) + "}";
+				desc.Format  = "{0:0." + new String ('0', pin.Digits) + "}";
 				desc.EU      = pin.EU;
 				desc.Type    = Pin.TypeName(pin.Type);
 				// Override se selezionato
@@ -917,7 +917,7 @@ namespace PLCSketch.UI
 				RalroVio.Controls.Pin   pin = m_block.GetPin ("X3");
 				desc.Name    = pin.Text;
 				desc.Formula = pin.Formula;
-				desc.Format  = "{0:0." + new String ('0', (int) pin.Digits) + "}";
+				desc.Format  = "{0:0." + new String ('0', pin.Digits) + "}";
 				desc.EU      = pin.EU;
 				desc.Type    = Pin.TypeName(pin.Type);
 				// Override se selezionato
@@ -942,7 +942,7 @@ namespace PLCSketch.UI
 				RalroVio.Controls.Pin   pin = m_block.GetPin ("X4");
 				desc.Name    = pin.Text;
 				desc.Formula = pin.Formula;
-				desc.Format  = "{0:0." + new String ('0', (int) pin.Digits) + "}";
+				desc.Format  = "{0:0." + new String ('0', pin.Digits) + "}";
 				desc.EU      = pin.EU;
 				desc.Type    = Pin.TypeName(pin.Type);
 				// Override se selezionato
@@ -967,7 +967,7 @@ namespace PLCSketch.UI
 				RalroVio.Controls.Pin   pin = m_block.GetPin ("X5");
 				desc.Name    = pin.Text;
 				desc.Formula = pin.Formula;
-				desc.Format  = "{0:0." + new String ('0', (int) pin.Digits) + "}";
+				desc.Format  = "{0:0." + new String ('0', pin.Digits) + "}";
 				desc.EU      = pin.EU;
 				desc.Type    = Pin.TypeName(pin.Type);
 				// Override se selezionato

@@ -673,7 +673,7 @@ namespace PLCSketch.UI
 
               // eu = (val - Cb) / Ca. These are double divisions, so Ca equal to 0 gives Infinity
               // or NaN instead of an exception.
-              double eu = (double)val / (double)adc.Ca - (double)adc.Cb / (double)adc.Ca;
+              double eu = (double)val / adc.Ca - (double)adc.Cb / adc.Ca;
 
               item.SubItems[6].Text = string.Format(EU.GetXFormat(adc.Type), eu) + " " + adc.UMSample + string.Format(" ({0})", val) + string.Format(" ({0})", val / 16);
               item.SubItems[6].ForeColor = System.Drawing.Color.Black;
