@@ -163,7 +163,7 @@ Public Class ServerEngine
       Client.Refused = False
       RaiseEvent ClientDisconnected(Client)
     Else
-      If Not Connection.Socket.Client Is Nothing AndAlso Connection.Socket.Client.Connected Then
+      If Not Connection.Socket Is Nothing AndAlso Not Connection.Socket.Client Is Nothing AndAlso Connection.Socket.Client.Connected Then
         Client = New Network.Client
         Client.Connection = Connection
         Client.CurrentUserName = "Intruder"
