@@ -605,9 +605,12 @@ Label_01:
     Public Shared Sub SaveSecurity()
         ' FileMode.Create truncates the existing security file before writing.
         Dim myStreamWriter As New FileStream(ClientConfiguration.DataServerPath & FileResources.FileName(FileResources.FileNames.SecurityFile), FileMode.Create)
-        Dim XmlUserSerializer As New BinarySecuritySerializer()
-        XmlUserSerializer.Serialize(myStreamWriter, Security)
-        myStreamWriter.Close()
+        Try
+            Dim XmlUserSerializer As New BinarySecuritySerializer()
+            XmlUserSerializer.Serialize(myStreamWriter, Security)
+        Finally
+            myStreamWriter.Close()
+        End Try
     End Sub
     '
     Public Shared Function DeleteLogin(ByVal username As String) As Windows.Forms.DialogResult
@@ -853,6 +856,7 @@ Label_01:
         'Add the tag for thi page into the OPCClient
         'Verify if the counter need to be resetted
         OPCLocker.AcquireWriterLock(-1)
+        Try
         ' Client handles restart from 0 once the counter passes 100000. The check runs once per
         ' call, not once per tag.
         If j > 100000 Then j = 0
@@ -922,7 +926,9 @@ Label_01:
                 End If
             End If
         Next
-        OPCLocker.ReleaseWriterLock()
+        Finally
+            OPCLocker.ReleaseWriterLock()
+        End Try
     End Sub
     Private Shared Sub OPCServerShutDown(ByVal reason As String)
         'The OPCserver catch a shutdown, try to reconnect
@@ -1209,7 +1215,7 @@ Label_01:
 
             mystreamreader = New FileStream(SystemStructure.System.ConfigurationFileByName(OpenSystem.Name), FileMode.Open, FileAccess.Read, FileShare.Read)
             Dim bytesof1(mystreamreader.Length - 1) As Byte
-            mystreamreader.Read(bytesof1, 0, mystreamreader.Length - 1)
+            mystreamreader.Read(bytesof1, 0, mystreamreader.Length)
 
             'Save the file into a copy
             mystreamwriter = New FileStream(Application.StartupPath() & "\" & OpenSystem.Name & "Copy", FileMode.Create, FileAccess.Write, FileShare.Read)
@@ -1218,7 +1224,7 @@ Label_01:
 
             mystreamwriter = New FileStream(Application.StartupPath() & "\" & OpenSystem.Name & "Copy", FileMode.Open)
             Dim bytesof2(mystreamwriter.Length - 1) As Byte
-            mystreamwriter.Read(bytesof2, 0, mystreamwriter.Length - 1)
+            mystreamwriter.Read(bytesof2, 0, mystreamwriter.Length)
             mystreamwriter.Close()
             'Delete the file
             Dim info As New FileInfo(Application.StartupPath() & "\" & OpenSystem.Name & "Copy")
@@ -1414,6 +1420,9 @@ Label_01:
         Catch ex As UnauthorizedAccessException
             Throw ex
         Finally
+            If mystream IsNot Nothing Then
+                mystream.Close()
+            End If
         End Try
     End Sub
     Public Shared Function MoveSystem(ByVal oldname As String, ByVal newname As String) As Boolean
@@ -1436,9 +1445,12 @@ Label_01:
             ' The name is changed only around SaveSystem: the file is written under the new name,
             ' and the open system keeps its old name afterwards.
             mOpenSystem.Name = newname
-            SaveSystem()
-            'Riassegno il vecchio nome
-            mOpenSystem.Name = oldname
+            Try
+                SaveSystem()
+            Finally
+                'Riassegno il vecchio nome
+                mOpenSystem.Name = oldname
+            End Try
             Return True
         Else
             Return False
@@ -1489,9 +1501,12 @@ Label_01:
     End Sub
     Public Shared Sub SaveClientConfiguration()
         Dim mystream As New FileStream(FileResources.FileName(FileResources.FileNames.ClientConfigurationFile), FileMode.Create, FileAccess.Write, FileShare.Read)
-        Dim XmlUserSerializer As New XmlClientConfigurationSerializer
-        XmlUserSerializer.Serialize(mystream, ClientConfiguration)
-        mystream.Close()
+        Try
+            Dim XmlUserSerializer As New XmlClientConfigurationSerializer
+            XmlUserSerializer.Serialize(mystream, ClientConfiguration)
+        Finally
+            mystream.Close()
+        End Try
     End Sub
     Private Shared Sub CreateDefaultClientConfigurationFile()
         ClientConfiguration = New ClientConfiguration
@@ -1520,13 +1535,13 @@ Label_01:
 
 #Region "Icon"
 
-    'Here there is a bug if the item on the source list has the same name but other type
     Public Shared Sub AddIconDropped(ByRef IconDragDrop As SystemStructure.IconDragAndDrop, ByVal UIPage As UserInterfaces.UIPage, ByVal x As Integer, ByVal y As Integer)
         Dim tag As SystemStructure.Tag
         Dim tagselected As SystemStructure.Tag
         Dim tags As SystemStructure.Tags = IconDragDrop.Tags
         Dim icon As SystemStructure.Icon = IconDragDrop.Icon
         Dim tagname As String
+        Dim renamed As New Hashtable
         For Each tagname In icon.SourceTags
             tag = tags(tagname)
             If tag IsNot Nothing Then
@@ -1550,9 +1565,13 @@ Label_01:
                         End While
                         'Aggiungo al tag ad alla pagina
                         OpenSystem.Tags.Add(tag)
+                        renamed(tagname2) = tag.Name
                     End If
                 End If
             End If
+        Next
+        For i As Integer = 0 To icon.SourceTags.Count - 1
+            If renamed.Contains(icon.SourceTags(i)) Then icon.SourceTags(i) = renamed(icon.SourceTags(i))
         Next
         icon.Location.X = x
         icon.Location.Y = y
