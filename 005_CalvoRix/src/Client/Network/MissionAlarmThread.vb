@@ -92,6 +92,7 @@ Public Class MissionAlarmThread : Inherits CalvoRix.Common.Threading.PollingThre
 
         ' The missions writer lock is held for the whole cycle and released only at the end.
         mMissionsLocker.AcquireWriterLock(-1)
+        Try
 
         For Each m As CalvoRix.Common.Network.ClientMission In mMissions
             'controllo che non sia tempo di update
@@ -177,6 +178,7 @@ Public Class MissionAlarmThread : Inherits CalvoRix.Common.Threading.PollingThre
                         mMessagesLocker.ReleaseWriterLock()
                         m.InvokeOkCallBack()
                         mMessagesLocker.AcquireWriterLock(-1)
+                        Exit For
                     End If
                 Next
 
@@ -341,7 +343,10 @@ Public Class MissionAlarmThread : Inherits CalvoRix.Common.Threading.PollingThre
 
             End If
         Next
-        mMissionsLocker.ReleaseWriterLock()
+        Finally
+            If mMessagesLocker.IsWriterLockHeld Then mMessagesLocker.ReleaseWriterLock()
+            mMissionsLocker.ReleaseWriterLock()
+        End Try
 
 
     End Sub
