@@ -82,6 +82,7 @@ Public Class MissionThread
         'Questa procedura può essere utilizzata nel caso in cui un errore ha pressuposto un blocco delle richieste
         'All'interno della coda delle missions. 
         mMissionsLocker.AcquireWriterLock(-1)
+        mBlockOthersMissions = False
         mMissions.Clear()
         mReadBufferMissions.Clear()         'Lui resta internamente 
         mPendingReadBufferMissions.Clear()  'Lui resta internamente 
@@ -102,6 +103,7 @@ Public Class MissionThread
         'Si svuota la lista dei buffer da leggere e si blocca l'accesso alle missions.
         mReadBufferMissions.Clear()
         mMissionsLocker.AcquireWriterLock(-1)
+        Try
 
         '========================================================================================='
         '  OPERAZIONE DI ELIMINAZIONE DELLE MISSION CHE SONO IN TIMEOUT E OPERAZIONE DI REFRESH  '
@@ -153,12 +155,14 @@ Public Class MissionThread
                 ' Any non-polling mission, answered or not, is removed once 25000 ms have passed
                 ' since RequestTime. Timing out also lifts the send block.
                 If Difference > TIMEOUTMISSION Then
-                    Mission.InvokeTimeOutCallBack()
-                    mBlockOthersMissions = False
                     Mission.ToGarbage = True
-                    Mission.Invalid = True
-                    Mission.UpdateData = True
-                    Mission.TimeOfResponse = Now
+                    mBlockOthersMissions = False
+                    If Not Mission.Responsed OrElse Mission.Invalid Then
+                        Mission.InvokeTimeOutCallBack()
+                        Mission.Invalid = True
+                        Mission.UpdateData = True
+                        Mission.TimeOfResponse = Now
+                    End If
                 End If
             End If
 
@@ -516,8 +520,11 @@ Public Class MissionThread
             End If
         Next
 
-        ' The missions lock has been held for the whole cycle.
-        mMissionsLocker.ReleaseWriterLock()
+        Finally
+            If mMessagesLocker.IsWriterLockHeld Then mMessagesLocker.ReleaseWriterLock()
+            ' The missions lock has been held for the whole cycle.
+            mMissionsLocker.ReleaseWriterLock()
+        End Try
 
     End Sub
 
