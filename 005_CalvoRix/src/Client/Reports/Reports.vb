@@ -21,6 +21,7 @@ Public Class Report
 
     Public Event EndRead(ByVal sender As Report)
     Private Keys As Hashtable
+    Private Reading As Boolean = False
 
     Public Sub CreateWithIcons(ByVal Icons As Icons)
         Dim i As Icon
@@ -53,12 +54,12 @@ Public Class Report
                             rt.FalseText = StringResources.StringName(StringResources.StringNames.TextForOFF)
                         End If
                     Else
-                        If CType(i, DigitalIcon).TrueText IsNot Nothing Then
+                        If CType(i, DigitalIcon).FalseText IsNot Nothing Then
                             rt.TrueText = CType(i, DigitalIcon).FalseText
                         Else
                             rt.TrueText = StringResources.StringName(StringResources.StringNames.TextForOFF)
                         End If
-                        If CType(i, DigitalIcon).FalseText IsNot Nothing Then
+                        If CType(i, DigitalIcon).TrueText IsNot Nothing Then
                             rt.FalseText = CType(i, DigitalIcon).TrueText
                         Else
                             rt.FalseText = StringResources.StringName(StringResources.StringNames.TextForON)
@@ -79,19 +80,23 @@ Public Class Report
     End Sub
 
     ''' <summary>
-    ''' EndRead is raised only from ReadOk or ReadTimeOut, so an empty report, or one with no
-    ''' sourced line, never raises it.
+    ''' EndRead is raised from ReadOk, ReadTimeOut or the end of BeginRead, and only when a sourced
+    ''' line was sent, so an empty report, or one with no sourced line, never raises it.
     ''' </summary>
     Public Sub BeginRead(ByVal caller As Form)
         Dim idx As Integer = 0
         Dim idx_tag As Integer = 0
         ' Answers to missions from an earlier round no longer find their key and are dropped.
+        Reading = True
         Keys.Clear()
         For Each rt As ReportTag In ReportTags
             If (rt.Tag.HasSource) Then
                 Dim m As ReadBufferMission = GetReadMission(rt, AddressOf ReadOk, AddressOf ReadTimeOut)
                 ' The key is added before the mission is sent, so an answer that comes back at
                 ' once still finds its line.
+                rt.Read = False
+                rt.Valid = False
+                idx = idx + 1
                 Keys.Add(m.ID.ToString, rt)
                 ClientEngine.SendMission(m)
                 If Not (caller Is Nothing) Then
@@ -119,6 +124,13 @@ Public Class Report
                 idx_tag = idx_tag + 1
             End If
         Next
+        Monitor.Enter(Me)
+        Try
+            Reading = False
+            If idx > 0 Then CheckEndRead()
+        Finally
+            Monitor.Exit(Me)
+        End Try
 
     End Sub
 
@@ -139,17 +151,19 @@ Public Class Report
     Public Sub ReadOk(ByVal m As ClientMission)
         Dim t As ReportTag
         Monitor.Enter(Me)
-        If Keys.Contains(CType(m, ReadBufferMission).ID.ToString) Then
-            t = CType(Keys(CType(m, ReadBufferMission).ID.ToString), ReportTag)
-            t.Tag.GetMission(m)
-            t.Read = True
-            t.Valid = Not m.Invalid
-        Else
+        Try
+            If Keys.Contains(CType(m, ReadBufferMission).ID.ToString) Then
+                t = CType(Keys(CType(m, ReadBufferMission).ID.ToString), ReportTag)
+                t.Tag.GetMission(m)
+                t.Read = True
+                t.Valid = Not m.Invalid
+            Else
+                Exit Sub
+            End If
+            CheckEndRead()
+        Finally
             Monitor.Exit(Me)
-            Exit Sub
-        End If
-        Monitor.Exit(Me)
-        CheckEndRead()
+        End Try
     End Sub
 
     ''' <summary>
@@ -158,14 +172,16 @@ Public Class Report
     ''' </summary>
     Public Sub ReadTimeOut(ByVal m As ClientMission)
         Monitor.Enter(Me)
-        If Keys.Contains(CType(m, ReadBufferMission).ID.ToString) Then
-            CType(Keys(CType(m, ReadBufferMission).ID.ToString), ReportTag).Read = True
-        Else
+        Try
+            If Keys.Contains(CType(m, ReadBufferMission).ID.ToString) Then
+                CType(Keys(CType(m, ReadBufferMission).ID.ToString), ReportTag).Read = True
+            Else
+                Exit Sub
+            End If
+            CheckEndRead()
+        Finally
             Monitor.Exit(Me)
-            Exit Sub
-        End If
-        Monitor.Exit(Me)
-        CheckEndRead()
+        End Try
     End Sub
 
     ''' <summary>
@@ -175,6 +191,7 @@ Public Class Report
     ''' </summary>
     Private Sub CheckEndRead()
         Monitor.Enter(Me)
+        Try
 
         Dim EndRead As Boolean = True
         Dim t As ReportTag
@@ -190,13 +207,15 @@ Public Class Report
             End If
         Next
 
-        If EndRead Then
+        If EndRead And Not Reading Then
             For Each t In Keys.Values
                 If t.Valid Then
                     If TypeOf t.Tag Is NumericTag Then
                         If CType(t.Tag, NumericTag).IsOutOfRange Then
                             ' Out-of-range numeric values print FS instead of a number.
                             t.Text = "FS"
+                        ElseIf t.Format Is Nothing Then
+                            t.Text = String.Format("{0}", CType(t.Tag, NumericTag).Value)
                         Else
                             ' Format must be a composite format with {0}; "{0:0.0}" turns 12.345
                             ' into "12.3".
@@ -211,11 +230,13 @@ Public Class Report
                 End If
 
             Next
-            ' Handlers run on the thread that called ReadOk or ReadTimeOut, while the lock on this
-            ' report is held.
+            ' Handlers run on the thread that called ReadOk, ReadTimeOut or BeginRead, while the
+            ' lock on this report is held.
             RaiseEvent EndRead(Me)
         End If
-        Monitor.Exit(Me)
+        Finally
+            Monitor.Exit(Me)
+        End Try
     End Sub
 
     Public Sub New()
