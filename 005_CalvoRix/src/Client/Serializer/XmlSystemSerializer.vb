@@ -480,7 +480,7 @@ Namespace Client.Serializer
             Value = CreateData(xmldocument, XMLFONTSIZE, Icon.Font.Size.ToString)
             Icon_s.AppendChild(Value)
             ' Font.Style.ToString gives the enum name, such as "Bold". A combined style is written
-            ' as "Bold, Italic", which the reader does not match and loads as Regular.
+            ' as "Bold, Italic", which the reader splits on commas and joins back together.
             Value = CreateData(xmldocument, XMLFONTSTYLE, Icon.Font.Style.ToString)
             Icon_s.AppendChild(Value)
             Value = CreateData(xmldocument, XMLGROUP, Icon.Group)
@@ -1677,9 +1677,9 @@ Namespace Client.Serializer
                                 m_RD = Integer.Parse(C.Substring(2, 2), Globalization.NumberStyles.AllowHexSpecifier)
                                 m_GD = Integer.Parse(C.Substring(4, 2), Globalization.NumberStyles.AllowHexSpecifier)
                                 m_BD = Integer.Parse(C.Substring(6, 2), Globalization.NumberStyles.AllowHexSpecifier)
-                            ' Only text that exactly equals one of these constants selects a
-                            ' style. Any other value, including a combined style written as "Bold,
-                            ' Italic", falls back to Regular.
+                            ' Text that exactly equals one of these constants selects that style.
+                            ' Other text, such as a combined style written as "Bold, Italic", is
+                            ' split on commas and its parts joined; no known part gives Regular.
                             Case XMLFONTSTYLE
                                 Select Case node.InnerText
                                     Case XMLFONTSTYLEREGULAR
@@ -1692,6 +1692,18 @@ Namespace Client.Serializer
                                         FontStyle = drawing.FontStyle.Italic
                                     Case Else
                                         FontStyle = drawing.FontStyle.Regular
+                                        For Each StylePart As String In node.InnerText.Split(","c)
+                                            Select Case StylePart.Trim
+                                                Case XMLFONTSTYLEBOLD
+                                                    FontStyle = FontStyle Or drawing.FontStyle.Bold
+                                                Case XMLFONTSTYLEITALIC
+                                                    FontStyle = FontStyle Or drawing.FontStyle.Italic
+                                                Case XMLFONTSTYLEUL
+                                                    FontStyle = FontStyle Or drawing.FontStyle.Underline
+                                                Case "Strikeout"
+                                                    FontStyle = FontStyle Or drawing.FontStyle.Strikeout
+                                            End Select
+                                        Next
                                 End Select
                         End Select
                 End Select
