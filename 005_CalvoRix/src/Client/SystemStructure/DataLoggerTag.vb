@@ -137,7 +137,7 @@ Public Class DataLoggerTag
     Public Function GetPointerMission(ByVal track As Integer, ByVal OK As CalvoRix.Common.Network.ClientMission.OkCallBack, ByVal TimeOut As CalvoRix.Common.Network.ClientMission.TimeOutCallBack) As Client.Network.ReadBufferMission
 
         Dim Mission As New Client.Network.ReadBufferMission
-        Dim Buffer(1) As Byte
+        Dim Buffer(3) As Byte
         Dim Address As New CalvoRix.Common.Network.Source
 
         '-----> Inizializzazione proprietà
