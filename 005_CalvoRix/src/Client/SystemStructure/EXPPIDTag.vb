@@ -239,14 +239,14 @@ Namespace Client.SystemStructure
 
       Select Case Type
         Case PIDTag.PIDType.P
-          Ti = 0
-          WindUp = 0
-          Td = 0
+          Ki = 0
+          WindUpD = 0
+          Kd = 0
         Case PIDTag.PIDType.PD
-          Ti = 0
-          WindUp = 0
+          Ki = 0
+          WindUpD = 0
         Case PIDTag.PIDType.PI
-          Td = 0
+          Kd = 0
       End Select
 
       ' Each field takes only the low two bytes of the Integer, in machine byte order. Anything
