@@ -87,10 +87,11 @@ Public Class OnOffProgramTag
                                 ByVal TimeOut As ClientMission.TimeOutCallBack) As ReadBufferMission
     End Function
 
+    Private Shared ReadOnly sRandom As New Random
+
     Overrides Sub RandomUpdate()
-        Dim r As New Random
         ' Next(0, 10) yields 0 to 9, and only 6 to 9 pass, so about 4 in 10 updates come out True.
-        Value = r.Next(0, 10) > 5
+        Value = sRandom.Next(0, 10) > 5
         InvalidSource = False
     End Sub
 
