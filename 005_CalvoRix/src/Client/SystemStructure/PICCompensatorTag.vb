@@ -124,6 +124,7 @@ Public Class PICCompensatorTag
             ' A is stored in 1/256 units and shown as a percentage: raw 128 gives 50 and raw 256
             ' gives 100.
             A = (NI / 256) * 100
+            Return True
 
         End If
 
@@ -136,6 +137,7 @@ Public Class PICCompensatorTag
         ' Input is one signed 16-bit word; any other length leaves Value untouched.
         If (Buffer.Length = 2) Then
             Value = CalcFormula(BitConverter.ToInt16(Buffer, 0))
+            Return True
         End If
 
     End Function
