@@ -184,6 +184,19 @@ Public Class PICPIDTag
         Dim Buffer(11) As Byte, M As WriteBufferMission, S As New Source
         Dim SetBuffer, BPBuffer As Integer
         Dim TiBuffer, TdBuffer, TnBuffer, WUBuffer, MnBuffer, MxBuffer, ManBuffer As Byte
+        Select Case Type
+            Case PIDType.P
+                Ti = 0
+                WindUp = 0
+                Td = 0
+                Tn = 0
+            Case PIDType.PD
+                Ti = 0
+                WindUp = 0
+            Case PIDType.PI
+                Td = 0
+                Tn = 0
+        End Select
         ' Any value that does not fit its byte throws here and returns Nothing. Examples are a
         ' percentage above 100, a negative value, or TLoop 0. Math.Round rounds halves to even, so
         ' 50 * 2.55 = 127.5 becomes 128.
@@ -201,19 +214,6 @@ Public Class PICPIDTag
             Return Nothing
         End Try
 
-        Select Case Type
-            Case PIDType.P
-                Ti = 0
-                WindUp = 0
-                Td = 0
-                Tn = 0
-            Case PIDType.PD
-                Ti = 0
-                WindUp = 0
-            Case PIDType.PI
-                Td = 0
-                Tn = 0
-        End Select
         ' Only the low 16 bits of each Integer are written, so values outside the Int16 range
         ' wrap.
         Array.Copy(BitConverter.GetBytes(SetBuffer), 0, Buffer, 0, 2)
