@@ -22,7 +22,8 @@ Partial Public Class UILoginProperties
             Return mMaxLevelShow
         End Get
         Set(ByVal NewMaxLevel As CalvoRix.Client.Access.Security.LevelOfSecurity)
-            ' The entries are appended, not cleared, giving 31 items: Infinite and then 1 to 30.
+            ' The list is cleared and refilled, giving 31 items: Infinite and then 1 to 30.
+            cmbAutoLogout.Items.Clear()
             cmbAutoLogout.Items.Add(Common.Resources.StringResources.StringName(Common.Resources.StringResources.StringNames.Infinite))
             Dim i As Int32 = 1
             cmbAutoLogout.Items.Add(i.ToString & " " & Common.Resources.StringResources.StringName(Common.Resources.StringResources.StringNames.Minute))
