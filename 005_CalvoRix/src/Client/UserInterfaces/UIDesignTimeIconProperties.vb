@@ -564,6 +564,7 @@ Public Class UIDesignTimeIconProperties
             ' rename leaves no entry under the old name.
             mTags.Remove(mstrName)
             mTags.Add(mFrmTagProp.TagToModify)
+            lblTagName.Text = mFrmTagProp.TagToModify.Name
 
         End If
 
