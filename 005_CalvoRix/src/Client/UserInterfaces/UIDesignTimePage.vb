@@ -216,7 +216,11 @@ Public Class UIDesignTimePage
 
     Private Sub DeleteIcon()
         If Common.Resources.Questions.ShowQuestionDialog(Me, Common.Resources.Questions.QuestionNames.DeleteIcon) = System.Windows.Forms.DialogResult.Yes Then
+            RemoveHandler CType(Me.mSelectedIcon.UI, CalvoRix.Lib.GraphicModifyIcon).Delete, AddressOf DeleteIcon
+            RemoveHandler CType(Me.mSelectedIcon.UI, CalvoRix.Lib.GraphicModifyIcon).Copy, AddressOf CopyIcon
+            RemoveHandler CType(Me.mSelectedIcon.UI, CalvoRix.Lib.GraphicModifyIcon).TextLocationChanged, AddressOf TextPositionChanged
             Me.RemoveIcon(Me.mSelectedIcon)
+            CType(Me.mSelectedIcon.UI, System.Windows.Forms.Control).Dispose()
             Me.mSelectedIcon = Nothing
         End If
     End Sub
