@@ -145,7 +145,7 @@ Partial Class UIRunTimeClockIconProperties
         Me.txtMonth.Filter = CalvoRix.Lib.CalvoRixNumericLinkBox.AcceptFilter.Base10
         Me.txtMonth.Location = New System.Drawing.Point(22, 0)
         Me.txtMonth.MaxLength = 2
-        Me.txtMonth.MaxValue = 59
+        Me.txtMonth.MaxValue = 12
         Me.txtMonth.MinValue = 0
         Me.txtMonth.Name = "txtMonth"
         Me.txtMonth.Size = New System.Drawing.Size(16, 13)
@@ -190,7 +190,7 @@ Partial Class UIRunTimeClockIconProperties
         Me.txtDays.Filter = CalvoRix.Lib.CalvoRixNumericLinkBox.AcceptFilter.Base10
         Me.txtDays.Location = New System.Drawing.Point(1, 0)
         Me.txtDays.MaxLength = 2
-        Me.txtDays.MaxValue = 59
+        Me.txtDays.MaxValue = 31
         Me.txtDays.MinValue = 0
         Me.txtDays.Name = "txtDays"
         Me.txtDays.Size = New System.Drawing.Size(16, 13)
