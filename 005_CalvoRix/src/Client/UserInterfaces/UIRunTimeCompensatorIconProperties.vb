@@ -171,7 +171,7 @@ Partial Public Class UIRunTimeCompensatorIconProperties
                                       " " & StringResources.StringName(StringResources.StringNames.NewValue) & " DDX:" & String.Format(PIDIcon.Format, NewDeltaDX) & _
                                       ", DSX:" & String.Format(PIDIcon.Format, mDeltaSX) & _
                                       " " & StringResources.StringName(StringResources.StringNames.NewValue) & " DSX:" & String.Format(PIDIcon.Format, NewDeltaSX) & _
-                                      ", A:" & String.Format("{0:#0} %", mA) & _
+                                      ", A:" & String.Format("{0:#0} %", mA * 100) & _
                                       " " & StringResources.StringName(StringResources.StringNames.NewValue) & " A:" & String.Format("{0:#0} %", NewA)
 
                 ClientEngine.SendMission(mission)
