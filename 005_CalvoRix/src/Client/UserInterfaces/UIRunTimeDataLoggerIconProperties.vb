@@ -228,11 +228,11 @@ Public Class UIRunTimeDataLoggerIconProperties
         ' Non-BOOL tracks keep only the low 24 bits, the address part, so a value of &H03001234
         ' becomes &H001234. This runs for all five tracks on every reply, not only for the track
         ' just read.
-        If mtag.Type1 <> "BOOL" Then mPointer1 = mPointer1 And &HFFFFFF
-        If mtag.Type2 <> "BOOL" Then mPointer2 = mPointer2 And &HFFFFFF
-        If mtag.Type3 <> "BOOL" Then mPointer3 = mPointer3 And &HFFFFFF
-        If mtag.Type4 <> "BOOL" Then mPointer4 = mPointer4 And &HFFFFFF
-        If mtag.Type5 <> "BOOL" Then mPointer5 = mPointer5 And &HFFFFFF
+        If mtag.Type1 <> "BOOL" AndAlso mPointer1 <> -1 Then mPointer1 = mPointer1 And &HFFFFFF
+        If mtag.Type2 <> "BOOL" AndAlso mPointer2 <> -1 Then mPointer2 = mPointer2 And &HFFFFFF
+        If mtag.Type3 <> "BOOL" AndAlso mPointer3 <> -1 Then mPointer3 = mPointer3 And &HFFFFFF
+        If mtag.Type4 <> "BOOL" AndAlso mPointer4 <> -1 Then mPointer4 = mPointer4 And &HFFFFFF
+        If mtag.Type5 <> "BOOL" AndAlso mPointer5 <> -1 Then mPointer5 = mPointer5 And &HFFFFFF
 
         ' Read replies are counted under the lock because each one arrives through a mission
         ' callback. Only the reply that brings the count to mpointers, whether it succeeded or
@@ -319,7 +319,7 @@ Public Class UIRunTimeDataLoggerIconProperties
         Dim bit As Integer
         value = address And &HFFFFFF
         bit = address And &HFF000000
-        bit = bit >> 24
+        bit = (bit >> 24) And &HFF
         For Each state As TagState In combo.Items
             Dim tag As CalvoRix.Client.SystemStructure.Tag = state.Tag
             If Not tag Is Nothing Then
@@ -691,6 +691,7 @@ Public Class UIRunTimeDataLoggerIconProperties
         Dim win As New DataLoggers.UIDataLogger(logger, com)
         win.StartPosition = FormStartPosition.CenterParent
         win.ShowDialog(Me)
+        win.Dispose()
     End Sub
 
     ''' <summary>
