@@ -173,11 +173,12 @@ Namespace Client.UserInterfaces
                 If Off = "" Then Off = StringResources. _
                     StringName(StringResources.StringNames.TextForOFF)
 
-                Dim Status As DigitalTag = IconLinked.GetMainTag
+                Dim Status As DigitalTag = TryCast(IconLinked.GetMainTag, DigitalTag)
 
-                ' Under zero logic the old and new labels are swapped relative to the tag value.
-                ' For example, Value True with mModifyStatus True gives "Off(0)" for both old and
-                ' new.
+                ' Under zero logic the old label is swapped relative to the tag value.
+                ' For example, Value True with mModifyStatus True gives "Off(0)" as old and
+                ' "On(1)" as new.
+                If Status IsNot Nothing Then
                 If Status.Value Then
                     If CType(IconLinked, DigitalIcon).ZeroLogic = False Then
                         Status.ModifyString = StringResources. _
@@ -188,7 +189,7 @@ Namespace Client.UserInterfaces
                         Status.ModifyString = StringResources. _
                             StringName(StringResources.StringNames.OldValue) + " " + Off + "(0) " _
                            + StringResources.StringName(StringResources.StringNames.NewValue) + _
-                            " " + CStr(IIf(mModifyStatus, Off + "(0)", On1 + "(1)"))
+                            " " + CStr(IIf(mModifyStatus, On1 + "(1)", Off + "(0)"))
                     End If
                 Else
                     If CType(IconLinked, DigitalIcon).ZeroLogic = False Then
@@ -200,8 +201,9 @@ Namespace Client.UserInterfaces
                         Status.ModifyString = StringResources. _
                             StringName(StringResources.StringNames.OldValue) + " " + On1 + "(1) " _
                            + StringResources.StringName(StringResources.StringNames.NewValue) + _
-                            " " + CStr(IIf(mModifyStatus, Off + "(0)", On1 + "(1)"))
+                            " " + CStr(IIf(mModifyStatus, On1 + "(1)", Off + "(0)"))
                     End If
+                End If
                 End If
                 ' mModifyStatus is the icon-side value. BeginWrite turns it into the raw bit.
                 BeginWrite(mModifyStatus)
