@@ -96,7 +96,7 @@ Public Class UIRunTimeIconProperties
         ' when that tag is writable.
         If Not IconLinked Is Nothing Then
             'relizzazioni particolari
-            btnModify.Visible = IconLinked.GetMainTag.WriteTag
+            btnModify.Visible = Not IconLinked.GetMainTag Is Nothing AndAlso IconLinked.GetMainTag.WriteTag
             btnDetails.Visible = True
 
         End If
@@ -449,6 +449,7 @@ Public Class UIRunTimeIconProperties
             ' Nothing. Any code that runs later must not dereference IconLinked.
             mIconLinked.onUpdateIconData = Nothing
             mIconLinked = Nothing
+            If Not UIProgress Is Nothing Then UIProgress.Dispose()
         End If
     End Sub
 
@@ -522,7 +523,11 @@ Public Class UIRunTimeIconProperties
                 .StartInfo.WindowStyle = ProcessWindowStyle.Minimized
                 .Start()
             End With
+            P.Dispose()
         End If
+        For Each Running As Process In Processes
+            Running.Dispose()
+        Next
 
 
     End Sub
