@@ -98,6 +98,7 @@ Public Class UIRunTimeOnOffProgramIconProperties
                 lblAutoMan.Text = "Auto"
             Else
                 rdbMan.Checked = True
+                lblAutoMan.BackColor = LEDOffColor
                 chkOutput.Checked = Output
                 lblAutoMan.Text = "Manual"
             End If
