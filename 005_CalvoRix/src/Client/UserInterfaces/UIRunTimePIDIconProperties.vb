@@ -481,6 +481,7 @@ Public Class UIRunTimePIDIconProperties
 
 
     Private Sub ThreadSafeReadOutputTimeout(ByVal Mission As ClientMission)
+        mOutputReading = False
         If mStatus = TypeOfStatus.Modify Then Return
         txtOutput.Text = ""
         mDrawOutput = False
@@ -521,9 +522,12 @@ Public Class UIRunTimePIDIconProperties
                     Me.txtWindUp.Visible = False
                     Me.lblTi.Visible = False
                     Me.lblWindUp.Visible = False
+                    Me.lblUMTi.Visible = False
+                    Me.lblUMWindUp.Visible = False
                     ' Td takes the slot of the hidden Ti so the PD layout has no gap.
                     Me.lblTd.Location = Me.lblTi.Location
                     Me.txtTd.Location = Me.txtTi.Location
+                    Me.lblUMTd.Location = Me.lblUMTi.Location
                 Case PIDTag.PIDType.PI
                     Me.txtTd.Visible = False
                     Me.lblTd.Visible = False
