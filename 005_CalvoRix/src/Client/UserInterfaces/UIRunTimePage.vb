@@ -24,8 +24,10 @@ Public Class UIRunTimePage
             ctrGraph.Scale(dx, dy)
         Next
         If Me.mPicture.BackgroundImage IsNot Nothing Then
+            Dim oldImage As Image = mPicture.BackgroundImage
             Dim bmp As Bitmap = New Bitmap(mPicture.BackgroundImage, New Size(CInt(Me.mPicture.BackgroundImage.Width * dx), CInt(Me.mPicture.BackgroundImage.Height * dy)))
             mPicture.BackgroundImage = bmp
+            oldImage.Dispose()
         End If
         Me.Invalidate()
         Me.ResumeLayout()
