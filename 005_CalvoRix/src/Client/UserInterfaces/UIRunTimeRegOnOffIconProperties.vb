@@ -104,6 +104,7 @@ Public Class UIRunTimeRegOnOffIconProperties
     Private mManual2 As Boolean
     Private mManual3 As Boolean
     Private mManual4 As Boolean
+    Private mReadManual1 As Boolean
 
     ''' <summary>
     ''' Each value is the number of idle ticks between two reads of the same kind, counted only
@@ -223,11 +224,12 @@ Public Class UIRunTimeRegOnOffIconProperties
     End Sub
 
     ''' <summary>
-    ''' A timeout clears the boxes and LEDs but keeps the stored values and mDraw. A later write
+    ''' Outside modify mode, a timeout clears the boxes and LEDs but keeps the stored values and mDraw. A later write
     ''' therefore still logs against the last valid read.
     ''' </summary>
     Private Sub ThreadSafeReadParametersTimeout(ByVal Mission As ClientMission)
         mParametersReading = False
+        If (mStatus = TypeOfStatus.Modify) Then Exit Sub
         txtSetpoint.Text = ""
         txtDx1.Text = ""
         txtDx2.Text = ""
@@ -267,6 +269,10 @@ Public Class UIRunTimeRegOnOffIconProperties
         Dim lXdz4 As Double
 
         If IconLinked Is Nothing Then Exit Sub
+        If (mStatus = TypeOfStatus.Modify) Then
+            mParametersReading = False
+            Exit Sub
+        End If
 
         ' The concrete type of the main tag decides the buffer layout. PIC tags carry per-step
         ' neutral zone, differential and manual flags. Other tags carry one differential and one
@@ -336,6 +342,7 @@ Public Class UIRunTimeRegOnOffIconProperties
             mDraw = True
 
             mManual1 = lManual
+            mReadManual1 = lManual
             mManual2 = lMan2
             mManual3 = lMan3
             mManual4 = lMan4
@@ -398,6 +405,7 @@ Public Class UIRunTimeRegOnOffIconProperties
             SetStatus(Status.STATUS_DISABLE)
         End If
         mEReading = False
+        mFlagsReading = False
     End Sub
 
     Private Sub ThreadSafeReadCorrectOk(ByVal Mission As ClientMission)
@@ -425,6 +433,7 @@ Public Class UIRunTimeRegOnOffIconProperties
     Private Sub ThreadSafeReadETimeout(ByVal Mission As ClientMission)
         SetStatus(Status.STATUS_DISABLE)
         mEReading = False
+        mFlagsReading = False
     End Sub
 
     Private Sub ThreadSafeReadCorrectTimeout(ByVal Mission As ClientMission)
@@ -599,6 +608,7 @@ Public Class UIRunTimeRegOnOffIconProperties
 
     Private Sub ThreadSafeReadOutputTimeout(ByVal Mission As ClientMission)
         ' In modify mode the output labels are left as they are.
+        mOutputReading = False
         If (mStatus = TypeOfStatus.Modify) Then Exit Sub
         lblOut1.BackColor = Color.Gray
         lblOut2.BackColor = Color.Gray
@@ -875,10 +885,9 @@ Public Class UIRunTimeRegOnOffIconProperties
             lManStatus4 = False
         End If
 
-        ' btnManual is visible while the edited mode is manual (see EnableDataEntry and the two
-        ' mode click handlers), so this reads the edited mode. Steps 2 to 4 always follow the mode
-        ' of step 1.
-        If btnManual.Visible Then
+        ' mManual1 holds the edited mode (see EnableDataEntry and the two mode click handlers),
+        ' also when the mode frame is hidden. Steps 2 to 4 always follow the mode of step 1.
+        If mManual1 Then
             lCtrlMode = True
         Else
             lCtrlMode = False
@@ -928,7 +937,7 @@ Public Class UIRunTimeRegOnOffIconProperties
                     If mDx2 <> lLowerValue2 Then lRegTag.ModifyString = lRegTag.ModifyString & " Dx2:" & String.Format(lRegIcon.Format, mDx2) & " " & StringResources.StringName(StringResources.StringNames.NewValue) & " " & String.Format(lRegIcon.Format, lLowerValue2)
                     If mDx3 <> lLowerValue3 Then lRegTag.ModifyString = lRegTag.ModifyString & " Dx3:" & String.Format(lRegIcon.Format, mDx3) & " " & StringResources.StringName(StringResources.StringNames.NewValue) & " " & String.Format(lRegIcon.Format, lLowerValue3)
                     If mDx4 <> lLowerValue4 Then lRegTag.ModifyString = lRegTag.ModifyString & " Dx4:" & String.Format(lRegIcon.Format, mDx4) & " " & StringResources.StringName(StringResources.StringNames.NewValue) & " " & String.Format(lRegIcon.Format, lLowerValue4)
-                    If mManual1 <> lCtrlMode Then lRegTag.ModifyString = lRegTag.ModifyString & CStr(IIf(mManual1, "Auto", "Man")) & StringResources.StringName(StringResources.StringNames.NewValue) & " " & CStr(IIf(lCtrlMode, "Auto", "Man"))
+                    If mReadManual1 <> lCtrlMode Then lRegTag.ModifyString = lRegTag.ModifyString & CStr(IIf(mReadManual1, "Man", "Auto")) & StringResources.StringName(StringResources.StringNames.NewValue) & " " & CStr(IIf(lCtrlMode, "Man", "Auto"))
                     If mManStatus1 <> lManStatus1 Then lRegTag.ModifyString = lRegTag.ModifyString & " MOut1:" & CStr(IIf(mManStatus1, "ON ", "OFF ")) & StringResources.StringName(StringResources.StringNames.NewValue) & " " & CStr(IIf(lManStatus1, "ON ", "OFF "))
                     If mManStatus2 <> lManStatus2 Then lRegTag.ModifyString = lRegTag.ModifyString & " MOut2:" & CStr(IIf(mManStatus2, "ON ", "OFF ")) & StringResources.StringName(StringResources.StringNames.NewValue) & " " & CStr(IIf(lManStatus2, "ON ", "OFF "))
                     If mManStatus3 <> lManStatus3 Then lRegTag.ModifyString = lRegTag.ModifyString & " MOut3:" & CStr(IIf(mManStatus3, "ON ", "OFF ")) & StringResources.StringName(StringResources.StringNames.NewValue) & " " & CStr(IIf(lManStatus3, "ON ", "OFF "))
@@ -950,7 +959,7 @@ Public Class UIRunTimeRegOnOffIconProperties
                     lRegTag.ModifyString = StringResources.StringName(StringResources.StringNames.OldValue)
                     If mSetpoint <> lSetpoint Then lRegTag.ModifyString = lRegTag.ModifyString & " SP:" & String.Format(lRegIcon.Format, mSetpoint) & " " & StringResources.StringName(StringResources.StringNames.NewValue) & " " & String.Format(lRegIcon.Format, lSetpoint)
                     If mDx1 <> lLowerValue1 Then lRegTag.ModifyString = lRegTag.ModifyString & " Dx:" & String.Format(lRegIcon.Format, mDx1) & " " & StringResources.StringName(StringResources.StringNames.NewValue) & " " & String.Format(lRegIcon.Format, lLowerValue1)
-                    If mManual1 <> lCtrlMode Then lRegTag.ModifyString = lRegTag.ModifyString & CStr(IIf(mManual1, "Auto", "Man")) & StringResources.StringName(StringResources.StringNames.NewValue) & " " & CStr(IIf(lCtrlMode, "Auto", "Man"))
+                    If mReadManual1 <> lCtrlMode Then lRegTag.ModifyString = lRegTag.ModifyString & CStr(IIf(mReadManual1, "Man", "Auto")) & StringResources.StringName(StringResources.StringNames.NewValue) & " " & CStr(IIf(lCtrlMode, "Man", "Auto"))
                     If mManStatus1 <> lManStatus1 Then lRegTag.ModifyString = lRegTag.ModifyString & " MY1:" & CStr(IIf(mManStatus1, "ON ", "OFF ")) & StringResources.StringName(StringResources.StringNames.NewValue) & " " & CStr(IIf(lManStatus1, "ON ", "OFF "))
                     If mManStatus2 <> lManStatus2 Then lRegTag.ModifyString = lRegTag.ModifyString & " MY2:" & CStr(IIf(mManStatus2, "ON ", "OFF ")) & StringResources.StringName(StringResources.StringNames.NewValue) & " " & CStr(IIf(lManStatus2, "ON ", "OFF "))
                     If mManStatus3 <> lManStatus3 Then lRegTag.ModifyString = lRegTag.ModifyString & " MY3:" & CStr(IIf(mManStatus3, "ON ", "OFF ")) & StringResources.StringName(StringResources.StringNames.NewValue) & " " & CStr(IIf(lManStatus3, "ON ", "OFF "))
@@ -1062,7 +1071,7 @@ Public Class UIRunTimeRegOnOffIconProperties
                 End If
             End If
 
-            If Not mCorrectReading Then
+            If Not mCorrectReading AndAlso TypeOf lRegTag Is EXPRegOnOffTag Then
                 If mCorrectCount = 0 Then
                     Dim lBuffer As ReadBufferMission
                     lBuffer = CType(lRegTag, EXPRegOnOffTag).GetCorrectMission(AddressOf ReadCorrectOk, AddressOf ReadCorrectTimeout)
