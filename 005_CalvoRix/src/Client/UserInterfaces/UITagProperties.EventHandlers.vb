@@ -35,9 +35,9 @@ Namespace Client.UserInterfaces
 
                 ' When ShortName is empty, icon renaming is skipped.
                 If mTag.ShortName <> "" Then
-                    If txtName.Text <> mTag.ShortName Then
+                    If txtName.Text.Trim <> mTag.ShortName Then
                         'Change tag name in all symbols that use this tag
-                        ClientEngine.OpenSystem.ChangeTagNameInIcons(mTag.Name, mTag.GroupName & IIf(mTag.GroupName <> "", ".", "") & txtName.Text)
+                        ClientEngine.OpenSystem.ChangeTagNameInIcons(mTag.Name, mTag.GroupName & IIf(mTag.GroupName <> "", ".", "") & txtName.Text.Trim)
                     End If
                 End If
 
