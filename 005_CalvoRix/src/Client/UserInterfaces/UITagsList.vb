@@ -930,17 +930,17 @@ Namespace Client.UserInterfaces
     End Sub
 
     ''' <summary>
-    ''' Returns True when more than one sibling, counting the node itself, has the node's current
-    ''' text. The node must have a parent, so the Tags root cannot be passed.
+    ''' Returns True when a sibling other than the node itself has the given name. The node must
+    ''' have a parent, so the Tags root cannot be passed.
     ''' </summary>
-    Private Function CheckGroup(ByVal node As ExtendedNode) As Boolean
+    Private Function CheckGroup(ByVal node As ExtendedNode, ByVal name As String) As Boolean
       Dim ctr As Integer = 0
       Dim searchnode As ExtendedNode
       Dim actualnode As ExtendedNode = node.Parent
       For Each searchnode In actualnode.Nodes
-        If searchnode.Text = node.Text Then ctr += 1
+        If searchnode IsNot node AndAlso searchnode.Text = name Then ctr += 1
       Next
-      If ctr > 1 Then Return True
+      If ctr > 0 Then Return True
       Return False
     End Function
 
@@ -958,7 +958,7 @@ Namespace Client.UserInterfaces
       Dim tg As CalvoRix.Client.SystemStructure.Tag
 
       Me.trwNodes.LabelEdit = False
-      If CheckGroup(e.Node) Then
+      If e.Label <> "" AndAlso CheckGroup(e.Node, e.Label) Then
         CalvoRix.Common.Resources.Messages.ShowMessageDialog(Me, Common.Resources.Messages.MessageNames.TagsGroupAlreadyExists)
         Me.trwNodes.LabelEdit = True
         e.Node.BeginEdit()
