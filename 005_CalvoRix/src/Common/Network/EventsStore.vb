@@ -90,6 +90,7 @@ Public Class EventsStore
         If mFileInfo.Exists Then
             If mFileInfo.Length > MAXLENGTH Then
                 Dim AllEvents As Events = Read([Event].EventGroup.ALLGROUPS)
+                If AllEvents Is Nothing Then AllEvents = New Events
                 Dim MinDate As Date = Date.MinValue
                 Dim MaxDate As Date = Date.MaxValue
                 For Each ev In AllEvents
