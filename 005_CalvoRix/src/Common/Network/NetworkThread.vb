@@ -39,6 +39,7 @@ Namespace Common.Network
         Public Overrides Sub OnPolling()
 
             mMessagesLocker.AcquireWriterLock(-1)
+            Try
 
             Dim i As Integer
             Dim j As Integer
@@ -58,11 +59,11 @@ Namespace Common.Network
                 For i = 0 To CountMessagesToSend - 1
                     o = mMessagesToSend.GetAt(i)
                     If o.Connection.ID = ind Then
+                        k = k + o.Length()
+                        If k > 8000 AndAlso j > 0 Then Exit For
                         If Not o.CallBack Is Nothing Then
                             mPendingMessages.AddLast(o)
                         End If
-                        k = k + o.Length()
-                        If k > 8000 Then Exit For
                         ActualMessagesToSend(j) = o
                         j = j + 1
                         listOfMessages.Add(o)
@@ -84,7 +85,9 @@ Namespace Common.Network
 
             End If
 
-            mMessagesLocker.ReleaseWriterLock()
+            Finally
+                mMessagesLocker.ReleaseWriterLock()
+            End Try
         End Sub
 
 
