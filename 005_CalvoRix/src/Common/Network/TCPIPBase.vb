@@ -32,7 +32,7 @@ Namespace Common.Network
         End Sub
 
         Protected Function GetPendingMessage(ByVal TCPResponse As TCPMessage) As TCPMessage
-            mMessagesLocker.AcquireReaderLock(Timeout.Infinite)
+            mMessagesLocker.AcquireWriterLock(Timeout.Infinite)
             Dim k As Integer = 0
             Dim c As Integer = mPendingMessages.Count
             Dim TCPMessage As TCPMessage
@@ -53,7 +53,7 @@ Namespace Common.Network
             For Each messa In messagetodelete
                 mPendingMessages.Remove(messa)
             Next
-            mMessagesLocker.ReleaseReaderLock()
+            mMessagesLocker.ReleaseWriterLock()
             Return result
         End Function
 
