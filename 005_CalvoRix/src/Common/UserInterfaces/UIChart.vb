@@ -56,12 +56,18 @@ Public Class UIChart
 
     'Cancellazione delle risorse (rimozione della lista di Track dalla tabella dei tag della pagina, rimozione degli eventuali mission di polling)
     Private Sub UIChart_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
-        ' If no system or no trend is open, the method returns before the handler and the chart
-        ' graphics are released.
+        ' If no system is open, only the handler and the chart graphics are released. If no trend
+        ' is open, the method returns before the handler and the chart graphics are released.
         Dim t As Track
         Dim removetracks As New System.Collections.Specialized.StringCollection
         'Controllo la chiusura del sistema.
-        If Client.ClientEngine.OpenSystem Is Nothing Then Exit Sub
+        If Client.ClientEngine.OpenSystem Is Nothing Then
+            If Me.mTrend IsNot Nothing Then
+                RemoveHandler mTrend.Update, AddressOf Me.UpdateTag
+                Me.chart.DisposeGraphics()
+            End If
+            Exit Sub
+        End If
         'Controllo la chiusura del trend.
         If Me.mTrend Is Nothing Then Exit Sub
         'Ne rimuovo gli eventuali avvolgimenti e destructors presenti.
@@ -70,9 +76,9 @@ Public Class UIChart
             Client.ClientEngine.OpenSystem.RemoveExtemporaneousTag(t.Tag)
             'Controllo se il tag del trend è in pagina aperta.
             For Each pages As CalvoRix.Client.SystemStructure.Page In Client.ClientEngine.OpenSystem.OpenPages
-                ' A tag stays in removetracks only if every open page contains it; the first open
-                ' page without it drops it. With no open pages, it stays.
-                If pages.GetTags.Contains(t.Tag) = False Then
+                ' A tag stays in removetracks only if no open page contains it; the first open
+                ' page with it drops it. With no open pages, it stays.
+                If pages.GetTags.Contains(t.Tag) = True Then
                     removetracks.Remove(t.Tag)
                     Exit For
                 End If
