@@ -22,9 +22,6 @@ Partial Public Class UINetworkDebugging
     Public Sub TCPMessageReceived(ByVal TCPMessage As Network.TCPMessage)
         ' While unchecked, messages are discarded, not saved for later.
         If Me.chkUpdate.Checked = False Then Exit Sub
-        ' Drops the oldest line once more than thirty are shown. For example, at 31 lines one is
-        ' removed and the new one is added, so the list holds about thirty-one.
-        If Me.lstTCPReceiveMessages.Items.Count > 30 Then Me.lstTCPReceiveMessages.Items.RemoveAt(0)
         Dim Details As String = TCPMessage.Details()
         Dim o(0) As String
         o(0) = TCPMessage.Connection.ID.ToString & " " & TCPMessage.Node & Chr(9) & "<- " & Details
@@ -34,16 +31,19 @@ Partial Public Class UINetworkDebugging
     End Sub
     Public Sub TCPMessageSend(ByVal TCPMessage As Network.TCPMessage)
         If Me.chkUpdate.Checked = False Then Exit Sub
-        If Me.lstTCPSendMessages.Items.Count > 30 Then Me.lstTCPSendMessages.Items.RemoveAt(0)
         Dim Details As String = TCPMessage.Details()
         Dim o(0) As String
         o(0) = TCPMessage.Connection.HostName & Chr(9) & "-> " & Details
         Me.BeginInvoke(ThreadSafeTCPMessageSend, o)
     End Sub
     Private Sub RunThreadSafeTCPMessageSend(ByVal s As String)
+        If Me.lstTCPSendMessages.Items.Count > 30 Then Me.lstTCPSendMessages.Items.RemoveAt(0)
         Me.lstTCPSendMessages.Items.Add(s)
     End Sub
     Private Sub RunThreadSafeTCPMessageReceived(ByVal s As String)
+        ' Drops the oldest line once more than thirty are shown. For example, at 31 lines one is
+        ' removed and the new one is added, so the list holds about thirty-one.
+        If Me.lstTCPReceiveMessages.Items.Count > 30 Then Me.lstTCPReceiveMessages.Items.RemoveAt(0)
         Me.lstTCPReceiveMessages.Items.Add(s)
     End Sub
 #End Region
