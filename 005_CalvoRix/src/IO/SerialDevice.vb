@@ -40,6 +40,7 @@ Public Class SerialDevice
         'impostazione indirizzo
         strCommand = "ATtd," & Address & Chr(&HD)
         Send(strCommand)
+        Return True
 
     End Function
 
@@ -95,7 +96,7 @@ Public Class SerialDevice
 
             ' j is the position of the next comma, or the remainder's length for the last token.
             ' For "COM1,9600,n,8,1" the tokens are COM1, 9600, n, 8 and 1. The loop stops once the
-            ' remainder is one character long.
+            ' last token is read.
             While j > 0
                 Dim token As String = strSetting.Substring(0, j)
                 Select Case index
@@ -121,7 +122,7 @@ Public Class SerialDevice
                         StopBit = Rs232.DataStopBit.StopBit_1
                 End Select
                 lastPosition = j
-                If strSetting.Length > 1 Then
+                If j < strSetting.Length Then
                     strSetting = strSetting.Substring(j + 1, strSetting.Length - j - 1)
                     If strSetting.IndexOf(",") >= 0 Then
                         j = strSetting.IndexOf(",")
@@ -252,13 +253,14 @@ Public Class SerialDevice
         Catch ex As Exceptions.IOTimeoutException
             'Se ho TimeOut ho ricevuto tutta la stringa e la leggo.
             strResponse = mobjPort.InputStreamString
+        Finally
+            'Reset  port configuration.
+            mobjPort.ReceiveTimeout = intReceiveTimeout
+            mobjPort.ReceiveDelayTimeout = intReceiveDelayTimeout
+            mobjPort.SendDelayTimeout = intSendeDelaytimeout
+            mobjPort.ReadTotalTimeoutMultiplier = intReadTotalTimeoutMultiplier
+            mobjPort.WriteTotalTimeoutMultiplier = intWriteTotalTimeoutMultiplier
         End Try
-        'Reset  port configuration.
-        mobjPort.ReceiveTimeout = intReceiveTimeout
-        mobjPort.ReceiveDelayTimeout = intReceiveDelayTimeout
-        mobjPort.SendDelayTimeout = intSendeDelaytimeout
-        mobjPort.ReadTotalTimeoutMultiplier = intReadTotalTimeoutMultiplier
-        mobjPort.WriteTotalTimeoutMultiplier = intWriteTotalTimeoutMultiplier
 
         'Return results
         Return strResponse
