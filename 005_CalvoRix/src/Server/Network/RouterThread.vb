@@ -43,6 +43,7 @@ Namespace Server.Network
             Dim Handled As Boolean
 
             System.Threading.Monitor.Enter(mMissions)
+            Try
             x = 0
             mMessagesLocker.AcquireWriterLock(System.Threading.Timeout.Infinite)
             Dim mUnhandled As New Common.Network.ListMessages
@@ -178,7 +179,10 @@ AfterLoop:
                 mMissions.Remove(Mission)
             Next
 
-            System.Threading.Monitor.Exit(mMissions)
+            Finally
+                If mMessagesLocker.IsWriterLockHeld Then mMessagesLocker.ReleaseWriterLock()
+                System.Threading.Monitor.Exit(mMissions)
+            End Try
         End Sub
         '---------------------------------------------------------------------
     End Class
