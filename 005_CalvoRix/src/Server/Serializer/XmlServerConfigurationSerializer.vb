@@ -293,10 +293,8 @@ Namespace Server.Serializer
                         Select Case node.Name
                             Case XMLDRIVER
                                 driver = New CalvoRix.IO.Drivers.Driver
-                                ' The driver is added before its Type is checked. A missing or
-                                ' unrecognised Type therefore still yields an entry, with IODriver
-                                ' unset and Channel and IODeviceName not read from the file.
-                                drivers.Add(driver)
+                                ' The driver is added only once a recognised Type has set its
+                                ' IODriver. A missing or unrecognised Type yields no entry.
                                 ''Detect if it's IP, ez80 or simulator device
                                 If node.Attributes.Count > 0 Then
                                     ' Only the first attribute is examined, so Type must be the
@@ -315,6 +313,7 @@ Namespace Server.Serializer
                                             driver.IODriver = simulatorIODriver
                                             DeserializeDriver(driver, node.OuterXml)
                                     End Select
+                                    If driver.IODriver IsNot Nothing Then drivers.Add(driver)
                                 End If
                         End Select
                 End Select
