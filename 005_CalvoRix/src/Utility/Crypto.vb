@@ -2,7 +2,7 @@ Namespace Utility
 Public Class StringConverter
 
     Public Shared Function CutDescription(ByVal nchars As Integer, ByVal stringtocut As String) As String
-        If stringtocut.Length > nchars - 3 Then
+        If stringtocut.Length > nchars Then
             stringtocut = stringtocut.Substring(0, nchars - 3) & "..."
         End If
         Return stringtocut
