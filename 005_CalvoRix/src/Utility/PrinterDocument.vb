@@ -42,6 +42,8 @@ Public MustInherit Class PrinterDocument
     Protected PRODUCTLOGO_SCALE As Single = 0.7
 
     Public Sub DialogAndPrintText(ByVal owner As System.Windows.Forms.IWin32Window, ByVal text As String)
+        If mDocument IsNot Nothing Then mDocument.Dispose()
+        If mFont IsNot Nothing Then mFont.Dispose()
         mDocument = New PrintDocument
         mText = text
         mStringReader = New StringReader(text)
@@ -71,6 +73,7 @@ Public MustInherit Class PrinterDocument
             mDocument.PrinterSettings = dlgPrint.PrinterSettings
             Print(owner)
         End If
+        dlgPrint.Dispose()
     End Sub
 
     Public Sub Print(ByVal owner As System.Windows.Forms.IWin32Window)
@@ -80,6 +83,7 @@ Public MustInherit Class PrinterDocument
         ' handler again, which is why the last page rewinds the reader.
         dlgPrint.Document = mDocument
         ret = dlgPrint.ShowDialog(owner)
+        dlgPrint.Dispose()
     End Sub
 
     Private Sub PrintDocumentLikeText(ByVal sender As Object, ByVal e As PrintPageEventArgs)
@@ -135,7 +139,8 @@ Public MustInherit Class PrinterDocument
             count += 1
         End While
 
-        ' A loop that ended on a full page leaves line set, so another page is requested.
+        If mStringReader.Peek() = -1 Then line = Nothing
+        ' A loop that ended on a full page with text still unread leaves line set, so another page is requested.
         If Not line Is Nothing Then
             PrintSubHeader(e)
             e.HasMorePages = True
