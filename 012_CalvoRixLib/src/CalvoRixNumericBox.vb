@@ -43,7 +43,8 @@ Public Class CalvoRixNumericBox
         End Set
     End Property
     Protected Overrides Sub OnValidating(ByVal e As System.ComponentModel.CancelEventArgs)
-        Dim val As Long = Long.Parse(mText)
+        MyBase.OnValidating(e)
+        Dim val As Long = Value
         ' Both bounds are inclusive. An out-of-range entry puts back moldText and does not cancel
         ' validation, so focus still leaves.
         If val >= MinValue And val <= MaxValue Then
