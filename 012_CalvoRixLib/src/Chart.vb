@@ -297,6 +297,8 @@ Public Class Chart
         objPen.Color = Track.Color
 
         objGraphics.DrawLine(objPen, 2, 9, 15, 9)
+        objGraphics.Dispose()
+        objPen.Dispose()
 
         ' The menu icon is a 22 x 22 bitmap with a 3-pixel line in the track color, so each menu
         ' entry shows the same color as its trace.
