@@ -37,8 +37,12 @@ Public Class Formula
         ' With "2*x" and y = 10 this gives "2*x-10"; a negative y gives "2*x--10", which Evaluate
         ' turns into "+".
         Me.Expression &= "-" & y.ToString(nfi)
-        Dim res As Double = Me.FirstZero(XMin, XMax, Epsilon)
-        Me.Expression = temp
+        Dim res As Double
+        Try
+            res = Me.FirstZero(XMin, XMax, Epsilon)
+        Finally
+            Me.Expression = temp
+        End Try
         Return res
 
     End Function
@@ -95,9 +99,9 @@ Public Class Formula
     Public Function Evaluate() As Double
         Dim e As String
 
-        Dim expPow As New Regex("(\-?\d+\.?\d*)\s*(\^)\s*(\-?\d+\.?\d*)")
+        Dim expPow As New Regex("((?<![\d.)]\s*)\-?\d+\.?\d*)\s*(\^)\s*(\-?\d+\.?\d*)")
         Dim expAddSub As New Regex("(\-?\d+\.?\d*)\s*([-+])\s*(\-?\d+\.?\d*)")
-        Dim expMulDiv As New Regex("(\-?\d+\.?\d*)\s*([*/])\s*(\-?\d+\.?\d*)")
+        Dim expMulDiv As New Regex("((?<![\d.)]\s*)\-?\d+\.?\d*)\s*([*/])\s*(\-?\d+\.?\d*)")
         Dim expFunc1 As New Regex("(exp|ln|log|abs|sqr|sqrt|sin|cos|tan|asin" & _
             "|acos|atan|ni1000|pt100)\(\s*(\-?\d+\.?\d*)\s*\)", RegexOptions.IgnoreCase)
         Dim expFunc2 As New Regex("(atan2|and|or|xor|gray2bin|rightshift" & _
@@ -111,7 +115,7 @@ Public Class Formula
         ' parentheses.
         Dim expPar As New Regex("(?<![A-Za-z0-9])\(\s*([-+]?\d+.?\d*)\s*\)")
         Dim expLot As New Regex("^\s*[-+]?\d+\.?\d*\s*$")
-        Dim expConstants As New Regex("\s*(e|pi)\s*", RegexOptions.IgnoreCase)
+        Dim expConstants As New Regex("\s*(?<![\w.])(e|pi)(?![\w.])\s*", RegexOptions.IgnoreCase)
         ' The lookahead excludes names followed by "(", so function names are not taken as
         ' variables.
         Dim expCapitalLetter As New Regex("\s*([A-Z_a-z]+[A-Z_a-z.0-9]*[A-Z_a-z]*\b(?!\())\s*", _
@@ -119,8 +123,8 @@ Public Class Formula
 
         ' Variable lookup compares upper-case names, so formulas are case-insensitive.
         e = Expression.ToLower()
-        e = expCapitalLetter.Replace(e, AddressOf DoVariables)
         e = expConstants.Replace(e, AddressOf DoConstants)
+        e = expCapitalLetter.Replace(e, AddressOf DoVariables)
 
         ' Each pass applies power, then multiply/divide, then functions, then signs, then
         ' add/subtract, then removes brackets round a lone number. "(2+3)*4" becomes "(5)*4", then
