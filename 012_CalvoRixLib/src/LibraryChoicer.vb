@@ -28,8 +28,13 @@ Public Class LibraryChoicer
             If Selected Then
                 ' An alpha of 70 out of 255 darkens the thumbnail but keeps it visible.
                 Dim SelectionColor As Color = Color.FromArgb(70, 60, 60, 60)
-                e.Graphics.FillRectangle(New SolidBrush(SelectionColor), _
-                                         New Rectangle(0, 0, Size.Width, Size.Height))
+                Dim SelectionBrush As New SolidBrush(SelectionColor)
+                Try
+                    e.Graphics.FillRectangle(SelectionBrush, _
+                                             New Rectangle(0, 0, Size.Width, Size.Height))
+                Finally
+                    SelectionBrush.Dispose()
+                End Try
             End If
         End Sub
     End Class
@@ -67,16 +72,18 @@ Public Class LibraryChoicer
                                     ' in the same panel are skipped.
                                     If TypeName(MyCont) = "MyPic" Then
                                         Dim p As MyPic = DirectCast(MyCont, MyPic)
-                                        If MyPage.Text & "\" & p.File = Value Then
+                                        If CStr(MyPage.Text & "\" & p.File).ToUpper = Value.ToUpper Then
                                             p.Selected = True
+                                            mFile = MyPage.Text & "\" & p.File
                                             p.Invalidate()
                                             p.Select()
-                                            Exit Property
                                         Else
+                                            p.Selected = False
                                             p.Invalidate()
                                         End If
                                     End If
                                 Next
+                                Exit Property
                             End If
                         End If
                     Next
@@ -136,6 +143,16 @@ Public Class LibraryChoicer
     ''' </summary>
     Private Sub SelectPage(ByVal tabpage As TabPage)
         If tabpage Is Nothing Then Exit Sub
+        Dim OldIndex As Integer
+        For OldIndex = panImages.Controls.Count - 1 To 0 Step -1
+            Dim OldCont As Control = panImages.Controls(OldIndex)
+            If TypeName(OldCont) = "MyPic" Then
+                Dim OldImage As Image = DirectCast(OldCont, MyPic).Image
+                DirectCast(OldCont, MyPic).Image = Nothing
+                If Not OldImage Is Nothing Then OldImage.Dispose()
+            End If
+            OldCont.Dispose()
+        Next
         panImages.Controls.Clear()
         GC.Collect()
         If tabpage.Text = "" Then Exit Sub
@@ -199,6 +216,7 @@ Public Class LibraryChoicer
                             NewWidth = (NewHeight * PicTemp.Width) \ PicTemp.Height
                         End If
                         MyThumbs.Image = PicTemp.GetThumbnailImage(NewWidth, NewHeight, Nothing, Nothing)
+                        PicTemp.Dispose()
                     Else
                         MyThumbs.Image = PicTemp
                     End If
@@ -243,7 +261,7 @@ Public Class LibraryChoicer
                 p.Invalidate()
             End If
         Next
-        ' Only clicks set the choice, built from the current tab and the clicked thumbnail's
+        ' A click sets the choice, built from the current tab and the clicked thumbnail's
         ' file name.
         mFile = tab.SelectedTab.Text & "\" & DirectCast(sender, MyPic).File
         DirectCast(sender, MyPic).Selected = True
