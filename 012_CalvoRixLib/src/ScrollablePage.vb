@@ -16,6 +16,7 @@ Public Class ScrollablePage
     Private mGrid As Boolean
     Private mGridSize As Size = New Size(10, 10)
     Private OldImage As Image
+    Private mGridImage As Bitmap
 #End Region
 
 #Region " Properties "
@@ -31,6 +32,7 @@ Public Class ScrollablePage
             mGrid = Value
             If Value Then
                 If mImage Is Nothing Then Exit Property
+                If mGridImage IsNot Nothing AndAlso mImage Is mGridImage Then mImage = OldImage
                 Dim mImageAddgrid As Bitmap = New Bitmap(mImage, mImage.Size)
                 Dim x As Integer = 0
                 Dim y As Integer = 0
@@ -49,10 +51,16 @@ Public Class ScrollablePage
                     x += lunx
                 End While
                 OldImage = mImage
+                If mGridImage IsNot Nothing Then mGridImage.Dispose()
+                mGridImage = mImageAddgrid
                 BackgroundImage = mImageAddgrid
 
             Else
-                BackgroundImage = OldImage
+                If mGridImage IsNot Nothing AndAlso mImage Is mGridImage Then
+                    BackgroundImage = OldImage
+                    mGridImage.Dispose()
+                    mGridImage = Nothing
+                End If
             End If
             Me.Invalidate()
         End Set
@@ -124,8 +132,9 @@ Public Class ScrollablePage
             ' gives factors of 2 and 2.
             Dim StX As Single = CSng((Me.Width / mImage.Width))
             Dim StY As Single = CSng((Me.Height / mImage.Height))
-            For Each lL As GraphicIcon In Me.Controls
-                lL.Scale(StX, StY)
+            For Each lC As Control In Me.Controls
+                Dim lL As GraphicIcon = TryCast(lC, GraphicIcon)
+                If lL IsNot Nothing Then lL.Scale(StX, StY)
             Next
             Me.Invalidate()
             Me.ResumeLayout()
