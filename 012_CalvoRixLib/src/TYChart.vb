@@ -301,6 +301,10 @@ Public Class TYChart : Inherits Chart
   Public Sub PrintPreview(ByVal owner As System.Windows.Forms.IWin32Window)
     Dim PrintPreviewDialog As New PrintPreviewDialog
 
+    If mPrintDocument Is Nothing Then
+      mPrintDocument = New PrintDocument
+      AddHandler mPrintDocument.PrintPage, AddressOf PrintDocument
+    End If
     PrintPreviewDialog.Document = mPrintDocument
     If PrintPreviewDialog.ShowDialog(owner) = Windows.Forms.DialogResult.OK Then
       mPrintDocument.Print()
