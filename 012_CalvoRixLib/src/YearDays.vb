@@ -34,10 +34,9 @@ Partial Public Class YearDays
             Return mReadOnly
         End Get
         Set(ByVal Value As Boolean)
-            ' Before Load creates the boxes, the call is dropped and mReadOnly keeps its old
-            ' value.
-            If txtDay(0) Is Nothing Then Exit Property
+            ' Before Load creates the boxes, only mReadOnly is stored and Load applies it.
             mReadOnly = Value
+            If txtDay(0) Is Nothing Then Exit Property
             ' Only the fifteen holiday boxes change; the period boxes keep their own ReadOnly
             ' state.
             txtDay(0).ReadOnly = Value
@@ -120,6 +119,8 @@ Partial Public Class YearDays
 
             ' Clears all fifteen holiday slots so none from an earlier call survive.
             ReDim Dates(SPECIALDAYSNUMBER)
+            ReDim StartDates(2)
+            ReDim StopDates(2)
             ' sameDay flags Value entries already placed, so each date is written only once.
             ReDim sameDay(Value.Length - 1)
             ReDim differencedays(Value.Length - 1)
@@ -210,6 +211,7 @@ Partial Public Class YearDays
                             Else
                                 ' Il periodo di ferie giorni consecutivi che non possono essere
                                 ' in un giorno festivo quindi messo come una festivita
+                                StartDates(contigInterval) = Nothing
                                 Dates(ix) = Value(i)
                                 ' For example 24, 25, 26 Dec become three holidays, since the run
                                 ' never reaches four differences of 1.
@@ -293,14 +295,14 @@ Partial Public Class YearDays
         End Get
         Set(ByVal Value() As DateTime)
             Dim i As Integer
-            ' Value must hold at least fifteen entries. A shorter array fails inside the loop and
-            ' surfaces as TooMuchSpecialDaysException. Entries past index 14 are ignored.
+            ' Slots past the end of a shorter Value are shown as 0-0. Entries past index 14 are
+            ' ignored.
             If Value Is Nothing Then Exit Property
             Try
                 For i = 0 To SPECIALDAYSNUMBER
                     ' Se la data non  nothing allora inizializza il numericlinjbox con la data
                     ' altrimenti inizializza (0;0)
-                    If Value(i) <> Nothing Then
+                    If i < Value.Length AndAlso Value(i) <> Nothing Then
                         txtDay(i).Value = Value(i).Day
                         txtMonth(i).Value = Value(i).Month
                     Else
@@ -413,6 +415,7 @@ Partial Public Class YearDays
 
             txtDay(i) = New CalvoRixNumericLinkBox
             With txtDay(i)
+                .ReadOnly = mReadOnly
                 .ContextMenu = mnu
                 .Location = New Point(4, 0)
                 .Size = New Size(txtDayWidth, txtDayHeight)
@@ -441,6 +444,7 @@ Partial Public Class YearDays
 
             txtMonth(i) = New CalvoRixNumericLinkBox
             With txtMonth(i)
+                .ReadOnly = mReadOnly
                 .ContextMenu = mnu
                 .Location = New Point(4 + txtDayWidth + dist, 0)
                 .Size = New Size(txtDayWidth, txtDayHeight)
