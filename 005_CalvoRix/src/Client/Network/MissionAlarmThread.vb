@@ -115,7 +115,8 @@ Public Class MissionAlarmThread : Inherits CalvoRix.Common.Threading.PollingThre
             End If
             'Controllo del timeout per le richieste extra-polling
             If Not m.Polling And TimeOfwait > TIMEOUTMISSION Then
-                m.InvokeTimeOutCallBack() : mBlockOthersMissions = False : m.ToGarbage = True : m.Invalid = True : m.UpdateData = True : m.TimeOfResponse = Now
+                mBlockOthersMissions = False : m.ToGarbage = True
+                If Not m.Responsed OrElse m.Invalid Then m.InvokeTimeOutCallBack() : m.Invalid = True : m.UpdateData = True : m.TimeOfResponse = Now
             End If
             'Elimino book
             If m.ToGarbage Then Garbage.Add(m)
