@@ -118,9 +118,12 @@ Public Class AllarmEngine
     Public Shared Sub SaveAllarmConfiguration(ByVal [file] As String)
         ' FileMode.Create truncates an existing file.
         Dim myFileStream As FileStream = New FileStream(file, FileMode.Create, FileAccess.Write, FileShare.Read)
-        Dim X As XmlAllarmConfigurationSerializer = New XmlAllarmConfigurationSerializer()
-        X.Serialize(myFileStream, AllarmConfiguration)
-        myFileStream.Close()
+        Try
+            Dim X As XmlAllarmConfigurationSerializer = New XmlAllarmConfigurationSerializer()
+            X.Serialize(myFileStream, AllarmConfiguration)
+        Finally
+            myFileStream.Close()
+        End Try
     End Sub
 
     Private Shared Sub CreateDefaultAllarmConfigurationFile()
