@@ -210,9 +210,12 @@ Public Class ServerEngine
     Dim serializer As XmlServerConfigurationSerializer
     Dim fs As FileStream
     fs = New FileStream(file, FileMode.Create)
-    serializer = New XmlServerConfigurationSerializer()
-    serializer.Serialize(fs, ServerConfiguration)
-    fs.Close()
+    Try
+      serializer = New XmlServerConfigurationSerializer()
+      serializer.Serialize(fs, ServerConfiguration)
+    Finally
+      fs.Close()
+    End Try
   End Sub
 
   Private Shared Sub CreateDefaultServerConfigurationFile(ByVal file As String)
