@@ -103,8 +103,11 @@ Public Class UIConfigurator
         Next
         Directory.CreateDirectory(TemplatesPath)
         Dim fs As New FileStream(Path.Combine(TemplatesPath, Template.Name & ".tlt"), FileMode.Create)
-        Call New XmlTemplateSerializer().Serialize(fs, Template)
-        fs.Close()
+        Try
+            Call New XmlTemplateSerializer().Serialize(fs, Template)
+        Finally
+            fs.Close()
+        End Try
         FillTemplates()
     End Sub
 
