@@ -64,6 +64,19 @@ Namespace CalvoRixConfigurator
         End Sub
 
         <Fact>
+        Public Sub ADroppedTagRenamedBecauseTheSystemHasItsNameWithAnotherTypeIsTheOneItsIconShows()
+            Dim Plant As New SystemStructure.System With {.Name = "Impianto"}
+            Plant.Tags.Add(New SystemStructure.DigitalTag With {.Name = "Temperatura"})
+            Dim Window As Global.CalvoRixConfigurator.UIConfigurator = NewWindow(Plant)
+            Dim Drop As New SystemStructure.IconDragAndDrop With {.Tags = New SystemStructure.Tags,
+                .Icon = New SystemStructure.AnalogIcon With {.Name = "T1", .Font = New Font("Arial", 10), .SourceTags = New Specialized.StringCollection From {"Temperatura"}}}
+            Drop.Tags.Add(New SystemStructure.NumericTag With {.Name = "Temperatura"})
+            ClientEngine.AddIconDropped(Drop, Nothing, 0, 0)
+            Window.Close()
+            Assert.Same(Plant.Tags("Temperatura_1"), Drop.Icon.GetMainTag())
+        End Sub
+
+        <Fact>
         Public Sub ASystemSavedWithNoPageIsListedByOpen()
             Dim Window As Global.CalvoRixConfigurator.UIConfigurator = NewWindow(Nothing)
             ClientEngine.Security.Logins.Add(New Access.Login With {.UserName = "tecnico", .Password = "t", .Level = Access.Security.LevelOfSecurity.Level2})
