@@ -12,5 +12,40 @@ Namespace CalvoRix
             Tag.LH = True
             Assert.Equal(-257L, Tag.BinaryValue)
         End Sub
+
+        <Fact>
+        Public Sub AReportEndsItsReadOnceEveryLineIsAnswered()
+            Dim Field As Reflection.FieldInfo = GetType(Global.CalvoRix.Client.ClientEngine).GetField("mMissions", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+            Dim Before As Object = Field.GetValue(Nothing)
+            Dim Missions As New Global.CalvoRix.Common.Network.Missions
+            Field.SetValue(Nothing, Missions)
+            Try
+                Dim Report As New Global.CalvoRix.Client.Reports.Report
+                For Each Name As String In {"Livello", "Pressione"}
+                    Report.ReportTags.Add(New Global.CalvoRix.Client.Reports.ReportTag With {.Format = "{0}", .Tag = New NumericTag With {.Name = Name, .Source = New Global.CalvoRix.Common.Network.Source With {.FromAddress = 32, .ToAddress = 33}}})
+                Next
+                Dim Answered As Integer = 0
+                Dim Ends As New List(Of Integer)
+                AddHandler Report.EndRead, Sub(r) Ends.Add(Answered)
+                Dim Answer As Action = Sub()
+                                           Dim m As Global.CalvoRix.Client.Network.ReadBufferMission = Missions.GetAt(0)
+                                           m.Buffer = New Byte() {0, 7}
+                                           Answered += 1
+                                           Report.ReadOk(m)
+                                       End Sub
+                Dim Reading As New Threading.Thread(Sub() Report.BeginRead(Nothing))
+                Reading.Start()
+                While Missions.Count = 0
+                    Threading.Thread.Sleep(5)
+                End While
+                ' The first line is answered while the second is not yet asked for.
+                Answer()
+                Reading.Join()
+                Answer()
+                Assert.Equal({2}, Ends)
+            Finally
+                Field.SetValue(Nothing, Before)
+            End Try
+        End Sub
     End Class
 End Namespace
