@@ -47,5 +47,15 @@ Namespace CalvoRix
                 Field.SetValue(Nothing, Before)
             End Try
         End Sub
+
+        <Fact>
+        Public Sub PIDTagsOfTypePWriteNoIntegralDerivativeOrWindUpTerms()
+            Dim Exp As New EXPPIDTag With {.Type = PIDTag.PIDType.P, .TLoop = 200}
+            Dim B() As Byte = Exp.CreateWriteParametersMission2(0, 0, 10, 4, 50, 0, 100, 0, False, Nothing, Nothing).Buffer
+            Assert.Equal(New Byte() {0, 0, 0, 0, 0, 0}, New Byte() {B(4), B(5), B(6), B(7), B(12), B(13)})
+            Dim Pic As New PICPIDTag With {.Type = PIDTag.PIDType.P, .TLoop = 200, .Source = New Global.CalvoRix.Common.Network.Source}
+            B = Pic.CreateWriteParametersMission(0, 0, 10, 4, 50, 0, 100, 2, 0, Nothing, Nothing).Buffer
+            Assert.Equal(New Byte() {0, 0, 0, 0}, New Byte() {B(4), B(5), B(6), B(9)})
+        End Sub
     End Class
 End Namespace
