@@ -112,14 +112,13 @@ Namespace Client.SystemStructure
             Return Nothing
         End Function
 
+        Private Shared ReadOnly sRandom As New Global.System.Random()
+
         ''' <summary>
-        ''' A new Random is made on every call and seeded from the clock. Next(0, 100) yields 0 to
-        ''' 99.
+        ''' One Random is shared by all calls. Next(0, 100) yields 0 to 99.
         ''' </summary>
         Public Overrides Sub RandomUpdate()
-            Dim classRandom As New Global.System.Random()
-
-            Value = classRandom.Next(0, 100)
+            Value = sRandom.Next(0, 100)
 
             ' Marks the simulated reading as valid so it is not shown as a source fault.
             InvalidSource = False
