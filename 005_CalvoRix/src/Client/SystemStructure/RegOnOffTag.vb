@@ -123,14 +123,14 @@ Namespace Client.SystemStructure
             Return Nothing
         End Function
 
+        Private Shared ReadOnly sRandom As New Global.System.Random()
+
         ''' <summary>
-        ''' A new Random is made on every call and seeded from the clock. Next(0, 100) gives 0 to
-        ''' 99, and the reading is then marked valid.
+        ''' One Random is shared by all calls. Next(0, 100) gives 0 to 99, and the reading is then
+        ''' marked valid.
         ''' </summary>
         Public Overrides Sub RandomUpdate()
-            Dim classRandom As New Global.System.Random()
-
-            Value = classRandom.Next(0, 100)
+            Value = sRandom.Next(0, 100)
 
             InvalidSource = False
         End Sub
