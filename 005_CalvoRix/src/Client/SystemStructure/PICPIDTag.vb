@@ -341,11 +341,11 @@ Public Class PICPIDTag
         Me.Source = New Common.Network.Source
     End Sub
 
+    Private Shared ReadOnly sRandom As New Random
+
     Public Overrides Sub RandomUpdate()
-        ' Random.Next excludes the upper bound, so values run from 0 to 99. A new Random on each
-        ' call can repeat values when called in quick succession.
-        Dim Rnd As New Random
-        Value = Rnd.Next(0, 100)
+        ' Random.Next excludes the upper bound, so values run from 0 to 99.
+        Value = sRandom.Next(0, 100)
         InvalidSource = False
     End Sub
 
