@@ -308,10 +308,11 @@ Public Class PICCompensatorTag
         Source = New CalvoRix.Common.Network.Source()
     End Sub
 
+    Private Shared ReadOnly sRandom As New Random
+
     Public Overrides Sub RandomUpdate()
-        Dim r As New Random
         ' Random.Next excludes its upper bound, so the value lies in 0..99.
-        Me.Value = r.Next(0, 100)
+        Me.Value = sRandom.Next(0, 100)
         Me.InvalidSource = False
     End Sub
 
