@@ -56,10 +56,11 @@ Namespace Client.SystemStructure
         Public Overridable Function GetInputMission(ByVal OK As ClientMission.OkCallBack, ByVal TimeOut As ClientMission.TimeOutCallBack) As Network.ReadBufferMission
             Return Nothing
         End Function
+        Private Shared ReadOnly sRandom As New Random
+
         Public Overrides Sub RandomUpdate()
-            Dim Randomizer As New Random
             ' Next's upper bound is exclusive, so the value is 0 to 99.
-            Value = Randomizer.Next(0, 100)
+            Value = sRandom.Next(0, 100)
             InvalidSource = False
         End Sub
     End Class
