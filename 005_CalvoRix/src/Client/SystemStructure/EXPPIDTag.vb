@@ -399,10 +399,11 @@ Namespace Client.SystemStructure
 
     End Sub
 
+    Private Shared ReadOnly sRandom As New Random
+
     Public Overrides Sub RandomUpdate()
-      Dim rndGenerator As New Random
       ' The upper bound is exclusive, so values run from 0 to 99.
-      Value = rndGenerator.Next(0, 100)
+      Value = sRandom.Next(0, 100)
       InvalidSource = False
     End Sub
 
