@@ -46,11 +46,12 @@ Namespace Client.SystemStructure
             Return Nothing
         End Function
 
+        Private Shared ReadOnly sRandom As New Random
+
         Public Overrides Sub RandomUpdate()
-            Dim Randomizer As New Random
             Dim d As DateTime = Now
             ' Next's upper bound is exclusive, so the time is 1 to 999 minutes ahead.
-            d = d.AddMinutes(Randomizer.Next(1, 1000))
+            d = d.AddMinutes(sRandom.Next(1, 1000))
             Value = d
             InvalidSource = False
         End Sub
