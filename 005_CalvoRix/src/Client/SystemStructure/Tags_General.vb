@@ -362,10 +362,11 @@ Namespace Client.SystemStructure
 
 #Region " Funzioni tag "
 
+        Private Shared ReadOnly sRandom As New Random
+
         Public Overrides Sub RandomUpdate()
-            Dim r As New Random
             ' Next(0, 9) returns 0 to 8, so 5 to 8 give True: 4 chances in 9.
-            Value = r.Next(0, 9) > 4
+            Value = sRandom.Next(0, 9) > 4
             InvalidSource = False
         End Sub
 
@@ -402,13 +403,14 @@ Namespace Client.SystemStructure
 
 #Region " Funzioni tag "
 
+        Private Shared ReadOnly sRandom As New Random
+
         Public Overrides Sub RandomUpdate()
-            Dim r As New Random
             Dim b As Byte()
             ' Needs SourceArray already sized, normally by assigning Source; keeps its length and
             ' fills it with random bytes.
             ReDim b(SourceArray.Length - 1)
-            r.NextBytes(b)
+            sRandom.NextBytes(b)
             SourceArray = b
             InvalidSource = False
         End Sub
