@@ -119,6 +119,7 @@ Public Class PICPIDTag
             MaxOut = Math.Round(MaxOutByte / 2.55)
             ManualByte = Buffer(10)
             ManualValue = Math.Round(ManualByte / 2.55)
+            Return True
         End If
     End Function
 
@@ -159,6 +160,7 @@ Public Class PICPIDTag
             Dim Temp As Int32
             Temp = BitConverter.ToInt16(Buffer, 0)
             Value = CalcFormula(Temp)
+            Return True
         End If
     End Function
 
