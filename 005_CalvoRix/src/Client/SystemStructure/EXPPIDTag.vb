@@ -147,6 +147,7 @@ Namespace Client.SystemStructure
 
         ' Only bit 0 is read. A clear bit means manual, which matches ManStatus = 0 on write.
         ManStatus = (Buffer(16) And 1) = 0
+        Return True
       End If
     End Function
     Public Overrides Function ParseDIBuffer(ByVal Buffer() As Byte, ByRef Direct As Boolean) As Boolean
@@ -183,6 +184,7 @@ Namespace Client.SystemStructure
     Public Overrides Function ParseInputBuffer(ByVal Buffer() As Byte, ByRef Value As Double) As Boolean
       If Buffer.Length = 2 Then
         Value = CalcFormula(BitConverter.ToInt16(Buffer, 0))
+        Return True
       End If
     End Function
 
