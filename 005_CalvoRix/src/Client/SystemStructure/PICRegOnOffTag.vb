@@ -189,6 +189,7 @@ Namespace Client.SystemStructure
                     OutStatus4 = True
                 End If
             End If
+            Return True
         End Function
 
         Public Overrides Function ParseFlagsBuffer(ByVal Buffer As Byte(), ByRef Status As Boolean, ByRef Compensator As Boolean) As Boolean
@@ -225,6 +226,7 @@ Namespace Client.SystemStructure
                 ' Two bytes are decoded as a signed 16-bit value in machine byte order before the
                 ' formula is applied.
                 Value = CalcFormula(BitConverter.ToInt16(Buffer, 0))
+                Return True
             End If
         End Function
 
