@@ -167,6 +167,7 @@ Public Class EXPRegOnOffTag
         Else
             OutStatus4 = False
         End If
+        Return True
 
     End Function
 
@@ -217,6 +218,7 @@ Public Class EXPRegOnOffTag
         If Buffer.Length = 2 Then
 
             Value = CalcFormula(BitConverter.ToInt16(Buffer, 0))
+            Return True
 
         End If
     End Function
