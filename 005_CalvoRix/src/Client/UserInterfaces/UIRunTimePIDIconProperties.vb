@@ -344,6 +344,7 @@ Public Class UIRunTimePIDIconProperties
             SetStatus(Status.STATUS_DISABLE)
         End If
         mEReading = False
+        mFlagsReading = False
     End Sub
     Private Sub ThreadSafeReadCorrectOk(ByVal Mission As ClientMission)
         If IconLinked Is Nothing Then Return
@@ -401,6 +402,7 @@ Public Class UIRunTimePIDIconProperties
     Private Sub ThreadSafeReadETimeout(ByVal Mission As ClientMission)
         SetStatus(Status.STATUS_DISABLE)
         mEReading = False
+        mFlagsReading = False
     End Sub
     Private Sub ThreadSafeReadCorrectTimeout(ByVal Mission As ClientMission)
         SetCompensation(Status.STATUS_DISABLE)
