@@ -210,6 +210,7 @@ Public Class UIRunTimePIDIconProperties
     'Thread safe invokation
     Private Sub ThreadSafeReadParametersTimeout(ByVal Mission As ClientMission)
         mParametersReading = False
+        If mStatus = TypeOfStatus.Modify Then Return
         txtSetpoint.Text = ""
         txtBp.Text = ""
         txtTi.Text = ""
@@ -228,6 +229,10 @@ Public Class UIRunTimePIDIconProperties
     End Sub
     Private Sub ThreadSafeReadParametersOk(ByVal Mission As ClientMission)
         If IconLinked Is Nothing Then Return
+        If mStatus = TypeOfStatus.Modify Then
+            mParametersReading = False
+            Return
+        End If
         Dim Tag As PIDTag = CType(IconLinked.GetMainTag, PIDTag)
         Dim BP, MaxOutput, MinOutput, ManualValue, Windup, Td, Ti, SetPoint As Double
         Dim IsOff As Boolean
