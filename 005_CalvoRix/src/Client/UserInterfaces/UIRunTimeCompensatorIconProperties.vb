@@ -260,6 +260,7 @@ Partial Public Class UIRunTimeCompensatorIconProperties
     Private Sub ThreadSafeReadParametersTimeout(ByVal Mission As ClientMission)
 
         Me.mParametersReading = False
+        If mStatus = TypeOfStatus.Modify Then Exit Sub
 
 
         Me.txtBasePoint.Text = ""
@@ -276,6 +277,10 @@ Partial Public Class UIRunTimeCompensatorIconProperties
 
         ' A reply can arrive after the form is unlinked from its icon.
         If IconLinked Is Nothing Then Exit Sub
+        If mStatus = TypeOfStatus.Modify Then
+            Me.mParametersReading = False
+            Exit Sub
+        End If
 
         PidTag = CType(Me.IconLinked.GetMainTag, PICCompensatorTag)
 
