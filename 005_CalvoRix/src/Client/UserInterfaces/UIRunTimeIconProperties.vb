@@ -308,6 +308,7 @@ Public Class UIRunTimeIconProperties
 
         'messo per il problema che setto un colore alla finestra nella showdialog => ce un hide mediante e dopo quindi lo setto a False e aggiungo questa linea che lo setta a true quando chiudo la sottomaschera dettagli!
         mDetailsMode = False
+        mUIDetails.Dispose()
 
     End Sub
 
