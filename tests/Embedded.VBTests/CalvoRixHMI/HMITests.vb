@@ -234,6 +234,17 @@ Namespace CalvoRixHMI
             Digital.Close()
         End Sub
 
+        ''' <summary>A digital icon may show a numeric tag (T1): its window's Write goes through without an error.</summary>
+        <Fact>
+        Public Sub TheDigitalIconWindowOfANumericTagWrites()
+            Dim Icon As New DigitalIcon With {.Name = "D3", .SourceTags = New Specialized.StringCollection From {"T1"}, .Font = New Font("Arial", 8), .Tags = ClientEngine.OpenSystem.Tags}
+            Dim Win As UIRunTimeIconProperties = UIRunTimeIconProperties.GetForm(Icon)
+            Win.Show()
+            Click(Win, "btnModify")
+            Click(Win, "btnWrite")
+            Win.Close()
+        End Sub
+
         <Fact>
         Public Sub OPCTagsOfAnOpenPageTakeTheServersValuesAndQuality()
             Dim Sim As New Global.OPCSimulation.Server
