@@ -392,5 +392,17 @@ Namespace CalvoRixHMI
             WritesAndReadsBack("C1", New Dictionary(Of String, Double) From {{"txtBasePoint", 18}, {"txtDeltaDX", 100}, {"txtDeltaSX", 50}, {"txtA", 50}})
             WritesAndReadsBack("R1", New Dictionary(Of String, Double) From {{"txtSetpoint", 22}, {"txtXdz1", 40}, {"txtDx1", 60}})
         End Sub
+
+        ''' <summary>The RegOnOff window of a PIC controller (R1) keeps polling past its sixth tick (1 s each) with no error in its timer.</summary>
+        <Fact>
+        Public Sub TheRegOnOffWindowOfAPICControllerPollsWithoutErrors()
+            Dim Win As UIRunTimeIconProperties = UIRunTimeIconProperties.GetForm(HomeIcon("R1"))
+            Win.Show()
+            Try
+                HMIFixture.WaitFor(Function() False, 8)
+            Finally
+                Win.Close()
+            End Try
+        End Sub
     End Class
 End Namespace
