@@ -321,4 +321,26 @@ Namespace CalvoRix
             End Try
         End Sub
     End Class
+
+    Public Class NetworkThreadTests
+        Private Shared Sub Answered(ByVal Request As TCPMessage, ByVal Response As TCPMessage)
+        End Sub
+
+        ' A message longer than a batch (8000) goes out alone, and one left for the next batch is
+        ' listed as pending once, when it is sent.
+        <Fact>
+        Public Sub ALongMessageIsSentAloneAndEachMessageIsPendingOnce()
+            Dim ToSend As New ListMessages, Pending As New ListMessages
+            Dim Sender As New NetworkThread
+            Sender.SetMessagesLocker(New ListMessages, ToSend, Pending, New Threading.ReaderWriterLock)
+            Dim Connection As New ConnectionBase
+            For Each Size As Integer In New Integer() {5000, 9000}
+                ToSend.AddLast(New TCPSpecial(TCPMessage.TypeOfClients.CLIENT) With {.Source = "", .BufferToSend = New Byte(Size - 1) {}, .Connection = Connection, .CallBack = AddressOf Answered})
+            Next
+            Sender.OnPolling()
+            Sender.OnPolling()
+            Assert.Equal(0, ToSend.Count)
+            Assert.Equal(2, Pending.Count)
+        End Sub
+    End Class
 End Namespace
