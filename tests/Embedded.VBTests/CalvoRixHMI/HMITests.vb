@@ -271,6 +271,22 @@ Namespace CalvoRixHMI
             Win.Close()
         End Sub
 
+        ' Closing the trend of a tag the open page shows leaves the tag polled.
+        <Fact>
+        Public Sub ATagStillUpdatesOnItsPageAfterItsTrendIsClosed()
+            Dim Home As UIRunTimePage = F.Host.MdiChildren(0)
+            Home.GetType().GetMethod("MouseLeftOnIcon", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Home, New Object() {HomeIcon("A1")})
+            Dim Win As Form = Application.OpenForms.Cast(Of Form).Single(Function(w) TypeOf w Is UIRunTimeAnalogIconProperties)
+            Click(Win, "btnGraph")
+            Dim Chart As Form = F.Host.MdiChildren.OfType(Of Global.CalvoRix.Common.UserInterfaces.UIChart).Single()
+            Dim Handle As IntPtr = Chart.Handle
+            Chart.Close()
+            Win.Close()
+            Dim T1 As NumericTag = ClientEngine.OpenSystem.Tags("T1")
+            ClientEngine.SendWriteBufferMission(T1, New Byte() {11, 0}, Nothing, Nothing)
+            Assert.True(HMIFixture.WaitFor(Function() Not T1.InvalidSource AndAlso T1.Value = 11))
+        End Sub
+
         ''' <summary>The trend's print button prints its chart on the default printer: the PDF file printer .ci/run sets up (cups-pdf, into ~/PDF).</summary>
         <Fact>
         Public Sub TheTrendWindowPrintsItsChartOnThePrinter()
