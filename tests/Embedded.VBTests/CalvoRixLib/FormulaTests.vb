@@ -9,6 +9,14 @@ Namespace CalvoRixLib
             CType(f.Variables(1), Formula.Variable).Value = 138.51  ' 100 °C
             Assert.Equal(110.0, f.Evaluate(), 6)
         End Sub
+
+        <Fact>
+        Public Sub EvaluatesMinusBeforePowerAndProductAndConstants()
+            Assert.Equal(-7.0, New Formula("2-3^2").Evaluate(), 6)
+            Assert.Equal(16.0, New Formula("10-2*-3").Evaluate(), 6)
+            Assert.Equal(Math.E, New Formula("exp(1)").Evaluate(), 6)
+            Assert.Equal(2 * Math.PI, New Formula("2*pi").Evaluate(), 6)
+        End Sub
     End Class
 
     Public Class TTableTests
