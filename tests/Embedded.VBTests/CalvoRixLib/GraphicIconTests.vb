@@ -48,5 +48,19 @@ Namespace CalvoRixLib
             Assert.Equal(New Point(50, 25), icon.Location)
             Assert.Equal(New Point(100, 50), icon.RealLocation)
         End Sub
+
+        <Fact>
+        Public Sub ScrollablePageGridOffShowsThePlainBackground()
+            ' As in 005's page designer, Grid is on before the background is set.
+            Dim page As New ScrollablePage With {.Grid = True}
+            Dim plain As New Bitmap(40, 30)
+            page.BackgroundImage = plain
+            page.Grid = False
+            Assert.Same(plain, page.BackgroundImage)
+            page.Grid = True
+            page.Grid = True
+            page.Grid = False
+            Assert.Same(plain, page.BackgroundImage)
+        End Sub
     End Class
 End Namespace
