@@ -60,5 +60,19 @@ Namespace CalvoRixLib
                 Assert.Throws(Of TooMuchSpecialDaysException)(Sub() y.Days = many)
             End Using
         End Sub
+
+        <Fact>
+        Public Sub YearDaysDropsThePeriodOfAnEarlierSet()
+            Dim y As New YearDays
+            Using f As Form = Host(y)
+                Dim days As New List(Of DateTime)
+                For d As Integer = 1 To 7
+                    days.Add(New DateTime(2024, 8, d))
+                Next
+                y.Days = days.ToArray()
+                y.Days = New DateTime() {New DateTime(2024, 1, 6), New DateTime(2024, 12, 25)}
+                Assert.Equal(New DateTime() {New DateTime(2024, 1, 6), New DateTime(2024, 12, 25)}, y.Days)
+            End Using
+        End Sub
     End Class
 End Namespace
