@@ -38,6 +38,23 @@ Namespace CalvoRixLib
         End Sub
 
         <Fact>
+        Public Sub LibraryChoicerAppliesThePreselectedSymbol()
+            Dim root As String = Path.Combine(Path.GetTempPath(), "calvorix_lib_" & Guid.NewGuid().ToString("N"))
+            Directory.CreateDirectory(Path.Combine(root, "Pumps"))
+            Using b As New Bitmap(8, 8)
+                b.Save(Path.Combine(root, "Pumps", "p1.bmp"), Imaging.ImageFormat.Bmp)
+            End Using
+            Using dlg As New UILibraryChoicer
+                dlg.Show()
+                dlg.Path = root
+                dlg.File = "Pumps\p1.bmp"
+                Raise(Find(dlg, "btnApply"), "OnClick", EventArgs.Empty)
+                Assert.Equal("Pumps\p1.bmp", dlg.File)
+            End Using
+            Directory.Delete(root, True)
+        End Sub
+
+        <Fact>
         Public Sub ChartOptionsDialogChangesTheChart()
             Dim chart As New TYChart With {.DefaultXTimeSpan = TimeSpan.FromMinutes(5)}
             Dim t As New Track
