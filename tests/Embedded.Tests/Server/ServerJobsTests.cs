@@ -160,6 +160,24 @@ namespace Embedded.Tests.Server
             }
         }
 
+        [Fact]
+        public void WrittenBufferIsLoggedWithItsBytesApart()
+        {
+            using (Client c = Login())
+            {
+                bool[] results; int group; int[] handles; ItemAttributes[] attributes;
+                var items = new[] { new ItemDescriptor { Path = "CH0:Temperature10", ClientHandle = 1, Description = "Recipe block" } };
+                c.Service.CreateGroup("", 1, 200, true, items, out results, out group, out handles, out attributes);
+                items[0].ServerHandle = handles[0];
+                items[0].Value = Enumerable.Range(0, 12).Select(i => (byte)i).ToArray();
+                OPCNetWriteResult[] written;
+                Assert.Equal(ServiceResult.Success, c.Service.Write("", group, items, out written));
+                List<EventLogEntryDescriptor> events;
+                Assert.Equal(ServiceResult.Success, c.Service.GetEventsLog(true, out events));
+                Assert.EndsWith("new value [00,01,02,03,04,05,06,07,08,09]", events.First(e => e.Description.StartsWith("Write Recipe block")).Notes);
+            }
+        }
+
         static bool Wait(Func<bool> condition)
         {
             for (DateTime end = DateTime.Now.AddSeconds(60); DateTime.Now < end; System.Threading.Thread.Sleep(200))

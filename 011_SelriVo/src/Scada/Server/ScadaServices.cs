@@ -3828,7 +3828,7 @@ namespace Scada.Server
 
                     int maxlen = Math.Min(10, b.Length);
 
-                    for (int i = 0; i < b.Length; i++)
+                    for (int i = 0; i < maxlen; i++)
                     {
                         ret += string.Format("{0:00}", b[i]);
 
