@@ -493,7 +493,7 @@ namespace DataLoggers
                    (mDataLogger.Size - 1 - post_mIndex + 1) * mDataLogger.RecordLen, out buffer1))
                 {
                     if (Com.Read(mDataLogger.PLCCode, mDataLogger.DataAddress,
-                       (mDataLogger.Size - 1 + 1) * mDataLogger.RecordLen, out buffer2))
+                       (post_mIndex_mark + 1) * mDataLogger.RecordLen, out buffer2))
                     {
                         buffer = new byte[buffer1.Length + buffer2.Length];
                         Array.Copy(buffer1, 0, buffer, 0, buffer1.Length);

@@ -1,6 +1,8 @@
 using System;
+using System.Collections.Generic;
 using System.Drawing;
 using System.IO;
+using System.Linq;
 using System.Windows.Forms;
 using DataLoggers;
 using Xunit;
@@ -114,26 +116,29 @@ namespace Embedded.Tests.DataLoggers
             }
         }
 
-        // A PLC memory of 20 records of 9 bytes from address 4 (type, 3-byte counter time, SHORT,
-        // INT), index word at 0; 30 records were written, so the ring has wrapped and slot 10 is
-        // the oldest. Record k: time 1000 k, SHORT 100 + k, INT -k.
+        // A PLC memory of 20 records (size) of 9 bytes from address 4 (type, 3-byte counter time, SHORT,
+        // INT), index word at 0; 30 records (written) were written, so the ring has wrapped and slot 10 is
+        // the oldest. Record k: time 1000 k, SHORT 100 + k, INT -k. Reads holds the length of each read.
         class Memory : IDataLoggerCom
         {
-            public readonly byte[] Bytes = new byte[4 + 20 * 9];
-            public Memory()
+            public readonly byte[] Bytes;
+            public readonly List<int> Reads = new List<int>();
+            public Memory(int size = 20, int written = 30)
             {
-                for (int k = 0; k < 30; k++)
+                Bytes = new byte[4 + size * 9];
+                for (int k = 0; k < written; k++)
                 {
-                    int a = 4 + k % 20 * 9;
+                    int a = 4 + k % size * 9;
                     Bytes[a] = 0xA0;
                     Array.Copy(BitConverter.GetBytes(1000 * k), 0, Bytes, a + 1, 3);
                     Array.Copy(BitConverter.GetBytes((short)(100 + k)), 0, Bytes, a + 4, 2);
                     Array.Copy(BitConverter.GetBytes(-k), 0, Bytes, a + 6, 3);
                 }
-                Bytes[0] = 4 + 10 * 9;
+                Array.Copy(BitConverter.GetBytes(4 + written % size * 9), 0, Bytes, 0, 3);
             }
             public bool Read(int code, int address, int len, out byte[] buffer)
             {
+                lock (Reads) Reads.Add(len);
                 buffer = new byte[len];
                 Array.Copy(Bytes, address, buffer, 0, len);
                 return true;
@@ -153,6 +158,26 @@ namespace Embedded.Tests.DataLoggers
                 Assert.Equal(new PointF(10000, 110), w.Track(0)[0]);
                 Assert.Equal(new PointF(29000, -29), w.Track(1)[19]);
                 Assert.Equal(20, w.Rows);
+            }
+        }
+
+        [Fact]
+        public void ReadsOnlyTheSampleWindowWhereItWrapsPastTheEndOfMemory()
+        {
+            // 40 slots, 70 records: the write index is slot 30 and the window of 20 samples after
+            // it runs from slot 29 to the end and on from slot 0 to slot 10.
+            var dl = new DataLogger(false, Window.Tracks("SHORT", "INT"));
+            dl.IndexAddress = 0;
+            dl.DataAddress = 4;
+            dl.Size = 40;
+            var plc = new Memory(40, 70);
+            using (var w = new Window(plc, dl))
+            {
+                w.Until(() => w.Chart.Tracks.Count == 2 && w.Track(0).Samples() == 40);
+                Assert.Equal(new PointF(30000, 130), w.Track(0)[0]);
+                Assert.Equal(new PointF(69000, -69), w.Track(1)[39]);
+                lock (plc.Reads)
+                    Assert.Equal(new[] { 4, 11 * 9, 11 * 9 }, plc.Reads.Take(3));
             }
         }
 
