@@ -708,7 +708,7 @@ namespace PLCSketch {
     }
 
     [FileVersion("CFG_V01")]
-    public class BoardEXDAC4_901 : BoardEXADC4 {
+    public class BoardEXDAC4_901 : BoardEXDAC4 {
         public BoardEXDAC4_901() {
             Remote = true;
             Name = "EX-DAC4-901";

@@ -169,6 +169,23 @@ namespace Embedded.Tests.PLCSketchBlocks
                 new[] { plc.Boards.ADCs[0], plc.Boards.DACs[0], plc.Boards.DIs[0], plc.Boards.DOs[0] }.Cast<IO>().Select(io => io.Remark));
         }
 
+        [Fact]
+        public void AnalogOutputModbusBoardListsFourOutputsAndNoInputs()
+        {
+            PLC plc = NewPLC();
+            plc.Boards.Add(new BoardEXDAC4_901(plc));
+            using (var list = new UIDACList(plc))
+            {
+                list.Show();
+                Assert.Equal(4, ((ListView)FindField(list, "lswDACs")).Items.Count);
+            }
+            using (var list = new UIADCList(plc))
+            {
+                list.Show();
+                Assert.Empty(((ListView)FindField(list, "lswADCs")).Items);
+            }
+        }
+
         // A block of the sheet opened as UIFBDProgram opens it on a double click
         // (ShowWindowCodeBlock picks the block's own dialog); its dialog is answered by set.
         static void Edit<T>(UIFBDProgram ui, Block block, Action<T> set) where T : Form
