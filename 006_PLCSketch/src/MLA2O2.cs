@@ -18,7 +18,7 @@ namespace PLCSketch
             SlotMask = 0x60;
             ReadMessage = true;
             WriteMessage = true;
-            BusCurrentmA = 60;
+            BusCurrentmA = 80;
         }
         
         public MLA2O2 (PLC plc) : base (plc)
@@ -33,7 +33,6 @@ namespace PLCSketch
             SlotMask = 0x60;
             ReadMessage = true;
             WriteMessage = true;
-            // This value differs from the 60 set by the parameterless constructor.
             BusCurrentmA = 80;
 
             // This overrides the image assigned a few lines above.

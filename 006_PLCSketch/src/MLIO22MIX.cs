@@ -23,7 +23,7 @@ namespace PLCSketch
             ReadMessage = true;
             WriteMessage = true;
 
-            BusCurrentmA = 60; 
+            BusCurrentmA = 80; 
         }
 
         public MLIO22MIX(PLC plc):base(plc)
@@ -37,7 +37,6 @@ namespace PLCSketch
             ReadMessage = true;
             WriteMessage = true;
 
-            // This constructor uses 80 mA while the parameterless one uses 60 mA.
             BusCurrentmA = 80;
             Image = "IMG_PLC_IO22";
 

@@ -426,6 +426,22 @@ namespace Embedded.Tests.PLCSketchModel
             Assert.IsType<TimerBlock>(((Diagram)prg.Diagrams[0]).Blocks[0]);
         }
 
+        // A board's bus current is not saved in Plc.cfg: the boards loaded back draw what they drew
+        // when they were added.
+        [Fact]
+        public void LoadedBoardsDrawTheBusCurrentTheyDrewWhenAdded()
+        {
+            PLC plc = new PLC();
+            NewProject(plc);
+            plc.Boards.Add(new MLA2O2(plc));
+            plc.Boards.Add(new MLIO22MIX(plc));
+            plc.Save();
+            PLC loaded;
+            PLC.Load(plc.ConfigurationFilePath, out loaded);
+            Assert.Equal(2, loaded.Boards.Count);
+            Assert.Equal(plc.LocalBusCurrentmA(), loaded.LocalBusCurrentmA());
+        }
+
         // A ROM constant's default is written whole into the constant area: the four bytes of an
         // Int32 and the eight of an Int64, also past 32 bits.
         [Fact]
