@@ -39,8 +39,8 @@ namespace PLCSketch
             Internal = false;
             ((ADC)ADCs[0]).SensorID = (int)ADCSetting.ADCUMInternalID.R1700;
             ((ADC)ADCs[1]).SensorID = (int)ADCSetting.ADCUMInternalID.R1700;
-            ((ADC)ADCs[2]).SensorID = (int)ADCSetting.ADCUMInternalID.mA;
-            ((ADC)ADCs[3]).SensorID = (int)ADCSetting.ADCUMInternalID.mA;
+            ((ADC)ADCs[2]).SensorID = (int)ADCSetting.ADCUMInternalID.V;
+            ((ADC)ADCs[3]).SensorID = (int)ADCSetting.ADCUMInternalID.V;
 
             ((ADC)ADCs[0]).CompatibleHardwareType = ADCSetting.ADCChannelType.INPUT_R1700;
             ((ADC)ADCs[1]).CompatibleHardwareType = ADCSetting.ADCChannelType.INPUT_R1700;

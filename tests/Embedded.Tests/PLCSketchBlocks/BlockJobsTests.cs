@@ -169,6 +169,24 @@ namespace Embedded.Tests.PLCSketchBlocks
                 new[] { plc.Boards.ADCs[0], plc.Boards.DACs[0], plc.Boards.DIs[0], plc.Boards.DOs[0] }.Cast<IO>().Select(io => io.Remark));
         }
 
+        // The list shows each channel's sensor, one of those its dialog offers for the channel's input.
+        [Fact]
+        public void AnalogInputListShowsASensorEachChannelTakes()
+        {
+            PLC plc = NewPLC();
+            new GraphPlc { Plc = plc }.AddBoard(new MLADC4R1700_010V(plc), null);
+            using (var list = new UIADCList(plc))
+            {
+                list.Show();
+                foreach (ListViewItem item in ((ListView)FindField(list, "lswADCs")).Items)
+                {
+                    ADC adc = (ADC)item.Tag;
+                    EU eu = App.GetEU(adc.SensorID);
+                    Assert.True(eu != null && (eu.CompatibleHardwareType & adc.CompatibleHardwareType) != 0, item.Text + ": " + item.SubItems[2].Text);
+                }
+            }
+        }
+
         [Fact]
         public void AnalogOutputModbusBoardListsFourOutputsAndNoInputs()
         {
