@@ -734,10 +734,10 @@ namespace PLCSketch {
             config[3] = bytes[0];
             config[4] = bytes[1];
             config[5] = bytes[2];
-            address.AOAddress += 8;
-            address.AOCount += 4;
             config[6] = 8;
             bytes = System.BitConverter.GetBytes(address.AOAddress);
+            address.AOAddress += 8;
+            address.AOCount += 4;
             config[7] = bytes[0];
             config[8] = bytes[1];
             config[9] = bytes[2];
@@ -823,10 +823,10 @@ namespace PLCSketch {
             config[13] = bytes[0];
             config[14] = bytes[1];
             config[15] = bytes[2];
-            address.AOAddress += 8;
-            address.AOCount += 4;
             config[16] = 8;
             bytes = System.BitConverter.GetBytes(address.AOAddress);
+            address.AOAddress += 8;
+            address.AOCount += 4;
             config[17] = bytes[0];
             config[18] = bytes[1];
             config[19] = bytes[2];

@@ -442,6 +442,22 @@ namespace Embedded.Tests.PLCSketchModel
             Assert.Equal(plc.LocalBusCurrentmA(), loaded.LocalBusCurrentmA());
         }
 
+        // The RS485 records of the remote analog boards: each takes its outputs from the AO address
+        // reached so far, as its inputs from the AI one, and leaves the next 8 higher.
+        [Fact]
+        public void RemoteAnalogBoardsMapTheirOutputsFromTheNextFreeAddress()
+        {
+            PLC plc = new PLC();
+            int messages = 0;
+            IOPointer io = new IOPointer { AIAddress = 0x200, AOAddress = 0x100 };
+            byte[] dac = new BoardEXDAC4_901(plc).GetRS485Buffers(ref messages, ref io);
+            byte[] aa = new BoardEXAA44_901(plc).GetRS485Buffers(ref messages, ref io);
+            Assert.Equal(0x100, BitConverter.ToUInt16(dac, 7));
+            Assert.Equal(0x200, BitConverter.ToUInt16(aa, 7));
+            Assert.Equal(0x108, BitConverter.ToUInt16(aa, 17));
+            Assert.Equal(0x110, io.AOAddress);
+        }
+
         // A ROM constant's default is written whole into the constant area: the four bytes of an
         // Int32 and the eight of an Int64, also past 32 bits.
         [Fact]
