@@ -1043,8 +1043,8 @@ Public Class AllarmEngine
     ''' <summary>
     ''' Runs on the UI thread every 200 ms and evaluates only missions with a new response
     ''' (UpdateData and Responsed). Clearing UpdateData makes each response count once. The
-    ''' MissionsLocker writer lock is held for the whole pass, and ThrowAlarm and AlarmReenter take
-    ''' the SystemLocker writer lock inside it.
+    ''' MissionsLocker writer lock is held for the whole pass, inside the SystemLocker writer lock
+    ''' that ThrowAlarm and AlarmReenter take again: the order onEventReceived takes them in.
     ''' </summary>
     Private Shared Sub UpdateAllTags()
 
@@ -1055,6 +1055,7 @@ Public Class AllarmEngine
         mTimer.Stop()
 
 
+        SystemLocker.AcquireWriterLock(-1)
         MissionsLocker.AcquireWriterLock(-1)
         For Each Mission In mMissions
             If Not Mission.Invalid And Not Mission.Tag Is Nothing Then
@@ -1158,6 +1159,7 @@ Public Class AllarmEngine
             End If
         Next
         MissionsLocker.ReleaseWriterLock()
+        SystemLocker.ReleaseWriterLock()
         GC.Collect()
         mTimer.Start()
     End Sub

@@ -92,5 +92,58 @@ Namespace CalvoRixAlarms
                 If Not Modem.HasExited Then Modem.Kill()
             End Try
         End Sub
+
+        ''' <summary>
+        ''' An alarm found in a polling pass while the network thread opens a system (it holds the systems'
+        ''' lock and then adds the system's polling missions): the pass waits for that open, and the open
+        ''' gets the missions' lock.
+        ''' </summary>
+        <Fact>
+        Public Sub AnAlarmFoundWhileASystemIsOpeningLetsTheOpenAddItsPollingMissions()
+            Dim Missions As Reflection.FieldInfo = GetType(AllarmEngine).GetField("mMissions", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+            Dim Tick As Reflection.PropertyInfo = GetType(AllarmEngine).GetProperty("mTimer", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+            Dim Before As Object() = {Missions.GetValue(Nothing), Tick.GetValue(Nothing), AllarmEngine.UpdatingSystems, AllarmEngine.MissionsLocker, AllarmEngine.SystemLocker}
+            Missions.SetValue(Nothing, New Global.CalvoRix.Common.Network.Missions)
+            Tick.SetValue(Nothing, New Timer)
+            AllarmEngine.UpdatingSystems = New AlarmServer.SystemAllarms
+            AllarmEngine.MissionsLocker = New Threading.ReaderWriterLock
+            AllarmEngine.SystemLocker = New Threading.ReaderWriterLock
+            Try
+                Dim D1 As New DigitalTag With {.Name = "D1", .Description = "Porta", .Allarm = True, .ThrowAllarm = 1}
+                Dim Polling As New Global.CalvoRix.Client.Network.ReadBufferMission(New Global.CalvoRix.Common.Network.Source With {.Channel = 1, .FromAddress = 20, .ToAddress = 20}, Nothing, Nothing)
+                Polling.Tag = D1
+                Polling.Buffer = New Byte() {1}
+                Polling.Invalid = False
+                Polling.Responsed = True
+                Polling.UpdateData = True
+                AllarmEngine.AddMission(Polling)
+                Dim Opening As New Threading.ManualResetEvent(False), Added As Boolean = False
+                Dim Network As New Threading.Thread(Sub()
+                                                        AllarmEngine.SystemLocker.AcquireWriterLock(-1)
+                                                        Opening.Set()
+                                                        Threading.Thread.Sleep(500)
+                                                        Try
+                                                            AllarmEngine.MissionsLocker.AcquireWriterLock(5000)
+                                                            Added = True
+                                                            AllarmEngine.MissionsLocker.ReleaseWriterLock()
+                                                        Catch ex As ApplicationException
+                                                        End Try
+                                                        AllarmEngine.SystemLocker.ReleaseWriterLock()
+                                                    End Sub)
+                Network.Start()
+                Opening.WaitOne()
+                GetType(AllarmEngine).GetMethod("UpdateAllTags", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).Invoke(Nothing, Nothing)
+                Network.Join()
+                Assert.True(Added)
+                Assert.True(D1.AlarmStatus)
+            Finally
+                CType(Tick.GetValue(Nothing), Timer).Stop()
+                Missions.SetValue(Nothing, Before(0))
+                Tick.SetValue(Nothing, Before(1))
+                AllarmEngine.UpdatingSystems = Before(2)
+                AllarmEngine.MissionsLocker = Before(3)
+                AllarmEngine.SystemLocker = Before(4)
+            End Try
+        End Sub
     End Class
 End Namespace
