@@ -402,6 +402,46 @@ Namespace CalvoRixHMI
             Win.Close()
         End Sub
 
+        ''' <summary>The first write of the program goes to a line with no controller and times out; Modify and Write pressed again send the same program.</summary>
+        <Fact>
+        Public Sub TheOnOffProgramWindowSendsTheProgramAgainAfterItsWriteTimedOut()
+            Dim Writes As Integer = 0
+            Dim Lost As ServerEngine.MessageReceivedEventHandler = Sub(m)
+                                                                      If TypeOf m Is Global.CalvoRix.Common.Network.TCPWriteBuffer Then
+                                                                          Dim w As Global.CalvoRix.Common.Network.TCPWriteBuffer = CType(m, Global.CalvoRix.Common.Network.TCPWriteBuffer)
+                                                                          Dim Src As Global.CalvoRix.Common.Network.Source = Global.CalvoRix.Common.Network.Source.Parse(w.Source)
+                                                                          If Src.FromAddress < 160 Then Return
+                                                                          Writes += 1
+                                                                          If Writes = 1 Then
+                                                                              Src.Channel = 9
+                                                                              w.Source = Src.ToString
+                                                                          End If
+                                                                      End If
+                                                                  End Sub
+            AddHandler ServerEngine.MessageReceived, Lost
+            Dim Win As UIRunTimeIconProperties = UIRunTimeIconProperties.GetForm(HomeIcon("W1"))
+            Try
+                Win.Show()
+                HMIFixture.WaitFor(Function() False, 2)
+                Click(Win, "btnModify")
+                Dim Manual As Boolean = Not CType(Find(Win, "rdbMan"), RadioButton).Checked
+                CType(Find(Win, If(Manual, "rdbMan", "rdbAuto")), RadioButton).Checked = True
+                Click(Win, "btnWrite")
+                Assert.True(HMIFixture.WaitFor(Function() Not Find(Win, "btnWrite").Visible, 40))
+                Click(Win, "btnModify")
+                Click(Win, "btnWrite")
+                Assert.True(HMIFixture.WaitFor(Function() Writes = 2))
+                HMIFixture.WaitFor(Function() False, 2)
+                Win.Close()
+                Win = UIRunTimeIconProperties.GetForm(HomeIcon("W1"))
+                Win.Show()
+                Assert.True(HMIFixture.WaitFor(Function() CType(Find(Win, "rdbMan"), RadioButton).Checked = Manual AndAlso CType(Find(Win, "rdbAuto"), RadioButton).Checked <> Manual))
+            Finally
+                RemoveHandler ServerEngine.MessageReceived, Lost
+                Win.Close()
+            End Try
+        End Sub
+
         <Fact>
         Public Sub ThePIDCompensatorAndRegOnOffWindowsReadAndWriteTheirParameters()
             WritesAndReadsBack("P1", New Dictionary(Of String, Double) From {{"txtSetpoint", 21}, {"txtBp", 5}, {"txtMaxOutput", 100}})

@@ -338,9 +338,9 @@ Public Class UIRunTimeOnOffProgramIconProperties
                 Buffer = OnOffTag.ParseProgram(WeekProgram.Bands, Status, SpecialDays.Days1, rdbAuto.Checked, chkOutput.Checked, SpecialDays.StartDates, SpecialDays.StopDates)
             End If
             mManual = Not rdbAuto.Checked
-            ' OldBuffer is set only by this method, so the first write after the dialog opens
-            ' always sends the whole buffer. StartDifference stays 0 when there is no previous
-            ' buffer or the lengths differ.
+            ' OldBuffer is set only by this method and cleared when a write fails, so the first
+            ' write after the dialog opens or after a failed write sends the whole buffer.
+            ' StartDifference stays 0 when there is no previous buffer or the lengths differ.
             If (OldBuffer IsNot Nothing) AndAlso Buffer.Length = OldBuffer.Length Then
                 ' Finds the first byte that differs from the last written buffer. If none differ,
                 ' the For loop leaves StartDifference equal to Buffer.Length, which the check
@@ -416,6 +416,20 @@ Public Class UIRunTimeOnOffProgramIconProperties
         Else
             DisableDataEntry()
         End If
+    End Sub
+
+#End Region
+
+#Region "WriteOk"
+
+    Protected Overrides Sub RunThreadSafeWriteOk(ByVal Mission As CalvoRix.Common.Network.ClientMission)
+        If Mission.Invalid Then OldBuffer = Nothing
+        MyBase.RunThreadSafeWriteOk(Mission)
+    End Sub
+
+    Protected Overrides Sub RunThreadSafeWriteTimeout(ByVal Mission As CalvoRix.Common.Network.ClientMission)
+        OldBuffer = Nothing
+        MyBase.RunThreadSafeWriteTimeout(Mission)
     End Sub
 
 #End Region
