@@ -57,5 +57,17 @@ Namespace CalvoRix
             B = Pic.CreateWriteParametersMission(0, 0, 10, 4, 50, 0, 100, 2, 0, Nothing, Nothing).Buffer
             Assert.Equal(New Byte() {0, 0, 0, 0}, New Byte() {B(4), B(5), B(6), B(9)})
         End Sub
+
+        <Fact>
+        Public Sub AnEXPProgramReadWithFewerSpecialDaysAndPeriodsDropsTheOnesReadBefore()
+            Dim Exp As New EXPOnOffProgramTag
+            Dim Status(6) As Boolean
+            Dim Buffer() As Byte = Exp.ParseProgram(New ArrayList, Status, {New Date(2004, 12, 25), New Date(2004, 1, 1)}, True, False, Nothing, Nothing)
+            Dim Days() As Date = {New Date(2004, 1, 6), New Date(2004, 4, 25), New Date(2004, 5, 1), New Date(2004, 6, 2), New Date(2004, 8, 15)}
+            Dim Starts() As Date = {New Date(2004, 8, 1)}, Ends() As Date = {New Date(2004, 8, 20)}
+            Assert.True(Exp.ParseProgramBuffer(Buffer, New ArrayList, Status, Days, False, False, Starts, Ends))
+            Assert.Equal({New Date(2004, 12, 25), New Date(2004, 1, 1)}, Days.Where(Function(d) d <> Date.MinValue))
+            Assert.All(Starts.Concat(Ends), Sub(d) Assert.Equal(Date.MinValue, d))
+        End Sub
     End Class
 End Namespace

@@ -110,9 +110,8 @@ Namespace Client.SystemStructure
                     buf_index = SpecialDaysPrgStart + 1
 
 
-                    ' Slots after the terminator keep what the array held before. Slots added by
-                    ' the resize are DateTime.MinValue.
-                    ReDim Preserve SpecialDays(14)
+                    ' Slots after the terminator are DateTime.MinValue.
+                    ReDim SpecialDays(14)
 
                     Dim myDay, myMonth As Integer
                     Dim myStart, myEnd As DateTime
@@ -131,8 +130,8 @@ Namespace Client.SystemStructure
                     Next
 
 
-                    ReDim Preserve StartDays(2)
-                    ReDim Preserve EndDays(2)
+                    ReDim StartDays(2)
+                    ReDim EndDays(2)
 
                     ' Holiday periods sit at a fixed offset, four bytes each: start day, start
                     ' month, end day, end month. At most three are read.
