@@ -69,5 +69,15 @@ Namespace CalvoRix
             Assert.Equal({New Date(2004, 12, 25), New Date(2004, 1, 1)}, Days.Where(Function(d) d <> Date.MinValue))
             Assert.All(Starts.Concat(Ends), Sub(d) Assert.Equal(Date.MinValue, d))
         End Sub
+
+        <Fact>
+        Public Sub APICProgramReadWithNoSpecialDaysDropsTheOnesReadBefore()
+            Dim Pic As New PICOnOffProgramTag
+            Dim Status(6) As Boolean
+            Dim Buffer() As Byte = Pic.ParseProgram(New ArrayList, Status, Nothing, True, False, Nothing, Nothing)
+            Dim Days() As Date = {New Date(2000, 1, 6), New Date(2000, 12, 25)}
+            Assert.True(Pic.ParseProgramBuffer(Buffer, New ArrayList, Status, Days, False, False, Nothing, Nothing))
+            Assert.Empty(If(Days, New Date() {}))
+        End Sub
     End Class
 End Namespace

@@ -287,6 +287,7 @@ Public Class PICOnOffProgramTag
 
             Count = 0
             If HasSpecialDays Then
+                SpecialDays = Nothing
 
                 For j = 0 To 11
                     Position = j + 1
