@@ -1478,10 +1478,12 @@ Public Class AllarmEngine
     End Sub
 
     ''' <summary>
-    ''' Only digital tags get a "-" placeholder on timeout. A numeric tag that times out stays not
-    ''' Updated, so that report is not filled on this cycle.
+    ''' Returns when the report has already been released, as ReadOk does. Only digital tags get a
+    ''' "-" placeholder on timeout. A numeric tag that times out stays not Updated, so that report
+    ''' is not filled on this cycle.
     ''' </summary>
     Protected Shared Sub ReadTimeout(ByVal Mission As ClientMission)
+        If (UpdatingReport Is Nothing) Then Return
         If TypeOf Mission.Tag Is SystemStructure.DigitalTag Then
             CType(Mission.Tag, SystemStructure.DigitalTag).GetMission(Mission)
             Dim reportTag As HTMLTag

@@ -145,5 +145,20 @@ Namespace CalvoRixAlarms
                 AllarmEngine.SystemLocker = Before(4)
             End Try
         End Sub
+
+        ''' <summary>A report's read of a digital tag that gets no answer times out after the 5 s tick has released the report.</summary>
+        <Fact>
+        Public Sub AReportReadThatTimesOutAfterItsReportWasReleasedIsDropped()
+            Dim Report As Reflection.FieldInfo = GetType(AllarmEngine).GetField("UpdatingReport", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+            Dim Before As Object = Report.GetValue(Nothing)
+            Report.SetValue(Nothing, Nothing)
+            Try
+                Dim D1 As New DigitalTag With {.Name = "D1", .Source = New Global.CalvoRix.Common.Network.Source With {.Channel = 1, .FromAddress = 20, .ToAddress = 20}}
+                Dim Read As Global.CalvoRix.Common.Network.ClientMission = D1.CreateReadMission(Nothing, Nothing)
+                GetType(AllarmEngine).GetMethod("ReadTimeout", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).Invoke(Nothing, New Object() {Read})
+            Finally
+                Report.SetValue(Nothing, Before)
+            End Try
+        End Sub
     End Class
 End Namespace
