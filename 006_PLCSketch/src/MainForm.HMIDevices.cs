@@ -28,9 +28,26 @@ namespace PLCSketch {
                     if (m_copyhmi != null)
                     {
                         hmi = (HMI)m_copyhmi.Clone();
-                        // Each paste adds a further "Copy " prefix to the name, and the name is
-                        // not checked against Project.HMIs.
+                        // Each paste adds a further "Copy " prefix to the name. As when an HMI is
+                        // loaded from a file, a name already in Project.HMIs takes _1, _2 and so on.
                         hmi.Name = "Copy " + hmi.Name;
+                        string devName = hmi.Name;
+                        int ih = 1;
+                        bool found = false;
+                        while (!found)
+                        {
+                            found = true;
+                            foreach (HMI h in Project.HMIs)
+                            {
+                                if (h.Name.ToLower() == hmi.Name.ToLower())
+                                {
+                                    found = false;
+                                    hmi.Name = devName + "_" + ih;
+                                    ih++;
+                                    break;
+                                }
+                            }
+                        }
                         this.Project.HMIs.Add(hmi);
                         HMITreeNode node = new HMITreeNode( hmi);
                         if (this.trwExplorer.SelectedNode is HMIsNode)

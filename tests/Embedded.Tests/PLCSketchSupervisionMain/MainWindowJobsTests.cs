@@ -100,6 +100,27 @@ namespace Embedded.Tests.PLCSketchSupervisionMain
             });
         }
 
+        // HMI > paste twice of one copied HMI: the second copy takes a name of its own.
+        [Fact]
+        public void PastingAnHMITwiceGivesEachCopyItsOwnName()
+        {
+            string name = null;
+            string[] names = Sketch.Run(() =>
+            {
+                Project();
+                name = ((HMI)Sketch.Select(n => n is HMITreeNode).Tag).Name;
+                Sketch.Click("m_mnuHMICopy_Click");
+                Sketch.Select(n => n is HMIsNode);
+                Sketch.Click("m_mnuHMIPaste_Click");
+                Sketch.Select(n => n is HMIsNode);
+                Sketch.Click("m_mnuHMIPaste_Click");
+                HMI[] copies = project.HMIs.Cast<HMI>().Where(h => h.Name.StartsWith("Copy " + name)).ToArray();
+                foreach (HMI copy in copies) { Sketch.Select(n => n.Tag == copy); Sketch.Click("m_mnuHMIDelete_Click"); }
+                return copies.Select(h => h.Name).ToArray();
+            });
+            Assert.Equal(new[] { "Copy " + name, "Copy " + name + "_1" }, names);
+        }
+
         static T Text<T>(Form f, string name, string text) where T : Control { T c = Sketch.Get<T>(f, name); c.Text = text; return c; }
 
         // Historians > add, properties (UIHistorianProperties: renamed, a value column added), OK: the historian's
