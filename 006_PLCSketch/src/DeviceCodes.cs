@@ -31,7 +31,8 @@ namespace PLCSketch
     /// <summary>
     /// Memory of a PLC read by its panel's info page (PLC.DiagnosticDisplay): the OS version is the 3 bytes at
     /// 0xFFF0 (as MainForm.PLC reads it), the program version the first 4 bytes of the versions
-    /// buffer (CONFIGURATIONBUFFERVERSIONS_ADDRESS of PLC.CreateDefaultLinkerFile, 1F200).
+    /// buffer (CONFIGURATIONBUFFERVERSIONS_ADDRESS of PLC.CreateDefaultLinkerFile, 1F200), the
+    /// Modulo Sketch version the next 4 (as PLC.ParseVersionsBuffer reads them).
     /// The upload command byte is the byte after the versions block.
     /// </summary>
     public class MultiClassSketch
@@ -40,6 +41,7 @@ namespace PLCSketch
         {
             ADDRESS_VERSION_OS_MAJOR = 0xFFF0, ADDRESS_VERSION_OS_MINOR, ADDRESS_VERSION_OS_REVISION,
             ADDRESS_VERSION_PROGRAMS_MAJOR = 0x1F200, ADDRESS_VERSION_PROGRAMS_MINOR, ADDRESS_VERSION_PROGRAMS_REVISION,
+            ADDRESS_VERSION_SKETCH_MAJOR = 0x1F204, ADDRESS_VERSION_SKETCH_MINOR, ADDRESS_VERSION_SKETCH_REVISION,
             ADDRESS_COMMAND_UPLOAD = 0x1F220
         }
     }

@@ -75,12 +75,10 @@ namespace PLCSketch
               BaseNode.Panel_SetBlockCode(ref vN.ID,(int)HMI.BlockCodeType.BLOCKCODE_BASIC_INFO_SKETCH_VERSION_1);
               BaseNode.Panel_SetSubCode(ref vN.ID,0);
 
-              // These are the same OS major, minor and revision addresses used by the OS row
-              // above, even though this row is labelled "Ske Ver" and uses a different block code.
-              // Only the length and type of the third field differ: 2 bytes, UINT_16.
-              pV1.Address=(int)MultiClassSketch.MultiClassSketch60.ADDRESS_VERSION_OS_MAJOR;
-              pV2.Address=(int)MultiClassSketch.MultiClassSketch60.ADDRESS_VERSION_OS_MINOR;
-              pV3.Address=(int)MultiClassSketch.MultiClassSketch60.ADDRESS_VERSION_OS_REVISION;
+              // The Modulo Sketch version follows the program version in the versions buffer.
+              pV1.Address=(int)MultiClassSketch.MultiClassSketch60.ADDRESS_VERSION_SKETCH_MAJOR;
+              pV2.Address=(int)MultiClassSketch.MultiClassSketch60.ADDRESS_VERSION_SKETCH_MINOR;
+              pV3.Address=(int)MultiClassSketch.MultiClassSketch60.ADDRESS_VERSION_SKETCH_REVISION;
               pV1.Code=pV2.Code=pV3.Code=Code;
               // The revision field is 2 bytes (UINT_16, range 0 to 65535), while major and minor
               // are 1 byte each. Len and Type have to change together.

@@ -610,6 +610,18 @@ namespace Embedded.Tests.PLCSketchDevice
             Assert.Equal(4, Memory(io.DOBAREA_ADDRESS, 1)[0]);
         }
 
+        // The operator panel's info rows of the controller: "Ske Ver" reads the Modulo Sketch version,
+        // bytes 4-7 of the versions buffer (1F200), past the program version.
+        [Fact]
+        public void PanelInfoRowsReadTheSketchVersionFromTheVersionsBuffer()
+        {
+            var group = new GroupNode("Info");
+            Sketch.Run(() => plc.GenerateDiagnosticNodeforDisplay(ref group));
+            Func<string, int[]> addresses = label => group.Nodes.OfType<VariablesNode>().Single(n => n.String.StartsWith(label)).Variables.Cast<PanelVariable>().Select(v => v.Address).ToArray();
+            Assert.Equal(new[] { 0x1F200, 0x1F201, 0x1F202 }, addresses("Prg Ver"));
+            Assert.Equal(new[] { 0x1F204, 0x1F205, 0x1F206 }, addresses("Ske Ver"));
+        }
+
         // Cancelled, the setpoint dialog leaves the block's own defaults: what the controller holds
         // is only shown.
         [Fact]
