@@ -151,7 +151,7 @@ namespace PLCSketch
 			HMINode.HMIID_SetPLCCode(ref hb.HMIID, UniqueID);
 			// The fault bits span three bytes: DIAGNOSTIC_ADDRESS + 2 (bits 0-7), + 1 (bits 0-6)
 			// and DIAGNOSTIC_ADDRESS itself (bits 0-3). Block codes rise from 0x81000a in the
-			// order the entries are built.
+			// order the entries are built, but for Farm Sett, which takes the next free one, 0x81001c.
 			HMINode.HMIID_SetBlockCode(ref hb.HMIID, 0x81000a);
 			hb.Code = Code;
 			hb.Address = DIAGNOSTIC_ADDRESS + 2;
@@ -529,7 +529,7 @@ namespace PLCSketch
 			hb = new HMIDigitalNode();
 
 			HMINode.HMIID_SetPLCCode(ref hb.HMIID, UniqueID);
-			HMINode.HMIID_SetBlockCode(ref hb.HMIID, 0x810018);
+			HMINode.HMIID_SetBlockCode(ref hb.HMIID, 0x81001c);
 			hb.Code = Code;
 			hb.Address = DIAGNOSTIC_ADDRESS;
 			hb.Len = 1;

@@ -622,6 +622,23 @@ namespace Embedded.Tests.PLCSketchDevice
             Assert.Equal(new[] { 0x1F204, 0x1F205, 0x1F206 }, addresses("Ske Ver"));
         }
 
+        // The controller's diagnostic entries of an HMI built again and merged in, as a rebuild of the
+        // HMI does: each fault bit keeps its own entry.
+        [Fact]
+        public void DiagnosticBitsKeepTheirEntriesWhenTheHMIIsMerged()
+        {
+            HMI hmi = new HMI(), again = new HMI();
+            Sketch.Run(() =>
+            {
+                plc.GenerateDiagnosticHMINode(ref hmi.Root, false);
+                plc.GenerateDiagnosticHMINode(ref again.Root, false);
+                hmi.Merge(again);
+            });
+            var bits = ((HMINodeGroup)hmi.Root.Nodes.Cast<HMINode>().Single(n => n.Name == "Diagnostic Bit")).Nodes.Cast<HMIBaseNode>();
+            Assert.Single(bits, n => n.Name == "Bus");
+            Assert.Single(bits, n => n.Name == "Farm Sett" && n.Address == plc.DIAGNOSTIC_ADDRESS && n.Bit == 0);
+        }
+
         // Cancelled, the setpoint dialog leaves the block's own defaults: what the controller holds
         // is only shown.
         [Fact]
