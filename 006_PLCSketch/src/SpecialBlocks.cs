@@ -121,8 +121,8 @@ namespace PLCSketch
                         YPin.AbsoluteAddress = XPin.AbsoluteAddress;
                         YPin.Allocated = true;
                         
-                        // Only the first unallocated connected pin is filled before the loop
-                        // stops, and so is the first conflicting one.
+                        // Every unallocated connected pin is filled; the loop stops at the first
+                        // conflicting one.
                         foreach (Pin p in YPin)
                         {
                             if (!p.Allocated)
@@ -137,10 +137,7 @@ namespace PLCSketch
                                 {
                                     ((CastBlock)p.Parent).YPin.Address = "";
                                     ((CastBlock)p.Parent).FillAbsoluteAddress(plc, ref modules);
-                                    break;
                                 }
-                                else
-                                    break;
                             }
                             else
                             if (p.Allocated && XPin.Address != p.Address)

@@ -45,7 +45,7 @@ namespace Embedded.Tests.PLCSketchDevice
         // PLC > Global Variables, Add: the variable dialog given a name, the type item of that key
         // (as a click on it picks it) or, for an array, of that text and its length; a dialog left
         // open is cancelled.
-        static Variable AddVariable(PLC plc, string name, int type, string array = null)
+        internal static Variable AddVariable(PLC plc, string name, int type, string array = null)
         {
             Sketch.Answer(f =>
             {
@@ -104,11 +104,13 @@ namespace Embedded.Tests.PLCSketchDevice
         }
 
         // A click of the sheet's editor on a pin, in wiring mode.
-        static void Click(FBD fbd, Pin pin)
+        static void Click(FBD fbd, Pin pin) { Click(fbd, new Point(pin.Rectangle.X + 9, pin.Rectangle.Y + 9)); }
+
+        // A click of the sheet's editor on a point of the sheet (a wire's, to branch it).
+        internal static void Click(FBD fbd, Point c)
         {
             float zoom = (float)typeof(FBD).GetField("m_zoom", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(fbd);
             var inside = (Rectangle)typeof(FBD).GetField("m_insideRectangle", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(fbd);
-            Point c = new Point(pin.Rectangle.X + 9, pin.Rectangle.Y + 9);
             var at = new MouseEventArgs(MouseButtons.Left, 1, (int)((c.X + inside.Left) * zoom) + 5 + fbd.AutoScrollPosition.X, (int)((c.Y + inside.Top) * zoom) + 5 + fbd.AutoScrollPosition.Y, 0);
             foreach (string m in new[] { "OnMouseMove", "OnMouseDown", "OnMouseUp" })
                 typeof(FBD).GetMethod(m, BindingFlags.NonPublic | BindingFlags.Instance).Invoke(fbd, new object[] { at });

@@ -1,8 +1,11 @@
 using System;
+using System.Drawing;
 using System.IO;
 using System.Linq;
 using System.Windows.Forms;
 using global::PLCSketch;
+using RalroVio.Controls;
+using Embedded.Tests.PLCSketchDevice;
 using Xunit;
 
 namespace Embedded.Tests.PLCSketchProject
@@ -162,6 +165,57 @@ namespace Embedded.Tests.PLCSketchProject
                 Sketch.Click("m_mnuResultsConfigurationBuffer_Click");
                 Assert.NotEmpty(dump);
             });
+        }
+
+        // A copy cast on a sheet between moves: a variable into the first move, its Y into the cast's
+        // X, the cast's Y into two more moves (the second on a branch of the wire). Compiled, both
+        // take the first move's output.
+        [Fact]
+        public void CopyCastGivesItsAddressToEveryPinItFeeds()
+        {
+            PromoBlock source = PromoBlock.CreateForLibrary();
+            PromoBlock[] moves = { PromoBlock.CreateForLibrary(), PromoBlock.CreateForLibrary() };
+            string[] errors = null;
+            Sketch.Run(() =>
+            {
+                NewProject();
+                PLC plc = AddPLC("PLC", "PLC", "Copia");
+                SelectPLC("Copia");
+                Sketch.Form.CurrentPLC = plc;
+                Sketch.Answer(Sketch.Ok);
+                Sketch.Click("m_mnuPLCAddProgram_Click");
+                FBD fbd = PinTypeNamesTests.Sheet((UIFBDProgram)Sketch.Form.ActiveMdiChild);
+                var cast = new CastBlock { Name = "Copy", Location = new Point(360, 90) };
+                cast.Pins = new System.Collections.ArrayList { new Pin("X", Pin.Types.BYTE, false, 0, 0), new Pin("Y", Pin.Types.BYTE, true, 0, 2) };
+                fbd.Diagram.AddBlock(cast);
+                source.Type = PromoterBlock.Types.MOVE_8u_8u;
+                source.Location = new Point(180, 72);
+                fbd.Diagram.AddBlock(source);
+                for (int i = 0; i < moves.Length; i++)
+                {
+                    moves[i].Type = PromoterBlock.Types.MOVE_8u_8u;
+                    moves[i].Location = new Point(540, 72 + 180 * i);
+                    fbd.Diagram.AddBlock(moves[i]);
+                }
+                Variable level = PinTypeNamesTests.AddVariable(plc, "Level", (int)Pin.Types.BYTE);
+                PinTypeNamesTests.Wire(fbd, PinTypeNamesTests.Put(fbd.Diagram, level, true, 0, 90).GetPin("Y"), source.GetPin("X"));
+                PinTypeNamesTests.Wire(fbd, source.GetPin("Y"), cast.XPin);
+                PinTypeNamesTests.Wire(fbd, cast.YPin, moves[0].GetPin("X"));
+                // A branch drawn from the middle of that wire to the second move.
+                Point[] wire = cast.YPin.Connection.Wire;
+                fbd.Operation = FBD.Operations.Connect;
+                Point to = wire.First(w => w != wire[0]);
+                PinTypeNamesTests.Click(fbd, new Point((wire[0].X + to.X) / 18 * 9, (wire[0].Y + to.Y) / 18 * 9));
+                Pin x1 = moves[1].GetPin("X");
+                PinTypeNamesTests.Click(fbd, new Point(x1.Rectangle.X + 9, x1.Rectangle.Y + 9));
+                fbd.Operation = FBD.Operations.Move;
+                Sketch.Click("m_mnuPLCCompile_Click");
+                errors = App.Errors.Cast<Error>().Select(e => e.Description).Where(e => !e.Contains("CONFIGURATIONBUFFERVERSIONS")).ToArray();
+            });
+            Assert.Empty(errors);
+            string y = source.GetPin("Y").Address;
+            Assert.NotEqual("", y);
+            Assert.Equal(new[] { y, y }, moves.Select(m => m.GetPin("X").Address).ToArray());
         }
 
         // A program added, renamed, excluded, imported back from its file, opened and deleted.
