@@ -121,11 +121,12 @@ namespace PLCSketch
                         YPin.AbsoluteAddress = XPin.AbsoluteAddress;
                         YPin.Allocated = true;
                         
-                        // Every unallocated connected pin is filled; the loop stops at the first
+                        // Every connected pin that is unallocated, or allocated with an empty
+                        // address as Reserve leaves it, is filled; the loop stops at the first
                         // conflicting one.
                         foreach (Pin p in YPin)
                         {
-                            if (!p.Allocated)
+                            if (!p.Allocated || p.Allocated && p.Address == "" && !p.FixAllocation)
                             {
                                 p.Address = XPin.Address;
                                 p.AbsoluteAddress = XPin.AbsoluteAddress;
@@ -173,7 +174,7 @@ namespace PLCSketch
                         }
                         foreach (Pin p in ((Pin)Pins[i]))
                         {
-                            if (!p.Allocated)
+                            if (!p.Allocated || p.Allocated && p.Address == "" && !p.FixAllocation)
                             {
                                 p.Address = IncAddress(XPin.Address, i - 1);
                                 p.AbsoluteAddress = XPin.AbsoluteAddress + i - 1;

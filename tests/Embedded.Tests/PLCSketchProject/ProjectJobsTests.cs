@@ -218,6 +218,77 @@ namespace Embedded.Tests.PLCSketchProject
             Assert.Equal(new[] { y, y }, moves.Select(m => m.GetPin("X").Address).ToArray());
         }
 
+        // The unsigned-short split of the library fed straight from a variable, its L and H into two
+        // moves: compiled without a conflict, the moves take the variable's two bytes.
+        [Fact]
+        public void SplitFedFromAVariableGivesItsBytesToThePinsItFeeds()
+        {
+            PromoBlock[] moves = { PromoBlock.CreateForLibrary(), PromoBlock.CreateForLibrary() };
+            var split = new CastBlock(CastBlock.CastFunctions.SPLIT) { Name = "Split?", Location = new Point(180, 90) };
+            split.Pins = new System.Collections.ArrayList { new Pin("X", Pin.Types.WORD, false, 0, 0), new Pin("L", Pin.Types.BYTE, true, 0, 2), new Pin("H", Pin.Types.BYTE, true, 1, 2) };
+            Variable word = null;
+            string[] errors = null;
+            Sketch.Run(() =>
+            {
+                NewProject();
+                PLC plc = AddPLC("PLC", "PLC", "Divisa");
+                SelectPLC("Divisa");
+                Sketch.Form.CurrentPLC = plc;
+                Sketch.Answer(Sketch.Ok);
+                Sketch.Click("m_mnuPLCAddProgram_Click");
+                FBD fbd = PinTypeNamesTests.Sheet((UIFBDProgram)Sketch.Form.ActiveMdiChild);
+                fbd.Diagram.AddBlock(split);
+                for (int i = 0; i < moves.Length; i++)
+                {
+                    moves[i].Type = PromoterBlock.Types.MOVE_8u_8u;
+                    moves[i].Location = new Point(360, 72 + 180 * i);
+                    fbd.Diagram.AddBlock(moves[i]);
+                }
+                word = PinTypeNamesTests.AddVariable(plc, "Word", (int)Pin.Types.WORD);
+                PinTypeNamesTests.Wire(fbd, PinTypeNamesTests.Put(fbd.Diagram, word, true, 0, 90).GetPin("Y"), split.XPin);
+                PinTypeNamesTests.Wire(fbd, split.GetPin("L"), moves[0].GetPin("X"));
+                PinTypeNamesTests.Wire(fbd, split.GetPin("H"), moves[1].GetPin("X"));
+                Sketch.Click("m_mnuPLCCompile_Click");
+                errors = App.Errors.Cast<Error>().Select(e => e.Description).Where(e => !e.Contains("CONFIGURATIONBUFFERVERSIONS")).ToArray();
+            });
+            Assert.Empty(errors);
+            Assert.Equal(new[] { split.GetPin("L").Address, split.GetPin("H").Address }, moves.Select(m => m.GetPin("X").Address).ToArray());
+            Assert.Equal(word.Address, split.GetPin("L").Address);
+        }
+
+        // A copy cast fed straight from a variable, its Y into a move: compiled without a conflict, the
+        // move reads the variable.
+        [Fact]
+        public void CopyCastFedFromAVariableGivesItsAddressToThePinItFeeds()
+        {
+            PromoBlock move = PromoBlock.CreateForLibrary();
+            var cast = new CastBlock { Name = "Copy", Location = new Point(180, 90) };
+            cast.Pins = new System.Collections.ArrayList { new Pin("X", Pin.Types.BYTE, false, 0, 0), new Pin("Y", Pin.Types.BYTE, true, 0, 2) };
+            Variable level = null;
+            string[] errors = null;
+            Sketch.Run(() =>
+            {
+                NewProject();
+                PLC plc = AddPLC("PLC", "PLC", "Copiata");
+                SelectPLC("Copiata");
+                Sketch.Form.CurrentPLC = plc;
+                Sketch.Answer(Sketch.Ok);
+                Sketch.Click("m_mnuPLCAddProgram_Click");
+                FBD fbd = PinTypeNamesTests.Sheet((UIFBDProgram)Sketch.Form.ActiveMdiChild);
+                fbd.Diagram.AddBlock(cast);
+                move.Type = PromoterBlock.Types.MOVE_8u_8u;
+                move.Location = new Point(360, 72);
+                fbd.Diagram.AddBlock(move);
+                level = PinTypeNamesTests.AddVariable(plc, "Level", (int)Pin.Types.BYTE);
+                PinTypeNamesTests.Wire(fbd, PinTypeNamesTests.Put(fbd.Diagram, level, true, 0, 90).GetPin("Y"), cast.XPin);
+                PinTypeNamesTests.Wire(fbd, cast.YPin, move.GetPin("X"));
+                Sketch.Click("m_mnuPLCCompile_Click");
+                errors = App.Errors.Cast<Error>().Select(e => e.Description).Where(e => !e.Contains("CONFIGURATIONBUFFERVERSIONS")).ToArray();
+            });
+            Assert.Empty(errors);
+            Assert.Equal(level.Address, move.GetPin("X").Address);
+        }
+
         // A program added, renamed, excluded, imported back from its file, opened and deleted.
         [Fact]
         public void ProgramJobs()
