@@ -402,6 +402,18 @@ Namespace CalvoRixHMI
             Win.Close()
         End Sub
 
+        ''' <summary>The program window is closed before the read it sends on opening is answered: the answer is dropped and the tags keep updating.</summary>
+        <Fact>
+        Public Sub AnIconWindowClosedBeforeItsReadIsAnsweredLeavesTheTagsUpdating()
+            Dim Win As UIRunTimeIconProperties = UIRunTimeIconProperties.GetForm(HomeIcon("W1"))
+            Win.Show()
+            Win.Close()
+            HMIFixture.WaitFor(Function() False, 10)
+            Dim T1 As NumericTag = ClientEngine.OpenSystem.Tags("T1")
+            ClientEngine.SendWriteBufferMission(T1, New Byte() {12, 0}, Nothing, Nothing)
+            Assert.True(HMIFixture.WaitFor(Function() Not T1.InvalidSource AndAlso T1.Value = 12))
+        End Sub
+
         ''' <summary>The first write of the program goes to a line with no controller and times out; Modify and Write pressed again send the same program.</summary>
         <Fact>
         Public Sub TheOnOffProgramWindowSendsTheProgramAgainAfterItsWriteTimedOut()

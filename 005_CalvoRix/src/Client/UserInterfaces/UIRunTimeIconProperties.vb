@@ -225,19 +225,23 @@ Public Class UIRunTimeIconProperties
         NewMission(0) = Mission
         ' The result may arrive off the UI thread. BeginInvoke queues the handler on the form's
         ' thread without waiting. The one-element array is the argument list for the delegate's
-        ' single parameter. BeginInvoke needs the form's handle to exist.
+        ' single parameter. BeginInvoke needs the form's handle to exist: Closing sets mIconLinked
+        ' to Nothing, and a result that arrives after it is dropped, here and below.
+        If mIconLinked Is Nothing Then Exit Sub
         Me.BeginInvoke(ThreadSafeReadOK, NewMission)
     End Sub
 
     Protected Overridable Sub ReadTimeout(ByVal Mission As ClientMission)
         Dim NewMission(0) As ClientMission
         NewMission(0) = Mission
+        If mIconLinked Is Nothing Then Exit Sub
         Me.BeginInvoke(ThreadSafeReadTimeout, NewMission)
     End Sub
 
     Protected Overridable Sub WriteTimeout(ByVal Mission As ClientMission)
         Dim NewMission(0) As ClientMission
         NewMission(0) = Mission
+        If mIconLinked Is Nothing Then Exit Sub
         Me.BeginInvoke(ThreadSafeWriteTimeout, NewMission)
     End Sub
 
@@ -256,6 +260,7 @@ Public Class UIRunTimeIconProperties
     Protected Overridable Sub WriteOk(ByVal Mission As ClientMission)
         Dim NewMission(0) As ClientMission
         NewMission(0) = Mission
+        If mIconLinked Is Nothing Then Exit Sub
         Me.BeginInvoke(ThreadSafeWriteOK, NewMission)
     End Sub
     Protected Overridable Sub RunThreadSafeReadOk(ByVal Mission As ClientMission)
