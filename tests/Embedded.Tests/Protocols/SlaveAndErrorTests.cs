@@ -55,6 +55,36 @@ namespace Embedded.Tests.Protocols
         }
 
         [Fact]
+        public void SlaveEngine_RaisesTheNextRequestAfterOneCompletedWithAnErrorThatSendsNoResponse()
+        {
+            int port = ChannelTests.FreePort();
+            IOSlaveEngine slave = new IOSlaveEngine();
+            slave.Protocol = P.MODBUS_TCP;
+            slave.ProtocolRequest += (s, e) =>
+            {
+                // A request beyond register 100 completes with an error that has no response.
+                e.Request.Data = new byte[e.Request.Len * 2];
+                for (int i = 0; i < e.Request.Len; i++) e.Request.Data[2 * i] = (byte)(e.Request.Address % 100000 + i);
+                slave.RequestCompleted(e.Request, e.Request.Address > 400100 ? ProtocolMessage.MessageErrors.BAD_FORMAT : ProtocolMessage.MessageErrors.NONE);
+            };
+            slave.StartListener("localhost", port);
+            try
+            {
+                IOChannel master = m_engine.CreateIOChannel("localhost", port);
+                Assert.True(master.Connect());
+                byte[] data;
+                E err;
+                Assert.False(master.Read(P.MODBUS_TCP, 1, 400200, 1, out data, out err));
+                Assert.True(master.Read(P.MODBUS_TCP, 1, 400010, 3, out data, out err), err.ToString());
+                Assert.Equal(new byte[] { 10, 0, 11, 0, 12, 0 }, data);
+            }
+            finally
+            {
+                slave.Dispose();
+            }
+        }
+
+        [Fact]
         public void SlaveEngine_AcceptsAgainAfterRefusingAMasterOverMaxMasters()
         {
             int port = ChannelTests.FreePort();

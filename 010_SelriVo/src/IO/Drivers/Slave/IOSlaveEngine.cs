@@ -352,6 +352,7 @@ namespace SelriVo.IO.Drivers.Slave
                     }
 
                     finder.ActualRequest = null;
+                    m_channelbusy = false;
                 }
 
 
