@@ -425,7 +425,7 @@ namespace SelriVo.Designer
                         string s = rd.ReadToEnd();
                         rd.Close();
                         //cerca le immagini referenziate
-                        Regex order = new Regex(@"/SelriVo;component/(Images/[a-zA-Z0-9 _]+(.png|.jpg|.bmp|.gif))", RegexOptions.IgnoreCase);
+                        Regex order = new Regex(@"/SelriVo;component/(Images/[^/""&]+(.png|.jpg|.bmp|.gif))", RegexOptions.IgnoreCase);
                         // Each match adds one image. For example,
                         // "/SelriVo;component/Images/Pump.png" is stored under the key
                         // "images/pump.png" with the value "Images\Pump.png".

@@ -44,6 +44,26 @@ namespace Embedded.Tests.Designer
             Assert.Contains(typeof(SelriVo.Runtime.UIEngine).GetMethods(), m => m.Name == "Run" && m.IsStatic);
         }
 
+        // An image a page shows, picked in the designer from a file whose name holds a hyphen and
+        // a second dot, keeps its file in Images\ when the project is saved.
+        [Fact]
+        public void SaveKeepsAnImageAPageShowsWhoseFileNameHoldsAHyphenAndASecondDot()
+        {
+            string folder = NewFolder();
+            WPFProject project = WPFProject.CreateProject(Path.Combine(folder, "Scada45.csproj"));
+            WPFSynoptic page = project.AddNewSynoptic("Page?", "");
+            string picked = Path.Combine(NewFolder(), "pump-1.v2.png");
+            File.WriteAllBytes(picked, new byte[] { 0x89, 0x50, 0x4E, 0x47 });
+            Assert.True(project.AddImageResource(picked));
+            // The image icon, its source set as the synoptic editor sets it.
+            string image = XamlCreator.GetXaml(XamlCreator.ObjType.IMAGE).Replace("<sei:ExtendedImage ", "<sei:ExtendedImage BackgroundImageSource=\"/SelriVo;component/Images/" + Path.GetFileName(picked) + "\" ");
+            File.WriteAllText(page.XamlPath, File.ReadAllText(page.XamlPath).Replace("</sei:SynopticCanvas>", image + "</sei:SynopticCanvas>"));
+
+            project.Save();
+
+            Assert.True(File.Exists(Path.Combine(folder, "Images", "pump-1.v2.png")));
+        }
+
         // A created project, and again a saved one, holds in dll\ each assembly its references
         // name and the assemblies of this build those need.
         [Fact]
