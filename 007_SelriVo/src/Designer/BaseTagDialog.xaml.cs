@@ -506,13 +506,12 @@ namespace SelriVo.Designer
 
         private void btnOk_Click(object sender, RoutedEventArgs e)
         {
-            // The text is lowercased before comparing with the stored ID. If they match, OK does
-            // nothing and the dialog stays open.
-            if (m_olditemid != txtItemID.Text.ToLower())
+            // OK does nothing, and the dialog stays open, only for a new binding with no ID.
+            if (m_olditemid != "" || txtItemID.Text != "")
             {
-                // For icons, the icon's description is taken from the point selected in the tree,
-                // not from the typed ID.
-                if (m_source is IconBase)
+                // For icons, when the lowercased text differs from the stored ID, the icon's
+                // description is taken from the point selected in the tree, not from the typed ID.
+                if (m_source is IconBase && m_olditemid != txtItemID.Text.ToLower())
                 {
                     if (this.trwItems.SelectedItem != null)
                     {
