@@ -172,9 +172,9 @@ namespace DataLoggers
                     complete = true;
                 }
 
-                // If the log has never wrapped, slots below zero do not exist, so the walk clamps
-                // at slot 0 and ends.
-                if (!mDataLogger.Filled && post_mIndex < 0)
+                // If the log has never wrapped, or the write index is slot 0 so the oldest record
+                // is slot 0, no older slots lie below zero, so the walk clamps at slot 0 and ends.
+                if ((!mDataLogger.Filled || mIndex == 0) && post_mIndex < 0)
                 {
                     post_mIndex = 0;
                     if (post_mIndex_mark < 0)

@@ -182,6 +182,28 @@ namespace Embedded.Tests.DataLoggers
         }
 
         [Fact]
+        public void ReadsEachRecordOnceWhenTheIndexPointsAtTheFirstSlot()
+        {
+            // 40 slots, 80 records: the newest record is in the last slot and the write index is
+            // slot 0, the oldest record.
+            var dl = new DataLogger(false, Window.Tracks("SHORT", "INT"));
+            dl.IndexAddress = 0;
+            dl.DataAddress = 4;
+            dl.Size = 40;
+            var plc = new Memory(40, 80);
+            using (var w = new Window(plc, dl))
+            {
+                w.Until(() => w.Chart.Tracks.Count == 2 && w.Track(0).Samples() >= 40);
+                // past the bulk read and into the real-time polling
+                w.Until(() => { lock (plc.Reads) return plc.Reads.Count >= 7; });
+                Assert.Equal(40, w.Track(0).Samples());
+                Assert.Equal(new PointF(40000, 140), w.Track(0)[0]);
+                Assert.Equal(new PointF(79000, -79), w.Track(1)[39]);
+                Assert.Equal(40, w.Rows);
+            }
+        }
+
+        [Fact]
         public void TrackStatisticsCountTheFirstPointAndASinglePoint()
         {
             using (var chart = new Chart())
