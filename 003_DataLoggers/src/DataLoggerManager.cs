@@ -546,6 +546,8 @@ namespace DataLoggers
                 {
                     EndDate = BaseDate;
                     mIndex++;
+                    if (mIndex == mDataLogger.Size)
+                        mIndex = 0;
                 }
                 else
                 {

@@ -138,9 +138,12 @@ namespace Embedded.Tests.DataLoggers
             }
             public bool Read(int code, int address, int len, out byte[] buffer)
             {
-                lock (Reads) Reads.Add(len);
-                buffer = new byte[len];
-                Array.Copy(Bytes, address, buffer, 0, len);
+                lock (Reads)
+                {
+                    Reads.Add(len);
+                    buffer = new byte[len];
+                    Array.Copy(Bytes, address, buffer, 0, len);
+                }
                 return true;
             }
         }
@@ -200,6 +203,28 @@ namespace Embedded.Tests.DataLoggers
                 Assert.Equal(new PointF(40000, 140), w.Track(0)[0]);
                 Assert.Equal(new PointF(79000, -79), w.Track(1)[39]);
                 Assert.Equal(40, w.Rows);
+            }
+        }
+
+        [Fact]
+        public void KeepsReadingNewRecordsWhenTheNewestOnesRunToTheEndOfMemory()
+        {
+            // 40 slots, 80 records, the index word still at slot 39: the walk from it finds record
+            // 79 in the last slot, so the next record, 80, goes to slot 0.
+            var dl = new DataLogger(false, Window.Tracks("SHORT", "INT"));
+            dl.IndexAddress = 0;
+            dl.DataAddress = 4;
+            dl.Size = 40;
+            var plc = new Memory(40, 80);
+            Array.Copy(BitConverter.GetBytes(4 + 39 * 9), 0, plc.Bytes, 0, 3);
+            using (var w = new Window(plc, dl))
+            {
+                w.Until(() => w.Chart.Tracks.Count == 2 && w.Track(0).Samples() == 40);
+                lock (plc.Reads)
+                    Array.Copy(new Memory(40, 81).Bytes, 4, plc.Bytes, 4, 9);
+                w.Until(() => w.Track(0).Samples() == 41, 10);
+                Assert.Equal(new PointF(80000, 180), w.Track(0)[40]);
+                Assert.Equal(41, w.Rows);
             }
         }
 
