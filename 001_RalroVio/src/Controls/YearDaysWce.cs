@@ -543,7 +543,6 @@ namespace RalroVio.Controls
 			sDate = new Date(0, 0);
 			eDate = new Date(0, 0);
 
-			Dates = new Date[SPECIALDAYSNUMBER];
 			for (i = 0; i <= SPECIALDAYSNUMBER - 1; i++)
 			{
 				ed = System.Convert.ToInt32(txtDay[i].Value);
@@ -600,6 +599,7 @@ namespace RalroVio.Controls
 					return false;
 				}
 			}
+			Dates = new Date[SPECIALDAYSNUMBER];
 			for (i = 0; i <= SPECIALDAYSNUMBER - 1; i++)
 			{
 				// Empty slots are stored as Date(0, 0), so Dates always holds SPECIALDAYSNUMBER
