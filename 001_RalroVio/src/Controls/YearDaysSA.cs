@@ -638,10 +638,8 @@ namespace RalroVio.Controls
 			Date MinDate = new Date(0, 0);
 			Date MaxDate = new Date(0, 0);
 
-			// Dates is replaced before any check, so a false return leaves it as a fresh array
-			// rather than the earlier values. StartDates and StopDates are written only after
-			// every check passes.
-			Dates = new Date[SPECIALDAYSNUMBER];
+			// Dates, StartDates and StopDates are written only after every check passes, so a
+			// false return leaves them as they were.
 			for (i = 0; i < SPECIALDAYSNUMBER; i++) {
 				b = Convert.ToInt32(txtDay[i].Value);
 				j = Convert.ToInt32(txtMonth[i].Value);
@@ -689,6 +687,7 @@ namespace RalroVio.Controls
 				}
 
 			}
+			Dates = new Date[SPECIALDAYSNUMBER];
 			for (i = 0; i < SPECIALDAYSNUMBER; i++) {
 				Dates[i] = new Date(Convert.ToInt32(txtMonth[i].Value), Convert.ToInt32(txtDay[i].Value));
 			}

@@ -231,5 +231,23 @@ namespace Embedded.Tests.RalroVio
                 Assert.Equal(new Date(12, 25), year.Dates[0]);
             }
         }
+
+        [Fact]
+        public void YearDaysSAKeepsItsHolidaysWhenAPeriodIsRefused()
+        {
+            using (var form = new Form())
+            {
+                var year = new YearDaysSA();
+                form.Controls.Add(year);
+                form.Show();
+                year.Dates[0] = new Date(12, 25);
+                year.StartDates[0] = new Date(9, 30);
+                year.StopDates[0] = new Date(9, 1);
+                year.Fill();
+
+                Assert.False(year.ValidateData());
+                Assert.Equal(new Date(12, 25), year.Dates[0]);
+            }
+        }
     }
 }
