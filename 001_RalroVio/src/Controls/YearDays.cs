@@ -555,9 +555,6 @@ namespace RalroVio.Controls
 			int Emonth;
 			Date startDate = new Date(0,0);
 			Date endDate = new Date(0,0);
-			// Dates is replaced by an empty 24-slot array before any check runs. After a false
-			// return it holds no Date objects until a later successful call.
-			Dates = new Date[SPECIALDAYSNUMBER ];
 			for (int i = 0;i<SPECIALDAYSNUMBER ;i++)
 			{
 				days = Convert.ToInt32(this.txtDay[i].Value);
@@ -610,7 +607,8 @@ namespace RalroVio.Controls
 				}
 			}
 			// The stored arrays are rebuilt only after every check has passed, so a false return
-			// leaves StartDates and StopDates as they were.
+			// leaves Dates, StartDates and StopDates as they were.
+			Dates = new Date[SPECIALDAYSNUMBER ];
 			for (int i = 0;i<SPECIALDAYSNUMBER ;i++)
 			{
 				Dates[i] = new Date(Convert.ToInt32(this.txtMonth[i].Value),Convert.ToInt32(this.txtDay[i].Value));

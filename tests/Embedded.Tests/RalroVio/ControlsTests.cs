@@ -211,6 +211,7 @@ namespace Embedded.Tests.RalroVio
                 year.StopDates[1] = new Date(9, 1);
                 year.Fill();
                 Assert.False(year.ValidateData());
+                Assert.Equal(new Date(12, 25), year.Dates[0]);
             }
         }
 
