@@ -10,7 +10,7 @@ namespace RalroVio.Controls
 	{
 		bool mReadOnly = false;
 		const int SPECIALDAYSNUMBER = 24;
-		const int SPECIALDAYSPERCOLUMN = 6;
+		const int SPECIALDAYSPERCOLUMN = 8;
 		#region Fields..
 		private NumericLinkText[] txtDay;
 		private NumericLinkText[] txtMonth;
@@ -336,7 +336,7 @@ namespace RalroVio.Controls
 			this.Controls.Add(this.lblDate1);
 			this.Controls.Add(this.lblBand);
 			this.Name = "YearDays";
-			this.Size = new System.Drawing.Size(270, 159);
+			this.Size = new System.Drawing.Size(270, 175);
 			this.Load += new System.EventHandler(this.TimeBand_Load);
 			this.Enter += new System.EventHandler(this.TimeBand_Enter);
 			this.ResumeLayout(false);
@@ -357,12 +357,11 @@ namespace RalroVio.Controls
 
 			for (i = 0;i<SPECIALDAYSNUMBER;i++)
 			{
-				// The checks run from widest to narrowest bound so the last match wins: slots 0-5
-				// go under lblDate1, 6-11 under lblDate2, 12-17 under lblDate3. Slots 18-23 match
-				// none, so fx keeps the value from the previous slot.
-				if (i<(SPECIALDAYSNUMBER*3/4)) fx = lblDate3.Left;
+				// The checks run from widest to narrowest bound so the last match wins: slots 0-7
+				// go under lblDate1, 8-15 under lblDate2, 16-23 under lblDate3.
+				if (i<SPECIALDAYSNUMBER) fx = lblDate3.Left;
 				fy = lblDate3.Top + lblDate3.Height - 1;
-				if (i<(SPECIALDAYSNUMBER/2)) fx = lblDate2.Left;
+				if (i<(SPECIALDAYSPERCOLUMN*2)) fx = lblDate2.Left;
 				fy = lblDate2.Top + lblDate2.Height - 1;
 				if (i<SPECIALDAYSPERCOLUMN) fx = lblDate1.Left;
 				// All three header labels share Top 24 and Height 23, so fy is always 46 whichever
@@ -372,7 +371,7 @@ namespace RalroVio.Controls
 				Panel p = panDate[i];
 				int px = fx;
 				// Rows step by h-1 so neighbouring panel borders overlap by one pixel. For
-				// example, i=8 lands at y = 46 + 2*16 = 78.
+				// example, i=10 lands at y = 46 + 2*16 = 78.
 				int py = fy + ((i%(SPECIALDAYSPERCOLUMN))*(h-1));
 				p.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle;
 				p.Size = new Size(w,q);

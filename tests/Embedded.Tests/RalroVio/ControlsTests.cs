@@ -1,6 +1,7 @@
 using System;
 using System.Collections;
 using System.Drawing;
+using System.Linq;
 using System.Reflection;
 using System.Windows.Forms;
 using RalroVio.Controls;
@@ -212,6 +213,22 @@ namespace Embedded.Tests.RalroVio
                 year.Fill();
                 Assert.False(year.ValidateData());
                 Assert.Equal(new Date(12, 25), year.Dates[0]);
+            }
+        }
+
+        [Fact]
+        public void YearDaysShowsEachHolidaySlotInAPlaceOfItsOwn()
+        {
+            using (var form = new Form())
+            {
+                var year = new YearDays();
+                form.Controls.Add(year);
+                form.Show();
+                // 24 holiday slots and 5 start and 5 stop boxes of the periods
+                var panels = year.Controls.OfType<Panel>().Select(p => p.Bounds).ToList();
+                Assert.Equal(34, panels.Count);
+                Assert.Equal(34, panels.Select(b => b.Location).Distinct().Count());
+                Assert.All(panels, b => Assert.True(year.ClientRectangle.Contains(b)));
             }
         }
 
