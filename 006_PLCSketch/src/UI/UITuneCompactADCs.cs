@@ -608,11 +608,11 @@ namespace PLCSketch.UI
           // applies to those unscaled readings.
           m_Graph.chart.Y1maxValue=4095;
           m_Graph.Text="Chart";
+          m_Graph.FormClosed+=new FormClosedEventHandler(m_Graph_FormClosed);
+          m_Graph.FormClosing+=new FormClosingEventHandler(m_Graph_FormClosing);
           // ShowDialog runs its own message loop. tmrPolling keeps ticking and feeding the chart
           // while this call blocks.
           m_Graph.ShowDialog();
-          m_Graph.FormClosed+=new FormClosedEventHandler(m_Graph_FormClosed);
-          m_Graph.FormClosing+=new FormClosingEventHandler(m_Graph_FormClosing);
         }
         else
         {
@@ -629,8 +629,10 @@ namespace PLCSketch.UI
 
     private void m_Graph_FormClosing(object sender, FormClosingEventArgs e)
     {
-      btnStop.PerformClick();
+      // The chart is closing already, so Stop must not close it again. Stop's handler is called
+      // as such: Mono keeps this window disabled while the chart is modal, which refuses PerformClick.
       m_Graph=null;
+      btnStop_Click(sender, e);
     }
 
     private void m_Graph_FormClosed(object sender, FormClosedEventArgs e)

@@ -98,6 +98,30 @@ namespace Embedded.Tests.PLCSketchDevice
             Assert.Equal(setting.bbin, BitConverter.ToInt16(table, 3));
         }
 
+        // Tools > ADC tune, Read: the live reading polls the board while its chart is shown;
+        // closing the chart stops it, as Stop does, and the list's Close works again.
+        [Fact]
+        public void ClosingTheLiveChartStopsReadingTheBoard()
+        {
+            var plc = m_jobs.Other<CPUC_IOMIX010V>("DDCCompact");
+            bool charted = false, polling = true;
+            Sketch.Run(() =>
+            {
+                Login(plc);
+                Sketch.Answer(list =>
+                {
+                    Sketch.Answer(chart => { charted = true; chart.Close(); });
+                    Press(list, "btnRead");
+                    polling = Sketch.Get<System.Windows.Forms.Timer>(list, "tmrPolling").Enabled;
+                    if (polling) Press(list, "btnStop");
+                    Press(list, "btnClose");
+                });
+                Sketch.Click("m_mnuPLCADCTune_Click");
+            });
+            Assert.True(charted);
+            Assert.False(polling);
+        }
+
         // Tools > DAC tune: the first outputs are checked, one per reading of a step, and each
         // step of the wizard (2 V, then 8 V) types what the meter reads on them; then Write.
         void TuneDacs(CPUC_IOMIX010V plc, params string[][] steps)
