@@ -423,8 +423,10 @@ namespace PLCSketch
 			{
 				return;
 			}
-			// Values are written to the block one by one as they pass. A later failure returns
-			// with the earlier values already stored.
+			// Values are written to the block one by one as they pass. A later failure puts back
+			// the unit and the setpoints the block had before, and returns.
+			byte[] setpoints = (byte[])m_block.PrimitiveModule.DefaultSetpointBuffer.Clone();
+			EU.Ranges range = m_block.EURange;
 			m_block.EURange = eutype;
 			m_block.Auto = chkAuto.Checked;
 
@@ -454,6 +456,8 @@ namespace PLCSketch
 				double max = dp.Evaluate(eu.FormulaY);
 				MessageBox.Show(string.Format(App.Resources.GetString("MESSAGE_DEFAULTSETPOINT_SP_OUTOFRANGE"), parname, min.ToString() + " " + eu.UnitY, max.ToString() + " " + eu.UnitY), App.Resources.GetString("MESSAGE_CAPTION_DEFAULTSETPOINT"), MessageBoxButtons.OK, MessageBoxIcon.Error);
 				txtXp.Focus();
+				m_block.EURange = range;
+				setpoints.CopyTo(m_block.PrimitiveModule.DefaultSetpointBuffer, 0);
 				return;
 			}
 
@@ -477,6 +481,8 @@ namespace PLCSketch
 				double max = dp.Evaluate(eu.FormulaY);
 				MessageBox.Show(string.Format(App.Resources.GetString("MESSAGE_DEFAULTSETPOINT_SP_OUTOFRANGE"), parname, min.ToString() + " " + eu.UnitY, max.ToString() + " " + eu.UnitY), App.Resources.GetString("MESSAGE_CAPTION_DEFAULTSETPOINT"), MessageBoxButtons.OK, MessageBoxIcon.Error);
 				txtBp.Focus();
+				m_block.EURange = range;
+				setpoints.CopyTo(m_block.PrimitiveModule.DefaultSetpointBuffer, 0);
 				return;
 			}
 
@@ -497,6 +503,8 @@ namespace PLCSketch
 			{
 				MessageBox.Show(string.Format(App.Resources.GetString("MESSAGE_DEFAULTSETPOINT_SP_OUTOFRANGE"), parname, "0%", "100%"), App.Resources.GetString("MESSAGE_CAPTION_DEFAULTSETPOINT"), MessageBoxButtons.OK, MessageBoxIcon.Error);
 				txtYmin.Focus();
+				m_block.EURange = range;
+				setpoints.CopyTo(m_block.PrimitiveModule.DefaultSetpointBuffer, 0);
 				return;
 			}
 
@@ -514,6 +522,8 @@ namespace PLCSketch
 			{
 				MessageBox.Show(string.Format(App.Resources.GetString("MESSAGE_DEFAULTSETPOINT_SP_OUTOFRANGE"), parname, "0%", "100%"), App.Resources.GetString("MESSAGE_CAPTION_DEFAULTSETPOINT"), MessageBoxButtons.OK, MessageBoxIcon.Error);
 				txtYmax.Focus();
+				m_block.EURange = range;
+				setpoints.CopyTo(m_block.PrimitiveModule.DefaultSetpointBuffer, 0);
 				return;
 			}
 
@@ -531,6 +541,8 @@ namespace PLCSketch
 			{
 				MessageBox.Show(string.Format(App.Resources.GetString("MESSAGE_DEFAULTSETPOINT_SP_OUTOFRANGE"), parname, "0%", "100%"), App.Resources.GetString("MESSAGE_CAPTION_DEFAULTSETPOINT"), MessageBoxButtons.OK, MessageBoxIcon.Error);
 				txtYman.Focus();
+				m_block.EURange = range;
+				setpoints.CopyTo(m_block.PrimitiveModule.DefaultSetpointBuffer, 0);
 				return;
 			}
 
@@ -540,6 +552,8 @@ namespace PLCSketch
 			{
 				MessageBox.Show(App.Resources.GetString("MESSAGE_DEFAULTSETPOINT_SP_PIDYMINMAX"), App.Resources.GetString("MESSAGE_CAPTION_DEFAULTSETPOINT"), MessageBoxButtons.OK, MessageBoxIcon.Error);
 				txtYmin.Focus();
+				m_block.EURange = range;
+				setpoints.CopyTo(m_block.PrimitiveModule.DefaultSetpointBuffer, 0);
 				return;
 			}
 
@@ -571,6 +585,8 @@ namespace PLCSketch
 					double max = (double)maxrange * m_block.PIDLoopMilliseconds() / 1000d;
 					MessageBox.Show(string.Format(App.Resources.GetString("MESSAGE_DEFAULTSETPOINT_SP_OUTOFRANGE"), parname, min.ToString() + " s", max.ToString() + " s"), App.Resources.GetString("MESSAGE_CAPTION_DEFAULTSETPOINT"), MessageBoxButtons.OK, MessageBoxIcon.Error);
 					txtTi.Focus();
+					m_block.EURange = range;
+					setpoints.CopyTo(m_block.PrimitiveModule.DefaultSetpointBuffer, 0);
 					return;
 				}
 			}

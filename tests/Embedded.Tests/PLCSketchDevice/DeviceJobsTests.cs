@@ -649,5 +649,36 @@ namespace Embedded.Tests.PLCSketchDevice
             EditSetpoints(pid, 500, f => { read = pid.Sp; f.DialogResult = DialogResult.Cancel; });
             Assert.Equal(new short[] { 500, before }, new[] { read, pid.Sp });
         }
+
+        // A PID band below its limit, typed in the unit just picked, is refused; the dialog, then
+        // cancelled, leaves the block as it was: its unit, auto flag and Xp too.
+        [Fact]
+        public void PidSetpointsRefusedLeaveTheBlockAsItWas()
+        {
+            var block = PIDBlockSA.CreateForLibrary();
+            object[] before = { block.EURange, block.Auto, block.Sp, block.Bp };
+            Assert.NotEqual(EU.Ranges.ENTHALPY, block.EURange);
+            var prg = new FBDProgram { Name = "SP" };
+            Sketch.Run(() =>
+            {
+                plc.AddProgram(prg);
+                prg.Diagrams.Add(new global::RalroVio.Controls.Diagram(prg));
+                ((global::RalroVio.Controls.Diagram)prg.Diagrams[0]).AddBlock(block);
+                try
+                {
+                    using (var f = new UISPPIDSA(block))
+                    {
+                        Sketch.Get<SelectBox>(f, "cmbEU").SelectedItem = EU.Ranges.ENTHALPY;
+                        Sketch.Get<Checker>(f, "chkAuto").Checked = !block.Auto;
+                        Sketch.Get<Control>(f, "txtXp").Text = "12";
+                        Sketch.Get<Control>(f, "txtBp").Text = "0";
+                        // The dialog is not shown, so its OK is clicked as the button would pass it on.
+                        typeof(Control).GetMethod("OnClick", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).Invoke(Sketch.Get<Control>(f, "btnOK"), new object[] { EventArgs.Empty });
+                    }
+                }
+                finally { plc.RemoveProgram(prg); }
+            });
+            Assert.Equal(before, new object[] { block.EURange, block.Auto, block.Sp, block.Bp });
+        }
     }
 }
