@@ -574,13 +574,12 @@ namespace PLCSketch {
                             if (item.Formula != "") item.CanonicalType = Pin.Types.REAL;
                             devTemp.AddNode(item);
                         }
-                        // This loop runs only inside the HD46 branch and overrides the RTU
-                        // protocol for every point in devTemp, including the CO2 point added
-                        // before the branch. The group itself and the root stay DRIVER_MODBUSRTU.
-                        foreach (HMINode n in devTemp.Nodes)
-                        {
-                            n.Protocol = HMINode.Protocols.DRIVER_MODBUSTCP;
-                        }
+                    }
+                    // The points are created without a protocol, so this loop gives every point in
+                    // devTemp, the CO2 point included, the group's and the root's DRIVER_MODBUSRTU.
+                    foreach (HMINode n in devTemp.Nodes)
+                    {
+                        n.Protocol = HMINode.Protocols.DRIVER_MODBUSRTU;
                     }
 
                 }

@@ -65,6 +65,30 @@ namespace Embedded.Tests.PLCSketchSupervisionMain
             Assert.Equal(2, ((HMINodeGroup)hmi.Root.Nodes[4]).Nodes.Cast<HMINode>().Count(n => n is HMINodeGroup));
         }
 
+        // HMI > third-party devices > Delta Ohm: the T/UR/CO2 sensor (HD46) and the CO2 one (HD45)
+        // read every point over Modbus RTU, as their group and the HMI do.
+        [Fact]
+        public void DeltaOhmSensorsReadEveryPointOverTheirGroupsProtocol()
+        {
+            HMI hmi = Sketch.Run(() =>
+            {
+                Project();
+                Sketch.Select(n => n is HMIsNode);
+                Sketch.Answer(Codes(5, 5));
+                Menu("m_mnuHMIAddExternal_DeltaOhm_HD46");
+                Sketch.Answer(Codes(6, 6));
+                Menu("m_mnuHMIAddExternal_DeltaOhm_HD45");
+                return (HMI)Sketch.Explorer.SelectedNode.Tag;
+            });
+            Assert.Equal(new[] { "Sensor_5", "Sensor_6" }, Names(hmi.Root.Nodes));
+            Assert.Equal(new[] { "CO2" }, Names(((HMINodeGroup)hmi.Root.Nodes[1]).Nodes));
+            foreach (HMINodeGroup sensor in hmi.Root.Nodes)
+            {
+                Assert.Equal(HMINode.Protocols.DRIVER_MODBUSRTU, sensor.Protocol);
+                Assert.All(sensor.Nodes.Cast<HMINode>(), n => Assert.Equal(HMINode.Protocols.DRIVER_MODBUSRTU, n.Protocol));
+            }
+        }
+
         // HMI and Panels > copy, paste (on the group) and delete (answered Yes): each reaches the project's list.
         [Fact]
         public void HMIAndPanelAreCopiedPastedAndDeleted()
