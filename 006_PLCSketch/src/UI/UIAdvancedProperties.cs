@@ -2728,12 +2728,12 @@ namespace PLCSketch.UI
                 {
                     MessageBox.Show(Resources.ResStrings.ERROR_CANNOTREAD_BOARDCONFIGURATION, Resources.ResStrings.CAPTION_EXPBOARDS, MessageBoxButtons.OK, MessageBoxIcon.Error);
                 }
-                // Refreshes the controls from the board even when the read failed.
-                Fill();
                 if (cmbRWCode.SelectedIndex > 0)
                 {
                     m_board.Slot = m_board.RemoteSlot = m_tmpplccode;
                 }
+                // Refreshes the controls from the board even when the read failed.
+                Fill();
             }
         }
 

@@ -680,5 +680,22 @@ namespace Embedded.Tests.PLCSketchDevice
             });
             Assert.Equal(before, new object[] { block.EURange, block.Auto, block.Sp, block.Bp });
         }
+
+        // A stand-alone controller's advanced properties, R/W: another code picked for the board,
+        // its core buffer read from there: the board then keeps its own code.
+        [Fact]
+        public void BoardConfigurationReadFromAnotherCodeLeavesTheBoardItsOwnCode()
+        {
+            var plc = Other<PLC_A202R10K>("StandAlonePLC");
+            var board = (BoardBase)plc.Boards.boardslist[0];
+            Sketch.Run(() => PLCSketchBlocks.FilterUsersTests.Advanced(plc, f =>
+            {
+                PLCSketchBlocks.FilterUsersTests.Page(f, "tab", "tabRW");
+                Sketch.Get<ListView>(f, "lswSelectedBuffers").Items[0].Checked = true;
+                Sketch.Get<SelectBox>(f, "cmbRWCode").SelectedItem = (byte)5;
+                Sketch.Click(Sketch.Get<Control>(f, "btnReadConfiguration"));
+            }));
+            Assert.Equal(new int[] { plc.Code, plc.Code }, new[] { board.Slot, board.RemoteSlot });
+        }
     }
 }
