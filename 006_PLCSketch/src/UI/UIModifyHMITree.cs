@@ -791,7 +791,7 @@ namespace PLCSketch.UI
 						//Creo l'HMI da salvare come una copia dell'HMI da cui esporto il pezzo
 						HMI toexport = this.HMI.Clone() as HMI;
 						toexport.Name = (this.trw.SelectedNode.Tag as HMINodeGroup).Name;
-						toexport.Root = (this.trw.SelectedNode.Tag as HMINodeGroup);
+						toexport.Root = (this.trw.SelectedNode.Tag as HMINodeGroup).Clone() as HMINodeGroup;
                         toexport.Root.ChangeNodeCodeIfOne(1);
 						System.IO.FileStream s=null;
 						try

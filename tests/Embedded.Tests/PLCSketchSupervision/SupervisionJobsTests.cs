@@ -292,6 +292,30 @@ namespace Embedded.Tests.PLCSketchSupervision
             }
         }
 
+        // HMI > save to file (UIModifyHMITree): the file takes the group's points with code 1 (as the test above loads
+        // them back); the group in the edited tree keeps its points' own code.
+        [Fact]
+        public void HMIGroupSavedToFileKeepsItsCodesInTheEditedTree()
+        {
+            Project project = NewProject();
+            var hmi = new HMI { Name = "Devices", UseTele = true, HMIType = HMI.HMITypes.Namespace, ExportType = HMI.ExportTypes.THIRD_PART };
+            var inverter = new HMINodeGroup("Inverter");
+            hmi.Root.AddNode(inverter);
+            inverter.AddNode(new HMIAnalogNode { Name = "Fout", Code = 5, Address = 300200, Len = 2 });
+            string file = Path.Combine(project.Path, "inverter.hmi");
+            using (var dlg = new UIModifyHMITree(hmi, project))
+            using (var answer = new Answerer(dlg) { FileName = file })
+            {
+                using (var own = new SaveFileDialog { InitialDirectory = project.Path }) own.ShowDialog();
+                dlg.Show();
+                var trw = Get<TreeView>(dlg, "trw");
+                Select(trw, n => n.Tag is HMINodeGroup && ((HMINode)n.Tag).Name == "Inverter");
+                Menu(dlg, "m_mnuHMISaveToFile");
+                Assert.True(File.Exists(file));
+                Assert.Equal(5, ((HMIBaseNode)((HMINodeGroup)trw.SelectedNode.Tag).Nodes[0]).Code);
+            }
+        }
+
         // Supervision > scripts (double click): UIScriptEditor starts a project without a script from the entry code and
         // hands the edited text back to the project when it closes.
         [Fact]
