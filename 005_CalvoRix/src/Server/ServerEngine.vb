@@ -517,6 +517,7 @@ Public Class ServerEngine
     '
     '
     mDevicesLocker.AcquireWriterLock(-1)
+    Try
     '
     RegularExpressionNumber = New Regex("\<Number\:(?<Data>[0-9,#*@LABCD]*)\>")
     RegularExpressionNrDriver = New Regex("\<CH\:(?<Data>\d+)\>")
@@ -613,7 +614,9 @@ Public Class ServerEngine
     End If
     DevicesConnected.Clear()
     DevicesConnected = Nothing
-    mDevicesLocker.ReleaseWriterLock()
+    Finally
+      mDevicesLocker.ReleaseWriterLock()
+    End Try
   End Sub
 
   Private Shared Sub LoadSystemAlarmServer(ByVal SystemName As String)
@@ -670,6 +673,7 @@ Public Class ServerEngine
     Next
     '
     mDevicesLocker.AcquireWriterLock(-1)
+    Try
     '
     ' cerca tutti i devices richiesti
     '
@@ -698,7 +702,9 @@ Public Class ServerEngine
         End If
       Next
     Next
-    mDevicesLocker.ReleaseWriterLock()
+    Finally
+      mDevicesLocker.ReleaseWriterLock()
+    End Try
   End Sub
   Private Shared Sub OnBreakCommunication(ByVal SystemName As String, ByVal Argument As String)
     Dim Match As Match

@@ -158,6 +158,18 @@ Namespace CalvoRix
             Assert.Equal(Clock.BufferToSend, Special.BufferReceived)
         End Sub
 
+        ' An open whose channel number does not fit an Integer fails on the server, which then
+        ' still answers the next open.
+        <Fact>
+        Public Sub AnOpenWithAChannelNumberTooLargeToReadLeavesTheDevicesFreeForTheNextOpen()
+            AddHandler ServerEngine.MessageReceived, AddressOf DataServerFixture.Accept
+            Dim Client As New TestClient(mServer.Port)
+            Client.Connection.SendMessage(New [Event]([Event].EventGroup.OTHERS) With {.Notify = [Event].NotifyType.SYSTEMOPEN, .SystemName = "Prova", .Argument = "<CH:99999999999>"}.CreateTCPMessage())
+            Threading.Thread.Sleep(500)
+            RemoveHandler ServerEngine.MessageReceived, AddressOf DataServerFixture.Accept
+            OpenSystem()
+        End Sub
+
         <Fact>
         Public Sub AReadOutsideTheDeviceMemoryComesBackInvalid()
             Dim Client As TestClient = OpenSystem()
