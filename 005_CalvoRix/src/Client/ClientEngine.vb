@@ -595,6 +595,8 @@ Label_01:
             Throw New AccessToDataServerNotPermittedException
         Catch ex As Exception
             MessageBox.Show("DEBUG:Login CORROTTE " & vbCrLf & ex.Message)
+            ' With no logins read, every login is refused as an unknown user.
+            Security = New Security
         Finally
             If myStreamWriter IsNot Nothing Then
                 myStreamWriter.Close()

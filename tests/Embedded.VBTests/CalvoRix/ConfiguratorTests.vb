@@ -25,6 +25,28 @@ Namespace CalvoRix
             Assert.Throws(Of Global.CalvoRix.Exceptions.UnknowUserException)(Sub() ClientEngine.Security.DeveloperLogin("progettista", "dev1"))
         End Sub
 
+        ' A logins file that does not read back is reported (the box is closed as a user would) and
+        ' leaves no login in: each one is refused as an unknown user.
+        <Fact>
+        Public Sub ACorruptLoginsFileIsReportedAndEveryLoginIsThenRefusedAsUnknown()
+            Dim Dir As String = Path.Combine(Path.GetTempPath(), "calvorix" & Guid.NewGuid().ToString("N"))
+            Directory.CreateDirectory(Dir)
+            File.WriteAllBytes(Path.Combine(Dir, "bin.calvorix"), New Byte() {1, 2, 3})
+            ClientEngine.ClientConfiguration = New ClientConfiguration With {.DataServerPath = Dir}
+            ClientEngine.Security = Nothing
+            Using Dismiss As New Timer With {.Interval = 200, .Enabled = True}
+                AddHandler Dismiss.Tick, Sub()
+                                             For Each w As Form In Application.OpenForms.Cast(Of Form).ToArray()
+                                                 If w.GetType().Name = "MessageBoxForm" Then w.Close()
+                                             Next
+                                         End Sub
+                ClientEngine.LoadSecurity()
+            End Using
+
+            Assert.Throws(Of Global.CalvoRix.Exceptions.UnknowUserException)(Sub() ClientEngine.Security.Login("admin", "admin"))
+            Assert.Equal("", ClientEngine.CurrentLoginUserName())
+        End Sub
+
         <Fact>
         Public Sub SystemIsSavedAndOpenedAgainWithItsPagesAndUnderlinedFonts()
             Dim Dir As String = Path.Combine(Path.GetTempPath(), "calvorix" & Guid.NewGuid().ToString("N"))
