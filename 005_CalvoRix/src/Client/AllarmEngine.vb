@@ -618,7 +618,7 @@ Public Class AllarmEngine
             ' Removes this system's codes from the shared BlackList. An empty list string clears
             ' the whole list, including the codes of other open systems.
             RemoveBlackList(System.BlackList)
-            If UpdatingReport IsNot Nothing AndAlso UpdatingReport.System Is System Then
+            If UpdatingReport IsNot Nothing AndAlso UpdatingSystem Is System Then
                 UpdatingReport = Nothing
             End If
             Monitor.Exit(System)
@@ -1357,13 +1357,15 @@ Public Class AllarmEngine
     End Sub
 
     ''' <summary>
-    ''' Handles at most one report at a time through UpdatingReport and UpdatingSystem. Each call
-    ''' first finishes the pending report. It is filled, and possibly sent, only if every HTMLTag
+    ''' Handles at most one report at a time through UpdatingReport and UpdatingSystem. The call
+    ''' for the pending report's system first finishes it; a call for another system leaves it
+    ''' pending and starts none. It is filled, and possibly sent, only if every HTMLTag
     ''' has been marked Updated, and it is released either way. Reads that have not all answered by
     ''' the next 5 s tick are dropped, and the report waits for its next UpdateTime.
     ''' </summary>
     Public Shared Sub ManageReport(ByVal s As SystemAllarm)
         If (UpdatingReport IsNot Nothing) Then
+            If UpdatingSystem IsNot s Then Exit Sub
             Dim allok As Boolean = True
             Dim rtag As HTMLTag
             For Each rtag In UpdatingReport.HTMLTags

@@ -160,5 +160,46 @@ Namespace CalvoRixAlarms
                 Report.SetValue(Nothing, Before)
             End Try
         End Sub
+
+        ''' <summary>
+        ''' Two open systems with a report each, both due in the same 5 s tick: the reads of each tick
+        ''' answer before the next one, and each report is filled.
+        ''' </summary>
+        <Fact>
+        Public Sub ReportsOfTwoOpenSystemsDueInTheSameTickAreEachFilledOnceTheirReadsAnswer()
+            Dim Missions As Reflection.FieldInfo = GetType(AllarmEngine).GetField("mMissions", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+            Dim Report As Reflection.FieldInfo = GetType(AllarmEngine).GetField("UpdatingReport", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+            Dim Before As Object() = {Missions.GetValue(Nothing), Report.GetValue(Nothing)}
+            Dim Queue As New Global.CalvoRix.Common.Network.Missions
+            Missions.SetValue(Nothing, Queue)
+            Report.SetValue(Nothing, Nothing)
+            Try
+                Dim Dir As String = Path.Combine(Path.GetTempPath(), "calvorix" & Guid.NewGuid().ToString("N"))
+                Directory.CreateDirectory(Dir)
+                Dim Systems As New List(Of AlarmServer.SystemAllarm)
+                For Each Name As String In New String() {"D1", "D2"}
+                    Dim Plant As New SystemStructure.System With {.Name = "Impianto" & Name}
+                    Plant.Tags.Add(New DigitalTag With {.Name = Name, .Source = New Global.CalvoRix.Common.Network.Source With {.Channel = 1, .FromAddress = 20, .ToAddress = 20}})
+                    File.WriteAllText(Path.Combine(Dir, Name & ".htm"), "<html><title>" & Name & "</title>" & Name & "=<sysctag><source>" & Name & "</source></sysctag></html>")
+                    Systems.Add(New AlarmServer.SystemAllarm With {.Name = Plant.Name, .HTMLReports = New List(Of Global.CalvoRix.Client.Reports.HTMLReport) From {
+                        Global.CalvoRix.Client.Reports.HTMLReport.LoadReport(Path.Combine(Dir, Name & ".htm"), Plant)}})
+                Next
+                For Tick As Integer = 1 To 3
+                    For Each s As AlarmServer.SystemAllarm In Systems
+                        AllarmEngine.ManageReport(s)
+                    Next
+                    While Queue.Count > 0
+                        Dim Read As Global.CalvoRix.Common.Network.ClientMission = CType(Queue.GetAt(0), Global.CalvoRix.Common.Network.ClientMission)
+                        Queue.Remove(Read)
+                        Read.Invalid = False
+                        Read.InvokeOkCallBack()
+                    End While
+                Next
+                Assert.All(Systems, Sub(s) Assert.Contains("=False<", s.HTMLReports(0).FilledHtml))
+            Finally
+                Missions.SetValue(Nothing, Before(0))
+                Report.SetValue(Nothing, Before(1))
+            End Try
+        End Sub
     End Class
 End Namespace
