@@ -220,10 +220,12 @@ namespace PLCSketch {
                 if (fileDialog.ShowDialog(this) == DialogResult.OK)
                 {
                     HMI hmi = (this.trwExplorer.SelectedNode as HMITreeNode).Tag as HMI;
+                    HMINodeGroup root = hmi.Root;
                     FileStream stream = null;
-                    // Before saving, the HMI in the project itself is changed back to code 1,
-                    // through ChangeNodeCodeIfOne. The import path then finds code 1 when it calls
-                    // ChangeNodeCode(1, code).
+                    // The file takes a copy of the points changed back to code 1, through
+                    // ChangeNodeCodeIfOne. The import path then finds code 1 when it calls
+                    // ChangeNodeCode(1, code). The HMI in the project keeps its codes.
+                    hmi.Root = root.Clone() as HMINodeGroup;
                     hmi.Root.ChangeNodeCodeIfOne(1);
                     try
                     {
@@ -238,6 +240,7 @@ namespace PLCSketch {
                     {
                         if (stream != null)
                             stream.Close();
+                        hmi.Root = root;
                     }
                 }
             }

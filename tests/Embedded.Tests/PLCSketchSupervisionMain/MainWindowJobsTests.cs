@@ -89,6 +89,32 @@ namespace Embedded.Tests.PLCSketchSupervisionMain
             }
         }
 
+        // HMI > save to file: the file takes the device's points with code 1 (the import's wizard gives them theirs);
+        // the HMI in the project keeps its own code.
+        [Fact]
+        public void HMISavedToFileKeepsItsCodesInTheProject()
+        {
+            string file = Path.Combine(Sketch.Root, "sensor.hmi");
+            int code = Sketch.Run(() =>
+            {
+                Project();
+                Sketch.Select(n => n is HMIsNode);
+                Sketch.Answer(Codes(7, 7));
+                Menu("m_mnuHMIAddExternal_DeltaOhm_HD45");
+                HMI hmi = (HMI)Sketch.Explorer.SelectedNode.Tag;
+                // The dialog opens on the runner's Devices folder, which doesn't exist: Mono opens it where its last file
+                // dialog closed, and deadlocks closing one that lists pictures. A dialog closed on the test's folder first.
+                Sketch.Answer(f => Sketch.Open(f, file), f => Sketch.Open(f, file));
+                using (var own = new SaveFileDialog { InitialDirectory = Sketch.Root }) own.ShowDialog();
+                Sketch.Click("m_mnuHMISaveToFile_Click");
+                Sketch.Click("m_mnuHMIDelete_Click");
+                return ((HMIBaseNode)((HMINodeGroup)hmi.Root.Nodes[0]).Nodes[0]).Code;
+            });
+            using (var saved = File.OpenRead(file))
+                Assert.Equal(1, ((HMIBaseNode)((HMINodeGroup)((HMI)new global::LorleLor.Serialization.BinarySerializer().Deserialize(saved)).Root.Nodes[0]).Nodes[0]).Code);
+            Assert.Equal(7, code);
+        }
+
         // HMI and Panels > copy, paste (on the group) and delete (answered Yes): each reaches the project's list.
         [Fact]
         public void HMIAndPanelAreCopiedPastedAndDeleted()
