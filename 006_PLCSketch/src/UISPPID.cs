@@ -949,7 +949,7 @@ namespace PLCSketch
 
 		/// <summary>
 		/// Checks and stores fields one at a time. Each value is written to m_block as soon as it
-		/// passes, so an early return leaves the fields before it already changed.
+		/// passes. An early return puts back the unit and the setpoints the block had before.
 		/// </summary>
 		private void btnOK_Click(object sender, System.EventArgs e)
 		{
@@ -969,6 +969,8 @@ namespace PLCSketch
 
 
 
+			byte[] setpoints=(byte[])m_block.PrimitiveModule.DefaultSetpointBuffer.Clone();
+			EU.Ranges range=m_block.EURange;
 			m_block.EURange=newrange;
 			m_block.Auto=chkAuto.Checked;
 
@@ -1000,6 +1002,8 @@ namespace PLCSketch
 					MessageBoxButtons.OK,
 					MessageBoxIcon.Error);
 				txtXp.Focus(); 
+				m_block.EURange=range;
+				setpoints.CopyTo(m_block.PrimitiveModule.DefaultSetpointBuffer,0);
 				return;
 			}
 
@@ -1027,6 +1031,8 @@ namespace PLCSketch
 					MessageBoxButtons.OK,
 					MessageBoxIcon.Error);
 				txtBp.Focus(); 
+				m_block.EURange=range;
+				setpoints.CopyTo(m_block.PrimitiveModule.DefaultSetpointBuffer,0);
 				return;
 			}
 
@@ -1051,6 +1057,8 @@ namespace PLCSketch
 					MessageBoxButtons.OK,
 					MessageBoxIcon.Error);
 				txtYmin.Focus(); 
+				m_block.EURange=range;
+				setpoints.CopyTo(m_block.PrimitiveModule.DefaultSetpointBuffer,0);
 				return;
 			}
 
@@ -1074,6 +1082,8 @@ namespace PLCSketch
 					MessageBoxButtons.OK,
 					MessageBoxIcon.Error);
 				txtYmax.Focus(); 
+				m_block.EURange=range;
+				setpoints.CopyTo(m_block.PrimitiveModule.DefaultSetpointBuffer,0);
 				return;
 			}
 
@@ -1096,6 +1106,8 @@ namespace PLCSketch
 					MessageBoxButtons.OK,
 					MessageBoxIcon.Error);
 				txtYman.Focus(); 
+				m_block.EURange=range;
+				setpoints.CopyTo(m_block.PrimitiveModule.DefaultSetpointBuffer,0);
 				return;
 			}
 
@@ -1117,6 +1129,8 @@ namespace PLCSketch
 					MessageBoxButtons.OK,
 					MessageBoxIcon.Error);
 				txtWu.Focus(); 
+				m_block.EURange=range;
+				setpoints.CopyTo(m_block.PrimitiveModule.DefaultSetpointBuffer,0);
 				return;
 			}
 
@@ -1131,6 +1145,8 @@ namespace PLCSketch
 					MessageBoxButtons.OK,
 					MessageBoxIcon.Error);
 				txtYmin.Focus(); 
+				m_block.EURange=range;
+				setpoints.CopyTo(m_block.PrimitiveModule.DefaultSetpointBuffer,0);
 				return;
 			}
 
@@ -1162,6 +1178,8 @@ namespace PLCSketch
 						MessageBoxButtons.OK,
 						MessageBoxIcon.Error);
 					txtTi.Focus(); 
+					m_block.EURange=range;
+					setpoints.CopyTo(m_block.PrimitiveModule.DefaultSetpointBuffer,0);
 					return;
 				}
 			}
@@ -1188,6 +1206,8 @@ namespace PLCSketch
 					MessageBoxButtons.OK,
 					MessageBoxIcon.Error);
 				txtTd.Focus(); 
+				m_block.EURange=range;
+				setpoints.CopyTo(m_block.PrimitiveModule.DefaultSetpointBuffer,0);
 				return;
 			}
 			
