@@ -396,8 +396,10 @@ namespace PLCSketch
             if (selEU == null) return;
             
             // The unit and the auto flag are written before any check. Each field is stored as
-            // soon as it passes, so a later failure leaves the earlier values already on the
-            // block.
+            // soon as it passes. A later failure puts back the unit and the setpoints the block
+            // had before, and returns.
+            byte[] setpoints = (byte[])m_block.PrimitiveModule.DefaultSetpointBuffer.Clone();
+            EU.Ranges range = m_block.EURange;
             m_block.EURange = selRange;
             m_block.Auto = chkAuto.Checked;
             
@@ -435,6 +437,8 @@ namespace PLCSketch
                 );
 
                 txtXp.Focus();
+                m_block.EURange = range;
+                setpoints.CopyTo(m_block.PrimitiveModule.DefaultSetpointBuffer, 0);
                 return;
             }
 
@@ -463,6 +467,8 @@ namespace PLCSketch
                 );
 
                 txtBp.Focus();
+                m_block.EURange = range;
+                setpoints.CopyTo(m_block.PrimitiveModule.DefaultSetpointBuffer, 0);
                 return;
             }
 
@@ -490,6 +496,8 @@ namespace PLCSketch
                 );
 
                 txtYmin.Focus();
+                m_block.EURange = range;
+                setpoints.CopyTo(m_block.PrimitiveModule.DefaultSetpointBuffer, 0);
                 return;
             }
 
@@ -513,6 +521,8 @@ namespace PLCSketch
                 );
 
                 txtYmax.Focus();
+                m_block.EURange = range;
+                setpoints.CopyTo(m_block.PrimitiveModule.DefaultSetpointBuffer, 0);
                 return;
             }
 
@@ -534,6 +544,8 @@ namespace PLCSketch
                 );
 
                 txtYman.Focus();
+                m_block.EURange = range;
+                setpoints.CopyTo(m_block.PrimitiveModule.DefaultSetpointBuffer, 0);
                 return;
             }
 
@@ -546,6 +558,8 @@ namespace PLCSketch
                 );
 
                 txtYmin.Focus();
+                m_block.EURange = range;
+                setpoints.CopyTo(m_block.PrimitiveModule.DefaultSetpointBuffer, 0);
                 return;
             }
 
@@ -585,6 +599,8 @@ namespace PLCSketch
                     );
 
                     txtTi.Focus();
+                    m_block.EURange = range;
+                    setpoints.CopyTo(m_block.PrimitiveModule.DefaultSetpointBuffer, 0);
                     return;
                 }
             }
