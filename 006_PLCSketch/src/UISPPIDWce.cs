@@ -471,8 +471,9 @@ namespace PLCSketch
 
 		/// <summary>
 		/// Fields are checked in the order Xp, Xpi, Bp, Ymin, Ymax, Yman, Windup, Ymin against
-		/// Ymax, Ti, Td. Each value is written to the block as soon as it passes, so on the first
-		/// failure the method returns with EURange, Auto and the earlier fields already changed.
+		/// Ymax, Ti, Td. Each value is written to the block as soon as it passes. On the first
+		/// failure the method puts back the unit and the setpoints the block had before, and
+		/// returns.
 		/// </summary>
 		private void btnOK_Click( object sender, EventArgs e)
 		{
@@ -501,6 +502,8 @@ namespace PLCSketch
 			// here.
 			if ( eu != null )
 			{
+				byte[] setpoints = (byte[]) m_block.PrimitiveModule.DefaultSetpointBuffer.Clone();
+				EU.Ranges eurange = m_block.EURange;
 				m_block.EURange = range;
 				m_block.Auto	= chkAuto.Checked;
 
@@ -535,6 +538,8 @@ namespace PLCSketch
 						MessageBoxIcon.Error );
 					txtXp.Focus();
 
+					m_block.EURange = eurange;
+					setpoints.CopyTo( m_block.PrimitiveModule.DefaultSetpointBuffer, 0 );
 					return;
 				}
 
@@ -561,6 +566,8 @@ namespace PLCSketch
 						MessageBoxIcon.Error );
 					txtXpi.Focus();
 
+					m_block.EURange = eurange;
+					setpoints.CopyTo( m_block.PrimitiveModule.DefaultSetpointBuffer, 0 );
 					return;
 				}
 
@@ -588,6 +595,8 @@ namespace PLCSketch
 						MessageBoxIcon.Error );
 					txtBp.Focus();
 
+					m_block.EURange = eurange;
+					setpoints.CopyTo( m_block.PrimitiveModule.DefaultSetpointBuffer, 0 );
 					return;
 				}
 
@@ -613,6 +622,8 @@ namespace PLCSketch
 						MessageBoxIcon.Error );
 					txtYmin.Focus();
 
+					m_block.EURange = eurange;
+					setpoints.CopyTo( m_block.PrimitiveModule.DefaultSetpointBuffer, 0 );
 					return;
 				}
 
@@ -635,6 +646,8 @@ namespace PLCSketch
 						MessageBoxIcon.Error );
 					txtYmax.Focus();
 
+					m_block.EURange = eurange;
+					setpoints.CopyTo( m_block.PrimitiveModule.DefaultSetpointBuffer, 0 );
 					return;
 				}
 
@@ -656,6 +669,8 @@ namespace PLCSketch
 						MessageBoxIcon.Error );
 					txtYman.Focus();
 
+					m_block.EURange = eurange;
+					setpoints.CopyTo( m_block.PrimitiveModule.DefaultSetpointBuffer, 0 );
 					return;
 				}
 
@@ -677,6 +692,8 @@ namespace PLCSketch
 						MessageBoxIcon.Error );
 					txtWu.Focus();
 
+					m_block.EURange = eurange;
+					setpoints.CopyTo( m_block.PrimitiveModule.DefaultSetpointBuffer, 0 );
 					return;
 				}
 
@@ -690,6 +707,8 @@ namespace PLCSketch
 						MessageBoxButtons.OK,
 						MessageBoxIcon.Error );
 					txtYmin.Focus();
+					m_block.EURange = eurange;
+					setpoints.CopyTo( m_block.PrimitiveModule.DefaultSetpointBuffer, 0 );
 					return;
 				}
 
@@ -720,6 +739,8 @@ namespace PLCSketch
 							MessageBoxIcon.Error );
 						txtTi.Focus();
 
+						m_block.EURange = eurange;
+						setpoints.CopyTo( m_block.PrimitiveModule.DefaultSetpointBuffer, 0 );
 						return;
 					}
 				}
@@ -746,6 +767,8 @@ namespace PLCSketch
 						MessageBoxIcon.Error );
 					txtTd.Focus();
 
+					m_block.EURange = eurange;
+					setpoints.CopyTo( m_block.PrimitiveModule.DefaultSetpointBuffer, 0 );
 					return;
 				}
 				

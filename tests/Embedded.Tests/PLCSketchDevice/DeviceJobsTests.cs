@@ -744,6 +744,38 @@ namespace Embedded.Tests.PLCSketchDevice
             Assert.Equal(before, new object[] { block.EURange, block.Auto, block.Sp, block.Bp });
         }
 
+        // The same for a DDC's PID (its loop time is the DDC's cycle): a band below its limit, typed in
+        // the unit just picked, is refused and leaves its unit, auto flag and Xp as they were.
+        [Fact]
+        public void DdcPidSetpointsRefusedLeaveTheBlockAsItWas()
+        {
+            var block = PIDBlockWce.CreateForLibrary();
+            object[] before = { block.EURange, block.Auto, block.Sp, block.Bp };
+            Assert.NotEqual(EU.Ranges.ENTHALPY, block.EURange);
+            DDCWce d = Other<DDCWce>("DDCWce");
+            var prg = new FBDProgram { Name = "SP" };
+            Sketch.Run(() =>
+            {
+                d.AddProgram(prg);
+                prg.Diagrams.Add(new global::RalroVio.Controls.Diagram(prg));
+                ((global::RalroVio.Controls.Diagram)prg.Diagrams[0]).AddBlock(block);
+                try
+                {
+                    using (var f = new UISPPIDWce(block))
+                    {
+                        Sketch.Get<SelectBox>(f, "cmbEU").SelectedItem = EU.Ranges.ENTHALPY;
+                        Sketch.Get<Checker>(f, "chkAuto").Checked = !block.Auto;
+                        Sketch.Get<Control>(f, "txtXp").Text = "12";
+                        Sketch.Get<Control>(f, "txtBp").Text = "0";
+                        // The dialog is not shown, so its OK is clicked as the button would pass it on.
+                        typeof(Control).GetMethod("OnClick", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).Invoke(Sketch.Get<Control>(f, "btnOK"), new object[] { EventArgs.Empty });
+                    }
+                }
+                finally { d.RemoveProgram(prg); }
+            });
+            Assert.Equal(before, new object[] { block.EURange, block.Auto, block.Sp, block.Bp });
+        }
+
         // A stand-alone controller's advanced properties, R/W: another code picked for the board,
         // its core buffer read from there: the board then keeps its own code.
         [Fact]
