@@ -159,14 +159,12 @@ Namespace CalvoRix
         End Sub
 
         ' An open whose channel number does not fit an Integer fails on the server, which then
-        ' still answers the next open.
+        ' still answers the next open. It is sent by a client already let in.
         <Fact>
         Public Sub AnOpenWithAChannelNumberTooLargeToReadLeavesTheDevicesFreeForTheNextOpen()
-            AddHandler ServerEngine.MessageReceived, AddressOf DataServerFixture.Accept
-            Dim Client As New TestClient(mServer.Port)
+            Dim Client As TestClient = OpenSystem()
             Client.Connection.SendMessage(New [Event]([Event].EventGroup.OTHERS) With {.Notify = [Event].NotifyType.SYSTEMOPEN, .SystemName = "Prova", .Argument = "<CH:99999999999>"}.CreateTCPMessage())
             Threading.Thread.Sleep(500)
-            RemoveHandler ServerEngine.MessageReceived, AddressOf DataServerFixture.Accept
             OpenSystem()
         End Sub
 
