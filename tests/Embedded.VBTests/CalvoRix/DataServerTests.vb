@@ -352,5 +352,25 @@ Namespace CalvoRix
             Assert.Equal(0, ToSend.Count)
             Assert.Equal(2, Pending.Count)
         End Sub
+
+        ' A message longer than one read (5000 bytes) comes whole, and so does the one sent after it.
+        <Fact>
+        Public Sub AMessageLongerThanOneReadArrivesWholeAndSoDoesTheNextOne()
+            Dim Listener As New TcpListener(IPAddress.Loopback, 0)
+            Listener.Start()
+            Dim Receiver As New TestClient(CType(Listener.LocalEndpoint, IPEndPoint).Port)
+            Dim Sender As New ClientConnection(Listener.AcceptTcpClient()) With {.Connected = True}
+            Sender.SendMessage(New TCPSpecial(TCPMessage.TypeOfClients.CLIENT) With {.Source = "", .BufferToSend = New Byte(5999) {}})
+            Sender.SendMessage(New TCPDisconnect(TCPMessage.TypeOfClients.CLIENT))
+            Dim Limit As Date = Now.AddSeconds(10)
+            While Receiver.Received.Count < 2 AndAlso Not Receiver.Closed AndAlso Now < Limit
+                Threading.Thread.Sleep(20)
+            End While
+            Assert.Equal(6000, CType(Receiver.Received(0), TCPSpecial).BufferToSend.Length)
+            Assert.IsType(Of TCPDisconnect)(Receiver.Received(1))
+            Sender.Stop()
+            Receiver.Connection.Stop()
+            Listener.Stop()
+        End Sub
     End Class
 End Namespace

@@ -116,16 +116,29 @@ Namespace Common.Network
 
             Dim B(Buffer.Length - 1) As Byte
             Array.Copy(Buffer, Offset, B, 0, count)
-            mStream.Seek(0, SeekOrigin.Begin)
+            ' Added after what earlier reads left: a message may take more than one read, and a
+            ' read may hold more than one message.
+            mStream.Seek(0, SeekOrigin.End)
             mStream.Write(B, 0, count)
 
-            Res = TCPMessageSerializer.Deserialize(mStream)
-            iCount = Res.GetLength(0)
-            For i = 0 To iCount - 1
-                TCPMessage = Res(i)
-                TCPMessage.Connection = Me
-                RaiseEvent MessageReceived(TCPMessage)
-            Next
+            Do
+                Try
+                    Res = TCPMessageSerializer.Deserialize(mStream)
+                Catch ex As EndOfStreamException
+                    Exit Sub ' the rest comes with the next read
+                End Try
+                ' Only the bytes after the messages read stay for the next.
+                Dim Used As Integer = CInt(mStream.Position)
+                B = mStream.ToArray
+                mStream.SetLength(0)
+                mStream.Write(B, Used, B.Length - Used)
+                iCount = Res.GetLength(0)
+                For i = 0 To iCount - 1
+                    TCPMessage = Res(i)
+                    TCPMessage.Connection = Me
+                    RaiseEvent MessageReceived(TCPMessage)
+                Next
+            Loop While mStream.Length > 0
         End Sub
 
         Sub SendMessage(ByVal TCPMessages() As TCPMessage)

@@ -181,9 +181,11 @@ Namespace Common.Network
             If NumOfCommands <> NumOfCommandsInterpreted Then
                 Return Nothing
             End If
-            If NumOfCommands < 0 OrElse NumOfCommands > Stream.Length - Stream.Position Then
+            If NumOfCommands < 0 Then
                 Return Nothing
             End If
+            ' More than has come so far: the rest is in the next read.
+            If NumOfCommands > Stream.Length - Stream.Position Then Throw New EndOfStreamException
             Dim ActualMessages(NumOfCommands - 1) As TCPMessage
             Dim ActualMessagesTypes(NumOfCommands - 1) As String
 
@@ -346,9 +348,10 @@ Namespace Common.Network
                         mTCPSpecial = CType(mTCPMessage, TCPSpecial)
                         mTCPSpecial.Source = br.ReadString
                         BufferSize = br.ReadInt32
-                        If BufferSize < 0 OrElse BufferSize > Stream.Length - Stream.Position Then
+                        If BufferSize < 0 Then
                             Return Nothing
                         End If
+                        If BufferSize > Stream.Length - Stream.Position Then Throw New EndOfStreamException
                         mTCPSpecial.BufferToSend = br.ReadBytes(BufferSize)
                         mTCPSpecial.Invalid = br.ReadBoolean
                         mTCPSpecial.Code = br.ReadInt32
@@ -358,9 +361,10 @@ Namespace Common.Network
                         mTCPSpecialResponse = CType(mTCPMessage, TCPSpecialResponse)
                         mTCPSpecialResponse.Source = br.ReadString
                         Count = br.ReadInt32
-                        If Count < 0 OrElse Count > Stream.Length - Stream.Position Then
+                        If Count < 0 Then
                             Return Nothing
                         End If
+                        If Count > Stream.Length - Stream.Position Then Throw New EndOfStreamException
                         mTCPSpecialResponse.BufferReceived = br.ReadBytes(Count)
                         mTCPSpecialResponse.Invalid = br.ReadBoolean
                         ActualMessages(i) = mTCPSpecialResponse
