@@ -66,6 +66,30 @@ Namespace CalvoRix
             Assert.True(Icon.Font.Underline)
         End Sub
 
+        ' A system saved where the decimal separator is a comma opens where it is a point with the same font size and range.
+        <Fact>
+        Public Sub ASystemSavedWithDecimalCommasOpensWithItsFontSizeAndRangeUnderDecimalPoints()
+            Dim Dir As String = Path.Combine(Path.GetTempPath(), "calvorix" & Guid.NewGuid().ToString("N"))
+            Directory.CreateDirectory(Dir)
+            ClientEngine.ClientConfiguration = New ClientConfiguration With {.DataServerPath = Dir}
+            Dim Plant As New SystemStructure.System With {.Name = "Virgola"}
+            Dim Home As New SystemStructure.Page With {.Name = "Home"}
+            Home.Icons.Add(New SystemStructure.AnalogIcon With {.Name = "T1", .Font = New Font("Arial", 8.25F), .MinValue = 0.5, .MaxValue = 99.5, .SourceTags = New Specialized.StringCollection})
+            Plant.Pages.Add(Home)
+            Dim Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+            Try
+                Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("it-IT")
+                ClientEngine.SaveSystem(Plant)
+                Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
+                ClientEngine.LoadSystem("Virgola")
+            Finally
+                Threading.Thread.CurrentThread.CurrentCulture = Culture
+            End Try
+            Dim Icon As SystemStructure.AnalogIcon = ClientEngine.OpenSystem.Pages("Home").Icons("T1")
+            Assert.Equal(8.25F, Icon.Font.Size)
+            Assert.Equal({0.5, 99.5}, {Icon.MinValue, Icon.MaxValue})
+        End Sub
+
         <Fact>
         Public Sub DesignTimePageShowsItsIconsAsMovableGraphics()
             Dim Dir As String = Path.Combine(Path.GetTempPath(), "calvorix" & Guid.NewGuid().ToString("N"))

@@ -474,9 +474,9 @@ Namespace Client.Serializer
 
             Value = CreateData(xmldocument, XMLFONTNAME, Icon.Font.Name)
             Icon_s.AppendChild(Value)
-            ' Single.ToString here and Single.Parse on load both follow the current culture. A
-            ' size of 8.25 is written as "8,25" under a comma-decimal culture, so a file must be
-            ' read under a culture with the same decimal separator.
+            ' Single.ToString here follows the current culture: a size of 8.25 is written as "8,25"
+            ' under a comma-decimal culture. The load takes a comma or a point as the decimal
+            ' separator, so the file opens under any culture.
             Value = CreateData(xmldocument, XMLFONTSIZE, Icon.Font.Size.ToString)
             Icon_s.AppendChild(Value)
             ' Font.Style.ToString gives the enum name, such as "Bold". A combined style is written
@@ -551,8 +551,8 @@ Namespace Client.Serializer
                 Icon_s.AppendChild(Value)
                 Value = CreateData(xmldocument, XMLDIGITS, CType(Icon, AnalogIcon).Digits.ToString)
                 Icon_s.AppendChild(Value)
-                ' MinValue and MaxValue are written with the current culture and read with
-                ' Double.Parse, under the same culture rule as the font size.
+                ' MinValue and MaxValue are written with the current culture and read back with
+                ' either decimal separator, as the font size is.
                 Value = CreateData(xmldocument, XMLMINVALUE, CType(Icon, AnalogIcon).MinValue.ToString)
                 Icon_s.AppendChild(Value)
                 Value = CreateData(xmldocument, XMLMAXVALUE, CType(Icon, AnalogIcon).MaxValue.ToString)
@@ -1637,7 +1637,7 @@ Namespace Client.Serializer
                             Case XMLHEIGHT
                                 Size.Height = Integer.Parse(node.InnerText)
                             Case XMLFONTSIZE
-                                FontSize = Single.Parse(node.InnerText)
+                                FontSize = Single.Parse(node.InnerText.Replace(","c, "."c), Globalization.CultureInfo.InvariantCulture)
                             Case XMLFONTNAME
                                 FontText = node.InnerText
                             Case XMLEVENTLEFTCLICK
@@ -1791,9 +1791,9 @@ Namespace Client.Serializer
                             Case XMLDIGITS
                                 Icon.Digits = Integer.Parse(Node.InnerText)
                             Case XMLMINVALUE
-                                Icon.MinValue = Double.Parse(Node.InnerText)
+                                Icon.MinValue = Double.Parse(Node.InnerText.Replace(","c, "."c), Globalization.CultureInfo.InvariantCulture)
                             Case XMLMAXVALUE
-                                Icon.MaxValue = Double.Parse(Node.InnerText)
+                                Icon.MaxValue = Double.Parse(Node.InnerText.Replace(","c, "."c), Globalization.CultureInfo.InvariantCulture)
                             Case XMLUM
                                 Icon.UM = Node.InnerText
                         End Select
@@ -1854,9 +1854,9 @@ Namespace Client.Serializer
                             Case XMLDIGITS
                                 Icon.Digits = Integer.Parse(Node.InnerText)
                             Case XMLMINVALUE
-                                Icon.MinValue = Double.Parse(Node.InnerText)
+                                Icon.MinValue = Double.Parse(Node.InnerText.Replace(","c, "."c), Globalization.CultureInfo.InvariantCulture)
                             Case XMLMAXVALUE
-                                Icon.MaxValue = Double.Parse(Node.InnerText)
+                                Icon.MaxValue = Double.Parse(Node.InnerText.Replace(","c, "."c), Globalization.CultureInfo.InvariantCulture)
                             Case XMLUM
                                 Icon.UM = Node.InnerText
                             Case XMLPIDMODIFYAUTOMAN '23.05.2017
@@ -1886,9 +1886,9 @@ Namespace Client.Serializer
                             Case XMLDIGITS
                                 Icon.Digits = Integer.Parse(Node.InnerText)
                             Case XMLMINVALUE
-                                Icon.MinValue = Double.Parse(Node.InnerText)
+                                Icon.MinValue = Double.Parse(Node.InnerText.Replace(","c, "."c), Globalization.CultureInfo.InvariantCulture)
                             Case XMLMAXVALUE
-                                Icon.MaxValue = Double.Parse(Node.InnerText)
+                                Icon.MaxValue = Double.Parse(Node.InnerText.Replace(","c, "."c), Globalization.CultureInfo.InvariantCulture)
                             Case XMLUM
                                 Icon.UM = Node.InnerText
                             ' XMLREGONOFFMODIFYAUTOMAN has the same text as the PID constant, so
@@ -1923,9 +1923,9 @@ Namespace Client.Serializer
                             Case XMLDIGITS
                                 Icon.Digits = Integer.Parse(Node.InnerText)
                             Case XMLMINVALUE
-                                Icon.MinValue = Double.Parse(Node.InnerText)
+                                Icon.MinValue = Double.Parse(Node.InnerText.Replace(","c, "."c), Globalization.CultureInfo.InvariantCulture)
                             Case XMLMAXVALUE
-                                Icon.MaxValue = Double.Parse(Node.InnerText)
+                                Icon.MaxValue = Double.Parse(Node.InnerText.Replace(","c, "."c), Globalization.CultureInfo.InvariantCulture)
                             Case XMLUM
                                 Icon.UM = Node.InnerText
 
@@ -1934,9 +1934,9 @@ Namespace Client.Serializer
                             Case XMLDIGITS2
                                 Icon.OutDigits = Integer.Parse(Node.InnerText)
                             Case XMLMINVALUE2
-                                Icon.OutMinValue = Double.Parse(Node.InnerText)
+                                Icon.OutMinValue = Double.Parse(Node.InnerText.Replace(","c, "."c), Globalization.CultureInfo.InvariantCulture)
                             Case XMLMAXVALUE2
-                                Icon.OutMaxValue = Double.Parse(Node.InnerText)
+                                Icon.OutMaxValue = Double.Parse(Node.InnerText.Replace(","c, "."c), Globalization.CultureInfo.InvariantCulture)
                             Case XMLUM2
                                 Icon.OutUM = Node.InnerText
                         End Select
@@ -2356,9 +2356,9 @@ Namespace Client.Serializer
                             Case XMLALLARMTHRESHOLDMAXVALUE
                                 Tag.AllarmThresholdMaxValue = Integer.Parse(Node.InnerText)
                             Case XMLMINVALUE
-                                Tag.MinValue = Double.Parse(Node.InnerText)
+                                Tag.MinValue = Double.Parse(Node.InnerText.Replace(","c, "."c), Globalization.CultureInfo.InvariantCulture)
                             Case XMLMAXVALUE
-                                Tag.MaxValue = Double.Parse(Node.InnerText)
+                                Tag.MaxValue = Double.Parse(Node.InnerText.Replace(","c, "."c), Globalization.CultureInfo.InvariantCulture)
                             Case XMLSIGNED
                                 ' Only ever sets True; an absent or other value leaves the flag as
                                 ' the new tag starts.
