@@ -884,7 +884,8 @@ Namespace Client.SystemStructure
                             ' such as &H4A, throws and sets CorruptsData.
                             mi = Integer.Parse(Hex(m.Buffer(0)).PadLeft(2, "0"c))
                             h = Integer.Parse(Hex(m.Buffer(1)).PadLeft(2, "0"c))
-                            d = Integer.Parse(Hex(m.Buffer(2)).PadLeft(2, "0"c))
+                            ' Bits 6-7 of the day byte carry the year mod 4, as GetWriteMission packs them.
+                            d = Integer.Parse(Hex(m.Buffer(2) And &H3F).PadLeft(2, "0"c))
                             ' DayOfWeek is assigned before the month and the date are parsed, so
                             ' it can change even when the rest of the reply is rejected.
                             DayOfWeek = DayToPC(m.Buffer(5))
