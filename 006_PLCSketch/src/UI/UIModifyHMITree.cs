@@ -1473,6 +1473,10 @@ namespace PLCSketch.UI
 
 				if (node!=null && node.Tag==d.Node)
 					return;
+				// Moved (no Ctrl) into its own subtree, the node would be removed with its copy.
+				for (TreeNode n=node; n!=null && (e.KeyState & 8)!=8; n=n.Parent)
+					if (n==d.TreeNode)
+						return;
 
 
 				HMINode dest=(HMINode)source.Clone();

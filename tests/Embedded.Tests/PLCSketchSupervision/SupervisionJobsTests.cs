@@ -316,6 +316,33 @@ namespace Embedded.Tests.PLCSketchSupervision
             }
         }
 
+        // HMI tree (UIModifyHMITree): a group dragged without Ctrl onto the middle of a group inside it stays where it was.
+        [Fact]
+        public void HMIGroupDroppedIntoItsOwnSubgroupIsKept()
+        {
+            Project project = NewProject();
+            var hmi = new HMI { Name = "Devices", UseTele = true, HMIType = HMI.HMITypes.Namespace, ExportType = HMI.ExportTypes.THIRD_PART };
+            var plant = new HMINodeGroup("Plant");
+            hmi.Root.AddNode(plant);
+            plant.AddNode(new HMINodeGroup("Boiler"));
+            using (var dlg = new UIModifyHMITree(hmi, project))
+            {
+                dlg.Show();
+                var trw = Get<TreeView>(dlg, "trw");
+                Select(trw, n => n.Tag is HMINodeGroup && ((HMINode)n.Tag).Name == "Plant");
+                trw.SelectedNode.Expand();
+                TreeNode boiler = trw.SelectedNode.Nodes[0];
+                var data = new DataObject();
+                data.SetData(new dropobject(trw.SelectedNode));
+                var at = trw.PointToScreen(new System.Drawing.Point(boiler.Bounds.X + 5, boiler.Bounds.Y + boiler.Bounds.Height / 2));
+                typeof(UIModifyHMITree).GetMethod("trw_DragDrop", BindingFlags.NonPublic | BindingFlags.Instance)
+                    .Invoke(dlg, new object[] { trw, new DragEventArgs(data, 0, at.X, at.Y, DragDropEffects.All, DragDropEffects.Move) });
+                HMINodeGroup kept = dlg.HMI.Root.Nodes.Cast<HMINodeGroup>().Single();
+                Assert.Equal("Plant", kept.Name);
+                Assert.Equal("Boiler", kept.Nodes.Cast<HMINode>().Single().Name);
+            }
+        }
+
         // Supervision > scripts (double click): UIScriptEditor starts a project without a script from the entry code and
         // hands the edited text back to the project when it closes.
         [Fact]
