@@ -469,6 +469,29 @@ namespace Embedded.Tests.PLCSketchSupervision
             Assert.DoesNotContain("Cannot compile script", log());
         }
 
+        // File > Supervision > upload: a server that stops once the slot is chosen makes the upload's next call fail;
+        // the failure is listed.
+        [Fact]
+        public void UploadToAServerThatStopsShowsTheError()
+        {
+            var server = new ServicesFixture();
+            Project project = SupervisionJobsTests.NewProject();
+            SupervisionJobsTests.WithSupervision(project);
+            var opc = project.WPFProject.OPCConfiguration;
+            opc.SelriVoServerIP = new Uri(server.Configuration.ConfigurationEndPoint).Authority;
+            opc.SelriVoServerUsername = opc.SelriVoServerPassword = "admin";
+            using (var dlg = new UIExportWeb())
+            using (var answer = new SupervisionJobsTests.Answerer(dlg))
+            {
+                answer.Fill["MessageBoxForm"] = f => server.Dispose();
+                dlg.Show();
+                SupervisionJobsTests.Click(dlg, "btnUpload");
+                var list = SupervisionJobsTests.Get<ListView>(dlg, "lstDownloadOperations");
+                string error = Res("STRING_EXPORTWEB_ERROR").Split('{')[0];
+                answer.Until(() => list.Items.Cast<ListViewItem>().Any(i => i.Text.StartsWith(error)), 30);
+            }
+        }
+
         void Upload()
         {
             using (var dlg = new UIExportWeb())

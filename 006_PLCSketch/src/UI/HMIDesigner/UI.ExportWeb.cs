@@ -375,6 +375,7 @@ namespace PLCSketch.UI.HMIDesigner
 
         private void Upload()
         {
+            try
             {
                 if (ConnectToService())
                 {
@@ -462,6 +463,18 @@ namespace PLCSketch.UI.HMIDesigner
                         }
                     }
                 }
+            }
+            catch (Exception e)
+            {
+                // Run through BeginInvoke, the upload would lose a failed service call's exception.
+                this.Invoke(new MethodInvoker(() =>
+                {
+                    ListViewItem itm = new ListViewItem();
+
+                    itm.ImageIndex = itm.StateImageIndex = (int)Icons.ICO_ERROR;
+                    itm.Text = string.Format(ResStrings.STRING_EXPORTWEB_ERROR, e.Message);
+                    this.lstDownloadOperations.Items.Add(itm);
+                }));
             }
         }
 
