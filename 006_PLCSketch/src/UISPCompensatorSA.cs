@@ -586,8 +586,10 @@ namespace PLCSketch
 				return;
 
 			// The axis ranges and each point are written to the block as soon as they are
-			// accepted. A rejection further down returns with the ranges and earlier points
-			// already stored.
+			// accepted. A rejection further down puts back the ranges and the points the block
+			// had before, and returns.
+			byte[] setpoints=(byte[])m_block.PrimitiveModule.DefaultSetpointBuffer.Clone();
+			EU.Ranges oldX=m_block.EURangeX, oldY=m_block.EURangeY;
 			m_block.EURangeX=euX.Range;
 			m_block.EURangeY=euY.Range;
 
@@ -622,6 +624,9 @@ namespace PLCSketch
 				MessageBox.Show(string.Format(App.Resources.GetString("MESSAGE_DEFAULTSETPOINT_SP_OUTOFRANGE"),errorPin,minF.ToString()+" "+euX.UnitY,maxF.ToString()+" "+euX.UnitY),
 					App.Resources.GetString("MESSAGE_CAPTION_DEFAULTSETPOINT"),MessageBoxButtons.OK,MessageBoxIcon.Error);
 				this.txtXp1.Focus();
+				m_block.EURangeX=oldX;
+				m_block.EURangeY=oldY;
+				setpoints.CopyTo(m_block.PrimitiveModule.DefaultSetpointBuffer,0);
 				return;
 			}
 
@@ -646,6 +651,9 @@ namespace PLCSketch
 				MessageBox.Show(string.Format(App.Resources.GetString("MESSAGE_DEFAULTSETPOINT_SP_OUTOFRANGE"),errorPin,minF.ToString()+" "+euY.UnitY,maxF.ToString()+" "+euY.UnitY),
 					App.Resources.GetString("MESSAGE_CAPTION_DEFAULTSETPOINT"),MessageBoxButtons.OK,MessageBoxIcon.Error);
 				this.txtYp1.Focus();
+				m_block.EURangeX=oldX;
+				m_block.EURangeY=oldY;
+				setpoints.CopyTo(m_block.PrimitiveModule.DefaultSetpointBuffer,0);
 				return;
 			}
 
@@ -670,6 +678,9 @@ namespace PLCSketch
 				MessageBox.Show(string.Format(App.Resources.GetString("MESSAGE_DEFAULTSETPOINT_SP_OUTOFRANGE"),errorPin,minF.ToString()+" "+euX.UnitY,maxF.ToString()+" "+euX.UnitY),
 					App.Resources.GetString("MESSAGE_CAPTION_DEFAULTSETPOINT"),MessageBoxButtons.OK,MessageBoxIcon.Error);
 				this.txtXp2.Focus();
+				m_block.EURangeX=oldX;
+				m_block.EURangeY=oldY;
+				setpoints.CopyTo(m_block.PrimitiveModule.DefaultSetpointBuffer,0);
 				return;
 			}
 
@@ -694,6 +705,9 @@ namespace PLCSketch
 				MessageBox.Show(string.Format(App.Resources.GetString("MESSAGE_DEFAULTSETPOINT_SP_OUTOFRANGE"),errorPin,minF.ToString()+" "+euY.UnitY,maxF.ToString()+" "+euY.UnitY),
 					App.Resources.GetString("MESSAGE_CAPTION_DEFAULTSETPOINT"),MessageBoxButtons.OK,MessageBoxIcon.Error);
 				this.txtYp2.Focus();
+				m_block.EURangeX=oldX;
+				m_block.EURangeY=oldY;
+				setpoints.CopyTo(m_block.PrimitiveModule.DefaultSetpointBuffer,0);
 				return;
 			}
 
@@ -718,6 +732,9 @@ namespace PLCSketch
 				MessageBox.Show(string.Format(App.Resources.GetString("MESSAGE_DEFAULTSETPOINT_SP_OUTOFRANGE"),errorPin,minF.ToString()+" "+euX.UnitY,maxF.ToString()+" "+euX.UnitY),
 					App.Resources.GetString("MESSAGE_CAPTION_DEFAULTSETPOINT"),MessageBoxButtons.OK,MessageBoxIcon.Error);
 				this.txtXp3.Focus();
+				m_block.EURangeX=oldX;
+				m_block.EURangeY=oldY;
+				setpoints.CopyTo(m_block.PrimitiveModule.DefaultSetpointBuffer,0);
 				return;
 			}
 
@@ -742,6 +759,9 @@ namespace PLCSketch
 				MessageBox.Show(string.Format(App.Resources.GetString("MESSAGE_DEFAULTSETPOINT_SP_OUTOFRANGE"),errorPin,minF.ToString()+" "+euY.UnitY,maxF.ToString()+" "+euY.UnitY),
 					App.Resources.GetString("MESSAGE_CAPTION_DEFAULTSETPOINT"),MessageBoxButtons.OK,MessageBoxIcon.Error);
 				this.txtYp3.Focus();
+				m_block.EURangeX=oldX;
+				m_block.EURangeY=oldY;
+				setpoints.CopyTo(m_block.PrimitiveModule.DefaultSetpointBuffer,0);
 				return;
 			}
 
@@ -766,6 +786,9 @@ namespace PLCSketch
 				MessageBox.Show(string.Format(App.Resources.GetString("MESSAGE_DEFAULTSETPOINT_SP_OUTOFRANGE"),errorPin,minF.ToString()+" "+euX.UnitY,maxF.ToString()+" "+euX.UnitY),
 					App.Resources.GetString("MESSAGE_CAPTION_DEFAULTSETPOINT"),MessageBoxButtons.OK,MessageBoxIcon.Error);
 				this.txtXp4.Focus();
+				m_block.EURangeX=oldX;
+				m_block.EURangeY=oldY;
+				setpoints.CopyTo(m_block.PrimitiveModule.DefaultSetpointBuffer,0);
 				return;
 			}
 
@@ -790,6 +813,9 @@ namespace PLCSketch
 				MessageBox.Show(string.Format(App.Resources.GetString("MESSAGE_DEFAULTSETPOINT_SP_OUTOFRANGE"),errorPin,minF.ToString()+" "+euY.UnitY,maxF.ToString()+" "+euY.UnitY),
 					App.Resources.GetString("MESSAGE_CAPTION_DEFAULTSETPOINT"),MessageBoxButtons.OK,MessageBoxIcon.Error);
 				this.txtYp4.Focus();
+				m_block.EURangeX=oldX;
+				m_block.EURangeY=oldY;
+				setpoints.CopyTo(m_block.PrimitiveModule.DefaultSetpointBuffer,0);
 				return;
 			}
 

@@ -776,6 +776,26 @@ namespace Embedded.Tests.PLCSketchDevice
             Assert.Equal(before, new object[] { block.EURange, block.Auto, block.Sp, block.Bp });
         }
 
+        // A stand-alone compensator's point above 100 %, typed in the unit just picked, is refused
+        // and leaves the block's units and its first point as they were.
+        [Fact]
+        public void CompensatorSetpointsRefusedLeaveTheBlockAsItWas()
+        {
+            var block = CompensatorBlockSA.CreateForLibrary();
+            object[] before = { block.EURangeX, block.EURangeY, block.UXp1 };
+            Sketch.Run(() =>
+            {
+                using (var f = new UISPCompensatorSA(block))
+                {
+                    Sketch.Get<SelectBox>(f, "cmbEUX").SelectedItem = Sketch.Get<SelectBox>(f, "cmbEUY").SelectedItem = EU.Ranges.VPERCENTUAL;
+                    Sketch.Get<Control>(f, "txtXp1").Text = "50";
+                    Sketch.Get<Control>(f, "txtYp1").Text = "150";
+                    typeof(Control).GetMethod("OnClick", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).Invoke(Sketch.Get<Control>(f, "btnOK"), new object[] { EventArgs.Empty });
+                }
+            });
+            Assert.Equal(before, new object[] { block.EURangeX, block.EURangeY, block.UXp1 });
+        }
+
         // A stand-alone controller's advanced properties, R/W: another code picked for the board,
         // its core buffer read from there: the board then keeps its own code.
         [Fact]
