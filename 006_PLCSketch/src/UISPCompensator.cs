@@ -249,8 +249,8 @@ namespace PLCSketch {
 		/// Writes the fourteen entered values back to the block, converting each from the chosen
 		/// unit to a raw value with the unit's inverse formula. Values are written one at a time, X
 		/// before Y, for points 1 to 7. The first value out of range stops the method and takes the
-		/// focus. Nothing is rolled back: the unit ranges and every value before the failing one
-		/// are already on the block. DialogResult is set only after all fourteen values pass.
+		/// focus. The unit ranges and the values the block had before are then put back.
+		/// DialogResult is set only after all fourteen values pass.
 		/// </summary>
 		private void btnOK_Click(object sender, System.EventArgs e) {
 			// Update Block
@@ -310,6 +310,8 @@ namespace PLCSketch {
 				return;
 
 			// Set EUs
+			byte[] setpoints = (byte[])m_block.PrimitiveModule.DefaultSetpointBuffer.Clone();
+			EU.Ranges oldX = m_block.EURangeX, oldY = m_block.EURangeY;
 			m_block.EURangeX = eux.Range;
 			m_block.EURangeY = euy.Range;
 
@@ -338,6 +340,9 @@ namespace PLCSketch {
 				maxY = parser.Evaluate(eux.FormulaY);
 				MessageBox.Show(String.Format(App.Resources.GetString("MESSAGE_DEFAULTSETPOINT_SP_OUTOFRANGE"), valueDescription, minY.ToString() + " " + eux.UnitY, maxY.ToString() + " " + eux.UnitY), App.Resources.GetString("MESSAGE_CAPTION_DEFAULTSETPOINT"), MessageBoxButtons.OK, MessageBoxIcon.Error); 
 				txtXp1.Focus();
+				m_block.EURangeX = oldX;
+				m_block.EURangeY = oldY;
+				setpoints.CopyTo(m_block.PrimitiveModule.DefaultSetpointBuffer, 0);
 				return;
 			}
 
@@ -358,6 +363,9 @@ namespace PLCSketch {
 				maxY = parser.Evaluate(euy.FormulaY);
 				MessageBox.Show(String.Format(App.Resources.GetString("MESSAGE_DEFAULTSETPOINT_SP_OUTOFRANGE"), valueDescription, minY.ToString() + " " + euy.UnitY, maxY.ToString() + " " + euy.UnitY), App.Resources.GetString("MESSAGE_CAPTION_DEFAULTSETPOINT"), MessageBoxButtons.OK, MessageBoxIcon.Error); 
 				txtYp1.Focus();
+				m_block.EURangeX = oldX;
+				m_block.EURangeY = oldY;
+				setpoints.CopyTo(m_block.PrimitiveModule.DefaultSetpointBuffer, 0);
 				return;
 			}
 
@@ -378,6 +386,9 @@ namespace PLCSketch {
 				maxY = parser.Evaluate(eux.FormulaY);
 				MessageBox.Show(String.Format(App.Resources.GetString("MESSAGE_DEFAULTSETPOINT_SP_OUTOFRANGE"), valueDescription, minY.ToString() + " " + eux.UnitY, maxY.ToString() + " " + eux.UnitY), App.Resources.GetString("MESSAGE_CAPTION_DEFAULTSETPOINT"), MessageBoxButtons.OK, MessageBoxIcon.Error); 
 				txtXp2.Focus();
+				m_block.EURangeX = oldX;
+				m_block.EURangeY = oldY;
+				setpoints.CopyTo(m_block.PrimitiveModule.DefaultSetpointBuffer, 0);
 				return;
 			}
 
@@ -398,6 +409,9 @@ namespace PLCSketch {
 				maxY = parser.Evaluate(euy.FormulaY);
 				MessageBox.Show(String.Format(App.Resources.GetString("MESSAGE_DEFAULTSETPOINT_SP_OUTOFRANGE"), valueDescription, minY.ToString() + " " + euy.UnitY, maxY.ToString() + " " + euy.UnitY), App.Resources.GetString("MESSAGE_CAPTION_DEFAULTSETPOINT"), MessageBoxButtons.OK, MessageBoxIcon.Error); 
 				txtYp2.Focus();
+				m_block.EURangeX = oldX;
+				m_block.EURangeY = oldY;
+				setpoints.CopyTo(m_block.PrimitiveModule.DefaultSetpointBuffer, 0);
 				return;
 			}
 
@@ -418,6 +432,9 @@ namespace PLCSketch {
 				maxY = parser.Evaluate(eux.FormulaY);
 				MessageBox.Show(String.Format(App.Resources.GetString("MESSAGE_DEFAULTSETPOINT_SP_OUTOFRANGE"), valueDescription, minY.ToString() + " " + eux.UnitY, maxY.ToString() + " " + eux.UnitY), App.Resources.GetString("MESSAGE_CAPTION_DEFAULTSETPOINT"), MessageBoxButtons.OK, MessageBoxIcon.Error); 
 				txtXp3.Focus();
+				m_block.EURangeX = oldX;
+				m_block.EURangeY = oldY;
+				setpoints.CopyTo(m_block.PrimitiveModule.DefaultSetpointBuffer, 0);
 				return;
 			}
 
@@ -438,6 +455,9 @@ namespace PLCSketch {
 				maxY = parser.Evaluate(euy.FormulaY);
 				MessageBox.Show(String.Format(App.Resources.GetString("MESSAGE_DEFAULTSETPOINT_SP_OUTOFRANGE"), valueDescription, minY.ToString() + " " + euy.UnitY, maxY.ToString() + " " + euy.UnitY), App.Resources.GetString("MESSAGE_CAPTION_DEFAULTSETPOINT"), MessageBoxButtons.OK, MessageBoxIcon.Error); 
 				txtYp3.Focus();
+				m_block.EURangeX = oldX;
+				m_block.EURangeY = oldY;
+				setpoints.CopyTo(m_block.PrimitiveModule.DefaultSetpointBuffer, 0);
 				return;
 			}
 
@@ -458,6 +478,9 @@ namespace PLCSketch {
 				maxY = parser.Evaluate(eux.FormulaY);
 				MessageBox.Show(String.Format(App.Resources.GetString("MESSAGE_DEFAULTSETPOINT_SP_OUTOFRANGE"), valueDescription, minY.ToString() + " " + eux.UnitY, maxY.ToString() + " " + eux.UnitY), App.Resources.GetString("MESSAGE_CAPTION_DEFAULTSETPOINT"), MessageBoxButtons.OK, MessageBoxIcon.Error); 
 				txtXp4.Focus();
+				m_block.EURangeX = oldX;
+				m_block.EURangeY = oldY;
+				setpoints.CopyTo(m_block.PrimitiveModule.DefaultSetpointBuffer, 0);
 				return;
 			}
 
@@ -478,6 +501,9 @@ namespace PLCSketch {
 				maxY = parser.Evaluate(euy.FormulaY);
 				MessageBox.Show(String.Format(App.Resources.GetString("MESSAGE_DEFAULTSETPOINT_SP_OUTOFRANGE"), valueDescription, minY.ToString() + " " + euy.UnitY, maxY.ToString() + " " + euy.UnitY), App.Resources.GetString("MESSAGE_CAPTION_DEFAULTSETPOINT"), MessageBoxButtons.OK, MessageBoxIcon.Error); 
 				txtYp4.Focus();
+				m_block.EURangeX = oldX;
+				m_block.EURangeY = oldY;
+				setpoints.CopyTo(m_block.PrimitiveModule.DefaultSetpointBuffer, 0);
 				return;
 			}
 
@@ -498,6 +524,9 @@ namespace PLCSketch {
 				maxY = parser.Evaluate(eux.FormulaY);
 				MessageBox.Show(String.Format(App.Resources.GetString("MESSAGE_DEFAULTSETPOINT_SP_OUTOFRANGE"), valueDescription, minY.ToString() + " " + eux.UnitY, maxY.ToString() + " " + eux.UnitY), App.Resources.GetString("MESSAGE_CAPTION_DEFAULTSETPOINT"), MessageBoxButtons.OK, MessageBoxIcon.Error); 
 				txtXp5.Focus();
+				m_block.EURangeX = oldX;
+				m_block.EURangeY = oldY;
+				setpoints.CopyTo(m_block.PrimitiveModule.DefaultSetpointBuffer, 0);
 				return;
 			}
 
@@ -518,6 +547,9 @@ namespace PLCSketch {
 				maxY = parser.Evaluate(euy.FormulaY);
 				MessageBox.Show(String.Format(App.Resources.GetString("MESSAGE_DEFAULTSETPOINT_SP_OUTOFRANGE"), valueDescription, minY.ToString() + " " + euy.UnitY, maxY.ToString() + " " + euy.UnitY), App.Resources.GetString("MESSAGE_CAPTION_DEFAULTSETPOINT"), MessageBoxButtons.OK, MessageBoxIcon.Error); 
 				txtYp5.Focus();
+				m_block.EURangeX = oldX;
+				m_block.EURangeY = oldY;
+				setpoints.CopyTo(m_block.PrimitiveModule.DefaultSetpointBuffer, 0);
 				return;
 			}
 
@@ -538,6 +570,9 @@ namespace PLCSketch {
 				maxY = parser.Evaluate(eux.FormulaY);
 				MessageBox.Show(String.Format(App.Resources.GetString("MESSAGE_DEFAULTSETPOINT_SP_OUTOFRANGE"), valueDescription, minY.ToString() + " " + eux.UnitY, maxY.ToString() + " " + eux.UnitY), App.Resources.GetString("MESSAGE_CAPTION_DEFAULTSETPOINT"), MessageBoxButtons.OK, MessageBoxIcon.Error); 
 				txtXp6.Focus();
+				m_block.EURangeX = oldX;
+				m_block.EURangeY = oldY;
+				setpoints.CopyTo(m_block.PrimitiveModule.DefaultSetpointBuffer, 0);
 				return;
 			}
 
@@ -558,6 +593,9 @@ namespace PLCSketch {
 				maxY = parser.Evaluate(euy.FormulaY);
 				MessageBox.Show(String.Format(App.Resources.GetString("MESSAGE_DEFAULTSETPOINT_SP_OUTOFRANGE"), valueDescription, minY.ToString() + " " + euy.UnitY, maxY.ToString() + " " + euy.UnitY), App.Resources.GetString("MESSAGE_CAPTION_DEFAULTSETPOINT"), MessageBoxButtons.OK, MessageBoxIcon.Error); 
 				txtYp6.Focus();
+				m_block.EURangeX = oldX;
+				m_block.EURangeY = oldY;
+				setpoints.CopyTo(m_block.PrimitiveModule.DefaultSetpointBuffer, 0);
 				return;
 			}
 
@@ -579,6 +617,9 @@ namespace PLCSketch {
 				maxY = parser.Evaluate(eux.FormulaY);
 				MessageBox.Show(String.Format(App.Resources.GetString("MESSAGE_DEFAULTSETPOINT_SP_OUTOFRANGE"), valueDescription, minY.ToString() + " " + eux.UnitY, maxY.ToString() + " " + eux.UnitY), App.Resources.GetString("MESSAGE_CAPTION_DEFAULTSETPOINT"), MessageBoxButtons.OK, MessageBoxIcon.Error); 
 				txtXp7.Focus();
+				m_block.EURangeX = oldX;
+				m_block.EURangeY = oldY;
+				setpoints.CopyTo(m_block.PrimitiveModule.DefaultSetpointBuffer, 0);
 				return;
 			}
 
@@ -599,6 +640,9 @@ namespace PLCSketch {
 				maxY = parser.Evaluate(euy.FormulaY);
 				MessageBox.Show(String.Format(App.Resources.GetString("MESSAGE_DEFAULTSETPOINT_SP_OUTOFRANGE"), valueDescription, minY.ToString() + " " + euy.UnitY, maxY.ToString() + " " + euy.UnitY), App.Resources.GetString("MESSAGE_CAPTION_DEFAULTSETPOINT"), MessageBoxButtons.OK, MessageBoxIcon.Error); 
 				txtYp7.Focus();
+				m_block.EURangeX = oldX;
+				m_block.EURangeY = oldY;
+				setpoints.CopyTo(m_block.PrimitiveModule.DefaultSetpointBuffer, 0);
 				return;
 			}
 

@@ -796,6 +796,26 @@ namespace Embedded.Tests.PLCSketchDevice
             Assert.Equal(before, new object[] { block.EURangeX, block.EURangeY, block.UXp1 });
         }
 
+        // An analog compensator's point above its range, typed in the unit just picked, is refused
+        // and leaves the block's units and its first point as they were.
+        [Fact]
+        public void PlcCompensatorSetpointsRefusedLeaveTheBlockAsItWas()
+        {
+            var block = CompensatorBlock.CreateForLibrary();
+            object[] before = { block.EURangeX, block.EURangeY, block.Xp1 };
+            Sketch.Run(() =>
+            {
+                using (var f = new UISPCompensator(block))
+                {
+                    Sketch.Get<SelectBox>(f, "cmbEUX").SelectedItem = Sketch.Get<SelectBox>(f, "cmbEUY").SelectedItem = EU.Ranges.TEMPERATURE_A;
+                    Sketch.Get<Control>(f, "txtXp1").Text = "20";
+                    Sketch.Get<Control>(f, "txtYp1").Text = "400";
+                    typeof(Control).GetMethod("OnClick", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).Invoke(Sketch.Get<Control>(f, "btnOK"), new object[] { EventArgs.Empty });
+                }
+            });
+            Assert.Equal(before, new object[] { block.EURangeX, block.EURangeY, block.Xp1 });
+        }
+
         // A stand-alone controller's advanced properties, R/W: another code picked for the board,
         // its core buffer read from there: the board then keeps its own code.
         [Fact]
