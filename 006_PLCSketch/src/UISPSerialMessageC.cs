@@ -568,8 +568,10 @@ namespace PLCSketch
 
 		private void btnOK_Click(object sender, System.EventArgs e)
 		{
-			// A parse failure is swallowed and the dialog stays open. Fields assigned before the
-			// failing line stay changed in Buffer.
+			// A value that fails to parse or to fit is shown, the message is put back as it was
+			// and the dialog stays open.
+			byte[] before = (byte[])Buffer.Clone();
+			Pin.Types type = DataType;
 			try
 			{
 				E = chkE.Checked;
@@ -617,8 +619,11 @@ namespace PLCSketch
 				StructName = stname;
 				DialogResult = DialogResult.OK;
 			}
-			catch
+			catch (Exception ex)
 			{
+				before.CopyTo(Buffer, 0);
+				DataType = type;
+				MessageBox.Show(this, ex.Message, Text, MessageBoxButtons.OK, MessageBoxIcon.Error);
 			}
 		}
 

@@ -816,6 +816,27 @@ namespace Embedded.Tests.PLCSketchDevice
             Assert.Equal(before, new object[] { block.EURangeX, block.EURangeY, block.Xp1 });
         }
 
+        // A serial message's register left empty is refused with a message, and the message keeps
+        // its enable bit and function as they were.
+        [Fact]
+        public void SerialMessageRefusedLeavesTheMessageAsItWas()
+        {
+            byte[] buffer = new byte[16], before = null;
+            buffer[1] = 3;
+            Sketch.Run(() =>
+            {
+                using (var f = new UISPSerialMessageC(buffer, Pin.Types.UnsignedShort, "", 0, PIDBlockC.CreateForLibrary()))
+                {
+                    before = (byte[])buffer.Clone();
+                    Sketch.Get<Checker>(f, "chkE").Checked = true;
+                    Sketch.Get<Control>(f, "txtRegister").Text = "";
+                    typeof(Control).GetMethod("OnClick", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).Invoke(Sketch.Get<Control>(f, "btnOK"), new object[] { EventArgs.Empty });
+                }
+            });
+            Assert.Equal(before, buffer);
+            Assert.Contains(Sketch.Seen, s => s.StartsWith("MessageBox"));
+        }
+
         // A stand-alone controller's advanced properties, R/W: another code picked for the board,
         // its core buffer read from there: the board then keeps its own code.
         [Fact]
