@@ -585,7 +585,7 @@ namespace PLCSketch
 				{
 					SlaveAddress = Int32.Parse(txtRegister.Text);
 				}
-				Code = (byte)txtSlaveCode.Value;
+				Code = Convert.ToByte(txtSlaveCode.Value);
 				DataType = (Pin.Types)cmbType.SelectedItem;
 				if (((int)DataType & 0x0f) == (int)Pin.Types.Structure)
 					DataType = Pin.Types.Structure;
@@ -596,7 +596,7 @@ namespace PLCSketch
 				}
 				if ((Pin.Types)cmbType.SelectedItem == Pin.Types.ArrayByte)
 				{
-					Bytes = (byte)txtLen.Value;
+					Bytes = Convert.ToByte(txtLen.Value);
 					ArrayLen = Bytes;
 				}
 				else if ((Pin.Types)cmbType.SelectedItem == Pin.Types.ArrayInt16)

@@ -837,6 +837,26 @@ namespace Embedded.Tests.PLCSketchDevice
             Assert.Contains(Sketch.Seen, s => s.StartsWith("MessageBox"));
         }
 
+        // OK on a serial message takes the slave code typed and closes the dialog.
+        [Fact]
+        public void SerialMessageTakesTheSlaveCodeTyped()
+        {
+            byte[] buffer = new byte[16];
+            buffer[1] = 3;
+            DialogResult result = DialogResult.None;
+            Sketch.Run(() =>
+            {
+                using (var f = new UISPSerialMessageC(buffer, Pin.Types.UnsignedShort, "", 0, PIDBlockC.CreateForLibrary()))
+                {
+                    Sketch.Get<Control>(f, "txtSlaveCode").Text = "7";
+                    Sketch.Get<Control>(f, "txtRegister").Text = "100";
+                    typeof(Control).GetMethod("OnClick", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).Invoke(Sketch.Get<Control>(f, "btnOK"), new object[] { EventArgs.Empty });
+                    result = f.DialogResult;
+                }
+            });
+            Assert.Equal(new object[] { DialogResult.OK, (byte)7 }, new object[] { result, buffer[0] });
+        }
+
         // A stand-alone controller's advanced properties, R/W: another code picked for the board,
         // its core buffer read from there: the board then keeps its own code.
         [Fact]
