@@ -901,7 +901,9 @@ namespace PLCSketch {
 			if(euX == null || euY == null) return;
 		
 			// The unit ranges are stored before any point is checked, and each point is stored as
-			// soon as it passes. A later rejection leaves these earlier writes on the block.
+			// soon as it passes. A later rejection puts back the ranges and points the block had.
+			byte[] setpoints = (byte[])m_block.PrimitiveModule.DefaultSetpointBuffer.Clone();
+			EU.Ranges oldX = m_block.EURangeX, oldY = m_block.EURangeY;
 			m_block.EURangeX = euX.Range;
 			m_block.EURangeY = euY.Range;
 			
@@ -930,6 +932,9 @@ namespace PLCSketch {
 					maxpi + " " + euX.UnitY),
 					App.Resources.GetString("MESSAGE_CAPTION_DEFAULTSETPOINT"), MessageBoxButtons.OK, MessageBoxIcon.Error);
 				txtXp1.Focus();
+				m_block.EURangeX = oldX;
+				m_block.EURangeY = oldY;
+				setpoints.CopyTo(m_block.PrimitiveModule.DefaultSetpointBuffer, 0);
 				return;
 			} else {
 				if (dinx) {
@@ -960,6 +965,9 @@ namespace PLCSketch {
 					max + " " + euY.UnitY),
 					App.Resources.GetString("MESSAGE_CAPTION_DEFAULTSETPOINT"), MessageBoxButtons.OK, MessageBoxIcon.Error);
 				txtYp1.Focus();
+				m_block.EURangeX = oldX;
+				m_block.EURangeY = oldY;
+				setpoints.CopyTo(m_block.PrimitiveModule.DefaultSetpointBuffer, 0);
 				return;
 			} else {
 				if (diny) {
@@ -985,6 +993,9 @@ namespace PLCSketch {
 					maxpi + " " + euX.UnitY),
 					App.Resources.GetString("MESSAGE_CAPTION_DEFAULTSETPOINT"), MessageBoxButtons.OK, MessageBoxIcon.Error);
 				txtXp2.Focus();
+				m_block.EURangeX = oldX;
+				m_block.EURangeY = oldY;
+				setpoints.CopyTo(m_block.PrimitiveModule.DefaultSetpointBuffer, 0);
 				return;
 			} else {
 				if (dinx) {
@@ -1010,6 +1021,9 @@ namespace PLCSketch {
 					max + " " + euY.UnitY),
 					App.Resources.GetString("MESSAGE_CAPTION_DEFAULTSETPOINT"), MessageBoxButtons.OK, MessageBoxIcon.Error);
 				txtYp2.Focus();
+				m_block.EURangeX = oldX;
+				m_block.EURangeY = oldY;
+				setpoints.CopyTo(m_block.PrimitiveModule.DefaultSetpointBuffer, 0);
 				return;
 			} else {
 				if (diny) {
@@ -1035,6 +1049,9 @@ namespace PLCSketch {
 					maxpi + " " + euX.UnitY),
 					App.Resources.GetString("MESSAGE_CAPTION_DEFAULTSETPOINT"), MessageBoxButtons.OK, MessageBoxIcon.Error);
 				txtXp3.Focus();
+				m_block.EURangeX = oldX;
+				m_block.EURangeY = oldY;
+				setpoints.CopyTo(m_block.PrimitiveModule.DefaultSetpointBuffer, 0);
 				return;
 			} else {
 				if (dinx) {
@@ -1060,6 +1077,9 @@ namespace PLCSketch {
 					max + " " + euY.UnitY),
 					App.Resources.GetString("MESSAGE_CAPTION_DEFAULTSETPOINT"), MessageBoxButtons.OK, MessageBoxIcon.Error);
 				txtYp3.Focus();
+				m_block.EURangeX = oldX;
+				m_block.EURangeY = oldY;
+				setpoints.CopyTo(m_block.PrimitiveModule.DefaultSetpointBuffer, 0);
 				return;
 			} else {
 				if (diny) {
@@ -1085,6 +1105,9 @@ namespace PLCSketch {
 					maxpi + " " + euX.UnitY),
 					App.Resources.GetString("MESSAGE_CAPTION_DEFAULTSETPOINT"), MessageBoxButtons.OK, MessageBoxIcon.Error);
 				txtXp4.Focus();
+				m_block.EURangeX = oldX;
+				m_block.EURangeY = oldY;
+				setpoints.CopyTo(m_block.PrimitiveModule.DefaultSetpointBuffer, 0);
 				return;
 			} else {
 				if (dinx) {
@@ -1110,6 +1133,9 @@ namespace PLCSketch {
 					max + " " + euY.UnitY),
 					App.Resources.GetString("MESSAGE_CAPTION_DEFAULTSETPOINT"), MessageBoxButtons.OK, MessageBoxIcon.Error);
 				txtYp4.Focus();
+				m_block.EURangeX = oldX;
+				m_block.EURangeY = oldY;
+				setpoints.CopyTo(m_block.PrimitiveModule.DefaultSetpointBuffer, 0);
 				return;
 			} else {
 				if (diny) {
@@ -1135,6 +1161,9 @@ namespace PLCSketch {
 					maxpi + " " + euX.UnitY),
 					App.Resources.GetString("MESSAGE_CAPTION_DEFAULTSETPOINT"), MessageBoxButtons.OK, MessageBoxIcon.Error);
 				txtXp5.Focus();
+				m_block.EURangeX = oldX;
+				m_block.EURangeY = oldY;
+				setpoints.CopyTo(m_block.PrimitiveModule.DefaultSetpointBuffer, 0);
 				return;
 			} else {
 				if (dinx) {
@@ -1160,6 +1189,9 @@ namespace PLCSketch {
 					max + " " + euY.UnitY),
 					App.Resources.GetString("MESSAGE_CAPTION_DEFAULTSETPOINT"), MessageBoxButtons.OK, MessageBoxIcon.Error);
 				txtYp5.Focus();
+				m_block.EURangeX = oldX;
+				m_block.EURangeY = oldY;
+				setpoints.CopyTo(m_block.PrimitiveModule.DefaultSetpointBuffer, 0);
 				return;
 			} else {
 				if (diny) {
@@ -1185,6 +1217,9 @@ namespace PLCSketch {
 					maxpi + " " + euX.UnitY),
 					App.Resources.GetString("MESSAGE_CAPTION_DEFAULTSETPOINT"), MessageBoxButtons.OK, MessageBoxIcon.Error);
 				txtXp6.Focus();
+				m_block.EURangeX = oldX;
+				m_block.EURangeY = oldY;
+				setpoints.CopyTo(m_block.PrimitiveModule.DefaultSetpointBuffer, 0);
 				return;
 			} else {
 				if (dinx) {
@@ -1210,6 +1245,9 @@ namespace PLCSketch {
 					max + " " + euY.UnitY),
 					App.Resources.GetString("MESSAGE_CAPTION_DEFAULTSETPOINT"), MessageBoxButtons.OK, MessageBoxIcon.Error);
 				txtYp6.Focus();
+				m_block.EURangeX = oldX;
+				m_block.EURangeY = oldY;
+				setpoints.CopyTo(m_block.PrimitiveModule.DefaultSetpointBuffer, 0);
 				return;
 			} else {
 				if (diny) {
@@ -1235,6 +1273,9 @@ namespace PLCSketch {
 					maxpi + " " + euX.UnitY),
 					App.Resources.GetString("MESSAGE_CAPTION_DEFAULTSETPOINT"), MessageBoxButtons.OK, MessageBoxIcon.Error);
 				txtXp7.Focus();
+				m_block.EURangeX = oldX;
+				m_block.EURangeY = oldY;
+				setpoints.CopyTo(m_block.PrimitiveModule.DefaultSetpointBuffer, 0);
 				return;
 			} else {
 				if (dinx) {
@@ -1260,6 +1301,9 @@ namespace PLCSketch {
 					max + " " + euY.UnitY),
 					App.Resources.GetString("MESSAGE_CAPTION_DEFAULTSETPOINT"), MessageBoxButtons.OK, MessageBoxIcon.Error);
 				txtYp7.Focus();
+				m_block.EURangeX = oldX;
+				m_block.EURangeY = oldY;
+				setpoints.CopyTo(m_block.PrimitiveModule.DefaultSetpointBuffer, 0);
 				return;
 			} else {
 				if (diny) {

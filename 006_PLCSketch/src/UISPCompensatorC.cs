@@ -619,8 +619,10 @@ namespace PLCSketch
 			//check
 			if (euX == null || euY == null) return;
 			// The unit ranges are written here, and each point is written as soon as it passes. If
-			// a later point is rejected, the ranges and the earlier points are already stored on
-			// the block.
+			// a later point is rejected, the ranges and the points the block had before are put
+			// back.
+			byte[] setpoints = (byte[])m_block.PrimitiveModule.DefaultSetpointBuffer.Clone();
+			EU.Ranges oldX = m_block.EURangeX, oldY = m_block.EURangeY;
 			m_block.EURangeX = euX.Range;
 			m_block.EURangeY = euY.Range;
 
@@ -656,6 +658,9 @@ namespace PLCSketch
 				y2 = par.Evaluate(euX.FormulaY);
 				MessageBox.Show(string.Format(App.Resources.GetString("MESSAGE_DEFAULTSETPOINT_SP_OUTOFRANGE"), text, y1 + " " + euX.UnitY, y2 + " " + euX.UnitY), App.Resources.GetString("MESSAGE_CAPTION_DEFAULTSETPOINT"), MessageBoxButtons.OK, MessageBoxIcon.Error);
 				txtXp1.Focus();
+				m_block.EURangeX = oldX;
+				m_block.EURangeY = oldY;
+				setpoints.CopyTo(m_block.PrimitiveModule.DefaultSetpointBuffer, 0);
 				return;
 			}
 			
@@ -680,6 +685,9 @@ namespace PLCSketch
 				y2 = par.Evaluate(euY.FormulaY);
 				MessageBox.Show(string.Format(App.Resources.GetString("MESSAGE_DEFAULTSETPOINT_SP_OUTOFRANGE"), text, y1 + " " + euY.UnitY, y2 + " " + euY.UnitY), App.Resources.GetString("MESSAGE_CAPTION_DEFAULTSETPOINT"), MessageBoxButtons.OK, MessageBoxIcon.Error);
 				txtYp1.Focus();
+				m_block.EURangeX = oldX;
+				m_block.EURangeY = oldY;
+				setpoints.CopyTo(m_block.PrimitiveModule.DefaultSetpointBuffer, 0);
 				return;
 			}
 
@@ -704,6 +712,9 @@ namespace PLCSketch
 				y2 = par.Evaluate(euX.FormulaY);
 				MessageBox.Show(string.Format(App.Resources.GetString("MESSAGE_DEFAULTSETPOINT_SP_OUTOFRANGE"), text, y1 + " " + euX.UnitY, y2 + " " + euX.UnitY), App.Resources.GetString("MESSAGE_CAPTION_DEFAULTSETPOINT"), MessageBoxButtons.OK, MessageBoxIcon.Error);
 				txtXp2.Focus();
+				m_block.EURangeX = oldX;
+				m_block.EURangeY = oldY;
+				setpoints.CopyTo(m_block.PrimitiveModule.DefaultSetpointBuffer, 0);
 				return;
 			}
 			
@@ -728,6 +739,9 @@ namespace PLCSketch
 				y2 = par.Evaluate(euY.FormulaY);
 				MessageBox.Show(string.Format(App.Resources.GetString("MESSAGE_DEFAULTSETPOINT_SP_OUTOFRANGE"), text, y1 + " " + euY.UnitY, y2 + " " + euY.UnitY), App.Resources.GetString("MESSAGE_CAPTION_DEFAULTSETPOINT"), MessageBoxButtons.OK, MessageBoxIcon.Error);
 				txtYp2.Focus();
+				m_block.EURangeX = oldX;
+				m_block.EURangeY = oldY;
+				setpoints.CopyTo(m_block.PrimitiveModule.DefaultSetpointBuffer, 0);
 				return;
 			}
 
@@ -752,6 +766,9 @@ namespace PLCSketch
 				y2 = par.Evaluate(euX.FormulaY);
 				MessageBox.Show(string.Format(App.Resources.GetString("MESSAGE_DEFAULTSETPOINT_SP_OUTOFRANGE"), text, y1 + " " + euX.UnitY, y2 + " " + euX.UnitY), App.Resources.GetString("MESSAGE_CAPTION_DEFAULTSETPOINT"), MessageBoxButtons.OK, MessageBoxIcon.Error);
 				txtXp3.Focus();
+				m_block.EURangeX = oldX;
+				m_block.EURangeY = oldY;
+				setpoints.CopyTo(m_block.PrimitiveModule.DefaultSetpointBuffer, 0);
 				return;
 			}
 			
@@ -776,6 +793,9 @@ namespace PLCSketch
 				y2 = par.Evaluate(euY.FormulaY);
 				MessageBox.Show(string.Format(App.Resources.GetString("MESSAGE_DEFAULTSETPOINT_SP_OUTOFRANGE"), text, y1 + " " + euY.UnitY, y2 + " " + euY.UnitY), App.Resources.GetString("MESSAGE_CAPTION_DEFAULTSETPOINT"), MessageBoxButtons.OK, MessageBoxIcon.Error);
 				txtYp3.Focus();
+				m_block.EURangeX = oldX;
+				m_block.EURangeY = oldY;
+				setpoints.CopyTo(m_block.PrimitiveModule.DefaultSetpointBuffer, 0);
 				return;
 			}
 
@@ -800,6 +820,9 @@ namespace PLCSketch
 				y2 = par.Evaluate(euX.FormulaY);
 				MessageBox.Show(string.Format(App.Resources.GetString("MESSAGE_DEFAULTSETPOINT_SP_OUTOFRANGE"), text, y1 + " " + euX.UnitY, y2 + " " + euX.UnitY), App.Resources.GetString("MESSAGE_CAPTION_DEFAULTSETPOINT"), MessageBoxButtons.OK, MessageBoxIcon.Error);
 				txtXp4.Focus();
+				m_block.EURangeX = oldX;
+				m_block.EURangeY = oldY;
+				setpoints.CopyTo(m_block.PrimitiveModule.DefaultSetpointBuffer, 0);
 				return;
 			}
 			
@@ -824,6 +847,9 @@ namespace PLCSketch
 				y2 = par.Evaluate(euY.FormulaY);
 				MessageBox.Show(string.Format(App.Resources.GetString("MESSAGE_DEFAULTSETPOINT_SP_OUTOFRANGE"), text, y1 + " " + euY.UnitY, y2 + " " + euY.UnitY), App.Resources.GetString("MESSAGE_CAPTION_DEFAULTSETPOINT"), MessageBoxButtons.OK, MessageBoxIcon.Error);
 				txtYp4.Focus();
+				m_block.EURangeX = oldX;
+				m_block.EURangeY = oldY;
+				setpoints.CopyTo(m_block.PrimitiveModule.DefaultSetpointBuffer, 0);
 				return;
 			}
 

@@ -816,6 +816,28 @@ namespace Embedded.Tests.PLCSketchDevice
             Assert.Equal(before, new object[] { block.EURangeX, block.EURangeY, block.Xp1 });
         }
 
+        // The same for a compact controller's and a DDC's compensator: a point above its range is
+        // refused and leaves the block's units and its first point as they were.
+        [Fact]
+        public void CompactAndDdcCompensatorSetpointsRefusedLeaveTheBlockAsItWas()
+        {
+            var c = CompensatorBlockC.CreateForLibrary();
+            var w = CompensatorBlockWce.CreateForLibrary();
+            object[] before = { c.EURangeX, c.EURangeY, c.UXp1, w.EURangeX, w.EURangeY, w.UXp1 };
+            Sketch.Run(() =>
+            {
+                foreach (var t in new[] { Tuple.Create((Form)new UISPCompensatorC(c), EU.Ranges.TEMPERATURE_A, "400"), Tuple.Create((Form)new UISPCompensatorWce(w), EU.Ranges.VPERCENTUAL, "150") })
+                    using (Form f = t.Item1)
+                    {
+                        Sketch.Get<SelectBox>(f, "cmbEUX").SelectedItem = Sketch.Get<SelectBox>(f, "cmbEUY").SelectedItem = t.Item2;
+                        Sketch.Get<Control>(f, "txtXp1").Text = "20";
+                        Sketch.Get<Control>(f, "txtYp1").Text = t.Item3;
+                        typeof(Control).GetMethod("OnClick", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).Invoke(Sketch.Get<Control>(f, "btnOK"), new object[] { EventArgs.Empty });
+                    }
+            });
+            Assert.Equal(before, new object[] { c.EURangeX, c.EURangeY, c.UXp1, w.EURangeX, w.EURangeY, w.UXp1 });
+        }
+
         // A serial message's register left empty is refused with a message, and the message keeps
         // its enable bit and function as they were.
         [Fact]
