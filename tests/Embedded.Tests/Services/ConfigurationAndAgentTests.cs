@@ -59,6 +59,30 @@ namespace Embedded.Tests.Services
         }
 
         [Fact]
+        public void ScriptUpdateWithTooFewValuesKeepsTheTrendSample()
+        {
+            var config = m_server.Open<IConfigurationServices>(m_server.Configuration.ConfigurationEndPoint);
+            config.Login("admin", "admin");
+            config.SetPlantSlot(config.GetPlantSlots(new GetPlantSlotsRequest()).slots.Single(s => s.PlantID == "Demo"));
+            config.UploadTrends(File.OpenRead(Path.GetDirectoryName(typeof(Scada.Server.ServiceResult).Assembly.Location) + "/DataLogger.xml"));
+            config.UploadScript(Text("namespace SelriVo.Framework { public class SelriVoScript { public void Main(Context c) {"
+                + " var q = new[] { SelriVo.IO.OPCNet.Quality.Good }; var t = new System.DateTime(2001, 1, 1);"
+                + " for (int i = 0; i < 100 && !c.Trends.UpdateValues(\"Temperatures\", t, new double[] { 101.25 }, q); i++) System.Threading.Thread.Sleep(100);"
+                + " c.Trends.UpdateValues(\"Temperatures\", t, new double[0], new SelriVo.IO.OPCNet.Quality[0]);"
+                + " c.Trends.UpdateValues(\"Temperatures\", t.AddDays(1), new double[] { 202.25 }, q); } } }"));
+            Assert.Equal(global::PLCSketch.ConfigurationService.ServiceResult.Success, config.ReloadPlant());
+            config.Logout();
+            using (var c = m_server.Login())
+            {
+                string json = "";
+                for (int i = 0; i < 100 && json != "1"; i++, System.Threading.Thread.Sleep(200))
+                    c.Service.QueryDB("Temperatures", "sqlquery", "SELECT COUNT(*) FROM <TableName> WHERE V0 = 202.25", "scalar", "", out json);
+                c.Service.QueryDB("Temperatures", "sqlquery", "SELECT COUNT(*) FROM <TableName> WHERE V0 = 101.25", "scalar", "", out json);
+                Assert.Equal("1", json);
+            }
+        }
+
+        [Fact]
         public void AgentReportsDiagnosticsAndRestartsTheService()
         {
             var agent = m_server.Open<IAgentWebService>(m_server.Configuration.AgentEndPoint);

@@ -437,13 +437,20 @@ namespace SelriVo.Framework
                 if (trend != null)
                 {
                     // Removal and insert happen under the same lock, so readers never see the
-                    // record missing. If AddRecord fails, the old sample stays removed.
-                    trend.RemoveSample(timestamp);
+                    // record missing. If AddRecord fails, the transaction is rolled back and the
+                    // old sample stays.
+                    using (var transaction = Scada.Server.Server.DataLogger.DBConnection.BeginTransaction())
+                    {
+                        trend.RemoveSample(timestamp);
 
-                    if (trend.AddRecord(timestamp, values, qualities) == true)
-                        return true;
-                    else
-                        return false;
+                        if (trend.AddRecord(timestamp, values, qualities) == true)
+                        {
+                            transaction.Commit();
+                            return true;
+                        }
+                        else
+                            return false;
+                    }
 
                 }
                 else
