@@ -187,10 +187,12 @@ namespace SelriVo.Runtime.Controls
 
         if (failedRequest)
         {
-          // Only the first row whose result is not Failed produces a message; each branch ends
+          // Only the first row whose result is not Success produces a message; each branch ends
           // with break.
           for (int i = 0; i < e.Results.Count; i++)
           {
+            if (e.Results[i] == AddUserResult.Success)
+              continue;
             UserDescriptor descr = m_originalusers[i];
             if (e.Results[i] == AddUserResult.BadUserName)
             {
