@@ -159,7 +159,7 @@ namespace SelriVo.Designer.Dashboard
             }
 
 
-            ToolBoxItem item = new ToolBoxItem();
+            ToolBoxItem item = new ToolBoxItem("", "", null, component);
 
             (existCat.Expander.Content as ListBox).Items.Add(item);
             object[] attribsDn = component.GetType().GetCustomAttributes(typeof(ToolBoxDisplayNameAttribute), true);
