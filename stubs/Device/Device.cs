@@ -275,7 +275,7 @@ namespace Stubs.Device
         // A controller's reset command is bit 1 of its command byte; once restarted it clears the bit
         // and counts the restart in the first backup diagnostic byte (what the program reads back).
         const long CommandAddress = 195580, RestartsAddress = 720896;
-        const long BoardResetAddress = 0xFF0013, BoardCommandAddress = 0xFFFE00;
+        const long BoardResetAddress = 0xFF0013, BoardCommandAddress = 0xFFFE00, MLBoardResetAddress = 310;
 
         void Restart()
         {
@@ -328,6 +328,8 @@ namespace Stubs.Device
                     // A board restarts on its reset command: a compact one (0xA5 at its reset register) answers
                     // 0x5A there once up, a stand-alone one (0x25 at its command byte) counts the restart.
                     if (Get(m_ram, BoardResetAddress, 1, 0)[0] == 0xA5) m_ram[BoardResetAddress] = 0x5A;
+                    // A stand-alone ML board restarts on 0xA5 at offset 310 and clears it once up.
+                    if (Get(m_ram, MLBoardResetAddress, 1, 0)[0] == 0xA5) m_ram[MLBoardResetAddress] = 0;
                     if (Get(m_ram, BoardCommandAddress, 1, 0)[0] == 0x25) { m_ram[BoardCommandAddress] = 0; m_ram[BoardCommandAddress + 0x100] = (byte)(Get(m_ram, BoardCommandAddress + 0x100, 1, 0)[0] + 1); }
                     return Data(fc, new byte[0]);
                 case 0x67:

@@ -718,13 +718,7 @@ namespace PLCSketch.UI
 					}
 					else
 					{
-						byte[] bufferReadSwapOP = new byte[m_board.ADCs.Count*2+1];
-						b = m_protocol.ReadMemory(m_board.LocalRemoteSlot,
-							(int)m_board.ADCAddress,1+(m_board.ADCs.Count*2),
-							ref bufferReadSwapOP,true);
-						// The protocol reply carries one extra leading byte, so the copy starts at
-						// offset 1.
-						Array.Copy(bufferReadSwapOP,1,bufferMemory,0,bufferMemory.Length);
+						b = App.Channel.ReadBoardMemory((byte)m_slot,(int)m_board.ADCAddress,m_board.ADCs.Count*2,ref bufferMemory);
 						
 						System.Threading.Thread.Sleep(10);
 					}

@@ -122,6 +122,36 @@ namespace Embedded.Tests.PLCSketchDevice
             Assert.False(polling);
         }
 
+        // A graphic panel's inputs tuned over a direct link (no CPU bridge): the wizard reads them
+        // and, stable, offers Next (a board other than the three read directly was read through
+        // the bridge, which a direct link has none of: the reading threw).
+        [Fact]
+        public void PanelInputsAreReadByTheWizardWithoutABridge()
+        {
+            var plc = m_jobs.Other<PLC_GPANEL_01>("StandAlonePLC");
+            bool offered = false;
+            Sketch.Run(() =>
+            {
+                Login(plc);
+                Sketch.Answer(list =>
+                {
+                    Sketch.Get<ListView>(list, "lswADCs").Items[0].Checked = true;
+                    Sketch.Answer(wizard =>
+                    {
+                        Press(wizard, "btnNext");
+                        Press(wizard, "btnNext");
+                        Press(wizard, "btnNext");
+                        offered = true;
+                        Press(wizard, "btnClose");
+                    });
+                    Press(list, "btnStartTune");
+                    Press(list, "btnClose");
+                });
+                Sketch.Click("m_mnuPLCADCTune_Click");
+            });
+            Assert.True(offered);
+        }
+
         // Tools > DAC tune: the first outputs are checked, one per reading of a step, and each
         // step of the wizard (2 V, then 8 V) types what the meter reads on them; then Write.
         void TuneDacs(CPUC_IOMIX010V plc, params string[][] steps)
