@@ -2739,9 +2739,8 @@ namespace PLCSketch.UI
 
         private void btnWriteConfiguration_Click(object sender, EventArgs e)
         {
-            if (MessageBox.Show(Resources.ResStrings.QUESTION_WRITE_BOARDCONFIGURATION, Resources.ResStrings.CAPTION_EXPBOARDS, MessageBoxButtons.YesNo, MessageBoxIcon.Question) == DialogResult.Yes)
+            if (MessageBox.Show(Resources.ResStrings.QUESTION_WRITE_BOARDCONFIGURATION, Resources.ResStrings.CAPTION_EXPBOARDS, MessageBoxButtons.YesNo, MessageBoxIcon.Question) == DialogResult.Yes && Store())
             {
-                Store();
                 if (cmbRWCode.SelectedIndex > 0)
                 {
                     m_tmpplccode = (byte)m_board.RemoteSlot;

@@ -31,5 +31,27 @@ namespace Embedded.Tests.PLCSketchDevice
             }));
             Assert.Equal(new[] { "2", "5", "7" }, shown);
         }
+
+        // The same, R/W: a diagnostic mask typed and a cycle out of range (five hex digits), Write of
+        // the core block: the range message, and the board's EEPROM gets no block (it was written
+        // with the mask).
+        [Fact]
+        public void BoardConfigurationWithACycleOutOfRangeIsNotWritten()
+        {
+            var plc = Other<PLC_A202R1700>("StandAlonePLC");
+            var board = (BoardBase)plc.Boards.boardslist[0];
+            Sketch.Run(() => FilterUsersTests.Advanced(plc, f =>
+            {
+                FilterUsersTests.Type(f, "txtDiagnosticMask1", "7f");
+                FilterUsersTests.Page(f, "tab", "tabScheduler");
+                FilterUsersTests.Type(f, "txtCycleProgrammable", "12345");
+                FilterUsersTests.Page(f, "tab", "tabRW");
+                Sketch.Get<System.Windows.Forms.ListView>(f, "lswSelectedBuffers").Items[0].Checked = true;
+                Sketch.Click(Sketch.Get<System.Windows.Forms.Control>(f, "btnWriteConfiguration"));
+            }));
+            byte[] core = new byte[3];
+            Sketch.Run(() => { App.Channel.Open(App.ConnectionType); App.Channel.ReadBoardMappedEEPROM(board.LocalRemoteSlot, 0x00FF4400, 3, ref core); App.Channel.Close(); });
+            Assert.Equal(0xFF, core[2]);
+        }
     }
 }
