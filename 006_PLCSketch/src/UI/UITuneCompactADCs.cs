@@ -108,7 +108,7 @@ namespace PLCSketch.UI
       this.lswADCs.ItemCheck += new System.Windows.Forms.ItemCheckEventHandler(this.lswADCs_ItemCheck);
     }
 
-    public UITuneCompactADCs(PLC plc) : this(plc, plc.Settings.ADCsSettings, null, false)
+    public UITuneCompactADCs(PLC plc) : this(plc, plc.Settings.ADCsSettings, plc.Boards.boardslist[0] as SmartBoard, false)
     {
 
     }

@@ -152,6 +152,26 @@ namespace Embedded.Tests.PLCSketchDevice
             Assert.True(offered);
         }
 
+        // The compact list opened for the controller alone takes the controller's board: Read
+        // charts it (the board was left out and the list threw as it was made).
+        [Fact]
+        public void CompactListOpenedForTheControllerReadsItsBoard()
+        {
+            var plc = m_jobs.Other<CPUC_IOMIX010V>("DDCCompact");
+            bool charted = false;
+            Sketch.Run(() =>
+            {
+                Sketch.Answer(list =>
+                {
+                    Sketch.Answer(chart => { charted = true; chart.Close(); });
+                    Press(list, "btnRead");
+                    Press(list, "btnClose");
+                });
+                new global::PLCSketch.UI.UITuneCompactADCs(plc).ShowDialog(Sketch.Form);
+            });
+            Assert.True(charted);
+        }
+
         // Tools > DAC tune: the first outputs are checked, one per reading of a step, and each
         // step of the wizard (2 V, then 8 V) types what the meter reads on them; then Write.
         void TuneDacs(CPUC_IOMIX010V plc, params string[][] steps)
