@@ -466,7 +466,7 @@ namespace PLCSketch.UI.HMIDesigner
             }
             catch (Exception e)
             {
-                // Run through BeginInvoke, the upload would lose a failed service call's exception.
+                // Upload runs through BeginInvoke with no EndInvoke: a failed service call is shown here, or it is lost.
                 this.Invoke(new MethodInvoker(() =>
                 {
                     ListViewItem itm = new ListViewItem();
