@@ -650,130 +650,81 @@ namespace Embedded.Tests.PLCSketchDevice
             Assert.Equal(new short[] { 500, before }, new[] { read, pid.Sp });
         }
 
+        // The dialog is not shown, so its OK is clicked as the button would pass it on.
+        internal static void ClickOK(Form f)
+        {
+            typeof(Control).GetMethod("OnClick", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).Invoke(Sketch.Get<Control>(f, "btnOK"), new object[] { EventArgs.Empty });
+        }
+
         // A PID band below its limit, typed in the unit just picked, is refused; the dialog, then
-        // cancelled, leaves the block as it was: its unit, auto flag and Xp too.
+        // cancelled, leaves the block as it was (state: its unit, auto flag, Sp and Bp).
+        static void RefuseABand(PLC owner, Block block, Func<Form> dialog, Func<object[]> state)
+        {
+            object[] before = state();
+            Assert.NotEqual<object>(EU.Ranges.ENTHALPY, before[0]);
+            var prg = new FBDProgram { Name = "SP" };
+            Sketch.Run(() =>
+            {
+                owner.AddProgram(prg);
+                prg.Diagrams.Add(new global::RalroVio.Controls.Diagram(prg));
+                ((global::RalroVio.Controls.Diagram)prg.Diagrams[0]).AddBlock(block);
+                try
+                {
+                    using (var f = dialog())
+                    {
+                        Sketch.Get<SelectBox>(f, "cmbEU").SelectedItem = EU.Ranges.ENTHALPY;
+                        Sketch.Get<Checker>(f, "chkAuto").Checked = !(bool)before[1];
+                        Sketch.Get<Control>(f, "txtXp").Text = "12";
+                        Sketch.Get<Control>(f, "txtBp").Text = "0";
+                        ClickOK(f);
+                    }
+                }
+                finally { owner.RemoveProgram(prg); }
+            });
+            Assert.Equal(before, state());
+        }
+
         [Fact]
         public void PidSetpointsRefusedLeaveTheBlockAsItWas()
         {
             var block = PIDBlockSA.CreateForLibrary();
-            object[] before = { block.EURange, block.Auto, block.Sp, block.Bp };
-            Assert.NotEqual(EU.Ranges.ENTHALPY, block.EURange);
-            var prg = new FBDProgram { Name = "SP" };
-            Sketch.Run(() =>
-            {
-                plc.AddProgram(prg);
-                prg.Diagrams.Add(new global::RalroVio.Controls.Diagram(prg));
-                ((global::RalroVio.Controls.Diagram)prg.Diagrams[0]).AddBlock(block);
-                try
-                {
-                    using (var f = new UISPPIDSA(block))
-                    {
-                        Sketch.Get<SelectBox>(f, "cmbEU").SelectedItem = EU.Ranges.ENTHALPY;
-                        Sketch.Get<Checker>(f, "chkAuto").Checked = !block.Auto;
-                        Sketch.Get<Control>(f, "txtXp").Text = "12";
-                        Sketch.Get<Control>(f, "txtBp").Text = "0";
-                        // The dialog is not shown, so its OK is clicked as the button would pass it on.
-                        typeof(Control).GetMethod("OnClick", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).Invoke(Sketch.Get<Control>(f, "btnOK"), new object[] { EventArgs.Empty });
-                    }
-                }
-                finally { plc.RemoveProgram(prg); }
-            });
-            Assert.Equal(before, new object[] { block.EURange, block.Auto, block.Sp, block.Bp });
+            RefuseABand(plc, block, () => new UISPPIDSA(block), () => new object[] { block.EURange, block.Auto, block.Sp, block.Bp });
         }
 
-        // The same for the controller's PID: a band below its limit, typed in the unit just picked, is
-        // refused and leaves its unit, auto flag and Xp as they were.
+        // The same for the controller's PID.
         [Fact]
         public void PlcPidSetpointsRefusedLeaveTheBlockAsItWas()
         {
             var block = PIDBlock.CreateForLibrary();
-            object[] before = { block.EURange, block.Auto, block.Sp, block.Bp };
-            Assert.NotEqual(EU.Ranges.ENTHALPY, block.EURange);
-            var prg = new FBDProgram { Name = "SP" };
-            Sketch.Run(() =>
-            {
-                plc.AddProgram(prg);
-                prg.Diagrams.Add(new global::RalroVio.Controls.Diagram(prg));
-                ((global::RalroVio.Controls.Diagram)prg.Diagrams[0]).AddBlock(block);
-                try
-                {
-                    using (var f = new UISPPID(block))
-                    {
-                        Sketch.Get<SelectBox>(f, "cmbEU").SelectedItem = EU.Ranges.ENTHALPY;
-                        Sketch.Get<Checker>(f, "chkAuto").Checked = !block.Auto;
-                        Sketch.Get<Control>(f, "txtXp").Text = "12";
-                        Sketch.Get<Control>(f, "txtBp").Text = "0";
-                        // The dialog is not shown, so its OK is clicked as the button would pass it on.
-                        typeof(Control).GetMethod("OnClick", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).Invoke(Sketch.Get<Control>(f, "btnOK"), new object[] { EventArgs.Empty });
-                    }
-                }
-                finally { plc.RemoveProgram(prg); }
-            });
-            Assert.Equal(before, new object[] { block.EURange, block.Auto, block.Sp, block.Bp });
+            RefuseABand(plc, block, () => new UISPPID(block), () => new object[] { block.EURange, block.Auto, block.Sp, block.Bp });
         }
 
-        // The same for a compact controller's PID: a band below its limit, typed in the unit just
-        // picked, is refused and leaves its unit, auto flag and Xp as they were.
+        // The same for a compact controller's PID.
         [Fact]
         public void CompactPidSetpointsRefusedLeaveTheBlockAsItWas()
         {
             var block = PIDBlockC.CreateForLibrary();
-            object[] before = { block.EURange, block.Auto, block.Sp, block.Bp };
-            Assert.NotEqual(EU.Ranges.ENTHALPY, block.EURange);
-            var c = Other<CPUC_IOMIX010V>("DDCCompact");
-            var prg = new FBDProgram { Name = "SP" };
-            Sketch.Run(() =>
-            {
-                c.AddProgram(prg);
-                prg.Diagrams.Add(new global::RalroVio.Controls.Diagram(prg));
-                ((global::RalroVio.Controls.Diagram)prg.Diagrams[0]).AddBlock(block);
-                try
-                {
-                    using (var f = new UISPPIDC(block))
-                    {
-                        Sketch.Get<SelectBox>(f, "cmbEU").SelectedItem = EU.Ranges.ENTHALPY;
-                        Sketch.Get<Checker>(f, "chkAuto").Checked = !block.Auto;
-                        Sketch.Get<Control>(f, "txtXp").Text = "12";
-                        Sketch.Get<Control>(f, "txtBp").Text = "0";
-                        // The dialog is not shown, so its OK is clicked as the button would pass it on.
-                        typeof(Control).GetMethod("OnClick", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).Invoke(Sketch.Get<Control>(f, "btnOK"), new object[] { EventArgs.Empty });
-                    }
-                }
-                finally { c.RemoveProgram(prg); }
-            });
-            Assert.Equal(before, new object[] { block.EURange, block.Auto, block.Sp, block.Bp });
+            RefuseABand(Other<CPUC_IOMIX010V>("DDCCompact"), block, () => new UISPPIDC(block), () => new object[] { block.EURange, block.Auto, block.Sp, block.Bp });
         }
 
-        // The same for a DDC's PID (its loop time is the DDC's cycle): a band below its limit, typed in
-        // the unit just picked, is refused and leaves its unit, auto flag and Xp as they were.
+        // The same for a DDC's PID (its loop time is the DDC's cycle).
         [Fact]
         public void DdcPidSetpointsRefusedLeaveTheBlockAsItWas()
         {
             var block = PIDBlockWce.CreateForLibrary();
-            object[] before = { block.EURange, block.Auto, block.Sp, block.Bp };
-            Assert.NotEqual(EU.Ranges.ENTHALPY, block.EURange);
-            DDCWce d = Other<DDCWce>("DDCWce");
-            var prg = new FBDProgram { Name = "SP" };
-            Sketch.Run(() =>
+            RefuseABand(Other<DDCWce>("DDCWce"), block, () => new UISPPIDWce(block), () => new object[] { block.EURange, block.Auto, block.Sp, block.Bp });
+        }
+
+        // Both units picked, the first point typed, then OK.
+        static void TypeTheFirstPoint(Form f, EU.Ranges unit, string x, string y)
+        {
+            using (f)
             {
-                d.AddProgram(prg);
-                prg.Diagrams.Add(new global::RalroVio.Controls.Diagram(prg));
-                ((global::RalroVio.Controls.Diagram)prg.Diagrams[0]).AddBlock(block);
-                try
-                {
-                    using (var f = new UISPPIDWce(block))
-                    {
-                        Sketch.Get<SelectBox>(f, "cmbEU").SelectedItem = EU.Ranges.ENTHALPY;
-                        Sketch.Get<Checker>(f, "chkAuto").Checked = !block.Auto;
-                        Sketch.Get<Control>(f, "txtXp").Text = "12";
-                        Sketch.Get<Control>(f, "txtBp").Text = "0";
-                        // The dialog is not shown, so its OK is clicked as the button would pass it on.
-                        typeof(Control).GetMethod("OnClick", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).Invoke(Sketch.Get<Control>(f, "btnOK"), new object[] { EventArgs.Empty });
-                    }
-                }
-                finally { d.RemoveProgram(prg); }
-            });
-            Assert.Equal(before, new object[] { block.EURange, block.Auto, block.Sp, block.Bp });
+                Sketch.Get<SelectBox>(f, "cmbEUX").SelectedItem = Sketch.Get<SelectBox>(f, "cmbEUY").SelectedItem = unit;
+                Sketch.Get<Control>(f, "txtXp1").Text = x;
+                Sketch.Get<Control>(f, "txtYp1").Text = y;
+                ClickOK(f);
+            }
         }
 
         // A stand-alone compensator's point above 100 %, typed in the unit just picked, is refused
@@ -783,16 +734,7 @@ namespace Embedded.Tests.PLCSketchDevice
         {
             var block = CompensatorBlockSA.CreateForLibrary();
             object[] before = { block.EURangeX, block.EURangeY, block.UXp1 };
-            Sketch.Run(() =>
-            {
-                using (var f = new UISPCompensatorSA(block))
-                {
-                    Sketch.Get<SelectBox>(f, "cmbEUX").SelectedItem = Sketch.Get<SelectBox>(f, "cmbEUY").SelectedItem = EU.Ranges.VPERCENTUAL;
-                    Sketch.Get<Control>(f, "txtXp1").Text = "50";
-                    Sketch.Get<Control>(f, "txtYp1").Text = "150";
-                    typeof(Control).GetMethod("OnClick", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).Invoke(Sketch.Get<Control>(f, "btnOK"), new object[] { EventArgs.Empty });
-                }
-            });
+            Sketch.Run(() => TypeTheFirstPoint(new UISPCompensatorSA(block), EU.Ranges.VPERCENTUAL, "50", "150"));
             Assert.Equal(before, new object[] { block.EURangeX, block.EURangeY, block.UXp1 });
         }
 
@@ -803,16 +745,7 @@ namespace Embedded.Tests.PLCSketchDevice
         {
             var block = CompensatorBlock.CreateForLibrary();
             object[] before = { block.EURangeX, block.EURangeY, block.Xp1 };
-            Sketch.Run(() =>
-            {
-                using (var f = new UISPCompensator(block))
-                {
-                    Sketch.Get<SelectBox>(f, "cmbEUX").SelectedItem = Sketch.Get<SelectBox>(f, "cmbEUY").SelectedItem = EU.Ranges.TEMPERATURE_A;
-                    Sketch.Get<Control>(f, "txtXp1").Text = "20";
-                    Sketch.Get<Control>(f, "txtYp1").Text = "400";
-                    typeof(Control).GetMethod("OnClick", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).Invoke(Sketch.Get<Control>(f, "btnOK"), new object[] { EventArgs.Empty });
-                }
-            });
+            Sketch.Run(() => TypeTheFirstPoint(new UISPCompensator(block), EU.Ranges.TEMPERATURE_A, "20", "400"));
             Assert.Equal(before, new object[] { block.EURangeX, block.EURangeY, block.Xp1 });
         }
 
@@ -826,14 +759,8 @@ namespace Embedded.Tests.PLCSketchDevice
             object[] before = { c.EURangeX, c.EURangeY, c.UXp1, w.EURangeX, w.EURangeY, w.UXp1 };
             Sketch.Run(() =>
             {
-                foreach (var t in new[] { Tuple.Create((Form)new UISPCompensatorC(c), EU.Ranges.TEMPERATURE_A, "400"), Tuple.Create((Form)new UISPCompensatorWce(w), EU.Ranges.VPERCENTUAL, "150") })
-                    using (Form f = t.Item1)
-                    {
-                        Sketch.Get<SelectBox>(f, "cmbEUX").SelectedItem = Sketch.Get<SelectBox>(f, "cmbEUY").SelectedItem = t.Item2;
-                        Sketch.Get<Control>(f, "txtXp1").Text = "20";
-                        Sketch.Get<Control>(f, "txtYp1").Text = t.Item3;
-                        typeof(Control).GetMethod("OnClick", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).Invoke(Sketch.Get<Control>(f, "btnOK"), new object[] { EventArgs.Empty });
-                    }
+                TypeTheFirstPoint(new UISPCompensatorC(c), EU.Ranges.TEMPERATURE_A, "20", "400");
+                TypeTheFirstPoint(new UISPCompensatorWce(w), EU.Ranges.VPERCENTUAL, "20", "150");
             });
             Assert.Equal(before, new object[] { c.EURangeX, c.EURangeY, c.UXp1, w.EURangeX, w.EURangeY, w.UXp1 });
         }
@@ -852,7 +779,7 @@ namespace Embedded.Tests.PLCSketchDevice
                     before = (byte[])buffer.Clone();
                     Sketch.Get<Checker>(f, "chkE").Checked = true;
                     Sketch.Get<Control>(f, "txtRegister").Text = "";
-                    typeof(Control).GetMethod("OnClick", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).Invoke(Sketch.Get<Control>(f, "btnOK"), new object[] { EventArgs.Empty });
+                    ClickOK(f);
                 }
             });
             Assert.Equal(before, buffer);
@@ -872,7 +799,7 @@ namespace Embedded.Tests.PLCSketchDevice
                 {
                     Sketch.Get<Control>(f, "txtSlaveCode").Text = "7";
                     Sketch.Get<Control>(f, "txtRegister").Text = "100";
-                    typeof(Control).GetMethod("OnClick", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).Invoke(Sketch.Get<Control>(f, "btnOK"), new object[] { EventArgs.Empty });
+                    ClickOK(f);
                     result = f.DialogResult;
                 }
             });

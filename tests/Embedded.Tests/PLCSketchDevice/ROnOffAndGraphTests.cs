@@ -176,8 +176,7 @@ namespace Embedded.Tests.PLCSketchDevice
                     Sketch.Get<Checker>(f, "chkAuto").Checked = !block.Auto;
                     Sketch.Get<Control>(f, "txtXp").Text = "12";
                     Sketch.Get<Control>(f, "txtBp").Text = "0";
-                    // The dialog is not shown, so its OK is clicked as the button would pass it on.
-                    typeof(Control).GetMethod("OnClick", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).Invoke(Sketch.Get<Control>(f, "btnOK"), new object[] { EventArgs.Empty });
+                    DeviceJobsTests.ClickOK(f);
                 }
             });
             Assert.Equal(before, new object[] { block.Auto, block.Sp });

@@ -280,6 +280,8 @@ namespace Embedded.Tests.PLCSketchSupervision
                 Select(trw, n => n.Tag is HMINodeGroup && ((HMINode)n.Tag).Name == "Inverter");
                 Menu(dlg, "m_mnuHMISaveToFile");
                 Assert.True(File.Exists(file));
+                // The file takes the points with code 1; the group in the edited tree keeps its own.
+                Assert.Equal(5, ((HMIBaseNode)((HMINodeGroup)trw.SelectedNode.Tag).Nodes[0]).Code);
                 trw.SelectedNode = trw.Nodes[0];
                 Menu(dlg, "m_mnuHMIAddFromFile");
                 Click(dlg, "btnOK");
@@ -289,30 +291,6 @@ namespace Embedded.Tests.PLCSketchSupervision
                 Assert.All(groups[1].Nodes.Cast<HMIBaseNode>(), n => Assert.Equal(3, n.Code));
                 Assert.All(groups[2].Nodes.Cast<HMIBaseNode>(), n => Assert.Equal(4, n.Code));
                 Assert.Equal(new[] { "Fout", "Iout" }, groups[2].Nodes.Cast<HMINode>().Select(n => n.Name));
-            }
-        }
-
-        // HMI > save to file (UIModifyHMITree): the file takes the group's points with code 1 (as the test above loads
-        // them back); the group in the edited tree keeps its points' own code.
-        [Fact]
-        public void HMIGroupSavedToFileKeepsItsCodesInTheEditedTree()
-        {
-            Project project = NewProject();
-            var hmi = new HMI { Name = "Devices", UseTele = true, HMIType = HMI.HMITypes.Namespace, ExportType = HMI.ExportTypes.THIRD_PART };
-            var inverter = new HMINodeGroup("Inverter");
-            hmi.Root.AddNode(inverter);
-            inverter.AddNode(new HMIAnalogNode { Name = "Fout", Code = 5, Address = 300200, Len = 2 });
-            string file = Path.Combine(project.Path, "inverter.hmi");
-            using (var dlg = new UIModifyHMITree(hmi, project))
-            using (var answer = new Answerer(dlg) { FileName = file })
-            {
-                using (var own = new SaveFileDialog { InitialDirectory = project.Path }) own.ShowDialog();
-                dlg.Show();
-                var trw = Get<TreeView>(dlg, "trw");
-                Select(trw, n => n.Tag is HMINodeGroup && ((HMINode)n.Tag).Name == "Inverter");
-                Menu(dlg, "m_mnuHMISaveToFile");
-                Assert.True(File.Exists(file));
-                Assert.Equal(5, ((HMIBaseNode)((HMINodeGroup)trw.SelectedNode.Tag).Nodes[0]).Code);
             }
         }
 

@@ -23,20 +23,28 @@ namespace Embedded.Tests.Protocols
             m_engine.Dispose();
         }
 
-        [Fact]
-        public void SlaveEngine_AnswersAModbusMaster()
+        // A Modbus slave on a free port whose registers hold their own number; a request beyond
+        // register 100 completes with the error given.
+        static IOSlaveEngine RegisterSlave(out int port, ProtocolMessage.MessageErrors beyond)
         {
-            int port = ChannelTests.FreePort();
+            port = ChannelTests.FreePort();
             IOSlaveEngine slave = new IOSlaveEngine();
             slave.Protocol = P.MODBUS_TCP;
             slave.ProtocolRequest += (s, e) =>
             {
-                // Registers hold their own number; a request beyond register 100 is refused.
                 e.Request.Data = new byte[e.Request.Len * 2];
                 for (int i = 0; i < e.Request.Len; i++) e.Request.Data[2 * i] = (byte)(e.Request.Address % 100000 + i);
-                slave.RequestCompleted(e.Request, e.Request.Address > 400100 ? ProtocolMessage.MessageErrors.ILLEGAL_DATA_ADDRESS : ProtocolMessage.MessageErrors.NONE);
+                slave.RequestCompleted(e.Request, e.Request.Address > 400100 ? beyond : ProtocolMessage.MessageErrors.NONE);
             };
             slave.StartListener("localhost", port);
+            return slave;
+        }
+
+        [Fact]
+        public void SlaveEngine_AnswersAModbusMaster()
+        {
+            int port;
+            IOSlaveEngine slave = RegisterSlave(out port, ProtocolMessage.MessageErrors.ILLEGAL_DATA_ADDRESS);
             try
             {
                 IOChannel master = m_engine.CreateIOChannel("localhost", port);
@@ -57,17 +65,9 @@ namespace Embedded.Tests.Protocols
         [Fact]
         public void SlaveEngine_RaisesTheNextRequestAfterOneCompletedWithAnErrorThatSendsNoResponse()
         {
-            int port = ChannelTests.FreePort();
-            IOSlaveEngine slave = new IOSlaveEngine();
-            slave.Protocol = P.MODBUS_TCP;
-            slave.ProtocolRequest += (s, e) =>
-            {
-                // A request beyond register 100 completes with an error that has no response.
-                e.Request.Data = new byte[e.Request.Len * 2];
-                for (int i = 0; i < e.Request.Len; i++) e.Request.Data[2 * i] = (byte)(e.Request.Address % 100000 + i);
-                slave.RequestCompleted(e.Request, e.Request.Address > 400100 ? ProtocolMessage.MessageErrors.BAD_FORMAT : ProtocolMessage.MessageErrors.NONE);
-            };
-            slave.StartListener("localhost", port);
+            // BAD_FORMAT sends no response.
+            int port;
+            IOSlaveEngine slave = RegisterSlave(out port, ProtocolMessage.MessageErrors.BAD_FORMAT);
             try
             {
                 IOChannel master = m_engine.CreateIOChannel("localhost", port);

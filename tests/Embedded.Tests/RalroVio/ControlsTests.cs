@@ -232,40 +232,23 @@ namespace Embedded.Tests.RalroVio
             }
         }
 
+        // The DDC's and the stand-alone controller's calendars alike.
         [Fact]
-        public void YearDaysWceKeepsItsHolidaysWhenAPeriodIsRefused()
+        public void YearDaysWceAndSAKeepTheirHolidaysWhenAPeriodIsRefused()
         {
-            using (var form = new Form())
-            {
-                var year = new YearDaysWce();
-                form.Controls.Add(year);
-                form.Show();
-                year.Dates[0] = new Date(12, 25);
-                year.StartDates[0] = new Date(9, 30);
-                year.StopDates[0] = new Date(9, 1);
-                year.Fill();
+            foreach (dynamic year in new UserControl[] { new YearDaysWce(), new YearDaysSA() })
+                using (var form = new Form())
+                {
+                    form.Controls.Add(year);
+                    form.Show();
+                    year.Dates[0] = new Date(12, 25);
+                    year.StartDates[0] = new Date(9, 30);
+                    year.StopDates[0] = new Date(9, 1);
+                    year.Fill();
 
-                Assert.False(year.ValidateData());
-                Assert.Equal(new Date(12, 25), year.Dates[0]);
-            }
-        }
-
-        [Fact]
-        public void YearDaysSAKeepsItsHolidaysWhenAPeriodIsRefused()
-        {
-            using (var form = new Form())
-            {
-                var year = new YearDaysSA();
-                form.Controls.Add(year);
-                form.Show();
-                year.Dates[0] = new Date(12, 25);
-                year.StartDates[0] = new Date(9, 30);
-                year.StopDates[0] = new Date(9, 1);
-                year.Fill();
-
-                Assert.False(year.ValidateData());
-                Assert.Equal(new Date(12, 25), year.Dates[0]);
-            }
+                    Assert.False((bool)year.ValidateData());
+                    Assert.Equal(new Date(12, 25), (Date)year.Dates[0]);
+                }
         }
     }
 }
