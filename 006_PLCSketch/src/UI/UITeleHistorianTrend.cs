@@ -1390,7 +1390,7 @@ namespace PLCSketch.UI {
 				if (MessageBox.Show(ResStrings.QUESTION_DELETECOLUMN, App.Resources.GetString("MESSAGE_CAPTION_DELETE"), MessageBoxButtons.YesNo, MessageBoxIcon.Question) == DialogResult.Yes)
 				{
 					btnDelete.Enabled = btnModify.Enabled = lstTracks.Items.Count > 1;
-					m_trend.Columns.Remove(lstTracks.SelectedItems[0].Tag as TrendColumn);
+					m_trend.Columns.Remove(lstTracks.SelectedItems[0].Tag as TrendColumnBase);
 					FillTracks();
 				}
 			}

@@ -238,7 +238,7 @@ namespace Embedded.Tests.PLCSketchSupervisionMain
         }
 
         // Trends > properties: a SQL view trend opens UITeleHistorianTrend (renamed, answered Yes; a historian
-        // track added), a DDC trend (as an old project's conversion leaves it) UITeleDDCTrend; OK puts the edited
+        // track added, then deleted), a DDC trend (as an old project's conversion leaves it) UITeleDDCTrend; OK puts the edited
         // copy in the project in the trend's place.
         [Fact]
         public void TrendPropertiesEditTheirKind()
@@ -260,6 +260,11 @@ namespace Embedded.Tests.PLCSketchSupervisionMain
                 Assert.Equal("Energy", sql.Name);
                 Assert.Equal("Meters", sql.DBTableName);
                 Assert.Equal("Tele:PLC[kWh]", ((SelriVo.DataLogger.TrendColumnBase)sql.Columns.Cast<object>().Single()).ItemID);
+                // Its track deleted (answered Yes), OK leaves the trend without it.
+                Sketch.Select(n => n is TrendNode && n.Text == "Energy");
+                Sketch.Answer(f => { Sketch.Get<ListView>(f, "lstTracks").Items[0].Selected = true; Sketch.Click(Sketch.Get<Button>(f, "btnDelete")); Sketch.Ok(f); });
+                Sketch.Click("m_mnuTrendProperty_Click");
+                Assert.Empty(((SelriVo.DataLogger.Trend)trends[0]).Columns);
 
                 trends.Add(new SelriVo.DataLogger.DDCTrend { Name = "DDC1", Description = "Trend" });
                 typeof(MainForm).GetMethod("RefillTeleTrends", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).Invoke(Sketch.Form, null);
