@@ -424,7 +424,7 @@ namespace SelriVo.Designer
                     foreach (WPFSynoptic syn in this.Synoptics)
                     {
                         // If we have found a new synoptic, exit
-                        if (syn.Name.ToUpper() == radix.ToUpper())
+                        if (syn.Name.ToUpper() == radix.Replace(' ', '_').ToUpper())
                         {
                             // Will be retry with a new value
                             found = true;
@@ -441,8 +441,7 @@ namespace SelriVo.Designer
                 radix = initialradix;
                 realname = initialradix;
             }
-            // Spaces become underscores only after the uniqueness check. The check compares
-            // against names as they stand, with spaces.
+            // Spaces become underscores, as the uniqueness check already compared them.
             realname = realname.Replace(' ', '_');
             // Create the files
             CreateSynoptic(m_projectpath.FullName, realname, this, syntype);

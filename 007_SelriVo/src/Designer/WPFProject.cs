@@ -1291,7 +1291,7 @@ namespace SelriVo.Designer
                         computed = initialradix.Replace("?", n.ToString());
                         foreach (WPFSynoptic s in this.Synoptics)
                         {
-                            if (s.Name.ToUpper() == computed.ToUpper())
+                            if (s.Name.ToUpper() == computed.Replace(' ', '_').ToUpper())
                             {
                                 found = true;
                                 break;
@@ -1307,8 +1307,7 @@ namespace SelriVo.Designer
             }
             else synname = initialradix;
 
-            // Spaces become underscores after the uniqueness check, so the check compares the name
-            // before they are replaced.
+            // Spaces become underscores, as the uniqueness check already compared them.
             synname = synname.Replace(' ', '_');            
             return WPFProject.CreateSynoptic(this.m_projectpath.FullName, synname, synname, this, syntype);
         }

@@ -64,6 +64,28 @@ namespace Embedded.Tests.Designer
             Assert.True(File.Exists(Path.Combine(folder, "Images", "pump-1.v2.png")));
         }
 
+        // A second page added under a name with a space is given a name of its own, and the
+        // first page's files stay as they were, in the supervision and in the web project.
+        [Fact]
+        public void SecondPageNamedWithASpaceLeavesTheFirstAsItWas()
+        {
+            string folder = NewFolder();
+            WPFProject project = WPFProject.CreateProject(Path.Combine(folder, "Scada45.csproj"));
+            project.AddNewSynoptic("Main Page?", "");
+            File.AppendAllText(Path.Combine(folder, "Main_Page1.xaml"), "<!-- drawn -->");
+            Assert.Equal("Main_Page2", project.AddNewSynoptic("Main Page?", "").Name);
+            Assert.EndsWith("<!-- drawn -->", File.ReadAllText(Path.Combine(folder, "Main_Page1.xaml")));
+
+            string web = NewFolder();
+            File.WriteAllText(Path.Combine(web, "ScadaWeb45.csproj"), "<Project xmlns=\"http://schemas.microsoft.com/developer/msbuild/2003\"><ItemGroup><Page Include=\"Main_Page1.xaml\" /></ItemGroup></Project>");
+            File.WriteAllText(Path.Combine(web, "Main_Page1.xaml"), "<!-- drawn -->");
+            SilverlightProject sl = new SilverlightProject();
+            Assert.True(sl.Load(Path.Combine(web, "ScadaWeb45.csproj")));
+            sl.AddNewSynoptic("Main Page?", "");
+            Assert.Equal("<!-- drawn -->", File.ReadAllText(Path.Combine(web, "Main_Page1.xaml")));
+            Assert.True(File.Exists(Path.Combine(web, "Main_Page2.xaml")));
+        }
+
         // A created project, and again a saved one, holds in dll\ each assembly its references
         // name and the assemblies of this build those need.
         [Fact]
