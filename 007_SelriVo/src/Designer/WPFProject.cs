@@ -585,7 +585,7 @@ namespace SelriVo.Designer
                     {    
                         // With an existing runtime channel, only the transport settings are copied
                         // onto it, and only when the editor has an enabled channel of the same
-                        // kind, serial or TCP.
+                        // kind, serial or TCP; exe\Channels.xml is then written again.
                         ChannelConfiguration c = RuntimeChannelsConfiguration.GetFirstEnabled();   //il canale in uso
                         ChannelConfiguration editorcom = null;                                                                        //la corrispondente configurazione da salvare
                         if(c is SerialChannelConfiguration)   
@@ -610,6 +610,7 @@ namespace SelriVo.Designer
                                 (c as TCPChannelConfiguration).Address = (editorcom as TCPChannelConfiguration).Address;
                                 c.ProtocolsParameters = editorcom.ProtocolsParameters;
                             }
+                            ChannelsConfiguration.Save(this.m_projectpath.FullName + "\\exe\\Channels.xml", this.RuntimeChannelsConfiguration);
                         }
                     }
                 }

@@ -6,6 +6,7 @@ using System.Reflection.Emit;
 using System.Text.RegularExpressions;
 using System.Xml.Linq;
 using SelriVo.Designer;
+using SelriVo.IO.Drivers;
 using Xunit;
 
 namespace Embedded.Tests.Designer
@@ -84,6 +85,22 @@ namespace Embedded.Tests.Designer
             sl.AddNewSynoptic("Main Page?", "");
             Assert.Equal("<!-- drawn -->", File.ReadAllText(Path.Combine(web, "Main_Page1.xaml")));
             Assert.True(File.Exists(Path.Combine(web, "Main_Page2.xaml")));
+        }
+
+        // Saving a project whose runtime already has a channel, after the editor's port is
+        // changed, writes the new port to exe\Channels.xml, which the local app reads.
+        [Fact]
+        public void SaveWritesTheEditorsNewPortToTheRuntimeChannel()
+        {
+            string folder = NewFolder();
+            WPFProject project = WPFProject.CreateProject(Path.Combine(folder, "Scada45.csproj"));
+            project.ChannelsConfiguration.Channels.Add(new TCPChannelConfiguration { Port = 502 });
+            project.RuntimeChannelsConfiguration.Channels.Add(new TCPChannelConfiguration { Name = "CH0_Scada" });
+            Directory.CreateDirectory(Path.Combine(folder, "exe"));   // the folder as the code names it, "Exe" elsewhere
+
+            project.Save();
+
+            Assert.Equal(502, ((TCPChannelConfiguration)ChannelsConfiguration.Load(Path.Combine(folder, "exe", "Channels.xml")).Channels[0]).Port);
         }
 
         // A created project, and again a saved one, holds in dll\ each assembly its references
