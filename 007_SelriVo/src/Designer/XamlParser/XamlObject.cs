@@ -380,7 +380,7 @@ namespace SelriVo.Designer.XamlParser {
 
 
                 // Values starting with '<' are markup and go into a property element. Everything
-                // else, including non-strings and the empty string, goes to an attribute.
+                // else, including non-strings, goes to an attribute; the empty string removes it.
                 if (!(value is string) || ((string)value).Length == 0 || ((string)value)[0] != '<') {
                     XmlAttribute node = m_xmlnode.Attributes[propertyName];
 
@@ -397,11 +397,13 @@ namespace SelriVo.Designer.XamlParser {
                         }
 
 
+                    } else if (value is string && ((string)value) == "") {  //Property removed
+                        // With no attribute, only a property element removed above is a change.
+                        if (bindingnode != null) changed = true;
                     } else {
 
-                        // Reached also for an empty string when no attribute exists, which adds an
-                        // attribute with an empty value. The attribute is created from the owner
-                        // document because Append only accepts attributes from the same document.
+                        // The attribute is created from the owner document because Append only
+                        // accepts attributes from the same document.
                         XmlAttribute newAttr = m_xmlnode.OwnerDocument.CreateAttribute(propertyName);
                         changed = true;
                         newAttr.Value = this.XamlSerializeValue(value);
