@@ -66,7 +66,8 @@ namespace SelriVo.Icons.Dialogs
         public CompensatorDialog()
 		{
             InitializeComponent();
-            Init();
+            // Init reads the icon, which only the other constructor gives.
+            if (m_icon != null) Init();
         }
 
         public CompensatorDialog(Compensator icon)

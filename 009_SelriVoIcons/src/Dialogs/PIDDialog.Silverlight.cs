@@ -1067,7 +1067,8 @@ namespace SelriVo.Icons.Dialogs
         public PIDDialog()
         {
             InitializeComponent();
-            Init();
+            // Init reads the icon, which only the other constructor gives.
+            if (m_icon != null) Init();
         }
 
         /// <summary>
