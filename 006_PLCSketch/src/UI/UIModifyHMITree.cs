@@ -1208,7 +1208,7 @@ namespace PLCSketch.UI
 				{
 					if (sb.OriginalString!="" && sb.NewString!="")
 					{
-						(this.trw.SelectedNode.Tag as HMINodeGroup).SearchAndChangeDescriptionAllTree(sb.OriginalString,sb.NewString);
+						(this.trw.SelectedNode.Tag as HMINode).SearchAndChangeDescriptionAllTree(sb.OriginalString,sb.NewString);
 					}
 				}
 			}

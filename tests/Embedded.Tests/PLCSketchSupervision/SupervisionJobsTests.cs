@@ -321,6 +321,25 @@ namespace Embedded.Tests.PLCSketchSupervision
             }
         }
 
+        // HMI tree (UIModifyHMITree): Substitute on a leaf tag rewrites that tag's remark.
+        [Fact]
+        public void LeafTagIsSubstituted()
+        {
+            Project project = NewProject();
+            var hmi = new HMI { Name = "Devices", UseTele = true, HMIType = HMI.HMITypes.Namespace, ExportType = HMI.ExportTypes.THIRD_PART };
+            hmi.Root.AddNode(new HMIAnalogNode { Name = "Fout", Remark = "Pump 1 frequency", Code = 5, Address = 300200, Len = 2 });
+            using (var dlg = new UIModifyHMITree(hmi, project))
+            using (var answer = new Answerer(dlg))
+            {
+                answer.Fill["UISubstitute"] = f => { Get<TextBox>(f, "txtOriginal").Text = "Pump 1"; Get<TextBox>(f, "txtNew").Text = "Pump 2"; };
+                dlg.Show();
+                var trw = Get<TreeView>(dlg, "trw");
+                Select(trw, n => n.Tag is HMIAnalogNode);
+                Menu(dlg, "m_mnuSubstitute");
+                Assert.Equal("Pump 2 frequency", ((HMINode)trw.SelectedNode.Tag).Remark);
+            }
+        }
+
         // Supervision > scripts (double click): UIScriptEditor starts a project without a script from the entry code and
         // hands the edited text back to the project when it closes.
         [Fact]
