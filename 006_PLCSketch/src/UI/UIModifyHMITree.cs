@@ -1223,7 +1223,7 @@ namespace PLCSketch.UI
 				{
 					if (sb.Offset >0 & sb.Offset <10000)
 					{
-						(this.trw.SelectedNode.Tag as HMINodeGroup).SearchAndChangeOffsetAllTree(sb.Offset);
+						(this.trw.SelectedNode.Tag as HMINode).SearchAndChangeOffsetAllTree(sb.Offset);
 					}
 				}
 			}

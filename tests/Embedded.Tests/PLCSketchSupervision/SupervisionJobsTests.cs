@@ -321,7 +321,7 @@ namespace Embedded.Tests.PLCSketchSupervision
             }
         }
 
-        // HMI tree (UIModifyHMITree): Substitute on a leaf tag rewrites that tag's remark.
+        // HMI tree (UIModifyHMITree): Substitute and Offset substitute on a leaf tag rewrite that tag's remark and address.
         [Fact]
         public void LeafTagIsSubstituted()
         {
@@ -332,11 +332,14 @@ namespace Embedded.Tests.PLCSketchSupervision
             using (var answer = new Answerer(dlg))
             {
                 answer.Fill["UISubstitute"] = f => { Get<TextBox>(f, "txtOriginal").Text = "Pump 1"; Get<TextBox>(f, "txtNew").Text = "Pump 2"; };
+                answer.Fill["UIOffsetSubstitute"] = f => Get<NumericUpDown>(f, "numOffset").Value = 10;
                 dlg.Show();
                 var trw = Get<TreeView>(dlg, "trw");
                 Select(trw, n => n.Tag is HMIAnalogNode);
                 Menu(dlg, "m_mnuSubstitute");
                 Assert.Equal("Pump 2 frequency", ((HMINode)trw.SelectedNode.Tag).Remark);
+                Menu(dlg, "m_mnuOffsetSubstitute");
+                Assert.Equal(300210, ((HMIBaseNode)trw.SelectedNode.Tag).Address);
             }
         }
 
