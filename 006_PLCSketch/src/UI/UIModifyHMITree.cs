@@ -1500,9 +1500,9 @@ namespace PLCSketch.UI
 
 				//priority to insert
 				//Nodo Consecutivo lo uso come padre
-				if (Math.Abs(p.Y-node.Bounds.Y)>3) 
+				if (Math.Abs(p.Y-node.Bounds.Y)>3 || node.Parent==null) 
 				{
-					if (Math.Abs(p.Y-node.Bounds.Bottom) >3)
+					if (Math.Abs(p.Y-node.Bounds.Bottom) >3 || node.Parent==null)
 					{
 						//Se è una Group lo aggiungo come figlio (in prima posizione)
 						if (node.Tag is HMINodeGroup)

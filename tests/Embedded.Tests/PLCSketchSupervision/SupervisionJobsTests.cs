@@ -321,6 +321,36 @@ namespace Embedded.Tests.PLCSketchSupervision
             }
         }
 
+        // HMI tree (UIModifyHMITree): a tag dragged onto the top or bottom edge of the root (which has no parent to put
+        // it beside) is moved into the root.
+        [Fact]
+        public void HMITagDroppedOnTheRootsEdgeMovesIntoTheRoot()
+        {
+            Project project = NewProject();
+            var hmi = new HMI { Name = "Devices", UseTele = true, HMIType = HMI.HMITypes.Namespace, ExportType = HMI.ExportTypes.THIRD_PART };
+            var plant = new HMINodeGroup("Plant");
+            hmi.Root.AddNode(plant);
+            plant.AddNode(new HMIAnalogNode { Name = "Fout" });
+            plant.AddNode(new HMIAnalogNode { Name = "Iout" });
+            using (var dlg = new UIModifyHMITree(hmi, project))
+            {
+                dlg.Show();
+                var trw = Get<TreeView>(dlg, "trw");
+                TreeNode root = trw.Nodes[0];
+                foreach (int y in new[] { root.Bounds.Y + 1, root.Bounds.Bottom - 1 })
+                {
+                    Select(trw, n => n.Tag is HMIAnalogNode && n.Parent != root);
+                    var data = new DataObject();
+                    data.SetData(new dropobject(trw.SelectedNode));
+                    var at = trw.PointToScreen(new System.Drawing.Point(root.Bounds.X + 5, y));
+                    typeof(UIModifyHMITree).GetMethod("trw_DragDrop", BindingFlags.NonPublic | BindingFlags.Instance)
+                        .Invoke(dlg, new object[] { trw, new DragEventArgs(data, 0, at.X, at.Y, DragDropEffects.All, DragDropEffects.Move) });
+                }
+                Assert.Equal(new[] { "Plant", "Fout", "Iout" }, dlg.HMI.Root.Nodes.Cast<HMINode>().Select(n => n.Name));
+                Assert.Empty(((HMINodeGroup)dlg.HMI.Root.Nodes[0]).Nodes);
+            }
+        }
+
         // HMI tree (UIModifyHMITree): Substitute and Offset substitute on a leaf tag rewrite that tag's remark and address.
         [Fact]
         public void LeafTagIsSubstituted()
