@@ -121,7 +121,7 @@ namespace PLCSketch {
                 try
                 {
                     // OpenOrCreate combined with read-only access throws if the file is missing,
-                    // because the file cannot be created. The empty catch below then hides that
+                    // because the file cannot be created. The catch below then reports that
                     // failure, along with any failure to deserialize.
                     stream = new FileStream(fileDialog.FileName, FileMode.OpenOrCreate, FileAccess.Read);
                     BinarySerializer bs = new BinarySerializer();
@@ -197,8 +197,9 @@ namespace PLCSketch {
                     this.trwExplorer.SelectedNode = node;
                     this.Project.HMIs.Add(hmi);
                 }
-                catch
+                catch (Exception ex)
                 {
+                    MessageBox.Show(this, ex.Message, App.Resources.GetString("STRING_IMPORTDBLIBRARY"), MessageBoxButtons.OK, MessageBoxIcon.Error);
                 }
                 finally
                 {

@@ -115,6 +115,25 @@ namespace Embedded.Tests.PLCSketchSupervisionMain
             Assert.Equal(7, code);
         }
 
+        // HMI > add from file, on a file that holds no HMI: the user is told it can't be read, and nothing is added.
+        [Fact]
+        public void HMIFileThatCannotBeReadIsReported()
+        {
+            string file = Path.Combine(Sketch.Root, "notes.hmi");
+            Sketch.Run(() =>
+            {
+                Project();
+                File.WriteAllText(file, "not an HMI");
+                int count = project.HMIs.Count;
+                Sketch.Select(n => n is HMIsNode);
+                Sketch.Answer(f => Sketch.Open(f, file), f => Sketch.Open(f, file));
+                using (var own = new OpenFileDialog { InitialDirectory = Sketch.Root }) own.ShowDialog();
+                Sketch.Click("m_mnuHMIAddFromFile_Click");
+                Assert.Equal(count, project.HMIs.Count);
+            });
+            Assert.Contains(Sketch.Seen, s => s.StartsWith("MessageBox"));
+        }
+
         // HMI and Panels > copy, paste (on the group) and delete (answered Yes): each reaches the project's list.
         [Fact]
         public void HMIAndPanelAreCopiedPastedAndDeleted()
