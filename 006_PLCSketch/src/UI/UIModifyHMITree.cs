@@ -764,7 +764,10 @@ namespace PLCSketch.UI
                                 FillTree(trw.SelectedNode.Nodes, newlist, -1);                                
                             }
 						}
-						catch{}
+						catch(Exception ex)
+						{
+							MessageBox.Show(this,ex.Message,App.Resources.GetString("STRING_IMPORTDBLIBRARY"),MessageBoxButtons.OK,MessageBoxIcon.Error);
+						}
 						finally
 						{
 							if (s!=null)

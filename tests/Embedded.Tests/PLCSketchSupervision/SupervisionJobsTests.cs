@@ -294,6 +294,26 @@ namespace Embedded.Tests.PLCSketchSupervision
             }
         }
 
+        // HMI tree > add from file (UIModifyHMITree), on a file that holds no HMI: the user is told it can't be read.
+        [Fact]
+        public void HMIFileThatCannotBeReadIsReportedInTheTree()
+        {
+            Project project = NewProject();
+            var hmi = new HMI { Name = "Devices", UseTele = true, HMIType = HMI.HMITypes.Namespace, ExportType = HMI.ExportTypes.THIRD_PART };
+            string file = Path.Combine(project.Path, "notes.hmi");
+            File.WriteAllText(file, "not an HMI");
+            using (var dlg = new UIModifyHMITree(hmi, project))
+            using (var answer = new Answerer(dlg) { FileName = file })
+            {
+                using (var own = new OpenFileDialog { InitialDirectory = project.Path }) own.ShowDialog();
+                dlg.Show();
+                Get<TreeView>(dlg, "trw").SelectedNode = Get<TreeView>(dlg, "trw").Nodes[0];
+                Menu(dlg, "m_mnuHMIAddFromFile");
+                Assert.Contains(answer.Dialogs, d => d.StartsWith("MessageBox"));
+                Assert.Empty(dlg.HMI.Root.Nodes);
+            }
+        }
+
         // HMI tree (UIModifyHMITree): a group dragged without Ctrl onto the middle of a group inside it stays where it was.
         [Fact]
         public void HMIGroupDroppedIntoItsOwnSubgroupIsKept()
