@@ -26,14 +26,14 @@ namespace PLCSketch
 	    {
             // Default source for a new C program, made of a banner header and an empty main body.
             StringBuilder sb = new StringBuilder();
-            sb.Append("\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\"); sb.Append("\n");
-            sb.Append(@"\\ C Language Program");sb.Append("\n");
-            sb.Append(@"\\");sb.Append("\n");
-            sb.Append(@"\\");sb.Append("\n");
-            sb.Append("\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\"); sb.Append("\n");
+            sb.Append("/////////////////////////////////////////////////////////////"); sb.Append("\n");
+            sb.Append(@"// C Language Program");sb.Append("\n");
+            sb.Append(@"//");sb.Append("\n");
+            sb.Append(@"//");sb.Append("\n");
+            sb.Append("/////////////////////////////////////////////////////////////"); sb.Append("\n");
             sb.Append(@"main()");sb.Append("\n");
             sb.Append(@"{");sb.Append("\n");
-            sb.Append(@"\\ Scriver il codice qui"); sb.Append("\n");
+            sb.Append(@"// Scriver il codice qui"); sb.Append("\n");
             sb.Append(@"}"); sb.Append("\n");
 	        Code = sb.ToString();
 	    }			
