@@ -624,9 +624,9 @@ namespace PLCSketch
             eu.ID = 200;
             eu.Range = EU.Ranges.RESISTANCE_B;
             eu.CompatibleHardwareType = ADCSetting.ADCChannelType.INPUT_R1600;
-            eu.FormulaX = "Me/37.8739872";
+            eu.FormulaX = "Me/40.2227616";
             // Ohm values are scaled by 10 and keep one decimal: 1600 ohm is held as 16000.
-            eu.FormulaXInv = "Me*37.8739872";            eu.FormulaY = "Me/10";
+            eu.FormulaXInv = "Me*40.2227616";            eu.FormulaY = "Me/10";
             eu.FormulaYInv = "Me*10";            eu.Name = "Ohmetro 0-1600 ohm";
             // X and Y are the same, so the reading is the measured resistance itself.
             eu.AddRange(new double[] { 0, 1600 }, new double[] { 0, 1600 });

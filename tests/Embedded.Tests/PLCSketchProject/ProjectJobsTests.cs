@@ -463,6 +463,20 @@ namespace Embedded.Tests.PLCSketchProject
             });
         }
 
+        // The sensor table "Ohmetro 0-1600 ohm" on an R1600 input: the count that input gives for
+        // 1000 ohm reads 1000 ohm (it read about 1062).
+        [Fact]
+        public void OhmmeterReadsTheResistanceOfItsInput()
+        {
+            EU eu = Sketch.Run(() => { App.LoadEUs(); return App.EUs.Cast<EU>().Single(u => u.Name == "Ohmetro 0-1600 ohm"); });
+            var parser = new global::LorleLor.Math.DoubleParser();
+            parser.AddVariable("Me", 1000);
+            double count = parser.Evaluate(EU.GetXInvFormula(ADCSetting.ADCChannelType.INPUT_R1600));
+            parser = new global::LorleLor.Math.DoubleParser();
+            parser.AddVariable("Me", count);
+            Assert.Equal(1000, parser.Evaluate(eu.FormulaX), 1);
+        }
+
         // Tools > Factory: the advanced login refuses a wrong password; the tools stay closed.
         [Fact]
         public void FactoryToolsRefuseAWrongLogin()
