@@ -246,12 +246,13 @@ namespace PLCSketch.UI
 			m_maxsamples = 0;
 			for (int count=0; count<m_adctotune.Count; count++)
 			{
-				if (((ADCSetting)m_adctotune[count]).Samples.Length > m_maxsamples)
+				if (count == 0 || ((ADCSetting)m_adctotune[count]).Samples.Length < m_maxsamples)
 				{
 					m_maxsamples = ((ADCSetting)m_adctotune[count]).Samples.Length;
 				}
 			}
-			// Every per-sample array is sized inputs × longest Samples array.
+			// Every per-sample array is sized inputs × shortest Samples array: the inputs are tuned
+			// together on the samples they all have.
 			m_measuredvalues = new int[m_adctotune.Count,m_maxsamples];
             m_oldmeasuredvalues = new int[m_adctotune.Count, m_maxsamples];
 			m_samples = new float[m_adctotune.Count,m_maxsamples];
@@ -260,8 +261,6 @@ namespace PLCSketch.UI
 			{
 				for (int samplecount=0; samplecount <= m_measuredvalues.GetUpperBound(1); samplecount++)
 				{
-					// Assumes every input has at least m_maxsamples samples; a shorter Samples
-					// array makes this index throw.
 					m_samples[adccount,samplecount] = ((ADCSetting)m_adctotune[adccount]).Samples[samplecount];
 				}
 			}

@@ -172,6 +172,28 @@ namespace Embedded.Tests.PLCSketchDevice
             Assert.True(charted);
         }
 
+        // A 0-10 V input (four samples) and a 4-20 mA input (two) tuned together: the wizard opens
+        // on the controller and offers Next (it threw as it was made).
+        [Fact]
+        public void AdcWizardOpensForInputsWithDifferentSampleCounts()
+        {
+            var plc = m_jobs.Other<CPUC_IOMIX010V>("DDCCompact");
+            var volts = new ADCSetting { Name = "AI1", Type = ADCSetting.ADCChannelType.INPUT_010V };
+            var amps = new ADCSetting { Name = "AI2", Type = ADCSetting.ADCChannelType.INPUT_420mA };
+            volts.SetDefault();
+            amps.SetDefault();
+            var inputs = new System.Collections.ArrayList { volts, amps };
+            bool offered = false;
+            Sketch.Run(() =>
+            {
+                var wizard = new global::PLCSketch.UI.UIADCTuning(ref inputs, plc);
+                Sketch.Answer(f => { offered = Sketch.Get<Control>(f, "btnNext").Enabled; f.Close(); });
+                wizard.ShowDialog(Sketch.Form);
+                App.Channel.Close();
+            });
+            Assert.True(offered);
+        }
+
         // Tools > DAC tune: the first outputs are checked, one per reading of a step, and each
         // step of the wizard (2 V, then 8 V) types what the meter reads on them; then Write.
         void TuneDacs(CPUC_IOMIX010V plc, params string[][] steps)
