@@ -319,7 +319,7 @@ namespace PLCSketch.UI
                 dato.TextAlign = HorizontalAlignment.Left;
                 // The box accepts at most 6 characters. Parsing and range checking happen only
                 // when Next is pressed.
-                dato.Filter = ExTextBox.Filters.Char_1234567890;
+                dato.Filter = ExTextBox.Filters.ANALOG_CUT_DIGIT;
                 dato.MaxLength = 6;
                 dato.Location = new Point(160, position);
                 nome.Location = new Point(10, position);

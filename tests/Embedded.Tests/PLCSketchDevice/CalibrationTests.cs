@@ -194,6 +194,34 @@ namespace Embedded.Tests.PLCSketchDevice
             Assert.True(offered);
         }
 
+        // Advanced properties, DAC tune of a stand-alone controller's outputs: the meter's reading
+        // is typed with its decimals (the box took digits alone: 2.1 became 21).
+        [Fact]
+        public void DacWizardTakesAReadingWithDecimals()
+        {
+            var plc = m_jobs.Other<PLC_IO22MIX010V>("StandAlonePLC");
+            var board = (BoardBase)plc.Boards.boardslist[0];
+            var outputs = new System.Collections.ArrayList(board.DACs);
+            string typed = null;
+            Sketch.Run(() =>
+            {
+                var wizard = new global::PLCSketch.UI.UIDACRemoteTuning(ref outputs, board, null);
+                Sketch.Answer(f =>
+                {
+                    Control box = Sketch.Get<Control[]>(f, "m_textboxes")[0];
+                    foreach (char c in "2.1")
+                    {
+                        var m = System.Windows.Forms.Message.Create(box.Handle, 0x102, (IntPtr)c, IntPtr.Zero);
+                        typeof(Control).GetMethod("WndProc", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).Invoke(box, new object[] { m });
+                    }
+                    typed = box.Text;
+                    f.Close();
+                });
+                wizard.ShowDialog(Sketch.Form);
+            });
+            Assert.Equal("2.1", typed);
+        }
+
         // Tools > DAC tune: the first outputs are checked, one per reading of a step, and each
         // step of the wizard (2 V, then 8 V) types what the meter reads on them; then Write.
         void TuneDacs(CPUC_IOMIX010V plc, params string[][] steps)
