@@ -2763,6 +2763,7 @@ namespace PLCSketch.UI
                 result = true;
                 if (bridge)
                 {
+                    App.Channel.Open(App.ConnectionType);
                     if (!m_board.Remote)
                     {
                         bp = new I2CBoardProtocol(m_tmpplccode);
@@ -2772,6 +2773,7 @@ namespace PLCSketch.UI
                         bp = new RS485BoardProtocol(m_tmpplccode);
                     }
                     result = bp.SetCPUAsProxy();
+                    App.Channel.Close();
                 }
                 // Writes follow their own order, with the DAC tune table always last. Each write
                 // runs only while all earlier ones succeeded.
