@@ -199,7 +199,7 @@ namespace Embedded.Tests.PLCSketchDevice
         [Fact]
         public void DacWizardTakesAReadingWithDecimals()
         {
-            var plc = m_jobs.Other<PLC_IO22MIX010V>("StandAlonePLC");
+            var plc = m_jobs.Other<PLC_IO22MIXR10K>("StandAlonePLC");
             var board = (BoardBase)plc.Boards.boardslist[0];
             var outputs = new System.Collections.ArrayList(board.DACs);
             string typed = null;
