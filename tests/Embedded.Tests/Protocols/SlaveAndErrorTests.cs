@@ -111,6 +111,33 @@ namespace Embedded.Tests.Protocols
         }
 
         [Fact]
+        public void SlaveEngine_AddsAMasterThatConnectsWhileAReceiveHoldsTheLockOnlyAfterIt()
+        {
+            // A receive callback walks and changes the masters under the engine's lock.
+            int port = ChannelTests.FreePort(), connected = 0;
+            IOSlaveEngine slave = new IOSlaveEngine();
+            slave.ClientConnected += (s, e) => connected++;
+            slave.StartListener("localhost", port);
+            try
+            {
+                TcpClient master;
+                lock (slave)
+                {
+                    master = new TcpClient("localhost", port);
+                    Thread.Sleep(500);
+                    Assert.Equal(0, connected);
+                }
+                for (int i = 0; i < 30 && connected == 0; i++) Thread.Sleep(100);
+                Assert.Equal(1, connected);
+                master.Close();
+            }
+            finally
+            {
+                slave.Close();
+            }
+        }
+
+        [Fact]
         public void OPCNetServer_BuildsUdpChannelsThatFollowTheirRoutingTable()
         {
             int port = ChannelTests.FreePort(), routed = ChannelTests.FreePort();

@@ -121,14 +121,17 @@ namespace SelriVo.IO.Drivers.Slave
             SocketState state = new SocketState();
 
             // Over the limit the new socket is dropped, and the listener waits for the next client.
-            if (m_masters.Count >= MaxMasters)
+            lock (this)
             {
-                acceptsocket.Disconnect(false);
-                m_listener.Listen();
-                return;
-            }
+                if (m_masters.Count >= MaxMasters)
+                {
+                    acceptsocket.Disconnect(false);
+                    m_listener.Listen();
+                    return;
+                }
 
-            m_masters.Add(state);
+                m_masters.Add(state);
+            }
 
             state.Socket = acceptsocket;            
             // Receives one byte at a time so MatchProtocolMessage can test for a complete frame
