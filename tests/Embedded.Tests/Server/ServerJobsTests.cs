@@ -63,6 +63,14 @@ namespace Embedded.Tests.Server
         }
 
         [Fact]
+        public void LoginCopyOfAUserKeepsItsID()
+        {
+            // CheckAuthentication hands the session a clone of the user of Users.xml.
+            User user = new User("Operator", "oper", "oper1", User.SecurityCategories.Maintainer) { ID = 3 };
+            Assert.Equal(3, ((User)user.Clone()).ID);
+        }
+
+        [Fact]
         public void UserCallsBeforeLoginAreRefused()
         {
             using (Client c = m_server.Connect())

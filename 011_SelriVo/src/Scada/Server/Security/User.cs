@@ -188,13 +188,15 @@ namespace Scada.Server.Security
             try
             {
                 ms = new System.IO.MemoryStream();
-                // The copy is made by an XML round trip. ID is XmlIgnore, so the clone gets 0 from
-                // the constructor. If any step throws, null is returned.
+                // The copy is made by an XML round trip. ID is XmlIgnore, so it is copied after it.
+                // If any step throws, null is returned.
                 System.Xml.Serialization.XmlSerializer x = new System.Xml.Serialization.XmlSerializer(this.GetType());
                 x.Serialize(ms, this);
                 ms.Flush();
                 ms.Position = 0;
-                return x.Deserialize(ms);
+                User copy = (User)x.Deserialize(ms);
+                copy.ID = ID;
+                return copy;
             }
             catch
             {
