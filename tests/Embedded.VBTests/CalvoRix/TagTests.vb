@@ -91,5 +91,17 @@ Namespace CalvoRix
             Assert.False(Clock.CorruptsData)
             Assert.Equal(New Date(2025, 3, 15, 12, 45, 0), Clock.Value)
         End Sub
+
+        ' The clock writes the weekday above the BCD month: the date it writes reads back.
+        <Fact>
+        Public Sub APICClockReadsBackTheDateItWrites()
+            Dim Clock As New PICClockTag
+            Dim Read As Global.CalvoRix.Client.Network.ReadBufferMission = Clock.CreatePollingMission()
+            Read.Buffer = CType(Clock.GetWriteMission(New Date(2025, 3, 15, 12, 45, 0), Nothing, Nothing), Global.CalvoRix.Client.Network.SpecialMission).BufferToSend
+            Read.Invalid = False
+            Clock.GetMission(Read)
+            Assert.False(Clock.CorruptsData)
+            Assert.Equal(New Date(2025, 3, 15, 12, 45, 0), Clock.Value)
+        End Sub
     End Class
 End Namespace
