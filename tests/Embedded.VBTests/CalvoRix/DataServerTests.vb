@@ -372,5 +372,23 @@ Namespace CalvoRix
             Receiver.Connection.Stop()
             Listener.Stop()
         End Sub
+
+        ' A port another program holds is reported (the box is closed as a user would), not dropped.
+        <Fact>
+        Public Sub AServerThatCannotListenOnItsPortSaysSo()
+            Dim Taken As New TcpListener(IPAddress.Loopback, 0)
+            Taken.Start()
+            Dim Server As New TCPIPServer(CType(Taken.LocalEndpoint, IPEndPoint).Port, "127.0.0.1")
+            Server.Listen()
+            Dim Box As Form = Nothing
+            Dim Limit As Date = Now.AddSeconds(30)
+            While Box Is Nothing AndAlso Now < Limit
+                Threading.Thread.Sleep(50)
+                Box = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(w) w.GetType().Name = "MessageBoxForm")
+            End While
+            Taken.Stop()
+            Assert.NotNull(Box)
+            Box.Invoke(New Action(AddressOf Box.Close))
+        End Sub
     End Class
 End Namespace

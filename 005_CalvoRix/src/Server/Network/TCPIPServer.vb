@@ -72,8 +72,9 @@ Public Class TCPIPServer
                 mClientConnections.Add(NewClientConnection)
             End While
             'We are disposings ...return ....
-        Catch
-
+        Catch ex As Exception
+            'Close stops the listener once the network thread is gone; any other failure (a port in use, an address not valid) is shown
+            If Not mNetworkThread Is Nothing Then Common.Resources.Messages.ShowMessageDialog(ex)
         End Try
     End Sub
     Protected Overrides Sub onMessageReceived(ByVal TCPMessage As TCPMessage)
