@@ -373,22 +373,38 @@ Namespace CalvoRix
             Listener.Stop()
         End Sub
 
-        ' A port another program holds is reported (the box is closed as a user would), not dropped.
-        <Fact>
-        Public Sub AServerThatCannotListenOnItsPortSaysSo()
-            Dim Taken As New TcpListener(IPAddress.Loopback, 0)
-            Taken.Start()
-            Dim Server As New TCPIPServer(CType(Taken.LocalEndpoint, IPEndPoint).Port, "127.0.0.1")
-            Server.Listen()
+        ''' <summary>Waits for the error box the server shows and closes it as a user would.</summary>
+        Private Shared Sub CloseTheErrorBox()
             Dim Box As Form = Nothing
             Dim Limit As Date = Now.AddSeconds(30)
             While Box Is Nothing AndAlso Now < Limit
                 Threading.Thread.Sleep(50)
                 Box = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(w) w.GetType().Name = "MessageBoxForm")
             End While
-            Taken.Stop()
             Assert.NotNull(Box)
             Box.Invoke(New Action(AddressOf Box.Close))
+        End Sub
+
+        ' A port another program holds is reported, not dropped.
+        <Fact>
+        Public Sub AServerThatCannotListenOnItsPortSaysSo()
+            Dim Taken As New TcpListener(IPAddress.Loopback, 0)
+            Taken.Start()
+            Dim Server As New TCPIPServer(CType(Taken.LocalEndpoint, IPEndPoint).Port, "127.0.0.1")
+            Server.Listen()
+            CloseTheErrorBox()
+            Taken.Stop()
+        End Sub
+
+        ' A server whose address is a name, not an address, says so and then closes as its start does at exit.
+        <Fact>
+        Public Sub AServerWhoseAddressIsNotValidSaysSoAndCloses()
+            Dim Server As New TCPIPServer(13, "myhost")
+            Server.SetMessagesLocker(New ListMessages, New Threading.ReaderWriterLock)
+            Server.Start()
+            Server.Listen()
+            CloseTheErrorBox()
+            Server.Close()
         End Sub
     End Class
 End Namespace

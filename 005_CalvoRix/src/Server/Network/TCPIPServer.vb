@@ -36,7 +36,8 @@ Public Class TCPIPServer
     End Sub
     Public Overrides Sub Close()
         MyBase.Close()
-        mTCPListener.Stop()
+        'No listener is made when the address is not valid
+        If Not mTCPListener Is Nothing Then mTCPListener.Stop()
         Dim Connection As ClientConnection
         'Disconnect the listen thread and set it free !
         For Each Connection In mClientConnections
