@@ -102,6 +102,7 @@ Namespace CalvoRix
             Clock.GetMission(Read)
             Assert.False(Clock.CorruptsData)
             Assert.Equal(New Date(2025, 3, 15, 12, 45, 0), Clock.Value)
+            Assert.Equal(DayOfWeek.Saturday, Clock.DayOfWeek)
         End Sub
     End Class
 End Namespace

@@ -888,8 +888,8 @@ Namespace Client.SystemStructure
                             d = Integer.Parse(Hex(m.Buffer(2) And &H3F).PadLeft(2, "0"c))
                             ' DayOfWeek is assigned before the month and the date are parsed, so
                             ' it can change even when the rest of the reply is rejected.
-                            DayOfWeek = DayToPC(m.Buffer(5))
                             ' Bits 5-7 of the month byte carry the weekday, as GetWriteMission packs them.
+                            DayOfWeek = DayToPC(m.Buffer(3) >> 5)
                             mo = Integer.Parse(Hex(m.Buffer(3) And &H1F).PadLeft(2, "0"c))
                             ' The year byte is plain binary, offset from 2000.
                             y = m.Buffer(4) + 2000
