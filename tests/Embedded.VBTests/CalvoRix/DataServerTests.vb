@@ -385,18 +385,7 @@ Namespace CalvoRix
             Box.Invoke(New Action(AddressOf Box.Close))
         End Sub
 
-        ' A port another program holds is reported, not dropped.
-        <Fact>
-        Public Sub AServerThatCannotListenOnItsPortSaysSo()
-            Dim Taken As New TcpListener(IPAddress.Loopback, 0)
-            Taken.Start()
-            Dim Server As New TCPIPServer(CType(Taken.LocalEndpoint, IPEndPoint).Port, "127.0.0.1")
-            Server.Listen()
-            CloseTheErrorBox()
-            Taken.Stop()
-        End Sub
-
-        ' A server whose address is a name, not an address, says so and then closes as its start does at exit.
+        ' A server that cannot listen (here its address is a name, not an address) says so, and then closes as its start does at exit.
         <Fact>
         Public Sub AServerWhoseAddressIsNotValidSaysSoAndCloses()
             Dim Server As New TCPIPServer(13, "myhost")

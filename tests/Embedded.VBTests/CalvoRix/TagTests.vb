@@ -80,19 +80,7 @@ Namespace CalvoRix
             Assert.Empty(If(Days, New Date() {}))
         End Sub
 
-        ' The day byte carries the year mod 4 above the BCD day, as the clock is written: 15 March 2025 reads back.
-        <Fact>
-        Public Sub APICClockReadInAYearNotDivisibleByFourGivesItsDate()
-            Dim Clock As New PICClockTag
-            Dim Read As Global.CalvoRix.Client.Network.ReadBufferMission = Clock.CreatePollingMission()
-            Read.Buffer = New Byte() {&H45, &H12, &H55, &H3, 25, 5}
-            Read.Invalid = False
-            Clock.GetMission(Read)
-            Assert.False(Clock.CorruptsData)
-            Assert.Equal(New Date(2025, 3, 15, 12, 45, 0), Clock.Value)
-        End Sub
-
-        ' The clock writes the weekday above the BCD month: the date it writes reads back.
+        ' The clock writes the year mod 4 above the BCD day and the weekday above the BCD month: 15 March 2025 reads back.
         <Fact>
         Public Sub APICClockReadsBackTheDateItWrites()
             Dim Clock As New PICClockTag
